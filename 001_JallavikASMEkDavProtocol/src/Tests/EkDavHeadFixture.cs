@@ -1,0 +1,6 @@
+namespace Jallavik.ASM.EkDavProtocol.Tests
+{
+    internal class EkDavHeadFixture
+    {
+    }
+}

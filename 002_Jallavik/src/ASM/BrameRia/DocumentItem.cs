@@ -1,0 +1,9 @@
+namespace Jallavik.ASM.BrameRia
+{
+	/// <summary>
+	/// Holds no members.
+	/// </summary>
+	class DocumentItem
+	{
+	}
+}

@@ -1,0 +1,98 @@
+using Jallavik.Cloud.Azure;
+using System;
+using System.Collections.Generic;
+using System.IO;
+using Microsoft.WindowsAzure.StorageClient;
+
+namespace Jallavik.Cloud.Azure.Blob
+{
+	public class DirectoryBlob
+	{
+		/// <summary>
+		/// Create folder references
+		/// </summary>
+		/// <param name="path"></param>
+		public static void CreateDirectory(String path)
+		{
+			string containerAddress;
+			// A folder is stored as a blob with no content at the converted path.
+			AzureStorageHelper.TryConvertPath(path, out path, out containerAddress);
+			CloudBlob blob = AzureStorageHelper.CmsContainer(containerAddress).GetBlobReference(path);
+			blob.UploadFromStream(new MemoryStream());
+		}
+		public static bool Exists(string path) {
+			if (String.IsNullOrEmpty(path)) return false;
+			string containerAddress;
+			AzureStorageHelper.TryConvertPath(path, out path, out containerAddress);
+
+			/* if path is empty then the user is querying whether the container exists */
+			if (String.IsNullOrEmpty(path) && AzureStorageHelper.CmsContainer(containerAddress) != null) {
+				return true;
+			}
+			CloudBlob blob = AzureStorageHelper.CmsContainer(containerAddress).GetBlobReference(path);
+			try {
+				blob.FetchAttributes();
+				return true;
+			} catch (StorageClientException) {
+				return false;
+			}
+		}
+
+		/// <summary>
+		/// Delete a folder reference
+		/// </summary>
+		/// <param name="path"></param>
+		public static void Delete(String path, bool recursive = true) {
+			string containerAddress;
+			AzureStorageHelper.TryConvertPath(path, out path, out containerAddress);
+			//delete every thing inside this folder
+			DeleteRecursively(path, recursive);
+			CloudBlob blob = AzureStorageHelper.CmsContainer(containerAddress).GetBlobReference(path);
+			blob.DeleteIfExists();
+		}
+		private static void DeleteRecursively(string directory, bool recursive) {
+			// The directory reference is resolved against the account's blob client, so the
+			// directory name must be an absolute blob URI.
+			CloudBlobDirectory dir = CmsContainers.StorageAccount.CreateCloudBlobClient().GetBlobDirectoryReference(directory);
+			var items = dir.ListBlobs();
+			foreach (var listBlobItem in items) {
+				if (listBlobItem.GetType() == typeof(CloudBlockBlob)) {
+					CmsContainers.StorageAccount.CreateCloudBlobClient().GetBlobReference(listBlobItem.Uri.AbsoluteUri).DeleteIfExists();
+				} else if (listBlobItem.GetType() == typeof(CloudBlobDirectory)) {
+					if (recursive)
+					{
+						CmsContainers.StorageAccount.CreateCloudBlobClient().GetBlobReference(listBlobItem.Uri.AbsoluteUri).DeleteIfExists();
+						// Subdirectories are only entered when recursive is true. With false, only
+						// block blobs directly in the folder are removed.
+						DeleteRecursively(listBlobItem.Uri.AbsoluteUri, recursive);
+                    }
+				}
+			}
+		}
+
+		/// <summary>
+		/// Return all blob in a given path
+		/// </summary>
+		/// <param name="path"></param>
+		/// <param name="searchPattern"></param>
+		/// <param name="searchOption"></param>
+		/// <returns></returns>
+		public static string[] GetFiles(String path, string searchPattern = "", SearchOption searchOption = SearchOption.AllDirectories) {
+			List<string> blob = new List<string>();
+			string containerAddress;
+			AzureStorageHelper.TryConvertPath(path, out path, out containerAddress);
+			// Builds an absolute URI: endpoint plus container plus path.
+			string containerAbsoluteBasePath = CmsContainers.StorageAccount.BlobEndpoint.ToString() + containerAddress + "/" + path;
+			CloudBlobDirectory dir = CmsContainers.StorageAccount.CreateCloudBlobClient().GetBlobDirectoryReference(containerAbsoluteBasePath);
+			var items = dir.ListBlobs();
+			// Only block blobs directly under the path are returned as absolute URIs.
+			// searchPattern and searchOption are not applied.
+			foreach (var listBlobItem in items) {
+				if (listBlobItem.GetType() == typeof(CloudBlockBlob)) {
+					blob.Add(listBlobItem.Uri.AbsoluteUri);
+				}
+			}
+			return blob.ToArray();
+		}
+	}
+}

@@ -1,0 +1,201 @@
+namespace Jallavik.Cms.Analytics.Providers
+{
+    using System;
+    using System.Collections;
+    using System.Collections.Generic;
+    using System.Configuration;
+    using System.Configuration.Provider;
+    using System.Web.Configuration;
+    using Jallavik.Cms.Analytics.InternalSupport.DAL;
+    using Jallavik.Cms.Framework.Analytics.BusinessAnalytics;
+
+	/// <summary>
+	/// BusinessAnalyticsQueryProvider
+	/// </summary>
+    public abstract class BusinessAnalyticsQueryProvider : ProviderBase, IBusinessAnalyticsQueryProvider, Jallavik.Cms.ICmsObject
+	{
+		#region Constructors
+
+        public BusinessAnalyticsQueryProvider()
+		{
+		}
+
+		#endregion
+
+		#region Properties
+
+        public Jallavik.Cms.Common.EkRequestInformation RequestInformation { get; set; }
+
+        public IBusinessAnalyticsQueryDal BusinessAnalyticsQueryDal { get; set; }
+		#endregion
+
+		#region Methods
+        #region Abstract Methods
+
+        public abstract IList<string> GetReportNameList();
+
+        public abstract IList<IAnalyticsEventItem> GetList(IAnalyticsQueryRequest queryRequest);
+
+        public abstract IList<IContentEventItem> GetList(IContentQueryRequest queryRequest);
+
+        public abstract void UpdateReportData(string eventName, DateTime eventDate);
+        #endregion
+		#endregion
+	}
+
+    /// <summary>
+    /// Typed collection that rejects any provider not derived from BusinessAnalyticsQueryProvider,
+    /// so the indexer's cast cannot fail.
+    /// </summary>
+    public class BusinessAnalyticsQueryProviderCollection : ProviderCollection
+    {
+        /// <summary>
+        /// BusinessAnalyticsQueryProviderCollection
+        /// </summary>
+        public BusinessAnalyticsQueryProvider this[string name]
+        {
+            get { return (BusinessAnalyticsQueryProvider)base[name]; }
+        }
+
+        /// <summary>
+        /// Add
+        /// </summary>
+        public override void Add(ProviderBase provider)
+        {
+            if (provider == null)
+                throw new ArgumentNullException("provider");
+            if (!(provider is BusinessAnalyticsQueryProvider))
+                throw new ArgumentException
+                    ("Invalid provider type", "provider");
+            base.Add(provider);
+        }
+    }
+
+    /// <summary>
+    /// Maps the businessAnalyticsQueryProvider config section: a providers list plus an optional
+    /// defaultProvider name.
+    /// </summary>
+    public class BusinessAnalyticsQueryProviderConfiguration : ConfigurationSection
+    {
+        /// <summary>
+        /// Providers
+        /// </summary>
+        [ConfigurationProperty("providers")]
+        public ProviderSettingsCollection Providers
+        {
+            get { return (ProviderSettingsCollection)base["providers"]; }
+        }
+        [ConfigurationProperty("defaultProvider")]
+        public string DefaultProvider
+        {
+            get { return (string)base["defaultProvider"]; }
+            set { base["defaultProvider"] = value; }
+        }
+    }
+    /// <summary>
+    /// Loads query providers once per AppDomain from configuration, in the static constructor.
+    /// </summary>
+    internal class BusinessAnalyticsQueryProviderManager
+    {
+        private static BusinessAnalyticsQueryProviderCollection _providers;
+        private static BusinessAnalyticsQueryProvider _defaultProvider;
+
+        /// <summary>
+        /// BusinessAnalyticsQueryProviderManager
+        /// </summary>
+        static BusinessAnalyticsQueryProviderManager()
+        {
+            Initialize();
+        }
+
+        /// <summary>
+        /// Initialize
+        /// </summary>
+        private static void Initialize()
+        {
+            // Created before the section check so Providers and the helpers below see an empty
+            // collection rather than null when the section is absent.
+            _providers = new BusinessAnalyticsQueryProviderCollection();
+            BusinessAnalyticsQueryProviderConfiguration section = (BusinessAnalyticsQueryProviderConfiguration)ConfigurationManager.GetSection("businessAnalyticsQueryProvider");
+            
+            // Without the section, Provider stays null.
+            if (section == null)
+                return;
+
+            ProvidersHelper.InstantiateProviders(section.Providers,
+                                                  _providers, typeof(BusinessAnalyticsQueryProvider));
+            // Locks the collection so later code cannot add or remove providers.
+            _providers.SetReadOnly();
+
+            _defaultProvider = _providers[section.DefaultProvider];
+
+            // An unnamed or unknown default falls back to the first configured provider; with
+            // none, Provider stays null.
+            if (_defaultProvider == null)
+            {
+                IEnumerator ie = _providers.GetEnumerator();
+                if (ie.MoveNext())
+                { _defaultProvider = ie.Current as BusinessAnalyticsQueryProvider; }
+            }
+        }
+
+        public static BusinessAnalyticsQueryProviderCollection Providers
+        {
+            get { return _providers; }
+        }
+
+        public static BusinessAnalyticsQueryProvider Provider
+        {
+            get { return _defaultProvider; }
+        }
+ 
+        public static List<string> GetProviderList()
+        {
+            List<string> list = new List<string>();
+            IEnumerator ie = _providers.GetEnumerator();
+            while (ie.MoveNext())
+            {
+                BusinessAnalyticsQueryProvider provider = (BusinessAnalyticsQueryProvider)ie.Current;
+                list.Add(provider.Name);
+            }
+            if (list.Count > 0)
+            {
+                // Names are returned sorted, not in configuration order.
+                list.Sort();
+            }
+            return list;
+        }
+
+        public static bool HasProviders()
+        {
+            return _providers.GetEnumerator().MoveNext();
+        }
+
+        /// <summary>
+        /// HasProvider
+        /// </summary>
+        public static bool HasProvider(string providerName)
+        {
+            // Matching is exact and case-sensitive; a null name is not caught here and simply
+            // matches nothing.
+            if (providerName == "")
+            {
+                return false;
+            }
+            bool found = false;
+
+            // See if providerName is found in the provider collection
+            IEnumerator ie = _providers.GetEnumerator();
+            while (ie.MoveNext())
+            {
+                BusinessAnalyticsQueryProvider provider = (BusinessAnalyticsQueryProvider)ie.Current;
+                if (providerName == provider.Name)
+                {
+                    found = true;
+                    break;
+                }
+            }
+            return found;
+        }
+    }
+}

@@ -1,0 +1,40 @@
+using System.Configuration.Provider;
+using System.Data;
+
+namespace Jallavik.Cms.Commerce.Subscriptions {
+    /// <summary>
+    /// Base for subscription handlers that act on order events and store per-entry subscription
+    /// data.
+    /// </summary>
+    public abstract class SubscriptionTypeProvider : ProviderBase {
+        private Jallavik.Cms.Common.EkRequestInformation _requestInfo;
+
+        /// <summary>
+        /// Fetched once per provider instance and reused after that.
+        /// </summary>
+        protected Jallavik.Cms.Common.EkRequestInformation RequestInformation {
+            get {
+                if (_requestInfo == null) {
+                    _requestInfo = ObjectFactory.GetRequestInfoProvider().GetRequestInformation();
+                }
+                return _requestInfo;
+            }
+        }
+
+        /// <summary>
+        /// Tells whether an entry may be bought again while its subscription is active.
+        /// </summary>
+        public abstract bool CanReSubscribe(long entryId, long entryLanguage);
+        public abstract void ProcessSubscription(long orderId, string recurringTransactionId, string transactionId);
+        public abstract void CancelSubscription(long orderId, string recurringTransactionId);
+        public abstract void ProcessPaymentError(long orderId, string recurringTransactionId);
+        public abstract void SaveSubscriptionInfo(long entryId, long entryLanguage, object subscriptionInfo, IDbTransaction transaction);
+        public abstract void DeleteSubscriptionInfo(long entryId, long entryLanguage, IDbTransaction transaction);
+        public abstract object GetItemSubscriptionInfo(long entryId, long entryLanguage);
+        public abstract bool ValidateSubscriptionInfo(long entryId, long entryLanguage, object subscriptionInfo, IDbTransaction transaction);
+        /// <summary>
+        /// Tells whether the user currently holds the access the entry grants.
+        /// </summary>
+        public abstract bool IsSubscribed(long entryId, long entryLanguage, long userId);
+    }
+}

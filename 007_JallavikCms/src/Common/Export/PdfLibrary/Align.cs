@@ -1,0 +1,7 @@
+namespace Jallavik.Cms.Common.Export.PdfLibrary
+{
+    /*----------------------------------------------------------
+     *                    namespace global
+     *---------------------------------------------------------*/
+    public enum Align { LeftAlign, CenterAlign, RightAlign };
+}

@@ -1,0 +1,53 @@
+using Jallavik.Cms.Common;
+using Jallavik.Cms.Messaging;
+
+namespace Jallavik.Cms.Activity
+{
+    public enum ActivityCommentProperty : int
+    {
+        /// <summary>
+        /// Implicit ordering from 0. Adding members anywhere but the end renumbers those that
+        /// follow.
+        /// </summary>
+        Id,
+        ActivityId,
+        Comment,
+        UserId, 
+        UserAvatar,
+        UserDisplayName, 
+        DateCreated,
+        CanDelete
+    }
+
+    public enum ActivityProperty : int
+    {
+        Id,
+        ActivityTypeId,
+        ObjectType,
+        ObjectId,
+        ActionUserId,
+        ActionUserDisplayName,
+        ActionType,
+        ScopeObjectType,
+        ScopeObjectId,
+        Message,
+        LanguageId,
+        Date, 
+        SiteId,
+        CommentCount,
+        CanComment,
+        UniqueId
+    }    
+
+    public enum ActivityTypeProperty : int
+    {
+        Id,
+        Name,
+        ObjectType, 
+        ActionType,
+        Scope,
+        DisplayInPreferences,
+        IsPublishByDefault,
+        SupportsComments
+    }
+}

@@ -1,0 +1,15 @@
+namespace Jallavik.Cms.Analytics.Providers
+{
+    /// <summary>
+    /// Defines the types of segments.
+    /// </summary>
+    public enum SegmentType
+    {
+        /// <summary>
+        /// Values follow declaration order starting at zero, so insert new members only at the end.
+        /// </summary>
+        Default,
+        Custom,
+        CMS,
+    }
+}

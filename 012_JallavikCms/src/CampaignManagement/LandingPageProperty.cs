@@ -1,0 +1,45 @@
+#region Using Directives
+
+using System;
+
+#endregion
+
+namespace Jallavik.Cms.CampaignManagement
+{
+    [Serializable]
+    public enum LandingPageProperty
+    {
+        /// <summary>
+        /// Values are numbered by position; add new members only at the end.
+        /// </summary>
+        Id,
+        FolderId,
+        FolderName,
+        Title,
+        Status,
+        Type,
+        LanguageId,
+        DateCreated,
+        DateModified,
+        UserId,
+        LastEditorLastName,
+        LastEditorFirstName,
+        IsPublished,
+        GoLiveDate,
+        EndDate,
+        ExpireDate,
+        Path,
+        ContentPath,
+        IsArchived,
+        EndDateActionType,
+        ExternalTypeId,
+        InternalNotes,
+        ManifestId,
+        SuccessCriteria,
+        TitleMetadata,
+        DescriptionMetadata,
+        KeywordsMetadata,
+        IsSearchable,
+        ResultPageManifestId,
+    }
+}

@@ -1,0 +1,25 @@
+using Jallavik.Cms.Common;
+
+namespace Jallavik.Cms.Commerce
+{
+    /// <summary>
+    /// Sort and filter fields for order payments.
+    /// </summary>
+    public enum OrderPaymentProperty
+    {
+        Id,
+        OrderId,
+        PaymentDate,
+        CapturedDate,
+        PaymentTotal,
+        PaymentType,
+        PaymentGateway,
+        TransactionId,
+        RecurringTransactionId,
+        AuthReceived,
+        Last4Digits,
+        CurrencyId,
+        SettledDate,
+        VoidedDate
+    }
+}

@@ -1,0 +1,14 @@
+using Jallavik.Cms.Common;
+
+namespace Jallavik.Cms.Commerce
+{
+    /// <summary>
+    /// Sort and filter fields for tax types.
+    /// </summary>
+    public enum TaxTypeProperty
+    {
+        Id,
+        Name,
+        Precedence
+    }
+}

@@ -1,0 +1,29 @@
+using System.Runtime.Serialization;
+
+namespace Jallavik.Cms.Commerce
+{
+    /// <summary>
+    /// Sort and filter fields for tier prices, one per quantity tier.
+    /// </summary>
+    public enum TierPriceProperty
+    {
+        [EnumMember]
+        Id,
+        [EnumMember]
+        TierQuantity,
+        [EnumMember]
+        SalePrice,
+        [EnumMember]
+        ListPrice,
+        [EnumMember]
+        CurrencyId,
+        [EnumMember]
+        EntryId,
+        [EnumMember]
+        CurrencyAlphaIsoCode,
+        [EnumMember]
+        IsFloatedPrice,
+        [EnumMember]
+        RecurrenceId
+    }
+}

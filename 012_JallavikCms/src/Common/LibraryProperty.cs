@@ -1,0 +1,24 @@
+namespace Jallavik.Cms.Common
+{
+    /// <summary>
+    /// This typed enum is used specify a property to retrieve by.
+    /// </summary>
+    public enum LibraryProperty
+    {
+        /// <summary>
+        /// Filter and sort property for library items. Member order sets the numeric values, so
+        /// append new members rather than inserting them.
+        /// </summary>
+        Id,
+        ContentType,
+        UserId,
+        CreatedDate,
+        LastEditDate,
+        TypeId,
+        ContentId,
+        ParentId,
+        LanguageId,
+        Searchable,
+        LibType
+    }
+}

@@ -1,0 +1,21 @@
+namespace Jallavik.Cms.Common
+{
+    /// <summary>
+    /// This typed enum is used specify a property to retreive by.
+    /// </summary>
+    public enum TaskProperty
+    {
+        /// <summary>
+        /// Values follow declaration order, so new members go last.
+        /// </summary>
+        Id,
+        Title,
+        Priority,
+        Description,
+        AssignedToUserId,
+        AssignedByUserId,
+        AssignedToGroupId,
+        DueDate,
+        ContentId
+    }
+}

@@ -1,0 +1,20 @@
+namespace Jallavik.Cms.Common
+{
+    using System;
+
+    /// <summary>
+    /// This typed enum is used specify a property to retreive by.
+    /// </summary>
+    public enum UserCustomProperty
+    {
+        /// <summary>
+        /// Members are numbered in order, so only append new ones.
+        /// </summary>
+        Id,
+        Name,
+        ValueType,
+        DisplayValueType,
+        IsRequired,
+        LanguageId
+    }
+}

@@ -1,0 +1,11 @@
+namespace Jallavik.Cms.Content
+{
+    /// <summary>
+    /// Fields that content taxonomy criteria can filter on.
+    /// </summary>
+    public enum ContentTaxonomyProperty
+    {
+        Id,
+        Path
+    }
+}

@@ -1,0 +1,29 @@
+namespace Jallavik.Cms.Content
+{
+    /// <summary>
+    /// The properties of a Metadata type that can be evaluated or sorted against.
+    /// </summary>
+    public enum MetadataTypeProperty
+    {
+        /// <summary>
+        /// Id
+        /// </summary>
+        Id,
+        /// <summary>
+        /// The metadata name
+        /// </summary>
+        Name,
+        /// <summary>
+        /// The language identifier
+        /// </summary>
+        Language,
+        /// <summary>
+        /// The metadata is a required field
+        /// </summary>
+        Requried,
+        /// <summary>
+        /// The type of object the metadata is applied to
+        /// </summary>
+        ObjectType
+    }
+}

@@ -1,0 +1,3 @@
+namespace Jallavik.Cms.Contracts.AssetConfiguration
+{
+}

@@ -1,0 +1,23 @@
+namespace Jallavik.Cms.Contracts.Core
+{
+    /// <summary>
+    /// The cache expiration type
+    /// </summary>
+    public enum CacheExpirationType
+    {
+        /// <summary>
+        /// Value not set or unknown
+        /// </summary>
+        Undefined = 0,
+
+        /// <summary>
+        /// At the specified time, the cached object will be removed
+        /// </summary>
+        Absolute = 1,
+
+        /// <summary>
+        /// After the specified time has elapsed, the cached object will be removed
+        /// </summary>
+        Sliding = 3
+    }
+}

@@ -1,0 +1,53 @@
+namespace Jallavik.Cms.CoreService
+{
+    using System.Runtime.Serialization;
+
+    /// <summary>
+    /// The type of things being synced.
+    /// </summary>
+    [DataContract]
+    public enum ESyncType
+    {
+        /// <summary>
+        /// Not specified.
+        /// </summary>
+        [EnumMember]
+        UnSpecified,
+
+        /// <summary>
+        /// The profile
+        /// </summary>
+        [EnumMember]
+        Profile,
+
+        /// <summary>
+        /// The package
+        /// </summary>
+        [EnumMember]
+        Package,
+
+        /// <summary>
+        /// The content
+        /// </summary>
+        [EnumMember]
+        Content,
+
+        /// <summary>
+        /// The folders
+        /// </summary>
+        [EnumMember]
+        Folder,
+
+        /// <summary>
+        /// The template
+        /// </summary>
+        [EnumMember]
+        TemplateFile,
+        
+        /// <summary>
+        /// Multi Site Config
+        /// </summary>
+        [EnumMember]
+        MultiSite
+    }
+}

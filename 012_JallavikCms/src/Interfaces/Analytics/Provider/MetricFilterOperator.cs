@@ -1,0 +1,15 @@
+namespace Jallavik.Cms.Interfaces.Analytics.Provider {
+
+    /// <summary>
+    /// Numeric comparisons for metric filters; the bounds are inclusive only for the OrEqualTo
+    /// members.
+    /// </summary>
+    public enum MetricFilterOperator {
+        EqualTo,
+        NotEqualTo,
+        GreaterThan,
+        LessThan,
+        GreaterThanOrEqualTo,
+        LessThanOrEqualTo
+    }
+}

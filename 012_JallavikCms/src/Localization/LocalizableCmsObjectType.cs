@@ -1,0 +1,24 @@
+namespace Jallavik.Cms.Localization
+{
+    /// <summary>
+    /// Cms object that can be localized
+    /// </summary>
+    public enum LocalizableCmsObjectType
+    {
+        /// <summary>
+        /// Object kinds that can carry a language; history and asset variants are listed apart from
+        /// their live counterparts.
+        /// </summary>
+        Content,
+        DmsAsset,
+        ContentHistory,
+        DmsAssetHistory,
+        FolderContents,
+        FolderTree,
+        Menu,
+        MenuItem,
+        Taxonomy,
+        LocaleTaxonomy,
+        Product
+    };
+}

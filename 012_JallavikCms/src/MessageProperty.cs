@@ -1,0 +1,47 @@
+using System.ComponentModel;
+
+namespace Jallavik.Cms
+{
+    #region PrivateMessageProperty
+
+    public enum PrivateMessageProperty : int
+    {
+        Id,
+        FromUserId,
+        Date,
+        Subject,
+        FolderId,
+        RecipientUserId,
+        IsRead
+    }
+
+    #endregion
+
+    #region MicroMessageProperty
+
+    public enum MicroMessageProperty : int
+    {
+        MessageId,
+        /// <summary>
+        /// Explicit values leave gaps: 1, 3 and 8 are unused. Later members follow on from the last
+        /// explicit value, so SiteId is 16.
+        /// </summary>
+        ParentMessageId = 2,
+        DateCreated = 4,
+        DateModified,
+        UserId,
+        MessageText,
+        FirstName = 9,
+        LastName,
+        UserName,
+        DisplayName,
+        Avatar,
+        EmailAddress,
+        ReplyCount,
+        SiteId
+
+    }
+    
+    #endregion
+
+}

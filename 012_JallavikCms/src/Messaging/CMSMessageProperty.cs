@@ -1,0 +1,21 @@
+namespace Jallavik.Cms.Messaging
+{
+    /// <summary>
+    /// Fields of a system message usable as criteria keys; each message belongs to a language and a
+    /// site.
+    /// </summary>
+    public enum CmsMessageProperty
+    {
+        Id, 
+        IsDefault, 
+        LanguageId, 
+        Title, 
+        HtmlBody, 
+        TextBody, 
+        Subject, 
+        MessageTypeId, 
+        MessageTypeScope, 
+        MessageTypeName, 
+        SiteId
+    }
+}

@@ -1,0 +1,64 @@
+namespace Jallavik.Cms.Settings.DxH
+{
+    using Jallavik.Cms.Common;
+
+    /// <summary>
+    /// Keys for filtering connection criteria. Add members only at the end so existing ordinal
+    /// values stay stable.
+    /// </summary>
+    public enum DxHConnectionProperty
+    {
+        Id,
+        AdapterName,
+        ConnectionName,
+        EndPoint,
+        CreateDate,
+        ModifiedDate
+    }
+
+    /// <summary>
+    /// Keys for user connection criteria. This type is a known type of the user connection service,
+    /// so it can travel on the wire; add members only at the end.
+    /// </summary>
+    public enum DxHUserConnectionProperty
+    {
+        Id,
+        VisitorId,
+        ConnectorName,
+        ConnectorObjectName,
+        ConnectionName,
+        ExternalUserKey
+    }
+
+    /// <summary>
+    /// Keys for links between site objects and external objects. Add members only at the end.
+    /// </summary>
+    public enum DxhCmsObjectMapProperty
+    {
+        MappingId,
+        ObjectType,
+        ObjectId,
+        LanguageId,
+        ExternalObjectId
+    }
+
+    /// <summary>
+    /// Keys for object map criteria. Add members only at the end so existing ordinal values stay
+    /// stable.
+    /// </summary>
+    public enum DxhObjectMapProperty
+    {
+        Id,
+        Title,
+        Adapter,
+        Connection,
+        SourceObjectDefinitionId,
+        SourceObjectDefinition,
+        TargetObjectDefinitionId,
+        TargetObjectDefinition,
+        MappingTaskId,
+        DateCreated,
+        WorkFlowId,
+        WorkFlowName
+    }
+}

@@ -1,0 +1,27 @@
+using System;
+
+namespace Jallavik.Cms.Settings.UrlAliasing.DataObjects
+{
+    /// <summary>State bag of properties whose values can specified in searches and selections.</summary>
+    /// <param><seealso cref="AliasCriteria"/></param>
+    public enum AliasProperty
+    {
+        /// <summary>
+        /// Alias fields that criteria can filter and sort on. A stored or transmitted ordinal
+        /// changes if members are reordered.
+        /// </summary>
+        Id,
+        ConfigurationId,
+        Alias,
+        Target,
+        LanguageId,
+        SiteId,
+        TargetId,
+        NodeId,
+        Type,
+        IsDefault,
+        QueryString,
+        QueryStringAction,
+        IsEnabled
+    }
+}

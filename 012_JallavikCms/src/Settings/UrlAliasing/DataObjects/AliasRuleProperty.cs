@@ -1,0 +1,30 @@
+using System;
+
+namespace Jallavik.Cms.Settings.UrlAliasing.DataObjects
+{
+    /// <summary>State bag of properties whose values can specified in searches and selections.</summary>
+    /// <param><seealso cref="AliasCriteria"/></param>
+    public enum AliasRuleProperty
+    {
+        /// <summary>
+        /// Alias rule fields for filtering and sorting. Keep the existing order, since ordinals can
+        /// be stored or sent.
+        /// </summary>
+        Id,
+        Type,
+        LanguageId,
+        SourceId,
+        SiteId,
+        FileExtensionId,
+        PageTypeId,
+        ExcludedPathId,
+        SourceParamName,
+        Prefix,
+        IsEnabled,
+        Name,
+        TargetTemplateSource,
+        AliasPriority,
+        IsDeleted
+
+    }
+}

@@ -1,0 +1,119 @@
+using System;
+using System.ServiceModel;
+using Jallavik.Cms.Settings.UrlAliasing.DataObjects;
+using EkEnumeration = Jallavik.Cms.Common.EkEnumeration;
+
+
+namespace Jallavik.Cms.Settings.UrlAliasing
+{
+    /// <summary>
+    /// SourceReassigned below has no OperationContract, so it can be called in process but is not
+    /// exposed to remote clients.
+    /// </summary>
+    [ServiceContract()]
+    public interface IAliasGenerator : ICmsObject
+    {
+        /// <summary>
+        /// A method to call when the source for your alias is deleted. An AliasRuleData is given and some of the alias data is removed.
+        /// </summary>
+        /// <param name="sourceId">The ID of the source</param>
+        /// <param name="sourceType">A AliasRuleType representing the source</param>
+        /// <param name="languageId">The languageId of the alias being deleted</param>
+        [OperationContract(Action = "SourceDeleted")]
+        void SourceDeleted(long sourceId, int languageId, EkEnumeration.AliasRuleType sourceType);
+
+        /// <summary>
+        /// A method to call when a source for your aliases has been modified. The modification may call for a
+        /// regeneration as well as a update of some kind. Some example of a source modification is a language
+        /// modification for content.
+        /// </summary>
+        /// <param name="sourceId">The ID of the source</param>
+        /// <param name="sourceType">A AliasRuleType representing the source</param>
+        /// <param name="languageId">The languageId of the alias being deleted</param>
+        [OperationContract(Action = "SourceModified")]
+        void SourceModified(long sourceId, EkEnumeration.AliasRuleType sourceType, int languageId);
+
+        /// <summary>
+        /// A method to call when a source is assigned to a target for a more specific filtering of
+        /// automatically generated aliases to only match specific targets
+        /// </summary>
+        /// <param name="sourceId">The ID of the source</param>
+        /// <param name="sourceType">A AliasRuleType representing the source</param>
+        /// <param name="targetId">Target ID object</param>
+        /// <param name="languageId">LanguageID Object</param>
+        [OperationContract(Action = "AssignedToSource")]
+        void AssignedToSource(long sourceId, EkEnumeration.AliasRuleType sourceType, long targetId, int languageId);
+
+        /// <summary>
+        /// A method to call when a targets of a source is reassigned by a AliasIntervention.  Such as when
+        /// a group is reassigned to a new set of emails 
+        /// </summary>
+        /// <param name="sourceType">A AliasRuleType representing the source</param>
+        /// <param name="targetId">Target ID object</param>
+        /// <param name="languageId">LanguageID Object</param>
+        void SourceReassigned(EkEnumeration.AliasRuleType sourceType, long targetId, int languageId);
+
+        /// <summary>
+        /// A method to call when a source for your alias is deleted. An AliasRuleData is given and some of the alias data is removed.
+        /// </summary>
+        /// <param name="sourceId">The ID of the source</param>
+        /// <param name="sourceType">A AliasRuleType representing the source</param>
+        /// <param name="targetId">Target ID object</param>
+        /// <param name="languageId">LanguageID Object</param>
+        [OperationContract(Action = "RemovedFromSource")]
+        void RemovedFromSource(long sourceId, EkEnumeration.AliasRuleType sourceType, long targetId, int languageId);
+
+        /// <summary>
+        /// A method to call when a content item needs to have all its alias content template changed. Must be content type.
+        /// </summary>
+        /// <param name="sourceId">The ID of the source</param>
+        /// <param name="languageId">LanguageID Object</param>
+        [OperationContract(Action = "UpdateContentTemplateForAliases")]
+        void UpdateContentTemplateForAliases(long sourceId, int languageId);
+
+        /// <summary>
+        /// A method to call when a folder needs to have all descendant aliases site_id updated. Must be folder type.
+        /// </summary>
+        /// <param name="folderId">The ID of the source</param>
+        [OperationContract(Action = "UpdateSiteIdForAliasMove")]
+        void UpdateSiteIdForAliasMove(long folderId);
+
+        /// <summary>
+        /// A method to call when a target is modified
+        /// </summary>
+        /// <param name="targetId">Target ID object</param>
+        /// <param name="languageId">LanguageID Object</param>
+        /// <param name="targetType">A type of the alias that was modified</param>
+        [OperationContract(Action = "TargetModifed")]
+        void TargetModifed(long targetId, int languageId, EkEnumeration.TargetType targetType);
+
+        /// <summary>
+        /// A method to call when a source for your alias is deleted.
+        /// This will delete all the aliases generated by a source.
+        /// Then regenerate them
+        /// </summary>
+        /// <param name="data">AliasRuleData identified as unreliable to trigger the deletion and the regeneration</param>
+        [OperationContract(Action = "TriggerFullRebuild_AliasRuleData")]
+        void TriggerFullRebuild(AliasRuleData data);
+
+        /// <summary>
+        /// A method to call when a source for your alias is deleted. 
+        /// This will delete all the aliases generated by a source.
+        /// Then regenerate them
+        /// </summary>
+        /// <param name="sourceId">The ID of the source</param>
+        /// <param name="sourceType">A AliasRuleType representing the source</param>
+        /// <param name="languageId">The languageId of the alias being deleted</param>
+        [OperationContract(Action = "TriggerFullRebuild")]
+        void TriggerFullRebuild(long sourceId, EkEnumeration.AliasRuleType sourceType, int languageId);
+
+        /// <summary>
+        /// Deletes the aliases of a target.
+        /// </summary>
+        /// <param name="targetId">The ID of the target</param>
+        /// <param name="type">A TargetType representing the target</param>
+        /// <param name="languageId">The languageId of the alias being deleted</param>
+        [OperationContract(Action = "Delete")]
+        void Delete(long targetId, EkEnumeration.TargetType type, int languageId);
+    }
+}

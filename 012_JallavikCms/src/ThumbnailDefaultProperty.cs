@@ -1,0 +1,46 @@
+using System.Runtime.Serialization;
+
+namespace Jallavik.Cms
+{
+    /// <summary>
+    /// Indicates the property of an <see cref="Jallavik.Cms.ThumbnailDefaultData"/> instance.
+    /// </summary>
+    public enum ThumbnailDefaultProperty: int
+    {
+        /// <summary>
+        /// The ID for the thumbnail.
+        /// </summary>
+        [EnumMember]
+        Id,
+        /// <summary>
+        /// The product  ID for the thumbnail.
+        /// </summary>
+        [EnumMember]
+        ProductTypeId,
+        /// <summary>
+        /// The thumbnail title.
+        /// </summary>
+        [EnumMember]
+        Title,
+        /// <summary>
+        /// The thumbnail file name format.
+        /// </summary>
+        [EnumMember]
+        FileNameFormat,
+        /// <summary>
+        /// The thumbnail MIME type.
+        /// </summary>
+        [EnumMember]
+        MimeType,
+        /// <summary>
+        /// The thumbnail width.
+        /// </summary>
+        [EnumMember]
+        Width,
+        /// <summary>
+        /// The thumbnail height.
+        /// </summary>
+        [EnumMember]
+        Height
+    }
+}

@@ -1,0 +1,25 @@
+using System;
+using System.Runtime.Serialization;
+using Jallavik.Cms.Common;
+
+namespace Jallavik.Cms.ToDo
+{
+    ///<summary>
+    /// Encapsulates the criteria used to query the system for TODO items.
+    ///</summary>
+    [Serializable]
+    [DataContract]
+    public class TodoItemCriteria : Criteria<TodoItemProperty>
+    {
+        public TodoItemCriteria()
+        { }
+
+        /// <summary>
+        /// Passes the sort field and direction to the Criteria base. The parameterless constructor
+        /// keeps the base defaults.
+        /// </summary>
+        public TodoItemCriteria(TodoItemProperty orderByField, EkEnumeration.OrderByDirection orderByDirection)
+            : base(orderByField, orderByDirection)
+        { }
+    }
+}

@@ -1,0 +1,27 @@
+namespace Jallavik.Cms.Controls
+{
+    using Jallavik.Cms.Widget;
+    using Jallavik.Cms.Widget.UI;
+    using System.ComponentModel;
+    using System.Web.UI.Design;
+
+    /// <summary>
+    /// Gets xslt checkout type.
+    /// </summary>
+    internal class XsltCheckoutTypeConverter : DynamicParameterTypeConverter
+    {
+        /// <summary>
+        /// Returns a collection of standard values for the data type this type converter is designed 
+        /// for when provided with a format context.
+        /// </summary>
+        /// <param name="context">An ITypeDescriptorContext that provides a format context.</param>
+        /// <returns>A StandardValuesCollection that holds a standard set of valid values,
+        /// or null if the data type does not support a standard set of values.</returns>
+        public override TypeConverter.StandardValuesCollection GetStandardValues(ITypeDescriptorContext context)
+        {
+            // The designer offers the default transform name and placeholder text that stands for
+            // the path of a custom XSLT file.
+            return new TypeConverter.StandardValuesCollection(new string[] { "Checkout.xsl", "(Path To Custom Xslt)" });
+        }
+    }
+}

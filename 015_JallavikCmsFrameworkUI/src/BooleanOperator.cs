@@ -1,0 +1,9 @@
+namespace Jallavik.Cms.Framework.UI
+{
+	public enum BooleanOperator
+    {
+        Unselected,
+        True,
+        False
+    }
+}

@@ -1,0 +1,10 @@
+namespace Jallavik.Cms.Framework.UI
+{
+    public interface ISearchView : IView
+    {
+        /// <summary>
+        /// Gets the whole search model after every search or reset.
+        /// </summary>
+        void Update(SearchModel model);
+    }
+}

@@ -1,0 +1,10 @@
+using System;
+
+namespace Jallavik.Cms.Framework.UI
+{
+	public enum SelectMode
+    {
+        Multiple,
+        Single
+    }
+}

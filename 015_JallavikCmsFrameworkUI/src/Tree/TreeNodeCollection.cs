@@ -1,0 +1,11 @@
+using System;
+using System.Collections.Generic;
+
+namespace Jallavik.Cms.Framework.UI.Tree
+{
+	[Serializable]
+	public class TreeNodeCollection : List<ITreeNode>
+    {
+
+    }
+}

@@ -1,0 +1,18 @@
+namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo
+{
+    using System.Drawing;
+    using System.Web.UI;
+    /// <summary>
+    /// Toolbox entry for the progress bar; all behaviour comes from ProgressbarBase.
+    /// </summary>
+    [
+        ToolboxData ("<{0}:Progressbar runat=server></{0}:Progressbar>" ),
+        ToolboxBitmap( typeof( ButtonSet ), "Resources.Jallavik.bmp" )
+    ]
+    public class Progressbar : ProgressbarBase
+    {
+        public Progressbar()
+        {
+        }
+    }
+}

@@ -1,0 +1,20 @@
+using System.Diagnostics.CodeAnalysis;
+using Jallavik.Cms.Framework.UI.Controls.ZenteTo.Core;
+using Jallavik.Newtonsoft.Json;
+using Packages.jQuery.jQueryUI;
+
+namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
+{
+    /// <summary>
+    /// ZenteTo ButtonSet control Events class.
+    /// </summary>
+    public class ButtonSetEvents : WidgetPropertiesBase
+    {
+        /// <summary>
+        /// Initializes a new instance of the <see cref="ButtonSetEvents"/> class.
+        /// </summary>
+        public ButtonSetEvents()
+        {
+        }
+    }
+}

@@ -1,0 +1,46 @@
+namespace Jallavik.Cms {
+    using System.Configuration;
+
+    /// <summary>
+    /// A collection of ObjectStrategyConfigElements
+    /// </summary>
+    /// <suppressMessage target= "Microsoft.Design"/>
+    public class ObjectStrategyConfigInfoCollection : ConfigurationElementCollection {
+
+        /// <summary>
+        /// Gets the element key for a specified configuration element when overridden in a derived class.
+        /// </summary>
+        /// <returns>
+        /// An <see cref="T:System.Object"/> that acts as the key for the specified <see cref="T:System.Configuration.ConfigurationElement"/>.
+        /// </returns>
+        /// <param name="element">The <see cref="T:System.Configuration.ConfigurationElement"/> to return the key for.</param>
+        protected override object GetElementKey(ConfigurationElement element)
+        {
+            // Elements are keyed by Name, so two elements with the same name collide in the
+            // collection.
+            return ((ObjectStrategyConfigElement)element).Name;
+        }
+
+        /// <summary>
+        /// When overridden in a derived class, creates a new <see cref="T:System.Configuration.ConfigurationElement"/>.
+        /// </summary>
+        /// <returns>
+        /// A new <see cref="T:System.Configuration.ConfigurationElement"/>.
+        /// </returns>
+        protected override ConfigurationElement CreateNewElement()
+        {
+            return new ObjectStrategyConfigElement();
+        }
+
+        /// <summary>
+        /// Gets the <see cref="Jallavik.Cms.ObjectStrategyConfigElement"/> with the specified name.
+        /// </summary>
+        /// <param name="name">The name.</param>
+        public new ObjectStrategyConfigElement this[string name] {
+            get {
+                // BaseGet returns null when no element has the given name.
+                return (ObjectStrategyConfigElement)BaseGet(name);
+            }
+        }
+    }
+}

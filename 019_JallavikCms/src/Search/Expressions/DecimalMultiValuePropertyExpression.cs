@@ -1,0 +1,78 @@
+using System;
+using System.Runtime.Serialization;
+
+namespace Jallavik.Cms.Search.Expressions
+{
+    /// <summary>
+    /// Represents a multi-value property name.
+    /// </summary>
+    [Serializable]
+    [DataContract]
+    public class DecimalMultiValuePropertyExpression : PropertyExpression
+    {
+        /// <summary>
+        /// Base keeps the unresolved name so the multi-value property can be rebuilt from it.
+        /// </summary>
+        public DecimalMultiValuePropertyExpression(string name)
+            : base(name)
+        {
+            this.Base = name;
+            this.ValueType = PropertyType.Decimal;
+            this.Category = PropertyCategory.None;
+        }
+
+        /// <summary>
+        /// The resolver maps name and category to the stored name for Decimal; Base keeps the
+        /// original name.
+        /// </summary>
+        internal DecimalMultiValuePropertyExpression(String name, PropertyCategory category, IPropertyNameResolver resolver)
+            : base(resolver.Resolve(name, category, PropertyType.Decimal))
+        {
+            this.Base = name;
+            this.ValueType = PropertyType.Decimal;
+            this.Category = category;
+        }
+
+        /// <summary>
+        /// Tests a property value for containing a specified value.
+        /// </summary>
+        /// <param name="value">The value to be checked in the property collection.</param>
+        /// <returns>A search expression.</returns>
+        public Expression Contains(double value)
+        {
+            // This chooses the ContainsExpression overload that takes a
+            // DecimalMultiValuePropertyExpression and wraps the value in a DecimalValueExpression.
+            return new ContainsExpression(this, value);
+        }
+
+        /// <summary>
+        /// Not supported for multi-value properties.
+        /// </summary>
+        /// <returns>A search expression.</returns>
+        public override Expression IsNotNull()
+        {
+            // Null checks are not supported for multi-value properties; only Contains is meant to
+            // be used.
+            throw new NotSupportedException("The 'IsNotNull' expression is not supported for MultiValue property expressions.");
+        }
+
+        /// <summary>
+        /// Not supported for multi-value properties.
+        /// </summary>
+        /// <returns>A search expression.</returns>
+        public override Expression IsNull()
+        {
+            // The message names IsNotNull even though this is IsNull.
+            throw new NotSupportedException("The 'IsNotNull' expression is not supported for MultiValue property expressions.");
+        }
+
+        /// <summary>
+        /// Accepts the specified visitor.
+        /// </summary>
+        /// <param name="visitor">The visitor.</param>
+        public override void Accept(ExpressionVisitor visitor)
+        {
+            visitor.Visit(this);
+        }
+    }
+}

@@ -1,0 +1,22 @@
+namespace Jallavik.Cms.Sync.Client.SyncScheduleServiceReference {
+    [System.CodeDom.Compiler.GeneratedCodeAttribute("System.ServiceModel", "4.0.0.0")]
+    [System.ServiceModel.ServiceContractAttribute(Namespace="http://jallavik.com/scheduleservice", ConfigurationName="SyncScheduleServiceReference.IScheduleService")]
+    public interface IScheduleService {
+        
+        [System.ServiceModel.OperationContractAttribute(Action="http://jallavik.com/scheduleservice/IScheduleService/ScheduleSync", ReplyAction="http://jallavik.com/scheduleservice/IScheduleService/ScheduleSyncResponse")]
+        void ScheduleSync(long scheduleId, string connectionString);
+        
+        [System.ServiceModel.OperationContractAttribute(Action="http://jallavik.com/scheduleservice/IScheduleService/ScheduleAllSync", ReplyAction="http://jallavik.com/scheduleservice/IScheduleService/ScheduleAllSyncResponse")]
+        void ScheduleAllSync(string dataconfigStr);
+        
+        [System.ServiceModel.OperationContractAttribute(Action="http://jallavik.com/scheduleservice/IScheduleService/DeleteScheduleSync", ReplyAction="http://jallavik.com/scheduleservice/IScheduleService/DeleteScheduleSyncResponse")]
+        void DeleteScheduleSync(long scheduleId, string connectionString);
+        
+        [System.ServiceModel.OperationContractAttribute(Action="http://jallavik.com/scheduleservice/IScheduleService/RefreshContentSchedules", ReplyAction="http://jallavik.com/scheduleservice/IScheduleService/RefreshContentSchedulesRespon" +
+            "se")]
+        void RefreshContentSchedules();
+        
+        [System.ServiceModel.OperationContractAttribute(Action="http://jallavik.com/scheduleservice/IScheduleService/ScheduleDeployment", ReplyAction="http://jallavik.com/scheduleservice/IScheduleService/ScheduleDeploymentResponse")]
+        void ScheduleDeployment(long scheduleId, string connectionString);
+    }
+}

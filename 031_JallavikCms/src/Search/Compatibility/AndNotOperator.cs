@@ -1,0 +1,17 @@
+namespace Jallavik.Cms.Search.Compatibility
+{
+    using Jallavik.Cms.Search.Expressions;
+
+    public class AndNotOperator : Operator
+    {
+        public override void Accept(TermVisitor visitor)
+        {
+            visitor.Visit(this);
+        }
+
+        public override Expression ToExpression()
+        {
+            return new AndExpression(this.Left.ToExpression(), new NotExpression(this.Right.ToExpression()));
+        }
+    }
+}

@@ -1,0 +1,343 @@
+using System;
+using System.Text;
+using System.Data;
+using System.Data.SqlClient;
+using System.Data.OleDb;
+using System.Security;
+using System.Security.Principal;
+using System.Web;
+using System.Web.UI;
+
+using Jallavik.Cms.WebSearch.SearchData;
+
+using Jallavik.Cms;
+using Jallavik.Cms.Common;
+using Jallavik.Cms.Interfaces.Context;
+using Jallavik.Cms.Search;
+using Jallavik.Cms.Search.Compatibility;
+
+namespace Jallavik.Cms.WebSearch.SearchProviders
+{
+    public class MSIndexDialectProvider : Provider
+    {
+        public MSIndexDialectProvider() {
+        }
+
+        //EP v4.0 SP1
+        #region internal protected overrides
+
+        //V2 interface
+        protected override DataTable PageSearch(ProviderSearchData searchReqData, HttpContext context, ref int resultCount, ref DataTable suggestedResultTable, ref DataTable privateResultTable)
+        {
+            DataTable returnDataTable = null;
+            try
+            {
+                returnDataTable = PageSearch(searchReqData, context, null, ref resultCount, ref suggestedResultTable, ref privateResultTable);
+            }
+            catch (Exception ex)
+            {
+                logWarningEvent("Error Message:" + ex.Message);
+
+            }
+            return returnDataTable;
+        }
+        protected override string AddCategoryToSearch(string searchText, string category, TaxonomyOperator taxOperator)
+        {
+            if (searchText != "")
+            {
+                searchText += " and ( ";
+            }
+            else
+            {
+                searchText += " ( ";
+            }
+
+            string[] catArray = category.TrimEnd(',').Split(',');
+            for (int i = 0; i < catArray.Length; ++i)
+            {
+                switch (taxOperator)
+                {
+                    case TaxonomyOperator.and:
+                        if (Environment.OSVersion.Version.Major <= 5 && Environment.OSVersion.Version.Minor <= 0)
+                        {
+                            searchText = searchText + " @TaxCategory  " + catArray[i].Trim() + "* and  ";
+                        }
+                        else
+                        {
+                            searchText = searchText + " @TaxCategory  \"" + catArray[i].Trim() + "\" and ";
+                        }
+                        break;
+                    case TaxonomyOperator.not:
+                        if (Environment.OSVersion.Version.Major <= 5 && Environment.OSVersion.Version.Minor <= 0)
+                        {
+                            searchText = searchText + " @TaxCategory  " + catArray[i].Trim() + "* not ";
+                        }
+                        else
+                        {
+                            searchText = searchText + " @TaxCategory  \"" + catArray[i].Trim() + "\" not ";
+                        }
+                        break;
+                    default:
+                        if (Environment.OSVersion.Version.Major <= 5 && Environment.OSVersion.Version.Minor <= 0)
+                        {
+                            searchText = searchText + " @TaxCategory  " + catArray[i].Trim() + "* or ";
+                        }
+                        else
+                        {
+                            searchText = searchText + " @TaxCategory  \"" + catArray[i].Trim() + "\" or ";
+                        }
+                        break;
+                }
+            }
+            if (Environment.OSVersion.Version.Major <= 5 && Environment.OSVersion.Version.Minor <= 0)
+            {
+                searchText = searchText + " @TaxCategory  " + catArray[catArray.Length - 1].Trim() + "* ) ";
+            }
+            else
+            {
+                searchText = searchText + " @TaxCategory  \"" + catArray[catArray.Length - 1].Trim() + "\" ) ";
+            }
+
+            return searchText;
+        }
+
+        //v2 interface
+        protected override DataTable PageSearch(ProviderSearchData searchReqData, HttpContext context, IQuery query, ref int resultCount, ref DataTable suggestedResultTable, ref DataTable privateResultTable)
+        {
+
+            SearchConverter converter = new SearchConverter();
+            KeywordSearchCriteria criteria = converter.Convert(searchReqData);
+            ISearchManager sm = ObjectFactory.GetSearchManager();
+            SearchResponseData searchResult = sm.Search(criteria);
+            resultCount = searchResult.PagingInfo.TotalRecords;
+
+            if (searchResult.SuggestedResults != null)
+            {
+                suggestedResultTable = converter.ConvertSuggestResultsDataTable(searchResult.SuggestedResults);
+            }
+            else
+            {
+                suggestedResultTable = null;
+            }
+            return converter.ConvertDataTable(searchResult, SearchForType.Content);
+        }
+
+        public DataTable ArrayToDataTable(string[] arr, DataTable dt, string nullVal, string[] colSep, int languageId)
+        {
+            foreach (string row in arr)
+            {
+                if (row != "")
+                {
+                    string[] col = row.Split(colSep, StringSplitOptions.None);
+                    DataRow dr = dt.NewRow();
+                    for (int colIdx = 0; colIdx < col.Length; colIdx++)
+                    {
+                        if (col[colIdx] == nullVal)
+                        {
+                            dr[colIdx] = DBNull.Value;
+                        }
+                        else
+                        {
+                            switch (dt.Columns[colIdx].ColumnName)
+                            {
+
+                                case "HitCount":
+                                    int n32;
+                                    if (int.TryParse(col[colIdx], out n32))
+                                    {
+                                        dr[colIdx] = n32;
+                                    }
+                                    else
+                                    {
+                                        dr[colIdx] = 0;
+                                    }
+                                    break;
+
+                                case "Rank":
+                                    int n33;
+                                    if (int.TryParse(col[colIdx], out n33))
+                                    {
+                                        dr[colIdx] = n33;
+                                    }
+                                    else
+                                    {
+                                        dr[colIdx] = 0;
+                                    }
+                                    break;
+
+                                case "ContentID64":
+                                    long n64;
+                                    if (long.TryParse(col[colIdx], out n64))
+                                    {
+                                        dr[colIdx] = n64;
+                                    }
+                                    else
+                                    {
+                                        dr[colIdx] = 0;
+                                    }
+                                    break;
+
+                                case "FolderID64":
+                                    long n641;
+                                    if (long.TryParse(col[colIdx], out n641))
+                                    {
+                                        dr[colIdx] = n641;
+                                    }
+                                    else
+                                    {
+                                        dr[colIdx] = 0;
+                                    }
+                                    break;
+
+                                case "CMSSize":
+                                    int n34;
+                                    if (int.TryParse(col[colIdx], out n34))
+                                    {
+                                        dr[colIdx] = n34;
+                                    }
+                                    else
+                                    {
+                                        dr[colIdx] = 0;
+                                    }
+                                    break;
+
+                                case "DateCreated":
+                                    DateTime dt5;
+                                    if (!DateTime.TryParse(col[colIdx], out dt5))
+                                    {
+                                        System.Globalization.CultureInfo forceCltI = new System.Globalization.CultureInfo(languageId, true);
+                                        if (DateTime.TryParse(col[colIdx], forceCltI, System.Globalization.DateTimeStyles.None, out dt5))
+                                        {
+                                            dr[colIdx] = dt5;
+                                        }
+                                        else if (DateTime.TryParse(col[colIdx], System.Globalization.CultureInfo.CurrentCulture, System.Globalization.DateTimeStyles.None, out dt5))
+                                        {
+                                            dr[colIdx] = dt5;
+                                        }
+                                        else if (DateTime.TryParse(col[colIdx], System.Globalization.CultureInfo.InstalledUICulture, System.Globalization.DateTimeStyles.None, out dt5))
+                                        {
+                                            dr[colIdx] = dt5;
+                                        }
+                                        else if (DateTime.TryParse(col[colIdx], System.Globalization.CultureInfo.InvariantCulture, System.Globalization.DateTimeStyles.None, out dt5))
+                                        {
+                                            dr[colIdx] = dt5;
+                                        }
+                                        else
+                                        {
+                                            dr[colIdx] = col[colIdx];
+                                        }
+                                    }
+                                    else
+                                    {
+                                        dr[colIdx] = dt5;
+                                    }
+                                    break;
+
+                                case "DateModified":
+                                    DateTime dt4;
+                                    if (!DateTime.TryParse(col[colIdx], out dt4))
+                                    {
+                                        System.Globalization.CultureInfo forceCltI = new System.Globalization.CultureInfo(languageId, true);
+                                        if (DateTime.TryParse(col[colIdx], forceCltI, System.Globalization.DateTimeStyles.None, out dt4))
+                                        {
+                                            dr[colIdx] = dt4;
+                                        }
+                                        else if (DateTime.TryParse(col[colIdx], System.Globalization.CultureInfo.CurrentCulture, System.Globalization.DateTimeStyles.None, out dt4))
+                                        {
+                                            dr[colIdx] = dt4;
+                                        }
+                                        else if (DateTime.TryParse(col[colIdx], System.Globalization.CultureInfo.InstalledUICulture, System.Globalization.DateTimeStyles.None, out dt4))
+                                        {
+                                            dr[colIdx] = dt4;
+                                        }
+                                        else if (DateTime.TryParse(col[colIdx], System.Globalization.CultureInfo.InvariantCulture, System.Globalization.DateTimeStyles.None, out dt4))
+                                        {
+                                            dr[colIdx] = dt4;
+                                        }
+                                        else
+                                        {
+                                            dr[colIdx] = col[colIdx];
+                                        }
+                                    }
+                                    else
+                                    {
+                                        dr[colIdx] = dt4;
+                                    }
+                                    break;
+
+                                case "ContentLanguage":
+                                    int n35;
+                                    if (int.TryParse(col[colIdx], out n35))
+                                    {
+                                        dr[colIdx] = n35;
+                                    }
+                                    else
+                                    {
+                                        dr[colIdx] = 0;
+                                    }
+                                    break;
+                                
+                                case "ContentType":
+                                    int n36;
+                                    if (int.TryParse(col[colIdx], out n36))
+                                    {
+                                        dr[colIdx] = n36;
+                                    }
+                                    else
+                                    {
+                                        dr[colIdx] = 0;
+                                    }
+                                    break;
+
+
+                                default:
+                                    dr[colIdx] = col[colIdx];
+                                    break;
+                            }
+                        }
+
+                    }
+                    dt.Rows.Add(dr);
+                }
+            }
+            return dt;
+        }
+        #endregion
+        #region public overrides
+
+        //EP v4.0 SP1
+        public override void Initialize(String name, System.Collections.Specialized.NameValueCollection config)
+        {
+
+            base.Initialize(name, config);
+            if (m_origPageSize == 0)
+            {
+                m_origPageSize = m_pageSize;
+            }
+        }
+
+        #endregion
+
+        #region WebSearch Dependency
+
+        //EP v4.0 SP1
+        protected override DataTable PageSearch(ProviderSearchData searchReqData, HttpContext context, ref int resultCount, ref DataTable suggestedResultTable)
+        {
+            DataTable returnDataTable = null;
+            return PageSearch(searchReqData, context, ref resultCount, ref suggestedResultTable, ref returnDataTable);
+        }
+        #endregion
+
+        #region MSIndex dependencies
+
+        //EP v4.0 SP1
+        protected override DataTable PageSearch(ProviderSearchData searchReqData, HttpContext context, IQuery query, ref int resultCount, ref DataTable suggestedResultTable)
+        {
+            DataTable returnDataTable = null;
+            return PageSearch(searchReqData, context, query, ref resultCount, ref suggestedResultTable, ref returnDataTable);
+        }
+
+        #endregion
+
+    }
+}

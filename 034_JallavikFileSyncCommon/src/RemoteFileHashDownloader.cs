@@ -1,0 +1,211 @@
+using System;
+using System.Collections.Generic;
+using Jallavik.Sync.Framework;
+
+namespace Jallavik.FileSync.Common
+{
+    /// <summary>
+    /// Fetches the original files' hashes from the peer server in batches, applies them to the
+    /// temporary copies, and records them in persistent hash storage.
+    /// </summary>
+    public class RemoteFileHashDownloader
+    {
+        /// <summary>
+        /// As with the attributes downloader, exceptions are written to the console and swallowed.
+        /// </summary>
+        public void GetHashCodesFromRemoteAndSetItLocally(Dictionary<string, string> remoteFilePathToLocalPathLookUp, Func<List<FileHashCode>, ActionResult<FileHashCode>> remoteHashCodeRetrieverFunction,
+            ISyncProfileActions profile)
+        {
+            if (remoteHashCodeRetrieverFunction == null)
+            {
+                return;
+            }
+            try
+            {
+                DebugWriter.WriteLine("filesync", "Going to get hash codes from remote.");
+                // Unlike the attributes path, no file count is recorded in this status message.
+                SyncStatusInfoList.SaveSyncInformation(profile, SyncStatusCode.DownloadingFileHashes, profile.RequestState.StatusInfo, StatusType.Information, string.Empty, string.Empty);
+
+                if (CommonConfig.DownloadFileStreamsInParallel())
+                    GetHashCodesFromRemoteAndSetItLocallyInParallel(remoteFilePathToLocalPathLookUp, remoteHashCodeRetrieverFunction, profile);
+                else
+                    GetHashCodesFromRemoteAndSetItLocallyInSequence(remoteFilePathToLocalPathLookUp, remoteHashCodeRetrieverFunction, profile);
+            }
+            catch (Exception ex)
+            {
+                ConsoleWriter.WriteLine(ex);
+            }
+            finally
+            {
+                DebugWriter.WriteLine("filesync", "Finished getting hash codes from remote.");
+            }
+        }
+
+        private void GetHashCodesFromRemoteAndSetItLocallyInParallel(Dictionary<string, string> remoteFilePathToLocalPathLookUp, Func<List<FileHashCode>, ActionResult<FileHashCode>> remoteHashCodeRetrieverFunction, ISyncProfileActions profile)
+        {
+            // Hashes are fetched only when the configuration enables using original file hashes
+            // for temporary files. Otherwise this method does nothing.
+            if (remoteFilePathToLocalPathLookUp.Count < 1 || remoteHashCodeRetrieverFunction == null || !CommonConfig.UseOriginalFileHashForTempFilesDuringFileSync())
+            {
+                return;
+            }
+            DebugWriter.WriteLine("filesync", "Going to get hash codes in parallel.");
+            var fileInfoForWeb = new List<FileHashCode>();
+            foreach (var remoteFileAndLocalPath in remoteFilePathToLocalPathLookUp)
+            {
+                fileInfoForWeb.Add(new FileHashCode { FullFileName = remoteFileAndLocalPath.Key });
+            }
+            ActionResult<FileHashCode> remoteFileHashCodeResult = null;
+            DebugWriter.WriteLine("filesync", string.Format("{0} hash codes need to be retrieved.", fileInfoForWeb.Count));
+            // The same rule applies here: fewer than 250 entries go in a single call, and larger
+            // lists are split into chunks of 250.
+            if (fileInfoForWeb.Count < 250)
+            {
+                remoteFileHashCodeResult = remoteHashCodeRetrieverFunction(fileInfoForWeb);
+            }
+            else
+            {
+                var partitionedList = DataPartitioner.PartitionBy(250, fileInfoForWeb);
+                var remoteFileHashCodeResultSyncLock = new object();
+                // Chunks complete in any order, so the merged Results order is not guaranteed to
+                // follow the request order.
+                ForLoopParallelizer.ExecuteInParallel(partitionedList, items =>
+                                                                              {
+                                                                                  var subResult = remoteHashCodeRetrieverFunction(items);
+                                                                                  if (subResult != null && subResult.Success.HasValue && subResult.Success.Value && subResult.Results != null && subResult.Results.Count > 0)
+                                                                                  {
+                                                                                      // The lock serialises both the accumulator swap and
+                                                                                      // AddRange on the shared list.
+                                                                                      lock (remoteFileHashCodeResultSyncLock)
+                                                                                      {
+                                                                                          if (remoteFileHashCodeResult == null)
+                                                                                          {
+                                                                                              remoteFileHashCodeResult = subResult;
+                                                                                          }
+                                                                                          else
+                                                                                          {
+                                                                                              if (remoteFileHashCodeResult.Results == null)
+                                                                                              {
+                                                                                                  remoteFileHashCodeResult.Results = new List<FileHashCode>();
+                                                                                              }
+                                                                                              remoteFileHashCodeResult.Results.AddRange(subResult.Results);
+                                                                                          }
+                                                                                      }
+                                                                                  }
+                                                                              });
+            }
+
+            if (remoteFileHashCodeResult != null && remoteFileHashCodeResult.Success.HasValue && remoteFileHashCodeResult.Success.Value && remoteFileHashCodeResult.Results != null && remoteFileHashCodeResult.Results.Count > 0)
+            {
+                // now save temp file landmarks
+                int remoteFileIndex = 0;
+                string tempFilePath = null;
+                // Each lookup entry is paired with Results[index] by position, which assumes a
+                // complete result in request order.
+                foreach (var remoteFileAndLocalPath in remoteFilePathToLocalPathLookUp)
+                {
+                    tempFilePath = FilePathAdjuster.ToLocalFilePath(remoteFileAndLocalPath.Key, profile);
+                    TempFileHelper.SetTempFileHashCode(remoteFileAndLocalPath.Value, remoteFileHashCodeResult.Results[remoteFileIndex], tempFilePath);
+
+                    // The result is cloned so that renaming it to the local path does not change
+                    // the shared result entry.
+                    var clonedCloudFile = remoteFileHashCodeResult.Results[remoteFileIndex].DeepClone();
+                    clonedCloudFile.FullFileName = tempFilePath;
+                    // The clone is added only if a storage state already exists for that path. No
+                    // state is created here.
+                    if (PersistentFileHashStorage.GetState(clonedCloudFile.FullFileName) != null)
+                    {
+                        PersistentFileHashStorage.GetState(clonedCloudFile.FullFileName).Add(clonedCloudFile);
+                    }
+
+                    if (LogLevel.Allowed(LogLevel.Warning))
+                    {
+                        // The clone has already been renamed by this point, so the logged
+                        // "corresponding to" value is the local path rather than the remote one.
+                        DebugWriter.WriteLine("filesync", string.Format("Set hash code for temp file '{0}' corresponding to {1}. Used profile properties RemoteSitePath={2} and SitePath={3}.",
+                            remoteFileAndLocalPath.Value, clonedCloudFile.FullFileName, profile.RemoteSitePath, profile.SitePath), LogLevel.Warning);
+                    }
+                    remoteFileIndex++;
+                }
+            }
+        }
+
+        /// <summary>
+        /// This is the sequential form of the hash download and has the same configuration gate and
+        /// batching.
+        /// </summary>
+        private void GetHashCodesFromRemoteAndSetItLocallyInSequence(Dictionary<string, string> remoteFilePathToLocalPathLookUp, Func<List<FileHashCode>, ActionResult<FileHashCode>> remoteHashCodeRetrieverFunction, ISyncProfileActions profile)
+        {
+            if (remoteFilePathToLocalPathLookUp.Count < 1 || remoteHashCodeRetrieverFunction == null || !CommonConfig.UseOriginalFileHashForTempFilesDuringFileSync())
+            {
+                return;
+            }
+            DebugWriter.WriteLine("filesync", "Going to get hash codes in sequence.");
+            var fileInfoForWeb = new List<FileHashCode>();
+            foreach (var remoteFileAndLocalPath in remoteFilePathToLocalPathLookUp)
+            {
+                fileInfoForWeb.Add(new FileHashCode { FullFileName = remoteFileAndLocalPath.Key });
+            }
+            ActionResult<FileHashCode> remoteFileHashCodeResult = null;
+            DebugWriter.WriteLine("filesync", string.Format("{0} hash codes need to be retrieved.", fileInfoForWeb.Count));
+            if (fileInfoForWeb.Count < 250)
+            {
+                remoteFileHashCodeResult = remoteHashCodeRetrieverFunction(fileInfoForWeb);
+            }
+            else
+            {
+                var partitionedList = DataPartitioner.PartitionBy(250, fileInfoForWeb);
+                ActionResult<FileHashCode> subResult = null;
+                foreach (var items in partitionedList)
+                {
+                    // A failed chunk is dropped, which shifts the positions of the later results.
+                    subResult = remoteHashCodeRetrieverFunction(items);
+                    if (subResult != null && subResult.Success.HasValue && subResult.Success.Value && subResult.Results != null && subResult.Results.Count > 0)
+                    {
+                        if (remoteFileHashCodeResult == null)
+                        {
+                            remoteFileHashCodeResult = subResult;
+                        }
+                        else
+                        {
+                            if (remoteFileHashCodeResult.Results == null)
+                            {
+                                remoteFileHashCodeResult.Results = new List<FileHashCode>();
+                            }
+                            remoteFileHashCodeResult.Results.AddRange(subResult.Results);
+                        }
+                    }
+                }
+            }
+
+            if (remoteFileHashCodeResult != null && remoteFileHashCodeResult.Success.HasValue && remoteFileHashCodeResult.Success.Value && remoteFileHashCodeResult.Results != null && remoteFileHashCodeResult.Results.Count > 0)
+            {
+                // now save temp file landmarks
+                int remoteFileIndex = 0;
+                string tempFilePath = null;
+                // Pairing is by position, as in the parallel method.
+                foreach (var remoteFileAndLocalPath in remoteFilePathToLocalPathLookUp)
+                {
+                    tempFilePath = FilePathAdjuster.ToLocalFilePath(remoteFileAndLocalPath.Key, profile);
+                    TempFileHelper.SetTempFileHashCode(remoteFileAndLocalPath.Value, remoteFileHashCodeResult.Results[remoteFileIndex], tempFilePath);
+
+                    // The clone keeps the shared result unchanged while its FullFileName is set to
+                    // the local path.
+                    var clonedCloudFile = remoteFileHashCodeResult.Results[remoteFileIndex].DeepClone();
+                    clonedCloudFile.FullFileName = tempFilePath;
+                    if (PersistentFileHashStorage.GetState(clonedCloudFile.FullFileName) != null)
+                    {
+                        PersistentFileHashStorage.GetState(clonedCloudFile.FullFileName).Add(clonedCloudFile);
+                    }
+
+                    if (LogLevel.Allowed(LogLevel.Warning))
+                    {
+                        DebugWriter.WriteLine("filesync", string.Format("Set hash code for temp file '{0}' corresponding to {1}. Used profile properties RemoteSitePath={2} and SitePath={3}.",
+                            remoteFileAndLocalPath.Value, clonedCloudFile.FullFileName, profile.RemoteSitePath, profile.SitePath), LogLevel.Warning);
+                    }
+                    remoteFileIndex++;
+                }
+            }
+        }
+    }
+}

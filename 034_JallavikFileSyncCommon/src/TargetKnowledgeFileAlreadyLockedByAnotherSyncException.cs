@@ -1,0 +1,49 @@
+using System;
+using System.Runtime.Serialization;
+using System.Xml.Serialization;
+
+namespace Jallavik.FileSync.Common
+{
+    /// <summary>
+    /// Represents the exception thrown by FileSync.
+    /// </summary>
+    [Serializable]
+    public class TargetKnowledgeFileAlreadyLockedByAnotherSyncException : Exception, ISerializable
+    {
+        /// <summary>
+        /// Represents the default constructor of the TargetKnowledgeFileAlreadyLockedByAnotherSyncException.
+        /// </summary>
+        public TargetKnowledgeFileAlreadyLockedByAnotherSyncException()
+        {
+        }
+
+        /// <summary>
+        /// Represents the constructor of the TargetKnowledgeFileAlreadyLockedByAnotherSyncException class.
+        /// </summary>
+        /// <param name="message">the message that this exception's message property is to contain.</param>
+        public TargetKnowledgeFileAlreadyLockedByAnotherSyncException(string message)
+            : base(message)
+        {
+        }
+
+        /// <summary>
+        /// Represents the constructor of the TargetKnowledgeFileAlreadyLockedByAnotherSyncException class.
+        /// </summary>
+        /// <param name="message">the message that this exception's message property is to contain.</param>
+        /// <param name="inner">the Exception instance that is the cause of this exception.</param>
+        public TargetKnowledgeFileAlreadyLockedByAnotherSyncException(string message, Exception inner)
+            : base(message, inner)
+        {
+        }
+
+        /// <summary>
+        /// Represents the constructor of the TargetKnowledgeFileAlreadyLockedByAnotherSyncException class.
+        /// </summary>
+        /// <param name="info">The information needed by the class to serialize and deserialize itself.</param>
+        /// <param name="context">The context information needed to serialize the object.</param>
+        protected TargetKnowledgeFileAlreadyLockedByAnotherSyncException(SerializationInfo info, StreamingContext context)
+            : base(info, context)
+        {
+        }
+    }
+}

@@ -1,0 +1,34 @@
+namespace Jallavik.WindowsServices.Core.Search
+{
+    using System;
+    using System.CodeDom.Compiler;
+    using System.Xml.Serialization;
+
+    /// <remarks/>
+    [GeneratedCodeAttribute("System.Xml", "4.0.30319.233")]
+    [SerializableAttribute()]
+    [XmlTypeAttribute(Namespace="http://tempuri.org/")]
+    public enum MetaComparer {
+        
+        /// <remarks/>
+        equalTo,
+        
+        /// <remarks/>
+        notEqualTo,
+        
+        /// <remarks/>
+        greaterThan,
+        
+        /// <remarks/>
+        lessThan,
+        
+        /// <remarks/>
+        greaterThanEqual,
+        
+        /// <remarks/>
+        lessThanEqual,
+        
+        /// <remarks/>
+        range,
+    }
+}

@@ -1,0 +1,25 @@
+namespace Jallavik.WindowsServices.Core.Search
+{
+    using System;
+    using System.CodeDom.Compiler;
+    using System.Xml.Serialization;
+
+    /// <remarks/>
+    [GeneratedCodeAttribute("System.Xml", "4.0.30319.233")]
+    [SerializableAttribute()]
+    [XmlTypeAttribute(Namespace="http://tempuri.org/")]
+    public enum TemplateSubType {
+        
+        /// <remarks/>
+        Default,
+        
+        /// <remarks/>
+        Workspace,
+        
+        /// <remarks/>
+        Photos,
+        
+        /// <remarks/>
+        Blog,
+    }
+}

@@ -1,0 +1,14 @@
+using System;
+
+namespace Jallavik.DbSync.Core.Enum
+{
+    [Serializable]
+    public enum Position
+    {
+        /// <summary>
+        /// Local is the first member and therefore the default value, 0.
+        /// </summary>
+        Local,
+        Remote
+    }
+}

@@ -1,0 +1,49 @@
+using System.Data.Common;
+using System.Data.SqlClient;
+using Jallavik.FileSync.Common;
+using Microsoft.Practices.EnterpriseLibrary.Data;
+using Packages = Jallavik.Sync.Entities.Cms.Packages;
+using System.ServiceModel;
+using Jallavik.FileSync.Common.DataConfiguration;
+
+namespace Jallavik.Sync.SyncServices
+{
+    static class GetContentsForMenuScopeAction
+    {
+        internal static byte[] HandleRequestForPeer(object[] parameters)
+        {
+            byte[] result = null;
+
+            if (parameters.Length < 3)
+            {
+                return result;
+            }
+
+            //package.XML -> @PackageXML
+            string packageXML = parameters[0].ToString();
+
+            string peerName = parameters[1].ToString();
+
+            // find the query structure that is configured.
+            string peerDBName = parameters[2].ToString();
+            string connectionName = null;
+
+            if (!ConnStringHelper.GetConnStringName(SiteCommunicationService.SiteDbCommonData, peerName, peerDBName, out connectionName))
+            {
+                return result;
+            }
+
+            // Query the information with an XML packed as listed folders and menus parameters.
+            GetContentsForMenuScopeHandler handler = new GetContentsForMenuScopeHandler();
+            GetEntitiesForMenuScopeParameter entityDataSource = new GetEntitiesForMenuScopeParameter() { ConnectionStringName = connectionName, PackageXML = packageXML };
+            GetContentsForMenuScopeResult entityResult = handler.Execute(entityDataSource);
+
+            if (entityResult.IsSuccessful() && entityResult.Records.Count > 0)
+            {
+                result = BinaryObjectSerializer<GetContentsForMenuScopeResult>.Serialize(entityResult);
+            }
+
+            return result;
+        }
+    }
+}

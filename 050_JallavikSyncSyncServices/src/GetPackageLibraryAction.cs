@@ -1,0 +1,46 @@
+using System;
+using Jallavik.FileSync.Common;
+
+namespace Jallavik.Sync.SyncServices
+{
+    /// <summary>
+    /// Gets all the libraries from the given package XML.
+    /// </summary>
+    static class GetPackageLibraryAction
+    {
+        /// <summary>
+        /// when calling the GetPackageLibrary method on a remote Cms database
+        /// </summary>
+        /// <param name="parameters">a list of 3 parameters: packageXml, PeerName and Database Name</param>
+        /// <returns>Array of PackageLibrary objects.</returns>
+        internal static byte[] HandleRequestForPeer(object[] parameters)
+        {
+            byte[] result = null;
+
+            if (parameters.Length < 3)
+            {
+                return result;
+            }
+            string packageXML = parameters[0].ToString();
+            string peerName = parameters[1].ToString();
+            string peerDBName = parameters[2].ToString();
+            string connectionName = null;
+            if (!ConnStringHelper.GetConnStringName(SiteCommunicationService.SiteDbCommonData, peerName, peerDBName, out connectionName))
+            {
+                return result;
+            }
+
+            GetPackageLibraryResult entityResult = null;
+            GetPackageLibraryHandler handler = new GetPackageLibraryHandler();
+            GetPackageLibraryParameter entityDataSource = new GetPackageLibraryParameter() { ConnectionStringName = connectionName, PackageXML = packageXML };
+            entityResult = handler.Execute(entityDataSource);
+
+            if (entityResult.IsSuccessful() && entityResult.Records.Count > 0)
+            {
+                result = BinaryObjectSerializer<GetPackageLibraryResult>.Serialize(entityResult);
+            }
+
+            return result;
+        }
+    }
+}
