@@ -39,7 +39,7 @@ namespace Jallavik.Cms.Connector.Brightcove
                     RegionEndpoint = RegionEndpoint.USEast1
                 };
 
-                using (IAmazonS3 s3Client = AWSClientFactory.CreateAmazonS3Client(credentials, config))
+                using (IAmazonS3 s3Client = new AmazonS3Client(credentials, config))
                 using (TransferUtility transferClient = new TransferUtility(s3Client))
                 {
                     var request = new TransferUtilityUploadRequest

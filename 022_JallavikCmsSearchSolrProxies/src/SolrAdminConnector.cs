@@ -72,7 +72,14 @@ namespace Jallavik.Cms.Search.Solr.Proxies
                     "Negotiate",
                     new NetworkCredential(adminConnectorRequest.User, adminConnectorRequest.Password, adminConnectorRequest.Domain));
                 handler.Credentials = credentialCache;
-                AuthenticationManager.CustomTargetNameDictionary[adminConnectorRequest.Endpoint] = string.Format("HTTP\\{0}", adminConnectorRequest.Domain);
+                try
+                {
+                    AuthenticationManager.CustomTargetNameDictionary[adminConnectorRequest.Endpoint] = string.Format("HTTP\\{0}", adminConnectorRequest.Domain);
+                }
+                catch (System.NotImplementedException)
+                {
+                    // Mono has no target-name dictionary; Negotiate then uses its default target.
+                }
             }
 
             client = new HttpClient(handler);
@@ -151,7 +158,7 @@ namespace Jallavik.Cms.Search.Solr.Proxies
         /// <typeparam name="U">Entity Type for Return</typeparam>
         /// <param name="url">Server URI that Contains the Method to Upload the Data</param>
         /// <returns>The Updated Version of the Entity</returns>
-        public U UploadObject<T, U>(T itemToUpload, string url, HttpVerbs verb)
+        public U UploadObject<T, U>(T itemToUpload, string url, HttpVerbs verb = HttpVerbs.POST)
             where U : class
         {
             var formatter = new System.Net.Http.Formatting.JsonMediaTypeFormatter();
