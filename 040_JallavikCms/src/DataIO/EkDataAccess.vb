@@ -265,7 +265,7 @@ Public MustInherit Class EkDataAccess
         Try
             ' Zero or negative batch sizes are treated as 1.
             If BatchSize <= 0 Then BatchSize = 1
-            Using conn As Common.DbConnection = Provider.CreateConnection
+            Using conn As DbConnection = Provider.CreateConnection
                 conn.ConnectionString = ConnectionString.ConnectionString
                 Using comm As DbCommand = Provider.CreateCommand
                     comm.Connection = conn

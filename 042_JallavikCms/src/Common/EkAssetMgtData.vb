@@ -277,9 +277,9 @@ Public Class EkAssetMgtData
         Dim cGroups As Collection, cItems As Collection
         Dim lItemTagOffset As Long
         Dim strTagName As String, strKeyName As String
-        Dim lOffsetStart As Long, lOffsetEnd As Long
+        Dim lOffsetStart As Integer, lOffsetEnd As Integer
         Dim strValue As String
-        Dim lTagEnd As Long
+        Dim lTagEnd As Integer
         Try
             cGroups = New Collection
             lTagEnd = 1
@@ -333,9 +333,9 @@ Public Class EkAssetMgtData
         Dim cGroups As Collection, cItems As Collection
         Dim lItemTagOffset As Long
         Dim strTagName As String, strKeyName As String
-        Dim lOffsetStart As Long, lOffsetEnd As Long
+        Dim lOffsetStart As Integer, lOffsetEnd As Integer
         Dim strValue As String
-        Dim lTagEnd As Long
+        Dim lTagEnd As Integer
         Try
             cGroups = New Collection
             lTagEnd = 1

@@ -1874,5 +1874,17 @@ Public Class EkEnumeration
     End Enum
 #End Region
 
+#Region "Enumerations used by the other parts"
+    ''' <summary>
+    ''' The content_type column values that the asset and search queries combine.
+    ''' </summary>
+    Public Enum EkContentType
+        Content = 1
+        Forms = 2
+        Archive_Content = 3
+        ArchiveForms = 4
+    End Enum
+#End Region
+
 End Class
 End Namespace
