@@ -30,6 +30,16 @@ namespace Jallavik.ASM.EkDavProtocol.Tests
             Assert.Equal(404, dav.Send("GET", "/docs/b.txt").StatusCode);
             Assert.Equal(405, dav.Send("GET", "/docs/").StatusCode);
         }
+    }
+
+    public class EkDavPutFixture
+    {
+        private readonly MemoryDav dav = new MemoryDav();
+
+        public EkDavPutFixture()
+        {
+            dav.Folder("/docs/");
+        }
 
         [Fact]
         public void PutThenGetGivesWhatWasPut()
