@@ -1,0 +1,57 @@
+// Stand-in for Microsoft.Practices.Unity (Unity 2.x API); the work is handed on to the Unity 5 package.
+using System;
+
+namespace Microsoft.Practices.Unity
+{
+    /// <summary>
+    /// One registration of a container, as listed by IUnityContainer.Registrations.
+    /// </summary>
+    public class ContainerRegistration
+    {
+        internal ContainerRegistration(Type registeredType, Type mappedToType, string name)
+        {
+            RegisteredType = registeredType;
+            MappedToType = mappedToType;
+            Name = name;
+        }
+
+        public Type RegisteredType { get; private set; }
+
+        public Type MappedToType { get; private set; }
+
+        public string Name { get; private set; }
+    }
+
+    /// <summary>
+    /// Thrown when the container cannot build what was asked for.
+    /// </summary>
+    public class ResolutionFailedException : Exception
+    {
+        public ResolutionFailedException(Type typeRequested, string nameRequested, Exception innerException)
+            : base(string.Format("Resolution of the dependency failed, type = \"{0}\", name = \"{1}\".", typeRequested, nameRequested ?? "(none)"), innerException)
+        {
+            TypeRequested = typeRequested == null ? null : typeRequested.FullName;
+            NameRequested = nameRequested;
+        }
+
+        public string TypeRequested { get; private set; }
+
+        public string NameRequested { get; private set; }
+    }
+
+    /// <summary>
+    /// Base of the container extensions that AddNewExtension and Configure work with.
+    /// </summary>
+    public abstract class UnityContainerExtension
+    {
+        protected IUnityContainer Container { get; private set; }
+
+        internal void InitializeExtension(IUnityContainer container)
+        {
+            Container = container;
+            Initialize();
+        }
+
+        protected abstract void Initialize();
+    }
+}

@@ -1,0 +1,89 @@
+// Stand-in for Microsoft.Practices.Unity (Unity 2.x API); the work is handed on to the Unity 5 package.
+using System;
+using System.Collections;
+using System.Collections.Generic;
+using System.Linq;
+
+namespace Microsoft.Practices.Unity
+{
+    /// <summary>
+    /// A value given at resolve time in place of what the container would supply.
+    /// </summary>
+    public abstract class ResolverOverride
+    {
+        internal abstract IEnumerable<global::Unity.Resolution.ResolverOverride> ToUnityOverrides();
+
+        internal static global::Unity.Resolution.ResolverOverride[] ToUnity(ResolverOverride[] overrides)
+        {
+            return (overrides ?? new ResolverOverride[0]).Where(o => o != null).SelectMany(o => o.ToUnityOverrides()).ToArray();
+        }
+
+        /// <summary>
+        /// Limits the override to objects of type T.
+        /// </summary>
+        public ResolverOverride OnType<T>()
+        {
+            return new TypeBasedOverride(typeof(T), this);
+        }
+
+        private sealed class TypeBasedOverride : ResolverOverride
+        {
+            private readonly Type targetType;
+            private readonly ResolverOverride inner;
+
+            public TypeBasedOverride(Type targetType, ResolverOverride inner)
+            {
+                this.targetType = targetType;
+                this.inner = inner;
+            }
+
+            internal override IEnumerable<global::Unity.Resolution.ResolverOverride> ToUnityOverrides()
+            {
+                return inner.ToUnityOverrides().Select(o => o.OnType(targetType));
+            }
+        }
+    }
+
+    /// <summary>
+    /// Overrides a constructor parameter by name.
+    /// </summary>
+    public class ParameterOverride : ResolverOverride
+    {
+        private readonly string parameterName;
+        private readonly object parameterValue;
+
+        public ParameterOverride(string parameterName, object parameterValue)
+        {
+            this.parameterName = parameterName;
+            this.parameterValue = parameterValue;
+        }
+
+        internal override IEnumerable<global::Unity.Resolution.ResolverOverride> ToUnityOverrides()
+        {
+            yield return new global::Unity.Resolution.ParameterOverride(parameterName, parameterValue);
+        }
+    }
+
+    /// <summary>
+    /// Several constructor parameter overrides, written as a collection initializer.
+    /// </summary>
+    public class ParameterOverrides : ResolverOverride, IEnumerable
+    {
+        private readonly List<ParameterOverride> overrides = new List<ParameterOverride>();
+
+        public void Add(string parameterName, object parameterValue)
+        {
+            overrides.Add(new ParameterOverride(parameterName, parameterValue));
+        }
+
+        public IEnumerator GetEnumerator()
+        {
+            return overrides.GetEnumerator();
+        }
+
+        internal override IEnumerable<global::Unity.Resolution.ResolverOverride> ToUnityOverrides()
+        {
+            return overrides.SelectMany(o => o.ToUnityOverrides());
+        }
+    }
+}
