@@ -11,6 +11,10 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> Product = 1
         <Xml.Serialization.XmlEnum()> WebEvent = 2
         <Xml.Serialization.XmlEnum()> ImportedData = 3
+        ' Members other parts use (numbers follow the last one above)
+        [CatalogDefinition] = 4
+        [Smart_Form] = 5
+        [CommerceProductType] = 6
     End Enum
 
     ''' <summary>
@@ -21,6 +25,9 @@ Public Class EkEnumeration
         High = 3
         Normal = 2
         Low = 1
+        ' Members other parts use (numbers follow the last one above)
+        [Easy] = 4
+        [Medium] = 5
     End Enum
 
     ''' <summary>
@@ -45,6 +52,16 @@ Public Class EkEnumeration
         Completed = 7
         Archived = 8
         Deleted = 9
+        ' Members other parts use (numbers follow the last one above)
+        [PostedToLive] = 10
+        [ResponseRequired] = 11
+        [Posted] = 12
+        [DB] = 13
+        [Closed] = 14
+        [Awaiting_Approval] = 15
+        [Assigned] = 16
+        [postPendSet] = 17
+        [postPosted] = 18
     End Enum
     ''' <summary>
     ''' The values start at 2; 0 and 1 are not members, so an unset TaskType holds no named type.
@@ -63,6 +80,10 @@ Public Class EkEnumeration
         BlogPostComment = 12
         TopicReply = 13
         TodoListItem = 14
+        ' Members other parts use (numbers follow the last one above)
+        [DiscussionReply] = 15
+        [DiscussionBoard] = 16
+        [topicPost] = 17
     End Enum
 
     ''' <summary>
@@ -74,6 +95,14 @@ Public Class EkEnumeration
         FormTaskCategory = 2
         FormDataTaskPrototype = 3
         FormDataTask = 4
+        ' Members other parts use (numbers follow the last one above)
+        [GreenLit] = 5
+        [Publish] = 6
+        [Active] = 7
+        [None] = 8
+        [Form] = 9
+        [FormPrototype] = 10
+        [FormTask] = 11
     End Enum
 
     ''' <summary>
@@ -135,6 +164,22 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> CalendarEvent = 23
         <Xml.Serialization.XmlEnum()> MicroMessage = 24
         <Xml.Serialization.XmlEnum()> Subscriber = 25
+        ' Members other parts use (numbers follow the last one above)
+        [ForumMessage] = 26
+        [ContentMetaData] = 27
+        [Undefined] = 28
+        [RestrictedIP] = 29
+        [Forum] = 30
+        [Topic] = 31
+        [ThreadedDiscussion] = 32
+        [Post] = 33
+        [Group] = 34
+        [UserCustomProperty] = 35
+        [FormBlockForm] = 36
+        [Category] = 37
+        [BlogAndPosts] = 38
+        [Product] = 39
+        [Taxonomy] = 40
     End Enum
 
     ''' <summary>
@@ -205,6 +250,16 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> LastEditorFname = 5
         ' for legacy reasons, keep UserId
         <Xml.Serialization.XmlEnum()> UserId = 6
+        ' Members other parts use (numbers follow the last one above)
+        [CreationDate] = 7
+        [LastEditDate] = 8
+        [ContentID] = 9
+        [LastEditorFirstName] = 10
+        [LastEditorLastName] = 11
+        [AuthorID] = 12
+        [FirstName] = 13
+        [LastName] = 14
+        [lastediterfname] = 15
     End Enum
     <Obsolete("New WebSearch API uses Jallavik.Cms.WebSearch.SearchData.WebSearchOrder.")>
     Public Enum WebSearchOrderBy
@@ -218,6 +273,9 @@ Public Class EkEnumeration
     Public Enum TaxonomyReorderItemType
         Content
         User
+        ' Members other parts use (numbers follow the last one above)
+        [ItemTypeUser]
+        [ItemTypeTaxonomy]
     End Enum
 
 
@@ -243,6 +301,19 @@ Public Class EkEnumeration
         [GREATERTHANOREQUAL] = 9
         [LESSTHANOREQUAL] = 10
         [RANGE] = 11
+        ' Members other parts use (numbers follow the last one above)
+        [Em_Like] = 12
+        [Em_NotLike] = 13
+        [Em_And] = 14
+        [Em_Or] = 15
+        [Em_Not] = 16
+        [Em_Equal] = 17
+        [Em_NotEqual] = 18
+        [Em_LessThan] = 19
+        [Em_GreaterThan] = 20
+        [Em_GreaterThanOrEqual] = 21
+        [Em_LessThanOrEqual] = 22
+        [Em_Between] = 23
     End Enum
 
     Public Enum Operators
@@ -275,10 +346,18 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> Contains = 5
         <Xml.Serialization.XmlEnum()> [True] = 6
         <Xml.Serialization.XmlEnum()> [False] = 7
+        ' Members other parts use (numbers follow the last one above)
+        [exact_phrase] = 8
+        [greater_than] = 9
+        [less_than] = 10
+        [undefined] = 11
     End Enum
     Public Enum SortOrder
         [Ascending] = 0
         [Descending] = 1
+        ' Members other parts use (numbers follow the last one above)
+        [Asc] = 2
+        [Desc] = 3
     End Enum
     Public Enum XMLDataType
         <Xml.Serialization.XmlEnum()> [Boolean] = 0
@@ -287,6 +366,9 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> [Number] = 3
         <Xml.Serialization.XmlEnum()> [Selection] = 4
         <Xml.Serialization.XmlEnum()> [String] = 5
+        ' Members other parts use (numbers follow the last one above)
+        [DateTime] = 6
+        [List] = 7
     End Enum
     Public Enum Links
         [Any] = 0
@@ -305,6 +387,15 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> CheckedOut = 6
         <Xml.Serialization.XmlEnum()> CheckedIn = 7
         <Xml.Serialization.XmlEnum()> PendingDelete = 8
+        ' Members other parts use (numbers follow the last one above)
+        [AwaitingApproval] = 9
+        [MarkedForDeletion] = 10
+        [IsApproved] = 11
+        [IsCI2] = 12
+        [IsCO] = 13
+        [IsSubmitted] = 14
+        [Unknown] = 15
+        [None] = 16
     End Enum
     ''' <summary>
     ''' All is -1 and no member is 0, so an unset value is neither All nor a real status.
@@ -320,6 +411,9 @@ Public Class EkEnumeration
         Edit = 1
         Save = 2
         History = 3
+        ' Members other parts use (numbers follow the last one above)
+        [EditTable] = 4
+        [CmsDataTable] = 5
     End Enum
 
     Public Enum CMSLinkTarget
@@ -327,6 +421,8 @@ Public Class EkEnumeration
         Self = 2
         Parent = 3
         Top = 4
+        ' Members other parts use (numbers follow the last one above)
+        [NewWindow] = 5
     End Enum
     Public Enum WorkflowType
         Order = 0
@@ -339,6 +435,8 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> Cancelled = 4
         <Xml.Serialization.XmlEnum()> OnHold = 5
         <Xml.Serialization.XmlEnum()> Fraud = 6
+        ' Members other parts use (numbers follow the last one above)
+        [Hold] = 7
     End Enum
     Public Enum OrderWorkflowEvent
         <Xml.Serialization.XmlEnum()> OrderUpdated = 0
@@ -348,11 +446,16 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> OrderShipped = 4
         <Xml.Serialization.XmlEnum()> OrderProcessed = 5
         <Xml.Serialization.XmlEnum()> OrderPaymentReceived = 6
+        ' Members other parts use (numbers follow the last one above)
+        [OrderPayment] = 7
     End Enum
 
     Public Enum CustomerType
         <Xml.Serialization.XmlEnum()> [New] = 0
         <Xml.Serialization.XmlEnum()> Returning = 1
+        ' Members other parts use (numbers follow the last one above)
+        [Guest] = 2
+        [Repeat] = 3
     End Enum
     Public Enum GroupType
         CMSGroup = 0
@@ -363,6 +466,8 @@ Public Class EkEnumeration
     Public Enum GroupOrderBy
         <Xml.Serialization.XmlEnum()> GroupName = 0
         <Xml.Serialization.XmlEnum()> GroupId = 1
+        ' Members other parts use (numbers follow the last one above)
+        [NONE] = 2
     End Enum
     Public Enum Database
         ''' <summary>
@@ -370,6 +475,10 @@ Public Class EkEnumeration
         ''' </summary>
         <Xml.Serialization.XmlEnum()> MSSQL = 1
         <Xml.Serialization.XmlEnum()> Oracle = 2
+        ' Members other parts use (numbers follow the last one above)
+        [SQLserver] = 3
+        [SqlClient] = 4
+        [MySql] = 5
     End Enum
     'Usergroups
     Public Enum UserGroups
@@ -378,6 +487,11 @@ Public Class EkEnumeration
         AllMemberShipGroup = 888888
         InternalAdmin = 18611864
         BuiltIn = 999999999
+        ' Members other parts use (numbers follow the last one above)
+        [Administrators] = 1000000000
+        [NonLoggedInUser] = 1000000001
+        [DefaultMemberUserGroup] = 1000000002
+        [DefaultUserGroup] = 1000000003
     End Enum
     'UserTypes
     Public Enum UserTypes
@@ -388,6 +502,21 @@ Public Class EkEnumeration
         ''' Or, which is 2040.
         ''' </summary>
         BothGroupTypes = 3000
+        ' Members other parts use (numbers follow the last one above)
+        [MemberUser] = 3001
+        [CmsUser] = 3002
+        [NotApplicable] = 3003
+        [AdministratorOnly] = 3004
+        [MembershipUser] = 3005
+        [None] = 3006
+        [CMembershipUser] = 3007
+        [NotAllowedUsers] = 3008
+        [AllowedUsers] = 3009
+        [Community] = 3010
+        [Membership] = 3011
+        [ExtranetUser] = 3012
+        [LdapMembership] = 3013
+        [LdapWindows] = 3014
     End Enum
 
     ''' <summary>
@@ -399,6 +528,11 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> Pending
         <Xml.Serialization.XmlEnum()> Approved
         <Xml.Serialization.XmlEnum()> Rejected
+        ' Members other parts use (numbers follow the last one above)
+        [All]
+        [UnapprovedReview]
+        [Unapproved]
+        [Active]
     End Enum
     Public Enum RatingState
         Pending = 0
@@ -420,12 +554,18 @@ Public Class EkEnumeration
         jseditor = 1
         ewebeditpro = 2
         aloha = 3
+        ' Members other parts use (numbers follow the last one above)
+        [FCK] = 4
+        [Jallavik] = 5
     End Enum
     Public Enum EnUiType
         <Xml.Serialization.XmlEnum()> dragdrop = 0
         <Xml.Serialization.XmlEnum()> html = 1
         <Xml.Serialization.XmlEnum()> snippet = 2
         <Xml.Serialization.XmlEnum()> url = 3
+        ' Members other parts use (numbers follow the last one above)
+        [Image] = 4
+        [PageMap] = 5
     End Enum
     Public Enum enumModuleType
         'CMS_MODULES
@@ -443,6 +583,8 @@ Public Class EkEnumeration
         Calendar = 7
         Forms = 8
         Survey = 9
+        ' Members other parts use (numbers follow the last one above)
+        [link] = 10
     End Enum
     ''' <summary>
     ''' This enum repeats g_CMSMenuItemType and adds JavaScript = 10, which has no name when cast
@@ -459,6 +601,16 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> Forms = 8
         <Xml.Serialization.XmlEnum()> Survey = 9
         <Xml.Serialization.XmlEnum()> JavaScript = 10
+        ' Members other parts use (numbers follow the last one above)
+        [EkLink] = 11
+        [Asset] = 12
+        [MenuFolder] = 13
+        [EctCommand] = 14
+        [ContentFolder] = 15
+        [QuickLink] = 16
+        [LinkedFolder] = 17
+        [ContentByTaxonomy] = 18
+        [Form] = 19
     End Enum
     ''' <summary>
     ''' The numbers match CMSLinkTarget, with Popup in the place of Blank at 1.
@@ -489,11 +641,15 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> Categories = 12
         <Xml.Serialization.XmlEnum()> Trackback = 13
         <Xml.Serialization.XmlEnum()> Ping = 14
+        ' Members other parts use (numbers follow the last one above)
+        [Content] = 15
     End Enum
 #Region "EnInstanceType"
     Public Enum EnInstanceType
         <Xml.Serialization.XmlEnum()> version = 0
         <Xml.Serialization.XmlEnum()> publish = 1
+        ' Members other parts use (numbers follow the last one above)
+        [Edit] = 2
     End Enum
 #End Region
 #Region "CONTENTS"
@@ -518,6 +674,11 @@ Public Class EkEnumeration
     Public Enum CommunityGroupSortBy
         GroupName = 0
         DateCreated = 1
+        ' Members other parts use (numbers follow the last one above)
+        [Name] = 2
+        [CreatedDate] = 3
+        [NameAsc] = 4
+        [Newest] = 5
     End Enum
     Public Enum CatalogEntryType
         <Xml.Serialization.XmlEnum()> Product = 0
@@ -525,6 +686,16 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> Kit = 2
         <Xml.Serialization.XmlEnum()> Bundle = 3
         <Xml.Serialization.XmlEnum()> SubscriptionProduct = 4
+        ' Members other parts use (numbers follow the last one above)
+        [Variant] = 5
+        [Subscription] = 6
+        [NetGiftCard] = 7
+        [BundledKit] = 8
+        [BundleProduct] = 9
+        [KitProduct] = 10
+        [MembershipProduct] = 11
+        [ProductVariant] = 12
+        [Configurable] = 13
     End Enum
 
     Public Enum ContentMetadataType
@@ -556,6 +727,11 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> [Boolean] = 9
         <Xml.Serialization.XmlEnum()> SingleSelect = 10
         <Xml.Serialization.XmlEnum()> MultiSelect = 11
+        ' Members other parts use (numbers follow the last one above)
+        [Int32] = 12
+        [DateTime] = 13
+        [StronglyTypedMDSelect] = 14
+        [WeaklyTypedMDSelect] = 15
     End Enum
 #End Region
     Public Enum CmsRoleIds As Integer
@@ -602,6 +778,68 @@ Public Class EkEnumeration
         WidgetSynchronizer = 41
         ContentWorkflowAdmin = 42
         CampaignManagementAdmin = 43
+        ' Members other parts use (numbers follow the last one above)
+        [EditContent] = 44
+        [ApprovePublish] = 45
+        [EditMembers] = 46
+        [CommunityCustom13] = 47
+        [CommunityCustom12] = 48
+        [EditUserTag] = 49
+        [SiteAdmin] = 50
+        [Administrator] = 51
+        [CollectionAdmin] = 52
+        [FolderSubmitWorkflow] = 53
+        [TrustedEditor] = 54
+        [AssetManager] = 55
+        [CheckinApprovalUsers] = 56
+        [ApproveAliases] = 57
+        [AddEditCatalogDefinitions] = 58
+        [AddEditXmlConfiguration] = 59
+        [CatalogManagement] = 60
+        [TaskView] = 61
+        [EditorAdmin] = 62
+        [SubscribeFolder] = 63
+        [PublishContent] = 64
+        [CollectionsEditor] = 65
+        [EditTaxonomy] = 66
+        [EditTasks] = 67
+        [UpdateCollections] = 68
+        [UpdateSMTPConfiguration] = 69
+        [Collections] = 70
+        [UrlAliasAdmins] = 71
+        [Administrators] = 72
+        [Calendar] = 73
+        [Collaborator] = 74
+        [EditCalendar] = 75
+        [AdministratorsGroup] = 76
+        [Community] = 77
+        [FolderUserAdmin] = 78
+        [MetadataAdmin] = 79
+        [ContentWorkflowSystemActor] = 80
+        [LibraryAuthor] = 81
+        [GeneralAdminUsers] = 82
+        [Author] = 83
+        [UserAdmin] = 84
+        [RuleSetAdministrators] = 85
+        [AuthenticatedAdmin] = 86
+        [UpdateCmsMessages] = 87
+        [IsAnalyticsViewer] = 88
+        [AdminsGroup] = 89
+        [TasksAssignRoles] = 90
+        [TaxonomyMgr] = 91
+        [Editor] = 92
+        [LibraryAdministrator] = 93
+        [Reader] = 94
+        [EditSettings] = 95
+        [MultivariateTesting] = 96
+        [EditContentOnMultiTargettedTaxonomy] = 97
+        [PersonalizationAdminWP] = 98
+        [Personalizer] = 99
+        [PersonalizationMover] = 100
+        [PersonalizationEditor] = 101
+        [PersonalizationContributor] = 102
+        [CommerceStores] = 103
+        [CommerceAdmins] = 104
     End Enum
 
 #Region "FolderType"
@@ -620,6 +858,20 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> Calendar = 8
         <Xml.Serialization.XmlEnum()> Catalog = 9
         <Xml.Serialization.XmlEnum()> Program = 14
+        ' Members other parts use (numbers follow the last one above)
+        [ContentForum] = 15
+        [Article] = 16
+        [Newsletter] = 17
+        [StagedContentMhd] = 18
+        [StagedContentDms] = 19
+        [StagedContentContComment] = 20
+        [Taxonomy] = 21
+        [CustomType] = 22
+        [Discussion] = 23
+        [MulilingualMaster] = 24
+        [TaskType] = 25
+        [BoardForum] = 26
+        [ContentServer] = 27
     End Enum
 #End Region
 
@@ -640,11 +892,17 @@ Public Class EkEnumeration
         Id = 0
         Name = 1
         SubFolderCount = 2
+        ' Members other parts use (numbers follow the last one above)
+        [NameAsc] = 3
+        [FolderId] = 4
+        [Count] = 5
     End Enum
     Public Enum FolderDestinationType
         Frame = 0
         Window = 1
         JavascriptEvent = 2
+        ' Members other parts use (numbers follow the last one above)
+        [Event] = 3
     End Enum
     ''' <summary>
     ''' With Flags, members combine by Or. For example, Content Or Summary Or Taxonomy is 1 + 2 +
@@ -687,15 +945,36 @@ Public Class EkEnumeration
         Calendar = 6
         Forum = 7
         MasterLayout = 8
+        ' Members other parts use (numbers follow the last one above)
+        [Topic] = 9
+        [CalendarEvent] = 10
+        [CommunityUserHomePage] = 11
+        [NestedMasterLayout] = 12
+        [CommunityForm] = 13
     End Enum
     Public Enum TemplateType
         [Default] = 0
         User = 1
         Group = 2
+        ' Members other parts use (numbers follow the last one above)
+        [CommunityGroup] = 3
+        [Structured] = 4
+        [Profile] = 5
+        [Message] = 6
+        [CommunityForum] = 7
+        [Content] = 8
+        [Staging] = 9
+        [Page] = 10
+        [Templates] = 11
+        [UserProfile] = 12
+        [Community] = 13
     End Enum
     Public Enum WorkSpace
         User = 0
         Group = 1
+        ' Members other parts use (numbers follow the last one above)
+        [ccCommunity] = 2
+        [AssetManagement] = 3
     End Enum
 
     Public Enum UserAuthenticationType
@@ -710,6 +989,8 @@ Public Class EkEnumeration
     Public Enum BlogArchiveMode
         <Xml.Serialization.XmlEnum()> Month = 0
         <Xml.Serialization.XmlEnum()> Year = 1
+        ' Members other parts use (numbers follow the last one above)
+        [ByMonth] = 2
     End Enum
 
     Public Enum BlogVisibility
@@ -719,6 +1000,12 @@ Public Class EkEnumeration
         ''' </summary>
         <Xml.Serialization.XmlEnum()> [Public]
         <Xml.Serialization.XmlEnum()> [Private]
+        ' Members other parts use (numbers follow the last one above)
+        [PostAuthors]
+        [All]
+        [Intranet]
+        [Internet]
+        [UserOnly]
     End Enum
 
     Public Enum BlogType
@@ -743,6 +1030,10 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> Quarterly = 2
         <Xml.Serialization.XmlEnum()> BiYearly = 3
         <Xml.Serialization.XmlEnum()> Year = 4
+        ' Members other parts use (numbers follow the last one above)
+        [Day] = 5
+        [All] = 6
+        [Upcoming] = 7
     End Enum
 
     'Discussions
@@ -761,6 +1052,13 @@ Public Class EkEnumeration
         ''' </summary>
         <Xml.Serialization.XmlEnum()> DiscussionBoard = 13
         <Xml.Serialization.XmlEnum()> CommunityGroup = 19
+        ' Members other parts use (numbers follow the last one above)
+        [GroupForum] = 20
+        [Community_Group_forum_type] = 21
+        [ContentPage] = 22
+        [Regular] = 23
+        [GroupBoard] = 24
+        [Groups] = 25
     End Enum
 #End Region
 
@@ -778,6 +1076,9 @@ Public Class EkEnumeration
         [Public] = 0
         [Private] = 1
         [Friends] = 2
+        ' Members other parts use (numbers follow the last one above)
+        [Everyone] = 3
+        [YouOnly] = 4
     End Enum
 
     Public Enum ProfileType
@@ -790,6 +1091,8 @@ Public Class EkEnumeration
         Approved = 1
         Pending = 2
         Invited = 3
+        ' Members other parts use (numbers follow the last one above)
+        [IsFriend] = 4
     End Enum
 
     Public Enum GroupMemberStatus
@@ -798,6 +1101,20 @@ Public Class EkEnumeration
         Pending = 2
         Leader = 3
         InvitedMember = 4
+        ' Members other parts use (numbers follow the last one above)
+        [Admin] = 5
+        [None] = 6
+        [Invited] = 7
+        [Administrator] = 8
+        [Manager] = 9
+        [Moderator] = 10
+        [Owner] = 11
+        [PendingMembership] = 12
+        [PendingAcceptance] = 13
+        [NotAMember] = 14
+        [Member] = 15
+        [Active] = 16
+        [SuperAdmin] = 17
     End Enum
 
     Public Enum CommunityType
@@ -806,11 +1123,17 @@ Public Class EkEnumeration
         Favorites = 2
         WorkSpace = 3
         SelectedFriends = 4
+        ' Members other parts use (numbers follow the last one above)
+        [Friend] = 5
+        [Users] = 6
+        [SelectedFriend] = 7
     End Enum
 
     Public Enum CommunityUserSearchType
         PersonalTags = 1
         EmailAddress = 2
+        ' Members other parts use (numbers follow the last one above)
+        [byUserName] = 3
     End Enum
 #End Region
 
@@ -824,18 +1147,28 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> [IsFalse] = 0
         <Xml.Serialization.XmlEnum()> [IsTrue] = 1
         <Xml.Serialization.XmlEnum()> [IsDefault] = 2
+        ' Members other parts use (numbers follow the last one above)
+        [Yes] = 3
+        [No] = 4
+        [Default] = 5
     End Enum
 #End Region
 
     Public Enum MaxSize
         Content = 1
         Summary = 2
+        ' Members other parts use (numbers follow the last one above)
+        [ContentGrid] = 3
+        [ContentDetails] = 4
     End Enum
 
 #Region "TteasersTemplate"
     Public Enum TeasersObjects
         <Xml.Serialization.XmlEnum()> Content = 0
         <Xml.Serialization.XmlEnum()> Folder = 1
+        ' Members other parts use (numbers follow the last one above)
+        [TeasersDatablocks] = 2
+        [TeasersList] = 3
     End Enum
 
     Public Enum TeasersOrderBy
@@ -847,6 +1180,16 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> Rated = 5
         <Xml.Serialization.XmlEnum()> StartDate = 6
         <Xml.Serialization.XmlEnum()> ContentViewCount = 7
+        ' Members other parts use (numbers follow the last one above)
+        [None] = 8
+        [Date] = 9
+        [LastEdited] = 10
+        [AuthorFName] = 11
+        [AuthorLName] = 12
+        [LastEditDate] = 13
+        [Author] = 14
+        [AuthorLastName] = 15
+        [LastEditDate_Descending] = 16
     End Enum
 
 #End Region
@@ -861,6 +1204,8 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> OrderOfTheIds = 5
         <Xml.Serialization.XmlEnum()> ContentViewCount = 6
         <Xml.Serialization.XmlEnum()> ContentRatingAverage = 7
+        ' Members other parts use (numbers follow the last one above)
+        [ListOrder] = 8
     End Enum
     Public Enum MenuItemType
         ''' <summary>
@@ -872,11 +1217,15 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> Menu = 3
         <Xml.Serialization.XmlEnum()> SubMenu = 4
         <Xml.Serialization.XmlEnum()> Link = 5
+        ' Members other parts use (numbers follow the last one above)
+        [File] = 6
     End Enum
 
     Public Enum MenuItemLinkType
         <Xml.Serialization.XmlEnum()> QuickLink = 0
         <Xml.Serialization.XmlEnum()> Template = 1
+        ' Members other parts use (numbers follow the last one above)
+        [Default] = 2
     End Enum
 
     Public Enum ContentOrderBy
@@ -901,6 +1250,8 @@ Public Class EkEnumeration
     Public Enum RecommendationType
         <Xml.Serialization.XmlEnum()> CrossSell = 0
         <Xml.Serialization.XmlEnum()> Upsell = 1
+        ' Members other parts use (numbers follow the last one above)
+        [Default] = 2
     End Enum
 
     Public Enum PaymentType
@@ -929,6 +1280,11 @@ Public Class EkEnumeration
     Public Enum PriceModificationType
         <Xml.Serialization.XmlEnum()> Delta = 0
         <Xml.Serialization.XmlEnum()> Percent = 1
+        ' Members other parts use (numbers follow the last one above)
+        [Absolute] = 2
+        [Relative] = 3
+        [None] = 4
+        [Actual] = 5
     End Enum
 
     Public Enum CouponType
@@ -940,6 +1296,11 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> MostExpensiveItem
         <Xml.Serialization.XmlEnum()> LeastExpensiveItem
         <Xml.Serialization.XmlEnum()> AllItems
+        ' Members other parts use (numbers follow the last one above)
+        [Basket]
+        [AllItem]
+        [MostExpensive]
+        [LeastExpensive]
     End Enum
 
     Public Enum CouponDiscountType
@@ -950,6 +1311,10 @@ Public Class EkEnumeration
         ''' declared lets a stored 2, or the XML text FreeShipping, still map to a member.
         ''' </summary>
         <Obsolete()> <Xml.Serialization.XmlEnum()> FreeShipping
+        ' Members other parts use (numbers follow the last one above)
+        [Percentage]
+        [Shipping]
+        [FixedAmount]
     End Enum
     Public Enum EntryGroupType
         <Xml.Serialization.XmlEnum()> Kit = 0
@@ -957,16 +1322,27 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> Variants = 2
         <Xml.Serialization.XmlEnum()> CrossSell = 3
         <Xml.Serialization.XmlEnum()> UpSell = 4
+        ' Members other parts use (numbers follow the last one above)
+        [InformationOnly] = 5
+        [Variant] = 6
+        [OptionGroup] = 7
+        [OneToMany] = 8
     End Enum
 
     Public Enum PricingType
         <Xml.Serialization.XmlEnum()> Fixed = 0
         <Xml.Serialization.XmlEnum()> Floating = 1
+        ' Members other parts use (numbers follow the last one above)
+        [Contract] = 2
+        [Retail] = 3
+        [Floated] = 4
     End Enum
 
     Public Enum TopProductsSortType
         [TotalSold] = 0
         [Totalvalue] = 1
+        ' Members other parts use (numbers follow the last one above)
+        [Quantity] = 2
     End Enum
 
 #End Region
@@ -978,6 +1354,10 @@ Public Class EkEnumeration
     Public Enum OrderByDirection
         <Xml.Serialization.XmlEnum()> Descending = 0
         <Xml.Serialization.XmlEnum()> Ascending = 1
+        ' Members other parts use (numbers follow the last one above)
+        [DESC] = 2
+        [None] = 3
+        [Asc] = 4
     End Enum
 
     ' E-Com Product Type Attributes
@@ -992,6 +1372,11 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> [Boolean] = 1
         <Xml.Serialization.XmlEnum()> Numeric = 2
         <Xml.Serialization.XmlEnum()> [Date] = 3
+        ' Members other parts use (numbers follow the last one above)
+        [Checkbox] = 4
+        [Number] = 5
+        [DateTime] = 6
+        [NumberDouble] = 7
     End Enum
 
 #Region "ASSET"
@@ -1022,11 +1407,64 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> Assets = 8
         <Xml.Serialization.XmlEnum()> Archive_Assets = 9
         <Xml.Serialization.XmlEnum()> LibraryItem = 7
+        ''' <summary>The library's files and images: the number is LibraryItem's (EkConstants.CMSContentType_Library).</summary>
+        FilesAndImages = 7
         <Xml.Serialization.XmlEnum()> Multimedia = 104
         <Xml.Serialization.XmlEnum()> Archive_Media = 12
         <Xml.Serialization.XmlEnum()> NonLibraryContent = 99
         <Xml.Serialization.XmlEnum()> DiscussionTopic = 1111
         <Xml.Serialization.XmlEnum()> CatalogEntry = 3333
+        ' Members other parts use (numbers follow the last one above)
+        [None] = 3334
+        [NonContentWithTaxonomy] = 3335
+        [ArchiveContent] = 3336
+        [ArchiveForm] = 3337
+        [ThreadedDiscussion] = 3338
+        [PrivateContent] = 3339
+        [ArchivesForms] = 3340
+        [ArchivesContent] = 3341
+        [CollectionForm] = 3342
+        [XmlForms] = 3343
+        [Products] = 3344
+        [MediaImage] = 3345
+        [AssetData] = 3346
+        [WebImage] = 3347
+        [ArchiveForms] = 3348
+        [ArchiveMedia] = 3349
+        [ArchiveAssets] = 3350
+        [All] = 3351
+        [ArchivedContent] = 3352
+        [ArchivedForms] = 3353
+        [LibraryForms] = 3354
+        [ImageContent] = 3355
+        [ImageMetadataType] = 3356
+        [SingleContentMetadataType] = 3357
+        [CollectionMetadataType] = 3358
+        [ListSummaryMetadataType] = 3359
+        [ContentMetadataType] = 3360
+        [CallToActionMetadataType] = 3361
+        [HyperlinkMetadataType] = 3362
+        [FileMetadataType] = 3363
+        [MenuMetadataType] = 3364
+        [UserMetadataType] = 3365
+        [CalendarEvent] = 3366
+        [WebEvent_Deprecated] = 3367
+        [Forum] = 3368
+        [DiscussionForum] = 3369
+        [ProductCatalog] = 3370
+        [Catalog] = 3371
+        [catalog_entry] = 3372
+        [Media] = 3373
+        [AssetBinaryFile] = 3374
+        [FormsParent] = 3375
+        [LibraryAssets] = 3376
+        [WebNavigation] = 3377
+        [WebCalendar] = 3378
+        [TaxonomyNode] = 3379
+        [ContentTaxonomy] = 3380
+        [ContentMultiLingual] = 3381
+        [EkForms] = 3382
+        [Survey] = 3383
     End Enum
     ''' <summary>
     ''' AllTypes = -1 keeps it apart from Content, which is 0 and is also the value of an unset
@@ -1040,6 +1478,12 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> PageBuilderMasterData = 3
         <Xml.Serialization.XmlEnum()> CTAData = 4
         <Xml.Serialization.XmlEnum()> LandingPageData = 5
+        ' Members other parts use (numbers follow the last one above)
+        [MultilingualCopy] = 6
+        [EmailArchive] = 7
+        [PageBuilderPage] = 8
+        [CTA] = 9
+        [PT_Template_ContentBlock] = 10
     End Enum
 
     Public Enum CMSEndDateAction
@@ -1047,6 +1491,14 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> Archive_Expire = 1
         <Xml.Serialization.XmlEnum()> Archive_Display = 2
         <Xml.Serialization.XmlEnum()> Refresh_Report = 3
+        ' Members other parts use (numbers follow the last one above)
+        [ArchiveAndExpire] = 4
+        [ArchiveAndDisplay] = 5
+        [RefreshReport] = 6
+        [MoveToArchiveDisplayOnly] = 7
+        [ContentUnchanged] = 8
+        [Expire] = 9
+        [Stop_Publish] = 10
     End Enum
 
     Public Enum ContentApprovalMethod
@@ -1059,6 +1511,11 @@ Public Class EkEnumeration
         [Double] = 1
         [Int] = 2
         [String] = 3
+        ' Members other parts use (numbers follow the last one above)
+        [WholeNumber] = 4
+        [YesNo] = 5
+        [FloatingPoint] = 6
+        [Text] = 7
     End Enum
 
 
@@ -1066,6 +1523,12 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> Save = 0
         <Xml.Serialization.XmlEnum()> Checkin = 1
         <Xml.Serialization.XmlEnum()> Submit = 2
+        ' Members other parts use (numbers follow the last one above)
+        [CheckOut] = 3
+        [Publish] = 4
+        [Add] = 5
+        [DesignChange] = 6
+        [New] = 7
     End Enum
 
     Public Enum StateWanted
@@ -1096,12 +1559,17 @@ Public Class EkEnumeration
         ByFormID = 2
         ByContentID = 3
         AllForms = 4
+        ' Members other parts use (numbers follow the last one above)
+        [ById] = 5
+        [All] = 6
     End Enum
     Public Enum CMSFormReportType
         DataTable = 1
         Bar = 2
         Pie = 3
         Combined = 4
+        ' Members other parts use (numbers follow the last one above)
+        [GroupedReport] = 5
     End Enum
 #End Region
 
@@ -1111,6 +1579,13 @@ Public Class EkEnumeration
         User = 1
         CommunityGroup = 2
         MessageReply = 3
+        ' Members other parts use (numbers follow the last one above)
+        [MessageBoard] = 4
+        [Message] = 5
+        [Asset] = 6
+        [Group] = 7
+        [Reply] = 8
+        [NotSpecified] = 9
     End Enum
     Public Enum MessageBoardSpamControlType
         None = 0
@@ -1134,6 +1609,10 @@ Public Class EkEnumeration
         Numeric = 1
         Alphabet = 2
         AlphaNumeric = 3
+        ' Members other parts use (numbers follow the last one above)
+        [Hybrid] = 4
+        [NumbersOnly] = 5
+        [AlphaOnly] = 6
     End Enum
 #End Region
 
@@ -1142,6 +1621,9 @@ Public Class EkEnumeration
         Colleagues = 1
         TimeLine = 2
         Message = 3
+        ' Members other parts use (numbers follow the last one above)
+        [Status] = 4
+        [Friends] = 5
     End Enum
     ''' <summary>
     ''' These values repeat MessageBoardSpamControlType one for one, including Custom = 100.
@@ -1158,6 +1640,17 @@ Public Class EkEnumeration
     Public Enum AutoAddUserTypes
         <Xml.Serialization.XmlEnum()> Author
         <Xml.Serialization.XmlEnum()> Member
+        ' Members other parts use (numbers follow the last one above)
+        [ANY]
+        [AdvancedMember]
+        [None]
+        [TypeUnknown]
+        [TypeAutoaddLDAPMember]
+        [UserFromAD]
+        [MemberUserFromAD]
+        [Disabled]
+        [ASPUser]
+        [Members]
     End Enum
 #Region "Search Profile"
     Public Enum SearchTypes
@@ -1167,6 +1660,22 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> ContainsWords = 3
         <Xml.Serialization.XmlEnum()> None = 4
         <Xml.Serialization.XmlEnum()> ContentId = 5
+        ' Members other parts use (numbers follow the last one above)
+        [SimpleExact] = 6
+        [Simple] = 7
+        [Any_Word] = 8
+        [All_Words] = 9
+        [Exact_Phrase] = 10
+        [And] = 11
+        [Or] = 12
+        [NotDefined] = 13
+        [MatchAll] = 14
+        [MatchAny] = 15
+        [Understand] = 16
+        [AllWords] = 17
+        [AnyWords] = 18
+        [BeginsWith] = 19
+        [EndsWith] = 20
     End Enum
 
     Public Enum SearchTypesMinMax
@@ -1175,12 +1684,24 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> After = 2
         <Xml.Serialization.XmlEnum()> Equals = 3
         <Xml.Serialization.XmlEnum()> None = 4
+        ' Members other parts use (numbers follow the last one above)
+        [EkNumberIsMore] = 5
+        [EkNumberIsLess] = 6
+        [EkNumberIsBetween] = 7
+        [EkNumberEquals] = 8
     End Enum
 
     Public Enum SearchTypesCompare
         <Xml.Serialization.XmlEnum()> Equals = 0
         <Xml.Serialization.XmlEnum()> NotEquals = 1
         <Xml.Serialization.XmlEnum()> None = 2
+        ' Members other parts use (numbers follow the last one above)
+        [EkStringIs] = 3
+        [EkStringIsNot] = 4
+        [EkStringIsLike] = 5
+        [dbEquals] = 6
+        [AND] = 7
+        [OR] = 8
     End Enum
 
 #End Region
@@ -1199,6 +1720,13 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> searchInteger = 9
         <Xml.Serialization.XmlEnum()> searchLong = 10
         <Xml.Serialization.XmlEnum()> searchShort = 11
+        ' Members other parts use (numbers follow the last one above)
+        [ExactMatchText] = 12
+        [DropDown] = 13
+        [CheckBox] = 14
+        [FormInput] = 15
+        [NumberRange] = 16
+        [NumberLessThan] = 17
     End Enum
 
     Public Enum SearchEngineType
@@ -1207,6 +1735,8 @@ Public Class EkEnumeration
         Yahoo = 2
         Other = 3
         None = 4
+        ' Members other parts use (numbers follow the last one above)
+        [Unknown] = 5
     End Enum
 
 #End Region
@@ -1223,6 +1753,10 @@ Public Class EkEnumeration
         [Boolean] = 1
         [Numeric] = 2
         [DateTime] = 3
+        ' Members other parts use (numbers follow the last one above)
+        [Date] = 4
+        [Number] = 5
+        [YesNo] = 6
     End Enum
 
     ''' <summary>
@@ -1232,6 +1766,8 @@ Public Class EkEnumeration
     Public Enum CustomPropertyObjectType
         Content = 0
         TaxonomyNode = 20
+        ' Members other parts use (numbers follow the last one above)
+        [Taxonomy] = 21
     End Enum
 #End Region
 
@@ -1239,6 +1775,13 @@ Public Class EkEnumeration
     Public Enum DefaultDeviceModels
         Generic = 0
         GenericMobile = 1
+        ' Members other parts use (numbers follow the last one above)
+        [DESKTOP] = 2
+        [Default] = 3
+        [FALLBACK] = 4
+        [DesktopComputer] = 5
+        [MobilePhone] = 6
+        [Unknown] = 7
     End Enum
 
 #Region "Custom Attributes"
@@ -1253,6 +1796,23 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> SelectList = 7
         <Xml.Serialization.XmlEnum()> MultiSelectList = 8
         <Xml.Serialization.XmlEnum()> ThreadedDiscussion = 9
+        ' Members other parts use (numbers follow the last one above)
+        [YES_NO] = 10
+        [DATETIME] = 11
+        [NUMBER] = 12
+        [TEXT] = 13
+        [BooleanType] = 14
+        [DateTimeType] = 15
+        [MultiSelect] = 16
+        [DateField] = 17
+        [Multiple] = 18
+        [List] = 19
+        [MultilineList] = 20
+        [Subscription] = 21
+        [Privacy] = 22
+        [File] = 23
+        [CheckBox] = 24
+        [MultiChoice] = 25
     End Enum
 
 #End Region
@@ -1277,6 +1837,14 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> SelectList = 7
         <Xml.Serialization.XmlEnum()> MultiSelectList = 8
         <Xml.Serialization.XmlEnum()> ThreadedDiscussion = 9
+        ' Members other parts use (numbers follow the last one above)
+        [DateTime] = 10
+        [BooleanType] = 11
+        [LongNumberType] = 12
+        [WholeNumberType] = 13
+        [DecimalNumberType] = 14
+        [DateTimeType] = 15
+        [ForumSubscribe] = 16
     End Enum
     Public Enum ObjectPropertyNotificationType
         <Xml.Serialization.XmlEnum()> Add = 0
@@ -1290,6 +1858,10 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> RadioButton = 4
         <Xml.Serialization.XmlEnum()> DropdownList = 5
         <Xml.Serialization.XmlEnum()> MultiSelectList = 6
+        ' Members other parts use (numbers follow the last one above)
+        [ReadOnly] = 7
+        [Listbox] = 8
+        [Multiline] = 9
     End Enum
 #End Region
 
@@ -1298,12 +1870,18 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> Action = 1
         <Xml.Serialization.XmlEnum()> ActionTrue = 2
         <Xml.Serialization.XmlEnum()> ActionFalse = 3
+        ' Members other parts use (numbers follow the last one above)
+        [ActionCondition] = 4
+        [ActionAction] = 5
     End Enum
 
 #Region "LDAP Defs"
     Public Enum LDAPBaseType
         <Xml.Serialization.XmlEnum()> Domain = 0
         <Xml.Serialization.XmlEnum()> Organization = 1
+        ' Members other parts use (numbers follow the last one above)
+        [OU] = 2
+        [O] = 3
     End Enum
 
     Public Enum LDAPServerType
@@ -1311,11 +1889,15 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> Novell = 1
         <Xml.Serialization.XmlEnum()> Sun = 2
         <Xml.Serialization.XmlEnum()> Other = 3
+        ' Members other parts use (numbers follow the last one above)
+        [OpenLDAP] = 4
     End Enum
 
     Public Enum LDAPEncryptionType
         <Xml.Serialization.XmlEnum()> None = 0
         <Xml.Serialization.XmlEnum()> SSL = 1
+        ' Members other parts use (numbers follow the last one above)
+        [enablessl] = 2
     End Enum
 
 #End Region
@@ -1346,6 +1928,8 @@ Public Class EkEnumeration
         Link = 1
         Folder = 2
         Taxonomy = 3
+        ' Members other parts use (numbers follow the last one above)
+        [Library] = 4
     End Enum
 
     ''' <summary>
@@ -1360,6 +1944,19 @@ Public Class EkEnumeration
         <ComponentModel.Description("User")> User = 4
         <ComponentModel.Description("Group")> Group = 5
         <ComponentModel.Description("RegEx")> RegEx = 6
+        ' Members other parts use (numbers follow the last one above)
+        [CommunityGroup] = 7
+        [Path] = 8
+        [Content] = 9
+        [DirectoryLevel] = 10
+        [ByAsset] = 11
+        [UserDefined] = 12
+        [AssetSinglePage] = 13
+        [CmsPageManual] = 14
+        [Automatic] = 15
+        [DisplayCommunityGroup] = 16
+        [DisplayCommunityMember] = 17
+        [Custom] = 18
     End Enum
     Public Enum UrlAliasingOrderBy
         None = 0
@@ -1373,6 +1970,12 @@ Public Class EkEnumeration
         QueryString = 8
         FileExtension = 9
         DisplayAlias = 10
+        ' Members other parts use (numbers follow the last one above)
+        [AliasId] = 11
+        [LibraryId] = 12
+        [Inactive] = 13
+        [Language] = 14
+        [Default] = 15
     End Enum
     Public Enum UrlAliasSearchField
         None = 0
@@ -1381,16 +1984,35 @@ Public Class EkEnumeration
         ContentTitle = 3
         Target = 4
         [Alias] = 5
+        ' Members other parts use (numbers follow the last one above)
+        [TargetUrl] = 6
+        [AliasName] = 7
+        [QueryString] = 8
+        [QueryandAlias] = 9
+        [Any] = 10
     End Enum
     Public Enum QueryStringActionType
         None = 0
         Replace = 1
         Append = 2
         Resolve = 3
+        ' Members other parts use (numbers follow the last one above)
+        [Override] = 4
+        [Merge] = 5
+        [RemoveQueryString] = 6
+        [AppendQueryString] = 7
+        [ReplaceQueryString] = 8
+        [MergeQueryString] = 9
+        [Default] = 10
+        [Delete] = 11
     End Enum
     Public Enum CommunityAliasType
         User = 1
         Group = 2
+        ' Members other parts use (numbers follow the last one above)
+        [CommunityGroup] = 3
+        [Profile] = 4
+        [UserProfile] = 5
     End Enum
     Public Enum CommunityAliasOrderBy
         None = 0
@@ -1409,6 +2031,15 @@ Public Class EkEnumeration
         High = 100
         Medium = 200
         Low = 300
+        ' Members other parts use (numbers follow the last one above)
+        [Regular] = 10001
+        [OutOfRange] = 10002
+        [HighPriority] = 10003
+        [MediumPriority] = 10004
+        [LowPriority] = 10005
+        [Filter] = 10006
+        [Normal] = 10007
+        [Undefined] = 10008
     End Enum
 
     Public Enum RegExOrderBy
@@ -1419,6 +2050,12 @@ Public Class EkEnumeration
         Active = 4
         ExpressionName = 5
         TransformedUrl = 6
+        ' Members other parts use (numbers follow the last one above)
+        [Ordinal] = 7
+        [DisplayOrder] = 8
+        [IsEnabled] = 9
+        [SortOrder] = 10
+        [ExpressionMap] = 11
     End Enum
 
     Public Enum RegExAliasSearchField
@@ -1426,23 +2063,41 @@ Public Class EkEnumeration
         All = 1
         ExpressionName = 2
         TransformedUrl = 3
+        ' Members other parts use (numbers follow the last one above)
+        [Expression] = 4
     End Enum
     Public Enum TargetType
         None = 0
         Content = 1
         User = 2
         Group = 3
+        ' Members other parts use (numbers follow the last one above)
+        [UserGroup] = 4
+        [Users] = 5
+        [CommunityGroup] = 6
+        [ContentItem] = 7
+        [EkItem] = 8
+        [Library] = 9
+        [Community] = 10
     End Enum
 
     Public Enum AutoAliasType
         Taxonomy = 1
         Folder = 2
+        ' Members other parts use (numbers follow the last one above)
+        [Collection] = 3
+        [Path] = 4
+        [Content] = 5
+        [Automatic] = 6
+        [Default] = 7
     End Enum
 
     Public Enum AutoAliasSearchField
         None = 0
         All = 1
         SourceName = 2
+        ' Members other parts use (numbers follow the last one above)
+        [Source] = 3
     End Enum
 
     Public Enum AutoAliasOrderBy
@@ -1451,6 +2106,12 @@ Public Class EkEnumeration
         SourceName = 2
         Active = 3
         Type = 4
+        ' Members other parts use (numbers follow the last one above)
+        [Id] = 5
+        [Alias] = 6
+        [Priority] = 7
+        [Source] = 8
+        [LanguageId] = 9
     End Enum
 
     ''' <summary>
@@ -1462,6 +2123,15 @@ Public Class EkEnumeration
         <ComponentModel.Description("Content Title")> ContentTitle = 1
         <ComponentModel.Description("Content Id")> ContentId = 2
         <ComponentModel.Description("Content Id And Language")> ContentIdAndLanguage = 3
+        ' Members other parts use (numbers follow the last one above)
+        [Title] = 4
+        [PageId] = 5
+        [SourceIdParm] = 6
+        [IDNumber] = 7
+        [NoRule] = 8
+        [AssetId] = 9
+        [Default] = 10
+        [ID] = 11
     End Enum
 
     Public Enum SyncConflictTypes
@@ -1476,6 +2146,11 @@ Public Class EkEnumeration
         None = 0
         Quicklink
         Taxonomy
+        ' Members other parts use (numbers follow the last one above)
+        [Content]
+        [InheritContentTemplate]
+        [SmartSearch]
+        [CMSPage]
     End Enum
 
 #Region "Campaign Management Enum"
@@ -1510,6 +2185,12 @@ Public Class EkEnumeration
         Inserting = 1
         Updating = 2
         Deleting = 3
+        ' Members other parts use (numbers follow the last one above)
+        [Add] = 4
+        [Delete] = 5
+        [Update] = 6
+        [AddToDB] = 7
+        [DeleteFromDB] = 8
     End Enum
 
     Public Enum CMSTaskItemType As Integer
@@ -1545,6 +2226,11 @@ Public Class EkEnumeration
         Read = 2
         Update = 3
         Delete = 4
+        ' Members other parts use (numbers follow the last one above)
+        [add] = 5
+        [fetch] = 6
+        [Remove] = 7
+        [GetItem] = 8
     End Enum
 
     Public Enum DataState
@@ -1552,6 +2238,11 @@ Public Class EkEnumeration
         Added = 1
         Updated = 2
         Deleted = 3
+        ' Members other parts use (numbers follow the last one above)
+        [New] = 4
+        [Delete] = 5
+        [Removed] = 6
+        [Changed] = 7
     End Enum
 
 #Region "Activity enums"
@@ -1591,11 +2282,53 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> GroupActivityAddCalendarEvent = 27
         <Xml.Serialization.XmlEnum()> GroupActivityEditCalendarEvent = 28
         <Xml.Serialization.XmlEnum()> GroupActivityGroupDocumentMessageboardPost = 29
+        ' Members other parts use (numbers follow the last one above)
+        [BlogPost] = 30
+        [BlogComment] = 31
+        [DiscussionBoardTopic] = 32
+        [DiscussionBoardReply] = 33
+        [PollComment] = 34
+        [PollCommentReply] = 35
+        [Survey] = 36
+        [SurveyComment] = 37
+        [Article] = 38
+        [ArticleComment] = 39
+        [Calendar] = 40
+        [CalendarComment] = 41
+        [CalendarCommentReply] = 42
+        [MicroMessage] = 43
+        [DiscussionBoardMessage] = 44
+        [DiscussionBoardMessageReply] = 45
+        [Note] = 46
+        [NoteComment] = 47
+        [NoteCommentReply] = 48
+        [Poll] = 49
+        [ForumReplyCreated] = 50
+        [ForumReplyEdited] = 51
+        [ForumReplyDeleted] = 52
+        [ForumThreadCreated] = 53
+        [ForumThreadEdited] = 54
+        [ForumThreadDeleted] = 55
+        [BlogEntryCreated] = 56
+        [BlogEntryEdited] = 57
+        [BlogEntryDeleted] = 58
+        [BlogCommentAdded] = 59
+        [BlogCommentDeleted] = 60
+        [GroupJoinRequestApproved] = 61
+        [GroupJoinRequestSent] = 62
+        [RequestApprovalEvent] = 63
+        [Edited] = 64
+        [CheckedOut] = 65
+        [CheckedIn] = 66
     End Enum
     Public Enum ActivityScope
         None = 0
         User = 1
         CommunityGroup = 2
+        ' Members other parts use (numbers follow the last one above)
+        [Event] = 3
+        [GlobalMessage] = 4
+        [Local] = 5
     End Enum
     Public Enum ActivityFeedType
         User = 1
@@ -1622,6 +2355,8 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> ContentMessageBoard = 103
         <Xml.Serialization.XmlEnum()> GroupDocumentMessageBoard = 104
         <Xml.Serialization.XmlEnum()> MicroMessage = CMSObjectTypes.MicroMessage
+        ' Members other parts use (numbers follow the last one above)
+        [Topic]
     End Enum
 
     Public Enum ActivityActionType
@@ -1630,6 +2365,8 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> Edit = 2
         <Xml.Serialization.XmlEnum()> Delete = 3
         <Xml.Serialization.XmlEnum()> Replies = 4
+        ' Members other parts use (numbers follow the last one above)
+        [RepliesAdded] = 5
     End Enum
 
     Public Enum ActivityActionSource
@@ -1645,6 +2382,10 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> Always = 0
         <Xml.Serialization.XmlEnum()> Initial = 1
         <Xml.Serialization.XmlEnum()> Never = 2
+        ' Members other parts use (numbers follow the last one above)
+        [SubscriptionSuppressed] = 3
+        [Suppress] = 4
+        [None] = 5
     End Enum
 
     ''' <summary>
@@ -1654,6 +2395,12 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> All = 0
         <Xml.Serialization.XmlEnum()> Replies = 1
         <Xml.Serialization.XmlEnum()> Never = 4
+        ' Members other parts use (numbers follow the last one above)
+        [Deleted] = 5
+        [IGOff] = 6
+        [Unsubscribe] = 7
+        [None] = 8
+        [FolderAndContent] = 9
     End Enum
 #End Region
 
@@ -1716,6 +2463,50 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> OptInVerification = 55
         <Xml.Serialization.XmlEnum()> OptOutVerification = 56
         <Xml.Serialization.XmlEnum()> GroupActivityGroupDocumentMessageboardPost = 57
+        ' Members other parts use (numbers follow the last one above)
+        [GroupInvite] = 58
+        [SiteInvite] = 59
+        [WebSiteInvite] = 60
+        [WebSiteInviteNonMember] = 61
+        [ReportMessage] = 62
+        [AddTopic] = 63
+        [PrivateMessageIsReceived] = 64
+        [FriendInvite] = 65
+        [CommunityGroupInviteUser] = 66
+        [ActivateAccount] = 67
+        [RequestPasswordReset] = 68
+        [CheckedInContentMenusReady] = 69
+        [CheckedInContentReady] = 70
+        [CheckedInContentPages] = 71
+        [CheckedInGroupsMenusReady] = 72
+        [CheckedInGroupsReady] = 73
+        [CommunityDashboardReady] = 74
+        [CommunityDashboardMenusReady] = 75
+        [MicroblogReady] = 76
+        [CommunityMessageBoardMenusReady] = 77
+        [CommunityMessageBoardReady] = 78
+        [ForumReady] = 79
+        [ForumPageMenusReady] = 80
+        [GroupForumMenusReady] = 81
+        [GroupForumReady] = 82
+        [MicroblogPageMenusReady] = 83
+        [BlogPagesReady] = 84
+        [ContentRequiresApproval] = 85
+        [IndividualTranslationWorkCompleted] = 86
+        [NewBlogComment] = 87
+        [NewBlogCommentNoCommunity] = 88
+        [NewGroupDiscussionTopic] = 89
+        [NewGroupDiscussionTopicReply] = 90
+        [NewGroupDiscussionTopicInitial] = 91
+        [NewGroupDiscussionTopicReplyInitial] = 92
+        [SiteRegistrationConfirmed] = 93
+        [CommunityRegisterationConfirmed] = 94
+        [SiteRegistrationPending] = 95
+        [CommunityRegisterationPending] = 96
+        [NewBlogCommentNoCommunitySystemOnly] = 97
+        [NewBlogCommentSystemOnly] = 98
+        [ResetPasswordRequest] = 99
+        [UserRegistration] = 100
     End Enum
 
 #Region "TplateTaxonomy Enums"
@@ -1759,6 +2550,22 @@ Public Class EkEnumeration
         Archive_Images = 1106
         Archive_MultiMedia = 1104
         CatalogEntry = 3333
+        ' Members other parts use (numbers follow the last one above)
+        [CommunityGroup]
+        [Blog]
+        [Folder]
+        [StaticXmlConfig]
+        [DynamicXmlConfig]
+        [DynamicWidget]
+        [StaticWidget]
+        [Menu]
+        [ContentChild]
+        [ContentFolder]
+        [ContentTaxonomy]
+        [SitemapTaxonomy]
+        [List]
+        [Root]
+        [UserGroup]
     End Enum
 
     Public Enum TaxonomyItemsSortOrder
@@ -1769,6 +2576,10 @@ Public Class EkEnumeration
         go_live = 4
         content_view_count = 5
         content_rating_average = 6
+        ' Members other parts use (numbers follow the last one above)
+        [Custom] = 7
+        [AssignedOrder] = 8
+        [Ordinal] = 9
     End Enum
 
     Public Enum TaxonomyType
@@ -1782,6 +2593,13 @@ Public Class EkEnumeration
         Locale
         Undefined
 
+        ' Members other parts use (numbers follow the last one above)
+        [Folder]
+        [All]
+        [Category]
+        [Global]
+        [CommunityGroup]
+        [CommunityUser]
     End Enum
 
     Public Enum TaxonomyConfiguration
@@ -1816,6 +2634,18 @@ Public Class EkEnumeration
         ThisYear
         LastYear
         LastYearToDate
+        ' Members other parts use (numbers follow the last one above)
+        [Last7Days]
+        [Last3Months]
+        [Week2Week]
+        [MonthToToday]
+        [LastFullMonth]
+        [LastMonthToToday]
+        [LastFullQuarter]
+        [LastFullCalendarYear]
+        [YearToToday]
+        [YearToTodayWeekends]
+        [LastFullYear]
     End Enum
 
 #End Region
@@ -1845,6 +2675,8 @@ Public Class EkEnumeration
         DxHInboundConnection = 5
         CampaignManagementSettings = 6
         DisableNotificationOfServicePackUpdate = 7
+        ' Members other parts use (numbers follow the last one above)
+        [CampaignManagementSettingsKey] = 8
     End Enum
 
     Public Enum SuppressProviderBeacon
@@ -1883,6 +2715,167 @@ Public Class EkEnumeration
         Forms = 2
         Archive_Content = 3
         ArchiveForms = 4
+    End Enum
+    ''' <summary>Whether an API object acts for the signed-in user or as an administrator.</summary>
+    Public Enum ApiAccessMode
+        LoggedInUser = 0
+        Admin = 1
+    End Enum
+    Public Enum AplState
+        Assigned = 1
+    End Enum
+    Public Enum AssetType
+        [Default] = 0
+    End Enum
+    ''' <summary>Whether a task is assigned to a user or to a user group.</summary>
+    Public Enum AssignToType
+        AssignToUser = 0
+        AssignToGroup = 1
+    End Enum
+    ''' <summary>A Boolean as the database's 0 and 1.</summary>
+    Public Enum CMSBoolean
+        [False] = 0
+        [True] = 1
+    End Enum
+    ''' <summary>Blog post properties; the numbers are BlogPostDataType's.</summary>
+    Public Enum CMSContentProperty
+        Tags = 11
+        Categories = 12
+        Trackback = 13
+        Pingback = 14
+    End Enum
+    ''' <summary>Where a link opens.</summary>
+    Public Enum CMSOpenInTypes
+        NEW_BROWSER = 0
+        NEW_WINDOW = 1
+        PARENT = 2
+        TOP = 3
+    End Enum
+    Public Enum CMSProductType
+        Content = 0
+    End Enum
+    ''' <summary>Whose a category is: a user's own or a community's.</summary>
+    Public Enum CategoryType
+        Personal = 0
+        Community = 1
+    End Enum
+    ''' <summary>Activity type ids; the numbers are ActivityType's.</summary>
+    Public Enum CmsActivityType
+        UserAddedFriend = 24
+        CreateCalendarEvent = 25
+        UpdateCalendarEvent = 26
+        CreateGroupCalendarEvent = 27
+        UpdateGroupCalendarEvent = 28
+    End Enum
+    ''' <summary>Group kinds; the numbers are GroupType's.</summary>
+    Public Enum CmsGroupType
+        CMSOnly = 0
+        MemberOnly = 1
+    End Enum
+    Public Enum CmsUserFields
+        AdDisplayName = 0
+    End Enum
+    ''' <summary>Built-in group ids; the numbers are UserGroups'.</summary>
+    Public Enum CmsUserGroupIds
+        Administrators = 1
+        [Public] = 2
+    End Enum
+    ''' <summary>Built-in user ids: 0 the anonymous visitor, 1 the administrator (EkConstants.AdminUser).</summary>
+    Public Enum CmsUserIds
+        Anonymous = 0
+        Administrator = 1
+    End Enum
+    ''' <summary>A CMS (author) user or a community (membership) user.</summary>
+    Public Enum CmsUserType
+        [Default] = 0
+        Community = 1
+    End Enum
+    Public Enum CommunityGroupActions
+        Join = 0
+        EditGroup = 1
+    End Enum
+    ''' <summary>The number is GroupType.CommunityGroup's.</summary>
+    Public Enum CommunityGroupType
+        Community = 2
+    End Enum
+    Public Enum ContentMemberType
+        User = 0
+    End Enum
+    Public Enum ESyncProfileType
+        Standard = 0
+    End Enum
+    Public Enum EntityType
+        Task = 0
+    End Enum
+    Public Enum FolderOrderByDirection
+        Ascending = 0
+        Descending = 1
+    End Enum
+    Public Enum LibType
+        Images = 1
+    End Enum
+    Public Enum MetadataApplicableType
+        Content = 0
+    End Enum
+    Public Enum ObjectTypes
+        EcmCollection = 0
+    End Enum
+    Public Enum PagingTypes
+        segment = 0
+    End Enum
+    Public Enum Permission
+        NoPermission = 0
+    End Enum
+    ''' <summary>Whether a permission entry is a user's or a group's.</summary>
+    Public Enum PermissionLevel
+        User = 0
+        Group = 1
+    End Enum
+    Public Enum PermissionedAction
+        AddColleague = 0
+        EditColleague = 1
+    End Enum
+    Public Enum PermissionedType
+        User = 0
+    End Enum
+    ''' <summary>0 is "no recurrence", as in Jallavik.Cms.Common.RecurrenceType.</summary>
+    Public Enum RecurrenceType
+        NonRecurring = 0
+    End Enum
+    ''' <summary>What a task or content list returns.</summary>
+    Public Enum ReturnType
+        Tasks = 0
+        ContentTasks = 1
+        GroupTasks = 2
+        GroupTasksWithState = 3
+        GroupTasksAssignedToMe = 4
+        GroupTasksAssignedToMeWithState = 5
+        AssignedToUserForPreApproval = 6
+        BlogPosts = 7
+    End Enum
+    ''' <summary>The kind of site a taxonomy path belongs to.</summary>
+    Public Enum SiteType
+        CommunityUser = 1
+        CommunityGroup = 2
+    End Enum
+    Public Enum TaskHistoryType
+        AssignUserGroup = 0
+    End Enum
+    ''' <summary>Whether a task's assignee is a user or a user group.</summary>
+    Public Enum TaskUserType
+        IsUser = 0
+        IsGroup = 1
+    End Enum
+    ''' <summary>Special values of a user limit: -1 read it from the licence key, -2 no limit.</summary>
+    Public Enum UserFeatureSettingTypes
+        GetUserSettingFromLicenseKey = -1
+        Unlimited = -2
+    End Enum
+    Public Enum WebMenuDisplay
+        WithText = 0
+    End Enum
+    Public Enum assetPublishStatus
+        Overwrites = 0
     End Enum
 #End Region
 
