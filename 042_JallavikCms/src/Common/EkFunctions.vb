@@ -218,14 +218,14 @@ Public Class EkFunctions
         Return uri.Scheme = System.Uri.UriSchemeHttp OrElse uri.Scheme = System.Uri.UriSchemeHttps OrElse uri.Scheme = System.Uri.UriSchemeFtp
     End Function
 
+    ''' <summary>EkConstants.UrlEncode (RFC 1738).</summary>
     Public Shared Function UrlEncode(ByVal text As String) As String
-        If text Is Nothing Then Return String.Empty
-        Return HttpUtility.UrlEncode(text)
+        Return EkConstants.UrlEncode(text)
     End Function
 
+    ''' <summary>EkConstants.UrlDecode.</summary>
     Public Shared Function UrlDecode(ByVal text As String) As String
-        If text Is Nothing Then Return String.Empty
-        Return HttpUtility.UrlDecode(text)
+        Return EkConstants.UrlDecode(text)
     End Function
 #End Region
 
@@ -539,13 +539,9 @@ Public Class EkFunctions
         Return name
     End Function
 
-    ''' <summary>True when none of the folder's smart forms is required, so plain HTML content may be added.</summary>
+    ''' <summary>EkConstants.IsNonFormattedContentAllowed.</summary>
     Public Shared Function IsNonFormattedContentAllowed(ByVal XmlConfigs As XmlConfigData()) As Boolean
-        If XmlConfigs Is Nothing OrElse XmlConfigs.Length = 0 Then Return True
-        For Each config As XmlConfigData In XmlConfigs
-            If config IsNot Nothing AndAlso config.Id = 0 Then Return True
-        Next
-        Return False
+        Return EkConstants.IsNonFormattedContentAllowed(XmlConfigs)
     End Function
 #End Region
 
