@@ -10,8 +10,8 @@ namespace Jallavik.Cms.UX.Dashboard.Web.Mocks
     public class MockTopicService : ITopicService
     {
         /// <summary>
-        /// Returns a new list of twelve fixed topics on every call, so callers may modify it
-        /// without affecting later results.
+        /// Returns a new list on every call, twelve fixed topics followed by those added, so
+        /// callers may modify it without affecting later results.
         /// </summary>
         public IEnumerable<Topic> GetAll()
         {
@@ -31,27 +31,29 @@ namespace Jallavik.Cms.UX.Dashboard.Web.Mocks
             result.Add(new Topic { Title = "Topic - H", Query = new Query() { Text = "Topic - H" } });
             result.Add(new Topic { Title = "Topic - I", Query = new Query() { Text = "Topic - I" } });
             result.Add(new Topic { Title = "Topic - K", Query = new Query() { Text = "Topic - K" } });
+            result.AddRange(TopicStore.GetAll());
 
             return result;
         }
 
 
         /// <summary>
-        /// Get, Add and Delete always throw, so only GetAll can be used with this service.
+        /// Get, Add and Delete work on the topics added in memory (TopicStore); Get gives null for
+        /// an id that none of them has.
         /// </summary>
         public Topic Get(Guid id)
         {
-            throw new NotImplementedException();
+            return TopicStore.Get(id);
         }
 
         public Guid Add(Topic topic)
         {
-            throw new NotImplementedException();
+            return TopicStore.Add(topic);
         }
 
         public void Delete(Guid id)
         {
-            throw new NotImplementedException();
+            TopicStore.Delete(id);
         }
     }
 }

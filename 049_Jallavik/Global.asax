@@ -1,0 +1,1 @@
+<%@ Application Inherits="Jallavik.Dashboard.Global" Language="C#" %>
