@@ -3,7 +3,6 @@ using Jallavik.Cms.Content;
 using Jallavik.Cms.Extensibility;
 using Jallavik.Cms.Instrumentation;
 using Jallavik.Cms.Localization;
-using Jallavik.Cms.Localization.Xliff_1_2;
 using System;
 using System.Collections.Generic;
 

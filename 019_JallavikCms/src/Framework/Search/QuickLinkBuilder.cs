@@ -1,6 +1,5 @@
 using System;
 using Jallavik.Cms.Search;
-using Jallavik.Cms.Common.EkUri;
 using Jallavik.Cms.Common;
 
 namespace Jallavik.Cms.Framework.Search
