@@ -1,0 +1,1 @@
+<%@ Application Inherits="Jallavik.Cms.UX.Site.Web.Global" Language="C#" %>

@@ -1,0 +1,95 @@
+#!/usr/bin/env bash
+# Builds the solution, lays out the two web apps under .run/ and serves them on 127.0.0.1 with nginx
+# in front of fastcgi-mono-server4:
+#   ./start.sh          build, lay out, start, print the URLs
+#   ./start.sh stop     stop nginx and the FastCGI server
+# Settings (environment): PORT (default 8080) for nginx, FASTCGI_PORT (default PORT+1000) for the
+# FastCGI server, CONFIGURATION (default Debug).
+set -euo pipefail
+cd "$(dirname "$0")"
+ROOT="$(pwd)"
+RUN="$ROOT/.run"
+PORT="${PORT:-8080}"
+FASTCGI_PORT="${FASTCGI_PORT:-$((PORT + 1000))}"
+CONFIGURATION="${CONFIGURATION:-Debug}"
+export MONO_IOMAP=all
+
+# Each app: URL path, folder under .run/, its project's folder, the folder holding Global.asax and Web.config.
+APPS=(
+  "/|site|029_JallavikCmsUXSiteWeb/src|029_JallavikCmsUXSiteWeb"
+  "/dashboard|dashboard|049_Jallavik/src|049_Jallavik"
+)
+
+stop() {
+  if [ -f "$RUN/nginx/nginx.pid" ]; then
+    nginx -p "$RUN/nginx" -c "$RUN/nginx/nginx.conf" -s stop 2>/dev/null || true
+  fi
+  if [ -f "$RUN/fastcgi.pid" ]; then
+    kill "$(cat "$RUN/fastcgi.pid")" 2>/dev/null || true
+    rm -f "$RUN/fastcgi.pid"
+  fi
+}
+
+if [ "${1:-}" = "stop" ]; then
+  stop
+  echo "stopped"
+  exit 0
+fi
+
+for tool in dotnet mono fastcgi-mono-server4 nginx; do
+  command -v "$tool" >/dev/null || { echo "missing $tool (apt-get install -y mono-complete mono-fastcgi-server4 nginx-light)" >&2; exit 1; }
+done
+
+stop
+dotnet build Jallavik.slnx -c "$CONFIGURATION" -nologo -v quiet
+
+# Lay out each app: bin/ gets every built part and stand-in, then the app's own output on top
+# (so its versions win), beside its Global.asax and Web.config.
+mkdir -p "$RUN"
+applications=""
+for app in "${APPS[@]}"; do
+  IFS='|' read -r vpath name project web <<<"$app"
+  dir="$RUN/$name"
+  rm -rf "$dir"
+  mkdir -p "$dir/bin"
+  for out in [0-9][0-9][0-9]_*/src/bin/"$CONFIGURATION"/net48 stubs/*/bin/"$CONFIGURATION"/net48; do
+    [ -d "$out" ] && cp -f "$out"/*.dll "$dir/bin/" 2>/dev/null || true
+  done
+  cp -f "$project/bin/$CONFIGURATION/net48/"*.dll "$dir/bin/"
+  cp -f "$web/Global.asax" "$web/Web.config" "$dir/"
+  applications="${applications:+$applications,}$vpath:$dir"
+done
+
+mkdir -p "$RUN/nginx/logs" "$RUN/nginx/tmp"
+cat > "$RUN/nginx/nginx.conf" <<CONF
+worker_processes 1;
+pid $RUN/nginx/nginx.pid;
+error_log $RUN/nginx/logs/error.log;
+events { worker_connections 64; }
+http {
+  access_log $RUN/nginx/logs/access.log;
+  client_body_temp_path $RUN/nginx/tmp/body;
+  fastcgi_temp_path $RUN/nginx/tmp/fastcgi;
+  proxy_temp_path $RUN/nginx/tmp/proxy;
+  server {
+    listen 127.0.0.1:$PORT;
+    server_name localhost;
+    location / {
+      include /etc/nginx/fastcgi_params;
+      fastcgi_param PATH_INFO "";
+      fastcgi_param SCRIPT_FILENAME \$document_root\$fastcgi_script_name;
+      fastcgi_pass 127.0.0.1:$FASTCGI_PORT;
+    }
+  }
+}
+CONF
+
+nohup fastcgi-mono-server4 --applications="$applications" --socket="tcp:127.0.0.1:$FASTCGI_PORT" \
+  --logfile="$RUN/fastcgi.log" --loglevels=Standard >"$RUN/fastcgi.out" 2>&1 &
+echo $! > "$RUN/fastcgi.pid"
+nginx -p "$RUN/nginx" -c "$RUN/nginx/nginx.conf"
+
+echo "site:      http://127.0.0.1:$PORT/api/ux/site/DevicePreviews"
+echo "dashboard: http://127.0.0.1:$PORT/dashboard/api/ux/dashboard/query"
+echo "           http://127.0.0.1:$PORT/dashboard/api/ux/dashboard/topics"
+echo "stop with: ./start.sh stop"
