@@ -16,7 +16,7 @@ namespace Microsoft.Practices.Unity
         private readonly List<UnityContainerExtension> extensions = new List<UnityContainerExtension>();
 
         public UnityContainer()
-            : this(new global::Unity.UnityContainer(), null)
+            : this(new global::Unity.UnityContainer().AddExtension(new AttributeConstructorExtension()), null)
         {
         }
 
