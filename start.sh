@@ -88,6 +88,13 @@ nohup fastcgi-mono-server4 --applications="$applications" --socket="tcp:127.0.0.
   --logfile="$RUN/fastcgi.log" --loglevels=Standard >"$RUN/fastcgi.out" 2>&1 &
 echo $! > "$RUN/fastcgi.pid"
 nginx -p "$RUN/nginx" -c "$RUN/nginx/nginx.conf"
+sleep 1
+if ! kill -0 "$(cat "$RUN/fastcgi.pid")" 2>/dev/null; then
+  echo "fastcgi-mono-server4 did not start:" >&2
+  cat "$RUN/fastcgi.out" >&2
+  stop
+  exit 1
+fi
 
 echo "site:      http://127.0.0.1:$PORT/api/ux/site/DevicePreviews"
 echo "dashboard: http://127.0.0.1:$PORT/dashboard/api/ux/dashboard/query"
