@@ -347,9 +347,9 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> [True] = 6
         <Xml.Serialization.XmlEnum()> [False] = 7
         ' Members other parts use (numbers follow the last one above)
-        [exact_phrase] = 8
-        [greater_than] = 9
-        [less_than] = 10
+        [Exact_Phrase] = 8
+        [GREATER_THAN] = 9
+        [LESS_THAN] = 10
         [undefined] = 11
     End Enum
     Public Enum SortOrder
@@ -504,7 +504,7 @@ Public Class EkEnumeration
         BothGroupTypes = 3000
         ' Members other parts use (numbers follow the last one above)
         [MemberUser] = 3001
-        [CmsUser] = 3002
+        [CMSUser] = 3002
         [NotApplicable] = 3003
         [AdministratorOnly] = 3004
         [MembershipUser] = 3005
