@@ -11,7 +11,7 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> Product = 1
         <Xml.Serialization.XmlEnum()> WebEvent = 2
         <Xml.Serialization.XmlEnum()> ImportedData = 3
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [CatalogDefinition] = 4
         [Smart_Form] = 5
         [CommerceProductType] = 6
@@ -25,7 +25,7 @@ Public Class EkEnumeration
         High = 3
         Normal = 2
         Low = 1
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [Easy] = 4
         [Medium] = 5
     End Enum
@@ -52,7 +52,7 @@ Public Class EkEnumeration
         Completed = 7
         Archived = 8
         Deleted = 9
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [PostedToLive] = 10
         [ResponseRequired] = 11
         [Posted] = 12
@@ -80,7 +80,7 @@ Public Class EkEnumeration
         BlogPostComment = 12
         TopicReply = 13
         TodoListItem = 14
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [DiscussionReply] = 15
         [DiscussionBoard] = 16
         [topicPost] = 17
@@ -95,7 +95,7 @@ Public Class EkEnumeration
         FormTaskCategory = 2
         FormDataTaskPrototype = 3
         FormDataTask = 4
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [GreenLit] = 5
         [Publish] = 6
         [Active] = 7
@@ -164,7 +164,7 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> CalendarEvent = 23
         <Xml.Serialization.XmlEnum()> MicroMessage = 24
         <Xml.Serialization.XmlEnum()> Subscriber = 25
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [ForumMessage] = 26
         [ContentMetaData] = 27
         [Undefined] = 28
@@ -250,7 +250,7 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> LastEditorFname = 5
         ' for legacy reasons, keep UserId
         <Xml.Serialization.XmlEnum()> UserId = 6
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [CreationDate] = 7
         [LastEditDate] = 8
         [ContentID] = 9
@@ -273,7 +273,7 @@ Public Class EkEnumeration
     Public Enum TaxonomyReorderItemType
         Content
         User
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [ItemTypeUser]
         [ItemTypeTaxonomy]
     End Enum
@@ -301,7 +301,7 @@ Public Class EkEnumeration
         [GREATERTHANOREQUAL] = 9
         [LESSTHANOREQUAL] = 10
         [RANGE] = 11
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [Em_Like] = 12
         [Em_NotLike] = 13
         [Em_And] = 14
@@ -346,7 +346,7 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> Contains = 5
         <Xml.Serialization.XmlEnum()> [True] = 6
         <Xml.Serialization.XmlEnum()> [False] = 7
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [Exact_Phrase] = 8
         [GREATER_THAN] = 9
         [LESS_THAN] = 10
@@ -355,7 +355,7 @@ Public Class EkEnumeration
     Public Enum SortOrder
         [Ascending] = 0
         [Descending] = 1
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [Asc] = 2
         [Desc] = 3
     End Enum
@@ -366,7 +366,7 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> [Number] = 3
         <Xml.Serialization.XmlEnum()> [Selection] = 4
         <Xml.Serialization.XmlEnum()> [String] = 5
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [DateTime] = 6
         [List] = 7
     End Enum
@@ -387,13 +387,13 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> CheckedOut = 6
         <Xml.Serialization.XmlEnum()> CheckedIn = 7
         <Xml.Serialization.XmlEnum()> PendingDelete = 8
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [AwaitingApproval] = 9
-        [MarkedForDeletion] = 10
-        [IsApproved] = 11
-        [IsCI2] = 12
-        [IsCO] = 13
-        [IsSubmitted] = 14
+        [MarkedForDeletion] = PendingDelete
+        [IsApproved] = Approved
+        [IsCI2] = CheckedIn
+        [IsCO] = CheckedOut
+        [IsSubmitted] = Submitted
         [Unknown] = 15
         [None] = 16
     End Enum
@@ -411,7 +411,7 @@ Public Class EkEnumeration
         Edit = 1
         Save = 2
         History = 3
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [EditTable] = 4
         [CmsDataTable] = 5
     End Enum
@@ -421,7 +421,7 @@ Public Class EkEnumeration
         Self = 2
         Parent = 3
         Top = 4
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [NewWindow] = 5
     End Enum
     Public Enum WorkflowType
@@ -435,7 +435,7 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> Cancelled = 4
         <Xml.Serialization.XmlEnum()> OnHold = 5
         <Xml.Serialization.XmlEnum()> Fraud = 6
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [Hold] = 7
     End Enum
     Public Enum OrderWorkflowEvent
@@ -446,14 +446,14 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> OrderShipped = 4
         <Xml.Serialization.XmlEnum()> OrderProcessed = 5
         <Xml.Serialization.XmlEnum()> OrderPaymentReceived = 6
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [OrderPayment] = 7
     End Enum
 
     Public Enum CustomerType
         <Xml.Serialization.XmlEnum()> [New] = 0
         <Xml.Serialization.XmlEnum()> Returning = 1
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [Guest] = 2
         [Repeat] = 3
     End Enum
@@ -466,7 +466,7 @@ Public Class EkEnumeration
     Public Enum GroupOrderBy
         <Xml.Serialization.XmlEnum()> GroupName = 0
         <Xml.Serialization.XmlEnum()> GroupId = 1
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [NONE] = 2
     End Enum
     Public Enum Database
@@ -475,7 +475,7 @@ Public Class EkEnumeration
         ''' </summary>
         <Xml.Serialization.XmlEnum()> MSSQL = 1
         <Xml.Serialization.XmlEnum()> Oracle = 2
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [SQLserver] = 3
         [SqlClient] = 4
         [MySql] = 5
@@ -487,7 +487,7 @@ Public Class EkEnumeration
         AllMemberShipGroup = 888888
         InternalAdmin = 18611864
         BuiltIn = 999999999
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [Administrators] = 1000000000
         [NonLoggedInUser] = 1000000001
         [DefaultMemberUserGroup] = 1000000002
@@ -502,19 +502,19 @@ Public Class EkEnumeration
         ''' Or, which is 2040.
         ''' </summary>
         BothGroupTypes = 3000
-        ' Members other parts use (numbers follow the last one above)
-        [MemberUser] = 3001
-        [CMSUser] = 3002
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
+        [MemberUser] = MemberShipType
+        [CMSUser] = AuthorType
         [NotApplicable] = 3003
         [AdministratorOnly] = 3004
-        [MembershipUser] = 3005
+        [MembershipUser] = MemberShipType
         [None] = 3006
         [CMembershipUser] = 3007
         [NotAllowedUsers] = 3008
         [AllowedUsers] = 3009
         [Community] = 3010
-        [Membership] = 3011
-        [ExtranetUser] = 3012
+        [Membership] = MemberShipType
+        [ExtranetUser] = MemberShipType
         [LdapMembership] = 3013
         [LdapWindows] = 3014
     End Enum
@@ -528,7 +528,7 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> Pending
         <Xml.Serialization.XmlEnum()> Approved
         <Xml.Serialization.XmlEnum()> Rejected
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [All]
         [UnapprovedReview]
         [Unapproved]
@@ -554,7 +554,7 @@ Public Class EkEnumeration
         jseditor = 1
         ewebeditpro = 2
         aloha = 3
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [FCK] = 4
         [Jallavik] = 5
     End Enum
@@ -563,7 +563,7 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> html = 1
         <Xml.Serialization.XmlEnum()> snippet = 2
         <Xml.Serialization.XmlEnum()> url = 3
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [Image] = 4
         [PageMap] = 5
     End Enum
@@ -583,7 +583,7 @@ Public Class EkEnumeration
         Calendar = 7
         Forms = 8
         Survey = 9
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [link] = 10
     End Enum
     ''' <summary>
@@ -601,7 +601,7 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> Forms = 8
         <Xml.Serialization.XmlEnum()> Survey = 9
         <Xml.Serialization.XmlEnum()> JavaScript = 10
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [EkLink] = 11
         [Asset] = 12
         [MenuFolder] = 13
@@ -641,14 +641,14 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> Categories = 12
         <Xml.Serialization.XmlEnum()> Trackback = 13
         <Xml.Serialization.XmlEnum()> Ping = 14
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [Content] = 15
     End Enum
 #Region "EnInstanceType"
     Public Enum EnInstanceType
         <Xml.Serialization.XmlEnum()> version = 0
         <Xml.Serialization.XmlEnum()> publish = 1
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [Edit] = 2
     End Enum
 #End Region
@@ -674,7 +674,7 @@ Public Class EkEnumeration
     Public Enum CommunityGroupSortBy
         GroupName = 0
         DateCreated = 1
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [Name] = 2
         [CreatedDate] = 3
         [NameAsc] = 4
@@ -686,7 +686,7 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> Kit = 2
         <Xml.Serialization.XmlEnum()> Bundle = 3
         <Xml.Serialization.XmlEnum()> SubscriptionProduct = 4
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [Variant] = 5
         [Subscription] = 6
         [NetGiftCard] = 7
@@ -727,7 +727,7 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> [Boolean] = 9
         <Xml.Serialization.XmlEnum()> SingleSelect = 10
         <Xml.Serialization.XmlEnum()> MultiSelect = 11
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [Int32] = 12
         [DateTime] = 13
         [StronglyTypedMDSelect] = 14
@@ -778,7 +778,7 @@ Public Class EkEnumeration
         WidgetSynchronizer = 41
         ContentWorkflowAdmin = 42
         CampaignManagementAdmin = 43
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [EditContent] = 44
         [ApprovePublish] = 45
         [EditMembers] = 46
@@ -858,7 +858,7 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> Calendar = 8
         <Xml.Serialization.XmlEnum()> Catalog = 9
         <Xml.Serialization.XmlEnum()> Program = 14
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [ContentForum] = 15
         [Article] = 16
         [Newsletter] = 17
@@ -892,7 +892,7 @@ Public Class EkEnumeration
         Id = 0
         Name = 1
         SubFolderCount = 2
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [NameAsc] = 3
         [FolderId] = 4
         [Count] = 5
@@ -901,7 +901,7 @@ Public Class EkEnumeration
         Frame = 0
         Window = 1
         JavascriptEvent = 2
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [Event] = 3
     End Enum
     ''' <summary>
@@ -945,7 +945,7 @@ Public Class EkEnumeration
         Calendar = 6
         Forum = 7
         MasterLayout = 8
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [Topic] = 9
         [CalendarEvent] = 10
         [CommunityUserHomePage] = 11
@@ -956,7 +956,7 @@ Public Class EkEnumeration
         [Default] = 0
         User = 1
         Group = 2
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [CommunityGroup] = 3
         [Structured] = 4
         [Profile] = 5
@@ -972,7 +972,7 @@ Public Class EkEnumeration
     Public Enum WorkSpace
         User = 0
         Group = 1
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [ccCommunity] = 2
         [AssetManagement] = 3
     End Enum
@@ -989,7 +989,7 @@ Public Class EkEnumeration
     Public Enum BlogArchiveMode
         <Xml.Serialization.XmlEnum()> Month = 0
         <Xml.Serialization.XmlEnum()> Year = 1
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [ByMonth] = 2
     End Enum
 
@@ -1000,7 +1000,7 @@ Public Class EkEnumeration
         ''' </summary>
         <Xml.Serialization.XmlEnum()> [Public]
         <Xml.Serialization.XmlEnum()> [Private]
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [PostAuthors]
         [All]
         [Intranet]
@@ -1030,7 +1030,7 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> Quarterly = 2
         <Xml.Serialization.XmlEnum()> BiYearly = 3
         <Xml.Serialization.XmlEnum()> Year = 4
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [Day] = 5
         [All] = 6
         [Upcoming] = 7
@@ -1052,7 +1052,7 @@ Public Class EkEnumeration
         ''' </summary>
         <Xml.Serialization.XmlEnum()> DiscussionBoard = 13
         <Xml.Serialization.XmlEnum()> CommunityGroup = 19
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [GroupForum] = 20
         [Community_Group_forum_type] = 21
         [ContentPage] = 22
@@ -1076,7 +1076,7 @@ Public Class EkEnumeration
         [Public] = 0
         [Private] = 1
         [Friends] = 2
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [Everyone] = 3
         [YouOnly] = 4
     End Enum
@@ -1091,7 +1091,7 @@ Public Class EkEnumeration
         Approved = 1
         Pending = 2
         Invited = 3
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [IsFriend] = 4
     End Enum
 
@@ -1101,7 +1101,7 @@ Public Class EkEnumeration
         Pending = 2
         Leader = 3
         InvitedMember = 4
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [Admin] = 5
         [None] = 6
         [Invited] = 7
@@ -1123,7 +1123,7 @@ Public Class EkEnumeration
         Favorites = 2
         WorkSpace = 3
         SelectedFriends = 4
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [Friend] = 5
         [Users] = 6
         [SelectedFriend] = 7
@@ -1132,7 +1132,7 @@ Public Class EkEnumeration
     Public Enum CommunityUserSearchType
         PersonalTags = 1
         EmailAddress = 2
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [byUserName] = 3
     End Enum
 #End Region
@@ -1147,7 +1147,7 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> [IsFalse] = 0
         <Xml.Serialization.XmlEnum()> [IsTrue] = 1
         <Xml.Serialization.XmlEnum()> [IsDefault] = 2
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [Yes] = 3
         [No] = 4
         [Default] = 5
@@ -1157,7 +1157,7 @@ Public Class EkEnumeration
     Public Enum MaxSize
         Content = 1
         Summary = 2
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [ContentGrid] = 3
         [ContentDetails] = 4
     End Enum
@@ -1166,7 +1166,7 @@ Public Class EkEnumeration
     Public Enum TeasersObjects
         <Xml.Serialization.XmlEnum()> Content = 0
         <Xml.Serialization.XmlEnum()> Folder = 1
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [TeasersDatablocks] = 2
         [TeasersList] = 3
     End Enum
@@ -1180,7 +1180,7 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> Rated = 5
         <Xml.Serialization.XmlEnum()> StartDate = 6
         <Xml.Serialization.XmlEnum()> ContentViewCount = 7
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [None] = 8
         [Date] = 9
         [LastEdited] = 10
@@ -1204,7 +1204,7 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> OrderOfTheIds = 5
         <Xml.Serialization.XmlEnum()> ContentViewCount = 6
         <Xml.Serialization.XmlEnum()> ContentRatingAverage = 7
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [ListOrder] = 8
     End Enum
     Public Enum MenuItemType
@@ -1217,14 +1217,14 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> Menu = 3
         <Xml.Serialization.XmlEnum()> SubMenu = 4
         <Xml.Serialization.XmlEnum()> Link = 5
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [File] = 6
     End Enum
 
     Public Enum MenuItemLinkType
         <Xml.Serialization.XmlEnum()> QuickLink = 0
         <Xml.Serialization.XmlEnum()> Template = 1
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [Default] = 2
     End Enum
 
@@ -1250,7 +1250,7 @@ Public Class EkEnumeration
     Public Enum RecommendationType
         <Xml.Serialization.XmlEnum()> CrossSell = 0
         <Xml.Serialization.XmlEnum()> Upsell = 1
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [Default] = 2
     End Enum
 
@@ -1280,7 +1280,7 @@ Public Class EkEnumeration
     Public Enum PriceModificationType
         <Xml.Serialization.XmlEnum()> Delta = 0
         <Xml.Serialization.XmlEnum()> Percent = 1
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [Absolute] = 2
         [Relative] = 3
         [None] = 4
@@ -1296,7 +1296,7 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> MostExpensiveItem
         <Xml.Serialization.XmlEnum()> LeastExpensiveItem
         <Xml.Serialization.XmlEnum()> AllItems
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [Basket]
         [AllItem]
         [MostExpensive]
@@ -1311,7 +1311,7 @@ Public Class EkEnumeration
         ''' declared lets a stored 2, or the XML text FreeShipping, still map to a member.
         ''' </summary>
         <Obsolete()> <Xml.Serialization.XmlEnum()> FreeShipping
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [Percentage]
         [Shipping]
         [FixedAmount]
@@ -1322,7 +1322,7 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> Variants = 2
         <Xml.Serialization.XmlEnum()> CrossSell = 3
         <Xml.Serialization.XmlEnum()> UpSell = 4
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [InformationOnly] = 5
         [Variant] = 6
         [OptionGroup] = 7
@@ -1332,7 +1332,7 @@ Public Class EkEnumeration
     Public Enum PricingType
         <Xml.Serialization.XmlEnum()> Fixed = 0
         <Xml.Serialization.XmlEnum()> Floating = 1
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [Contract] = 2
         [Retail] = 3
         [Floated] = 4
@@ -1341,7 +1341,7 @@ Public Class EkEnumeration
     Public Enum TopProductsSortType
         [TotalSold] = 0
         [Totalvalue] = 1
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [Quantity] = 2
     End Enum
 
@@ -1354,7 +1354,7 @@ Public Class EkEnumeration
     Public Enum OrderByDirection
         <Xml.Serialization.XmlEnum()> Descending = 0
         <Xml.Serialization.XmlEnum()> Ascending = 1
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [DESC] = 2
         [None] = 3
         [Asc] = 4
@@ -1372,7 +1372,7 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> [Boolean] = 1
         <Xml.Serialization.XmlEnum()> Numeric = 2
         <Xml.Serialization.XmlEnum()> [Date] = 3
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [Checkbox] = 4
         [Number] = 5
         [DateTime] = 6
@@ -1414,7 +1414,7 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> NonLibraryContent = 99
         <Xml.Serialization.XmlEnum()> DiscussionTopic = 1111
         <Xml.Serialization.XmlEnum()> CatalogEntry = 3333
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [None] = 3334
         [NonContentWithTaxonomy] = 3335
         [ArchiveContent] = 3336
@@ -1478,7 +1478,7 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> PageBuilderMasterData = 3
         <Xml.Serialization.XmlEnum()> CTAData = 4
         <Xml.Serialization.XmlEnum()> LandingPageData = 5
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [MultilingualCopy] = 6
         [EmailArchive] = 7
         [PageBuilderPage] = 8
@@ -1491,7 +1491,7 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> Archive_Expire = 1
         <Xml.Serialization.XmlEnum()> Archive_Display = 2
         <Xml.Serialization.XmlEnum()> Refresh_Report = 3
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [ArchiveAndExpire] = 4
         [ArchiveAndDisplay] = 5
         [RefreshReport] = 6
@@ -1511,7 +1511,7 @@ Public Class EkEnumeration
         [Double] = 1
         [Int] = 2
         [String] = 3
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [WholeNumber] = 4
         [YesNo] = 5
         [FloatingPoint] = 6
@@ -1523,7 +1523,7 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> Save = 0
         <Xml.Serialization.XmlEnum()> Checkin = 1
         <Xml.Serialization.XmlEnum()> Submit = 2
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [CheckOut] = 3
         [Publish] = 4
         [Add] = 5
@@ -1559,7 +1559,7 @@ Public Class EkEnumeration
         ByFormID = 2
         ByContentID = 3
         AllForms = 4
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [ById] = 5
         [All] = 6
     End Enum
@@ -1568,7 +1568,7 @@ Public Class EkEnumeration
         Bar = 2
         Pie = 3
         Combined = 4
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [GroupedReport] = 5
     End Enum
 #End Region
@@ -1579,7 +1579,7 @@ Public Class EkEnumeration
         User = 1
         CommunityGroup = 2
         MessageReply = 3
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [MessageBoard] = 4
         [Message] = 5
         [Asset] = 6
@@ -1609,7 +1609,7 @@ Public Class EkEnumeration
         Numeric = 1
         Alphabet = 2
         AlphaNumeric = 3
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [Hybrid] = 4
         [NumbersOnly] = 5
         [AlphaOnly] = 6
@@ -1621,7 +1621,7 @@ Public Class EkEnumeration
         Colleagues = 1
         TimeLine = 2
         Message = 3
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [Status] = 4
         [Friends] = 5
     End Enum
@@ -1640,7 +1640,7 @@ Public Class EkEnumeration
     Public Enum AutoAddUserTypes
         <Xml.Serialization.XmlEnum()> Author
         <Xml.Serialization.XmlEnum()> Member
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [ANY]
         [AdvancedMember]
         [None]
@@ -1660,7 +1660,7 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> ContainsWords = 3
         <Xml.Serialization.XmlEnum()> None = 4
         <Xml.Serialization.XmlEnum()> ContentId = 5
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [SimpleExact] = 6
         [Simple] = 7
         [Any_Word] = 8
@@ -1684,7 +1684,7 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> After = 2
         <Xml.Serialization.XmlEnum()> Equals = 3
         <Xml.Serialization.XmlEnum()> None = 4
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [EkNumberIsMore] = 5
         [EkNumberIsLess] = 6
         [EkNumberIsBetween] = 7
@@ -1695,7 +1695,7 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> Equals = 0
         <Xml.Serialization.XmlEnum()> NotEquals = 1
         <Xml.Serialization.XmlEnum()> None = 2
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [EkStringIs] = 3
         [EkStringIsNot] = 4
         [EkStringIsLike] = 5
@@ -1720,7 +1720,7 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> searchInteger = 9
         <Xml.Serialization.XmlEnum()> searchLong = 10
         <Xml.Serialization.XmlEnum()> searchShort = 11
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [ExactMatchText] = 12
         [DropDown] = 13
         [CheckBox] = 14
@@ -1735,7 +1735,7 @@ Public Class EkEnumeration
         Yahoo = 2
         Other = 3
         None = 4
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [Unknown] = 5
     End Enum
 
@@ -1753,7 +1753,7 @@ Public Class EkEnumeration
         [Boolean] = 1
         [Numeric] = 2
         [DateTime] = 3
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [Date] = 4
         [Number] = 5
         [YesNo] = 6
@@ -1766,7 +1766,7 @@ Public Class EkEnumeration
     Public Enum CustomPropertyObjectType
         Content = 0
         TaxonomyNode = 20
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [Taxonomy] = 21
     End Enum
 #End Region
@@ -1775,7 +1775,7 @@ Public Class EkEnumeration
     Public Enum DefaultDeviceModels
         Generic = 0
         GenericMobile = 1
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [DESKTOP] = 2
         [Default] = 3
         [FALLBACK] = 4
@@ -1796,7 +1796,7 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> SelectList = 7
         <Xml.Serialization.XmlEnum()> MultiSelectList = 8
         <Xml.Serialization.XmlEnum()> ThreadedDiscussion = 9
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [YES_NO] = 10
         [DATETIME] = 11
         [NUMBER] = 12
@@ -1837,7 +1837,7 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> SelectList = 7
         <Xml.Serialization.XmlEnum()> MultiSelectList = 8
         <Xml.Serialization.XmlEnum()> ThreadedDiscussion = 9
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [DateTime] = 10
         [BooleanType] = 11
         [LongNumberType] = 12
@@ -1858,7 +1858,7 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> RadioButton = 4
         <Xml.Serialization.XmlEnum()> DropdownList = 5
         <Xml.Serialization.XmlEnum()> MultiSelectList = 6
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [ReadOnly] = 7
         [Listbox] = 8
         [Multiline] = 9
@@ -1870,7 +1870,7 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> Action = 1
         <Xml.Serialization.XmlEnum()> ActionTrue = 2
         <Xml.Serialization.XmlEnum()> ActionFalse = 3
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [ActionCondition] = 4
         [ActionAction] = 5
     End Enum
@@ -1879,7 +1879,7 @@ Public Class EkEnumeration
     Public Enum LDAPBaseType
         <Xml.Serialization.XmlEnum()> Domain = 0
         <Xml.Serialization.XmlEnum()> Organization = 1
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [OU] = 2
         [O] = 3
     End Enum
@@ -1889,14 +1889,14 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> Novell = 1
         <Xml.Serialization.XmlEnum()> Sun = 2
         <Xml.Serialization.XmlEnum()> Other = 3
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [OpenLDAP] = 4
     End Enum
 
     Public Enum LDAPEncryptionType
         <Xml.Serialization.XmlEnum()> None = 0
         <Xml.Serialization.XmlEnum()> SSL = 1
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [enablessl] = 2
     End Enum
 
@@ -1928,7 +1928,7 @@ Public Class EkEnumeration
         Link = 1
         Folder = 2
         Taxonomy = 3
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [Library] = 4
     End Enum
 
@@ -1944,7 +1944,7 @@ Public Class EkEnumeration
         <ComponentModel.Description("User")> User = 4
         <ComponentModel.Description("Group")> Group = 5
         <ComponentModel.Description("RegEx")> RegEx = 6
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [CommunityGroup] = 7
         [Path] = 8
         [Content] = 9
@@ -1970,7 +1970,7 @@ Public Class EkEnumeration
         QueryString = 8
         FileExtension = 9
         DisplayAlias = 10
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [AliasId] = 11
         [LibraryId] = 12
         [Inactive] = 13
@@ -1984,7 +1984,7 @@ Public Class EkEnumeration
         ContentTitle = 3
         Target = 4
         [Alias] = 5
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [TargetUrl] = 6
         [AliasName] = 7
         [QueryString] = 8
@@ -1996,7 +1996,7 @@ Public Class EkEnumeration
         Replace = 1
         Append = 2
         Resolve = 3
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [Override] = 4
         [Merge] = 5
         [RemoveQueryString] = 6
@@ -2009,7 +2009,7 @@ Public Class EkEnumeration
     Public Enum CommunityAliasType
         User = 1
         Group = 2
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [CommunityGroup] = 3
         [Profile] = 4
         [UserProfile] = 5
@@ -2031,7 +2031,7 @@ Public Class EkEnumeration
         High = 100
         Medium = 200
         Low = 300
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [Regular] = 10001
         [OutOfRange] = 10002
         [HighPriority] = 10003
@@ -2050,7 +2050,7 @@ Public Class EkEnumeration
         Active = 4
         ExpressionName = 5
         TransformedUrl = 6
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [Ordinal] = 7
         [DisplayOrder] = 8
         [IsEnabled] = 9
@@ -2063,7 +2063,7 @@ Public Class EkEnumeration
         All = 1
         ExpressionName = 2
         TransformedUrl = 3
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [Expression] = 4
     End Enum
     Public Enum TargetType
@@ -2071,7 +2071,7 @@ Public Class EkEnumeration
         Content = 1
         User = 2
         Group = 3
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [UserGroup] = 4
         [Users] = 5
         [CommunityGroup] = 6
@@ -2084,7 +2084,7 @@ Public Class EkEnumeration
     Public Enum AutoAliasType
         Taxonomy = 1
         Folder = 2
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [Collection] = 3
         [Path] = 4
         [Content] = 5
@@ -2096,7 +2096,7 @@ Public Class EkEnumeration
         None = 0
         All = 1
         SourceName = 2
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [Source] = 3
     End Enum
 
@@ -2106,7 +2106,7 @@ Public Class EkEnumeration
         SourceName = 2
         Active = 3
         Type = 4
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [Id] = 5
         [Alias] = 6
         [Priority] = 7
@@ -2123,7 +2123,7 @@ Public Class EkEnumeration
         <ComponentModel.Description("Content Title")> ContentTitle = 1
         <ComponentModel.Description("Content Id")> ContentId = 2
         <ComponentModel.Description("Content Id And Language")> ContentIdAndLanguage = 3
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [Title] = 4
         [PageId] = 5
         [SourceIdParm] = 6
@@ -2146,7 +2146,7 @@ Public Class EkEnumeration
         None = 0
         Quicklink
         Taxonomy
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [Content]
         [InheritContentTemplate]
         [SmartSearch]
@@ -2185,7 +2185,7 @@ Public Class EkEnumeration
         Inserting = 1
         Updating = 2
         Deleting = 3
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [Add] = 4
         [Delete] = 5
         [Update] = 6
@@ -2226,7 +2226,7 @@ Public Class EkEnumeration
         Read = 2
         Update = 3
         Delete = 4
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [add] = 5
         [fetch] = 6
         [Remove] = 7
@@ -2238,7 +2238,7 @@ Public Class EkEnumeration
         Added = 1
         Updated = 2
         Deleted = 3
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [New] = 4
         [Delete] = 5
         [Removed] = 6
@@ -2282,7 +2282,7 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> GroupActivityAddCalendarEvent = 27
         <Xml.Serialization.XmlEnum()> GroupActivityEditCalendarEvent = 28
         <Xml.Serialization.XmlEnum()> GroupActivityGroupDocumentMessageboardPost = 29
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [BlogPost] = 30
         [BlogComment] = 31
         [DiscussionBoardTopic] = 32
@@ -2325,7 +2325,7 @@ Public Class EkEnumeration
         None = 0
         User = 1
         CommunityGroup = 2
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [Event] = 3
         [GlobalMessage] = 4
         [Local] = 5
@@ -2355,7 +2355,7 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> ContentMessageBoard = 103
         <Xml.Serialization.XmlEnum()> GroupDocumentMessageBoard = 104
         <Xml.Serialization.XmlEnum()> MicroMessage = CMSObjectTypes.MicroMessage
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [Topic]
     End Enum
 
@@ -2365,7 +2365,7 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> Edit = 2
         <Xml.Serialization.XmlEnum()> Delete = 3
         <Xml.Serialization.XmlEnum()> Replies = 4
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [RepliesAdded] = 5
     End Enum
 
@@ -2382,7 +2382,7 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> Always = 0
         <Xml.Serialization.XmlEnum()> Initial = 1
         <Xml.Serialization.XmlEnum()> Never = 2
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [SubscriptionSuppressed] = 3
         [Suppress] = 4
         [None] = 5
@@ -2395,7 +2395,7 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> All = 0
         <Xml.Serialization.XmlEnum()> Replies = 1
         <Xml.Serialization.XmlEnum()> Never = 4
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [Deleted] = 5
         [IGOff] = 6
         [Unsubscribe] = 7
@@ -2463,7 +2463,7 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> OptInVerification = 55
         <Xml.Serialization.XmlEnum()> OptOutVerification = 56
         <Xml.Serialization.XmlEnum()> GroupActivityGroupDocumentMessageboardPost = 57
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [GroupInvite] = 58
         [SiteInvite] = 59
         [WebSiteInvite] = 60
@@ -2550,7 +2550,7 @@ Public Class EkEnumeration
         Archive_Images = 1106
         Archive_MultiMedia = 1104
         CatalogEntry = 3333
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [CommunityGroup]
         [Blog]
         [Folder]
@@ -2576,7 +2576,7 @@ Public Class EkEnumeration
         go_live = 4
         content_view_count = 5
         content_rating_average = 6
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [Custom] = 7
         [AssignedOrder] = 8
         [Ordinal] = 9
@@ -2593,7 +2593,7 @@ Public Class EkEnumeration
         Locale
         Undefined
 
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [Folder]
         [All]
         [Category]
@@ -2634,7 +2634,7 @@ Public Class EkEnumeration
         ThisYear
         LastYear
         LastYearToDate
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [Last7Days]
         [Last3Months]
         [Week2Week]
@@ -2675,7 +2675,7 @@ Public Class EkEnumeration
         DxHInboundConnection = 5
         CampaignManagementSettings = 6
         DisableNotificationOfServicePackUpdate = 7
-        ' Members other parts use (numbers follow the last one above)
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
         [CampaignManagementSettingsKey] = 8
     End Enum
 

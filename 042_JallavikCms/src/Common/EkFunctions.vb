@@ -210,6 +210,11 @@ Public Class EkFunctions
         Return Path & slash & URL
     End Function
 
+    ''' <summary>Joins a path and two more parts, each join as QualifyURL(Path, URL) does.</summary>
+    Public Shared Function QualifyURL(ByVal Path As String, ByVal URL As String, ByVal SubURL As String) As String
+        Return QualifyURL(QualifyURL(Path, URL), SubURL)
+    End Function
+
     ''' <summary>True when the text is an absolute http, https or ftp URL.</summary>
     Public Shared Function IsURL(ByVal text As String) As Boolean
         If String.IsNullOrEmpty(text) Then Return False
@@ -458,7 +463,7 @@ Public Class EkFunctions
     ''' The text for a database parameter, cut to MaxLength characters (no limit when it is 0 or
     ''' less), trimmed when TrimValue. Nothing gives an empty string.
     ''' </summary>
-    Public Shared Function GetDbString(ByVal Value As String, ByVal MaxLength As Integer, Optional ByVal TrimValue As Boolean = True) As String
+    Public Shared Function GetDbString(ByVal Value As String, Optional ByVal MaxLength As Integer = -1, Optional ByVal TrimValue As Boolean = True) As String
         If Value Is Nothing Then Return String.Empty
         If TrimValue Then Value = Value.Trim()
         If MaxLength > 0 AndAlso Value.Length > MaxLength Then Value = Value.Substring(0, MaxLength)
@@ -636,16 +641,22 @@ Public Class EkFunctions
     End Function
 
     ''' <summary>
-    ''' True when Active Directory sign-in applies to the user type: the setting is 1 (AD
-    ''' enabled), and the user is a CMS user (type 0) or membership users are directory users.
+    ''' True when Active Directory sign-in applies to the user type: the site's setting is 1 (AD
+    ''' enabled), and the user is a CMS user, or a membership user while membership users are
+    ''' directory users too.
     ''' </summary>
-    Public Shared Function ADAuthenticationEnabledForUserType(ByVal UserType As Integer, ByVal AuthenticationSetting As Integer, ByVal MembershipUserInDirectory As Boolean) As Boolean
-        Return AuthenticationSetting = CInt(EkConstants.g_lADAuthEnabled) AndAlso (UserType = 0 OrElse MembershipUserInDirectory)
+    Public Shared Function ADAuthenticationEnabledForUserType(ByVal UserType As EkEnumeration.UserTypes, ByVal AuthenticationSetting As Integer, ByVal MembershipUserInDirectory As Boolean) As Boolean
+        Return AuthenticationSetting = CInt(EkConstants.g_lADAuthEnabled) AndAlso DirectoryAppliesTo(UserType, MembershipUserInDirectory)
     End Function
 
     ''' <summary>As ADAuthenticationEnabledForUserType, for LDAP (setting 2).</summary>
-    Public Shared Function LDAPAuthenticationEnabledForUserType(ByVal UserType As Integer, ByVal AuthenticationSetting As Integer, ByVal MembershipUserInDirectory As Boolean) As Boolean
-        Return AuthenticationSetting = CInt(EkConstants.g_lLDAPAuthEnabled) AndAlso (UserType = 0 OrElse MembershipUserInDirectory)
+    Public Shared Function LDAPAuthenticationEnabledForUserType(ByVal UserType As EkEnumeration.UserTypes, ByVal AuthenticationSetting As Integer, ByVal MembershipUserInDirectory As Boolean) As Boolean
+        Return AuthenticationSetting = CInt(EkConstants.g_lLDAPAuthEnabled) AndAlso DirectoryAppliesTo(UserType, MembershipUserInDirectory)
+    End Function
+
+    Private Shared Function DirectoryAppliesTo(ByVal UserType As EkEnumeration.UserTypes, ByVal MembershipUserInDirectory As Boolean) As Boolean
+        If UserType = EkEnumeration.UserTypes.MemberShipType Then Return MembershipUserInDirectory
+        Return True
     End Function
 #End Region
 #Region "Dates"
@@ -730,6 +741,11 @@ Public Class EkFunctions
         Dim result As DateTime = ReadDbDate(Value)
         If result = DateTime.MinValue OrElse result = DateTime.MaxValue Then Return String.Empty
         Return ConvertDateTimeUtcToClient(result, TimeZone).ToString(GetCultureInfo(LanguageId.ToString()))
+    End Function
+
+    ''' <summary>A date for display in the user's time zone, written in the current culture; empty for no date.</summary>
+    Public Shared Function FormatDisplayDate(ByVal Value As Object, ByVal TimeZone As String) As String
+        Return FormatDisplayDate(Value, CultureInfo.CurrentCulture.LCID, TimeZone)
     End Function
 
     ''' <summary>A date as an XML element: its ISO text, with year, month, day, hour, minute and second attributes.</summary>
