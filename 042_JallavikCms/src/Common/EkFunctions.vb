@@ -661,14 +661,19 @@ Public Class EkFunctions
 #End Region
 #Region "Dates"
     ''' <summary>
-    ''' A select-list item for a date column: the column under the alias, or under the column's
-    ''' name followed by "_date" when no alias is given ("content.go_live" gives go_live_date).
+    ''' A select-list item for a date column, as ISO text ("yyyy-mm-dd hh:mi:ss.mmm") that is
+    ''' empty (on Oracle, which has no empty text, NULL) when the column is NULL, so callers can compare it with "" and ReadDbDate reads
+    ''' it back. It is named by the alias, or by the column's name followed by "_date" when no
+    ''' alias is given ("content.go_live" gives go_live_date).
     ''' </summary>
     Public Shared Function GetDateRequest(ByVal ColumnName As String, ByVal AliasName As String, ByVal ProviderName As String) As String
         If String.IsNullOrEmpty(AliasName) Then
             AliasName = ColumnName.Substring(ColumnName.LastIndexOf("."c) + 1) & "_date"
         End If
-        Return ColumnName & " AS " & AliasName
+        If Not String.IsNullOrEmpty(ProviderName) AndAlso ProviderName.IndexOf("Oracle", StringComparison.OrdinalIgnoreCase) >= 0 Then
+            Return "TO_CHAR(" & ColumnName & ", 'YYYY-MM-DD HH24:MI:SS') AS " & AliasName
+        End If
+        Return "ISNULL(CONVERT(varchar(23), " & ColumnName & ", 121), '') AS " & AliasName
     End Function
 
     ''' <summary>A date as an SQL literal for the provider (Oracle's TO_DATE, else a quoted ISO text).</summary>
@@ -687,10 +692,12 @@ Public Class EkFunctions
         Return result.ToString()
     End Function
 
-    ''' <summary>A database date as it is; an empty string for Nothing or DBNull.</summary>
+    ''' <summary>A database date as a Date; an empty string for Nothing, DBNull and text that is no date.</summary>
     Public Shared Function GetDateValue(ByVal Value As Object) As Object
         If IsDbEmpty(Value) Then Return String.Empty
-        Return ReadDbDate(Value)
+        Dim result As DateTime = ReadDbDate(Value)
+        If result = DateTime.MinValue AndAlso Not TypeOf Value Is DateTime Then Return String.Empty
+        Return result
     End Function
 
     ''' <summary>A start date: the value's date, DateTime.MinValue when there is none.</summary>
