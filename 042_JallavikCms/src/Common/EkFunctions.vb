@@ -210,6 +210,11 @@ Public Class EkFunctions
         Return Path & slash & URL
     End Function
 
+    ''' <summary>Joins a path and two more parts, each join as QualifyURL(Path, URL) does.</summary>
+    Public Shared Function QualifyURL(ByVal Path As String, ByVal URL As String, ByVal SubURL As String) As String
+        Return QualifyURL(QualifyURL(Path, URL), SubURL)
+    End Function
+
     ''' <summary>True when the text is an absolute http, https or ftp URL.</summary>
     Public Shared Function IsURL(ByVal text As String) As Boolean
         If String.IsNullOrEmpty(text) Then Return False
@@ -458,7 +463,7 @@ Public Class EkFunctions
     ''' The text for a database parameter, cut to MaxLength characters (no limit when it is 0 or
     ''' less), trimmed when TrimValue. Nothing gives an empty string.
     ''' </summary>
-    Public Shared Function GetDbString(ByVal Value As String, ByVal MaxLength As Integer, Optional ByVal TrimValue As Boolean = True) As String
+    Public Shared Function GetDbString(ByVal Value As String, Optional ByVal MaxLength As Integer = -1, Optional ByVal TrimValue As Boolean = True) As String
         If Value Is Nothing Then Return String.Empty
         If TrimValue Then Value = Value.Trim()
         If MaxLength > 0 AndAlso Value.Length > MaxLength Then Value = Value.Substring(0, MaxLength)
@@ -636,28 +641,39 @@ Public Class EkFunctions
     End Function
 
     ''' <summary>
-    ''' True when Active Directory sign-in applies to the user type: the setting is 1 (AD
-    ''' enabled), and the user is a CMS user (type 0) or membership users are directory users.
+    ''' True when Active Directory sign-in applies to the user type: the site's setting is 1 (AD
+    ''' enabled), and the user is a CMS user, or a membership user while membership users are
+    ''' directory users too.
     ''' </summary>
-    Public Shared Function ADAuthenticationEnabledForUserType(ByVal UserType As Integer, ByVal AuthenticationSetting As Integer, ByVal MembershipUserInDirectory As Boolean) As Boolean
-        Return AuthenticationSetting = CInt(EkConstants.g_lADAuthEnabled) AndAlso (UserType = 0 OrElse MembershipUserInDirectory)
+    Public Shared Function ADAuthenticationEnabledForUserType(ByVal UserType As EkEnumeration.UserTypes, ByVal AuthenticationSetting As Integer, ByVal MembershipUserInDirectory As Boolean) As Boolean
+        Return AuthenticationSetting = CInt(EkConstants.g_lADAuthEnabled) AndAlso DirectoryAppliesTo(UserType, MembershipUserInDirectory)
     End Function
 
     ''' <summary>As ADAuthenticationEnabledForUserType, for LDAP (setting 2).</summary>
-    Public Shared Function LDAPAuthenticationEnabledForUserType(ByVal UserType As Integer, ByVal AuthenticationSetting As Integer, ByVal MembershipUserInDirectory As Boolean) As Boolean
-        Return AuthenticationSetting = CInt(EkConstants.g_lLDAPAuthEnabled) AndAlso (UserType = 0 OrElse MembershipUserInDirectory)
+    Public Shared Function LDAPAuthenticationEnabledForUserType(ByVal UserType As EkEnumeration.UserTypes, ByVal AuthenticationSetting As Integer, ByVal MembershipUserInDirectory As Boolean) As Boolean
+        Return AuthenticationSetting = CInt(EkConstants.g_lLDAPAuthEnabled) AndAlso DirectoryAppliesTo(UserType, MembershipUserInDirectory)
+    End Function
+
+    Private Shared Function DirectoryAppliesTo(ByVal UserType As EkEnumeration.UserTypes, ByVal MembershipUserInDirectory As Boolean) As Boolean
+        If UserType = EkEnumeration.UserTypes.MemberShipType Then Return MembershipUserInDirectory
+        Return True
     End Function
 #End Region
 #Region "Dates"
     ''' <summary>
-    ''' A select-list item for a date column: the column under the alias, or under the column's
-    ''' name followed by "_date" when no alias is given ("content.go_live" gives go_live_date).
+    ''' A select-list item for a date column, as ISO text ("yyyy-mm-dd hh:mi:ss.mmm") that is
+    ''' empty (on Oracle, which has no empty text, NULL) when the column is NULL, so callers can compare it with "" and ReadDbDate reads
+    ''' it back. It is named by the alias, or by the column's name followed by "_date" when no
+    ''' alias is given ("content.go_live" gives go_live_date).
     ''' </summary>
     Public Shared Function GetDateRequest(ByVal ColumnName As String, ByVal AliasName As String, ByVal ProviderName As String) As String
         If String.IsNullOrEmpty(AliasName) Then
             AliasName = ColumnName.Substring(ColumnName.LastIndexOf("."c) + 1) & "_date"
         End If
-        Return ColumnName & " AS " & AliasName
+        If Not String.IsNullOrEmpty(ProviderName) AndAlso ProviderName.IndexOf("Oracle", StringComparison.OrdinalIgnoreCase) >= 0 Then
+            Return "TO_CHAR(" & ColumnName & ", 'YYYY-MM-DD HH24:MI:SS') AS " & AliasName
+        End If
+        Return "ISNULL(CONVERT(varchar(23), " & ColumnName & ", 121), '') AS " & AliasName
     End Function
 
     ''' <summary>A date as an SQL literal for the provider (Oracle's TO_DATE, else a quoted ISO text).</summary>
@@ -676,10 +692,12 @@ Public Class EkFunctions
         Return result.ToString()
     End Function
 
-    ''' <summary>A database date as it is; an empty string for Nothing or DBNull.</summary>
+    ''' <summary>A database date as a Date; an empty string for Nothing, DBNull and text that is no date.</summary>
     Public Shared Function GetDateValue(ByVal Value As Object) As Object
         If IsDbEmpty(Value) Then Return String.Empty
-        Return ReadDbDate(Value)
+        Dim result As DateTime = ReadDbDate(Value)
+        If result = DateTime.MinValue AndAlso Not TypeOf Value Is DateTime Then Return String.Empty
+        Return result
     End Function
 
     ''' <summary>A start date: the value's date, DateTime.MinValue when there is none.</summary>
@@ -730,6 +748,11 @@ Public Class EkFunctions
         Dim result As DateTime = ReadDbDate(Value)
         If result = DateTime.MinValue OrElse result = DateTime.MaxValue Then Return String.Empty
         Return ConvertDateTimeUtcToClient(result, TimeZone).ToString(GetCultureInfo(LanguageId.ToString()))
+    End Function
+
+    ''' <summary>A date for display in the user's time zone, written in the current culture; empty for no date.</summary>
+    Public Shared Function FormatDisplayDate(ByVal Value As Object, ByVal TimeZone As String) As String
+        Return FormatDisplayDate(Value, CultureInfo.CurrentCulture.LCID, TimeZone)
     End Function
 
     ''' <summary>A date as an XML element: its ISO text, with year, month, day, hour, minute and second attributes.</summary>
