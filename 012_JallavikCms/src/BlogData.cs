@@ -5,6 +5,7 @@ using Jallavik.Cms.Common;
 
 namespace Jallavik.Cms
 {
+#if DEFINED_IN_042 // BlogComment: 042 (Jallavik.Cms.Common) builds this copy
     #region BlogComment
     /// <summary>
     /// Provides the definition of a blog comment.
@@ -126,6 +127,7 @@ namespace Jallavik.Cms
         #endregion Properties
     }
     #endregion 
+#endif
     #region BlogData
     /// <summary>
     /// Represents a blog.

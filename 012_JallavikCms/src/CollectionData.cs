@@ -26,6 +26,7 @@ namespace  Jallavik.Cms
         }
     }
     #endregion
+#if DEFINED_IN_042 // CollectionBaseData and CollectionListData: 042 (Jallavik.Cms.Common) builds this copy
     #region CollectionBaseData
     /// <summary>
     /// Represents the basic definition of a content collection.
@@ -182,4 +183,5 @@ namespace  Jallavik.Cms
         #endregion Properties
     }
     #endregion
+#endif
 }

@@ -379,7 +379,7 @@ namespace Jallavik.Cms
         {
             int index = -1;
 
-            if (item.ValueType == Common.EkEnumeration.CustomAttributeValueTypes.DateTime)
+            if (item.ValueType == Common.EkEnumeration.CustomAttributeValueTypes.Date)
             {
                 index = FindAttributeIndex(item.Id, item.Value.ToString());
             }

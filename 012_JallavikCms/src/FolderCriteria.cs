@@ -6,7 +6,6 @@ namespace Jallavik.Cms
     using Jallavik.Cms;
     using Jallavik.Cms.Common;
     using Jallavik.Cms.Framework;
-    using Jallavik.Cms.Search;
     using System.Runtime.Serialization;
 
     /// <summary>

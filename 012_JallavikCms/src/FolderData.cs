@@ -2,7 +2,6 @@ using System;
 using Jallavik.Cms.Common;
 using System.Text.RegularExpressions;
 using Microsoft.Practices.EnterpriseLibrary.Validation;
-using Jallavik.Cms.Contracts.Resource;
 using System.Text.RegularExpressions;
 
 namespace Jallavik.Cms

@@ -107,6 +107,7 @@ namespace Jallavik.Cms
     }
     #endregion TagRequestData
 
+#if DEFINED_IN_042 // UserSearchData and UserSearchRequestData: 042 (Jallavik.Cms.Common) builds this copy
     #region UserSearchData
 
     /// <summary>
@@ -394,4 +395,5 @@ namespace Jallavik.Cms
         #endregion
     }
     #endregion UserSearchRequestData
+#endif
 }

@@ -2,7 +2,6 @@
 
 using System.ServiceModel;
 
-using Jallavik.Cms.BusinessObjects.Content;
 
 #endregion
 

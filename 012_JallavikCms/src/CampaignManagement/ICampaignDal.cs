@@ -5,7 +5,6 @@ namespace Jallavik.Cms.CampaignManagement
     using System.Collections.Generic;
 
     using Jallavik.Cms.Common;
-    using Jallavik.Cms.BusinessObjects.Content;
     using Jallavik.Cms.Contracts.CampaignManagement;
 
     #endregion

@@ -4,7 +4,6 @@ namespace Jallavik.Cms.CampaignManagement
 
 
     using Jallavik.Cms.Common;
-    using Jallavik.Cms.BusinessObjects.Content;
 
 
     #endregion

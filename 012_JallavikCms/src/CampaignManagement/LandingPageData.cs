@@ -4,7 +4,6 @@ namespace Jallavik.Cms.CampaignManagement
 
     using System;
 
-    using Jallavik.Cms.Common.Search;
 
     #endregion
 

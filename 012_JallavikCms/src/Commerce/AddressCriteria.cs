@@ -4,7 +4,6 @@ namespace Jallavik.Cms.Commerce
 
     using System;
     using System.Runtime.Serialization;
-    using Jallavik.Cms.Framework.Criteria;
 
     #endregion
 

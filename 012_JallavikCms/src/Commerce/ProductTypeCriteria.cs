@@ -3,7 +3,6 @@ namespace Jallavik.Cms.Commerce
     #region Using
 
     using System;
-    using Jallavik.Cms.Framework.Criteria;
 
     #endregion
 

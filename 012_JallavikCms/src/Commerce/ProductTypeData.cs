@@ -4,9 +4,7 @@ namespace Jallavik.Cms.Commerce
     using System.Collections.Generic;
     using System.Xml.Serialization;
     using Jallavik.Cms.Common;
-    using Jallavik.Cms.DynamicParameters;
     using Newtonsoft.Json;
-    using Jallavik.Cms.Framework.ManagedAssets;
     using Jallavik.Cms.Exceptions;
 
     [Serializable]
@@ -59,7 +57,7 @@ namespace Jallavik.Cms.Commerce
                 // old title kept; a null value throws on IndexOfAny.
                 if (value.IndexOfAny(new char[] { '>', '<' }) > -1)
                 {
-                    throw new Exceptions.SpecialCharactersException();
+                    throw new Jallavik.Cms.Exceptions.SpecialCharactersException();
                 }
                 else
                 {

@@ -10,6 +10,12 @@ namespace Jallavik.Cms.Common
         /// </summary>
         Id,
         TemplateName,
-        FileName
+        FileName,
+        Thumbnail,
+        Type,
+        SubType,
+        Description,
+        MasterLayoutID,
+        IsToolbarEnabled
     }
 }

@@ -5,7 +5,6 @@ namespace Jallavik.Cms.Common
     
     using Jallavik.Cms.Common;
 
-    using Jallavik.Cms.Common.EkException;
 
     /// <summary>
     /// An automatic URL alias rule for a site, for example one based on a folder or a taxonomy. Id

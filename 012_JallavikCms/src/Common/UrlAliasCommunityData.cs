@@ -2,7 +2,6 @@ namespace Jallavik.Cms.Common
 {
     using System;
     using Jallavik.Cms.Common;
-    using Jallavik.Cms.Common.EkException;
     using System.ComponentModel;
 
     /// <summary>

@@ -3,7 +3,6 @@ namespace Jallavik.Cms.Common
     using System;
     using System.ComponentModel;
     using Jallavik.Cms.Common;
-    using Jallavik.Cms.Common.EkException;
 
     /// <summary>
     /// A manual URL alias for a single content item. Id and the obsolete AliasId share _AliasId.

@@ -1,6 +1,3 @@
-using Jallavik.Cms.Data;
-using Jallavik.Cms.Device.Data.Service;
-using Jallavik.Cms.Device.Data.Validator;
 using Jallavik.Cms.Settings;
 using Microsoft.Practices.EnterpriseLibrary.Validation;
 using Microsoft.Practices.EnterpriseLibrary.Validation.Validators;

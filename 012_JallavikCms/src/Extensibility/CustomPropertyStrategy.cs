@@ -1,7 +1,5 @@
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Extensibility;
-using Jallavik.Cms.BusinessObjects.Content;
-using Jallavik.Cms.BusinessObjects.Collections;
 
 namespace Jallavik.Cms.Extensibility
 {

@@ -4,8 +4,6 @@ using Jallavik.Cms.Localization;
 namespace Jallavik.Cms.Extensibility
 {
     using Jallavik.Cms;
-    using Jallavik.Cms.BusinessObjects.Collections;
-    using Jallavik.Cms.BusinessObjects.Content;
 
     /// <summary>
     /// Handles calls from the CMS localization APIs.

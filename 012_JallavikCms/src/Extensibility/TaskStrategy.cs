@@ -1,6 +1,5 @@
 using Jallavik.Cms;
 using Jallavik.Cms.Exceptions;
-using Jallavik.Cms.Task;
 
 namespace Jallavik.Cms.Extensibility
 {

@@ -2,8 +2,6 @@ using System;
 
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Extensibility;
-using Jallavik.Cms.BusinessObjects.Content;
-using Jallavik.Cms.BusinessObjects.Collections;
 
 namespace Jallavik.Cms.Extensibility
 {

@@ -1,5 +1,3 @@
-using Jallavik.Cms.Data;
-using Jallavik.Cms.Localization.Validator;
 using Jallavik.Cms.Settings;
 using Microsoft.Practices.EnterpriseLibrary.Validation;
 using Microsoft.Practices.EnterpriseLibrary.Validation.Validators;

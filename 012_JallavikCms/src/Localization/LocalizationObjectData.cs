@@ -1,4 +1,3 @@
-using Jallavik.Cms.Localization.Validator;
 using System;
 
 namespace Jallavik.Cms.Localization

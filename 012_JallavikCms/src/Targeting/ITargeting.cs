@@ -3,7 +3,7 @@ using System.ServiceModel;
 
 namespace Jallavik.Cms.Targeting
 {
-    using ContractRoot = Framework.ICmsObject;
+    using ContractRoot = Jallavik.Cms.ICmsObject;
 
     /// <summary>
     /// Routes rule work to a targeting provider chosen by name. Callers can check HasProvider

@@ -13,7 +13,7 @@ namespace Jallavik.Cms.ToDo
     ///    <Reference Name="Find_TodoList" ObjectClass="TodoList" ObjectProperty="ID" LookupArgumentType="Int64" LookupArgumentTypeIsPrimitive="true" LookupReturnType="TodoListData" LookupMatchProperty="Id"/>
     /// </ReferencedLookups>
     [System.ServiceModel.ServiceContract]
-    public interface ITodoItem : Cms.Framework.ICmsObject
+    public interface ITodoItem : Cms.ICmsObject
     {
         [System.ServiceModel.OperationContract(Action = "Add")]
         TodoItemData Add(TodoItemData todoItem);

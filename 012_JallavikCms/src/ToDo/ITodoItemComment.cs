@@ -11,7 +11,7 @@ namespace Jallavik.Cms.ToDo
     ///    <Reference Name="Find" ObjectClass="TodoItem" ObjectProperty="ID" LookupArgumentType="Int64" LookupArgumentTypeIsPrimitive="true" LookupReturnType="TodoItemData" LookupMatchProperty="Id"/>
     /// </ReferencedLookups>
     [System.ServiceModel.ServiceContract]
-    public interface ITodoItemComment : Cms.Framework.ICmsObject
+    public interface ITodoItemComment : Cms.ICmsObject
     {
         [System.ServiceModel.OperationContract(Action = "Add")]
         TodoItemCommentData Add(TodoItemCommentData todoItemComment);

@@ -6,7 +6,7 @@ namespace Jallavik.Cms.ToDo
 
     /// <summary>Contract defining CRUD behavior for TODO List</summary>
     [System.ServiceModel.ServiceContract]
-    public interface ITodoList : Cms.Framework.ICmsObject
+    public interface ITodoList : Cms.ICmsObject
     {
         [System.ServiceModel.OperationContract(Action = "Add")]
         TodoListData Add(TodoListData todoItem);

@@ -2,7 +2,7 @@ using Jallavik.Cms.Common;
 
 namespace Jallavik.Cms.ToolBar
 {
-    using ContractRoot = Framework.ICmsObject;
+    using ContractRoot = Jallavik.Cms.ICmsObject;
 
     /// <summary>
     /// Produces the toolbar for a menu object, either as markup or as data.

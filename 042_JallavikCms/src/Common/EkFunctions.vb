@@ -803,7 +803,7 @@ Public Class EkFunctions
     End Function
 
     ''' <summary>Part as a percentage of whole; 0 when the whole is 0.</summary>
-    Public Shared Function GetPercent(ByVal Part As Double, ByVal Whole As Double) As Double
+    Public Shared Function GetPercent(ByVal Part As Double, ByVal Whole As Double) As Single
         If Whole = 0 Then Return 0
         Return Part / Whole * 100.0
     End Function

@@ -23,7 +23,7 @@ namespace Jallavik.Cms.Common.Calendar
             // If the date 7 days later falls outside the month, this is the last such weekday, and
             // that takes priority over the week number.
             if (date.Day + 7 > System.DateTime.DaysInMonth(date.Year, date.Month))
-                day = Jallavik.Cms.Common.Calendar.RecurrenceDayOfMonth.Last;
+                day = RecurrenceDayOfMonth.Last;
 
             return day;
         }

@@ -3,7 +3,7 @@ using System.Linq;
 
 namespace Jallavik.Cms.Targeting.Providers
 {
-    using ContractRoot = Framework.ICmsObject;
+    using ContractRoot = Jallavik.Cms.ICmsObject;
 
     /// <summary>
     /// Rules and their values are typed as object, so each provider has to recognize the shape of

@@ -2,7 +2,6 @@ using System;
 using System.Runtime.Serialization;
 using System.Net;
 using Microsoft.Practices.EnterpriseLibrary.Validation;
-using Jallavik.Cms.Data;
 using Jallavik.Cms.Common;
 
 namespace Jallavik.Cms.Settings.UrlAliasing.DataObjects

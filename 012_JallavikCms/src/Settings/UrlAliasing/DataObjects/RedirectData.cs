@@ -1,7 +1,6 @@
 using System;
 using System.Net;
 using Microsoft.Practices.EnterpriseLibrary.Validation;
-using Jallavik.Cms.Data;
 using Jallavik.Cms.Common;
 
 namespace Jallavik.Cms.Settings.UrlAliasing.DataObjects

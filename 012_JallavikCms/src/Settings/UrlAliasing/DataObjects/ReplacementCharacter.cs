@@ -1,6 +1,5 @@
 using System;
 using Microsoft.Practices.EnterpriseLibrary.Validation;
-using Jallavik.Cms.Data;
 using Jallavik.Cms.Common;
 
 namespace Jallavik.Cms.Settings.UrlAliasing.DataObjects

@@ -1,0 +1,63 @@
+namespace Jallavik.Cms.Common
+{
+    using System;
+    using System.Net.Mail;
+    using System.Text.RegularExpressions;
+
+    /// <summary>
+    /// Sends one email: set the addresses, subject and body, then call <see cref="SendMail"/>. The
+    /// mail server is the one the application's configuration (system.net/mailSettings) names.
+    /// </summary>
+    public class EkMailService
+    {
+        private static readonly Regex HtmlTag = new Regex(@"<\s*[a-zA-Z][^>]*>", RegexOptions.Compiled);
+
+        private readonly EkRequestInformation requestInformation;
+
+        public EkMailService(EkRequestInformation requestInformation)
+        {
+            this.requestInformation = requestInformation;
+        }
+
+        /// <summary>The recipients; several are separated by commas or semicolons.</summary>
+        public string MailTo { get; set; }
+
+        /// <summary>The sender; empty for the configuration's sender.</summary>
+        public string MailFrom { get; set; }
+
+        public string MailSubject { get; set; }
+
+        /// <summary>The body; a body with HTML tags is sent as HTML.</summary>
+        public string MailBodyText { get; set; }
+
+        /// <summary>Sends the message.</summary>
+        public void SendMail()
+        {
+            using (MailMessage message = new MailMessage())
+            {
+                if (!string.IsNullOrEmpty(this.MailFrom))
+                {
+                    message.From = new MailAddress(this.MailFrom);
+                }
+                foreach (string address in (this.MailTo ?? string.Empty).Split(new[] { ',', ';' }, StringSplitOptions.RemoveEmptyEntries))
+                {
+                    if (address.Trim().Length > 0)
+                    {
+                        message.To.Add(address.Trim());
+                    }
+                }
+                if (message.To.Count == 0)
+                {
+                    throw new InvalidOperationException("The mail has no recipient.");
+                }
+                message.Subject = this.MailSubject ?? string.Empty;
+                message.Body = this.MailBodyText ?? string.Empty;
+                message.IsBodyHtml = HtmlTag.IsMatch(message.Body);
+                using (SmtpClient client = new SmtpClient())
+                {
+                    client.Send(message);
+                }
+            }
+        }
+    }
+}

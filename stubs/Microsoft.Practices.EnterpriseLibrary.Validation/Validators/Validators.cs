@@ -1,0 +1,216 @@
+// Stand-in for Microsoft.Practices.EnterpriseLibrary.Validation (Enterprise Library Validation
+// Application Block): the value validators that the parts' attributes name, written from their calls.
+using System;
+using System.Text.RegularExpressions;
+
+namespace Microsoft.Practices.EnterpriseLibrary.Validation.Validators
+{
+    /// <summary>How a bound of a range takes part in the check.</summary>
+    public enum RangeBoundaryType
+    {
+        /// <summary>The bound is not checked.</summary>
+        Ignore,
+        /// <summary>A value equal to the bound passes.</summary>
+        Inclusive,
+        /// <summary>A value equal to the bound fails.</summary>
+        Exclusive
+    }
+
+    /// <summary>A validator of one value whose outcome can be negated.</summary>
+    public abstract class ValueValidator : Validator
+    {
+        protected ValueValidator(string messageTemplate, string tag, bool negated)
+            : base(messageTemplate, tag)
+        {
+            Negated = negated;
+        }
+
+        /// <summary>When true, the value fails where it would pass, and passes where it would fail.</summary>
+        public bool Negated { get; private set; }
+
+        public override void DoValidate(object objectToValidate, object currentTarget, string key, ValidationResults validationResults)
+        {
+            if (IsValid(objectToValidate) == Negated)
+            {
+                LogValidationResult(validationResults, GetMessage(objectToValidate, key), currentTarget, key);
+            }
+        }
+
+        /// <summary>Whether the value passes the rule (before negation).</summary>
+        protected abstract bool IsValid(object objectToValidate);
+
+        protected override string GetMessage(object objectToValidate, string key)
+        {
+            try
+            {
+                return base.GetMessage(objectToValidate, key);
+            }
+            catch (FormatException)
+            {
+                return MessageTemplate;
+            }
+        }
+    }
+
+    /// <summary>Checks that a value lies within bounds.</summary>
+    internal static class RangeChecker
+    {
+        public static bool IsInRange(IComparable value, object lowerBound, RangeBoundaryType lowerBoundType,
+            object upperBound, RangeBoundaryType upperBoundType)
+        {
+            if (lowerBoundType != RangeBoundaryType.Ignore)
+            {
+                int compared = value.CompareTo(Convert.ChangeType(lowerBound, value.GetType()));
+                if (compared < 0 || (compared == 0 && lowerBoundType == RangeBoundaryType.Exclusive)) return false;
+            }
+            if (upperBoundType != RangeBoundaryType.Ignore)
+            {
+                int compared = value.CompareTo(Convert.ChangeType(upperBound, value.GetType()));
+                if (compared > 0 || (compared == 0 && upperBoundType == RangeBoundaryType.Exclusive)) return false;
+            }
+            return true;
+        }
+    }
+
+    /// <summary>Fails a null value.</summary>
+    public class NotNullValidator : ValueValidator
+    {
+        public NotNullValidator() : this(false) { }
+
+        public NotNullValidator(bool negated) : this(negated, null) { }
+
+        public NotNullValidator(bool negated, string messageTemplate) : base(messageTemplate, null, negated) { }
+
+        protected override string DefaultMessageTemplate
+        {
+            get { return Negated ? "The value must be null." : "The value cannot be null."; }
+        }
+
+        protected override bool IsValid(object objectToValidate)
+        {
+            return objectToValidate != null;
+        }
+    }
+
+    /// <summary>Checks the length of a string; a null string fails.</summary>
+    public class StringLengthValidator : ValueValidator
+    {
+        public StringLengthValidator(int upperBound)
+            : this(0, RangeBoundaryType.Ignore, upperBound, RangeBoundaryType.Inclusive, null, false)
+        {
+        }
+
+        public StringLengthValidator(int lowerBound, int upperBound)
+            : this(lowerBound, RangeBoundaryType.Inclusive, upperBound, RangeBoundaryType.Inclusive, null, false)
+        {
+        }
+
+        public StringLengthValidator(int lowerBound, RangeBoundaryType lowerBoundType, int upperBound,
+            RangeBoundaryType upperBoundType, string messageTemplate, bool negated)
+            : base(messageTemplate, null, negated)
+        {
+            LowerBound = lowerBound;
+            LowerBoundType = lowerBoundType;
+            UpperBound = upperBound;
+            UpperBoundType = upperBoundType;
+        }
+
+        public int LowerBound { get; private set; }
+        public RangeBoundaryType LowerBoundType { get; private set; }
+        public int UpperBound { get; private set; }
+        public RangeBoundaryType UpperBoundType { get; private set; }
+
+        protected override string DefaultMessageTemplate
+        {
+            get { return "The length of the value must fall within the range \"" + LowerBound + "\" - \"" + UpperBound + "\"."; }
+        }
+
+        protected override bool IsValid(object objectToValidate)
+        {
+            string text = objectToValidate as string;
+            if (text == null) return false;
+            return RangeChecker.IsInRange(text.Length, LowerBound, LowerBoundType, UpperBound, UpperBoundType);
+        }
+    }
+
+    /// <summary>Checks a string against a regular expression; a null string fails.</summary>
+    public class RegexValidator : ValueValidator
+    {
+        public RegexValidator(string pattern) : this(pattern, RegexOptions.None, null, false) { }
+
+        public RegexValidator(string pattern, RegexOptions options, string messageTemplate, bool negated)
+            : base(messageTemplate, null, negated)
+        {
+            Pattern = pattern;
+            Options = options;
+        }
+
+        public string Pattern { get; private set; }
+        public RegexOptions Options { get; private set; }
+
+        protected override string DefaultMessageTemplate
+        {
+            get { return "The value does not match the regular expression \"" + Pattern + "\"."; }
+        }
+
+        protected override bool IsValid(object objectToValidate)
+        {
+            string text = objectToValidate as string;
+            return text != null && Regex.IsMatch(text, Pattern, Options);
+        }
+    }
+
+    /// <summary>Checks that a comparable value lies within bounds; a null value fails.</summary>
+    public class RangeValidator : ValueValidator
+    {
+        public RangeValidator(IComparable lowerBound, RangeBoundaryType lowerBoundType, IComparable upperBound,
+            RangeBoundaryType upperBoundType)
+            : this(lowerBound, lowerBoundType, upperBound, upperBoundType, null, false)
+        {
+        }
+
+        public RangeValidator(IComparable lowerBound, RangeBoundaryType lowerBoundType, IComparable upperBound,
+            RangeBoundaryType upperBoundType, string messageTemplate, bool negated)
+            : base(messageTemplate, null, negated)
+        {
+            LowerBound = lowerBound;
+            LowerBoundType = lowerBoundType;
+            UpperBound = upperBound;
+            UpperBoundType = upperBoundType;
+        }
+
+        public IComparable LowerBound { get; private set; }
+        public RangeBoundaryType LowerBoundType { get; private set; }
+        public IComparable UpperBound { get; private set; }
+        public RangeBoundaryType UpperBoundType { get; private set; }
+
+        protected override string DefaultMessageTemplate
+        {
+            get { return "The value must fall within the range \"" + LowerBound + "\" - \"" + UpperBound + "\"."; }
+        }
+
+        protected override bool IsValid(object objectToValidate)
+        {
+            IComparable value = objectToValidate as IComparable;
+            if (value == null) return false;
+            try
+            {
+                return RangeChecker.IsInRange(value, LowerBound, LowerBoundType, UpperBound, UpperBoundType);
+            }
+            catch (InvalidCastException)
+            {
+                return false;
+            }
+            catch (OverflowException)
+            {
+                // A bound that the value's type cannot hold lies beyond every value of that type.
+                return RangeChecker.IsInRange(Convert.ToDecimal(value), ToDecimal(LowerBound), LowerBoundType, ToDecimal(UpperBound), UpperBoundType);
+            }
+        }
+
+        private static decimal ToDecimal(IComparable bound)
+        {
+            return bound == null ? 0m : Convert.ToDecimal(bound);
+        }
+    }
+}
