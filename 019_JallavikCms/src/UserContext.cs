@@ -8,7 +8,6 @@ namespace Jallavik.Cms
     using System.Configuration;
     using System.Collections.Specialized;
 
-    using Jallavik.ASM.DeviceConfiguration;
     using Jallavik.Cms.Common;
     using Jallavik.Cms.Common.Cache;
     using Jallavik.Cms.User;

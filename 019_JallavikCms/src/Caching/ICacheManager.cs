@@ -91,7 +91,7 @@ namespace Jallavik.Cms.Caching
 		/// <param name="keyPrefix">The prefix to use when creating a unique key in the cached collection.</param>
 		/// <param name="requiredSegmentKeys">The required segment keys added to invalidate these items in cache.</param>
 		/// <param name="cacheSegmentKeys">Segment keys to add to these specific CachedList items.</param>
-		void CacheList<T>(System.Collections.Generic.IEnumerable<T> list, string listKey, string keyPrefix, string[] requiredSegmentKeys, string[] cacheSegmentKeys = null) where T : class, Jallavik.Cms.BusinessObjects.Interfaces.ICmsDataObject;
+		void CacheList<T>(System.Collections.Generic.IEnumerable<T> list, string listKey, string keyPrefix, string[] requiredSegmentKeys, string[] cacheSegmentKeys = null) where T : class, Jallavik.Cms.ICmsDataObject;
 
 		/// <summary>
 		/// Takes a list and caches the list and its items to in-memory.
@@ -103,7 +103,7 @@ namespace Jallavik.Cms.Caching
 		/// <param name="slidingExpiration">The time to keep cached data past its last use.</param>
 		/// <param name="requiredSegmentKeys">The required segment keys added to invalidate these items in cache.</param>
 		/// <param name="cacheSegmentKeys">Segment keys to add to these specific CachedList items.</param>
-		void CacheList<T>(System.Collections.Generic.IEnumerable<T> list, string listKey, string itemKeyPrefix, TimeSpan slidingExpiration, string[] requiredSegmentKeys, string[] cacheSegmentKeys = null) where T : class, Jallavik.Cms.BusinessObjects.Interfaces.ICmsDataObject;
+		void CacheList<T>(System.Collections.Generic.IEnumerable<T> list, string listKey, string itemKeyPrefix, TimeSpan slidingExpiration, string[] requiredSegmentKeys, string[] cacheSegmentKeys = null) where T : class, Jallavik.Cms.ICmsDataObject;
 
 		/// <summary>
 		/// Takes a list and caches the list and its items to in-memory.
@@ -115,7 +115,7 @@ namespace Jallavik.Cms.Caching
 		/// <param name="absoluteExpiration">When the cache for this item should expire.</param>
 		/// <param name="requiredSegmentKeys">The required segment keys added to invalidate these items in cache.</param>
 		/// <param name="cacheSegmentKeys">Segment keys to add to these specific CachedList items.</param>
-		void CacheList<T>(System.Collections.Generic.IEnumerable<T> list, string listKey, string itemKeyPrefix, DateTime absoluteExpiration, string[] requiredSegmentKeys, string[] cacheSegmentKeys = null) where T : class, Jallavik.Cms.BusinessObjects.Interfaces.ICmsDataObject;
+		void CacheList<T>(System.Collections.Generic.IEnumerable<T> list, string listKey, string itemKeyPrefix, DateTime absoluteExpiration, string[] requiredSegmentKeys, string[] cacheSegmentKeys = null) where T : class, Jallavik.Cms.ICmsDataObject;
 
 		/// <summary>
 		/// Takes a list and caches the list and its items to in-memory.
@@ -124,7 +124,7 @@ namespace Jallavik.Cms.Caching
 		/// <param name="descriptor">A <see cref="CacheListDescriptor"/> object containing all the necessary information and settings required to cache a list.</param>
 		/// <param name="slidingExpiration">The time to keep cached data past its last use.</param>
 		/// <exception cref="ArgumentNullException">List to cache was empty.</exception>
-		void CacheList<T>(CacheListDescriptor<T> descriptor, TimeSpan? slidingExpiration = null) where T : class, Jallavik.Cms.BusinessObjects.Interfaces.ICmsDataObject;
+		void CacheList<T>(CacheListDescriptor<T> descriptor, TimeSpan? slidingExpiration = null) where T : class, Jallavik.Cms.ICmsDataObject;
 
 		/// <summary>
 		/// Takes a list and caches the list and its items to in-memory.
@@ -133,7 +133,7 @@ namespace Jallavik.Cms.Caching
 		/// <param name="descriptor">A <see cref="CacheListDescriptor"/> object containing all the necessary information and settings required to cache a list.</param>
 		/// <param name="absoluteExpiration">When the cache for this item should expire.</param>
 		/// <exception cref="ArgumentNullException">List to cache was empty.</exception>
-		void CacheList<T>(CacheListDescriptor<T> descriptor, DateTime? absoluteExpiration = null) where T : class, Jallavik.Cms.BusinessObjects.Interfaces.ICmsDataObject;
+		void CacheList<T>(CacheListDescriptor<T> descriptor, DateTime? absoluteExpiration = null) where T : class, Jallavik.Cms.ICmsDataObject;
 
 		/// <summary>
 		/// Gets a cached list. Does not affect sliding expirations.
@@ -142,7 +142,7 @@ namespace Jallavik.Cms.Caching
 		/// <param name="listKey">The key used to uniquely identify the list.</param>
 		/// <param name="itemKeyPrefix">The prefix to use when creating a unique key in the cached collection.</param>
 		/// <returns></returns>
-		List<T> GetCachedList<T>(string listKey, string itemKeyPrefix) where T : class, Jallavik.Cms.BusinessObjects.Interfaces.ICmsDataObject;
+		List<T> GetCachedList<T>(string listKey, string itemKeyPrefix) where T : class, Jallavik.Cms.ICmsDataObject;
 
 		/// <summary>
 		/// Gets a cached list. Does not affect sliding expirations.
@@ -150,7 +150,7 @@ namespace Jallavik.Cms.Caching
 		/// <typeparam name="T"></typeparam>
 		/// <param name="listKey">The key used to uniquely identify the list.</param>
 		/// <returns></returns>
-		List<T> GetCachedList<T>(string listKey) where T : class, Jallavik.Cms.BusinessObjects.Interfaces.ICmsDataObject;
+		List<T> GetCachedList<T>(string listKey) where T : class, Jallavik.Cms.ICmsDataObject;
 
 		/// <summary>
 		/// Creates a cache segment that can be used to group sets of items in cache together.

@@ -3,7 +3,6 @@ namespace Jallavik.Cms.Community
     using Jallavik.Cms;
     using Jallavik.Cms.Activity;
     using Jallavik.Cms.Extensibility;
-    using Jallavik.Cms.Site;
     using Jallavik.Cms.Notifications;
 
     /// <summary>

@@ -1,7 +1,6 @@
 namespace Jallavik.Cms.Community
 {
     using Jallavik.Cms;
-    using Jallavik.Cms.Api.Analytics;
     using Jallavik.Cms.Extensibility;
 
     /// <summary>

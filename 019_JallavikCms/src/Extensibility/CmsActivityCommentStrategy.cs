@@ -3,7 +3,6 @@ namespace Jallavik.Cms.Extensibility
     using Jallavik.Cms;
     using Jallavik.Cms.Activity;
     using Jallavik.Cms.Framework;
-    using Jallavik.Cms.Framework.Community;
 
     /// <summary>
     /// Clears the cached activity comment entry by id after the comment is updated or deleted.

@@ -3,7 +3,6 @@ namespace Jallavik.Cms.Extensibility
     using Jallavik.Cms;
     using Jallavik.Cms.Activity;
     using Jallavik.Cms.Framework;
-    using Jallavik.Cms.Framework.Community;
 
     /// <summary>
     /// Clears an activity's cached comment counts after the activity is updated or deleted.

@@ -1,6 +1,5 @@
 namespace Jallavik.Cms.Search
 {
-    using Jallavik.Cms.Search.Data;
 
     /// <summary>
     /// Interface declaration for QueryProposition service

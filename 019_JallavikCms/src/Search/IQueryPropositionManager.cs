@@ -1,6 +1,5 @@
 namespace Jallavik.Cms.Search
 {
-    using Jallavik.Cms.Search.Data;
     using System;
     using System.ServiceModel;
 

@@ -7,7 +7,6 @@ using System.Web;
 using Jallavik.Cms.Analytics.Reporting;
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Analytics.Provider;
-using Jallavik.Cms.Analytics.UI;
 using Jallavik.Cms.Instrumentation;
 
 namespace Jallavik.Cms.Analytics.Providers

@@ -1,6 +1,5 @@
 using Jallavik.Cms.Caching;
 using Jallavik.Cms.Common;
-using Jallavik.Cms.Contracts.Caching;
 using Jallavik.Cms.Contracts.Core;
 using Jallavik.Cms.Instrumentation;
 using System;

@@ -1,7 +1,6 @@
 using System;
 using System.Collections.Generic;
 using Jallavik.Cms.Interfaces.Context;
-using Jallavik.Cms.BusinessObjects.Calendar;
 
 namespace Jallavik.Cms.Common.Calendar
 {

@@ -2,7 +2,6 @@ namespace Jallavik.Cms.Contracts.CampaignManagement
 {
     using System;
     using System.Collections.Generic;
-    using Jallavik.Cms.Framework.CampaignManagement;
     using Jallavik.Cms.Common;
     using Jallavik.Cms.PageBuilder;
     using Jallavik.Cms.Instrumentation;

@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using System.Web.Http;
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Instrumentation;
-using Jallavik.Cms.Search.Contracts.Common;
 using Newtonsoft.Json;
 
 namespace Jallavik.Cms.Search.QueryStatistics

@@ -4,7 +4,6 @@ namespace Jallavik.Cms.ObjectStrategies.Implementations.Community
     using Jallavik.Cms.Instrumentation;
     using Jallavik.Cms.Extensibility;
     using Jallavik.Cms.Community;
-    using Jallavik.Cms.Framework.Notifications;
 
     /// <summary>
     /// Clears the cached friend entry after friend updates and deletes.
