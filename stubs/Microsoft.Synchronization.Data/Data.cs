@@ -1,0 +1,1 @@
+// Stand-in for Microsoft Sync Framework 2.1 (Microsoft.Synchronization.Data).

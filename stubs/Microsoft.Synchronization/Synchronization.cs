@@ -1,0 +1,389 @@
+// Stand-in for Microsoft Sync Framework 2.1 (Microsoft.Synchronization): a plain stand-in with the
+// types and members the project's sync code calls. It runs no sync engine of its own: the
+// orchestrator hands the session to the two providers, batch by batch.
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Runtime.Serialization.Formatters.Binary;
+
+namespace Microsoft.Synchronization
+{
+    public enum SyncProviderPosition { Unknown = 0, Local, Remote }
+
+    public enum ConflictResolutionPolicy { ApplicationDefined = 0, DestinationWins, SourceWins }
+
+    public enum SyncDirectionOrder { Upload = 0, Download, UploadAndDownload, DownloadAndUpload }
+
+    public enum SyncOrchestratorState { Ready = 0, Uploading, Downloading, UploadingAndDownloading, DownloadingAndUploading, Canceling, Canceled }
+
+    public enum SessionProgressStage { ChangeDetection = 0, ChangeEnumeration, ChangeApplication }
+
+    public enum ChangeKind { Deleted = 0, Update, UnknownItem, Ghost }
+
+    /// <summary>The format of the ids a provider uses.</summary>
+    [Serializable]
+    public class SyncIdFormat
+    {
+        public bool IsVariableLength { get; set; }
+        public ushort Length { get; set; }
+    }
+
+    [Serializable]
+    public class SyncIdFormatGroup
+    {
+        public SyncIdFormatGroup()
+        {
+            ItemIdFormat = new SyncIdFormat();
+            ReplicaIdFormat = new SyncIdFormat();
+            ChangeUnitIdFormat = new SyncIdFormat();
+        }
+
+        public SyncIdFormat ItemIdFormat { get; set; }
+        public SyncIdFormat ReplicaIdFormat { get; set; }
+        public SyncIdFormat ChangeUnitIdFormat { get; set; }
+    }
+
+    /// <summary>An id of a replica, item or change unit.</summary>
+    [Serializable]
+    public class SyncId : IComparable<SyncId>
+    {
+        private readonly byte[] _raw;
+
+        public SyncId(byte[] rawId) : this(rawId, false) { }
+        public SyncId(byte[] rawId, bool isVariableLength) { _raw = (byte[])rawId.Clone(); IsVariableLength = isVariableLength; }
+        public SyncId(Guid id) : this(id.ToByteArray()) { }
+        public SyncId(string id) : this(System.Text.Encoding.UTF8.GetBytes(id ?? string.Empty), true) { }
+
+        public bool IsVariableLength { get; private set; }
+        public byte[] RawId { get { return (byte[])_raw.Clone(); } }
+        public Guid GetGuidId() { return new Guid(_raw); }
+        public string GetStringId() { return System.Text.Encoding.UTF8.GetString(_raw); }
+        public byte[] GetByteId() { return RawId; }
+
+        public int CompareTo(SyncId other)
+        {
+            if (other == null) return 1;
+            for (int i = 0; i < Math.Min(_raw.Length, other._raw.Length); i++)
+            {
+                int c = _raw[i].CompareTo(other._raw[i]);
+                if (c != 0) return c;
+            }
+            return _raw.Length.CompareTo(other._raw.Length);
+        }
+
+        public override bool Equals(object obj) { return obj is SyncId && CompareTo((SyncId)obj) == 0; }
+        public override int GetHashCode() { return BitConverter.ToString(_raw).GetHashCode(); }
+        public override string ToString() { return BitConverter.ToString(_raw); }
+    }
+
+    /// <summary>What a replica knows: kept as a serialisable set of item versions.</summary>
+    [Serializable]
+    public class SyncKnowledge
+    {
+        public SyncKnowledge() : this(new SyncIdFormatGroup(), null, 0) { }
+
+        public SyncKnowledge(SyncIdFormatGroup idFormats, SyncId replicaId, ulong tickCount)
+        {
+            IdFormats = idFormats;
+            ReplicaId = replicaId;
+            TickCount = tickCount;
+        }
+
+        public SyncIdFormatGroup IdFormats { get; private set; }
+        public SyncId ReplicaId { get; private set; }
+        public ulong TickCount { get; set; }
+
+        public SyncKnowledge Clone() { return Deserialize(IdFormats, Serialize()); }
+
+        public byte[] Serialize() { return Serializer.ToBytes(this); }
+
+        public static SyncKnowledge Deserialize(SyncIdFormatGroup idFormats, byte[] data) { return (SyncKnowledge)Serializer.FromBytes(data); }
+
+        public override string ToString() { return "SyncKnowledge(" + ReplicaId + ", " + TickCount + ")"; }
+    }
+
+    [Serializable]
+    public class ForgottenKnowledge : SyncKnowledge
+    {
+        public ForgottenKnowledge() { }
+        public ForgottenKnowledge(SyncIdFormatGroup idFormats, SyncKnowledge knowledge) : base(idFormats, knowledge == null ? null : knowledge.ReplicaId, knowledge == null ? 0 : knowledge.TickCount) { }
+    }
+
+    /// <summary>A change to one item.</summary>
+    [Serializable]
+    public class ItemChange
+    {
+        public ItemChange(SyncIdFormatGroup idFormats, SyncId sourceReplicaId, SyncId itemId, ChangeKind changeKind)
+        {
+            IdFormats = idFormats;
+            SourceReplicaId = sourceReplicaId;
+            ItemId = itemId;
+            ChangeKind = changeKind;
+        }
+
+        public SyncIdFormatGroup IdFormats { get; private set; }
+        public SyncId SourceReplicaId { get; private set; }
+        public SyncId ItemId { get; private set; }
+        public ChangeKind ChangeKind { get; private set; }
+    }
+
+    /// <summary>A batch of changes a source sends to a destination.</summary>
+    [Serializable]
+    public class ChangeBatch : IEnumerable<ItemChange>
+    {
+        private readonly List<ItemChange> _changes = new List<ItemChange>();
+
+        public ChangeBatch(SyncIdFormatGroup idFormats, SyncKnowledge destinationKnowledge, ForgottenKnowledge sourceForgottenKnowledge)
+        {
+            IdFormats = idFormats;
+            DestinationKnowledge = destinationKnowledge;
+            SourceForgottenKnowledge = sourceForgottenKnowledge;
+        }
+
+        public SyncIdFormatGroup IdFormats { get; private set; }
+        public SyncKnowledge DestinationKnowledge { get; private set; }
+        public ForgottenKnowledge SourceForgottenKnowledge { get; private set; }
+        public bool IsLastBatch { get; private set; }
+        public bool IsEmpty { get { return _changes.Count == 0; } }
+
+        public void AddChange(ItemChange change) { _changes.Add(change); }
+        public void SetLastBatch() { IsLastBatch = true; }
+
+        public byte[] Serialize() { return Serializer.ToBytes(this); }
+
+        public static ChangeBatch Deserialize(SyncIdFormatGroup idFormats, byte[] data) { return (ChangeBatch)Serializer.FromBytes(data); }
+
+        public IEnumerator<ItemChange> GetEnumerator() { return _changes.GetEnumerator(); }
+        System.Collections.IEnumerator System.Collections.IEnumerable.GetEnumerator() { return GetEnumerator(); }
+    }
+
+    [Serializable]
+    public class FullEnumerationChangeBatch : ChangeBatch
+    {
+        public FullEnumerationChangeBatch(SyncIdFormatGroup idFormats, SyncKnowledge destinationKnowledge, ForgottenKnowledge sourceForgottenKnowledge)
+            : base(idFormats, destinationKnowledge, sourceForgottenKnowledge) { }
+    }
+
+    /// <summary>Counts of one side of a session.</summary>
+    [Serializable]
+    public class SyncSessionStatistics
+    {
+        public uint ChangesApplied { get; set; }
+        public uint ChangesFailed { get; set; }
+    }
+
+    /// <summary>Counts and times of a whole synchronisation.</summary>
+    [Serializable]
+    public class SyncOperationStatistics
+    {
+        public DateTime SyncStartTime { get; set; }
+        public DateTime SyncEndTime { get; set; }
+        public int UploadChangesTotal { get; set; }
+        public int UploadChangesApplied { get; set; }
+        public int UploadChangesFailed { get; set; }
+        public int DownloadChangesTotal { get; set; }
+        public int DownloadChangesApplied { get; set; }
+        public int DownloadChangesFailed { get; set; }
+    }
+
+    public class SyncSessionContext
+    {
+        public SyncSessionContext(SyncIdFormatGroup idFormats, SyncCallbacks callbacks)
+        {
+            IdFormats = idFormats;
+            Callbacks = callbacks;
+        }
+
+        public SyncIdFormatGroup IdFormats { get; private set; }
+        public SyncCallbacks Callbacks { get; private set; }
+    }
+
+    public class ItemConflictingEventArgs : EventArgs { }
+
+    public class SyncStagedProgressEventArgs : EventArgs
+    {
+        public SyncStagedProgressEventArgs(SyncProviderPosition reportingProvider, SessionProgressStage stage, uint completedWork, uint totalWork)
+        {
+            ReportingProvider = reportingProvider;
+            Stage = stage;
+            CompletedWork = completedWork;
+            TotalWork = totalWork;
+        }
+
+        public SyncProviderPosition ReportingProvider { get; private set; }
+        public SessionProgressStage Stage { get; private set; }
+        public uint CompletedWork { get; private set; }
+        public uint TotalWork { get; private set; }
+    }
+
+    public class SyncOrchestratorStateChangedEventArgs : EventArgs
+    {
+        public SyncOrchestratorStateChangedEventArgs(SyncOrchestratorState oldState, SyncOrchestratorState newState)
+        {
+            OldState = oldState;
+            NewState = newState;
+        }
+
+        public SyncOrchestratorState OldState { get; private set; }
+        public SyncOrchestratorState NewState { get; private set; }
+    }
+
+    /// <summary>The callbacks a destination provider raises while it applies changes.</summary>
+    public class SyncCallbacks
+    {
+        public event EventHandler<ItemConflictingEventArgs> ItemConflicting;
+        public event EventHandler<SyncStagedProgressEventArgs> ProgressChanged;
+
+        public void OnItemConflicting(ItemConflictingEventArgs args) { var h = ItemConflicting; if (h != null) h(this, args); }
+        public void OnProgressChanged(SyncStagedProgressEventArgs args) { var h = ProgressChanged; if (h != null) h(this, args); }
+    }
+
+    public abstract class SyncProvider
+    {
+        public SyncProviderConfiguration Configuration { get; private set; } = new SyncProviderConfiguration();
+    }
+
+    public class SyncProviderConfiguration
+    {
+        public ConflictResolutionPolicy ConflictResolutionPolicy { get; set; }
+    }
+
+    /// <summary>A provider that synchronises through knowledge and change batches.</summary>
+    public abstract class KnowledgeSyncProvider : SyncProvider
+    {
+        public abstract SyncIdFormatGroup IdFormats { get; }
+        public abstract void BeginSession(SyncProviderPosition position, SyncSessionContext syncSessionContext);
+        public abstract void EndSession(SyncSessionContext syncSessionContext);
+        public abstract void GetSyncBatchParameters(out uint batchSize, out SyncKnowledge knowledge);
+        public abstract ChangeBatch GetChangeBatch(uint batchSize, SyncKnowledge destinationKnowledge, out object changeDataRetriever);
+        public abstract FullEnumerationChangeBatch GetFullEnumerationChangeBatch(uint batchSize, SyncId lowerEnumerationBound, SyncKnowledge knowledgeForDataRetrieval, out object changeDataRetriever);
+        public abstract void ProcessChangeBatch(ConflictResolutionPolicy resolutionPolicy, ChangeBatch sourceChanges, object changeDataRetriever, SyncCallbacks syncCallbacks, SyncSessionStatistics sessionStatistics);
+        public abstract void ProcessFullEnumerationChangeBatch(ConflictResolutionPolicy resolutionPolicy, FullEnumerationChangeBatch sourceChanges, object changeDataRetriever, SyncCallbacks syncCallbacks, SyncSessionStatistics sessionStatistics);
+    }
+
+    /// <summary>
+    /// Runs a synchronisation between a local and a remote provider: each source hands its change
+    /// batches to the destination until the last batch.
+    /// </summary>
+    public class SyncOrchestrator
+    {
+        private SyncOrchestratorState _state = SyncOrchestratorState.Ready;
+
+        public SyncProvider LocalProvider { get; set; }
+        public SyncProvider RemoteProvider { get; set; }
+        public SyncDirectionOrder Direction { get; set; }
+        public SyncOrchestratorState State { get { return _state; } }
+
+        public event EventHandler<SyncStagedProgressEventArgs> SessionProgress;
+        public event EventHandler<SyncOrchestratorStateChangedEventArgs> StateChanged;
+
+        public void Cancel() { SetState(SyncOrchestratorState.Canceling); }
+
+        public SyncOperationStatistics Synchronize()
+        {
+            var stats = new SyncOperationStatistics { SyncStartTime = DateTime.Now };
+            var local = LocalProvider as KnowledgeSyncProvider;
+            var remote = RemoteProvider as KnowledgeSyncProvider;
+            if (local == null || remote == null)
+            {
+                throw new InvalidOperationException("Both providers must be knowledge sync providers.");
+            }
+
+            switch (Direction)
+            {
+                case SyncDirectionOrder.Upload:
+                    SetState(SyncOrchestratorState.Uploading);
+                    Run(local, remote, stats, true);
+                    break;
+                case SyncDirectionOrder.Download:
+                    SetState(SyncOrchestratorState.Downloading);
+                    Run(remote, local, stats, false);
+                    break;
+                case SyncDirectionOrder.UploadAndDownload:
+                    SetState(SyncOrchestratorState.UploadingAndDownloading);
+                    Run(local, remote, stats, true);
+                    Run(remote, local, stats, false);
+                    break;
+                case SyncDirectionOrder.DownloadAndUpload:
+                    SetState(SyncOrchestratorState.DownloadingAndUploading);
+                    Run(remote, local, stats, false);
+                    Run(local, remote, stats, true);
+                    break;
+            }
+
+            SetState(_state == SyncOrchestratorState.Canceling ? SyncOrchestratorState.Canceled : SyncOrchestratorState.Ready);
+            stats.SyncEndTime = DateTime.Now;
+            return stats;
+        }
+
+        private void Run(KnowledgeSyncProvider source, KnowledgeSyncProvider destination, SyncOperationStatistics stats, bool upload)
+        {
+            var callbacks = new SyncCallbacks();
+            callbacks.ProgressChanged += (s, e) => { var h = SessionProgress; if (h != null) h(this, e); };
+            var sourceContext = new SyncSessionContext(source.IdFormats, callbacks);
+            var destinationContext = new SyncSessionContext(destination.IdFormats, callbacks);
+            source.BeginSession(upload ? SyncProviderPosition.Local : SyncProviderPosition.Remote, sourceContext);
+            destination.BeginSession(upload ? SyncProviderPosition.Remote : SyncProviderPosition.Local, destinationContext);
+            try
+            {
+                while (_state != SyncOrchestratorState.Canceling)
+                {
+                    uint batchSize;
+                    SyncKnowledge knowledge;
+                    destination.GetSyncBatchParameters(out batchSize, out knowledge);
+                    object retriever;
+                    ChangeBatch batch = source.GetChangeBatch(batchSize, knowledge, out retriever);
+                    if (batch == null) break;
+                    var sessionStats = new SyncSessionStatistics();
+                    destination.ProcessChangeBatch(destination.Configuration.ConflictResolutionPolicy, batch, retriever, callbacks, sessionStats);
+                    if (upload)
+                    {
+                        stats.UploadChangesApplied += (int)sessionStats.ChangesApplied;
+                        stats.UploadChangesFailed += (int)sessionStats.ChangesFailed;
+                        stats.UploadChangesTotal += (int)(sessionStats.ChangesApplied + sessionStats.ChangesFailed);
+                    }
+                    else
+                    {
+                        stats.DownloadChangesApplied += (int)sessionStats.ChangesApplied;
+                        stats.DownloadChangesFailed += (int)sessionStats.ChangesFailed;
+                        stats.DownloadChangesTotal += (int)(sessionStats.ChangesApplied + sessionStats.ChangesFailed);
+                    }
+                    if (batch.IsLastBatch) break;
+                }
+            }
+            finally
+            {
+                destination.EndSession(destinationContext);
+                source.EndSession(sourceContext);
+            }
+        }
+
+        private void SetState(SyncOrchestratorState newState)
+        {
+            var old = _state;
+            _state = newState;
+            var h = StateChanged;
+            if (h != null && old != newState) h(this, new SyncOrchestratorStateChangedEventArgs(old, newState));
+        }
+    }
+
+    internal static class Serializer
+    {
+        public static byte[] ToBytes(object value)
+        {
+            using (var ms = new MemoryStream())
+            {
+                new BinaryFormatter().Serialize(ms, value);
+                return ms.ToArray();
+            }
+        }
+
+        public static object FromBytes(byte[] data)
+        {
+            using (var ms = new MemoryStream(data))
+            {
+                return new BinaryFormatter().Deserialize(ms);
+            }
+        }
+    }
+}
