@@ -4,7 +4,6 @@ using System.Data.SqlClient;
 
 using Microsoft.Synchronization.Data;
 
-using Jallavik.DbSync.Core.Resolution;
 using Jallavik.DbSync.Core.Script;
 
 namespace Jallavik.DbSync.Core.Provider

@@ -5,7 +5,6 @@ using System.Data;
 using System.Data.SqlClient;
 using System.Linq;
 
-using Jallavik.DbSync.Core.Resolution;
 using Jallavik.FileSync.Common;
 using System.Text;
 

@@ -20,6 +20,14 @@ namespace Jallavik.DbSync.Core.Provider
         {
         }
 
+        /// <summary>
+        /// The table's query as the script builds it, unfiltered.
+        /// </summary>
+        protected override string GenerateSQLQueryForTable(ScopeTable ti, FilterScript script)
+        {
+            return script.ActualQuery;
+        }
+
         #endregion
     }
 }

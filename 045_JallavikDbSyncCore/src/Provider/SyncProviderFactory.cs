@@ -3,7 +3,6 @@ using Microsoft.Synchronization.Data;
 using Jallavik.DbSync.Core.Enum;
 using Jallavik.DbSync.Core.Provider;
 using Jallavik.FileSync.Common;
-using Jallavik.DbSync.Core.Compatibility;
 
 namespace Jallavik.DbSync.Core.Provider
 {

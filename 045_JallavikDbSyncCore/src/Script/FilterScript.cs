@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using System.Linq;
 using System.Text;
 using Jallavik.DbSync.Core.Script.Template;
-using Jallavik.Cms.Contracts.Synchronization;
 using Microsoft.Synchronization.Data;
 namespace Jallavik.DbSync.Core.Script
 {

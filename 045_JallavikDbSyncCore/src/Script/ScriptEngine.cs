@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.Text;
 using Jallavik.DbSync.Core.Script.Template;
-using Jallavik.Cms.Contracts.Synchronization;
 namespace Jallavik.DbSync.Core.Script
 {
     [Serializable]
