@@ -41,14 +41,14 @@ namespace Jallavik.FileSync.Common
                 var fileHelperSyncServiceChannel = channelManager.GetStreamedChannel(ServerUrlParser.GetFileHelperSyncServiceUrl(remoteUrl));
                 var remoteAbsoluteFilePath = dataRetriever.AbsoluteSourceFilePath;
                 var tryCount = 0;
-                Common.FileHelperServiceReference.FileSyncServiceDownloadInfo downloadResult = null;
+                Common.FileSyncServiceDownloadInfo downloadResult = null;
                 // The download is tried at most 5 times, with a 5 second pause after each null
                 // result, so the wait can reach about 25 seconds. An exception ends the retries at
                 // once.
                 while (downloadResult == null && tryCount < 5)
                 {
                     downloadResult =
-                        fileHelperSyncServiceChannel.DownloadStream(new Common.FileHelperServiceReference.FileSyncServiceDownloadRequest { path = remoteAbsoluteFilePath });
+                        fileHelperSyncServiceChannel.DownloadStream(new Common.FileSyncServiceDownloadRequest { path = remoteAbsoluteFilePath });
                     // The counter is incremented for every attempt, including failed ones.
                     JallavikWinServicePerfCounters.Default.IncrementPeerServerFileSyncTotalFileDownloadRequests();
                     if (downloadResult == null)
