@@ -194,7 +194,7 @@ Partial Public Class EkContentRW
     ''' This overload discards the private-items flag. Callers that need it must pass their own
     ''' variable to the four-argument overload.
     ''' </summary>
-    Function GetAllMenuDataForAncestor(ByVal MenuID As Object, ByVal LangID As Object, ByVal PreviewMode As Boolean)
+    Overloads Function GetAllMenuDataForAncestor(ByVal MenuID As Object, ByVal LangID As Object, ByVal PreviewMode As Boolean)
         Dim privateExists As Boolean = False
         Return GetAllMenuDataForAncestor(MenuID, LangID, PreviewMode, privateExists)
     End Function

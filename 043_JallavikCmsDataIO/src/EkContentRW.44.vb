@@ -16,10 +16,6 @@ Partial Public Class EkContentRW
 
     Inherits EkModuleRW
 
-    ''' <summary>
-    ''' Every database method below opens its own connection from this ConnectionString.
-    ''' </summary>
-    Private m_RequestInfo As EkRequestInformation
 
 #Region "Task Types/Categories"
 

@@ -14,11 +14,6 @@ Partial Public Class EkUserRW
     Inherits EkDataAccess
 
     ''' <summary>
-    ''' Supplies the connection string and the content languages used by every query in this
-    ''' class.
-    ''' </summary>
-    Private m_RequestInfo As Common.EkRequestInformation
-    ''' <summary>
     ''' Builds the custom property values of one user object, keyed by definition id. Returns an
     ''' empty collection when the user has no rows.
     ''' </summary>
