@@ -1,0 +1,114 @@
+Namespace Global.Jallavik.Cms
+
+    Partial Public Class LocalizationJobDataSet
+
+        Partial Public Class LocalizationJobRow
+            Public Enum Types
+                Export = 1
+                ExportFromFolder = 2
+                ExportFromXml = 3
+                ExportMenusFromXml = 4
+                ExportTaxonomyFromXml = 5
+                Extract = 6
+                Compress = 7
+                ImportFromXml = 8
+                ImportTranslation = 9
+                MergeXliff = 10
+                UnzipFile = 11
+            End Enum
+
+            Public Enum States
+                Pending = 0
+            End Enum
+
+            ''' <summary>Gives a new row its JobID from the table's id allocator.</summary>
+            Public Sub SetIdentity(ByVal GetTableMaxID As Func(Of String, Long))
+                Me.JobID = GetTableMaxID("localizationjobtable")
+            End Sub
+
+            Public Sub SetErrorMessage(ByVal Message As String)
+                Me.ErrorMessage = LimitErrorMessage(Message, Me.tableLocalizationJob.ErrorMessageColumn)
+            End Sub
+        End Class
+
+        Partial Public Class LocalizationJobFileRow
+            Public Sub SetIdentity(ByVal GetTableMaxID As Func(Of String, Long))
+                Me.FileID = GetTableMaxID("localizationjobfiletable")
+            End Sub
+
+            Public Sub SetErrorMessage(ByVal Message As String)
+                Me.ErrorMessage = LimitErrorMessage(Message, Me.tableLocalizationJobFile.ErrorMessageColumn)
+            End Sub
+        End Class
+
+        Partial Public Class LocalizationSkeletonRow
+            Public Enum Types
+                Unknown = 0
+                Content = 1
+                Form = 2
+                SmartForm = 3
+                Product = 4
+                MenuInfo = 5
+                MenuItemInfo = 6
+                TaxonomyInfo = 7
+                LocalizationInformation = 8
+                HTML = 9
+                XML = 10
+                Text = 11
+                Office = 12
+                Word = 13
+                Excel = 14
+                Powerpoint = 15
+                Visio = 16
+                Publisher = 17
+                OOXMLDocument = 18
+                PDF = 19
+                Image = 20
+                Audio = 21
+                Video = 22
+                Flash = 23
+                Archive = 24
+            End Enum
+
+            Public Sub SetIdentity(ByVal GetTableMaxID As Func(Of String, Long))
+                Me.SkeletonID = GetTableMaxID("localizationskeletontable")
+            End Sub
+
+            Public Sub SetErrorMessage(ByVal Message As String)
+                Me.ErrorMessage = LimitErrorMessage(Message, Me.tableLocalizationSkeleton.ErrorMessageColumn)
+            End Sub
+
+            ''' <summary>Keeps the exception's message and, after it, its stack trace as far as the column holds.</summary>
+            Public Sub SetErrorMessage(ByVal ex As Exception)
+                SetErrorMessage(ex.Message & Environment.NewLine & ex.StackTrace)
+            End Sub
+        End Class
+
+        Partial Public Class LocalizationTargetRow
+            Public Enum States
+                FileEntry = 0
+                Ready = 1
+                IsTranslated = 2
+                [Error] = 3
+            End Enum
+
+            Public Sub SetIdentity(ByVal GetTableMaxID As Func(Of String, Long))
+                Me.TargetID = GetTableMaxID("localizationtargettable")
+            End Sub
+
+            Public Sub SetErrorMessage(ByVal Message As String)
+                Me.ErrorMessage = LimitErrorMessage(Message, Me.tableLocalizationTarget.ErrorMessageColumn)
+            End Sub
+        End Class
+
+        Private Shared Function LimitErrorMessage(ByVal Message As String, ByVal Column As Global.System.Data.DataColumn) As String
+            If Message Is Nothing Then Return ""
+            If Column.MaxLength > 0 AndAlso Message.Length > Column.MaxLength Then
+                Return Message.Substring(0, Column.MaxLength)
+            End If
+            Return Message
+        End Function
+
+    End Class
+
+End Namespace
