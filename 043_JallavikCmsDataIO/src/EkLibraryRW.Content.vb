@@ -1,0 +1,275 @@
+#Region "Imports"
+
+Imports System.Data.SqlClient
+Imports System.Text
+Imports Jallavik.Cms.Common
+
+#End Region
+
+''' <summary>
+''' The folder, metadata, XML configuration and link helpers that the content and module readers
+''' above EkLibraryRW call on their base.
+''' </summary>
+Partial Public Class EkLibraryRW
+
+#Region "Folders"
+
+    ''' <summary>
+    ''' The direct subfolders of ParentId, one Collection each: ID, Name, Description, ParentID,
+    ''' FolderType, Inherited (permissions), InheritMetadata and PrivateContent. OrderBy names
+    ''' the sort: "name" (default) or the folder id ("id", "FolderID").
+    ''' </summary>
+    Public Function GetAllChildContentFoldersv2_0(ByVal ParentId As Long, ByVal OrderBy As String) As Collection
+        Dim orderColumn As String = "folder_name"
+        Select Case LCase(Trim(If(OrderBy, "")))
+            Case "id", "folderid", "folder_id"
+                orderColumn = "folder_id"
+        End Select
+        Return ReadLibraryRows(Function(dr)
+                                   Dim row As New Collection
+                                   row.Add(CLng(dr("folder_id")), "ID")
+                                   row.Add(EkFunctions.ReadDbString(dr("folder_name")), "Name")
+                                   row.Add(EkFunctions.ReadDbString(dr("folder_description")), "Description")
+                                   row.Add(EkFunctions.ReadDbLong(dr("parent_id")), "ParentID")
+                                   row.Add(CInt(EkFunctions.ReadDbLong(dr("folder_type"))), "FolderType")
+                                   row.Add(CInt(EkFunctions.ReadDbLong(dr("inherit_permissions"))), "Inherited")
+                                   row.Add(CInt(EkFunctions.ReadDbLong(dr("inherit_meta"))), "InheritMetadata")
+                                   row.Add(CInt(EkFunctions.ReadDbLong(dr("private_content"))), "PrivateContent")
+                                   Return row
+                               End Function, "SELECT folder_id, folder_name, folder_description, parent_id, folder_type, inherit_permissions, inherit_meta, private_content FROM content_folder_tbl WHERE parent_id = @parent_id AND folder_id <> 0 ORDER BY " & orderColumn,
+                               "@parent_id", ParentId)
+    End Function
+
+    Public Function GetFolderType(ByVal FolderId As Long) As EkEnumeration.FolderType
+        Return CType(CInt(EkFunctions.ReadDbLong(ExecLibraryScalar("SELECT folder_type FROM content_folder_tbl WHERE folder_id = @folder_id", "@folder_id", FolderId))), EkEnumeration.FolderType)
+    End Function
+
+    ''' <summary>The ids from the root down to the folder, "0/12/34/" for folder 34 in 12.</summary>
+    Public Function GetFolderIdPath(ByVal FolderId As Long) As String
+        Dim ids As New List(Of Long)
+        Dim current As Long = FolderId
+        ' A folder chain longer than this would hold a loop.
+        While current > 0 AndAlso ids.Count < 1000
+            ids.Insert(0, current)
+            current = EkFunctions.ReadDbLong(ExecLibraryScalar("SELECT parent_id FROM content_folder_tbl WHERE folder_id = @folder_id", "@folder_id", current))
+        End While
+        Dim path As New StringBuilder("0/")
+        For Each id As Long In ids
+            path.Append(id).Append("/"c)
+        Next
+        Return path.ToString()
+    End Function
+
+    ''' <summary>
+    ''' Appends "id," for StartFolder and every folder below it to Folders. Folders holds the
+    ''' rows of content_folder_tbl (FolderID, ParentID), keyed by folder id.
+    ''' </summary>
+    Protected Sub GetAllSubFolderIdsRecussion(ByVal Folders As Collection, ByVal StartFolder As Long, ByRef FolderList As String)
+        FolderList &= StartFolder & ","
+        For Each folder As Collection In Folders
+            Dim id As Long = CLng(folder("FolderID"))
+            If CLng(folder("ParentID")) = StartFolder AndAlso id <> StartFolder Then
+                GetAllSubFolderIdsRecussion(Folders, id, FolderList)
+            End If
+        Next
+    End Sub
+
+    ''' <summary>The folder's breadcrumb (sitemap path) nodes in the language, in their order.</summary>
+    Public Function GetFolderSitemapPath(ByVal FolderId As Long, ByVal LanguageId As Integer) As SitemapPath()
+        Dim nodes As New List(Of SitemapPath)
+        Using conn As New SqlConnection(m_objRI.ConnectionString), command As New SqlCommand("SELECT title, url, description, [order], contentid, language FROM sitemap WHERE folderid = @folderid AND language = @language ORDER BY [order]", conn)
+            command.Parameters.AddWithValue("@folderid", FolderId)
+            command.Parameters.AddWithValue("@language", LanguageId)
+            conn.Open()
+            Using dr As SqlDataReader = command.ExecuteReader()
+                While dr.Read()
+                    Dim node As New SitemapPath()
+                    node.Title = EkFunctions.ReadDbString(dr("title"))
+                    node.Url = EkFunctions.ReadDbString(dr("url"))
+                    node.Description = EkFunctions.ReadDbString(dr("description"))
+                    node.Order = CInt(EkFunctions.ReadDbLong(dr("order")))
+                    node.FolderId = FolderId
+                    node.ContentId = EkFunctions.ReadDbLong(dr("contentid"))
+                    node.Language = CInt(EkFunctions.ReadDbLong(dr("language")))
+                    nodes.Add(node)
+                End While
+            End Using
+        End Using
+        Return nodes.ToArray()
+    End Function
+
+    ''' <summary>Points the folders below FolderId that inherit their templates at FolderId's templates.</summary>
+    Public Sub UpdateTemplateInheritance(ByVal FolderId As Long, ByVal IncludeFolder As Boolean)
+        Dim children As Collection = GetAllChildContentFoldersv2_0(FolderId, "id")
+        For Each child As Collection In children
+            Dim childId As Long = CLng(child("ID"))
+            If EkFunctions.ReadDbLong(ExecLibraryScalar("SELECT template_inherited FROM content_folder_tbl WHERE folder_id = @folder_id", "@folder_id", childId)) <> 0 Then
+                ExecLibrarySql("DELETE FROM template_to_folder_tbl WHERE folder_id = @folder_id", "@folder_id", childId)
+                ExecLibrarySql("INSERT INTO template_to_folder_tbl (folder_id, template_id, is_default) SELECT @folder_id, template_id, is_default FROM template_to_folder_tbl WHERE folder_id = @parent_id",
+                               "@folder_id", childId, "@parent_id", FolderId)
+                UpdateTemplateInheritance(childId, False)
+            End If
+        Next
+    End Sub
+
+#End Region
+
+#Region "Metadata"
+
+    Protected Shared Function ReadMetadataType(ByVal dr As IDataRecord) As Collection
+        Dim row As New Collection
+        row.Add(Convert.ToInt64(dr("meta_type_id")), "MetaTypeID")
+        row.Add(EkFunctions.ReadDbString(dr("meta_name")), "MetaTypeName")
+        row.Add(EkFunctions.ReadDbString(dr("meta_name_title")), "MetaNameTitle")
+        row.Add(EkFunctions.ReadDbString(dr("meta_default")), "MetaDefault")
+        row.Add(EkFunctions.ReadDbWholeNumber(dr("meta_required")), "MetaRequired")
+        row.Add(EkFunctions.ReadDbWholeNumber(dr("meta_tag_type")), "MetaTagType")
+        row.Add(EkFunctions.ReadDbWholeNumber(dr("meta_editable")), "MetaEditable")
+        row.Add(EkFunctions.ReadDbString(dr("meta_separator")), "MetaSeparator")
+        row.Add(EkFunctions.ReadDbWholeNumber(dr("meta_case_sensitive")), "MetaCaseSensitive")
+        row.Add(EkFunctions.ReadDbWholeNumber(dr("meta_remove_dups")), "MetaRemoveDuplicates")
+        row.Add(EkFunctions.ReadDbWholeNumber(dr("meta_allow_search")), "MetaAllowSearch")
+        row.Add(EkFunctions.ReadDbWholeNumber(dr("meta_display")), "MetaDisplay")
+        row.Add(EkFunctions.ReadDbWholeNumber(dr("selectable_only")), "SelectableOnly")
+        row.Add(EkFunctions.ReadDbWholeNumber(dr("allow_multi")), "AllowMulti")
+        row.Add(EkFunctions.ReadDbString(dr("meta_selectabletext")), "MetaSelectableText")
+        row.Add(EkFunctions.ReadDbString(dr("meta_language")), "MetaLanguage")
+        row.Add(EkFunctions.ReadDbWholeNumber(dr("meta_display_ee")), "MetaDisplayEE")
+        row.Add(EkFunctions.ReadDbWholeNumber(dr("object_type")), "ObjectType")
+        Return row
+    End Function
+
+    Private Const MetadataTypeSelect As String = "SELECT m.meta_type_id, m.meta_name, m.meta_name_title, m.meta_default, m.meta_required, m.meta_tag_type, m.meta_editable, m.meta_separator, m.meta_case_sensitive, m.meta_remove_dups, m.meta_allow_search, m.meta_display, m.selectable_only, m.allow_multi, m.meta_selectabletext, m.meta_language, m.meta_display_ee, m.object_type FROM metadata_type m "
+
+    Private Shared Function MetadataOrder(ByVal OrderBy As String) As String
+        Select Case LCase(Trim(If(OrderBy, "")))
+            Case "name", "meta_name"
+                Return " ORDER BY m.meta_name"
+            Case Else
+                Return " ORDER BY m.meta_type_id"
+        End Select
+    End Function
+
+    ''' <summary>The content metadata types in LanguageId (0: the request's language), one Collection each.</summary>
+    Public Function GetMetadataTypes(ByVal OrderBy As String, Optional ByVal LanguageId As Integer = 0) As Collection
+        If LanguageId = 0 Then LanguageId = GetValidLanguage(m_objRI.ContentLanguage)
+        Return ReadLibraryRows(AddressOf ReadMetadataType, MetadataTypeSelect & "WHERE m.meta_language = @meta_language AND (m.object_type = 0 OR m.object_type IS NULL)" & MetadataOrder(OrderBy), "@meta_language", LanguageId)
+    End Function
+
+    ''' <summary>The metadata types the catalog's folder assigns for the product type (its XML configuration).</summary>
+    Public Function GetCatalogMetadataTypes(ByVal FolderId As Long, ByVal XmlConfigId As Long, ByVal OrderBy As String) As Collection
+        Return ReadLibraryRows(AddressOf ReadMetadataType, MetadataTypeSelect & "INNER JOIN custom_field_folder_tbl cff ON cff.custom_field_set_id = m.meta_type_id AND cff.lang_id = m.meta_language " &
+                               "WHERE cff.folder_id = @folder_id AND m.meta_language = @meta_language AND (cff.spare_int2 = @xml_id OR cff.spare_int2 IS NULL OR cff.spare_int2 = 0)" & MetadataOrder(OrderBy),
+                               "@folder_id", FolderId, "@meta_language", GetValidLanguage(m_objRI.ContentLanguage), "@xml_id", XmlConfigId)
+    End Function
+
+    Public Function GetMetadataTypeByID(ByVal TypeId As Long) As Collection
+        Return ReadLibraryRow(AddressOf ReadMetadataType, MetadataTypeSelect & "WHERE m.meta_type_id = @meta_type_id AND m.meta_language = @meta_language", "@meta_type_id", TypeId, "@meta_language", GetValidLanguage(m_objRI.ContentLanguage))
+    End Function
+
+    ''' <summary>Removes the metadata values that objects of ObjectType with this id hold (all languages for 0).</summary>
+    Protected Sub ClearRelatedMetadata(ByVal ObjectType As Integer, ByVal ObjectId As Long, ByVal LanguageId As Integer)
+        ExecLibrarySql("DELETE FROM content_meta_tbl WHERE content_id = @object_id AND (@content_language = 0 OR content_language = @content_language) AND meta_type_id IN (SELECT meta_type_id FROM metadata_type WHERE object_type = @object_type)",
+                       "@object_id", ObjectId, "@content_language", LanguageId, "@object_type", ObjectType)
+    End Sub
+
+    ''' <summary>The folder's metadata changed: the search crawler takes its content again.</summary>
+    Protected Sub UpdateLastCrawlDateForMetadata(ByVal FolderId As Long)
+        ExecLibrarySql("UPDATE content SET last_crawl_date = NULL WHERE folder_id = @folder_id", "@folder_id", FolderId)
+    End Sub
+
+#End Region
+
+#Region "XML configurations"
+
+    ''' <summary>
+    ''' The XML configuration (Smart Form) with its keys: Source 0 reads configuration Id, 1 the
+    ''' default configuration of folder Id, 2 the configuration of content item Id. An empty
+    ''' Collection when there is none.
+    ''' </summary>
+    Protected Function pGetXmlConfiguration(ByVal Id As Long, ByVal Source As Integer) As Collection
+        Const columns As String = "SELECT x.xml_collection_id, x.collection_title, x.collection_description, x.edit_xslt, x.save_xslt, x.display_xslt1, x.display_xslt2, x.display_xslt3, x.display_xslt4, x.display_xslt5, x.xml_schema, x.xml_namespace, x.xml_adv_config, x.date_created, x.last_edit_date, x.user_id, x.last_edit_fname, x.last_edit_lname, x.physical_path, x.logical_path, x.default_xslt, x.design_stylesheet, x.package_xslt, x.package_display_xslt, x.fieldlist FROM xml_collection_tbl x "
+        Dim where As String
+        Select Case Source
+            Case 1
+                where = "INNER JOIN folder_to_xml_tbl f ON f.xml_id = x.xml_collection_id WHERE f.folder_id = @id AND f.isDefault = 1"
+            Case 2
+                where = "INNER JOIN content c ON c.xml_config_id = x.xml_collection_id WHERE c.content_id = @id"
+            Case Else
+                where = "WHERE x.xml_collection_id = @id"
+        End Select
+        Return ReadLibraryRow(Function(dr)
+                                  Dim row As New Collection
+                                  row.Add(Convert.ToInt64(dr("xml_collection_id")), "CollectionID")
+                                  row.Add(EkFunctions.ReadDbString(dr("collection_title")), "CollectionTitle")
+                                  row.Add(EkFunctions.ReadDbString(dr("collection_description")), "CollectionDescription")
+                                  row.Add(EkFunctions.ReadDbString(dr("edit_xslt")), "EditXslt")
+                                  row.Add(EkFunctions.ReadDbString(dr("save_xslt")), "SaveXslt")
+                                  row.Add(EkFunctions.ReadDbString(dr("display_xslt1")), "Xslt1")
+                                  row.Add(EkFunctions.ReadDbString(dr("display_xslt2")), "Xslt2")
+                                  row.Add(EkFunctions.ReadDbString(dr("display_xslt3")), "Xslt3")
+                                  row.Add(EkFunctions.ReadDbString(dr("display_xslt4")), "Xslt4")
+                                  row.Add(EkFunctions.ReadDbString(dr("display_xslt5")), "Xslt5")
+                                  row.Add(EkFunctions.ReadDbString(dr("xml_schema")), "XmlSchema")
+                                  row.Add(EkFunctions.ReadDbString(dr("xml_namespace")), "XmlNameSpace")
+                                  row.Add(EkFunctions.ReadDbString(dr("xml_adv_config")), "XmlAdvConfig")
+                                  row.Add(EkFunctions.ReadDbString(dr("date_created")), "DateCreated")
+                                  row.Add(EkFunctions.ReadDbString(dr("last_edit_date")), "LastEditDate")
+                                  row.Add(EkFunctions.ReadDbLong(dr("user_id")), "UserID")
+                                  row.Add(EkFunctions.ReadDbString(dr("last_edit_fname")), "EditorFName")
+                                  row.Add(EkFunctions.ReadDbString(dr("last_edit_lname")), "EditorLName")
+                                  row.Add(EkFunctions.ReadDbString(dr("physical_path")), "PhysicalPath")
+                                  row.Add(EkFunctions.ReadDbString(dr("logical_path")), "LogicalPath")
+                                  row.Add(EkFunctions.ReadDbWholeNumber(dr("default_xslt")), "DefaultXslt")
+                                  row.Add(EkFunctions.ReadDbString(dr("design_stylesheet")), "DesignStylesheet")
+                                  row.Add(EkFunctions.ReadDbString(dr("package_xslt")), "PackageXslt")
+                                  row.Add(EkFunctions.ReadDbString(dr("package_display_xslt")), "PackageDisplayXslt")
+                                  row.Add(EkFunctions.ReadDbString(dr("fieldlist")), "FieldList")
+                                  Return row
+                              End Function, columns & where, "@id", Id)
+    End Function
+
+#End Region
+
+#Region "Flags, menus, links"
+
+    ''' <summary>Gives the content the flag definition (by default the one its folder assigns).</summary>
+    Public Sub AssignFlagToContent(ByVal ContentId As Long, Optional ByVal FlagDefinitionId As Long = -1)
+        If FlagDefinitionId = -1 Then
+            FlagDefinitionId = EkFunctions.ReadDbLong(ExecLibraryScalar("SELECT TOP 1 f.flag_def_id FROM folder_flag_tbl f INNER JOIN content c ON c.folder_id = f.folder_id WHERE c.content_id = @content_id AND f.is_default = 1", "@content_id", ContentId))
+        End If
+        ExecLibrarySql("UPDATE content SET flag_def_id = @flag_def_id WHERE content_id = @content_id", "@flag_def_id", FlagDefinitionId, "@content_id", ContentId)
+    End Sub
+
+    ''' <summary>Removes the menu entries of ItemType that point at ItemId.</summary>
+    Protected Sub DeleteMenuItemByItemID(ByVal ItemType As EkEnumeration.MenuItemType, ByVal ItemId As Long)
+        ExecLibrarySql("DELETE FROM menu_to_item_tbl WHERE item_type = @item_type AND item_id = @item_id", "@item_type", CInt(ItemType), "@item_id", ItemId)
+    End Sub
+
+    ''' <summary>The URL of a content item's quicklink, built the way QuickLinkRW builds them.</summary>
+    Protected Function GetQuicklink(ByVal Link As String, ByVal ContentId As Long, ByVal LanguageId As Integer, ByVal ContentType As Integer, ByVal Host As String, ByVal StagingHost As String, ByVal ProductionHost As String, ByVal IsPrivate As Boolean, ByVal AliasFileName As String) As String
+        Dim data As New QuickLinkData()
+        data.Link = If(Link, "")
+        data.ContentId = ContentId
+        data.ContentLanguage = LanguageId
+        data.ContentType = CType(ContentType, EkEnumeration.CMSContentType)
+        data.Host = If(String.IsNullOrEmpty(Host), m_objRI.HostUrl, Host)
+        data.StagingHostName = If(StagingHost, "")
+        data.ProductionHostName = If(ProductionHost, "")
+        data.IsPrivate = IsPrivate
+        data.UrlAlias = AliasFileName
+        data.SitePath = m_objRI.SitePath
+        data.ApplicationPath = m_objRI.ApplicationPath
+        Return QuickLinkRW.BuildQuicklink(data)
+    End Function
+
+    ''' <summary>An image of the workarea's image folder, "../UI/Icons/x.png" relative to it.</summary>
+    Protected Function AppendImagePathToImage(ByVal Image As String) As String
+        Dim imagePath As String = If(m_objRI.AppImgPath, "")
+        If imagePath.Length > 0 AndAlso Not imagePath.EndsWith("/") Then imagePath &= "/"
+        Return imagePath & Image
+    End Function
+
+#End Region
+
+End Class
