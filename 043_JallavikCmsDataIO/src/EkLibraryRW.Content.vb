@@ -272,4 +272,52 @@ Partial Public Class EkLibraryRW
 
 #End Region
 
+#Region "Content search"
+
+    ''' <summary>
+    ''' The select list of the content search readers (content c joined to content_folder_tbl cf),
+    ''' ending in a space; with IncludeHtml the body and summary come too.
+    ''' </summary>
+    Protected Function GetContentBaseSelectStr(ByVal IncludeHtml As Boolean) As String
+        Dim sql As New StringBuilder("SELECT c.content_id, c.content_language, c.content_title, c.last_edit_fname, c.last_edit_lname, c.image, c.last_edit_comment, c.last_edit_date, c.date_created, c.user_id, c.folder_id, ")
+        sql.Append("c.inherit_permissions, c.inherit_permissions_from, c.content_status, c.private_content, c.published, c.content_type, cf.private_content AS folder_private_content, ")
+        sql.Append("c.inherit_xml, c.inherit_xml_from, c.go_live, c.end_date, c.end_date_action")
+        If IncludeHtml Then
+            sql.Append(", c.content_html, c.content_teaser")
+        End If
+        sql.Append(" "c)
+        Return sql.ToString()
+    End Function
+
+    ''' <summary>
+    ''' Content of ContentType in the folders of FolderIDs whose title (SearchType "ContentTitle"),
+    ''' HTML ("HtmlContent") or text ("TextContent") holds SearchTerm; the staged copies when
+    ''' Preview; only UserId's items unless UserId is 0. One Collection a match: ContentID,
+    ''' ContentLanguage, ContentTitle, FolderID.
+    ''' </summary>
+    Protected Function pGetInternalContentSearch(ByVal SearchTerm As String, ByVal SearchType As String, ByVal FolderIDs As String, ByVal UserId As Long, ByVal Preview As Boolean, ByVal ContentType As EkEnumeration.CMSContentType) As Collection
+        Dim table As String = If(Preview, "content_edit", "content")
+        Dim column As String
+        Select Case SearchType
+            Case "HtmlContent"
+                column = "content_html"
+            Case "TextContent"
+                column = "content_text"
+            Case Else
+                column = "content_title"
+        End Select
+        Dim sql As String = "SELECT content_id, content_language, content_title, folder_id FROM " & table & " WHERE " & column & " LIKE @search_term AND content_type = @content_type" &
+            " AND folder_id IN (SELECT id FROM SplitId(@folder_ids, ','))" & If(UserId <> 0, " AND user_id = @user_id", "") & " ORDER BY folder_id, content_title"
+        Return ReadLibraryRows(Function(dr)
+                                   Dim row As New Collection
+                                   row.Add(Convert.ToInt64(dr("content_id")), "ContentID")
+                                   row.Add(CLng(dr("content_language")), "ContentLanguage")
+                                   row.Add(EkFunctions.ReadDbString(dr("content_title")), "ContentTitle")
+                                   row.Add(Convert.ToInt64(dr("folder_id")), "FolderID")
+                                   Return row
+                               End Function, sql, "@search_term", "%" & SearchTerm & "%", "@content_type", CInt(ContentType), "@folder_ids", GetValididatedLongIntList(If(FolderIDs, "")), "@user_id", UserId)
+    End Function
+
+#End Region
+
 End Class
