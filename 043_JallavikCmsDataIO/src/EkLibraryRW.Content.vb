@@ -320,4 +320,60 @@ Partial Public Class EkLibraryRW
 
 #End Region
 
+#Region "History and catalog"
+
+    ''' <summary>
+    ''' Keeps the content item being published (ContObj, the merged record: ContentID,
+    ''' ContentLanguage, ContentTitle, ContentHtml, ContentTeaser, ContentStatus, FolderID, UserID,
+    ''' EditorFname, EditorLname, Comment, LastEditDate, Approvers) as a new row of
+    ''' content_history, written by cms_InsertIntoHistoryTbl like the save and edit rows.
+    ''' </summary>
+    Protected Function InsertIntoHistoryTbl(ByVal ContObj As Collection) As Long
+        Dim historyId As Long = GetTableMaxID("content_history", 1)
+        Using conn As New SqlConnection(m_objRI.ConnectionString), command As New SqlCommand("cms_InsertIntoHistoryTbl", conn)
+            command.CommandType = CommandType.StoredProcedure
+            command.Parameters.Add("@history_id", SqlDbType.BigInt).Value = historyId
+            command.Parameters.Add("@content_id", SqlDbType.BigInt).Value = CLng(ContObj("ContentID"))
+            command.Parameters.Add("@content_language", SqlDbType.Int).Value = CInt(ContObj("ContentLanguage"))
+            command.Parameters.Add("@content_title", SqlDbType.NVarChar, 200).Value = ValueOrEmpty(ContObj, "ContentTitle")
+            command.Parameters.Add("@content_status", SqlDbType.NVarChar, 1).Value = ValueOrEmpty(ContObj, "ContentStatus")
+            command.Parameters.Add("@content_html", SqlDbType.NVarChar, -1).Value = ValueOrEmpty(ContObj, "ContentHtml")
+            command.Parameters.Add("@content_teaser", SqlDbType.NVarChar, -1).Value = ValueOrEmpty(ContObj, "ContentTeaser")
+            command.Parameters.Add("@folder_id", SqlDbType.BigInt).Value = CLng(ContObj("FolderID"))
+            command.Parameters.Add("@user_id", SqlDbType.BigInt).Value = EkFunctions.ReadDbLong(ContObj("UserID"))
+            command.Parameters.Add("@last_edit_fname", SqlDbType.NVarChar, 50).Value = ValueOrEmpty(ContObj, "EditorFname")
+            command.Parameters.Add("@last_edit_lname", SqlDbType.NVarChar, 50).Value = ValueOrEmpty(ContObj, "EditorLname")
+            command.Parameters.Add("@last_edit_comment", SqlDbType.NVarChar).Value = ValueOrEmpty(ContObj, "Comment")
+            Dim lastEdit As Date
+            command.Parameters.Add("@last_edit_date", SqlDbType.DateTime).Value = If(Date.TryParse(ValueOrEmpty(ContObj, "LastEditDate"), lastEdit), lastEdit, DateTime.UtcNow)
+            command.Parameters.Add("@approvers", SqlDbType.NVarChar).Value = ValueOrEmpty(ContObj, "Approvers")
+            conn.Open()
+            command.ExecuteNonQuery()
+        End Using
+        Return historyId
+    End Function
+
+    ''' <summary>Publishes the catalog entry of a product that is being published (ecom_Entry_Publish).</summary>
+    Protected Sub PublishEntry(ByVal EntryId As Long, ByVal UserId As Long, ByVal Comments As String, ByVal Transaction As IDbTransaction)
+        Using conn As SqlConnection = If(Transaction Is Nothing, New SqlConnection(m_objRI.ConnectionString), Nothing)
+            Using command As New SqlCommand("ecom_Entry_Publish")
+                command.CommandType = CommandType.StoredProcedure
+                command.Parameters.Add("@entryId", SqlDbType.BigInt).Value = EntryId
+                command.Parameters.Add("@auditId", SqlDbType.BigInt).Direction = ParameterDirection.Output
+                command.Parameters.Add("@userId", SqlDbType.BigInt).Value = UserId
+                command.Parameters.Add("@comments", SqlDbType.NVarChar, 255).Value = If(Comments, "")
+                If Transaction Is Nothing Then
+                    command.Connection = conn
+                    conn.Open()
+                Else
+                    command.Connection = CType(Transaction.Connection, SqlConnection)
+                    command.Transaction = CType(Transaction, SqlTransaction)
+                End If
+                command.ExecuteNonQuery()
+            End Using
+        End Using
+    End Sub
+
+#End Region
+
 End Class

@@ -434,7 +434,7 @@ Partial Public Class EkLibraryRW
         ExecLibrarySql("DELETE FROM library WHERE filename = @filename AND libtype_id = @libtype_id", "@filename", Filename, "@libtype_id", LIB_TYPE_IMAGES)
     End Sub
 
-    Private Shared Function ValueOrEmpty(ByVal values As Collection, ByVal key As String) As String
+    Protected Shared Function ValueOrEmpty(ByVal values As Collection, ByVal key As String) As String
         If EkFunctions.DoesKeyExist(values, key) Then
             Return Trim(Convert.ToString(values(key)))
         End If
