@@ -103,9 +103,9 @@ Partial Public Class EkLibraryRW
         Dim children As Collection = GetAllChildContentFoldersv2_0(FolderId, "id")
         For Each child As Collection In children
             Dim childId As Long = CLng(child("ID"))
-            If EkFunctions.ReadDbLong(ExecLibraryScalar("SELECT template_inherited FROM content_folder_tbl WHERE folder_id = @folder_id", "@folder_id", childId)) <> 0 Then
-                ExecLibrarySql("DELETE FROM template_to_folder_tbl WHERE folder_id = @folder_id", "@folder_id", childId)
-                ExecLibrarySql("INSERT INTO template_to_folder_tbl (folder_id, template_id, is_default) SELECT @folder_id, template_id, is_default FROM template_to_folder_tbl WHERE folder_id = @parent_id",
+            If EkFunctions.ReadDbLong(ExecLibraryScalar("SELECT inherit_template FROM content_folder_tbl WHERE folder_id = @folder_id", "@folder_id", childId)) <> 0 Then
+                ExecLibrarySql("DELETE FROM folder_to_template_tbl WHERE folder_id = @folder_id", "@folder_id", childId)
+                ExecLibrarySql("INSERT INTO folder_to_template_tbl (folder_id, template_id, isDefault) SELECT @folder_id, template_id, isDefault FROM folder_to_template_tbl WHERE folder_id = @parent_id",
                                "@folder_id", childId, "@parent_id", FolderId)
                 UpdateTemplateInheritance(childId, False)
             End If

@@ -303,4 +303,38 @@ Partial Public Class EkLibraryRW
 
 #End Region
 
+#Region "Templates and flags"
+
+    ''' <summary>
+    ''' The default template of each folder of the comma-separated list, one TemplateData a
+    ''' folder that has one; its Id is the folder's id (the readers look templates up by folder).
+    ''' </summary>
+    Protected Function LoadTemplateByFolderList(ByVal FolderIds As String) As TemplateData()
+        Dim templates As New List(Of TemplateData)
+        Using conn As New SqlConnection(m_objRI.ConnectionString), command As New SqlCommand("SELECT f.folder_id, t.template_id, t.template_filename FROM folder_to_template_tbl f INNER JOIN templates_tbl t ON t.template_id = f.template_id WHERE f.isDefault = 1 AND f.folder_id IN (SELECT id FROM SplitId(@folder_ids, ','))", conn)
+            command.Parameters.Add("@folder_ids", SqlDbType.NVarChar).Value = GetValididatedLongIntList(If(FolderIds, ""))
+            conn.Open()
+            Using dr As SqlDataReader = command.ExecuteReader()
+                While dr.Read()
+                    Dim template As New TemplateData()
+                    template.Id = CLng(dr("folder_id"))
+                    template.FileName = EkFunctions.ReadDbString(dr("template_filename"))
+                    templates.Add(template)
+                End While
+            End Using
+        End Using
+        Return templates.ToArray()
+    End Function
+
+    ''' <summary>The flag definition the folder gives its content by default, or Nothing.</summary>
+    Public Function GetDefaultFolderFlagDef(ByVal FolderId As Long) As FolderFlagDefData
+        Dim flagId As Long = EkFunctions.ReadDbLong(ExecLibraryScalar("SELECT TOP 1 flag_def_id FROM folder_flag_tbl WHERE folder_id = @folder_id AND is_default = 1", "@folder_id", FolderId))
+        If flagId = 0 Then Return Nothing
+        Dim flag As New FolderFlagDefData()
+        flag.Id = flagId
+        Return flag
+    End Function
+
+#End Region
+
 End Class
