@@ -1,0 +1,140 @@
+Imports Jallavik.Cms.Common
+Imports Jallavik.Cms.Extensibility
+
+''' <summary>
+''' Hands the content readers' events to the strategies registered for them (ObjectFactory's
+''' strategy lists). A Before event may be cancelled by a strategy: CheckCancelAction then throws
+''' before the action runs.
+''' </summary>
+Partial Public Class EkContentRW
+
+    Private Function Strategies(Of T As Class)(ByVal objectName As String) As List(Of T)
+        Return ObjectFactory.GetStrategyList(Of T)(objectName)
+    End Function
+
+    Private Function EventArgs(ByVal id As Long) As CmsEventArgs
+        Return New CmsEventArgs(id, m_RequestInfo)
+    End Function
+
+    Protected Sub OnBeforePublishContent(ByVal data As ContentData)
+        For Each strategy As ContentStrategy In Strategies(Of ContentStrategy)("Content")
+            Dim args As CmsEventArgs = EventArgs(data.Id)
+            strategy.OnBeforePublishContent(data, args)
+            strategy.CheckCancelAction(System.Reflection.MethodBase.GetCurrentMethod().Name, args)
+        Next
+    End Sub
+
+    Protected Sub OnAfterPublishContent(ByVal data As ContentData)
+        For Each strategy As ContentStrategy In Strategies(Of ContentStrategy)("Content")
+            strategy.OnAfterPublishContent(data, EventArgs(data.Id))
+        Next
+    End Sub
+
+    Protected Sub OnBeforeDeleteContent(ByVal id As Long)
+        For Each strategy As ContentStrategy In Strategies(Of ContentStrategy)("Content")
+            Dim args As CmsEventArgs = EventArgs(id)
+            strategy.OnBeforeDeleteContent(id, args)
+            strategy.CheckCancelAction(System.Reflection.MethodBase.GetCurrentMethod().Name, args)
+        Next
+    End Sub
+
+    Protected Sub OnAfterDeleteContent(ByVal id As Long)
+        For Each strategy As ContentStrategy In Strategies(Of ContentStrategy)("Content")
+            strategy.OnAfterDeleteContent(id, EventArgs(id))
+        Next
+    End Sub
+
+    Protected Sub OnBeforePublishBlogPost(ByVal data As ContentData)
+        For Each strategy As Content.BlogStrategy In Strategies(Of Content.BlogStrategy)("Blog")
+            Dim args As CmsEventArgs = EventArgs(data.Id)
+            strategy.OnBeforePublishBlogPost(data, args)
+            strategy.CheckCancelAction(System.Reflection.MethodBase.GetCurrentMethod().Name, args)
+        Next
+    End Sub
+
+    Protected Sub OnAfterPublishBlogPost(ByVal data As ContentData)
+        For Each strategy As Content.BlogStrategy In Strategies(Of Content.BlogStrategy)("Blog")
+            strategy.OnAfterPublishBlogPost(data, EventArgs(data.Id))
+        Next
+    End Sub
+
+    Protected Sub OnAfterUpdateCollection(ByVal data As Organization.ContentCollectionData)
+        For Each strategy As CollectionStrategy In Strategies(Of CollectionStrategy)("Collection")
+            strategy.OnAfterUpdateCollection(data, EventArgs(data.Id))
+        Next
+    End Sub
+
+    Protected Sub OnAfterDeleteCollection(ByVal id As Long)
+        For Each strategy As CollectionStrategy In Strategies(Of CollectionStrategy)("Collection")
+            strategy.OnAfterDeleteCollection(id, EventArgs(id))
+        Next
+    End Sub
+
+    Protected Sub OnAfterDeleteMetaDataType(ByVal id As Long)
+        For Each strategy As MetaDataStrategy In Strategies(Of MetaDataStrategy)("MetaData")
+            strategy.OnAfterMetaTypeDeleted(id, EventArgs(id))
+        Next
+    End Sub
+
+    ''' <summary>The configuration as the strategies see it: the id and what the package collection holds.</summary>
+    Private Shared Function ToXmlConfigData(ByVal id As Long, ByVal values As Collection) As XmlConfigData
+        Dim data As New XmlConfigData()
+        data.Id = id
+        If values IsNot Nothing Then
+            If EkFunctions.DoesKeyExist(values, "CollectionTitle") Then data.Title = CStr(values("CollectionTitle"))
+            If EkFunctions.DoesKeyExist(values, "CollectionDescription") Then data.Description = CStr(values("CollectionDescription"))
+            If EkFunctions.DoesKeyExist(values, "EditXslt") Then data.EditXslt = CStr(values("EditXslt"))
+            If EkFunctions.DoesKeyExist(values, "SaveXslt") Then data.SaveXslt = CStr(values("SaveXslt"))
+            If EkFunctions.DoesKeyExist(values, "XmlSchema") Then data.XmlSchema = CStr(values("XmlSchema"))
+            If EkFunctions.DoesKeyExist(values, "XmlNameSpace") Then data.XmlNameSpace = CStr(values("XmlNameSpace"))
+        End If
+        Return data
+    End Function
+
+    Protected Sub OnAfterPublishXmlConfiguration(ByVal id As Long, ByVal values As Collection)
+        Dim data As XmlConfigData = ToXmlConfigData(id, values)
+        For Each strategy As XmlConfigurationStrategy In Strategies(Of XmlConfigurationStrategy)("XmlConfiguration")
+            strategy.OnAfterPublishXmlConfiguration(data, EventArgs(id))
+        Next
+    End Sub
+
+    Protected Sub OnAfterUpdateXmlConfiguration(ByVal id As Long, ByVal values As Collection)
+        Dim data As XmlConfigData = ToXmlConfigData(id, values)
+        For Each strategy As XmlConfigurationStrategy In Strategies(Of XmlConfigurationStrategy)("XmlConfiguration")
+            strategy.OnAfterUpdateXmlConfiguration(data, EventArgs(id))
+        Next
+    End Sub
+
+    Protected Sub OnAfterDeleteXmlConfiguration(ByVal id As Long)
+        For Each strategy As XmlConfigurationStrategy In Strategies(Of XmlConfigurationStrategy)("XmlConfiguration")
+            strategy.OnAfterDeleteXmlConfiguration(id, EventArgs(id))
+        Next
+    End Sub
+
+    Protected Sub OnBeforeDeleteTemplate(ByVal id As Long)
+        For Each strategy As TemplateStrategy In Strategies(Of TemplateStrategy)("Template")
+            Dim args As CmsEventArgs = EventArgs(id)
+            strategy.OnBeforeDeleteTemplate(id, args)
+            strategy.CheckCancelAction(System.Reflection.MethodBase.GetCurrentMethod().Name, args)
+        Next
+    End Sub
+
+    Protected Sub OnAfterDeleteTemplate(ByVal id As Long)
+        For Each strategy As TemplateStrategy In Strategies(Of TemplateStrategy)("Template")
+            strategy.OnAfterDeleteTemplate(id, EventArgs(id))
+        Next
+    End Sub
+
+    Protected Sub OnAfterUpdateTaskCategory(ByVal data As TaskCategoryData)
+        For Each strategy As TaskCategoryStrategy In Strategies(Of TaskCategoryStrategy)("TaskCategory")
+            strategy.OnAfterUpdateTaskCategory(data, EventArgs(data.ID))
+        Next
+    End Sub
+
+    Protected Sub OnAfterDeleteTaskCategory(ByVal id As Long)
+        For Each strategy As TaskCategoryStrategy In Strategies(Of TaskCategoryStrategy)("TaskCategory")
+            strategy.OnAfterDeleteTaskCategory(id, EventArgs(id))
+        Next
+    End Sub
+
+End Class
