@@ -8,71 +8,71 @@ Imports Jallavik.Cms.Extensibility
 ''' </summary>
 Partial Public Class EkContentRW
 
-    Private Function Strategies(Of T As Class)(ByVal objectName As String) As List(Of T)
+    Private Function GetStrategies(Of T As Class)(ByVal objectName As String) As List(Of T)
         Return ObjectFactory.GetStrategyList(Of T)(objectName)
     End Function
 
-    Private Function EventArgs(ByVal id As Long) As CmsEventArgs
+    Private Function StrategyArgs(ByVal id As Long) As CmsEventArgs
         Return New CmsEventArgs(id, m_RequestInfo)
     End Function
 
     Protected Sub OnBeforePublishContent(ByVal data As ContentData)
-        For Each strategy As ContentStrategy In Strategies(Of ContentStrategy)("Content")
-            Dim args As CmsEventArgs = EventArgs(data.Id)
+        For Each strategy As ContentStrategy In GetStrategies(Of ContentStrategy)("Content")
+            Dim args As CmsEventArgs = StrategyArgs(data.Id)
             strategy.OnBeforePublishContent(data, args)
             strategy.CheckCancelAction(System.Reflection.MethodBase.GetCurrentMethod().Name, args)
         Next
     End Sub
 
     Protected Sub OnAfterPublishContent(ByVal data As ContentData)
-        For Each strategy As ContentStrategy In Strategies(Of ContentStrategy)("Content")
-            strategy.OnAfterPublishContent(data, EventArgs(data.Id))
+        For Each strategy As ContentStrategy In GetStrategies(Of ContentStrategy)("Content")
+            strategy.OnAfterPublishContent(data, StrategyArgs(data.Id))
         Next
     End Sub
 
     Protected Sub OnBeforeDeleteContent(ByVal id As Long)
-        For Each strategy As ContentStrategy In Strategies(Of ContentStrategy)("Content")
-            Dim args As CmsEventArgs = EventArgs(id)
+        For Each strategy As ContentStrategy In GetStrategies(Of ContentStrategy)("Content")
+            Dim args As CmsEventArgs = StrategyArgs(id)
             strategy.OnBeforeDeleteContent(id, args)
             strategy.CheckCancelAction(System.Reflection.MethodBase.GetCurrentMethod().Name, args)
         Next
     End Sub
 
     Protected Sub OnAfterDeleteContent(ByVal id As Long)
-        For Each strategy As ContentStrategy In Strategies(Of ContentStrategy)("Content")
-            strategy.OnAfterDeleteContent(id, EventArgs(id))
+        For Each strategy As ContentStrategy In GetStrategies(Of ContentStrategy)("Content")
+            strategy.OnAfterDeleteContent(id, StrategyArgs(id))
         Next
     End Sub
 
     Protected Sub OnBeforePublishBlogPost(ByVal data As ContentData)
-        For Each strategy As Content.BlogStrategy In Strategies(Of Content.BlogStrategy)("Blog")
-            Dim args As CmsEventArgs = EventArgs(data.Id)
+        For Each strategy As Jallavik.Cms.Extensibility.Content.BlogStrategy In GetStrategies(Of Jallavik.Cms.Extensibility.Content.BlogStrategy)("Blog")
+            Dim args As CmsEventArgs = StrategyArgs(data.Id)
             strategy.OnBeforePublishBlogPost(data, args)
             strategy.CheckCancelAction(System.Reflection.MethodBase.GetCurrentMethod().Name, args)
         Next
     End Sub
 
     Protected Sub OnAfterPublishBlogPost(ByVal data As ContentData)
-        For Each strategy As Content.BlogStrategy In Strategies(Of Content.BlogStrategy)("Blog")
-            strategy.OnAfterPublishBlogPost(data, EventArgs(data.Id))
+        For Each strategy As Jallavik.Cms.Extensibility.Content.BlogStrategy In GetStrategies(Of Jallavik.Cms.Extensibility.Content.BlogStrategy)("Blog")
+            strategy.OnAfterPublishBlogPost(data, StrategyArgs(data.Id))
         Next
     End Sub
 
     Protected Sub OnAfterUpdateCollection(ByVal data As Organization.ContentCollectionData)
-        For Each strategy As CollectionStrategy In Strategies(Of CollectionStrategy)("Collection")
-            strategy.OnAfterUpdateCollection(data, EventArgs(data.Id))
+        For Each strategy As CollectionStrategy In GetStrategies(Of CollectionStrategy)("Collection")
+            strategy.OnAfterUpdateCollection(data, StrategyArgs(data.Id))
         Next
     End Sub
 
     Protected Sub OnAfterDeleteCollection(ByVal id As Long)
-        For Each strategy As CollectionStrategy In Strategies(Of CollectionStrategy)("Collection")
-            strategy.OnAfterDeleteCollection(id, EventArgs(id))
+        For Each strategy As CollectionStrategy In GetStrategies(Of CollectionStrategy)("Collection")
+            strategy.OnAfterDeleteCollection(id, StrategyArgs(id))
         Next
     End Sub
 
     Protected Sub OnAfterDeleteMetaDataType(ByVal id As Long)
-        For Each strategy As MetaDataStrategy In Strategies(Of MetaDataStrategy)("MetaData")
-            strategy.OnAfterMetaTypeDeleted(id, EventArgs(id))
+        For Each strategy As MetaDataStrategy In GetStrategies(Of MetaDataStrategy)("MetaData")
+            strategy.OnAfterMetaTypeDeleted(id, StrategyArgs(id))
         Next
     End Sub
 
@@ -93,47 +93,47 @@ Partial Public Class EkContentRW
 
     Protected Sub OnAfterPublishXmlConfiguration(ByVal id As Long, ByVal values As Collection)
         Dim data As XmlConfigData = ToXmlConfigData(id, values)
-        For Each strategy As XmlConfigurationStrategy In Strategies(Of XmlConfigurationStrategy)("XmlConfiguration")
-            strategy.OnAfterPublishXmlConfiguration(data, EventArgs(id))
+        For Each strategy As XmlConfigurationStrategy In GetStrategies(Of XmlConfigurationStrategy)("XmlConfiguration")
+            strategy.OnAfterPublishXmlConfiguration(data, StrategyArgs(id))
         Next
     End Sub
 
     Protected Sub OnAfterUpdateXmlConfiguration(ByVal id As Long, ByVal values As Collection)
         Dim data As XmlConfigData = ToXmlConfigData(id, values)
-        For Each strategy As XmlConfigurationStrategy In Strategies(Of XmlConfigurationStrategy)("XmlConfiguration")
-            strategy.OnAfterUpdateXmlConfiguration(data, EventArgs(id))
+        For Each strategy As XmlConfigurationStrategy In GetStrategies(Of XmlConfigurationStrategy)("XmlConfiguration")
+            strategy.OnAfterUpdateXmlConfiguration(data, StrategyArgs(id))
         Next
     End Sub
 
     Protected Sub OnAfterDeleteXmlConfiguration(ByVal id As Long)
-        For Each strategy As XmlConfigurationStrategy In Strategies(Of XmlConfigurationStrategy)("XmlConfiguration")
-            strategy.OnAfterDeleteXmlConfiguration(id, EventArgs(id))
+        For Each strategy As XmlConfigurationStrategy In GetStrategies(Of XmlConfigurationStrategy)("XmlConfiguration")
+            strategy.OnAfterDeleteXmlConfiguration(id, StrategyArgs(id))
         Next
     End Sub
 
     Protected Sub OnBeforeDeleteTemplate(ByVal id As Long)
-        For Each strategy As TemplateStrategy In Strategies(Of TemplateStrategy)("Template")
-            Dim args As CmsEventArgs = EventArgs(id)
+        For Each strategy As TemplateStrategy In GetStrategies(Of TemplateStrategy)("Template")
+            Dim args As CmsEventArgs = StrategyArgs(id)
             strategy.OnBeforeDeleteTemplate(id, args)
             strategy.CheckCancelAction(System.Reflection.MethodBase.GetCurrentMethod().Name, args)
         Next
     End Sub
 
     Protected Sub OnAfterDeleteTemplate(ByVal id As Long)
-        For Each strategy As TemplateStrategy In Strategies(Of TemplateStrategy)("Template")
-            strategy.OnAfterDeleteTemplate(id, EventArgs(id))
+        For Each strategy As TemplateStrategy In GetStrategies(Of TemplateStrategy)("Template")
+            strategy.OnAfterDeleteTemplate(id, StrategyArgs(id))
         Next
     End Sub
 
     Protected Sub OnAfterUpdateTaskCategory(ByVal data As TaskCategoryData)
-        For Each strategy As TaskCategoryStrategy In Strategies(Of TaskCategoryStrategy)("TaskCategory")
-            strategy.OnAfterUpdateTaskCategory(data, EventArgs(data.ID))
+        For Each strategy As TaskCategoryStrategy In GetStrategies(Of TaskCategoryStrategy)("TaskCategory")
+            strategy.OnAfterUpdateTaskCategory(data, StrategyArgs(data.ID))
         Next
     End Sub
 
     Protected Sub OnAfterDeleteTaskCategory(ByVal id As Long)
-        For Each strategy As TaskCategoryStrategy In Strategies(Of TaskCategoryStrategy)("TaskCategory")
-            strategy.OnAfterDeleteTaskCategory(id, EventArgs(id))
+        For Each strategy As TaskCategoryStrategy In GetStrategies(Of TaskCategoryStrategy)("TaskCategory")
+            strategy.OnAfterDeleteTaskCategory(id, StrategyArgs(id))
         Next
     End Sub
 
