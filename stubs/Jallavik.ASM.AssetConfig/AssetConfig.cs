@@ -1,0 +1,159 @@
+// Stand-in for the Jallavik.ASM.AssetConfig library (the asset server's shared types: states,
+// views, search requests, file information), which no package registry serves. Only the members
+// the CMS code calls, written from those callers.
+using System;
+using System.IO;
+
+namespace Jallavik.ASM.AssetConfig
+{
+    public enum InstanceType { Edit, Working, Live, View, Version, Published, Library, History }
+
+    public enum UIType { LocationBased, Image, Static, Preview, View, LinkOnly, LibraryUI, ImageViewSelection, Full, ContextBased }
+
+    public enum AssetStatus { CheckedIn, Checkout, Staged, PreApproval, Pdf, Html, Published, Approved, error, Pending }
+
+    public enum PurgeHistoryType { Document, AllHistory }
+
+    public enum ActionToPerform { tran, publish, distribute, dist, Delete, actionDeleteFolder }
+
+    public enum ConfigType { File, Application, Document, HtmlTemplate, Icon, Image, ImageList, Other, Screenshot, Slideshow, Video }
+
+    public enum enComparision { isEqual, Contains, isBetween, isLessThanOrEqualTo, isGreaterThanOrEqualTo }
+
+    public enum enQueryType { AND, OR, ExactPhrase, AllWords, AnyWords, KEYWORD, Wildcard }
+
+    public enum enSortOrder { Relevance }
+
+    public enum enSearchOrder { Ascending, Descending, ASC, DESC }
+
+    public enum enSearchInstance { Content, DMS }
+
+    /// <summary>What the asset server tells about a stored file version.</summary>
+    public class AssetFileInformation
+    {
+        public string FileName { get; set; } = "";
+        public string FileExtension { get; set; } = "";
+        public string MimeType { get; set; } = "";
+        public string ImageUrl { get; set; } = "";
+    }
+
+    /// <summary>An asset as the asset server keeps it.</summary>
+    public class AssetData
+    {
+        public string ID { get; set; } = "";
+        public string Name { get; set; } = "";
+        public string Handle { get; set; } = "";
+        public string PublishName { get; set; } = "";
+        public string Storage { get; set; } = "";
+        public string Version { get; set; } = "";
+        public AssetStatus Status { get; set; }
+
+        /// <summary>Callers that keep the answer as text get the asset's handle.</summary>
+        public static implicit operator string(AssetData data) => data?.Handle ?? "";
+    }
+
+    /// <summary>What a client hands the asset server to create or update an asset.</summary>
+    public class AssetMetaData
+    {
+        public string ClientID { get; set; } = "";
+        public string AssetType { get; set; } = "";
+        public string AssetName { get; set; } = "";
+        public string AssetID { get; set; } = "";
+        public string Language { get; set; } = "";
+        public string ParentFolderPath { get; set; } = "";
+        public string AssetVersion { get; set; } = "";
+        public string ErrorMessage { get; set; } = "";
+    }
+
+    public class AssetManagementConfig
+    {
+        public ConfigType ConfigType { get; set; }
+        public string ConfigData { get; set; } = "";
+    }
+
+    public class CreateMultipleResult
+    {
+        public string AssetID { get; set; } = "";
+        public string Version { get; set; } = "";
+        public string ErrorMessage { get; set; } = "";
+    }
+
+    public class CopyMultipleResult
+    {
+        public string AssetID { get; set; } = "";
+        public string Version { get; set; } = "";
+    }
+
+    public class SearchMetaData
+    {
+        public string MetaDataName { get; set; } = "";
+        public enComparision CompareType { get; set; }
+        public string MetaDataLowValue { get; set; } = "";
+        public string MetaDataHighValue { get; set; } = "";
+    }
+
+    public class AssetSearchRequestData
+    {
+        public string AssetType { get; set; } = "";
+        public string ClientID { get; set; } = "";
+        public string Language { get; set; } = "";
+        public enQueryType QueryType { get; set; }
+        public enSearchInstance SearchInstance { get; set; }
+        public SearchMetaData[] SearchMetaDataArray { get; set; }
+        public enSearchOrder SearchOrder { get; set; }
+        public string SearchString { get; set; } = "";
+        public enSortOrder SortOrder { get; set; }
+        public long FolderID { get; set; }
+        public int RecordToStart { get; set; }
+    }
+
+    public class SearchData
+    {
+        public string ID { get; set; } = "";
+        public double Rank { get; set; }
+        public long Size { get; set; }
+    }
+
+    /// <summary>The settings of the document-management server this site talks to.</summary>
+    public class DocumentManagerData
+    {
+        private static readonly DocumentManagerData _instance = new DocumentManagerData();
+
+        public static DocumentManagerData Instance => _instance;
+
+        /// <summary>The server's id; the setting ek_DocumentServerID, else this machine's name.</summary>
+        public string ServerID => System.Configuration.ConfigurationManager.AppSettings["ek_DocumentServerID"] ?? Environment.MachineName;
+
+        public string UserDomain => System.Configuration.ConfigurationManager.AppSettings["ek_UserDomain"] ?? "";
+
+        /// <summary>1 when the setting ek_LoadBalanced says the site runs on several servers.</summary>
+        public int LoadBalanced => System.Configuration.ConfigurationManager.AppSettings["ek_LoadBalanced"] == "1" ? 1 : 0;
+    }
+
+    /// <summary>File-type knowledge of the asset server.</summary>
+    public static class ConfigManager
+    {
+        public static string GetExtensionFromName(string fileName) => Path.GetExtension(fileName ?? "").TrimStart('.').ToLowerInvariant();
+
+        public static string GetMimeTypeForExt(string extension) => System.Web.MimeMapping.GetMimeMapping("file." + (extension ?? "").TrimStart('.'));
+
+        public static bool IsImageAsset(string fileName) => GetMimeTypeForExt(GetExtensionFromName(fileName)).StartsWith("image/", StringComparison.Ordinal);
+
+        public static bool IsOfficeDoc(string fileName)
+        {
+            switch (GetExtensionFromName(fileName))
+            {
+                case "doc": case "docx": case "xls": case "xlsx": case "ppt": case "pptx": case "vsd": case "vsdx": case "pub": case "rtf":
+                    return true;
+                default:
+                    return false;
+            }
+        }
+
+        public static bool IsMultiMediaDoc(string fileName)
+        {
+            string mime = GetMimeTypeForExt(GetExtensionFromName(fileName));
+            return mime.StartsWith("audio/", StringComparison.Ordinal) || mime.StartsWith("video/", StringComparison.Ordinal);
+        }
+    }
+}
