@@ -137,4 +137,32 @@ Partial Public Class EkContentRW
         Next
     End Sub
 
+    Protected Sub OnBeforeUpdateContent(ByVal data As ContentData)
+        For Each strategy As ContentStrategy In GetStrategies(Of ContentStrategy)("Content")
+            Dim args As CmsEventArgs = StrategyArgs(data.Id)
+            strategy.OnBeforeUpdateContent(data, args)
+            strategy.CheckCancelAction(System.Reflection.MethodBase.GetCurrentMethod().Name, args)
+        Next
+    End Sub
+
+    Protected Sub OnAfterUpdateContent(ByVal data As ContentData)
+        For Each strategy As ContentStrategy In GetStrategies(Of ContentStrategy)("Content")
+            strategy.OnAfterUpdateContent(data, StrategyArgs(data.Id))
+        Next
+    End Sub
+
+    Protected Sub OnBeforeUpdateBlogPost(ByVal data As ContentData)
+        For Each strategy As Jallavik.Cms.Extensibility.Content.BlogStrategy In GetStrategies(Of Jallavik.Cms.Extensibility.Content.BlogStrategy)("Blog")
+            Dim args As CmsEventArgs = StrategyArgs(data.Id)
+            strategy.OnBeforeUpdateBlogPost(data, args)
+            strategy.CheckCancelAction(System.Reflection.MethodBase.GetCurrentMethod().Name, args)
+        Next
+    End Sub
+
+    Protected Sub OnAfterUpdateBlogPost(ByVal data As ContentData)
+        For Each strategy As Jallavik.Cms.Extensibility.Content.BlogStrategy In GetStrategies(Of Jallavik.Cms.Extensibility.Content.BlogStrategy)("Blog")
+            strategy.OnAfterUpdateBlogPost(data, StrategyArgs(data.Id))
+        Next
+    End Sub
+
 End Class

@@ -368,7 +368,7 @@ Partial Public Class EkContentRW
 
             sql = sql & "SELECT COUNT(*) AS match_count," & folderCriteria
             sql = sql & " FROM " & contentTable & m_strTableHint
-            sql = sql & Me.pBuildSqlJoinForCustomSearchProperties(metaTable, sarO.CustomSearchItems)
+            sql = sql & Me.pBuildSqlJoinForCustomSearchProperties(metaTable, sarO.CustomSearchItems, parameterList)
 
             If (sarO.FolderIdCSVlist.Trim.Length > 0) Then
                 For Each strItem As String In sarO.FolderIdCSVlist.Split(",".ToCharArray())

@@ -241,10 +241,11 @@ Partial Public Class EkLibraryRW
         ExecLibrarySql("UPDATE content SET flag_def_id = @flag_def_id WHERE content_id = @content_id", "@flag_def_id", FlagDefinitionId, "@content_id", ContentId)
     End Sub
 
-    ''' <summary>Removes the menu entries of ItemType that point at ItemId.</summary>
-    Protected Sub DeleteMenuItemByItemID(ByVal ItemType As EkEnumeration.MenuItemType, ByVal ItemId As Long)
+    ''' <summary>Removes the menu entries of ItemType that point at ItemId; False (no error), as the delete chain reads it.</summary>
+    Protected Function DeleteMenuItemByItemID(ByVal ItemType As EkEnumeration.MenuItemType, ByVal ItemId As Long) As Boolean
         ExecLibrarySql("DELETE FROM menu_to_item_tbl WHERE item_type = @item_type AND item_id = @item_id", "@item_type", CInt(ItemType), "@item_id", ItemId)
-    End Sub
+        Return False
+    End Function
 
     ''' <summary>The URL of a content item's quicklink, built the way QuickLinkRW builds them.</summary>
     Protected Function GetQuicklink(ByVal Link As String, ByVal ContentId As Long, ByVal LanguageId As Integer, ByVal ContentType As Integer, ByVal Host As String, ByVal StagingHost As String, ByVal ProductionHost As String, ByVal IsPrivate As Boolean, ByVal AliasFileName As String) As String
@@ -373,6 +374,48 @@ Partial Public Class EkLibraryRW
             End Using
         End Using
     End Sub
+
+#End Region
+
+#Region "Custom property search"
+
+    ''' <summary>
+    ''' The join that pairs content with the metadata values matching the custom search items; one
+    ''' joined row a matching item, so a content row that matches them all counts as many rows as
+    ''' there are items. Text items match a value holding the text (ExactMatchText: equal to it),
+    ''' number and date items a value within their range. The values go into Parameters.
+    ''' </summary>
+    Protected Function pBuildSqlJoinForCustomSearchProperties(ByVal MetaTable As String, ByVal Items As SearchItemCustom(), ByVal Parameters As List(Of SqlParameter)) As String
+        Dim contentTable As String = If(MetaTable = "edit_meta_tbl", "content_edit", "content")
+        If MetaTable <> "edit_meta_tbl" Then MetaTable = "content_meta_tbl"
+        Dim conditions As New List(Of String)
+        For i As Integer = 0 To If(Items Is Nothing, 0, Items.Length) - 1
+            Dim item As SearchItemCustom = Items(i)
+            Dim id As String = "@sic_id_" & i
+            Parameters.Add(New SqlParameter(id, SqlDbType.BigInt) With {.Value = item.SIC_Id})
+            Dim condition As String
+            Select Case item.SearchStyle
+                Case EkEnumeration.SearchItemStyle.searchNumeric, EkEnumeration.SearchItemStyle.searchByte, EkEnumeration.SearchItemStyle.searchDouble,
+                     EkEnumeration.SearchItemStyle.searchFloat, EkEnumeration.SearchItemStyle.searchInteger, EkEnumeration.SearchItemStyle.searchLong, EkEnumeration.SearchItemStyle.searchShort
+                    Parameters.Add(New SqlParameter("@sic_min_" & i, SqlDbType.Float) With {.Value = CDbl(item.SearchNumberMin)})
+                    Parameters.Add(New SqlParameter("@sic_max_" & i, SqlDbType.Float) With {.Value = CDbl(item.SearchNumberMax)})
+                    condition = "ISNUMERIC(m.meta_value) = 1 AND CAST(m.meta_value AS float) BETWEEN @sic_min_" & i & " AND @sic_max_" & i
+                Case EkEnumeration.SearchItemStyle.searchDate
+                    Parameters.Add(New SqlParameter("@sic_min_" & i, SqlDbType.DateTime) With {.Value = If(item.SearchDateMin = Date.MinValue, New Date(1753, 1, 1), item.SearchDateMin)})
+                    Parameters.Add(New SqlParameter("@sic_max_" & i, SqlDbType.DateTime) With {.Value = If(item.SearchDateMax = Date.MinValue, New Date(9999, 12, 31), item.SearchDateMax)})
+                    condition = "ISDATE(m.meta_value) = 1 AND CAST(m.meta_value AS datetime) BETWEEN @sic_min_" & i & " AND @sic_max_" & i
+                Case EkEnumeration.SearchItemStyle.ExactMatchText
+                    Parameters.Add(New SqlParameter("@sic_text_" & i, SqlDbType.NVarChar) With {.Value = If(item.SearchText, "")})
+                    condition = "m.meta_value = @sic_text_" & i
+                Case Else
+                    Parameters.Add(New SqlParameter("@sic_text_" & i, SqlDbType.NVarChar) With {.Value = "%" & If(item.SearchText, "") & "%"})
+                    condition = "m.meta_value LIKE @sic_text_" & i
+            End Select
+            conditions.Add("(m.meta_type_id = " & id & " AND " & condition & ")")
+        Next
+        If conditions.Count = 0 Then Return ""
+        Return " INNER JOIN " & MetaTable & " m ON m.content_id = " & contentTable & ".content_id AND m.content_language = " & contentTable & ".content_language AND (" & String.Join(" OR ", conditions) & ")"
+    End Function
 
 #End Region
 
