@@ -41,6 +41,19 @@ namespace Jallavik.Cms.Tests
         }
 
         [Fact]
+        public void CalendarNeedsANameAndTheCalendarFolderType()
+        {
+            var calendar = new Jallavik.Cms.Common.Calendar.WebCalendarData { Name = "Events" };
+            Assert.True(calendar.IsValid(new ValidationResults()));
+
+            calendar.Name = null;
+            calendar.FolderType = (int)EkEnumeration.FolderType.Blog;
+            var results = new ValidationResults();
+            Assert.False(calendar.IsValid(results));
+            Assert.Equal(new[] { "Name", "FolderType" }, results.Select(r => r.Key).ToArray());
+        }
+
+        [Fact]
         public void AttributeRulesOfADataClassAreChecked()
         {
             var list = new TodoListData { Name = null };

@@ -585,8 +585,16 @@ namespace Jallavik.Cms
         [DataMember]
         public string Tags { get; set; }
 
+        /// <summary>The group's categories (taxonomies), as text.</summary>
         [DataMember]
         public string Category { get; set; }
+
+        /// <summary>The same value as <see cref="Category"/>, under its older name.</summary>
+        public string GroupCategory
+        {
+            get { return this.Category; }
+            set { this.Category = value; }
+        }
 
         /// <summary>Whether users may join without approval.</summary>
         [DataMember]
