@@ -15,6 +15,7 @@ Public Class EkEnumeration
         [CatalogDefinition] = 4
         [Smart_Form] = 5
         [CommerceProductType] = 6
+        [Tool] = 7
     End Enum
 
     ''' <summary>
@@ -27,7 +28,7 @@ Public Class EkEnumeration
         Low = 1
         ' Members other parts use (numbers follow the last one above unless a member names its like)
         [Easy] = 4
-        [Medium] = 5
+        [Medium] = Normal
     End Enum
 
     ''' <summary>
@@ -168,12 +169,12 @@ Public Class EkEnumeration
         [ForumMessage] = 26
         [ContentMetaData] = 27
         [Undefined] = 28
-        [RestrictedIP] = 29
-        [Forum] = 30
-        [Topic] = 31
+        [RestrictedIP] = RestrictIP
+        [Forum] = DiscussionForum
+        [Topic] = DiscussionTopic
         [ThreadedDiscussion] = 32
         [Post] = 33
-        [Group] = 34
+        [Group] = CommunityGroup
         [UserCustomProperty] = 35
         [FormBlockForm] = 36
         [Category] = 37
@@ -302,18 +303,19 @@ Public Class EkEnumeration
         [LESSTHANOREQUAL] = 10
         [RANGE] = 11
         ' Members other parts use (numbers follow the last one above unless a member names its like)
-        [Em_Like] = 12
-        [Em_NotLike] = 13
-        [Em_And] = 14
-        [Em_Or] = 15
-        [Em_Not] = 16
-        [Em_Equal] = 17
-        [Em_NotEqual] = 18
-        [Em_LessThan] = 19
-        [Em_GreaterThan] = 20
-        [Em_GreaterThanOrEqual] = 21
-        [Em_LessThanOrEqual] = 22
-        [Em_Between] = 23
+        [Em_Like] = [LIKE]
+        [Em_NotLike] = NOTLIKE
+        [Em_And] = [AND]
+        [Em_Or] = [OR]
+        [Em_Not] = [NOT]
+        [Em_Equal] = EQUAL
+        [Em_NotEqual] = NOTEQUAL
+        [Em_LessThan] = LESSTHAN
+        [Em_GreaterThan] = GREATERTHAN
+        [Em_GreaterThanOrEqual] = GREATERTHANOREQUAL
+        [Em_LessThanOrEqual] = LESSTHANOREQUAL
+        [Em_Between] = RANGE
+        [Equals] = EQUAL
     End Enum
 
     Public Enum Operators
@@ -356,8 +358,8 @@ Public Class EkEnumeration
         [Ascending] = 0
         [Descending] = 1
         ' Members other parts use (numbers follow the last one above unless a member names its like)
-        [Asc] = 2
-        [Desc] = 3
+        [Asc] = Ascending
+        [Desc] = Descending
     End Enum
     Public Enum XMLDataType
         <Xml.Serialization.XmlEnum()> [Boolean] = 0
@@ -476,8 +478,8 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> MSSQL = 1
         <Xml.Serialization.XmlEnum()> Oracle = 2
         ' Members other parts use (numbers follow the last one above unless a member names its like)
-        [SQLserver] = 3
-        [SqlClient] = 4
+        [SQLserver] = MSSQL
+        [SqlClient] = MSSQL
         [MySql] = 5
     End Enum
     'Usergroups
@@ -488,10 +490,11 @@ Public Class EkEnumeration
         InternalAdmin = 18611864
         BuiltIn = 999999999
         ' Members other parts use (numbers follow the last one above unless a member names its like)
-        [Administrators] = 1000000000
+        [Administrators] = AdminGroup
         [NonLoggedInUser] = 1000000001
         [DefaultMemberUserGroup] = 1000000002
         [DefaultUserGroup] = 1000000003
+        [Everyone] = EveryOneGroup
     End Enum
     'UserTypes
     Public Enum UserTypes
@@ -517,6 +520,9 @@ Public Class EkEnumeration
         [ExtranetUser] = MemberShipType
         [LdapMembership] = 3013
         [LdapWindows] = 3014
+        [Community_Member] = 3015
+        [Personalization] = 3016
+        [User] = 3017
     End Enum
 
     ''' <summary>
@@ -566,6 +572,8 @@ Public Class EkEnumeration
         ' Members other parts use (numbers follow the last one above unless a member names its like)
         [Image] = 4
         [PageMap] = 5
+        [Offline] = 6
+        [Publish] = 7
     End Enum
     Public Enum enumModuleType
         'CMS_MODULES
@@ -610,7 +618,8 @@ Public Class EkEnumeration
         [QuickLink] = 16
         [LinkedFolder] = 17
         [ContentByTaxonomy] = 18
-        [Form] = 19
+        [Form] = Forms
+        [HyperLink] = ExternalLink
     End Enum
     ''' <summary>
     ''' The numbers match CMSLinkTarget, with Popup in the place of Blank at 1.
@@ -650,6 +659,8 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> publish = 1
         ' Members other parts use (numbers follow the last one above unless a member names its like)
         [Edit] = 2
+        [Live] = 3
+        [Staging] = 4
     End Enum
 #End Region
 #Region "CONTENTS"
@@ -840,6 +851,7 @@ Public Class EkEnumeration
         [PersonalizationContributor] = 102
         [CommerceStores] = 103
         [CommerceAdmins] = 104
+        [AccessMenus] = 105
     End Enum
 
 #Region "FolderType"
@@ -872,6 +884,7 @@ Public Class EkEnumeration
         [TaskType] = 25
         [BoardForum] = 26
         [ContentServer] = 27
+        [ContentFolder] = Content
     End Enum
 #End Region
 
@@ -951,6 +964,9 @@ Public Class EkEnumeration
         [CommunityUserHomePage] = 11
         [NestedMasterLayout] = 12
         [CommunityForm] = 13
+        [Content] = 14
+        [None] = 15
+        [Wireframe] = 16
     End Enum
     Public Enum TemplateType
         [Default] = 0
@@ -1104,15 +1120,15 @@ Public Class EkEnumeration
         ' Members other parts use (numbers follow the last one above unless a member names its like)
         [Admin] = 5
         [None] = 6
-        [Invited] = 7
+        [Invited] = InvitedMember
         [Administrator] = 8
         [Manager] = 9
         [Moderator] = 10
         [Owner] = 11
-        [PendingMembership] = 12
+        [PendingMembership] = Pending
         [PendingAcceptance] = 13
-        [NotAMember] = 14
-        [Member] = 15
+        [NotAMember] = NotInGroup
+        [Member] = Approved
         [Active] = 16
         [SuperAdmin] = 17
     End Enum
@@ -1355,9 +1371,9 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> Descending = 0
         <Xml.Serialization.XmlEnum()> Ascending = 1
         ' Members other parts use (numbers follow the last one above unless a member names its like)
-        [DESC] = 2
+        [DESC] = Descending
         [None] = 3
-        [Asc] = 4
+        [Asc] = Ascending
     End Enum
 
     ' E-Com Product Type Attributes
@@ -1365,6 +1381,8 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> ActiveAndVisible = 0
         <Xml.Serialization.XmlEnum()> ActiveAndHidden = 1
         <Xml.Serialization.XmlEnum()> Inactive = 2
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
+        [Disabled] = 3
     End Enum
 
     Public Enum ProductTypeAttributeDataType
@@ -1415,28 +1433,28 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> DiscussionTopic = 1111
         <Xml.Serialization.XmlEnum()> CatalogEntry = 3333
         ' Members other parts use (numbers follow the last one above unless a member names its like)
-        [None] = 3334
+        [None] = Undefined
         [NonContentWithTaxonomy] = 3335
-        [ArchiveContent] = 3336
-        [ArchiveForm] = 3337
+        [ArchiveContent] = Archive_Content
+        [ArchiveForm] = Archive_Forms
         [ThreadedDiscussion] = 3338
         [PrivateContent] = 3339
-        [ArchivesForms] = 3340
-        [ArchivesContent] = 3341
+        [ArchivesForms] = Archive_Forms
+        [ArchivesContent] = Archive_Content
         [CollectionForm] = 3342
         [XmlForms] = 3343
         [Products] = 3344
         [MediaImage] = 3345
         [AssetData] = 3346
         [WebImage] = 3347
-        [ArchiveForms] = 3348
-        [ArchiveMedia] = 3349
-        [ArchiveAssets] = 3350
-        [All] = 3351
-        [ArchivedContent] = 3352
-        [ArchivedForms] = 3353
+        [ArchiveForms] = Archive_Forms
+        [ArchiveMedia] = Archive_Media
+        [ArchiveAssets] = Archive_Assets
+        [All] = AllTypes
+        [ArchivedContent] = Archive_Content
+        [ArchivedForms] = Archive_Forms
         [LibraryForms] = 3354
-        [ImageContent] = 3355
+        [ImageContent] = 106
         [ImageMetadataType] = 3356
         [SingleContentMetadataType] = 3357
         [CollectionMetadataType] = 3358
@@ -1453,8 +1471,8 @@ Public Class EkEnumeration
         [DiscussionForum] = 3369
         [ProductCatalog] = 3370
         [Catalog] = 3371
-        [catalog_entry] = 3372
-        [Media] = 3373
+        [catalog_entry] = CatalogEntry
+        [Media] = Multimedia
         [AssetBinaryFile] = 3374
         [FormsParent] = 3375
         [LibraryAssets] = 3376
@@ -1465,6 +1483,11 @@ Public Class EkEnumeration
         [ContentMultiLingual] = 3381
         [EkForms] = 3382
         [Survey] = 3383
+        [Asset] = Assets
+        [ContentMenuAlias] = 3385
+        [ContentUnion] = 3386
+        [MultimediaLibrary] = 3387
+        [TemplateCatalogEntry] = 3388
     End Enum
     ''' <summary>
     ''' AllTypes = -1 keeps it apart from Content, which is 0 and is also the value of an unset
@@ -1484,6 +1507,8 @@ Public Class EkEnumeration
         [PageBuilderPage] = 8
         [CTA] = 9
         [PT_Template_ContentBlock] = 10
+        [Album] = 11
+        [Catalog] = 12
     End Enum
 
     Public Enum CMSEndDateAction
@@ -1499,6 +1524,7 @@ Public Class EkEnumeration
         [ContentUnchanged] = 8
         [Expire] = 9
         [Stop_Publish] = 10
+        [UnpublishOnly] = 11
     End Enum
 
     Public Enum ContentApprovalMethod
@@ -1529,6 +1555,7 @@ Public Class EkEnumeration
         [Add] = 5
         [DesignChange] = 6
         [New] = 7
+        [TryCheckIn] = 8
     End Enum
 
     Public Enum StateWanted
@@ -1586,6 +1613,7 @@ Public Class EkEnumeration
         [Group] = 7
         [Reply] = 8
         [NotSpecified] = 9
+        [Comment] = 10
     End Enum
     Public Enum MessageBoardSpamControlType
         None = 0
@@ -1685,10 +1713,13 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> Equals = 3
         <Xml.Serialization.XmlEnum()> None = 4
         ' Members other parts use (numbers follow the last one above unless a member names its like)
-        [EkNumberIsMore] = 5
-        [EkNumberIsLess] = 6
-        [EkNumberIsBetween] = 7
-        [EkNumberEquals] = 8
+        [EkNumberIsMore] = After
+        [EkNumberIsLess] = Before
+        [EkNumberIsBetween] = Between
+        [EkNumberEquals] = [Equals]
+        [GreaterThan_Equal] = 9
+        [IsNotNull] = 10
+        [Less_Than] = 11
     End Enum
 
     Public Enum SearchTypesCompare
@@ -1696,12 +1727,14 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> NotEquals = 1
         <Xml.Serialization.XmlEnum()> None = 2
         ' Members other parts use (numbers follow the last one above unless a member names its like)
-        [EkStringIs] = 3
-        [EkStringIsNot] = 4
+        [EkStringIs] = [Equals]
+        [EkStringIsNot] = NotEquals
         [EkStringIsLike] = 5
-        [dbEquals] = 6
+        [dbEquals] = [Equals]
         [AND] = 7
         [OR] = 8
+        [Exact] = 9
+        [InCriteria] = 10
     End Enum
 
 #End Region
@@ -1727,6 +1760,11 @@ Public Class EkEnumeration
         [FormInput] = 15
         [NumberRange] = 16
         [NumberLessThan] = 17
+        [DateRelative] = 18
+        [SelectCriteria] = 19
+        [SelectOne] = 20
+        [Text] = 21
+        [Toggle] = 22
     End Enum
 
     Public Enum SearchEngineType
@@ -2320,6 +2358,21 @@ Public Class EkEnumeration
         [Edited] = 64
         [CheckedOut] = 65
         [CheckedIn] = 66
+        [AssetAdd] = 67
+        [AssetUpdate] = 68
+        [ContentComment] = 69
+        [Document] = 70
+        [DocumentApprove] = 71
+        [DocumentComment] = 72
+        [ForumPost] = 73
+        [ForumReply] = 74
+        [GroupBlogComment] = 75
+        [GroupBlogPost] = 76
+        [GroupDocument] = 77
+        [GroupDocumentApprove] = 78
+        [GroupDocumentComment] = 79
+        [GroupForumPost] = 80
+        [GroupForumReply] = 81
     End Enum
     Public Enum ActivityScope
         None = 0
@@ -2580,6 +2633,7 @@ Public Class EkEnumeration
         [Custom] = 7
         [AssignedOrder] = 8
         [Ordinal] = 9
+        [SortOrder] = 10
     End Enum
 
     Public Enum TaxonomyType
@@ -2600,6 +2654,9 @@ Public Class EkEnumeration
         [Global]
         [CommunityGroup]
         [CommunityUser]
+        [GroupCategory]
+        [None]
+        [UserCategory]
     End Enum
 
     Public Enum TaxonomyConfiguration
