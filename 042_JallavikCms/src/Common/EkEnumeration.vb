@@ -1919,7 +1919,7 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> Organization = 1
         ' Members other parts use (numbers follow the last one above unless a member names its like)
         [OU] = 2
-        [O] = 3
+        [O] = Organization
     End Enum
 
     Public Enum LDAPServerType
@@ -1935,7 +1935,7 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> None = 0
         <Xml.Serialization.XmlEnum()> SSL = 1
         ' Members other parts use (numbers follow the last one above unless a member names its like)
-        [enablessl] = 2
+        [enablessl] = SSL
     End Enum
 
 #End Region

@@ -631,8 +631,10 @@ Public Class EkFunctions
             Next
             result.Paths = baseParts
             result.Base = String.Join(",", baseParts.ToArray())
-            If baseParts.Count > 0 AndAlso baseParts(0).StartsWith("o=", StringComparison.OrdinalIgnoreCase) Then
-                result.BaseType = EkEnumeration.LDAPBaseType.Organization
+            If baseParts.Count > 0 AndAlso baseParts(0).StartsWith("ou=", StringComparison.OrdinalIgnoreCase) Then
+                result.BaseType = EkEnumeration.LDAPBaseType.OU
+            ElseIf baseParts.Count > 0 AndAlso baseParts(0).StartsWith("o=", StringComparison.OrdinalIgnoreCase) Then
+                result.BaseType = EkEnumeration.LDAPBaseType.O
             Else
                 result.BaseType = EkEnumeration.LDAPBaseType.Domain
             End If
