@@ -1547,5 +1547,14 @@ Public Class EkConstants
     End Function
 
 #End Region
+    ''' <summary>
+    ''' The object types of a blog post's metadata rows; the numbers are EkEnumeration.MetaDataType's.
+    ''' </summary>
+    Public Enum MetadataObjectType
+        Tags = EkEnumeration.MetaDataType.Tags
+        Categories = EkEnumeration.MetaDataType.Categories
+        TrackBackURL = EkEnumeration.MetaDataType.Trackback
+        Pingback = EkEnumeration.MetaDataType.Ping
+    End Enum
 End Class
 End Namespace
