@@ -63,6 +63,21 @@ namespace Jallavik.Cms.Tests
         }
 
         [Fact]
+        public void SubSelectsStayAsWrittenAndLikePatternsKeepTheirWildcards()
+        {
+            var criteria = new Criteria<FolderProperty>();
+            criteria.AddFilter(FolderProperty.Id, CriteriaFilterOperator.StoredProcedure, "select folder_id from content_folder_tbl where private_content = 0");
+            criteria.AddFilter(FolderProperty.FolderName, CriteriaFilterOperator.Like, "a_b%");
+            var command = new SqlCommand();
+
+            string where, orderBy;
+            criteria.GenerateSql(command, FolderColumns, out where, out orderBy);
+
+            Assert.Equal("((folder_id IN (select folder_id from content_folder_tbl where private_content = 0)) AND (folder_name LIKE @p0))", where);
+            Assert.Equal("a_b%", Param(command, "@p0"));
+        }
+
+        [Fact]
         public void GroupsUseTheirOwnConditionAndRequiredPartsAlwaysApply()
         {
             var criteria = new Criteria<FolderProperty>();

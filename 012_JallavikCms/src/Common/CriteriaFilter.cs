@@ -67,6 +67,7 @@ namespace Jallavik.Cms.Common
                     whereGroupBuilder.Append(this.Value == null ? columnName + " IS NULL" : columnName + " = " + names[0]);
                     break;
                 case CriteriaFilterOperator.NotEqualTo:
+                case CriteriaFilterOperator.IsNotEqualTo:
                     whereGroupBuilder.Append(this.Value == null ? columnName + " IS NOT NULL" : columnName + " <> " + names[0]);
                     break;
                 case CriteriaFilterOperator.GreaterThan:
@@ -89,22 +90,30 @@ namespace Jallavik.Cms.Common
                 case CriteriaFilterOperator.DoesNotContain:
                     whereGroupBuilder.Append(columnName + " NOT LIKE " + names[0] + " ESCAPE '\\'");
                     break;
+                case CriteriaFilterOperator.Like:
+                    whereGroupBuilder.Append(columnName + " LIKE " + names[0]);
+                    break;
                 case CriteriaFilterOperator.In:
                 case CriteriaFilterOperator.NotIn:
+                case CriteriaFilterOperator.EqualToList:
+                case CriteriaFilterOperator.NotEqualToList:
+                    bool inList = this.Operator == CriteriaFilterOperator.In || this.Operator == CriteriaFilterOperator.EqualToList;
                     if (names.Count == 0)
                     {
                         // An empty list matches nothing for In and everything for NotIn.
-                        whereGroupBuilder.Append(this.Operator == CriteriaFilterOperator.In ? "1 = 0" : "1 = 1");
+                        whereGroupBuilder.Append(inList ? "1 = 0" : "1 = 1");
                     }
                     else
                     {
                         whereGroupBuilder.Append(columnName)
-                            .Append(this.Operator == CriteriaFilterOperator.In ? " IN (" : " NOT IN (")
+                            .Append(inList ? " IN (" : " NOT IN (")
                             .Append(string.Join(", ", names.ToArray()))
                             .Append(")");
                     }
                     break;
                 case CriteriaFilterOperator.InSubClause:
+                case CriteriaFilterOperator.StoredProcedure:
+                case CriteriaFilterOperator.SubClause:
                     // The value is a sub-select that the calling code wrote.
                     whereGroupBuilder.Append(columnName + " IN (" + Convert.ToString(this.Value) + ")");
                     break;
@@ -184,6 +193,8 @@ namespace Jallavik.Cms.Common
             {
                 case CriteriaFilterOperator.In:
                 case CriteriaFilterOperator.NotIn:
+                case CriteriaFilterOperator.EqualToList:
+                case CriteriaFilterOperator.NotEqualToList:
                     return ListValues(this.Value);
                 case CriteriaFilterOperator.StartsWith:
                     return new object[] { EscapeLike(this.Value) + "%" };
@@ -193,6 +204,8 @@ namespace Jallavik.Cms.Common
                 case CriteriaFilterOperator.DoesNotContain:
                     return new object[] { "%" + EscapeLike(this.Value) + "%" };
                 case CriteriaFilterOperator.InSubClause:
+                case CriteriaFilterOperator.StoredProcedure:
+                case CriteriaFilterOperator.SubClause:
                 case CriteriaFilterOperator.IsNull:
 #pragma warning disable 618
                 case CriteriaFilterOperator.IsNotNull:
@@ -200,6 +213,7 @@ namespace Jallavik.Cms.Common
                     return new object[0];
                 case CriteriaFilterOperator.EqualTo:
                 case CriteriaFilterOperator.NotEqualTo:
+                case CriteriaFilterOperator.IsNotEqualTo:
                     return this.Value == null ? new object[0] : new object[] { ToDbValue(this.Value) };
                 default:
                     return new object[] { ToDbValue(this.Value) };

@@ -29,6 +29,24 @@ namespace Jallavik.Cms.Common
         /// </summary>
         [Obsolete("Please use IsNull, which expects a boolean value.")]
         IsNotNull,
-        IsNull
+        IsNull,
+        /// <summary>
+        /// The value is a LIKE pattern, wildcards included.
+        /// </summary>
+        Like,
+        /// <summary>
+        /// StoredProcedure and SubClause take a sub-select, as InSubClause does.
+        /// </summary>
+        StoredProcedure,
+        SubClause,
+        /// <summary>
+        /// EqualToList and NotEqualToList take a list of values, as In and NotIn do.
+        /// </summary>
+        EqualToList,
+        NotEqualToList,
+        /// <summary>
+        /// The same test as NotEqualTo.
+        /// </summary>
+        IsNotEqualTo
     }
 }
