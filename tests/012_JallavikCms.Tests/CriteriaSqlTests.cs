@@ -170,6 +170,28 @@ namespace Jallavik.Cms.Tests
         }
 
         [Fact]
+        public void CriteriaSentThroughADataContractSerializerGivesTheSameSql()
+        {
+            var criteria = new Criteria<FolderProperty>(FolderProperty.FolderName, EkEnumeration.OrderByDirection.Descending);
+            criteria.AddFilter(FolderProperty.ParentId, CriteriaFilterOperator.In, new List<long> { 3, 4 });
+            criteria.PagingInfo = new PagingInfo(20, 2);
+            var serializer = new System.Runtime.Serialization.DataContractSerializer(typeof(Criteria<FolderProperty>), new[] { typeof(List<long>) });
+            var stream = new System.IO.MemoryStream();
+            serializer.WriteObject(stream, criteria);
+            stream.Position = 0;
+            var copy = (Criteria<FolderProperty>)serializer.ReadObject(stream);
+
+            var original = new SqlCommand();
+            var received = new SqlCommand();
+            criteria.PopulateCommand(original, FolderColumns, "content_folder_tbl");
+            copy.PopulateCommand(received, FolderColumns, "content_folder_tbl");
+
+            Assert.Equal(original.CommandText, received.CommandText);
+            Assert.Equal(21, Param(received, "@StartRow"));
+            Assert.Equal(4L, Param(received, "@p1"));
+        }
+
+        [Fact]
         public void CacheKeysDifferWhenSelectionOrPageDiffers()
         {
             Func<string, int, string> key = (name, page) =>

@@ -43,6 +43,16 @@ namespace Jallavik.Cms.Common
             this.FilterGroups = new List<CriteriaFilterGroup<T>>();
         }
 
+        /// <summary>Gives a criteria that a serializer made without a constructor its list of other filters.</summary>
+        [OnDeserialized]
+        private void OnDeserialized(StreamingContext context)
+        {
+            if (this.filters == null)
+            {
+                this.filters = new List<CriteriaFilter>();
+            }
+        }
+
         [DataMember]
         public T OrderByField { get; set; }
 

@@ -12,11 +12,9 @@ namespace Jallavik.Cms.Common
     {
         private static readonly Regex HtmlTag = new Regex(@"<\s*[a-zA-Z][^>]*>", RegexOptions.Compiled);
 
-        private readonly EkRequestInformation requestInformation;
-
+        /// <summary>A mail for the request <paramref name="requestInformation"/> (the server comes from the configuration).</summary>
         public EkMailService(EkRequestInformation requestInformation)
         {
-            this.requestInformation = requestInformation;
         }
 
         /// <summary>The recipients; several are separated by commas or semicolons.</summary>
