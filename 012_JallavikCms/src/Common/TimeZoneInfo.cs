@@ -97,26 +97,31 @@ namespace Jallavik.Cms.Common
         }
 
         /// <summary>
-        /// The zone as an iCalendar VTIMEZONE component (TZID is the display name), with its
-        /// standard time and, when it has one, its yearly daylight time rule.
+        /// The zone as an iCalendar VTIMEZONE component (TZID is the display name): its standard
+        /// time and, when it changes to daylight time this year, both yearly changes, each as
+        /// "the n-th (or last) weekday of the month".
         /// </summary>
         public string GetICalTimeZoneSection()
         {
             StringBuilder text = new StringBuilder();
             text.Append("BEGIN:VTIMEZONE\r\n");
             text.Append("TZID:").Append(this.DisplayName).Append("\r\n");
-            System.TimeZoneInfo.AdjustmentRule rule = this.zone.GetAdjustmentRules()
-                .FirstOrDefault(r => r.DateStart <= DateTime.UtcNow && r.DateEnd >= DateTime.UtcNow);
+            int year = DateTime.UtcNow.Year;
+            System.TimeZoneInfo.AdjustmentRule rule = this.zone.GetAdjustmentRules().FirstOrDefault(r =>
+                r.DaylightDelta != TimeSpan.Zero && r.DateStart.Year <= year && r.DateEnd.Year >= year);
             TimeSpan standard = this.zone.BaseUtcOffset;
-            if (rule == null || rule.DaylightDelta == TimeSpan.Zero)
+            if (rule == null)
             {
-                AppendPart(text, "STANDARD", standard, standard, null);
+                AppendPart(text, "STANDARD", new DateTime(1970, 1, 1), standard, standard, false);
             }
             else
             {
+                // A rule that spans years holds floating dates; one per period (as some systems
+                // give) holds the dates of its own year.
+                int ruleYear = rule.DateStart.Year == rule.DateEnd.Year ? rule.DateStart.Year : year;
                 TimeSpan daylight = standard + rule.DaylightDelta;
-                AppendPart(text, "STANDARD", daylight, standard, rule.DaylightTransitionEnd);
-                AppendPart(text, "DAYLIGHT", standard, daylight, rule.DaylightTransitionStart);
+                AppendPart(text, "STANDARD", TransitionDate(rule.DaylightTransitionEnd, ruleYear), daylight, standard, true);
+                AppendPart(text, "DAYLIGHT", TransitionDate(rule.DaylightTransitionStart, ruleYear), standard, daylight, true);
             }
             text.Append("END:VTIMEZONE\r\n");
             return text.ToString();
@@ -127,33 +132,46 @@ namespace Jallavik.Cms.Common
             return this.DisplayName;
         }
 
-        private static void AppendPart(StringBuilder text, string name, TimeSpan offsetFrom, TimeSpan offsetTo, System.TimeZoneInfo.TransitionTime? transition)
+        private static void AppendPart(StringBuilder text, string name, DateTime start, TimeSpan offsetFrom, TimeSpan offsetTo, bool yearly)
         {
             text.Append("BEGIN:").Append(name).Append("\r\n");
-            DateTime start = new DateTime(1970, 1, 1);
-            if (transition.HasValue)
-            {
-                System.TimeZoneInfo.TransitionTime t = transition.Value;
-                start = new DateTime(1970, t.Month, t.IsFixedDateRule ? t.Day : 1).Add(t.TimeOfDay.TimeOfDay);
-            }
             text.Append("DTSTART:").Append(start.ToString("yyyyMMdd'T'HHmmss", CultureInfo.InvariantCulture)).Append("\r\n");
             text.Append("TZOFFSETFROM:").Append(FormatOffset(offsetFrom)).Append("\r\n");
             text.Append("TZOFFSETTO:").Append(FormatOffset(offsetTo)).Append("\r\n");
-            if (transition.HasValue)
+            if (yearly)
             {
-                System.TimeZoneInfo.TransitionTime t = transition.Value;
-                text.Append("RRULE:FREQ=YEARLY;BYMONTH=").Append(t.Month);
-                if (t.IsFixedDateRule)
-                {
-                    text.Append(";BYMONTHDAY=").Append(t.Day);
-                }
-                else
-                {
-                    text.Append(";BYDAY=").Append(t.Week == 5 ? -1 : t.Week).Append(t.DayOfWeek.ToString().Substring(0, 2).ToUpperInvariant());
-                }
-                text.Append("\r\n");
+                int week = start.Day + 7 > DateTime.DaysInMonth(start.Year, start.Month) ? -1 : (start.Day - 1) / 7 + 1;
+                text.Append("RRULE:FREQ=YEARLY;BYMONTH=").Append(start.Month)
+                    .Append(";BYDAY=").Append(week).Append(start.DayOfWeek.ToString().Substring(0, 2).ToUpperInvariant())
+                    .Append("\r\n");
             }
             text.Append("END:").Append(name).Append("\r\n");
+        }
+
+        /// <summary>When the change happens in <paramref name="year"/>, in the local time before it.</summary>
+        private static DateTime TransitionDate(System.TimeZoneInfo.TransitionTime transition, int year)
+        {
+            DateTime day;
+            if (transition.IsFixedDateRule)
+            {
+                day = new DateTime(year, transition.Month, Math.Min(transition.Day, DateTime.DaysInMonth(year, transition.Month)));
+            }
+            else
+            {
+                DateTime first = new DateTime(year, transition.Month, 1);
+                day = first.AddDays(((int)transition.DayOfWeek - (int)first.DayOfWeek + 7) % 7 + 7 * (transition.Week - 1));
+                while (day.Month != transition.Month)
+                {
+                    day = day.AddDays(-7);
+                }
+            }
+            TimeSpan time = transition.TimeOfDay.TimeOfDay;
+            if (time.Seconds == 59)
+            {
+                // A change given as the last second before it (01:59:59) happens on the minute.
+                time = time.Add(TimeSpan.FromSeconds(1));
+            }
+            return day.Add(time);
         }
 
         private static string FormatOffset(TimeSpan offset)
