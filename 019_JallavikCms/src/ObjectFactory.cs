@@ -5067,14 +5067,14 @@ namespace Jallavik.Cms
                 case "User":
                     // This strategy is always present and comes ahead of search, aliasing and
                     // auditing for users.
-                    strategies.Add(new Jallavik.Cms.User.CmsUserStategy() as T);
+                    strategies.Add(new Jallavik.Cms.CmsUserStategy() as T);
                     strategies.Add(LoadStrategy<T>("Jallavik.Cms.Search.Strategies.SearchUserStrategy, Jallavik.Cms.Search.Strategies"));
                     strategies.Add(LoadStrategy<T>("Jallavik.Cms.Settings.UrlAliasing.Strategies.UserAliasStrategy, Jallavik.Cms.Settings.UrlAliasing.Strategies"));
                     if (IsCmsAuditingEnabled) { strategies.Add(LoadStrategy<T>("Cms.Extensions.Auditing.UserAuditing, Cms.Extensions.Auditing")); }
                     break;
 
                 case "WebEvent":
-                    strategies.Add(new Jallavik.Cms.Common.Calendar.CmsWebEventStrategy() as T);
+                    strategies.Add(new Jallavik.Cms.CmsWebEventStrategy() as T);
                     strategies.Add(LoadStrategy<T>("Jallavik.Cms.Search.Strategies.SearchWebEventStrategy, Jallavik.Cms.Search.Strategies"));
                     break;
 

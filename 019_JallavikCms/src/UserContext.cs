@@ -167,7 +167,7 @@ namespace Jallavik.Cms
                     var deviceOs = m_refDevice.RequestInformation.DeviceOs;
                     var deviceCriteria = new CmsDeviceConfigurationCriteria();
 
-                    deviceCriteria.OrderByField = CmsDeviceConfigurationProperty.Id;
+                    deviceCriteria.OrderByField = Jallavik.Cms.Device.CmsDeviceConfigurationProperty.Id;
                     deviceCriteria.OrderByDirection = EkEnumeration.OrderByDirection.Ascending;
 
                     // Gets all matching devices.

@@ -32,6 +32,15 @@ namespace Jallavik.Cms.Activity
             this.Comments = new List<ActivityCommentData>();
         }
 
+        /// <summary>An activity of a type, about an object, done by a user.</summary>
+        public ActivityData(long activityTypeId, long objectId, long actionUserId)
+            : this()
+        {
+            this.ActivityTypeId = activityTypeId;
+            this.ObjectId = objectId;
+            this.ActionUser.Id = actionUserId;
+        }
+
         [DataMember]
         public long ActivityTypeId { get; set; }
 

@@ -28,5 +28,6 @@ namespace Jallavik.Cms.Common
         ViewportOffsetX, // The X coordinate of the viewport.
         ViewportOffsetY, // The y coordinate of the viewport.
         Width, // The width.
+        IsTemplate, // If true, then this preview is a template's.
     }
 }

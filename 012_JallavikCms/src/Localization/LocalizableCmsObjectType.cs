@@ -19,6 +19,10 @@ namespace Jallavik.Cms.Localization
         MenuItem,
         Taxonomy,
         LocaleTaxonomy,
-        Product
+        Product,
+        /// <summary>
+        /// Content of an asset content type (a file), exported apart from other content.
+        /// </summary>
+        Asset
     };
 }

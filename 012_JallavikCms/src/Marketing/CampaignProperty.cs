@@ -14,6 +14,7 @@ namespace Jallavik.Cms.Marketing
         ProgramId, 
         AudienceSize, 
         Cost, 
-        CostModel
+        CostModel,
+        TypeName
     }
 }

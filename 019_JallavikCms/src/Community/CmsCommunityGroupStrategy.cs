@@ -4,6 +4,8 @@ namespace Jallavik.Cms.Community
     using Jallavik.Cms;
     using Jallavik.Cms.Activity;
     using Jallavik.Cms.Extensibility;
+    using Jallavik.Cms.Common;
+    using ActivityType = Jallavik.Cms.Common.EkEnumeration.CmsActivityType;
 
     /// <summary>
     /// Hooks for community group events: posts group activities to the feed and clears the group's

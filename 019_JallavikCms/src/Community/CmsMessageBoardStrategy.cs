@@ -5,6 +5,7 @@ namespace Jallavik.Cms.Community
     using Jallavik.Cms;
     using Jallavik.Cms.Activity;
     using Jallavik.Cms.Extensibility;
+    using ActivityType = Jallavik.Cms.Common.EkEnumeration.CmsActivityType;
     using Jallavik.Cms.Common;
 
     /// <summary>

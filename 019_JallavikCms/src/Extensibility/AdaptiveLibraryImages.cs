@@ -58,7 +58,7 @@ namespace Jallavik.Cms.Extensibility
 
                 // Only image items have resized copies; a missing item is skipped rather than
                 // failing.
-                if (item != null && item.LibraryType == LibraryType.Images)
+                if (item != null && item.LibraryType == LibraryType.images)
                 {
                     string filePath = GetFilePath(item);
                     processor.ClearCache(filePath);
@@ -83,7 +83,7 @@ namespace Jallavik.Cms.Extensibility
 
                 // Unlike OnBeforeDelete there is no null check, so a missing item throws and lands
                 // in the catch.
-                if (item.LibraryType == LibraryType.Images)
+                if (item.LibraryType == LibraryType.images)
                 {
                     string filePath = GetFilePath(item);
                     processor.ProcessImage(filePath);
@@ -105,7 +105,7 @@ namespace Jallavik.Cms.Extensibility
             {
                 LibraryData item = Library.GetItem(eventItem.Id);
 
-                if (item.LibraryType == LibraryType.Images)
+                if (item.LibraryType == LibraryType.images)
                 {
                     string filePath = GetFilePath(item);
 

@@ -421,7 +421,7 @@ namespace Jallavik.Cms.Search
         {
             get
             {
-                if (titleProperty == null)
+                if ((object)titleProperty == null)
                 {
                     // Unlike most properties here, Title is created without a PropertyCategory
                     // argument. Its category is whatever the single-argument CreateStringProperty
@@ -440,7 +440,7 @@ namespace Jallavik.Cms.Search
         {
             get
             {
-                if (quickLinkProperty == null)
+                if ((object)quickLinkProperty == null)
                 {
                     quickLinkProperty = PropertyExpression.CreateStringProperty(QuickLinkPropertyName, PropertyCategory.Core);
                 }
@@ -456,7 +456,7 @@ namespace Jallavik.Cms.Search
         {
             get
             {
-                if (taxonomyCategoryProperty == null)
+                if ((object)taxonomyCategoryProperty == null)
                 {
                     taxonomyCategoryProperty = PropertyExpression.CreateStringProperty(TaxonomyCategoryPropertyName, PropertyCategory.Core);
                 }
@@ -472,7 +472,7 @@ namespace Jallavik.Cms.Search
         {
             get
             {
-                if (pathProperty == null)
+                if ((object)pathProperty == null)
                 {
                     // Path, like Title, Size and HighlightedSummary, passes no category. Keep that
                     // difference in mind when adding category-based filtering.
@@ -490,7 +490,7 @@ namespace Jallavik.Cms.Search
         {
             get
             {
-                if (tagsProperty == null)
+                if ((object)tagsProperty == null)
                 {
                     tagsProperty = PropertyExpression.CreateStringProperty(TagsPropertyName, PropertyCategory.Core);
                 }
@@ -528,7 +528,7 @@ namespace Jallavik.Cms.Search
             {
                 // The backing field is named characterizationProperty, but it holds the
                 // "hithighlightedsummary" index field.
-                if (characterizationProperty == null)
+                if ((object)characterizationProperty == null)
                 {
                     characterizationProperty =
                         PropertyExpression.CreateStringProperty(HighlightedSummaryPropertyName);
@@ -563,7 +563,7 @@ namespace Jallavik.Cms.Search
         {
             get
             {
-                if (descriptionProperty == null)
+                if ((object)descriptionProperty == null)
                 {
                     descriptionProperty =
                         PropertyExpression.CreateStringProperty(DescriptionPropertyName, PropertyCategory.Core);
@@ -580,7 +580,7 @@ namespace Jallavik.Cms.Search
         {
             get
             {
-                if (authorProperty == null)
+                if ((object)authorProperty == null)
                 {
                     // Maps to "cmsauthor", not "author". Renaming the constant would break
                     // matching against the index.
@@ -684,7 +684,7 @@ namespace Jallavik.Cms.Search
         {
             get
             {
-                if (folderNameProperty == null)
+                if ((object)folderNameProperty == null)
                 {
                     folderNameProperty = PropertyExpression.CreateStringProperty(FolderNamePropertyName, PropertyCategory.Core);
                 }
@@ -768,7 +768,7 @@ namespace Jallavik.Cms.Search
         {
             get
             {
-                if (mapAddressProperty == null)
+                if ((object)mapAddressProperty == null)
                 {
                     mapAddressProperty = PropertyExpression.CreateStringProperty(MapAddressPropertyName, PropertyCategory.Core);
                 }
@@ -784,7 +784,7 @@ namespace Jallavik.Cms.Search
         {
             get
             {
-                if (folderPathProperty == null)
+                if ((object)folderPathProperty == null)
                 {
                     // Folder path ("foldernamepath") and folder id path ("folderidpath") are both
                     // strings, even though the second one holds ids.
@@ -802,7 +802,7 @@ namespace Jallavik.Cms.Search
         {
             get
             {
-                if (folderIdPathProperty == null)
+                if ((object)folderIdPathProperty == null)
                 {
                     folderIdPathProperty = PropertyExpression.CreateStringProperty(FolderIdPathPropertyName, PropertyCategory.Core);
                 }
@@ -835,7 +835,7 @@ namespace Jallavik.Cms.Search
         {
             get
             {
-                if (assetVersionProperty == null)
+                if ((object)assetVersionProperty == null)
                 {
                     // The asset version is indexed as a string, so ordering on it is textual. For
                     // example, "10" sorts before "9".

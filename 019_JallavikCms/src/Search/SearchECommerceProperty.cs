@@ -162,7 +162,7 @@ namespace Jallavik.Cms.Search
         {
             get
             {
-                if (descriptionProperty == null)
+                if ((object)descriptionProperty == null)
                 {
                     descriptionProperty = PropertyExpression.CreateStringProperty(DescriptionPropertyName, PropertyCategory.Core);
                 }
@@ -178,7 +178,7 @@ namespace Jallavik.Cms.Search
         {
             get
             {
-                if (quickLinkProperty == null)
+                if ((object)quickLinkProperty == null)
                 {
                     quickLinkProperty = PropertyExpression.CreateStringProperty(QuickLinkPropertyName, PropertyCategory.Core);
                 }
@@ -194,7 +194,7 @@ namespace Jallavik.Cms.Search
         {
             get
             {
-                if (imageUrlProperty == null)
+                if ((object)imageUrlProperty == null)
                 {
                     imageUrlProperty = PropertyExpression.CreateStringProperty(ImageUrlPropertyName, PropertyCategory.Core);
                 }
@@ -210,7 +210,7 @@ namespace Jallavik.Cms.Search
         {
             get
             {
-                if (pathProperty == null)
+                if ((object)pathProperty == null)
                 {
                     // Unlike most fields here, path is created without PropertyCategory.Core, so
                     // it uses the factory's default category.
@@ -246,7 +246,7 @@ namespace Jallavik.Cms.Search
         {
             get
             {
-                if (highlightedSummaryProperty == null)
+                if ((object)highlightedSummaryProperty == null)
                 {
                     // Created without a category, like Path, Title and Size.
                     highlightedSummaryProperty = PropertyExpression.CreateStringProperty(HighlightedSummaryPropertyName);
@@ -315,7 +315,7 @@ namespace Jallavik.Cms.Search
         {
             get
             {
-                if (skuNumberProperty == null)
+                if ((object)skuNumberProperty == null)
                 {
                     skuNumberProperty = PropertyExpression.CreateStringProperty(SkuNumberPropertyName, PropertyCategory.Core);
                 }
@@ -476,7 +476,7 @@ namespace Jallavik.Cms.Search
         {
             get
             {
-                if (titleProperty == null)
+                if ((object)titleProperty == null)
                 {
                     // Title takes the default category, unlike the Core product fields.
                     titleProperty = PropertyExpression.CreateStringProperty(TitlePropertyName);

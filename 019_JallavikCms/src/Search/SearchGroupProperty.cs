@@ -94,7 +94,7 @@ namespace Jallavik.Cms.Search
         {
             get
             {
-                if (nameProperty == null)
+                if ((object)nameProperty == null)
                 {
                     nameProperty = PropertyExpression.CreateStringProperty(NamePropertyName, PropertyCategory.Core);
                 }
@@ -110,7 +110,7 @@ namespace Jallavik.Cms.Search
         {
             get
             {
-                if (quickLinkProperty == null)
+                if ((object)quickLinkProperty == null)
                 {
                     quickLinkProperty = PropertyExpression.CreateStringProperty(QuickLinkPropertyName, PropertyCategory.Core);
                 }
@@ -126,7 +126,7 @@ namespace Jallavik.Cms.Search
         {
             get
             {
-                if (taxonomyCategoryProperty == null)
+                if ((object)taxonomyCategoryProperty == null)
                 {
                     taxonomyCategoryProperty = PropertyExpression.CreateStringProperty(TaxonomyCategoryPropertyName, PropertyCategory.Core);
                 }
@@ -176,7 +176,7 @@ namespace Jallavik.Cms.Search
         {
             get
             {
-                if (locationProperty == null)
+                if ((object)locationProperty == null)
                 {
                     locationProperty = PropertyExpression.CreateStringProperty(LocationPropertyName, PropertyCategory.Core);
                 }
@@ -192,7 +192,7 @@ namespace Jallavik.Cms.Search
         {
             get
             {
-                if (shortDescriptionProperty == null)
+                if ((object)shortDescriptionProperty == null)
                 {
                     shortDescriptionProperty = PropertyExpression.CreateStringProperty(ShortDescriptionPropertyName, PropertyCategory.Core);
                 }
@@ -208,7 +208,7 @@ namespace Jallavik.Cms.Search
         {
             get
             {
-                if (longDescriptionProperty == null)
+                if ((object)longDescriptionProperty == null)
                 {
                     longDescriptionProperty = PropertyExpression.CreateStringProperty(LongDescriptionPropertyName, PropertyCategory.Core);
                 }
@@ -224,7 +224,7 @@ namespace Jallavik.Cms.Search
         {
             get
             {
-                if (pathProperty == null)
+                if ((object)pathProperty == null)
                 {
                     pathProperty = PropertyExpression.CreateStringProperty(PathPropertyName, PropertyCategory.Core);
                 }
@@ -240,7 +240,7 @@ namespace Jallavik.Cms.Search
         {
             get
             {
-                if (tagsProperty == null)
+                if ((object)tagsProperty == null)
                 {
                     tagsProperty = PropertyExpression.CreateStringProperty(TagsPropertyName, PropertyCategory.Core);
                 }
@@ -273,7 +273,7 @@ namespace Jallavik.Cms.Search
         {
             get
             {
-                if (highlightedSummaryProperty == null)
+                if ((object)highlightedSummaryProperty == null)
                 {
                     // Highlighted summary, Title and Size omit the category, so they take the
                     // factory default instead of Core.
@@ -291,7 +291,7 @@ namespace Jallavik.Cms.Search
         {
             get
             {
-                if (avatarProperty == null)
+                if ((object)avatarProperty == null)
                 {
                     avatarProperty = PropertyExpression.CreateStringProperty(AvatarPropertyName, PropertyCategory.Core);
                 }
@@ -324,7 +324,7 @@ namespace Jallavik.Cms.Search
         {
             get
             {
-                if (titleProperty == null)
+                if ((object)titleProperty == null)
                 {
                     titleProperty = PropertyExpression.CreateStringProperty(TitlePropertyName);
                 }
@@ -356,7 +356,7 @@ namespace Jallavik.Cms.Search
         {
             get
             {
-                if (emailAddressProperty == null)
+                if ((object)emailAddressProperty == null)
                 {
                     emailAddressProperty = PropertyExpression.CreateStringProperty(EmailAddressPropertyName, PropertyCategory.Core);
                 }

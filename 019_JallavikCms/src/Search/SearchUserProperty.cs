@@ -120,7 +120,7 @@ namespace Jallavik.Cms.Search
         {
             get
             {
-                if (userNameProperty == null)
+                if ((object)userNameProperty == null)
                 {
                     userNameProperty = PropertyExpression.CreateStringProperty(UserNamePropertyName, PropertyCategory.Core);
                 }
@@ -136,7 +136,7 @@ namespace Jallavik.Cms.Search
         {
             get
             {
-                if (emailAddressProperty == null)
+                if ((object)emailAddressProperty == null)
                 {
                     emailAddressProperty = PropertyExpression.CreateStringProperty(EmailAddressPropertyName, PropertyCategory.Core);
                 }
@@ -152,7 +152,7 @@ namespace Jallavik.Cms.Search
         {
             get
             {
-                if (displayNameProperty == null)
+                if ((object)displayNameProperty == null)
                 {
                     displayNameProperty = PropertyExpression.CreateStringProperty(DisplayNamePropertyName, PropertyCategory.Core);
                 }
@@ -168,7 +168,7 @@ namespace Jallavik.Cms.Search
         {
             get
             {
-                if (quickLinkProperty == null)
+                if ((object)quickLinkProperty == null)
                 {
                     quickLinkProperty = PropertyExpression.CreateStringProperty(QuickLinkPropertyName, PropertyCategory.Core);
                 }
@@ -184,7 +184,7 @@ namespace Jallavik.Cms.Search
         {
             get
             {
-                if (taxonomyCategoryProperty == null)
+                if ((object)taxonomyCategoryProperty == null)
                 {
                     taxonomyCategoryProperty = PropertyExpression.CreateStringProperty(TaxonomyCategoryPropertyName, PropertyCategory.Core);
                 }
@@ -200,7 +200,7 @@ namespace Jallavik.Cms.Search
         {
             get
             {
-                if (pathProperty == null)
+                if ((object)pathProperty == null)
                 {
                     // Path, HighlightedSummary and Size are created without a category, unlike the
                     // Core properties.
@@ -218,7 +218,7 @@ namespace Jallavik.Cms.Search
         {
             get
             {
-                if (tagsProperty == null)
+                if ((object)tagsProperty == null)
                 {
                     tagsProperty = PropertyExpression.CreateStringProperty(TagsPropertyName, PropertyCategory.Core);
                 }
@@ -251,7 +251,7 @@ namespace Jallavik.Cms.Search
         {
             get
             {
-                if (highlightedSummaryProperty == null)
+                if ((object)highlightedSummaryProperty == null)
                 {
                     highlightedSummaryProperty = PropertyExpression.CreateStringProperty(HighlightedSummaryPropertyName);
                 }
@@ -283,7 +283,7 @@ namespace Jallavik.Cms.Search
         {
             get
             {
-                if (avatarProperty == null)
+                if ((object)avatarProperty == null)
                 {
                     avatarProperty = PropertyExpression.CreateStringProperty(AvatarPropertyName, PropertyCategory.Core);
                 }
@@ -347,7 +347,7 @@ namespace Jallavik.Cms.Search
         {
             get
             {
-                if (mapAddressProperty == null)
+                if ((object)mapAddressProperty == null)
                 {
                     mapAddressProperty = PropertyExpression.CreateStringProperty(MapAddressPropertyName, PropertyCategory.Core);
                 }
@@ -379,7 +379,7 @@ namespace Jallavik.Cms.Search
         {
             get
             {
-                if (firstNameProperty == null)
+                if ((object)firstNameProperty == null)
                 {
                     firstNameProperty = PropertyExpression.CreateStringProperty(FirstNamePropertyName, PropertyCategory.Core);
                 }
@@ -395,7 +395,7 @@ namespace Jallavik.Cms.Search
         {
             get
             {
-                if (lastNameProperty == null)
+                if ((object)lastNameProperty == null)
                 {
                     lastNameProperty = PropertyExpression.CreateStringProperty(LastNamePropertyName, PropertyCategory.Core);
                 }
@@ -428,7 +428,7 @@ namespace Jallavik.Cms.Search
         {
             get
             {
-                if (friendsProperty == null)
+                if ((object)friendsProperty == null)
                 {
                     friendsProperty = PropertyExpression.CreateStringProperty(FriendsPropertyName, PropertyCategory.Core);
                 }

@@ -2818,11 +2818,18 @@ Public Class EkEnumeration
     End Enum
     ''' <summary>Activity type ids; the numbers are ActivityType's.</summary>
     Public Enum CmsActivityType
+        CreateContentMessage = 13
+        CreateMessage = 15
+        CreateGroupMessage = 17
+        CreateMicroMessage = 19
+        CreateGroup = 22
+        JoinGroup = 23
         UserAddedFriend = 24
         CreateCalendarEvent = 25
         UpdateCalendarEvent = 26
         CreateGroupCalendarEvent = 27
         UpdateGroupCalendarEvent = 28
+        CreateGroupBoardContentMessage = 29
     End Enum
     ''' <summary>Group kinds; the numbers are GroupType's.</summary>
     Public Enum CmsGroupType

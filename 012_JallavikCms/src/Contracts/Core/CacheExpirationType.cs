@@ -16,6 +16,11 @@ namespace Jallavik.Cms.Contracts.Core
         Absolute = 1,
 
         /// <summary>
+        /// A fixed deadline and a sliding window together (CacheService applies the sliding one)
+        /// </summary>
+        Both = 2,
+
+        /// <summary>
         /// After the specified time has elapsed, the cached object will be removed
         /// </summary>
         Sliding = 3

@@ -62,9 +62,9 @@ namespace Jallavik.Cms.BusinessObjects.Localization
                 return;
 
             Log.WriteInfo("AutoPseudoLocalize ID: " + contentData.Id);
-            LocalizableCmsObjectType objectType = LocalizableCmsObjectType.ContentBase;
+            LocalizableCmsObjectType objectType = LocalizableCmsObjectType.Content;
             // Asset content types are exported as Asset objects; all other content goes out as
-            // ContentBase.
+            // Content.
             if (Jallavik.Cms.Common.EkConstants.IsAssetContentType(contentData.ContType, true))
                 objectType = LocalizableCmsObjectType.Asset;
             LocalizationExportJob job = new LocalizationExportJob("Automatic Pseudo Localization");

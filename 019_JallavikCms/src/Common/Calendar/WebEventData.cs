@@ -227,7 +227,7 @@ namespace Jallavik.Cms.Common.Calendar
 
         public bool IsRecurring
         {
-            get { return this.Recurrence != null && this.Recurrence.RecurrenceType != EkEnumeration.RecurrenceType.NonRecurring; }
+            get { return this.Recurrence != null && this.Recurrence.RecurrenceType != RecurrenceType.None; }
         }
 
         /// <summary>

@@ -20,7 +20,7 @@ namespace Jallavik.Cms.Framework.Search
         /// <summary>
         /// Returns an empty string unless the result has both the QuickLink and SiteId columns.
         /// </summary>
-        public static string GetAbsoluteQuicklink(SearchResultData result, EkRequestInformation requestInformation, string stagingDomain, string productionDomain)
+        public static string GetAbsoluteQuicklink(Jallavik.Cms.Search.SearchResultData result, EkRequestInformation requestInformation, string stagingDomain, string productionDomain)
         {
             string output = string.Empty;
             if (result.HasColumn(SearchContentProperty.QuickLink) && result.HasColumn(SearchContentProperty.SiteId))
