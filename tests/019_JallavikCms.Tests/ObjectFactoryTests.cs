@@ -3,6 +3,9 @@ using Jallavik.Cms.Common;
 using Jallavik.Cms.Extensibility;
 using Xunit;
 
+// ObjectFactory reads its configuration sections once, when first used; the tests share it.
+[assembly: CollectionBehavior(DisableTestParallelization = true)]
+
 namespace Jallavik.Cms.Tests
 {
     /// <summary>

@@ -17,6 +17,15 @@ namespace Jallavik.Cms.Tests
     }
 
     /// <summary>
+    /// The search provider that App.config maps: the expressions only ask for its type.
+    /// </summary>
+    public class TestSearchProvider : ISearchProvider
+    {
+        public SearchResponseData Search(KeywordSearchCriteria criteria) { throw new System.NotSupportedException(); }
+        public SearchResponseData Search(AdvancedSearchCriteria criteria) { throw new System.NotSupportedException(); }
+    }
+
+    /// <summary>
     /// Writes the tree it walks, e.g. And(Eq(contentid,5),Contains(title,"x")).
     /// </summary>
     internal class TreeWriter : ExpressionVisitor
