@@ -5,7 +5,6 @@ using System.IO;
 namespace Jallavik.FileSync.Common
 {
     using Jallavik.Cms.CoreService;
-    using Jallavik.FileSync.Common.FileSystem;
     using Jallavik.Sync.Framework;
     using ES = Jallavik.Cms.CoreService;
 

@@ -5,7 +5,6 @@ using Microsoft.Practices.EnterpriseLibrary.ExceptionHandling;
 using Microsoft.Practices.Unity.InterceptionExtension;
 using Microsoft.Synchronization.Files;
 
-using Jallavik.FileSync.Common.Utility;
 
 namespace Jallavik.FileSync.Common
 {

@@ -8,7 +8,6 @@ using Microsoft.Practices.EnterpriseLibrary.ExceptionHandling;
 using Microsoft.Practices.Unity.InterceptionExtension;
 using Microsoft.Synchronization.Files.Extended;
 
-using Jallavik.FileSync.Common.Utility;
 using Jallavik.Sync.Framework;
 
 namespace Jallavik.FileSync.Common

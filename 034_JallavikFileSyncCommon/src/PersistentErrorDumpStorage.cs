@@ -1,5 +1,3 @@
-using Jallavik.ASM.FileHandler;
-using Jallavik.FileSync.Infrastructure;
 using System;
 using System.Collections.Generic;
 using System.IO;

@@ -8,7 +8,6 @@ namespace Jallavik.FileSync.Common
 	using System.Linq;
 	
 	using Jallavik.FileSync.Common.DataConfiguration;
-	using Jallavik.FileSync.Common.IO;
 	using Jallavik.Sync.Framework;
 
 	#endregion                              // Namespace Linking

@@ -1,4 +1,3 @@
-using Jallavik.Sync.Framework.Entities;
 
 namespace Jallavik.FileSync.Common
 {

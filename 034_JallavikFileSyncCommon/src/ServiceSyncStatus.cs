@@ -1,7 +1,6 @@
 using System;
 using System.Collections.Generic;
 using System.Linq;
-using Jallavik.ASM.WindowsServices.LoadBalanceQueues;
 using Jallavik.WindowsServices.Common;
 
 namespace Jallavik.FileSync.Common

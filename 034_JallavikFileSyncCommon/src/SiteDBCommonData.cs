@@ -6,7 +6,6 @@ using System.Configuration;
 using Jallavik.ASM.AssetConfig;
 using Jallavik.Cms.Common;
 using Jallavik.FileSync.Common.DataConfiguration;
-using Jallavik.FileSync.Common.DataConfiguration.DatabaseEncryptionLibrary;
 using Jallavik.WindowsServices.Common;
 using Microsoft.Practices.EnterpriseLibrary.Data;
 

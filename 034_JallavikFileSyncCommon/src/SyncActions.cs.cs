@@ -5,7 +5,6 @@ using System.Linq;
 using System.Runtime.Serialization;
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Core;
-using Jallavik.FileSync.Common.Setting;
 using Jallavik.Cms.Common.EkFileSyncScopeFilterExtensions;
 
 namespace Jallavik.FileSync.Common

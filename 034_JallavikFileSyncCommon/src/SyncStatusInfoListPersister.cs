@@ -3,7 +3,7 @@ using System.IO;
 using System.Linq;
 using System.Threading;
 using System.Xml.Linq;
-using WriterCategories = Jallavik.FileSync.Common.ConsoleWriterCategories;
+using WriterCategories = Jallavik.FileSync.Common.WriterCategories;
 namespace Jallavik.FileSync.Common
 {
     /// <summary>

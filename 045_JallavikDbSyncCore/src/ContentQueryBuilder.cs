@@ -1,7 +1,6 @@
 namespace Jallavik.DbSync.Core
 {
     using System;
-    using global::Jallavik.Cms.Package;
     using global::Jallavik.FileSync.Common;
 
     /// <summary>

@@ -237,7 +237,7 @@ namespace Microsoft.Synchronization.Data
 
         public override void ProcessFullEnumerationChangeBatch(ConflictResolutionPolicy resolutionPolicy, FullEnumerationChangeBatch sourceChanges, object changeDataRetriever, SyncCallbacks syncCallbacks, SyncSessionStatistics sessionStatistics)
         {
-            ProcessChangeBatch(resolutionPolicy, sourceChanges, changeDataRetriever, syncCallbacks, sessionStatistics);
+            OnChangesApplied(new DbChangesAppliedEventArgs(changeDataRetriever as DbSyncContext ?? new DbSyncContext { ScopeName = ScopeName }));
         }
     }
 }

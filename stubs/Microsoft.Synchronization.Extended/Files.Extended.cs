@@ -165,6 +165,16 @@ namespace Microsoft.Synchronization.Files.Extended
         public int PercentCopied { get; private set; }
     }
 
+    /// <summary>The data of one file change: its metadata, where it is, and its content.</summary>
+    public interface IFileDataRetriever
+    {
+        FileData FileData { get; }
+        string RelativeDirectoryPath { get; }
+        string AbsoluteSourceFilePath { get; }
+        Stream FileStream { get; }
+        uint GetFileHash(ref byte[] fileHash, out uint fileHashLength);
+    }
+
     /// <summary>The file system provider of a folder.</summary>
     public class FileSyncProvider : KnowledgeSyncProvider, IDisposable
     {

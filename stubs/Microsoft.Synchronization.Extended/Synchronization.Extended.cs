@@ -129,11 +129,11 @@ namespace Microsoft.Synchronization.Extended
 
     /// <summary>A batch of changes a source sends to a destination.</summary>
     [Serializable]
-    public class ChangeBatch : IEnumerable<ItemChange>
+    public abstract class ChangeBatchBase : IEnumerable<ItemChange>
     {
         private readonly List<ItemChange> _changes = new List<ItemChange>();
 
-        public ChangeBatch(SyncIdFormatGroup idFormats, SyncKnowledge destinationKnowledge, ForgottenKnowledge sourceForgottenKnowledge)
+        protected ChangeBatchBase(SyncIdFormatGroup idFormats, SyncKnowledge destinationKnowledge, ForgottenKnowledge sourceForgottenKnowledge)
         {
             IdFormats = idFormats;
             DestinationKnowledge = destinationKnowledge;
@@ -151,14 +151,21 @@ namespace Microsoft.Synchronization.Extended
 
         public byte[] Serialize() { return Serializer.ToBytes(this); }
 
-        public static ChangeBatch Deserialize(SyncIdFormatGroup idFormats, byte[] data) { return (ChangeBatch)Serializer.FromBytes(data); }
-
         public IEnumerator<ItemChange> GetEnumerator() { return _changes.GetEnumerator(); }
         System.Collections.IEnumerator System.Collections.IEnumerable.GetEnumerator() { return GetEnumerator(); }
     }
 
     [Serializable]
-    public class FullEnumerationChangeBatch : ChangeBatch
+    public class ChangeBatch : ChangeBatchBase
+    {
+        public ChangeBatch(SyncIdFormatGroup idFormats, SyncKnowledge destinationKnowledge, ForgottenKnowledge sourceForgottenKnowledge)
+            : base(idFormats, destinationKnowledge, sourceForgottenKnowledge) { }
+
+        public static ChangeBatch Deserialize(SyncIdFormatGroup idFormats, byte[] data) { return (ChangeBatch)Serializer.FromBytes(data); }
+    }
+
+    [Serializable]
+    public class FullEnumerationChangeBatch : ChangeBatchBase
     {
         public FullEnumerationChangeBatch(SyncIdFormatGroup idFormats, SyncKnowledge destinationKnowledge, ForgottenKnowledge sourceForgottenKnowledge)
             : base(idFormats, destinationKnowledge, sourceForgottenKnowledge) { }
@@ -365,6 +372,20 @@ namespace Microsoft.Synchronization.Extended
             var h = StateChanged;
             if (h != null && old != newState) h(this, new SyncOrchestratorStateChangedEventArgs(old, newState));
         }
+    }
+
+    /// <summary>What a destination asks a change data retriever for: one change.</summary>
+    public class LoadChangeContext
+    {
+        public LoadChangeContext(ItemChange itemChange) { ItemChange = itemChange; }
+        public ItemChange ItemChange { get; private set; }
+    }
+
+    /// <summary>Hands the data of the changes of a batch to the destination provider.</summary>
+    public interface IChangeDataRetriever
+    {
+        SyncIdFormatGroup IdFormats { get; }
+        object LoadChangeData(LoadChangeContext loadChangeContext);
     }
 
     internal static class Serializer

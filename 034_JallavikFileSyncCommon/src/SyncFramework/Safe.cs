@@ -8,7 +8,7 @@ namespace Jallavik.Sync.Framework
     public static class Safe
     {
         /// <summary>True when the collection is there and holds at least one item.</summary>
-        public static bool List(IEnumerable list)
+        public static bool List(this IEnumerable list)
         {
             if (list == null) return false;
             ICollection collection = list as ICollection;
@@ -17,7 +17,7 @@ namespace Jallavik.Sync.Framework
         }
 
         /// <summary>True when the typed collection is there and holds at least one item.</summary>
-        public static bool GList<T>(IEnumerable<T> list)
+        public static bool GList<T>(this IEnumerable<T> list)
         {
             return list != null && list.Any();
         }

@@ -1,0 +1,200 @@
+using System;
+using System.Collections.Generic;
+using System.Linq;
+using System.Runtime.Serialization;
+using Jallavik.Sync.Framework;
+
+namespace Jallavik.FileSync.Common
+{
+    /// <summary>
+    /// What an entity sync (content, folder, taxonomy, template file) carries: the profile it runs
+    /// under and the criteria that select the entities.
+    /// </summary>
+    [DataContract]
+    [Serializable]
+    public abstract class BaseSyncEnvelope<T> where T : class, new()
+    {
+        protected List<T> _criteriaList;
+
+        [DataMember]
+        public SyncProfileActions SyncProfile { get; set; }
+
+        [DataMember]
+        public List<T> CriteriaList
+        {
+            get { return _criteriaList; }
+            set { _criteriaList = value; }
+        }
+
+        /// <summary>The request state of the profile the envelope runs under.</summary>
+        public ESyncRequestState RequestState
+        {
+            get { return this.SyncProfile == null ? null : this.SyncProfile.RequestState; }
+        }
+
+        /// <summary>Gives a missing profile or criteria list an empty one.</summary>
+        public void Initialize()
+        {
+            if (this.SyncProfile == null)
+            {
+                this.SyncProfile = new SyncProfileActions();
+            }
+
+            if (_criteriaList == null)
+            {
+                _criteriaList = new List<T>();
+            }
+        }
+
+        /// <summary>Throws when the envelope has no profile or no criteria.</summary>
+        public virtual void Validate()
+        {
+            if (this.SyncProfile == null)
+            {
+                throw new ArgumentNullException("SyncProfile", "SyncProfile cannot be NULL.");
+            }
+
+            if (!Safe.List(_criteriaList))
+            {
+                throw new ArgumentNullException("CriteriaList", "CriteriaList cannot be NULL or empty.");
+            }
+        }
+    }
+
+    /// <summary>A content sync: the content items (id and language) to sync.</summary>
+    [DataContract]
+    [Serializable]
+    public class ContentSyncEnvelope : BaseSyncEnvelope<ContentSyncCriteria>, ICloneable
+    {
+        public ContentSyncEnvelope()
+        {
+            this.Initialize();
+        }
+
+        public ContentSyncEnvelope(SyncProfileActions profile, List<ContentSyncCriteria> criteria)
+        {
+            this.SyncProfile = profile;
+            this.CriteriaList = criteria;
+            this.Initialize();
+        }
+
+        /// <summary>Set once the global sync flag of the content has been checked (and to its result).</summary>
+        [DataMember]
+        public bool? GlobalFlagValidated { get; set; }
+
+        public List<Jallavik.Cms.CoreService.ContentIdentifier> CreateContentIdentifiers()
+        {
+            return this.CriteriaList.Select(p => APITypeConverter.Convert(p)).ToList();
+        }
+
+        public object Clone()
+        {
+            return this.MemberwiseClone();
+        }
+    }
+
+    /// <summary>A content sync that creates the content on the other side (same criteria as a content sync).</summary>
+    [DataContract]
+    [Serializable]
+    public class CreateContentSyncEnvelope : ContentSyncEnvelope
+    {
+        public CreateContentSyncEnvelope()
+        {
+        }
+
+        public CreateContentSyncEnvelope(SyncProfileActions profile, List<ContentSyncCriteria> criteria)
+            : base(profile, criteria)
+        {
+        }
+    }
+
+    /// <summary>A folder sync: the folders to sync.</summary>
+    [DataContract]
+    [Serializable]
+    public class FolderSyncEnvelope : BaseSyncEnvelope<FolderSyncCriteria>, ICloneable
+    {
+        public FolderSyncEnvelope()
+        {
+            this.Initialize();
+        }
+
+        public FolderSyncEnvelope(SyncProfileActions profile, List<FolderSyncCriteria> criteria)
+        {
+            this.SyncProfile = profile;
+            this.CriteriaList = criteria;
+            this.Initialize();
+        }
+
+        public List<Jallavik.Cms.CoreService.FolderIdentifier> CreateFolderIdentifiers()
+        {
+            return this.CriteriaList.Select(p => APITypeConverter.Convert(p)).ToList();
+        }
+
+        public object Clone()
+        {
+            return this.MemberwiseClone();
+        }
+    }
+
+    /// <summary>A template file sync: the files and folders under the site's template folder to sync.</summary>
+    [DataContract]
+    [Serializable]
+    public class TemplateFileSyncEnvelope : BaseSyncEnvelope<TemplateFileSyncCriteria>, ICloneable
+    {
+        public TemplateFileSyncEnvelope()
+        {
+            this.Initialize();
+        }
+
+        public TemplateFileSyncEnvelope(SyncProfileActions profile, TemplateFileSyncCriteria criteria)
+        {
+            this.SyncProfile = profile;
+            this.CriteriaList = new List<TemplateFileSyncCriteria>();
+            if (criteria != null)
+            {
+                this.CriteriaList.Add(criteria);
+            }
+
+            this.Initialize();
+        }
+
+        /// <summary>The one criteria of the envelope (a template file sync carries a single set of paths).</summary>
+        public TemplateFileSyncCriteria Criteria
+        {
+            get
+            {
+                this.Initialize();
+                if (this.CriteriaList.Count == 0)
+                {
+                    this.CriteriaList.Add(new TemplateFileSyncCriteria());
+                }
+
+                return this.CriteriaList[0];
+            }
+        }
+
+        public Jallavik.Cms.CoreService.TemplateFileIdentifiers CreateTemplateFileIdentifiers()
+        {
+            var identifiers = new Jallavik.Cms.CoreService.TemplateFileIdentifiers();
+            foreach (TemplateFileSyncCriteria criteria in this.CriteriaList)
+            {
+                if (Safe.List(criteria.LocalFilePaths))
+                {
+                    identifiers.LocalFilePaths.AddRange(criteria.LocalFilePaths);
+                }
+
+                if (Safe.List(criteria.LocalFolderPaths))
+                {
+                    identifiers.LocalFolderPaths.AddRange(criteria.LocalFolderPaths);
+                }
+            }
+
+            return identifiers;
+        }
+
+        public object Clone()
+        {
+            return this.MemberwiseClone();
+        }
+    }
+}
