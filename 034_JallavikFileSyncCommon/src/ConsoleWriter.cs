@@ -170,6 +170,15 @@ namespace Jallavik.FileSync.Common
         }
 
         /// <summary>
+        /// Writes out exception data like <see cref="WriteLine(Exception, string, int, object[])"/>,
+        /// with the values the caller was working on (callers name them args).
+        /// </summary>
+        public static void WriteLine(Exception ex, params object[] args)
+        {
+            WriteLine(ex, string.Empty, 0, args);
+        }
+
+        /// <summary>
         /// Writes out exception data to the log/debug/console outputs under the <see cref="WriterCategories.Error"/> category
         /// Also sends an e-mail notification
         /// See <see cref="WriteLine(string, Exception, string, int, object[])"/> for more details
