@@ -419,4 +419,79 @@ Partial Public Class EkLibraryRW
 
 #End Region
 
+#Region "Permissions, ratings, distribution, taxonomy configuration"
+
+    ''' <summary>
+    ''' Removes the permission rows of a folder (FolderID numeric: every language) or of a content
+    ''' item (ContentID, in the request's language unless that is -1). False (no error), as the
+    ''' delete chain reads it.
+    ''' </summary>
+    Public Function DeleteAllItemPermissions(ByVal PermissionObj As Collection) As Boolean
+        If Not EnsureValidLanguage() Then
+            Return False
+        End If
+        If IsNumeric(PermissionObj("FolderID")) Then
+            ExecLibrarySql("DELETE FROM permissions_tbl WHERE folder_id = @id", "@id", CLng(PermissionObj("FolderID")))
+        Else
+            ExecLibrarySql("DELETE FROM permissions_tbl WHERE content_id = @id AND (@content_language = -1 OR content_language = @content_language)",
+                           "@id", CLng(PermissionObj("ContentID")), "@content_language", m_objRI.ContentLanguage)
+        End If
+        Return False
+    End Function
+
+    ''' <summary>Removes the ratings of the content given between FromDate and ToDate.</summary>
+    Public Sub PurgeContentRatings(ByVal ContentId As Long, ByVal FromDate As Date, ByVal ToDate As Date)
+        ExecLibrarySql("DELETE FROM content_rating_tbl WHERE content_id = @content_id AND rating_date BETWEEN @from_date AND @to_date",
+                       "@content_id", ContentId, "@from_date", If(FromDate < New Date(1753, 1, 1), New Date(1753, 1, 1), FromDate), "@to_date", If(ToDate > New Date(9999, 12, 31), New Date(9999, 12, 31), ToDate))
+    End Sub
+
+    ''' <summary>Forgets which content the item was distributed from (cms_DeleteDistributionRelationship).</summary>
+    Public Sub DeleteDistributionRelationship(ByVal SourceContentId As Long, ByVal LanguageId As Integer)
+        Using conn As New SqlConnection(m_objRI.ConnectionString), command As New SqlCommand("cms_DeleteDistributionRelationship", conn)
+            command.CommandType = CommandType.StoredProcedure
+            command.Parameters.Add("@source_content_id", SqlDbType.BigInt).Value = SourceContentId
+            command.Parameters.Add("@language_id", SqlDbType.Int).Value = LanguageId
+            conn.Open()
+            command.ExecuteNonQuery()
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Sets which configurations (the comma-separated ids of ConfigList) the taxonomy is used
+    ''' with, in LanguageId (-1: every language it has).
+    ''' </summary>
+    Public Sub UpdateTaxonomyConfig(ByVal TaxonomyId As Long, ByVal LanguageId As Integer, ByVal ConfigList As String)
+        ExecLibrarySql("DELETE FROM taxonomy_config_tbl WHERE taxonomy_id = @taxonomy_id AND (@taxonomy_language_id = -1 OR taxonomy_language_id = @taxonomy_language_id)",
+                       "@taxonomy_id", TaxonomyId, "@taxonomy_language_id", LanguageId)
+        For Each id As String In GetValididatedLongIntList(If(ConfigList, "")).Split(","c)
+            If id.Length = 0 Then Continue For
+            If LanguageId = -1 Then
+                ExecLibrarySql("INSERT INTO taxonomy_config_tbl (taxonomy_id, taxonomy_language_id, config_id) SELECT DISTINCT taxonomy_id, taxonomy_language_id, @config_id FROM taxonomy_tbl WHERE taxonomy_id = @taxonomy_id",
+                               "@config_id", CLng(id), "@taxonomy_id", TaxonomyId)
+            Else
+                ExecLibrarySql("INSERT INTO taxonomy_config_tbl (taxonomy_id, taxonomy_language_id, config_id) VALUES (@taxonomy_id, @taxonomy_language_id, @config_id)",
+                               "@taxonomy_id", TaxonomyId, "@taxonomy_language_id", LanguageId, "@config_id", CLng(id))
+            End If
+        Next
+    End Sub
+
+    Public Sub UpdateTaxonomyConfig(ByVal TaxonomyId As Long, ByVal ConfigList As String)
+        UpdateTaxonomyConfig(TaxonomyId, -1, ConfigList)
+    End Sub
+
+    Public Function GetAllConfigIdListByTaxonomy(ByVal TaxonomyId As Long, ByVal LanguageId As Integer) As List(Of Integer)
+        Dim ids As New List(Of Integer)
+        For Each row As Collection In ReadLibraryRows(Function(dr)
+                                                          Dim r As New Collection
+                                                          r.Add(CInt(dr("config_id")), "ID")
+                                                          Return r
+                                                      End Function, "SELECT DISTINCT config_id FROM taxonomy_config_tbl WHERE taxonomy_id = @taxonomy_id AND (@taxonomy_language_id = -1 OR taxonomy_language_id = @taxonomy_language_id) ORDER BY config_id",
+                                                      "@taxonomy_id", TaxonomyId, "@taxonomy_language_id", LanguageId)
+            ids.Add(CInt(row("ID")))
+        Next
+        Return ids
+    End Function
+
+#End Region
+
 End Class
