@@ -1,5 +1,6 @@
 #Region "Imports"
 
+Imports System.Data.Common
 Imports System.Data.SqlClient
 Imports System.Text
 Imports Jallavik.Cms.Common
@@ -507,6 +508,27 @@ Partial Public Class EkLibraryRW
         End If
         values.Add(value, key)
     End Sub
+
+#End Region
+
+#Region "Provider commands"
+
+    ''' <summary>A connection of the site's provider; returned closed, callers open and dispose it.</summary>
+    Protected Function GetDBConnection() As DbConnection
+        Dim connection As DbConnection = Provider.CreateConnection()
+        connection.ConnectionString = m_objRI.ConnectionString
+        Return connection
+    End Function
+
+    ''' <summary>A stored-procedure command on the connection; it also becomes Me.Command.</summary>
+    Protected Function GetDBCommand(ByVal connection As DbConnection, ByVal proc As String) As DbCommand
+        Me.Command = Provider.CreateCommand()
+        Me.Command.CommandType = CommandType.StoredProcedure
+        Me.Command.CommandText = proc
+        Me.Command.Connection = connection
+        Me.Command.Parameters.Clear()
+        Return Me.Command
+    End Function
 
 #End Region
 
