@@ -494,4 +494,48 @@ Partial Public Class EkLibraryRW
 
 #End Region
 
+#Region "Library search"
+
+    ''' <summary>
+    ''' The library items in the folders of FolderIds whose title (or, when asked, file name with
+    ''' SearchLink, summary with SearchTeaser) holds SearchParams("SearchTerm"), of library type
+    ''' LibTypeID (0: any), owned by OwnerId (0: anyone), in ContentLanguage (-1: any), last edited
+    ''' by LastEditorsLastName when one is given, and, when ContentIds lists any, linked to one of
+    ''' those content items. One Collection an item: LibID, LibTitle, LibTypeID, FileName, ParentID,
+    ''' ContentID, ContentLanguage, ContentType, ContentTeaser, ContentExist, Private.
+    ''' </summary>
+    Public Function GetInternalLibrarySearch(ByVal SearchParams As Collection, ByVal OwnerId As Long, ByVal FolderIds As String, ByVal ContentIds As String) As Collection
+        Dim term As String = "%" & ValueOrEmpty(SearchParams, "SearchTerm") & "%"
+        Dim textMatch As String = "l.lib_title LIKE @term"
+        If EkFunctions.DoesKeyExist(SearchParams, "SearchLink") AndAlso CBool(SearchParams("SearchLink")) Then textMatch &= " OR l.filename LIKE @term"
+        If EkFunctions.DoesKeyExist(SearchParams, "SearchTeaser") AndAlso CBool(SearchParams("SearchTeaser")) Then textMatch &= " OR c.content_teaser LIKE @term"
+        Dim contentIdList As String = GetValididatedLongIntList(If(ContentIds, ""))
+        Dim sql As String = "SELECT l.lib_id, l.lib_title, l.libtype_id, l.filename, l.parent_id, l.content_id, l.content_language, c.content_type, c.content_teaser, f.private_content " &
+            "FROM library l LEFT JOIN content c ON c.content_id = l.content_id AND c.content_language = l.content_language LEFT JOIN content_folder_tbl f ON f.folder_id = l.parent_id " &
+            "WHERE (" & textMatch & ") AND (@libtype_id = 0 OR l.libtype_id = @libtype_id) AND (@owner_id = 0 OR l.user_id = @owner_id) " &
+            "AND (@content_language = -1 OR l.content_language = @content_language OR l.content_language IS NULL) AND l.parent_id IN (SELECT id FROM SplitId(@folder_ids, ',')) " &
+            "AND (@last_edit_lname = '' OR l.last_edit_lname = @last_edit_lname)" &
+            If(contentIdList.Length > 0, " AND l.content_id IN (SELECT id FROM SplitId(@content_ids, ','))", "") & " ORDER BY l.parent_id, l.lib_title"
+        Dim language As Integer = If(EkFunctions.DoesKeyExist(SearchParams, "ContentLanguage"), CInt(SearchParams("ContentLanguage")), m_objRI.ContentLanguage)
+        Return ReadLibraryRows(Function(dr)
+                                   Dim row As New Collection
+                                   row.Add(CLng(dr("lib_id")), "LibID")
+                                   row.Add(EkFunctions.ReadDbString(dr("lib_title")), "LibTitle")
+                                   row.Add(CLng(dr("libtype_id")), "LibTypeID")
+                                   row.Add(EkFunctions.ReadDbString(dr("filename")), "FileName")
+                                   row.Add(EkFunctions.ReadDbLong(dr("parent_id")), "ParentID")
+                                   row.Add(EkFunctions.ReadDbLong(dr("content_id")), "ContentID")
+                                   row.Add(EkFunctions.ReadDbLong(dr("content_language")), "ContentLanguage")
+                                   row.Add(EkFunctions.ReadDbLong(dr("content_type")), "ContentType")
+                                   row.Add(EkFunctions.ReadDbString(dr("content_teaser")), "ContentTeaser")
+                                   row.Add(Not IsDBNull(dr("content_type")), "ContentExist")
+                                   row.Add(CInt(EkFunctions.ReadDbLong(dr("private_content"))), "Private")
+                                   Return row
+                               End Function, sql, "@term", term, "@libtype_id", CLng(EkFunctions.ReadDbLong(SearchParams("LibTypeID"))), "@owner_id", OwnerId,
+                               "@content_language", language, "@folder_ids", GetValididatedLongIntList(If(FolderIds, "")), "@last_edit_lname", ValueOrEmpty(SearchParams, "LastEditorsLastName"),
+                               "@content_ids", contentIdList)
+    End Function
+
+#End Region
+
 End Class
