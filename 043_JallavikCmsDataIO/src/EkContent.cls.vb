@@ -416,7 +416,7 @@ Partial Public Class EkContentRW
 
                         ' Get asset management info
                         If EkFunctions.ReadDbString(dr("asset_id")).Length > 0 AndAlso EkFunctions.IsContextValid() Then
-                            cInfo.AssetInfo = New AssetData()
+                            cInfo.AssetInfo = New Common.AssetData()
                             cInfo.AssetInfo.Id = EkFunctions.ReadDbString(dr("asset_id"))
                             cInfo.AssetInfo.Version = EkFunctions.ReadDbString(dr("asset_version"))
                             Dim assetService As AssetManagementService = New AssetManagementService()

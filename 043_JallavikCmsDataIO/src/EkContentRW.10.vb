@@ -16,7 +16,6 @@ Imports Jallavik.Cms.Settings
 Imports Jallavik.Cms.Workarea
 Imports TellaraFilter = Jallavik.Cms.ContentAPI.SearchOptimaEnums.Filter
 Imports TellaraSearch = Jallavik.Cms.ContentAPI.SearchOptimaEnums.Search
-Imports FilterList = System.Collections.Generic.List(Of Jallavik.Cms.ContentAPI.SearchOptimaModelTypes.BaseFilter)
 
 ''' <summary>
 ''' Provides routines to read and write to the data store.

@@ -60,7 +60,7 @@ Partial Public Class EkContentRW
         Dim config(asset_config.Length - 1) As Jallavik.ASM.AssetConfig.AssetManagementConfig
         Dim i As Integer = 0
         Try
-            Dim asm As New AssetManagement.AssetManagementService()
+            Dim assetService As New AssetManagement.AssetManagementService()
             For Each item As AssetConfigInfo In asset_config
                 Dim asKV As Jallavik.ASM.AssetConfig.AssetManagementConfig
                 Select Case (item.Tag)
@@ -134,7 +134,7 @@ Partial Public Class EkContentRW
                     Case Else
                 End Select
             Next
-            Return asm.SetConfigData(config)
+            Return assetService.SetConfigData(config)
         Catch ex As Exception
             EkException.ThrowException(ex)
             ' Reached only if ThrowException returns; Nothing converts to False for a Boolean

@@ -75,7 +75,7 @@ Partial Public Class EkContentRW
                     taxonomyItem.ContentType = dr("content_type")
                     taxonomyItem.ContentSubType = Common.EkFunctions.ReadDbWholeNumber(dr("content_subtype"))
 
-                    taxonomyItem.AssetData = New AssetData
+                    taxonomyItem.AssetData = New Common.AssetData
                     ' A DBNull asset_id turns into "" through ToString(), so content that is
                     ' not an asset skips this block. AssetData is still created, so it is
                     ' never Nothing.
@@ -175,7 +175,7 @@ Partial Public Class EkContentRW
                         content.Title = Convert.ToString(dr("content_title"))
                         content.SubType = EkFunctions.ReadDbWholeNumber(dr("content_subtype"))
 
-                        content.AssetData = New AssetData
+                        content.AssetData = New Common.AssetData
                         ' Content with a DBNull or empty asset_id keeps an empty AssetData
                         ' rather than Nothing.
                         If dr("asset_id").ToString() <> "" Then
@@ -528,7 +528,7 @@ Partial Public Class EkContentRW
                         content.SubType = EkFunctions.ReadDbWholeNumber(dr("content_subtype"))
                         content.Html = EkFunctions.ReadDbString(dr("content_html"))
 
-                        content.AssetData = New AssetData
+                        content.AssetData = New Common.AssetData
                         ' A DBNull asset_id becomes "" and skips the asset lookup, leaving an
                         ' empty AssetData.
                         If dr("asset_id").ToString() <> "" Then

@@ -3,9 +3,6 @@ Imports Jallavik.Cms.Common
 
 Partial Public Class EkContentRW
 
-    ''' <summary>The client of the asset server, made on first use by the batch document calls.</summary>
-    Private m_refAMS As AssetManagement.AssetManagementService
-
     ''' <summary>
     ''' The asset server's description of one document, as MakeAssetMetaDataArray builds it for a
     ''' batch: this site's client id, the plug-in type, file name, asset id, language and the

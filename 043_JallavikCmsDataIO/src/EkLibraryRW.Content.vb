@@ -168,7 +168,7 @@ Partial Public Class EkLibraryRW
     End Function
 
     ''' <summary>Removes the metadata values that objects of ObjectType with this id hold (all languages for 0).</summary>
-    Protected Sub ClearRelatedMetadata(ByVal ObjectType As Integer, ByVal ObjectId As Long, ByVal LanguageId As Integer)
+    Public Sub ClearRelatedMetadata(ByVal ObjectType As Integer, ByVal ObjectId As Long, ByVal LanguageId As Integer)
         ExecLibrarySql("DELETE FROM content_meta_tbl WHERE content_id = @object_id AND (@content_language = 0 OR content_language = @content_language) AND meta_type_id IN (SELECT meta_type_id FROM metadata_type WHERE object_type = @object_type)",
                        "@object_id", ObjectId, "@content_language", LanguageId, "@object_type", ObjectType)
     End Sub

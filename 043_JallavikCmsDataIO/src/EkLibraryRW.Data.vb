@@ -337,4 +337,119 @@ Partial Public Class EkLibraryRW
 
 #End Region
 
+#Region "Site"
+
+    ''' <summary>The request's content language, or the default one when the request names all (-1).</summary>
+    Friend Function GetValidContentLanguage() As Integer
+        If m_objRI.ContentLanguage <> EkConstants.ALL_CONTENT_LANGUAGES Then
+            Return m_objRI.ContentLanguage
+        End If
+        Return m_objRI.DefaultContentLanguage
+    End Function
+
+    ''' <summary>The sites (domain folders) with their staging and production host names, as the site reader lists them.</summary>
+    Protected Function GetMultiSiteList(Optional ByVal RevertLinks As Boolean = False) As List(Of FolderDomainData)
+        Return (New EkSiteRW(m_objRI)).GetMultiSiteList(RevertLinks)
+    End Function
+
+#End Region
+
+#Region "Users, subscriptions, collections"
+
+    Public Function GetUserByIDv2_6(ByVal Id As Long, ByVal ReturnDeleted As Boolean, Optional ByVal GetPreferences As Boolean = False) As Collection
+        Return (New EkUserRW(m_objRI)).GetUserByIDv2_6(Id, ReturnDeleted, GetPreferences)
+    End Function
+
+    Public Function GetUserGroupByIDv2_0(ByVal UserGroupId As Long) As Collection
+        Return (New EkUserRW(m_objRI)).GetUserGroupByIDv2_0(UserGroupId)
+    End Function
+
+    Public Function GetGroupsUserIsInv2_0(ByVal UserId As Long, ByVal OrderBy As String) As Collection
+        Return (New EkUserRW(m_objRI)).GetGroupsUserIsInv2_0(UserId, OrderBy)
+    End Function
+
+    Private Function ReadSubscriptions(ByVal ActiveOnly As Boolean) As Collection
+        Return ReadLibraryRows(Function(dr)
+                                   Dim row As New Collection
+                                   row.Add(CLng(dr("id")), "ID")
+                                   row.Add(EkFunctions.ReadDbString(dr("name")), "Name")
+                                   row.Add(EkFunctions.ReadDbBool(dr("enable")), "Enabled")
+                                   row.Add(CInt(EkFunctions.ReadDbLong(dr("content_language"))), "ContentLanguage")
+                                   Return row
+                               End Function, "SELECT id, name, enable, content_language FROM subscriptions_tbl WHERE content_language = @content_language AND (@active_only = 0 OR enable = 1) ORDER BY name",
+                               "@content_language", GetValidContentLanguage(), "@active_only", If(ActiveOnly, 1, 0))
+    End Function
+
+    ''' <summary>The subscriptions of the request's language: ID, Name, Enabled, ContentLanguage.</summary>
+    Public Function GetAllSubscriptions() As Collection
+        Return ReadSubscriptions(False)
+    End Function
+
+    Public Function GetAllActiveSubscriptions() As Collection
+        Return ReadSubscriptions(True)
+    End Function
+
+    ''' <summary>
+    ''' The collection (nav_tbl, or its staged copy nav_stage_tbl in Preview) with its keys
+    ''' (CollectionID, CollectionTitle, CollectionTemplate, CollectionDescription, FolderID,
+    ''' Recursive, UserID, EditorFName, EditorLName, EnableReplication, ApprovalRequired, Status)
+    ''' and under "Contents" its items in their order (ContentID, ContentLanguage, Order), one
+    ''' page of them when EnablePaging. An empty Collection when there is no such collection.
+    ''' </summary>
+    Public Function GetCollectionWithItem(ByVal CollectionId As Long, ByVal Preview As Boolean, ByVal Administrator As Boolean, ByVal EnablePaging As Boolean, ByVal Paging As PageRequestData, ByVal OrderDirection As String, ByVal OrderBy As String) As Collection
+        Dim table As String = If(Preview, "nav_stage_tbl", "nav_tbl")
+        Dim info As Collection = ReadLibraryRow(Function(dr)
+                                                    Dim row As New Collection
+                                                    row.Add(CLng(dr("nav_id")), "CollectionID")
+                                                    row.Add(EkFunctions.ReadDbString(dr("nav_name")), "CollectionTitle")
+                                                    row.Add(EkFunctions.ReadDbString(dr("nav_template")), "CollectionTemplate")
+                                                    row.Add(EkFunctions.ReadDbString(dr("nav_description")), "CollectionDescription")
+                                                    row.Add(EkFunctions.ReadDbLong(dr("folder_id")), "FolderID")
+                                                    row.Add(EkFunctions.ReadDbLong(dr("recursive")), "Recursive")
+                                                    row.Add(EkFunctions.ReadDbLong(dr("user_id")), "UserID")
+                                                    row.Add(EkFunctions.ReadDbString(dr("last_edit_fname")), "EditorFName")
+                                                    row.Add(EkFunctions.ReadDbString(dr("last_edit_lname")), "EditorLName")
+                                                    row.Add(CInt(EkFunctions.ReadDbLong(dr("dynamic_replication_method"))), "EnableReplication")
+                                                    row.Add(EkFunctions.ReadDbLong(dr("approval_method")) <> 0, "ApprovalRequired")
+                                                    row.Add(EkFunctions.ReadDbString(dr("status")), "Status")
+                                                    Return row
+                                                End Function, "SELECT nav_id, nav_name, nav_template, nav_description, folder_id, recursive, user_id, last_edit_fname, last_edit_lname, dynamic_replication_method, approval_method, status FROM " & table & " WHERE nav_id = @nav_id",
+                                                "@nav_id", CollectionId)
+        If info.Count = 0 Then Return info
+        Dim orderColumn As String = "n.order_loc"
+        Select Case LCase(Trim(If(OrderBy, "")))
+            Case "title"
+                orderColumn = "c.content_title"
+            Case "datemodified", "lasteditdate"
+                orderColumn = "c.last_edit_date"
+            Case "datecreated"
+                orderColumn = "c.date_created"
+        End Select
+        If LCase(Trim(If(OrderDirection, ""))) = "desc" OrElse LCase(Trim(If(OrderDirection, ""))) = "descending" Then orderColumn &= " DESC"
+        Dim items As Collection = ReadLibraryRows(Function(dr)
+                                                      Dim row As New Collection
+                                                      row.Add(CLng(dr("content_id")), "ContentID")
+                                                      row.Add(CInt(dr("content_language")), "ContentLanguage")
+                                                      row.Add(CInt(EkFunctions.ReadDbLong(dr("order_loc"))), "Order")
+                                                      Return row
+                                                  End Function, "SELECT n.content_id, n.content_language, n.order_loc FROM nav_to_content_tbl n LEFT JOIN content c ON c.content_id = n.content_id AND c.content_language = n.content_language " &
+                                                  "WHERE n.nav_id = @nav_id AND (@content_language = -1 OR n.content_language = @content_language) AND (@administrator = 1 OR c.content_status = 'A') ORDER BY " & orderColumn,
+                                                  "@nav_id", CollectionId, "@content_language", m_objRI.ContentLanguage, "@administrator", If(Administrator, 1, 0))
+        Dim contents As New Collection
+        Dim first As Integer = 1
+        Dim last As Integer = items.Count
+        If EnablePaging AndAlso Paging IsNot Nothing AndAlso Paging.PageSize > 0 Then
+            Paging.RecordsAffected = items.Count
+            first = (Math.Max(Paging.CurrentPage, 1) - 1) * Paging.PageSize + 1
+            last = Math.Min(items.Count, first + Paging.PageSize - 1)
+        End If
+        For i As Integer = first To last
+            contents.Add(items(i))
+        Next
+        info.Add(contents, "Contents")
+        Return info
+    End Function
+
+#End Region
+
 End Class

@@ -317,7 +317,7 @@ Partial Public Class EkModuleRW
     ''' absent.
     ''' </summary>
     Function GetAllFormRawData(ByVal FormData As Collection) As DataSet
-        Dim da As Common.DbDataAdapter
+        Dim da As System.Data.Common.DbDataAdapter
         Dim ds As New DataSet
         Dim field_name As String = ""
         Dim langauge As Integer = 0
@@ -341,8 +341,8 @@ Partial Public Class EkModuleRW
             langauge = Me.m_RequestInfo.DefaultContentLanguage
         End If
         da = Provider.CreateDataAdapter()
-        Using spConnection As Common.DbConnection = MyBase.GetDBConnection()
-            Using spCommand As Common.DbCommand = MyBase.GetDBCommand(spConnection, "dbo.cms_getallformdata")
+        Using spConnection As System.Data.Common.DbConnection = MyBase.GetDBConnection()
+            Using spCommand As System.Data.Common.DbCommand = MyBase.GetDBCommand(spConnection, "dbo.cms_getallformdata")
                 spCommand.Parameters.Add(SqlDbParameter.SqlInParameter("form_id", FormData("FORM_ID"), DbType.Int64, 8))
                 ' The start date is padded to the first instant of its day and the end date to the
                 ' last second of its day, so both days are included.

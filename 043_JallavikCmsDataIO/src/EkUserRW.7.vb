@@ -217,7 +217,7 @@ Partial Public Class EkUserRW
     End Function
 
     Public Function CreateAuthenticationTokenExpiration() As DateTime
-        Return DateTime.UtcNow.AddHours(4)
+        Return Date.UtcNow.AddHours(4)
     End Function
 
     Public Sub SetAuthenticationToken(ByVal userId As Int64, ByVal authenticationToken As String, ByVal expires As DateTime)
@@ -285,7 +285,7 @@ Partial Public Class EkUserRW
                         If returnData.Id > 0 Then
 
                             'do we need a new token?
-                            If String.IsNullOrEmpty(returnData.AuthenticationToken) OrElse DateTime.UtcNow > returnData.AuthenticationTokenExpires Then
+                            If String.IsNullOrEmpty(returnData.AuthenticationToken) OrElse Date.UtcNow > returnData.AuthenticationTokenExpires Then
                                 returnData.AuthenticationToken = CreateAuthenticationToken()
                                 returnData.AuthenticationTokenExpires = CreateAuthenticationTokenExpiration()
                                 SetAuthenticationToken(returnData.Id, returnData.AuthenticationToken, returnData.AuthenticationTokenExpires)
@@ -432,7 +432,7 @@ Partial Public Class EkUserRW
                                     End Using
 
                                     'create new authentication token if necessary
-                                    If String.IsNullOrEmpty(authenticationToken) OrElse DateTime.UtcNow > authenticationTokenExpires OrElse successLoginIdentification = False Then
+                                    If String.IsNullOrEmpty(authenticationToken) OrElse Date.UtcNow > authenticationTokenExpires OrElse successLoginIdentification = False Then
 
                                         authenticationToken = CreateAuthenticationToken()
                                         authenticationTokenExpires = CreateAuthenticationTokenExpiration()

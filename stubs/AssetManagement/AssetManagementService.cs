@@ -193,6 +193,11 @@ namespace AssetManagement
             return true;
         }
 
+        public bool Delete(string assetId)
+        {
+            lock (Sync) return assetId != null && Assets.Remove(assetId);
+        }
+
         public bool CheckOut(string assetId) => UpdateAssetRevision(assetId, AssetStatus.Checkout, true);
 
         public bool UndoCheckOut(string assetId) => UpdateAssetRevision(assetId, AssetStatus.CheckedIn, true);
@@ -248,6 +253,28 @@ namespace AssetManagement
         }
 
         public AssetManagementConfig[] GetConfigData() => _config;
+
+        /// <summary>The configuration, read again; this client holds it in the process, so it is the same.</summary>
+        public AssetManagementConfig[] GetForceReadConfigData(bool force) => _config;
+
+        public string GetUserDomain() => DocumentManagerData.Instance.UserDomain;
+
+        /// <summary>The markup that edits the asset: a link to its current version.</summary>
+        public string GetEditUI(string assetId, UIType ui) => GetViewUI(assetId, InstanceType.Edit, "", ui);
+
+        /// <summary>Makes an earlier version the current one again.</summary>
+        public bool RestoreHistory(string assetId, string version)
+        {
+            StoredAsset asset = Find(assetId);
+            if (asset == null || !asset.History.Contains(version)) return false;
+            asset.History.Remove(version);
+            asset.History.Add(asset.Data.Version);
+            asset.Data.Version = version;
+            return true;
+        }
+
+        /// <summary>Nothing is indexed apart from the assets' own metadata, which is always current.</summary>
+        public bool ReIndexAllDocs(long configId) => true;
 
         public bool SetConfigData(AssetManagementConfig[] config)
         {

@@ -16,11 +16,17 @@ namespace Jallavik.ASM.AssetConfig
 
     public enum ActionToPerform { tran, publish, distribute, dist, Delete, actionDeleteFolder }
 
-    public enum ConfigType { File, Application, Document, HtmlTemplate, Icon, Image, ImageList, Other, Screenshot, Slideshow, Video }
+    public enum ConfigType
+    {
+        File, Application, Document, HtmlTemplate, Icon, Image, ImageList, Other, Screenshot, Slideshow, Video,
+        Server_URL, PDF_GENERATOR, Dms_DefaultAppDomain, Dms_DefaultMimeTypes, Dms_TemporaryAssetStorageFolder, Dms_DraftStorageLocation,
+        Dms_TemporaryStorage_AuthorizedUser, Dms_TemporaryStorage_PasswordOfAuthorizedUser, Dms_UserDomains, Dms_TemporaryStorage_LoadBalanced,
+        Barton_DMS_AssetLibrary_CatalogLocation_d30292D, Barton_DMS_AssetLibrary_CatalogName_d30292C
+    }
 
     public enum enComparision { isEqual, Contains, isBetween, isLessThanOrEqualTo, isGreaterThanOrEqualTo }
 
-    public enum enQueryType { AND, OR, ExactPhrase, AllWords, AnyWords, KEYWORD, Wildcard }
+    public enum enQueryType { AND, OR, AND_Condition, OR_Condition, ExactPhrase, AllWords, AnyWords, KEYWORD, Wildcard }
 
     public enum enSortOrder { Relevance }
 
@@ -133,6 +139,9 @@ namespace Jallavik.ASM.AssetConfig
     /// <summary>File-type knowledge of the asset server.</summary>
     public static class ConfigManager
     {
+        /// <summary>The name an asset is published under: its publish name when it has one.</summary>
+        public static string GetPublishAssetName(string storedName, string publishName) => string.IsNullOrEmpty(publishName) ? storedName ?? "" : publishName;
+
         public static string GetExtensionFromName(string fileName) => Path.GetExtension(fileName ?? "").TrimStart('.').ToLowerInvariant();
 
         public static string GetMimeTypeForExt(string extension) => System.Web.MimeMapping.GetMimeMapping("file." + (extension ?? "").TrimStart('.'));
