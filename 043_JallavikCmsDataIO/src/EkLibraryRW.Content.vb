@@ -168,7 +168,7 @@ Partial Public Class EkLibraryRW
     End Function
 
     ''' <summary>Removes the metadata values that objects of ObjectType with this id hold (all languages for 0).</summary>
-    Protected Sub ClearRelatedMetadata(ByVal ObjectType As Integer, ByVal ObjectId As Long, ByVal LanguageId As Integer)
+    Public Sub ClearRelatedMetadata(ByVal ObjectType As Integer, ByVal ObjectId As Long, ByVal LanguageId As Integer)
         ExecLibrarySql("DELETE FROM content_meta_tbl WHERE content_id = @object_id AND (@content_language = 0 OR content_language = @content_language) AND meta_type_id IN (SELECT meta_type_id FROM metadata_type WHERE object_type = @object_type)",
                        "@object_id", ObjectId, "@content_language", LanguageId, "@object_type", ObjectType)
     End Sub
@@ -415,6 +415,125 @@ Partial Public Class EkLibraryRW
         Next
         If conditions.Count = 0 Then Return ""
         Return " INNER JOIN " & MetaTable & " m ON m.content_id = " & contentTable & ".content_id AND m.content_language = " & contentTable & ".content_language AND (" & String.Join(" OR ", conditions) & ")"
+    End Function
+
+#End Region
+
+#Region "Permissions, ratings, distribution, taxonomy configuration"
+
+    ''' <summary>
+    ''' Removes the permission rows of a folder (FolderID numeric: every language) or of a content
+    ''' item (ContentID, in the request's language unless that is -1). False (no error), as the
+    ''' delete chain reads it.
+    ''' </summary>
+    Public Function DeleteAllItemPermissions(ByVal PermissionObj As Collection) As Boolean
+        If Not EnsureValidLanguage() Then
+            Return False
+        End If
+        If IsNumeric(PermissionObj("FolderID")) Then
+            ExecLibrarySql("DELETE FROM permissions_tbl WHERE folder_id = @id", "@id", CLng(PermissionObj("FolderID")))
+        Else
+            ExecLibrarySql("DELETE FROM permissions_tbl WHERE content_id = @id AND (@content_language = -1 OR content_language = @content_language)",
+                           "@id", CLng(PermissionObj("ContentID")), "@content_language", m_objRI.ContentLanguage)
+        End If
+        Return False
+    End Function
+
+    ''' <summary>Removes the ratings of the content given between FromDate and ToDate.</summary>
+    Public Sub PurgeContentRatings(ByVal ContentId As Long, ByVal FromDate As Date, ByVal ToDate As Date)
+        ExecLibrarySql("DELETE FROM content_rating_tbl WHERE content_id = @content_id AND rating_date BETWEEN @from_date AND @to_date",
+                       "@content_id", ContentId, "@from_date", If(FromDate < New Date(1753, 1, 1), New Date(1753, 1, 1), FromDate), "@to_date", If(ToDate > New Date(9999, 12, 31), New Date(9999, 12, 31), ToDate))
+    End Sub
+
+    ''' <summary>Forgets which content the item was distributed from (cms_DeleteDistributionRelationship).</summary>
+    Public Sub DeleteDistributionRelationship(ByVal SourceContentId As Long, ByVal LanguageId As Integer)
+        Using conn As New SqlConnection(m_objRI.ConnectionString), command As New SqlCommand("cms_DeleteDistributionRelationship", conn)
+            command.CommandType = CommandType.StoredProcedure
+            command.Parameters.Add("@source_content_id", SqlDbType.BigInt).Value = SourceContentId
+            command.Parameters.Add("@language_id", SqlDbType.Int).Value = LanguageId
+            conn.Open()
+            command.ExecuteNonQuery()
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Sets which configurations (the comma-separated ids of ConfigList) the taxonomy is used
+    ''' with, in LanguageId (-1: every language it has).
+    ''' </summary>
+    Public Sub UpdateTaxonomyConfig(ByVal TaxonomyId As Long, ByVal LanguageId As Integer, ByVal ConfigList As String)
+        ExecLibrarySql("DELETE FROM taxonomy_config_tbl WHERE taxonomy_id = @taxonomy_id AND (@taxonomy_language_id = -1 OR taxonomy_language_id = @taxonomy_language_id)",
+                       "@taxonomy_id", TaxonomyId, "@taxonomy_language_id", LanguageId)
+        For Each id As String In GetValididatedLongIntList(If(ConfigList, "")).Split(","c)
+            If id.Length = 0 Then Continue For
+            If LanguageId = -1 Then
+                ExecLibrarySql("INSERT INTO taxonomy_config_tbl (taxonomy_id, taxonomy_language_id, config_id) SELECT DISTINCT taxonomy_id, taxonomy_language_id, @config_id FROM taxonomy_tbl WHERE taxonomy_id = @taxonomy_id",
+                               "@config_id", CLng(id), "@taxonomy_id", TaxonomyId)
+            Else
+                ExecLibrarySql("INSERT INTO taxonomy_config_tbl (taxonomy_id, taxonomy_language_id, config_id) VALUES (@taxonomy_id, @taxonomy_language_id, @config_id)",
+                               "@taxonomy_id", TaxonomyId, "@taxonomy_language_id", LanguageId, "@config_id", CLng(id))
+            End If
+        Next
+    End Sub
+
+    Public Sub UpdateTaxonomyConfig(ByVal TaxonomyId As Long, ByVal ConfigList As String)
+        UpdateTaxonomyConfig(TaxonomyId, -1, ConfigList)
+    End Sub
+
+    Public Function GetAllConfigIdListByTaxonomy(ByVal TaxonomyId As Long, ByVal LanguageId As Integer) As List(Of Integer)
+        Dim ids As New List(Of Integer)
+        For Each row As Collection In ReadLibraryRows(Function(dr)
+                                                          Dim r As New Collection
+                                                          r.Add(CInt(dr("config_id")), "ID")
+                                                          Return r
+                                                      End Function, "SELECT DISTINCT config_id FROM taxonomy_config_tbl WHERE taxonomy_id = @taxonomy_id AND (@taxonomy_language_id = -1 OR taxonomy_language_id = @taxonomy_language_id) ORDER BY config_id",
+                                                      "@taxonomy_id", TaxonomyId, "@taxonomy_language_id", LanguageId)
+            ids.Add(CInt(row("ID")))
+        Next
+        Return ids
+    End Function
+
+#End Region
+
+#Region "Library search"
+
+    ''' <summary>
+    ''' The library items in the folders of FolderIds whose title (or, when asked, file name with
+    ''' SearchLink, summary with SearchTeaser) holds SearchParams("SearchTerm"), of library type
+    ''' LibTypeID (0: any), owned by OwnerId (0: anyone), in ContentLanguage (-1: any), last edited
+    ''' by LastEditorsLastName when one is given, and, when ContentIds lists any, linked to one of
+    ''' those content items. One Collection an item: LibID, LibTitle, LibTypeID, FileName, ParentID,
+    ''' ContentID, ContentLanguage, ContentType, ContentTeaser, ContentExist, Private.
+    ''' </summary>
+    Public Function GetInternalLibrarySearch(ByVal SearchParams As Collection, ByVal OwnerId As Long, ByVal FolderIds As String, ByVal ContentIds As String) As Collection
+        Dim term As String = "%" & ValueOrEmpty(SearchParams, "SearchTerm") & "%"
+        Dim textMatch As String = "l.lib_title LIKE @term"
+        If EkFunctions.DoesKeyExist(SearchParams, "SearchLink") AndAlso CBool(SearchParams("SearchLink")) Then textMatch &= " OR l.filename LIKE @term"
+        If EkFunctions.DoesKeyExist(SearchParams, "SearchTeaser") AndAlso CBool(SearchParams("SearchTeaser")) Then textMatch &= " OR c.content_teaser LIKE @term"
+        Dim contentIdList As String = GetValididatedLongIntList(If(ContentIds, ""))
+        Dim sql As String = "SELECT l.lib_id, l.lib_title, l.libtype_id, l.filename, l.parent_id, l.content_id, l.content_language, c.content_type, c.content_teaser, f.private_content " &
+            "FROM library l LEFT JOIN content c ON c.content_id = l.content_id AND c.content_language = l.content_language LEFT JOIN content_folder_tbl f ON f.folder_id = l.parent_id " &
+            "WHERE (" & textMatch & ") AND (@libtype_id = 0 OR l.libtype_id = @libtype_id) AND (@owner_id = 0 OR l.user_id = @owner_id) " &
+            "AND (@content_language = -1 OR l.content_language = @content_language OR l.content_language IS NULL) AND l.parent_id IN (SELECT id FROM SplitId(@folder_ids, ',')) " &
+            "AND (@last_edit_lname = '' OR l.last_edit_lname = @last_edit_lname)" &
+            If(contentIdList.Length > 0, " AND l.content_id IN (SELECT id FROM SplitId(@content_ids, ','))", "") & " ORDER BY l.parent_id, l.lib_title"
+        Dim language As Integer = If(EkFunctions.DoesKeyExist(SearchParams, "ContentLanguage"), CInt(SearchParams("ContentLanguage")), m_objRI.ContentLanguage)
+        Return ReadLibraryRows(Function(dr)
+                                   Dim row As New Collection
+                                   row.Add(CLng(dr("lib_id")), "LibID")
+                                   row.Add(EkFunctions.ReadDbString(dr("lib_title")), "LibTitle")
+                                   row.Add(CLng(dr("libtype_id")), "LibTypeID")
+                                   row.Add(EkFunctions.ReadDbString(dr("filename")), "FileName")
+                                   row.Add(EkFunctions.ReadDbLong(dr("parent_id")), "ParentID")
+                                   row.Add(EkFunctions.ReadDbLong(dr("content_id")), "ContentID")
+                                   row.Add(EkFunctions.ReadDbLong(dr("content_language")), "ContentLanguage")
+                                   row.Add(EkFunctions.ReadDbLong(dr("content_type")), "ContentType")
+                                   row.Add(EkFunctions.ReadDbString(dr("content_teaser")), "ContentTeaser")
+                                   row.Add(Not IsDBNull(dr("content_type")), "ContentExist")
+                                   row.Add(CInt(EkFunctions.ReadDbLong(dr("private_content"))), "Private")
+                                   Return row
+                               End Function, sql, "@term", term, "@libtype_id", CLng(EkFunctions.ReadDbLong(SearchParams("LibTypeID"))), "@owner_id", OwnerId,
+                               "@content_language", language, "@folder_ids", GetValididatedLongIntList(If(FolderIds, "")), "@last_edit_lname", ValueOrEmpty(SearchParams, "LastEditorsLastName"),
+                               "@content_ids", contentIdList)
     End Function
 
 #End Region
