@@ -3,9 +3,6 @@ using Jallavik.Cms.Common;
 using Jallavik.Cms.Extensibility;
 using Xunit;
 
-// ObjectFactory reads its configuration sections once, when first used; the tests share it.
-[assembly: CollectionBehavior(DisableTestParallelization = true)]
-
 namespace Jallavik.Cms.Tests
 {
     /// <summary>
@@ -26,6 +23,26 @@ namespace Jallavik.Cms.Tests
     {
     }
 
+    /// <summary>
+    /// Has ObjectFactory read its sections (container and strategies) before any test runs: under
+    /// Mono the first use of HttpRuntime (PBXmlSerializer's serializer cache, EkMessageHelper's
+    /// application path) hands ConfigurationManager over to the web configuration system, which
+    /// reads no App.config.
+    /// </summary>
+    public class ObjectFactoryFixture
+    {
+        public ObjectFactoryFixture()
+        {
+            ObjectFactory.GetStrategyList<TodoListStrategy>("TodoList");
+        }
+    }
+
+    [CollectionDefinition("ObjectFactory")]
+    public class ObjectFactoryCollection : ICollectionFixture<ObjectFactoryFixture>
+    {
+    }
+
+    [Collection("ObjectFactory")]
     public class ObjectFactoryTests
     {
         [Fact]

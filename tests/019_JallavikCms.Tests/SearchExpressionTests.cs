@@ -61,6 +61,7 @@ namespace Jallavik.Cms.Tests
         }
     }
 
+    [Collection("ObjectFactory")]
     public class SearchExpressionTests
     {
         [Fact]

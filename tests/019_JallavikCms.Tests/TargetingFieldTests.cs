@@ -5,6 +5,7 @@ using Xunit;
 
 namespace Jallavik.Cms.Tests
 {
+    [Collection("ObjectFactory")]
     public class TargetingFieldTests
     {
         [Fact]

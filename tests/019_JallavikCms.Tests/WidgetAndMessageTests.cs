@@ -6,6 +6,7 @@ using Xunit;
 
 namespace Jallavik.Cms.Tests
 {
+    [Collection("ObjectFactory")]
     public class WidgetAndMessageTests
     {
         [Fact]
