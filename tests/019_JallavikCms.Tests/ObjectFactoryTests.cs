@@ -24,7 +24,8 @@ namespace Jallavik.Cms.Tests
     }
 
     /// <summary>
-    /// Has ObjectFactory read its sections (container and strategies) before any test runs: under
+    /// Has ObjectFactory read its sections (container and strategies), and the cache its provider,
+    /// before any test runs: under
     /// Mono the first use of HttpRuntime (PBXmlSerializer's serializer cache, EkMessageHelper's
     /// application path) hands ConfigurationManager over to the web configuration system, which
     /// reads no App.config.
@@ -34,6 +35,7 @@ namespace Jallavik.Cms.Tests
         public ObjectFactoryFixture()
         {
             ObjectFactory.GetStrategyList<TodoListStrategy>("TodoList");
+            var provider = Jallavik.Cms.Caching.Provider.CacheProviderManager.Provider;
         }
     }
 
