@@ -1,0 +1,45 @@
+using System;
+using System.Linq;
+using Jallavik.FileSync.Common;
+using Xunit;
+
+namespace Jallavik.DbSync.Core.Tests
+{
+    public class DatabaseSyncReflectorTests
+    {
+        [Fact]
+        public void QueryBuildersAreFoundByTheirAttribute()
+        {
+            var builders = DatabaseSyncReflector.GetAllQueryBuilderTypes();
+
+            Assert.Contains(typeof(NavTblQueryBuilder), builders);
+            Assert.Contains(typeof(NavStageTblQueryBuilder), builders);
+            Assert.DoesNotContain(typeof(BaseTableQueryBuilder), builders);
+            Assert.All(builders, t => Assert.True(t.IsDefined(typeof(QueryBuilderClassAttribute), false), t.FullName));
+            // The lookup is cached: a second call gives the same list.
+            Assert.Same(builders, DatabaseSyncReflector.GetAllQueryBuilderTypes());
+        }
+
+        [Fact]
+        public void QueryBuildersByNameLeaveOutInterfacesTheBaseAndEntityBuilders()
+        {
+            var builders = DatabaseSyncReflector.GetAllQueryBuilderTypesFromName();
+
+            Assert.Contains(typeof(NavTblQueryBuilder), builders);
+            Assert.DoesNotContain(builders, t => t.IsInterface);
+            Assert.DoesNotContain(builders, t => t.Name == "BaseTableQueryBuilder");
+            Assert.DoesNotContain(builders, t => t.FullName.Contains("SyncQueryBuilder"));
+        }
+
+        [Fact]
+        public void ACollectionQueryBuilderFiltersByItsIdsAndTheChangeTimestamp()
+        {
+            var builder = new NavTblQueryBuilder(VersionParser.ParseVersionString("9.1.0.15", CmsVersion.Phoenix));
+
+            string sql = builder.GenerateCollectionSyncQuery("select t.* from content t", "3,5");
+
+            Assert.StartsWith("select t.* from content t where t.nav_id IN (3,5)", sql);
+            Assert.EndsWith("t.sync_row_timestamp > @sync_min_timestamp ", sql);
+        }
+    }
+}
