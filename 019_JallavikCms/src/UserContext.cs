@@ -8,7 +8,6 @@ namespace Jallavik.Cms
     using System.Configuration;
     using System.Collections.Specialized;
 
-    using Jallavik.ASM.DeviceConfiguration;
     using Jallavik.Cms.Common;
     using Jallavik.Cms.Common.Cache;
     using Jallavik.Cms.User;
@@ -168,7 +167,7 @@ namespace Jallavik.Cms
                     var deviceOs = m_refDevice.RequestInformation.DeviceOs;
                     var deviceCriteria = new CmsDeviceConfigurationCriteria();
 
-                    deviceCriteria.OrderByField = CmsDeviceConfigurationProperty.Id;
+                    deviceCriteria.OrderByField = Jallavik.Cms.Device.CmsDeviceConfigurationProperty.Id;
                     deviceCriteria.OrderByDirection = EkEnumeration.OrderByDirection.Ascending;
 
                     // Gets all matching devices.
