@@ -14,7 +14,7 @@ namespace Jallavik.ASM.AssetConfig
 
     public enum PurgeHistoryType { Document, AllHistory }
 
-    public enum ActionToPerform { tran, publish, distribute, dist, Delete, actionDeleteFolder }
+    public enum ActionToPerform { tran, publish, tran_publish, distribute, dist, dist_to_pdf, Delete, actionDeleteFolder }
 
     public enum ConfigType
     {
