@@ -63,6 +63,21 @@ namespace Jallavik.Cms.Tests
         }
 
         [Fact]
+        public void SubSelectsStayAsWrittenAndLikePatternsKeepTheirWildcards()
+        {
+            var criteria = new Criteria<FolderProperty>();
+            criteria.AddFilter(FolderProperty.Id, CriteriaFilterOperator.StoredProcedure, "select folder_id from content_folder_tbl where private_content = 0");
+            criteria.AddFilter(FolderProperty.FolderName, CriteriaFilterOperator.Like, "a_b%");
+            var command = new SqlCommand();
+
+            string where, orderBy;
+            criteria.GenerateSql(command, FolderColumns, out where, out orderBy);
+
+            Assert.Equal("((folder_id IN (select folder_id from content_folder_tbl where private_content = 0)) AND (folder_name LIKE @p0))", where);
+            Assert.Equal("a_b%", Param(command, "@p0"));
+        }
+
+        [Fact]
         public void GroupsUseTheirOwnConditionAndRequiredPartsAlwaysApply()
         {
             var criteria = new Criteria<FolderProperty>();
@@ -152,6 +167,28 @@ namespace Jallavik.Cms.Tests
 
             Assert.Equal("content_id IN (select content_id from cms_contentmetadatalistview where (meta_name = @p0) AND (meta_value LIKE @p1 ESCAPE '\\'))", where);
             Assert.Equal("Keywords", Param(command, "@p0"));
+        }
+
+        [Fact]
+        public void CriteriaSentThroughADataContractSerializerGivesTheSameSql()
+        {
+            var criteria = new Criteria<FolderProperty>(FolderProperty.FolderName, EkEnumeration.OrderByDirection.Descending);
+            criteria.AddFilter(FolderProperty.ParentId, CriteriaFilterOperator.In, new List<long> { 3, 4 });
+            criteria.PagingInfo = new PagingInfo(20, 2);
+            var serializer = new System.Runtime.Serialization.DataContractSerializer(typeof(Criteria<FolderProperty>), new[] { typeof(List<long>) });
+            var stream = new System.IO.MemoryStream();
+            serializer.WriteObject(stream, criteria);
+            stream.Position = 0;
+            var copy = (Criteria<FolderProperty>)serializer.ReadObject(stream);
+
+            var original = new SqlCommand();
+            var received = new SqlCommand();
+            criteria.PopulateCommand(original, FolderColumns, "content_folder_tbl");
+            copy.PopulateCommand(received, FolderColumns, "content_folder_tbl");
+
+            Assert.Equal(original.CommandText, received.CommandText);
+            Assert.Equal(21, Param(received, "@StartRow"));
+            Assert.Equal(4L, Param(received, "@p1"));
         }
 
         [Fact]

@@ -23,6 +23,26 @@ namespace Jallavik.Cms.Tests
     {
     }
 
+    /// <summary>
+    /// Has ObjectFactory read its sections (container and strategies) before any test runs: under
+    /// Mono the first use of HttpRuntime (PBXmlSerializer's serializer cache, EkMessageHelper's
+    /// application path) hands ConfigurationManager over to the web configuration system, which
+    /// reads no App.config.
+    /// </summary>
+    public class ObjectFactoryFixture
+    {
+        public ObjectFactoryFixture()
+        {
+            ObjectFactory.GetStrategyList<TodoListStrategy>("TodoList");
+        }
+    }
+
+    [CollectionDefinition("ObjectFactory")]
+    public class ObjectFactoryCollection : ICollectionFixture<ObjectFactoryFixture>
+    {
+    }
+
+    [Collection("ObjectFactory")]
     public class ObjectFactoryTests
     {
         [Fact]
