@@ -71,3 +71,18 @@ Friend Class RoleUtilities
         Return ids.ToArray()
     End Function
 End Class
+
+''' <summary>Text tests the user readers make on optional settings.</summary>
+Friend Module StringExtensions
+    ''' <summary>True when the text is Nothing or empty.</summary>
+    <System.Runtime.CompilerServices.Extension()>
+    Friend Function IsValueNullOrEmpty(ByVal value As String) As Boolean
+        Return String.IsNullOrEmpty(value)
+    End Function
+End Module
+
+''' <summary>The kind of a menu row (menu_tbl.mnu_type): a menu of its own or a submenu under a parent.</summary>
+Friend Enum MenuType
+    Menu = 0
+    SubMenu = 1
+End Enum

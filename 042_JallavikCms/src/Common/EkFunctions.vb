@@ -668,7 +668,7 @@ Public Class EkFunctions
     ''' it back. It is named by the alias, or by the column's name followed by "_date" when no
     ''' alias is given ("content.go_live" gives go_live_date).
     ''' </summary>
-    Public Shared Function GetDateRequest(ByVal ColumnName As String, ByVal AliasName As String, ByVal ProviderName As String) As String
+    Public Shared Function GetDateRequest(ByVal ColumnName As String, Optional ByVal AliasName As String = "", Optional ByVal ProviderName As String = "") As String
         If String.IsNullOrEmpty(AliasName) Then
             AliasName = ColumnName.Substring(ColumnName.LastIndexOf("."c) + 1) & "_date"
         End If
