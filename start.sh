@@ -14,10 +14,12 @@ FASTCGI_PORT="${FASTCGI_PORT:-$((PORT + 1000))}"
 CONFIGURATION="${CONFIGURATION:-Debug}"
 export MONO_IOMAP=all
 
-# Each app: URL path, folder under .run/, its project's folder, the folder holding Global.asax and Web.config.
+# Each app: URL path, folder under .run/, its project's folder, the folder holding Global.asax and
+# Web.config, and what goes into its bin/: "all" built parts and stand-ins (the site, where the parts
+# join through its Web.config) or only its "own" build output (the dashboard).
 APPS=(
-  "/|site|029_JallavikCmsUXSiteWeb/src|029_JallavikCmsUXSiteWeb"
-  "/dashboard|dashboard|049_Jallavik/src|049_Jallavik"
+  "/|site|029_JallavikCmsUXSiteWeb/src|029_JallavikCmsUXSiteWeb|all"
+  "/dashboard|dashboard|049_Jallavik/src|049_Jallavik|own"
 )
 
 stop() {
@@ -43,18 +45,19 @@ done
 stop
 dotnet build Jallavik.slnx -c "$CONFIGURATION" -nologo -v quiet
 
-# Lay out each app: bin/ gets every built part and stand-in, then the app's own output on top
+# Lay out each app: bin/ gets the built parts and stand-ins, then the app's own output on top
 # (so its versions win), beside its Global.asax and Web.config.
 mkdir -p "$RUN"
 applications=""
 for app in "${APPS[@]}"; do
-  IFS='|' read -r vpath name project web <<<"$app"
+  IFS='|' read -r vpath name project web dlls <<<"$app"
   dir="$RUN/$name"
   rm -rf "$dir"
   mkdir -p "$dir/bin"
-  for out in [0-9][0-9][0-9]_*/src/bin/"$CONFIGURATION"/net48 stubs/*/bin/"$CONFIGURATION"/net48; do
-    [ -d "$out" ] && cp -f "$out"/*.dll "$dir/bin/" 2>/dev/null || true
-  done
+  if [ "$dlls" = "all" ]; then
+    find . \( -path ./tests -o -path ./.run -o -path ./.git \) -prune -o -type d -path "*/bin/$CONFIGURATION/net48" -print |
+      while read -r out; do cp -f "$out"/*.dll "$dir/bin/" 2>/dev/null || true; done
+  fi
   cp -f "$project/bin/$CONFIGURATION/net48/"*.dll "$dir/bin/"
   cp -f "$web/Global.asax" "$web/Web.config" "$dir/"
   applications="${applications:+$applications,}$vpath:$dir"
