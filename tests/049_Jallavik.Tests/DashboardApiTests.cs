@@ -121,6 +121,18 @@ namespace Jallavik.Dashboard.Tests
         }
 
         [Fact]
+        public void AnEmptyBodyAddsThePlaceholderTopic()
+        {
+            var added = app.Client.PostAsync("api/ux/dashboard/topics", new StringContent("")).Result;
+            var id = added.Content.ReadAsAsync<Guid>().Result;
+
+            var read = app.Get("api/ux/dashboard/topics/" + id);
+            Assert.Equal("test-topic", (string)read["Title"]);
+            Assert.Equal("test-text", (string)read["Query"]["Text"]);
+            app.Client.DeleteAsync("api/ux/dashboard/topics/" + id).Wait();
+        }
+
+        [Fact]
         public void AnUnknownTopicIdGivesNothing()
         {
             Assert.Equal(JTokenType.Null, app.Get("api/ux/dashboard/topics/" + Guid.NewGuid()).Type);
