@@ -29,7 +29,11 @@ namespace Jallavik.Cms
             /// <summary>
             /// Specifies member group of a group
             /// </summary>
-            MemberGroup = 4
+            MemberGroup = 4,
+            // Names the data layer (043) uses: a user group is a Group; AD and community groups have their own numbers.
+            UserGroup = Group,
+            ADGroup = 5,
+            CUG = 6
         }
 
         /// <summary>

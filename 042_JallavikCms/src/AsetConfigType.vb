@@ -14,4 +14,25 @@ Public Enum AsetConfigType
     ServerName
     LoadBalanced
     pdfGenerator
+    ' Names the data layer (043) uses for the asset server's settings.
+    AllConfig
+    AppConfig
+    DocmgtConfig
+    FilesConfig
+    HtmConfig
+    IconConfig
+    ImageConfigList
+    ImgConfig
+    OtherConfig
+    ScreenshotConfig
+    SlideshowConfig
+    VidConfig
+    TemporaryDirectoryName
+    TempDirectoryUser
+    TempDirectoryPassword
+    TempDirectoryDomain
+    MimeTypes
+    DraftDirectoryLocation
+    DefaultAppDomain
+    Catalog
 End Enum

@@ -38,7 +38,14 @@ namespace Jallavik.Cms.Common
         EndDateActionType,
         ExternalTypeId,
         InheritedFromId,
-        IsSearchable
+        IsSearchable,
+        // Names the data layer (043) sorts content by.
+        ContentType,
+        StagingDomainName,
+        ProduvtionDomainName,
+        LastEditDate,
+        InheritedFrom,
+        FolderPath
     }
 
 }

@@ -35,6 +35,9 @@ namespace Jallavik.Cms.Common
         CommunityGroupId,
         IsMembershipGroup,
         UserGroupPath,
-        UserCount
+        UserCount,
+        // Names the data layer (043) sorts groups by.
+        Path,
+        MembershipGroup
     }
 }

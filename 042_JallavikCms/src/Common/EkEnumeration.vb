@@ -117,6 +117,11 @@ Public Class EkEnumeration
         RedirectTask = 2
         DeleteTask = 4
         EditAlias = 8
+        ' Names the data layer (043) grants through user_permission; the powers of two go on.
+        AddContent = 16
+        EditContent = 32
+        PublishContent = 64
+        ReviewContent = 128
     End Enum
     Public Enum TaskChangeType
         Assignment = 1
