@@ -25,14 +25,6 @@ End Enum
 Public Interface ILogWriter
     Sub WriteError(ByVal message As String)
     Sub WriteError(ByVal ex As Exception)
-    Sub WriteWarning(ByVal message As String)
-    Sub WriteInfo(ByVal message As String)
-    Sub WriteVerbose(ByVal message As String)
-    Sub WriteMessage(ByVal message As String, ByVal level As LogLevel)
-    Sub WriteMessage(ByVal message As String, ByVal category As String)
-    Sub WriteMessage(ByVal message As String, ByVal categories As String(), ByVal properties As IDictionary(Of String, Object))
-    Sub WriteStartMethod()
-    Sub WriteEndMethod()
 End Interface
 
 ''' <summary>
@@ -46,30 +38,6 @@ Public Class LogWriter
     End Sub
     Public Sub WriteError(ByVal ex As Exception) Implements ILogWriter.WriteError
         Log.WriteError(ex)
-    End Sub
-    Public Sub WriteWarning(ByVal message As String) Implements ILogWriter.WriteWarning
-        Log.WriteWarning(message)
-    End Sub
-    Public Sub WriteInfo(ByVal message As String) Implements ILogWriter.WriteInfo
-        Log.WriteInfo(message)
-    End Sub
-    Public Sub WriteVerbose(ByVal message As String) Implements ILogWriter.WriteVerbose
-        Log.WriteVerbose(message)
-    End Sub
-    Public Sub WriteMessage(ByVal message As String, ByVal level As LogLevel) Implements ILogWriter.WriteMessage
-        Log.WriteMessage(message, level)
-    End Sub
-    Public Sub WriteMessage(ByVal message As String, ByVal category As String) Implements ILogWriter.WriteMessage
-        Log.WriteMessage(message, category)
-    End Sub
-    Public Sub WriteMessage(ByVal message As String, ByVal categories As String(), ByVal properties As IDictionary(Of String, Object)) Implements ILogWriter.WriteMessage
-        Log.WriteMessage(message, categories, properties)
-    End Sub
-    Public Sub WriteStartMethod() Implements ILogWriter.WriteStartMethod
-        Log.Write(LogLevel.Trace, "Trace", "Start " & Log.CallerName(3), Nothing)
-    End Sub
-    Public Sub WriteEndMethod() Implements ILogWriter.WriteEndMethod
-        Log.Write(LogLevel.Trace, "Trace", "End " & Log.CallerName(3), Nothing)
     End Sub
 End Class
 
