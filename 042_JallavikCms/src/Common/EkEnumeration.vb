@@ -2579,7 +2579,6 @@ Public Class EkEnumeration
         ' Members other parts use (numbers follow the last one above unless a member names its like)
         [Custom] = 7
         [AssignedOrder] = 8
-        [Ordinal] = 9
     End Enum
 
     Public Enum TaxonomyType
@@ -2777,7 +2776,6 @@ Public Class EkEnumeration
     End Enum
     ''' <summary>Built-in group ids; the numbers are UserGroups'.</summary>
     Public Enum CmsUserGroupIds
-        Administrators = 1
         [Public] = 2
     End Enum
     ''' <summary>Built-in user ids: 0 the anonymous visitor, 1 the administrator (EkConstants.AdminUser).</summary>
