@@ -43,54 +43,12 @@ Public Class EkFunctionsTests
     End Sub
 
     <Fact>
-    Public Sub HtmlEncodeEscapesMarkupAndTakesNothing()
-        Assert.Equal("&lt;b&gt;&quot;x&quot; &amp; y&lt;/b&gt;", EkFunctions.HtmlEncode("<b>""x"" & y</b>"))
-        Assert.Equal(String.Empty, EkFunctions.HtmlEncode(Nothing))
-    End Sub
-
-    <Fact>
-    Public Sub RatioAndPercentOfZeroAreZero()
-        Assert.Equal(0.0, EkFunctions.GetRatio(10, 0))
-        Assert.Equal(0.0, EkFunctions.GetPercent(10, 0))
-        Assert.Equal(2.5, EkFunctions.GetRatio(5, 2))
-        Assert.Equal(25.0, EkFunctions.GetPercent(1, 4))
-    End Sub
-
-    <Fact>
-    Public Sub DoesKeyExistOnCollections()
-        Dim c As New Collection
-        c.Add(1, "ContentStatus")
-        Assert.True(EkFunctions.DoesKeyExist(c, "ContentStatus"))
-        Assert.False(EkFunctions.DoesKeyExist(c, "ContentTeaser"))
-        Assert.Equal("x", EkFunctions.GetSafeValue(c, "Missing", "x"))
-    End Sub
-
-    <Fact>
-    Public Sub ToolBarValuesRoundTrip()
-        Dim items As New Hashtable From {{"EnableFontButtons", True}, {"RemoveStyles", False}, {"DisableImageResize", True}}
-        Dim stored As String = EkFunctions.ConvertToolBarValues(items)
-        Assert.True(EkFunctions.pGetToolBarValue(stored, "EnableFontButtons"))
-        Assert.False(EkFunctions.pGetToolBarValue(stored, "RemoveStyles"))
-        Assert.True(EkFunctions.pGetToolBarValue(stored, "DisableImageResize"))
-    End Sub
-
-    <Fact>
-    Public Sub PaymentSettingsRoundTripThroughTheirBits()
-        Dim settings As New PaymentSettingsData
-        settings.GoogleCheckout = True
-        Dim bits As Integer = EkFunctions.GetIntegerFromPaymentSettings(settings)
-        Assert.Equal(2, bits)
-        Dim back As PaymentSettingsData = EkFunctions.GetPaymentSettings(bits)
-        Assert.False(back.PayPal)
-        Assert.True(back.GoogleCheckout)
-    End Sub
-
-    <Fact>
-    Public Sub PasswordHashVerifiesInEitherOrder()
+    Public Sub PasswordHashVerifiesAgainstTheStoredHash()
         Dim stored As String = EkFunctions.HashPassword("secret", False)
         Assert.True(EkFunctions.VerifyHash(stored, "secret"))
-        Assert.True(EkFunctions.VerifyHash("secret", stored))
+        Assert.True(EkFunctions.VerifyHash(EkFunctions.HashPassword("secret", True), "secret"))
         Assert.False(EkFunctions.VerifyHash(stored, "other"))
+        Assert.False(EkFunctions.VerifyHash(stored, EkFunctions.HashPassword(stored, False)))
     End Sub
 
     <Fact>

@@ -1160,14 +1160,10 @@ Public Class EkFunctions
         Return EncryptSHA384(Password)
     End Function
 
-    ''' <summary>
-    ''' True when one value is the hash (either kind) of the other; callers hand the stored hash
-    ''' and the password in either order.
-    ''' </summary>
+    ''' <summary>True when First, the stored hash, is the hash (either kind) of Second, the password.</summary>
     Public Shared Function VerifyHash(ByVal First As String, ByVal Second As String) As Boolean
         If First Is Nothing OrElse Second Is Nothing Then Return False
-        Return First = HashPassword(Second, False) OrElse First = HashPassword(Second, True) OrElse _
-            Second = HashPassword(First, False) OrElse Second = HashPassword(First, True)
+        Return First = HashPassword(Second, False) OrElse First = HashPassword(Second, True)
     End Function
 
     ''' <summary>The xxHash64 of the text's UTF-8 bytes, as 16 hexadecimal digits.</summary>
