@@ -23,11 +23,9 @@ namespace Saxon.Api
     /// <summary>Builds source trees from a URI or a reader.</summary>
     public class DocumentBuilder
     {
-        public XmlResolver XmlResolver { get; set; }
-
         public XdmNode Build(Uri uri)
         {
-            var doc = new XmlDocument { PreserveWhitespace = true, XmlResolver = XmlResolver ?? new XmlUrlResolver() };
+            var doc = new XmlDocument { PreserveWhitespace = true, XmlResolver = new XmlUrlResolver() };
             doc.Load(uri.AbsoluteUri);
             return new XdmNode(doc);
         }
@@ -53,7 +51,6 @@ namespace Saxon.Api
         public XdmNode(XmlNode node) { this.node = node; }
         internal XmlNode Node { get { return node; } }
         internal override object Value { get { return node.CreateNavigator(); } }
-        public override string ToString() { return node.OuterXml; }
     }
 
     /// <summary>A single atomic value (string, integer, decimal, float, double or boolean).</summary>
@@ -67,18 +64,15 @@ namespace Saxon.Api
         public XdmAtomicValue(double value) { this.value = value; }
         public XdmAtomicValue(bool value) { this.value = value; }
         internal override object Value { get { return value; } }
-        public override string ToString() { return Convert.ToString(value, System.Globalization.CultureInfo.InvariantCulture); }
     }
 
     /// <summary>A qualified name.</summary>
     public class QName
     {
         public QName(XmlQualifiedName name) { Name = name; }
-        public QName(string uri, string local) { Name = new XmlQualifiedName(local, uri); }
         public XmlQualifiedName Name { get; private set; }
         public string LocalName { get { return Name.Name; } }
         public string Uri { get { return Name.Namespace; } }
-        public override string ToString() { return Name.ToString(); }
     }
 
     /// <summary>A compile-time error of a stylesheet.</summary>
@@ -100,14 +94,13 @@ namespace Saxon.Api
     {
         public IList ErrorList { get; set; }
         public Uri BaseUri { get; set; }
-        public XmlResolver XmlResolver { get; set; }
 
         public XsltExecutable Compile(Uri uri)
         {
             return Compile(() =>
             {
                 var xslt = new XslCompiledTransform();
-                xslt.Load(uri.AbsoluteUri, new XsltSettings(true, false), XmlResolver ?? new XmlUrlResolver());
+                xslt.Load(uri.AbsoluteUri, new XsltSettings(true, false), new XmlUrlResolver());
                 return xslt;
             });
         }
@@ -117,14 +110,9 @@ namespace Saxon.Api
             return Compile(() =>
             {
                 var xslt = new XslCompiledTransform();
-                xslt.Load(reader, new XsltSettings(true, false), XmlResolver ?? new XmlUrlResolver());
+                xslt.Load(reader, new XsltSettings(true, false), new XmlUrlResolver());
                 return xslt;
             });
-        }
-
-        public XsltExecutable Compile(TextReader reader)
-        {
-            return Compile(XmlReader.Create(reader));
         }
 
         private XsltExecutable Compile(Func<XslCompiledTransform> load)
