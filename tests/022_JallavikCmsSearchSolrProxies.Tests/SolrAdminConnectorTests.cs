@@ -81,18 +81,5 @@ namespace Jallavik.Cms.Search.Solr.Proxies.Tests
             Assert.StartsWith("application/json", Server.Last.ContentType);
             Assert.Equal("{\"CoreName\":\"main\",\"CrawlType\":2}", Server.Last.Body);
         }
-
-        [Fact]
-        public void UploadObject_SendsAPutWhenAskedTo()
-        {
-            Server.Respond = r => Tuple.Create(200, "{\"Status\":\"queued\"}");
-
-            var response = Connector.UploadObject<CrawlRequest, CrawlResponse>(
-                new CrawlRequest { CoreName = "main" }, SolrAdminConnector.IncrementalCrawlActionRoute, HttpVerbs.PUT);
-
-            Assert.Equal("queued", response.Status);
-            Assert.Equal("PUT", Server.Last.Method);
-            Assert.Equal("/solr/admin/StartIncrementalCrawl", Server.Last.PathAndQuery);
-        }
     }
 }

@@ -13,13 +13,9 @@ Public Class EkXmlTests
     Public Sub XslTransformRunsAStylesheetOnXml()
         Dim result As String = EkXml.XSLTransform("<items><item>a</item><item>b</item></items>", Xslt)
         Assert.Equal("<ul><li>Hello a</li><li>Hello b</li></ul>", result.Trim())
-    End Sub
-
-    <Fact>
-    Public Sub XslTransformPassesArguments()
         Dim args As New System.Xml.Xsl.XsltArgumentList()
         args.AddParam("greeting", String.Empty, "Hi")
-        Dim result As String = EkXml.XSLTransform("<items><item>a</item></items>", Xslt, False, False, args)
+        result = EkXml.XSLTransform("<items><item>a</item></items>", Xslt, False, False, args)
         Assert.Equal("<ul><li>Hi a</li></ul>", result.Trim())
     End Sub
 
