@@ -308,11 +308,6 @@ namespace Jallavik.ASM.EkDavProtocol.Server
         {
             List<EkLockInfo> inherited = InheritedLocks();
 
-            if (string.IsNullOrEmpty(lockInfo.Token))
-            {
-                lockInfo.Token = Guid.NewGuid().ToString();
-            }
-
             lock (sync)
             {
                 List<LockEntry> entries = LiveEntries();
