@@ -55,19 +55,6 @@ namespace Jallavik.ASM.EkDavProtocol.Tests
             Assert.Equal(502, dav.Send("COPY", "/docs/a.txt", null, "Destination", "http://elsewhere.test/site/docs/z.txt").StatusCode);
             Assert.Equal(409, dav.Send("COPY", "/docs/a.txt", null, "Destination", "/site/nothing/z.txt").StatusCode);
         }
-    }
-
-    public class EkDavMoveFixture
-    {
-        private readonly MemoryDav dav = new MemoryDav();
-
-        public EkDavMoveFixture()
-        {
-            dav.Folder("/docs/");
-            dav.File("/docs/a.txt", "first");
-            dav.File("/docs/b.txt", "second");
-            dav.Folder("/docs/sub/");
-        }
 
         [Fact]
         public void MoveTakesTheItemToItsDestination()

@@ -14,7 +14,6 @@ namespace Jallavik.Tests
         public string Method;
         public string PathAndQuery;
         public string ContentType;
-        public string Authorization;
         public string Body;
     }
 
@@ -57,7 +56,6 @@ namespace Jallavik.Tests
                     Method = context.Request.HttpMethod,
                     PathAndQuery = context.Request.Url.PathAndQuery,
                     ContentType = context.Request.ContentType,
-                    Authorization = context.Request.Headers["Authorization"],
                     Body = new StreamReader(context.Request.InputStream, Encoding.UTF8).ReadToEnd()
                 };
                 lock (Requests) Requests.Add(received);
