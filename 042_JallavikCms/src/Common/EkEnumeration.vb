@@ -251,15 +251,15 @@ Public Class EkEnumeration
         ' for legacy reasons, keep UserId
         <Xml.Serialization.XmlEnum()> UserId = 6
         ' Members other parts use (numbers follow the last one above unless a member names its like)
-        [CreationDate] = 7
+        [CreationDate] = 3
         [LastEditDate] = 8
         [ContentID] = 9
-        [LastEditorFirstName] = 10
-        [LastEditorLastName] = 11
+        [LastEditorFirstName] = 5
+        [LastEditorLastName] = 4
         [AuthorID] = 12
         [FirstName] = 13
         [LastName] = 14
-        [lastediterfname] = 15
+        [lastediterfname] = 5
     End Enum
     <Obsolete("New WebSearch API uses Jallavik.Cms.WebSearch.SearchData.WebSearchOrder.")>
     Public Enum WebSearchOrderBy
@@ -347,9 +347,9 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> [True] = 6
         <Xml.Serialization.XmlEnum()> [False] = 7
         ' Members other parts use (numbers follow the last one above unless a member names its like)
-        [Exact_Phrase] = 8
-        [GREATER_THAN] = 9
-        [LESS_THAN] = 10
+        [Exact_Phrase] = 4
+        [GREATER_THAN] = 0
+        [LESS_THAN] = 1
         [undefined] = 11
     End Enum
     Public Enum SortOrder
@@ -610,7 +610,7 @@ Public Class EkEnumeration
         [QuickLink] = 16
         [LinkedFolder] = 17
         [ContentByTaxonomy] = 18
-        [Form] = 19
+        [Form] = 8
     End Enum
     ''' <summary>
     ''' The numbers match CMSLinkTarget, with Popup in the place of Blank at 1.
@@ -839,7 +839,7 @@ Public Class EkEnumeration
         [PersonalizationEditor] = 101
         [PersonalizationContributor] = 102
         [CommerceStores] = 103
-        [CommerceAdmins] = 104
+        [CommerceAdmins] = 26
     End Enum
 
 #Region "FolderType"
@@ -1124,9 +1124,9 @@ Public Class EkEnumeration
         WorkSpace = 3
         SelectedFriends = 4
         ' Members other parts use (numbers follow the last one above unless a member names its like)
-        [Friend] = 5
+        [Friend] = 1
         [Users] = 6
-        [SelectedFriend] = 7
+        [SelectedFriend] = 4
     End Enum
 
     Public Enum CommunityUserSearchType
@@ -1297,10 +1297,10 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> LeastExpensiveItem
         <Xml.Serialization.XmlEnum()> AllItems
         ' Members other parts use (numbers follow the last one above unless a member names its like)
-        [Basket]
-        [AllItem]
-        [MostExpensive]
-        [LeastExpensive]
+        [Basket] = 0
+        [AllItem] = 3
+        [MostExpensive] = 1
+        [LeastExpensive] = 2
     End Enum
 
     Public Enum CouponDiscountType
@@ -1324,7 +1324,7 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> UpSell = 4
         ' Members other parts use (numbers follow the last one above unless a member names its like)
         [InformationOnly] = 5
-        [Variant] = 6
+        [Variant] = 2
         [OptionGroup] = 7
         [OneToMany] = 8
     End Enum
@@ -1417,24 +1417,24 @@ Public Class EkEnumeration
         ' Members other parts use (numbers follow the last one above unless a member names its like)
         [None] = 3334
         [NonContentWithTaxonomy] = 3335
-        [ArchiveContent] = 3336
-        [ArchiveForm] = 3337
+        [ArchiveContent] = 3
+        [ArchiveForm] = 4
         [ThreadedDiscussion] = 3338
         [PrivateContent] = 3339
-        [ArchivesForms] = 3340
-        [ArchivesContent] = 3341
+        [ArchivesForms] = 4
+        [ArchivesContent] = 3
         [CollectionForm] = 3342
         [XmlForms] = 3343
         [Products] = 3344
         [MediaImage] = 3345
         [AssetData] = 3346
         [WebImage] = 3347
-        [ArchiveForms] = 3348
-        [ArchiveMedia] = 3349
-        [ArchiveAssets] = 3350
-        [All] = 3351
-        [ArchivedContent] = 3352
-        [ArchivedForms] = 3353
+        [ArchiveForms] = 4
+        [ArchiveMedia] = 12
+        [ArchiveAssets] = 9
+        [All] = -1
+        [ArchivedContent] = 3
+        [ArchivedForms] = 4
         [LibraryForms] = 3354
         [ImageContent] = 3355
         [ImageMetadataType] = 3356
@@ -1453,8 +1453,8 @@ Public Class EkEnumeration
         [DiscussionForum] = 3369
         [ProductCatalog] = 3370
         [Catalog] = 3371
-        [catalog_entry] = 3372
-        [Media] = 3373
+        [catalog_entry] = 3333
+        [Media] = 104
         [AssetBinaryFile] = 3374
         [FormsParent] = 3375
         [LibraryAssets] = 3376
@@ -1492,9 +1492,9 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> Archive_Display = 2
         <Xml.Serialization.XmlEnum()> Refresh_Report = 3
         ' Members other parts use (numbers follow the last one above unless a member names its like)
-        [ArchiveAndExpire] = 4
-        [ArchiveAndDisplay] = 5
-        [RefreshReport] = 6
+        [ArchiveAndExpire] = 1
+        [ArchiveAndDisplay] = 2
+        [RefreshReport] = 3
         [MoveToArchiveDisplayOnly] = 7
         [ContentUnchanged] = 8
         [Expire] = 9
@@ -1650,7 +1650,7 @@ Public Class EkEnumeration
         [MemberUserFromAD]
         [Disabled]
         [ASPUser]
-        [Members]
+        [Members] = 1
     End Enum
 #Region "Search Profile"
     Public Enum SearchTypes
@@ -1665,15 +1665,15 @@ Public Class EkEnumeration
         [Simple] = 7
         [Any_Word] = 8
         [All_Words] = 9
-        [Exact_Phrase] = 10
+        [Exact_Phrase] = 2
         [And] = 11
         [Or] = 12
         [NotDefined] = 13
         [MatchAll] = 14
         [MatchAny] = 15
         [Understand] = 16
-        [AllWords] = 17
-        [AnyWords] = 18
+        [AllWords] = 9
+        [AnyWords] = 8
         [BeginsWith] = 19
         [EndsWith] = 20
     End Enum
@@ -2073,7 +2073,7 @@ Public Class EkEnumeration
         Group = 3
         ' Members other parts use (numbers follow the last one above unless a member names its like)
         [UserGroup] = 4
-        [Users] = 5
+        [Users] = 2
         [CommunityGroup] = 6
         [ContentItem] = 7
         [EkItem] = 8
@@ -2552,8 +2552,8 @@ Public Class EkEnumeration
         CatalogEntry = 3333
         ' Members other parts use (numbers follow the last one above unless a member names its like)
         [CommunityGroup]
-        [Blog]
-        [Folder]
+        [Blog] = 3
+        [Folder] = 3336
         [StaticXmlConfig]
         [DynamicXmlConfig]
         [DynamicWidget]
