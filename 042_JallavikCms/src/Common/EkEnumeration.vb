@@ -1436,7 +1436,7 @@ Public Class EkEnumeration
         [ArchivedContent] = 3
         [ArchivedForms] = 4
         [LibraryForms] = 3354
-        [ImageContent] = 3355
+        [ImageContent] = 106
         [ImageMetadataType] = 3356
         [SingleContentMetadataType] = 3357
         [CollectionMetadataType] = 3358
