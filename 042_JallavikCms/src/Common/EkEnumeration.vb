@@ -855,7 +855,7 @@ Public Class EkEnumeration
         [PersonalizationEditor] = 101
         [PersonalizationContributor] = 102
         [CommerceStores] = 103
-        [CommerceAdmins] = 104
+        [CommerceAdmins] = CommerceAdmin
         [AccessMenus] = 105
     End Enum
 
