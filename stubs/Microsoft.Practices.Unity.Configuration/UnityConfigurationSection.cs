@@ -10,7 +10,7 @@ namespace Microsoft.Practices.Unity.Configuration
 {
     /// <summary>
     /// A Unity configuration section: aliases, namespaces and assemblies to search for type names,
-    /// and named containers of registrations and instances.
+    /// and named containers of registrations.
     /// </summary>
     /// <example>
     /// &lt;unity xmlns="http://schemas.microsoft.com/practices/2010/unity"&gt;
@@ -18,9 +18,7 @@ namespace Microsoft.Practices.Unity.Configuration
     ///   &lt;container name="storageContainer"&gt;
     ///     &lt;register type="IFileService" mapTo="Jallavik.Storage.FileService, Jallavik.Storage"&gt;
     ///       &lt;lifetime type="singleton" /&gt;
-    ///       &lt;constructor&gt;&lt;param name="root" value="/tmp" /&gt;&lt;/constructor&gt;
     ///     &lt;/register&gt;
-    ///     &lt;instance type="System.String" name="root" value="/tmp" /&gt;
     ///   &lt;/container&gt;
     /// &lt;/unity&gt;
     /// </example>
@@ -42,7 +40,7 @@ namespace Microsoft.Practices.Unity.Configuration
         }
 
         /// <summary>
-        /// Applies the unnamed container (or, when there is none, the first one).
+        /// Applies the unnamed container.
         /// </summary>
         public IUnityContainer Configure(IUnityContainer container)
         {
@@ -55,10 +53,6 @@ namespace Microsoft.Practices.Unity.Configuration
         public IUnityContainer Configure(IUnityContainer container, string configuredContainerName)
         {
             var element = containers[configuredContainerName ?? string.Empty];
-            if (element == null && string.IsNullOrEmpty(configuredContainerName))
-            {
-                element = containers.FirstOrDefault();
-            }
             if (element == null)
             {
                 throw new ArgumentException(string.Format("The container named \"{0}\" is not defined in this configuration section.", configuredContainerName), "configuredContainerName");
@@ -75,17 +69,15 @@ namespace Microsoft.Practices.Unity.Configuration
         }
 
         /// <summary>
-        /// Reads the section's XML; the Unity 2 names are read, and the older typeAliases, containers,
-        /// types and type wrappers are looked through.
+        /// Reads the section's XML.
         /// </summary>
         internal void Load(XElement root)
         {
-            foreach (var e in Children(root))
+            foreach (var e in root.Elements())
             {
                 switch (e.Name.LocalName)
                 {
                     case "alias":
-                    case "typeAlias":
                         typeAliases.Add(new AliasElement(Attr(e, "alias"), Attr(e, "type")));
                         break;
                     case "namespace":
@@ -96,32 +88,6 @@ namespace Microsoft.Practices.Unity.Configuration
                         break;
                     case "container":
                         containers.Add(ContainerElement.Load(e));
-                        break;
-                }
-            }
-        }
-
-        /// <summary>
-        /// The element's children, with the wrapper elements of the older schema looked through.
-        /// </summary>
-        internal static IEnumerable<XElement> Children(XElement e)
-        {
-            foreach (var child in e.Elements())
-            {
-                switch (child.Name.LocalName)
-                {
-                    case "typeAliases":
-                    case "containers":
-                    case "types":
-                    case "instances":
-                    case "typeConfig":
-                        foreach (var inner in Children(child))
-                        {
-                            yield return inner;
-                        }
-                        break;
-                    default:
-                        yield return child;
                         break;
                 }
             }
@@ -141,14 +107,8 @@ namespace Microsoft.Practices.Unity.Configuration
         {
             private static readonly Dictionary<string, Type> BuiltIn = new Dictionary<string, Type>(StringComparer.OrdinalIgnoreCase)
             {
-                { "sbyte", typeof(sbyte) }, { "short", typeof(short) }, { "int", typeof(int) }, { "integer", typeof(int) },
-                { "long", typeof(long) }, { "byte", typeof(byte) }, { "ushort", typeof(ushort) }, { "uint", typeof(uint) },
-                { "ulong", typeof(ulong) }, { "float", typeof(float) }, { "single", typeof(float) }, { "double", typeof(double) },
-                { "decimal", typeof(decimal) }, { "char", typeof(char) }, { "bool", typeof(bool) }, { "object", typeof(object) },
-                { "string", typeof(string) }, { "datetime", typeof(DateTime) }, { "date", typeof(DateTime) }, { "guid", typeof(Guid) },
                 { "singleton", typeof(ContainerControlledLifetimeManager) }, { "transient", typeof(TransientLifetimeManager) },
-                { "perthread", typeof(PerThreadLifetimeManager) }, { "external", typeof(ExternallyControlledLifetimeManager) },
-                { "hierarchical", typeof(HierarchicalLifetimeManager) }
+                { "perthread", typeof(PerThreadLifetimeManager) }
             };
 
             private readonly UnityConfigurationSection section;
@@ -174,7 +134,7 @@ namespace Microsoft.Practices.Unity.Configuration
                 {
                     return type;
                 }
-                type = Type.GetType(name, false) ?? typeof(LifetimeManager).Assembly.GetType(name, false);
+                type = Type.GetType(name, false);
                 if (type != null)
                 {
                     return type;
@@ -190,11 +150,6 @@ namespace Microsoft.Practices.Unity.Configuration
                         {
                             return type;
                         }
-                    }
-                    type = typeof(LifetimeManager).Assembly.GetType(candidate, false);
-                    if (type != null)
-                    {
-                        return type;
                     }
                 }
                 throw new InvalidOperationException(string.Format("The type name or alias {0} could not be resolved.", name));

@@ -8,18 +8,15 @@ namespace Microsoft.Practices.Unity
     /// </summary>
     public class ContainerRegistration
     {
-        internal ContainerRegistration(Type registeredType, Type mappedToType, string name)
+        internal ContainerRegistration(Type registeredType, Type mappedToType)
         {
             RegisteredType = registeredType;
             MappedToType = mappedToType;
-            Name = name;
         }
 
         public Type RegisteredType { get; private set; }
 
         public Type MappedToType { get; private set; }
-
-        public string Name { get; private set; }
     }
 
     /// <summary>
@@ -30,13 +27,7 @@ namespace Microsoft.Practices.Unity
         public ResolutionFailedException(Type typeRequested, string nameRequested, Exception innerException)
             : base(string.Format("Resolution of the dependency failed, type = \"{0}\", name = \"{1}\".", typeRequested, nameRequested ?? "(none)"), innerException)
         {
-            TypeRequested = typeRequested == null ? null : typeRequested.FullName;
-            NameRequested = nameRequested;
         }
-
-        public string TypeRequested { get; private set; }
-
-        public string NameRequested { get; private set; }
     }
 
     /// <summary>

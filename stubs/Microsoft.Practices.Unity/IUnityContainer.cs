@@ -23,8 +23,6 @@ namespace Microsoft.Practices.Unity
 
         object Configure(Type configurationInterface);
 
-        IUnityContainer Parent { get; }
-
         IUnityContainer CreateChildContainer();
 
         IEnumerable<ContainerRegistration> Registrations { get; }

@@ -35,22 +35,4 @@ namespace Microsoft.Practices.Unity
             return new global::Unity.Lifetime.PerThreadLifetimeManager();
         }
     }
-
-    /// <summary>The container holds the object weakly and never disposes it.</summary>
-    public class ExternallyControlledLifetimeManager : LifetimeManager
-    {
-        internal override global::Unity.Lifetime.LifetimeManager CreateUnityManager()
-        {
-            return new global::Unity.Lifetime.ExternallyControlledLifetimeManager();
-        }
-    }
-
-    /// <summary>One object per container, child containers getting their own.</summary>
-    public class HierarchicalLifetimeManager : LifetimeManager
-    {
-        internal override global::Unity.Lifetime.LifetimeManager CreateUnityManager()
-        {
-            return new global::Unity.Lifetime.HierarchicalLifetimeManager();
-        }
-    }
 }

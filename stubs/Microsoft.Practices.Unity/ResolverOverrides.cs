@@ -45,35 +45,15 @@ namespace Microsoft.Practices.Unity
     }
 
     /// <summary>
-    /// Overrides a constructor parameter by name.
-    /// </summary>
-    public class ParameterOverride : ResolverOverride
-    {
-        private readonly string parameterName;
-        private readonly object parameterValue;
-
-        public ParameterOverride(string parameterName, object parameterValue)
-        {
-            this.parameterName = parameterName;
-            this.parameterValue = parameterValue;
-        }
-
-        internal override IEnumerable<global::Unity.Resolution.ResolverOverride> ToUnityOverrides()
-        {
-            yield return new global::Unity.Resolution.ParameterOverride(parameterName, parameterValue);
-        }
-    }
-
-    /// <summary>
     /// Several constructor parameter overrides, written as a collection initializer.
     /// </summary>
     public class ParameterOverrides : ResolverOverride, IEnumerable
     {
-        private readonly List<ParameterOverride> overrides = new List<ParameterOverride>();
+        private readonly List<global::Unity.Resolution.ResolverOverride> overrides = new List<global::Unity.Resolution.ResolverOverride>();
 
         public void Add(string parameterName, object parameterValue)
         {
-            overrides.Add(new ParameterOverride(parameterName, parameterValue));
+            overrides.Add(new global::Unity.Resolution.ParameterOverride(parameterName, parameterValue));
         }
 
         public IEnumerator GetEnumerator()
@@ -83,7 +63,7 @@ namespace Microsoft.Practices.Unity
 
         internal override IEnumerable<global::Unity.Resolution.ResolverOverride> ToUnityOverrides()
         {
-            return overrides.SelectMany(o => o.ToUnityOverrides());
+            return overrides;
         }
     }
 }

@@ -12,18 +12,16 @@ namespace Microsoft.Practices.Unity
     public class UnityContainer : IUnityContainer
     {
         private readonly global::Unity.IUnityContainer inner;
-        private readonly UnityContainer parent;
         private readonly List<UnityContainerExtension> extensions = new List<UnityContainerExtension>();
 
         public UnityContainer()
-            : this(new global::Unity.UnityContainer().AddExtension(new AttributeConstructorExtension()), null)
+            : this(new global::Unity.UnityContainer().AddExtension(new AttributeConstructorExtension()))
         {
         }
 
-        private UnityContainer(global::Unity.IUnityContainer inner, UnityContainer parent)
+        private UnityContainer(global::Unity.IUnityContainer inner)
         {
             this.inner = inner;
-            this.parent = parent;
             // As in Unity 2, the container resolves itself for constructors that take it.
             inner.RegisterInstance(typeof(IUnityContainer), null, this, new global::Unity.Lifetime.ExternallyControlledLifetimeManager());
         }
@@ -99,14 +97,9 @@ namespace Microsoft.Practices.Unity
             return extensions.FirstOrDefault(e => configurationInterface.IsInstanceOfType(e));
         }
 
-        public IUnityContainer Parent
-        {
-            get { return parent; }
-        }
-
         public IUnityContainer CreateChildContainer()
         {
-            return new UnityContainer(inner.CreateChildContainer(), this);
+            return new UnityContainer(inner.CreateChildContainer());
         }
 
         public IEnumerable<ContainerRegistration> Registrations
@@ -115,7 +108,7 @@ namespace Microsoft.Practices.Unity
             {
                 return inner.Registrations
                     .Where(r => r.RegisteredType != typeof(IUnityContainer) && r.RegisteredType != typeof(global::Unity.IUnityContainer))
-                    .Select(r => new ContainerRegistration(r.RegisteredType, r.MappedToType, r.Name))
+                    .Select(r => new ContainerRegistration(r.RegisteredType, r.MappedToType))
                     .ToList();
             }
         }
