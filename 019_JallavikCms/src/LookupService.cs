@@ -12,11 +12,8 @@ namespace Jallavik.Cms
     /// </summary>
     public class LookupService
     {
-        /// <summary>Read the database from its file (as opposed to caching it in memory first).</summary>
+        /// <summary>Read the database from its file.</summary>
         public const int GEOIP_STANDARD = 0;
-
-        /// <summary>Load the whole database into memory when it is first opened.</summary>
-        public const int GEOIP_MEMORY_CACHE = 1;
 
         private static readonly ConcurrentDictionary<string, DatabaseReader> readers = new ConcurrentDictionary<string, DatabaseReader>(StringComparer.OrdinalIgnoreCase);
 
@@ -24,7 +21,7 @@ namespace Jallavik.Cms
 
         public LookupService(string databaseFile, int options)
         {
-            this.reader = readers.GetOrAdd(databaseFile, file => new DatabaseReader(file, options == GEOIP_MEMORY_CACHE ? MaxMind.Db.FileAccessMode.Memory : MaxMind.Db.FileAccessMode.MemoryMapped));
+            this.reader = readers.GetOrAdd(databaseFile, file => new DatabaseReader(file, MaxMind.Db.FileAccessMode.MemoryMapped));
         }
 
         /// <summary>
