@@ -53,14 +53,8 @@ namespace Jallavik.Cms.Tests
             var strategies = ObjectFactory.GetStrategyList<TodoListStrategy>("TodoList");
 
             Assert.Equal(new[] { typeof(CmsTodoListStrategy), typeof(ExtraTodoListStrategy) }, strategies.Select(s => s.GetType()));
-        }
-
-        [Fact]
-        public void AnObjectWithoutConfiguredStrategiesGetsOnlyItsBuiltIns()
-        {
-            var strategies = ObjectFactory.GetStrategyList<TaskStrategy>("Task");
-
-            Assert.Equal(new[] { typeof(CmsTaskStrategy) }, strategies.Select(s => s.GetType()));
+            // An object that the section does not name gets only its built-ins.
+            Assert.Equal(new[] { typeof(CmsTaskStrategy) }, ObjectFactory.GetStrategyList<TaskStrategy>("Task").Select(s => s.GetType()));
         }
 
         [Fact]

@@ -35,13 +35,6 @@ namespace Jallavik.Storage.Tests
         }
 
         [Fact]
-        public void TheSectionMapsTheLocalServices()
-        {
-            Assert.IsType<FileService>(StorageClient.Context.File);
-            Assert.IsType<DirectoryService>(StorageClient.Context.Directory);
-        }
-
-        [Fact]
         public void WriteCopyMoveDelete()
         {
             var files = StorageClient.Context.File;

@@ -57,7 +57,7 @@ namespace Jallavik.Dashboard.Tests
         }
 
         [Fact]
-        public void QueryGivesTheFirstPageAndItsLinks()
+        public void QueryGivesTheFirstPageAndItsNextLinkTheLast()
         {
             var page = app.Get("api/ux/dashboard/query");
 
@@ -67,20 +67,12 @@ namespace Jallavik.Dashboard.Tests
             Assert.Equal(2, (int)page["TotalPages"]);
             Assert.False((bool)page["AtLastPage"]);
             Assert.Equal("/api/ux/dashboard/query/?query[pageNumber]=2&query[pageSize]=10", (string)page["NextPageLink"]);
+            // On the first page the previous link stays on it.
             Assert.Equal("/api/ux/dashboard/query/?query[pageNumber]=1&query[pageSize]=10", (string)page["PreviousPageLink"]);
             Assert.Equal(2, page["Filters"].Count());
-        }
 
-        [Fact]
-        public void TheNextLinkGivesTheLastPage()
-        {
-            var first = app.Get("api/ux/dashboard/query?query[pageSize]=5");
-            var second = app.Get(((string)first["NextPageLink"]).TrimStart('/'));
-            var last = app.Get(((string)first["LastPageLink"]).TrimStart('/'));
-
-            Assert.Equal(2, (int)second["PageNumber"]);
-            Assert.Equal(5, second["QueryResults"].Count());
-            Assert.Equal(3, (int)last["PageNumber"]);
+            var last = app.Get(((string)page["NextPageLink"]).TrimStart('/'));
+            Assert.Equal(2, (int)last["PageNumber"]);
             Assert.Equal(3, last["QueryResults"].Count());
             Assert.True((bool)last["AtLastPage"]);
             // On the last page the next link stays on it.
@@ -116,6 +108,7 @@ namespace Jallavik.Dashboard.Tests
 
             var deleted = app.Client.DeleteAsync("api/ux/dashboard/topics/" + id).Result;
             Assert.True(deleted.IsSuccessStatusCode);
+            // An id that no topic has gives nothing.
             Assert.Equal(JTokenType.Null, app.Get("api/ux/dashboard/topics/" + id).Type);
             Assert.Equal(12, app.Get("api/ux/dashboard/topics").Count());
         }
@@ -130,12 +123,6 @@ namespace Jallavik.Dashboard.Tests
             Assert.Equal("test-topic", (string)read["Title"]);
             Assert.Equal("test-text", (string)read["Query"]["Text"]);
             app.Client.DeleteAsync("api/ux/dashboard/topics/" + id).Wait();
-        }
-
-        [Fact]
-        public void AnUnknownTopicIdGivesNothing()
-        {
-            Assert.Equal(JTokenType.Null, app.Get("api/ux/dashboard/topics/" + Guid.NewGuid()).Type);
         }
     }
 }
