@@ -13,7 +13,6 @@ namespace Jallavik.Cms {
         [ConfigurationProperty("name", IsRequired = true, IsKey = true)]
         public string Name {
             get { return (string)base["name"]; }
-            set { base["name"] = value; }
         }
 
         /// <summary>

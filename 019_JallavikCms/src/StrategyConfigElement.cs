@@ -12,7 +12,6 @@ namespace Jallavik.Cms {
         [ConfigurationProperty("name", IsRequired = true, IsKey = true)]
         public string Name {
             get { return (string)base["name"]; }
-            set { base["name"] = value; }
         }
 
         /// <summary>
@@ -21,7 +20,6 @@ namespace Jallavik.Cms {
         [ConfigurationProperty("type")]
         public string Type {
             get { return string.IsNullOrEmpty((string)base["type"]) ? null : (string)base["type"]; }
-            set { base["type"] = value; }
         }
     }
 }
