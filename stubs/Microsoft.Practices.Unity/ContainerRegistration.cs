@@ -35,11 +35,8 @@ namespace Microsoft.Practices.Unity
     /// </summary>
     public abstract class UnityContainerExtension
     {
-        protected IUnityContainer Container { get; private set; }
-
-        internal void InitializeExtension(IUnityContainer container)
+        internal void InitializeExtension()
         {
-            Container = container;
             Initialize();
         }
 

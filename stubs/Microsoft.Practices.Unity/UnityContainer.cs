@@ -88,7 +88,7 @@ namespace Microsoft.Practices.Unity
         public IUnityContainer AddExtension(UnityContainerExtension extension)
         {
             extensions.Add(extension);
-            extension.InitializeExtension(this);
+            extension.InitializeExtension();
             return this;
         }
 
