@@ -770,14 +770,14 @@ Public Class EkFunctions
     ''' <summary>
     ''' Fills the date formatting collection: "DateString" (the short date pattern),
     ''' "FormatString" (the long date pattern) and "MonthNameString" (the English month
-    ''' abbreviations, separated by commas).
+    ''' abbreviations, separated by commas, after an empty first entry so that entry n is month n).
     ''' </summary>
     Public Shared Function GetDateStrings(ByVal DateFormattingInfo As Collection) As Collection
         Dim result As New Collection
         Dim english As DateTimeFormatInfo = CultureInfo.GetCultureInfo("en-US").DateTimeFormat
         result.Add(english.ShortDatePattern, "DateString")
         result.Add(english.LongDatePattern, "FormatString")
-        Dim months As New List(Of String)
+        Dim months As New List(Of String) From {String.Empty}
         For i As Integer = 0 To 11
             months.Add(english.AbbreviatedMonthNames(i))
         Next
