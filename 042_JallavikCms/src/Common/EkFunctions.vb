@@ -913,11 +913,10 @@ Public Class EkFunctions
         Return Regex.Replace(Regex.Replace(Value, "[\[\]\(\)\{\}\|\\\^~;]", " "), "\s+", " ").Trim()
     End Function
 
-    ''' <summary>The first words of the HTML's text, up to 50 words (the appSetting "ek_AutoSummaryWords" changes it), ending in "..." when cut.</summary>
+    ''' <summary>The first words of the HTML's text, up to 50 words, ending in "..." when cut.</summary>
     Public Shared Function AutoSummary(ByVal Html As String) As String
         Dim words As String() = StripHTML(Html).Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
-        Dim count As Integer = ReadDbWholeNumber(GetAppSettingsValue("ek_AutoSummaryWords"), 50)
-        If count <= 0 Then count = 50
+        Dim count As Integer = 50
         If words.Length <= count Then Return String.Join(" ", words)
         Return String.Join(" ", words, 0, count) & "..."
     End Function
