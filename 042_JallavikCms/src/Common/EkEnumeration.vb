@@ -675,8 +675,8 @@ Public Class EkEnumeration
         GroupName = 0
         DateCreated = 1
         ' Members other parts use (numbers follow the last one above unless a member names its like)
-        [Name] = 2
-        [CreatedDate] = 3
+        [Name] = 0
+        [CreatedDate] = 1
         [NameAsc] = 4
         [Newest] = 5
     End Enum
@@ -826,7 +826,7 @@ Public Class EkEnumeration
         [IsAnalyticsViewer] = 30
         [AdminsGroup] = 89
         [TasksAssignRoles] = 90
-        [TaxonomyMgr] = 91
+        [TaxonomyMgr] = 21
         [Editor] = 92
         [LibraryAdministrator] = 93
         [Reader] = 94
@@ -1148,9 +1148,9 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> [IsTrue] = 1
         <Xml.Serialization.XmlEnum()> [IsDefault] = 2
         ' Members other parts use (numbers follow the last one above unless a member names its like)
-        [Yes] = 3
-        [No] = 4
-        [Default] = 5
+        [Yes] = 1
+        [No] = 0
+        [Default] = 2
     End Enum
 #End Region
 
@@ -2474,7 +2474,7 @@ Public Class EkEnumeration
         [FriendInvite] = 65
         [CommunityGroupInviteUser] = 66
         [ActivateAccount] = 67
-        [RequestPasswordReset] = 68
+        [RequestPasswordReset] = 4
         [CheckedInContentMenusReady] = 69
         [CheckedInContentReady] = 70
         [CheckedInContentPages] = 71
@@ -2505,7 +2505,7 @@ Public Class EkEnumeration
         [CommunityRegisterationPending] = 96
         [NewBlogCommentNoCommunitySystemOnly] = 97
         [NewBlogCommentSystemOnly] = 98
-        [ResetPasswordRequest] = 99
+        [ResetPasswordRequest] = 4
         [UserRegistration] = 100
     End Enum
 
