@@ -81,7 +81,7 @@ Public Class EkSite
             langData = (New EkLanguageRW(m_RequestInfo)).GetLanguageDataByID(Id)
 
         Catch ex As Exception
-            Jallavik.Cms.Common.EkException.ThrowException(ex)
+            Jallavik.Cms.EkException.ThrowException(ex)
         End Try
 
         Return langData
@@ -560,7 +560,7 @@ Public Class EkSite
 
             bIsCms = (New EkSiteRW(m_RequestInfo)).IsMultiSite()
         Catch ex As Exception
-            Jallavik.Cms.Common.EkException.LogException(ex)
+            Jallavik.Cms.EkException.LogException(ex)
             bIsCms = True
         End Try
 
@@ -1302,8 +1302,7 @@ Public Class EkSite
 
     ' This function returns the languages in the given state as a data table
 
-    Public Function GetLanguages(ByVal State As LanguageDataSet.LanguageState, Optional ByVal SortBy As LanguageDataSet.SortBy = Nothing, Optional ByVal SortDirection As LanguageDataSet.SortDirection = Nothing) As LanguageDataSet.LanguageDataTable _
-    Implements ISite.GetLanguages
+    Public Function GetLanguages(ByVal State As LanguageDataSet.LanguageState, Optional ByVal SortBy As LanguageDataSet.SortBy = Nothing, Optional ByVal SortDirection As LanguageDataSet.SortDirection = Nothing) As LanguageDataSet.LanguageDataTable
         Dim langs As LanguageDataSet.LanguageDataTable
         Try
             langs = (New EkLanguageRW(m_RequestInfo)).GetLanguages(State, SortBy, SortDirection)

@@ -6,4 +6,6 @@ Public Interface IPermission
         ByVal PermisionType As String,
         Optional ByVal CallerId As Long = 0
     ) As Boolean
+    Sub AddAssetForImageTool(ByVal OldFilename As String, ByVal NewFilename As String)
+    Sub DeleteAssetForImageTool(ByVal Filename As String)
 End Interface 'IPermission

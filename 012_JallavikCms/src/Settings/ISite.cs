@@ -47,7 +47,44 @@ namespace Jallavik.Cms.Settings
         /// string.
         /// </summary>
         [OperationContract(Action = "GetSites")]
-        Dictionary<long, string> GetSiteList();        
+        Dictionary<long, string> GetSiteList();
+
+        // The rest of the site service that EkSite (041) implements.
+        [OperationContract(Action = "GetLanguageDataById")] LanguageData GetLanguageDataById(int Id);
+        [OperationContract(Action = "GetSiteVariables")] Hashtable GetSiteVariables();
+        [OperationContract(Action = "GetSiteVariablesFlush")] Hashtable GetSiteVariables(bool FlushCache);
+        [OperationContract(Action = "GetSiteVariablesForCaller")] Hashtable GetSiteVariables(object CallerId, bool FlushCache = false);
+        [OperationContract(Action = "GetSiteSettings")] SettingsData GetSiteSettings(long Id, bool flushcache);
+        [OperationContract(Action = "GetSiteFolders")] List<FolderData> GetSites();
+        [OperationContract(Action = "GetMultiSiteList")] List<FolderDomainData> GetMultiSiteList(bool RevertLinks);
+        [OperationContract(Action = "UpdateSiteVariables")] void UpdateSiteVariables(long CallerId, Hashtable Items);
+        [OperationContract(Action = "CMSGetStatus")] string CMSGetStatus();
+        [OperationContract(Action = "EncryptString")] string EncryptString(bool bEncrypt, string szText);
+        [OperationContract(Action = "GetEditorInternal")] string GetEditorInternal();
+        [OperationContract(Action = "GetEditorInternalBytes")] byte[] GetEditorInternal(int type);
+        [OperationContract(Action = "GetInternal")] string GetInternal();
+        [OperationContract(Action = "GetCorrectInfo")] bool GetCorrectInfo(string Info);
+        [OperationContract(Action = "GetLanguageByID")] Hashtable GetLanguageByID(int LanguageId);
+        [OperationContract(Action = "GetAllActiveLanguages")] Hashtable GetAllActiveLanguages();
+        [OperationContract(Action = "UpdateSiteEnabledLanguages")] void UpdateSiteEnabledLanguages(string LanguageIDs);
+        [OperationContract(Action = "UpdatePaymentOptions")] void UpdatePaymentOptions(PaymentSettingsData paymentOptions);
+        [OperationContract(Action = "SetTaskPermission")] bool SetTaskPermission(long ID, int UserType, int PermissionType);
+        [OperationContract(Action = "GetTaskPermission")] long GetTaskPermission(long ID, int UserType);
+        [OperationContract(Action = "IsTaskPermissionInherited")] bool IsTaskPermissionInherited(long ID);
+        [OperationContract(Action = "BreakTaskPermissionInherit")] bool BreakTaskPermissionInherit(long ID);
+        [OperationContract(Action = "IsSyncReviewPending")] bool IsSyncReviewPending();
+        [OperationContract(Action = "GetSyncConflictListByType")] List<SyncResolveData> GetSyncConflictList(EkEnumeration.CMSObjectTypes objectType, bool reviewed);
+        [OperationContract(Action = "GetSyncConflictList")] List<SyncResolveData> GetSyncConflictList(bool reviewed);
+        [OperationContract(Action = "UpdateConflictReview")] void UpdateConflictReview(List<SyncResolveData> data);
+        [OperationContract(Action = "ResolveSyncConflicts")] void ResolveSyncConflicts();
+        [OperationContract(Action = "SyncConflictsExist")] bool SyncConflictsExist();
+        [OperationContract(Action = "IsValidVersion")] bool IsValidVersion();
+        [OperationContract(Action = "GetAllSynchedRows")] System.Data.DataSet GetAllSynchedRows(string tableName);
+        [OperationContract(Action = "GetSyncLog")] List<global::SyncLogData> GetSyncLog();
+        [OperationContract(Action = "GetSyncLogById")] global::SyncLogData GetSyncLog(int logId);
+        [OperationContract(Action = "GetAllCustomEntities")] List<string> GetAllCustomEntities();
+        [OperationContract(Action = "GetWorkflowType")] string GetWorkflowType(EkEnumeration.WorkflowType flowType);
+        [OperationContract(Action = "UpdateWorkflowType")] void UpdateWorkflowType(string typeName, EkEnumeration.WorkflowType flowType);
     }
     #endregion  
 }
