@@ -17,8 +17,8 @@ Public Class EkServerlicense
     End Function
 
     ''' <summary>
-    ''' Encrypts (bEncrypt True) text to Base64, or decrypts such text back, with the machine's
-    ''' data-protection key. Text that can't be decrypted gives "".
+    ''' Encrypts (bEncrypt True) text to Base64, or decrypts such text back, with the data-protection
+    ''' key of the account the site runs as. Text that can't be decrypted gives "".
     ''' </summary>
     Public Function EncryptString(ByVal bEncrypt As Boolean, ByVal szText As String) As String
         If String.IsNullOrEmpty(szText) Then
@@ -26,9 +26,9 @@ Public Class EkServerlicense
         End If
         Try
             If bEncrypt Then
-                Return Convert.ToBase64String(ProtectedData.Protect(Encoding.UTF8.GetBytes(szText), Nothing, DataProtectionScope.LocalMachine))
+                Return Convert.ToBase64String(ProtectedData.Protect(Encoding.UTF8.GetBytes(szText), Nothing, DataProtectionScope.CurrentUser))
             End If
-            Return Encoding.UTF8.GetString(ProtectedData.Unprotect(Convert.FromBase64String(szText), Nothing, DataProtectionScope.LocalMachine))
+            Return Encoding.UTF8.GetString(ProtectedData.Unprotect(Convert.FromBase64String(szText), Nothing, DataProtectionScope.CurrentUser))
         Catch ex As Exception
             Return ""
         End Try
