@@ -19,7 +19,34 @@ Namespace Global.Jallavik.Cms
 
             Public Enum States
                 Pending = 0
+                Running = 1
+                Completed = 2
+                CompletedWithErrors = 3
+                Cancelled = 4
             End Enum
+
+            ''' <summary>A job in one of these states has ended and takes no more steps.</summary>
+            Public Shared Function IsJobDone(ByVal State As States) As Boolean
+                Return State = States.Completed OrElse State = States.CompletedWithErrors OrElse State = States.Cancelled
+            End Function
+
+            Public Sub StartJob()
+                Me.State = States.Running
+            End Sub
+
+            Public Sub CompleteJob()
+                Me.State = States.Completed
+                Me.CurrentStep = Me.TotalSteps
+            End Sub
+
+            Public Sub CompleteJobWithErrors()
+                Me.State = States.CompletedWithErrors
+                Me.CurrentStep = Me.TotalSteps
+            End Sub
+
+            Public Sub CancelJob()
+                Me.State = States.Cancelled
+            End Sub
 
             ''' <summary>Gives a new row its JobID from the table's id allocator.</summary>
             Public Sub SetIdentity(ByVal GetTableMaxID As Func(Of String, Long))
