@@ -86,14 +86,14 @@ namespace Jallavik.FileSync.Common
             switch (direction)
             {
                 case SyncDirection.bidirectional:
-                    return Cms.CoreService.SyncDirection.bidirectional;
+                    return Cms.CoreService.SyncDirection.BiDirectional;
                 case SyncDirection.download:
-                    return Cms.CoreService.SyncDirection.download;
+                    return Cms.CoreService.SyncDirection.Download;
                 case SyncDirection.upload:
-                    return Cms.CoreService.SyncDirection.upload;
+                    return Cms.CoreService.SyncDirection.Upload;
                 // Values outside the three directions become unspecified.
                 default:
-                    return Cms.CoreService.SyncDirection.unspecified;
+                    return Cms.CoreService.SyncDirection.UnSpecified;
             }
         }
 
@@ -101,11 +101,11 @@ namespace Jallavik.FileSync.Common
         {
             switch (direction)
             {
-                case Cms.CoreService.SyncDirection.bidirectional:
+                case Cms.CoreService.SyncDirection.BiDirectional:
                     return SyncDirection.bidirectional;
-                case Cms.CoreService.SyncDirection.download:
+                case Cms.CoreService.SyncDirection.Download:
                     return SyncDirection.download;
-                case Cms.CoreService.SyncDirection.upload:
+                case Cms.CoreService.SyncDirection.Upload:
                     return SyncDirection.upload;
                 default:
                     return SyncDirection.unspecified;
@@ -151,37 +151,37 @@ namespace Jallavik.FileSync.Common
         {
             switch (scope)
             {
-                case Cms.CoreService.JallavikDatabaseSyncScope.aspnet:
+                case Cms.CoreService.JallavikDatabaseSyncScope.AspNet:
                     return SyncDBScope.aspnet;
-                case Cms.CoreService.JallavikDatabaseSyncScope.collections:
+                case Cms.CoreService.JallavikDatabaseSyncScope.Collections:
                     return SyncDBScope.collections;
-                case Cms.CoreService.JallavikDatabaseSyncScope.content:
+                case Cms.CoreService.JallavikDatabaseSyncScope.Content:
                     return SyncDBScope.content;
-                case Cms.CoreService.JallavikDatabaseSyncScope.custom:
+                case Cms.CoreService.JallavikDatabaseSyncScope.Custom:
                     return SyncDBScope.custom;
-                case Cms.CoreService.JallavikDatabaseSyncScope.jallavik:
+                case Cms.CoreService.JallavikDatabaseSyncScope.Jallavik:
                     return SyncDBScope.jallavik;
-                case Cms.CoreService.JallavikDatabaseSyncScope.folder:
+                case Cms.CoreService.JallavikDatabaseSyncScope.Folder:
                     return SyncDBScope.folder;
-                case Cms.CoreService.JallavikDatabaseSyncScope.groups:
+                case Cms.CoreService.JallavikDatabaseSyncScope.Groups:
                     return SyncDBScope.groups;
-                case Cms.CoreService.JallavikDatabaseSyncScope.history:
+                case Cms.CoreService.JallavikDatabaseSyncScope.History:
                     return SyncDBScope.history;
-                case Cms.CoreService.JallavikDatabaseSyncScope.menu:
+                case Cms.CoreService.JallavikDatabaseSyncScope.Menu:
                     return SyncDBScope.menu;
-                case Cms.CoreService.JallavikDatabaseSyncScope.notification:
+                case Cms.CoreService.JallavikDatabaseSyncScope.Notification:
                     return SyncDBScope.notification;
-                case Cms.CoreService.JallavikDatabaseSyncScope.packagedefn:
+                case Cms.CoreService.JallavikDatabaseSyncScope.PackageDefinition:
                     return SyncDBScope.packagedefn;
-                case Cms.CoreService.JallavikDatabaseSyncScope.search:
+                case Cms.CoreService.JallavikDatabaseSyncScope.Search:
                     return SyncDBScope.search;
-                case Cms.CoreService.JallavikDatabaseSyncScope.taxonomy:
+                case Cms.CoreService.JallavikDatabaseSyncScope.Taxonomy:
                     return SyncDBScope.taxonomy;
-                case Cms.CoreService.JallavikDatabaseSyncScope.ugc:
+                case Cms.CoreService.JallavikDatabaseSyncScope.UserGeneratedContent:
                     return SyncDBScope.ugc;
-                case Cms.CoreService.JallavikDatabaseSyncScope.users:
+                case Cms.CoreService.JallavikDatabaseSyncScope.Users:
                     return SyncDBScope.users;
-                case Cms.CoreService.JallavikDatabaseSyncScope.workflow:
+                case Cms.CoreService.JallavikDatabaseSyncScope.Workflow:
                     return SyncDBScope.workflow;
                 default:
                     return SyncDBScope.None;
@@ -196,39 +196,39 @@ namespace Jallavik.FileSync.Common
             switch (scope)
             {
                 case SyncDBScope.aspnet:
-                    return Cms.CoreService.JallavikDatabaseSyncScope.aspnet;
+                    return Cms.CoreService.JallavikDatabaseSyncScope.AspNet;
                 case SyncDBScope.collections:
-                    return Cms.CoreService.JallavikDatabaseSyncScope.collections;
+                    return Cms.CoreService.JallavikDatabaseSyncScope.Collections;
                 case SyncDBScope.content:
-                    return Cms.CoreService.JallavikDatabaseSyncScope.content;
+                    return Cms.CoreService.JallavikDatabaseSyncScope.Content;
                 case SyncDBScope.custom:
-                    return Cms.CoreService.JallavikDatabaseSyncScope.custom;
+                    return Cms.CoreService.JallavikDatabaseSyncScope.Custom;
                 case SyncDBScope.jallavik:
-                    return Cms.CoreService.JallavikDatabaseSyncScope.jallavik;
+                    return Cms.CoreService.JallavikDatabaseSyncScope.Jallavik;
                 case SyncDBScope.folder:
-                    return Cms.CoreService.JallavikDatabaseSyncScope.folder;
+                    return Cms.CoreService.JallavikDatabaseSyncScope.Folder;
                 case SyncDBScope.groups:
-                    return Cms.CoreService.JallavikDatabaseSyncScope.groups;
+                    return Cms.CoreService.JallavikDatabaseSyncScope.Groups;
                 case SyncDBScope.history:
-                    return Cms.CoreService.JallavikDatabaseSyncScope.history;
+                    return Cms.CoreService.JallavikDatabaseSyncScope.History;
                 case SyncDBScope.menu:
-                    return Cms.CoreService.JallavikDatabaseSyncScope.menu;
+                    return Cms.CoreService.JallavikDatabaseSyncScope.Menu;
                 case SyncDBScope.notification:
-                    return Cms.CoreService.JallavikDatabaseSyncScope.notification;
+                    return Cms.CoreService.JallavikDatabaseSyncScope.Notification;
                 case SyncDBScope.packagedefn:
-                    return Cms.CoreService.JallavikDatabaseSyncScope.packagedefn;
+                    return Cms.CoreService.JallavikDatabaseSyncScope.PackageDefinition;
                 case SyncDBScope.search:
-                    return Cms.CoreService.JallavikDatabaseSyncScope.search;
+                    return Cms.CoreService.JallavikDatabaseSyncScope.Search;
                 case SyncDBScope.taxonomy:
-                    return Cms.CoreService.JallavikDatabaseSyncScope.taxonomy;
+                    return Cms.CoreService.JallavikDatabaseSyncScope.Taxonomy;
                 case SyncDBScope.ugc:
-                    return Cms.CoreService.JallavikDatabaseSyncScope.ugc;
+                    return Cms.CoreService.JallavikDatabaseSyncScope.UserGeneratedContent;
                 case SyncDBScope.users:
-                    return Cms.CoreService.JallavikDatabaseSyncScope.users;
+                    return Cms.CoreService.JallavikDatabaseSyncScope.Users;
                 case SyncDBScope.workflow:
-                    return Cms.CoreService.JallavikDatabaseSyncScope.workflow;
+                    return Cms.CoreService.JallavikDatabaseSyncScope.Workflow;
                 default:
-                    return Cms.CoreService.JallavikDatabaseSyncScope.None;
+                    return Cms.CoreService.JallavikDatabaseSyncScope.UnSpecified;
             }
         }
 

@@ -6,6 +6,7 @@ namespace Jallavik.FileSync.Common
 {
     using Jallavik.Cms.CoreService;
     using Jallavik.Sync.Framework;
+    using Jallavik.Cms.Common.EkFileSyncScopeFilterExtensions;
     using ES = Jallavik.Cms.CoreService;
 
     /// <summary>

@@ -69,6 +69,7 @@ namespace Jallavik.FileSync.Common
         public static bool DisableDirectionalSyncValidationForBackgroundContentSync() { return Bool("DisableDirectionalSyncValidationForBackgroundContentSync", false); }
         public static bool DisableAutoEWSLoggingWithinJallavik() { return Bool("DisableAutoEWSLoggingWithinJallavik", false); }
         public static bool CEIPSmtpEnableSSL() { return Bool("CEIPSmtpEnableSSL", false); }
+        public static bool LogESyncStartAndStopInJallavikL4EventLog() { return Bool("LogESyncStartAndStopInJallavikL4EventLog", false); }
 
         /// <summary>Messages of a higher level than this are not logged (LogLevel.Normal by default).</summary>
         public static int DebugLogLevel() { return Int("DebugLogLevel", LogLevel.Normal); }

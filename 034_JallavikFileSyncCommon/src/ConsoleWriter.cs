@@ -91,14 +91,14 @@ namespace Jallavik.FileSync.Common
         /// Also outputs to the DebugWriter (Visual Studio Debugger)
         /// Default log level is LogLevel.Normal
         /// </summary>
-        public static void WriteLine(string category, string message, int logLevel = LogLevel.Normal, [CallerLineNumber] int sourceLineNumber = 0, params object[] parameterValues)
+        public static void WriteLine(string category, string message, int logLevel = LogLevel.Normal, [CallerLineNumber] int sourceLineNumber = 0, params object[] args)
         {
             if (HttpContext.Current != null)
             {
                 return;
             }
 
-            WriteLine(category, message, false, logLevel, sourceLineNumber, parameterValues);
+            WriteLine(category, message, false, logLevel, sourceLineNumber, args);
         }
 
         /// <summary>
@@ -167,6 +167,12 @@ namespace Jallavik.FileSync.Common
             {
                 WriteLine(exception, sourceFilePath, sourceLineNumber, parameterValues);
             }
+        }
+
+        /// <summary>Writes a line under all the given categories.</summary>
+        public static void WriteLine(string[] categories, string message, int logLevel = LogLevel.Normal)
+        {
+            WriteLine(WriterCategories.Join(categories), message, logLevel);
         }
 
         /// <summary>

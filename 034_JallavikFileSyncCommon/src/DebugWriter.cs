@@ -9,6 +9,12 @@ namespace Jallavik.FileSync.Common
     /// </summary>
     public static class DebugWriter
     {
+        /// <summary>Log categories, as named by the load balancer code.</summary>
+        public static class LineType
+        {
+            public const string LOADBALANCE = WriterCategories.LoadBalancer;
+        }
+
         #region Event Generators
 
         public static event Action<string> DebugLineGeneratedEvent;
@@ -124,6 +130,18 @@ namespace Jallavik.FileSync.Common
         {
             if (System.Web.HttpContext.Current != null) return;
             WriteLine("info", message, logLevel, sourceLineNumber, parameterValues);
+        }
+
+        /// <summary>Marks the entry into the calling method under the information category.</summary>
+        public static void MarkMethodEntry()
+        {
+            MarkMethodEntry(WriterCategories.Information);
+        }
+
+        /// <summary>Marks the completion of the calling method under the information category.</summary>
+        public static void MarkMethodCompletion()
+        {
+            MarkMethodCompletion(WriterCategories.Information);
         }
 
         public static void MarkMethodEntry(string category, int logLevel = 1, bool addCallStack = false, [System.Runtime.CompilerServices.CallerLineNumber] int sourceLineNumber = 0, params object[] parameterValues)

@@ -11,6 +11,7 @@ using System.ServiceModel.Dispatcher;
 using Microsoft.Synchronization;
 using Jallavik.FileSync.Common.Sync;
 using Jallavik.WindowsServices.Common;
+using ServiceConfiguration = Jallavik.WindowsServices.Common.ServiceConfiguration;
 using InvalidOperationException = System.InvalidOperationException;
 
 

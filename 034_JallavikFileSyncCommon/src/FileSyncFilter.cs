@@ -20,13 +20,15 @@ namespace Jallavik.FileSync.Common
         ServerDeletedFiles
     }
 
-    /// <summary>The site folder a load balancer's file watcher saw a file in.</summary>
+    /// <summary>
+    /// The site folder a load balancer's file watcher saw a file in, numbered like the CMS's
+    /// FileWatchedLoadBalancedFolder it is sent as.
+    /// </summary>
     public enum FileWatchedLoadBalancerFolder
     {
-        None = 0,
-        WatchedAssetFoldersPath,
-        WatchedPrivateAssetFoldersPath,
-        WatchedUploadedFilePath,
-        WatchedUploadedImagePath
+        WatchedUploadedImagePath = 0,
+        WatchedUploadedFilePath = 1,
+        WatchedAssetFoldersPath = 2,
+        WatchedPrivateAssetFoldersPath = 3
     }
 }

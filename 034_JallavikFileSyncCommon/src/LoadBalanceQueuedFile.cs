@@ -72,7 +72,7 @@ namespace Jallavik.FileSync.Common
                 FileName = FileSystemEventArgsName,
                 FullFileName = FullFileName,
                 WatchedFolderFullName = WatchedFolderFullName,
-                WatchedFolderType = WatchedFolderType,
+                WatchedFolderType = (FileWatchedLoadBalancedFolder)WatchedFolderType,
                 ChangeType = FileWatcherChangeType
             };
             return file;

@@ -171,7 +171,7 @@ namespace Jallavik.FileSync.Common
             catch (Exception e)
             {
                 ConsoleWriter.WriteLine(WriterCategories.Join("database", "error"), "Error occured within connection string name: " + _connectionStringName);
-                ConsoleWriter.WriteLine(e, parameterEntity: procParameterEntity);
+                ConsoleWriter.WriteLine(e, args: procParameterEntity);
                 
                 this.IncrementExceptionsGeneratedPerfCounter();
 
@@ -196,7 +196,7 @@ namespace Jallavik.FileSync.Common
             {
                 this.IncrementExceptionsGeneratedPerfCounter();
 
-                ConsoleWriter.WriteLine(e, parameterEntity: procParameterEntity);
+                ConsoleWriter.WriteLine(e, args: procParameterEntity);
 
                 result.ResultParsingExceptionOccured = true;
             }

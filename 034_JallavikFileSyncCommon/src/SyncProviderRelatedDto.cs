@@ -205,7 +205,7 @@ namespace Jallavik.FileSync.Common
 
                         // Only standard profiles take the remote server name from this
                         // configuration.
-                        if (profile.ProfileType == Jallavik.Cms.Common.EkEnumeration.ESyncProfileType.Standard)
+                        if ((int)profile.ProfileType == (int)Jallavik.Cms.Common.EkEnumeration.ESyncProfileType.Standard)
                         {
                             profile.RemoteServerName = this.RemoteAddress;
                         }
@@ -250,7 +250,7 @@ namespace Jallavik.FileSync.Common
                             profile.IsRemoteSiteLoadBalanced = this.IsSiteLoadBalanced;
                             profile.IsESyncLoadBalancingEnabled = this.IsESyncLoadBalancingEnabled;
 
-                            if (profile.ProfileType == Jallavik.Cms.Common.EkEnumeration.ESyncProfileType.Standard)
+                            if ((int)profile.ProfileType == (int)Jallavik.Cms.Common.EkEnumeration.ESyncProfileType.Standard)
                             {
                                 profile.RemoteServerName = this.RemoteAddress;
                             }
@@ -294,34 +294,34 @@ namespace Jallavik.FileSync.Common
 
             // One detail object is used for all three values, so the symmetric key and IV it ends
             // up with are shared by every encrypted field and stored on this instance.
-            Jallavik.Sync.Framework.EncryptionDetail encrypted = new Sync.Framework.EncryptionDetail();
+            Jallavik.Sync.Framework.EncryptionDetail encrypted = new Jallavik.Sync.Framework.EncryptionDetail();
 
             if (!string.IsNullOrEmpty(this.ConnectionInfo))
             {
                 encrypted.DecryptedString = this.ConnectionInfo;
-                this.ConnectionInfo = Sync.Framework.CryptoManager.Encrypt(callingServerName, encrypted).EncryptedString;
+                this.ConnectionInfo = Jallavik.Sync.Framework.CryptoManager.Encrypt(callingServerName, encrypted).EncryptedString;
             }
 
             if (!string.IsNullOrEmpty(this.CloudAccountId))
             {
                 encrypted.DecryptedString = this.CloudAccountId;
-                this.CloudAccountId = Sync.Framework.CryptoManager.Encrypt(callingServerName, encrypted).EncryptedString;
+                this.CloudAccountId = Jallavik.Sync.Framework.CryptoManager.Encrypt(callingServerName, encrypted).EncryptedString;
             }
 
             if (!string.IsNullOrEmpty(this.CloudAccountKey))
             {
                 encrypted.DecryptedString = this.CloudAccountKey;
-                this.CloudAccountKey = Sync.Framework.CryptoManager.Encrypt(callingServerName, encrypted).EncryptedString;
+                this.CloudAccountKey = Jallavik.Sync.Framework.CryptoManager.Encrypt(callingServerName, encrypted).EncryptedString;
             }
 
             // The key and IV are replaced only when encryption produced them, so with no secrets
             // to encrypt the existing arrays are kept.
-            if (Sync.Framework.Safe.List(encrypted.EncryptedSymmetricKey))
+            if (Jallavik.Sync.Framework.Safe.List(encrypted.EncryptedSymmetricKey))
             {
                 this.EncryptedSymmetricKey = encrypted.EncryptedSymmetricKey;
             }
 
-            if (Sync.Framework.Safe.List(encrypted.EncryptedSymmetricIV))
+            if (Jallavik.Sync.Framework.Safe.List(encrypted.EncryptedSymmetricIV))
             {
                 this.EncryptedSymmetricIV = encrypted.EncryptedSymmetricIV;
             }
@@ -343,11 +343,11 @@ namespace Jallavik.FileSync.Common
             if (string.IsNullOrEmpty(targetServerName)) { return; }
 
             if (
-                !Sync.Framework.Safe.List(this.EncryptedSymmetricKey) ||
-                !Sync.Framework.Safe.List(this.EncryptedSymmetricIV)
+                !Jallavik.Sync.Framework.Safe.List(this.EncryptedSymmetricKey) ||
+                !Jallavik.Sync.Framework.Safe.List(this.EncryptedSymmetricIV)
                ) { return; }
 
-            Jallavik.Sync.Framework.EncryptionDetail decrypted = new Sync.Framework.EncryptionDetail();
+            Jallavik.Sync.Framework.EncryptionDetail decrypted = new Jallavik.Sync.Framework.EncryptionDetail();
 
             // Every field is decrypted with the single key and IV pair saved by Encrypt.
             decrypted.EncryptedSymmetricKey = this.EncryptedSymmetricKey;
@@ -356,19 +356,19 @@ namespace Jallavik.FileSync.Common
             if (!string.IsNullOrEmpty(this.ConnectionInfo))
             {
                 decrypted.EncryptedString = this.ConnectionInfo;
-                this.ConnectionInfo = Sync.Framework.CryptoManager.Decrypt(decrypted, targetServerName).DecryptedString;
+                this.ConnectionInfo = Jallavik.Sync.Framework.CryptoManager.Decrypt(decrypted, targetServerName).DecryptedString;
             }
 
             if (!string.IsNullOrEmpty(this.CloudAccountId))
             {
                 decrypted.EncryptedString = this.CloudAccountId;
-                this.CloudAccountId = Sync.Framework.CryptoManager.Decrypt(decrypted, targetServerName).DecryptedString;
+                this.CloudAccountId = Jallavik.Sync.Framework.CryptoManager.Decrypt(decrypted, targetServerName).DecryptedString;
             }
 
             if (!string.IsNullOrEmpty(this.CloudAccountKey))
             {
                 decrypted.EncryptedString = this.CloudAccountKey;
-                this.CloudAccountKey = Sync.Framework.CryptoManager.Decrypt(decrypted, targetServerName).DecryptedString;
+                this.CloudAccountKey = Jallavik.Sync.Framework.CryptoManager.Decrypt(decrypted, targetServerName).DecryptedString;
             }
         }
         #endregion

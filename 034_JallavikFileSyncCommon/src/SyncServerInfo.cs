@@ -529,7 +529,7 @@ namespace Jallavik.FileSync.Common
             }
 
             // Real object compare
-            return ObjectComparer<SyncServerInfo>.SimpleObjectCompare(compare: compared as SyncServerInfo, source: this);
+            return ObjectComparer<SyncServerInfo>.SimpleObjectCompare(compared as SyncServerInfo, this);
         }
 
         /// <summary>

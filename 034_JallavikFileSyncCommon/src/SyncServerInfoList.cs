@@ -282,6 +282,14 @@ namespace Jallavik.FileSync.Common
 		}
 
 		/// <summary>
+		/// Loads every row of the file at filePath as it is, without the site configuration.
+		/// </summary>
+		public void Load(string filePath)
+		{
+			Load(filePath, true, false, null);
+		}
+
+		/// <summary>
 		/// filePath is used exactly as given. No site path is combined with it.
 		/// </summary>
 		public void Load(string filePath, bool loadInvalid, bool makeFilePath, List<SiteConfigurationData> siteConfigEntries)

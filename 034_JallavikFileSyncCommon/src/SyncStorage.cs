@@ -48,7 +48,7 @@ namespace Jallavik.FileSync.Common
             // Intialize timers
             _saveStateTimer.Interval = (1000 * 5 * 60); // 5 minutes
             _saveStateTimer.CallBack = _saveStateTimer_Elapsed;
-            _saveStateTimer.Start();
+            _saveStateTimer.Start(null);
 
             ConsoleWriter.WriteLine("Client|Started service state save timer.");
         }

@@ -30,7 +30,7 @@ namespace Jallavik.FileSync.Common
         {
             return new Cms.CoreService.LoadBalancerSyncedFolder()
             {
-                FolderSource = this.PathSource,
+                FolderSource = (Jallavik.Cms.CoreService.SyncedFolderSource)this.PathSource,
                 FullName = this.Path
             };
         }

@@ -120,12 +120,21 @@ namespace Jallavik.ASM.AssetConfig
         public long Size { get; set; }
     }
 
-    /// <summary>The settings of the document-management server this site talks to.</summary>
-    public class DocumentManagerData
+    /// <summary>
+    /// The settings of the document-management server this site talks to; also the
+    /// "DocumentManagerData" section of a site's web.config (storage location, e-sync load balancing).
+    /// </summary>
+    public class DocumentManagerData : System.Configuration.ConfigurationSection
     {
-        private static readonly DocumentManagerData _instance = new DocumentManagerData();
+        public static DocumentManagerData Instance { get; set; } = new DocumentManagerData();
 
-        public static DocumentManagerData Instance => _instance;
+        /// <summary>The folder the site's asset library is stored in (attribute storageLocation).</summary>
+        [System.Configuration.ConfigurationProperty("storageLocation", DefaultValue = "")]
+        public string StorageLocation => (string)this["storageLocation"];
+
+        /// <summary>1 when e-sync runs load balanced for the site (attribute eSyncLoadBalanced).</summary>
+        [System.Configuration.ConfigurationProperty("eSyncLoadBalanced", DefaultValue = 0)]
+        public int ESyncLoadBalanced => (int)this["eSyncLoadBalanced"];
 
         /// <summary>The server's id; the setting ek_DocumentServerID, else this machine's name.</summary>
         public string ServerID => System.Configuration.ConfigurationManager.AppSettings["ek_DocumentServerID"] ?? Environment.MachineName;
@@ -139,6 +148,9 @@ namespace Jallavik.ASM.AssetConfig
     /// <summary>File-type knowledge of the asset server.</summary>
     public static class ConfigManager
     {
+        /// <summary>The name this server's asset store goes by: the document server id.</summary>
+        public static string GetNameForStore() => DocumentManagerData.Instance.ServerID;
+
         /// <summary>The name an asset is published under: its publish name when it has one.</summary>
         public static string GetPublishAssetName(string storedName, string publishName) => string.IsNullOrEmpty(publishName) ? storedName ?? "" : publishName;
 

@@ -195,6 +195,12 @@ namespace Jallavik.Cms.CoreService
         /// The content collections database scope
         /// </summary>
         [EnumMember]
-        Collections
+        Collections,
+
+        /// <summary>
+        /// The virtual scope of the web site's user generated content
+        /// </summary>
+        [EnumMember]
+        WebUGCVirtual
     }
 }

@@ -54,6 +54,12 @@ namespace Jallavik.Cms.CoreService
         /// Signifies the AssetLibrary folder.
         /// </summary>
         [EnumMember]
-        AssetLibrary
+        AssetLibrary,
+
+        /// <summary>
+        /// Signifies the assets or the private assets folder, whichever holds the file.
+        /// </summary>
+        [EnumMember]
+        AssetsOrPrivateAssets
     }
 }

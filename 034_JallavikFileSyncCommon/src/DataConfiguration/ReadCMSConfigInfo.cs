@@ -6,6 +6,7 @@ using System.Diagnostics;
 using System.Linq;
 using System.ServiceModel;
 using Jallavik.WindowsServices.Common;
+using ServiceConfiguration = Jallavik.WindowsServices.Common.ServiceConfiguration;
 using Microsoft.Practices.EnterpriseLibrary.ExceptionHandling.PolicyInjection;
 using Microsoft.Practices.Unity;
 using Microsoft.Practices.Unity.InterceptionExtension;
