@@ -55,6 +55,13 @@ namespace Jallavik.FileSync.Common
         public const int ThatsEnough = 8;
 
         /// <summary>
+        /// Information and warnings log at the default level.
+        /// </summary>
+        public const int Info = Normal;
+
+        public const int Warning = Normal;
+
+        /// <summary>
         /// Determines whether the given log level is high enough to allow the resulting message to be logged
         /// </summary>
         public static bool Allowed(int logLevel)

@@ -114,7 +114,8 @@ namespace Jallavik.FileSync.Common
         SyncServicesEng41985,
         Tracking,
         TrackingTables,
-        XMLConfiguration
+        XMLConfiguration,
+        v85EWS
     }
 
     /// <summary>How a file sync resolves a conflict.</summary>
