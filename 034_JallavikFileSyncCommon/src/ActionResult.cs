@@ -12,6 +12,13 @@ namespace Jallavik.FileSync.Common
     [DataContract]
     public class ActionResult<T>
     {
+        /// <summary>The status codes of a file hash request (as the file sync provider reads them).</summary>
+        public enum ReturnStatus : uint
+        {
+            OK = 0,
+            INVALID_ARG = 0x80070057
+        }
+
         /// <summary>
         /// Initializes a new instance of the <see cref="ActionResult{T}" /> class.
         /// </summary>

@@ -78,6 +78,14 @@ namespace Jallavik.FileSync.Common
             this.Initialize();
         }
 
+        /// <summary>Adds a content item to sync; the arguments are those of ContentSyncCriteria.CreateInstance.</summary>
+        public void AddCriteria(long? contentId, int? contentLanguage, long? folderId, string folderPath, bool? isAsset, string assetID,
+            string assetVersion, List<long> parentFolderIds, FolderToSync? fileFolderType, string fileRelativeUrl)
+        {
+            this.Initialize();
+            _criteriaList.Add(ContentSyncCriteria.CreateInstance(contentId, contentLanguage, folderId, folderPath, isAsset, assetID, assetVersion, parentFolderIds, fileFolderType, fileRelativeUrl));
+        }
+
         /// <summary>Set once the global sync flag of the content has been checked (and to its result).</summary>
         [DataMember]
         public bool? GlobalFlagValidated { get; set; }
