@@ -132,6 +132,12 @@ namespace Jallavik.FileSync.Common
             WriteLine("info", message, logLevel, sourceLineNumber, parameterValues);
         }
 
+        /// <summary>Writes a line under all the given categories.</summary>
+        public static void WriteLine(string[] categories, string message, int logLevel = 1)
+        {
+            WriteLine(WriterCategories.Join(categories), message, logLevel);
+        }
+
         /// <summary>Marks the entry into the calling method under the information category.</summary>
         public static void MarkMethodEntry()
         {

@@ -214,7 +214,7 @@ namespace Jallavik.FileSync.Common
                 }
                 else
                 {
-                   ConsoleWriter.WriteLine(ex.ToString(), 1, filePath);
+                   ConsoleWriter.WriteLine(ex.ToString(), 1, 0, filePath);
                 }
 
                 if (retryCount < 5)

@@ -233,6 +233,12 @@ namespace Jallavik.FileSync.Common
             }
         }
 
+        /// <summary>Adds the hash code, keeping an entry already there for its file.</summary>
+        public void Add(FileHashCode hashCode)
+        {
+            Add(hashCode, false);
+        }
+
         /// <summary>
         /// Add a file hash code list into the cache
         /// </summary>

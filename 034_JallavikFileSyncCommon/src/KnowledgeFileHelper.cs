@@ -28,7 +28,7 @@ namespace Jallavik.FileSync.Common
             List<string> includedFiles = null;
             StringBuilder includedFilesString = new StringBuilder();
             SyncDirection direction = profile.SyncDirection;
-            ConflictResolutionPolicy defaultConflictResolutionPolicy = profile.ConflictResolutionPolicy;
+            ConflictResolution defaultConflictResolutionPolicy = profile.ConflictResolutionPolicy;
 
             try
             {

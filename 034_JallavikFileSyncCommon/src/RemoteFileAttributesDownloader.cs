@@ -80,7 +80,7 @@ namespace Jallavik.FileSync.Common
                 // Sub-results can arrive in any order, and a failed or empty chunk is dropped
                 // without notice. This means Results may not line up with the lookup's order by
                 // position.
-                ForLoopParallelizer.ExecuteInParallel(partitionedList, items =>
+                ForLoopParallelizer.ExecuteInParallel(partitionedList, (List<SyncedFileAttributes> items) =>
                                                                            {
                                                                                var subResult = remoteFileAttributesRetrieverFunction(items);
                                                                                if (subResult != null && subResult.Success.HasValue && subResult.Success.Value && subResult.Results != null && subResult.Results.Count > 0)

@@ -69,7 +69,7 @@ namespace Jallavik.FileSync.Common
                 var remoteFileHashCodeResultSyncLock = new object();
                 // Chunks complete in any order, so the merged Results order is not guaranteed to
                 // follow the request order.
-                ForLoopParallelizer.ExecuteInParallel(partitionedList, items =>
+                ForLoopParallelizer.ExecuteInParallel(partitionedList, (List<FileHashCode> items) =>
                                                                               {
                                                                                   var subResult = remoteHashCodeRetrieverFunction(items);
                                                                                   if (subResult != null && subResult.Success.HasValue && subResult.Success.Value && subResult.Results != null && subResult.Results.Count > 0)

@@ -290,6 +290,14 @@ namespace Jallavik.FileSync.Common
 		}
 
 		/// <summary>
+		/// Loads the file at filePath as it is, without the site configuration.
+		/// </summary>
+		public void Load(string filePath, bool loadInvalid, bool makeFilePath)
+		{
+			Load(filePath, loadInvalid, makeFilePath, null);
+		}
+
+		/// <summary>
 		/// filePath is used exactly as given. No site path is combined with it.
 		/// </summary>
 		public void Load(string filePath, bool loadInvalid, bool makeFilePath, List<SiteConfigurationData> siteConfigEntries)
