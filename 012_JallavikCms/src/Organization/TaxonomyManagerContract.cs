@@ -51,8 +51,8 @@ namespace Jallavik.Cms.Organization
             int depth = 1,
             bool includeItems = false,
             PagingInfo pagingInfo = null,
-            EkEnumeration.TaxonomyType type = EkEnumeration.TaxonomyType.Content,
-            EkEnumeration.TaxonomyItemsSortOrder sortOrder = EkEnumeration.TaxonomyItemsSortOrder.taxonomy_item_display_order);
+            EkEnumeration.TaxonomyType type = EkEnumeration.TaxonomyType.Category,
+            EkEnumeration.TaxonomyItemsSortOrder sortOrder = EkEnumeration.TaxonomyItemsSortOrder.Ordinal);
 
         /// <summary>
         /// The wire name here is GetItemByPath2 while the Action says GetTreeByPath2; clients bind
@@ -63,8 +63,8 @@ namespace Jallavik.Cms.Organization
             int depth = 1,
             bool includeItems = false,
             PagingInfo pagingInfo = null,
-            EkEnumeration.TaxonomyType type = EkEnumeration.TaxonomyType.Content,
-            EkEnumeration.TaxonomyItemsSortOrder sortOrder = EkEnumeration.TaxonomyItemsSortOrder.taxonomy_item_display_order);
+            EkEnumeration.TaxonomyType type = EkEnumeration.TaxonomyType.Category,
+            EkEnumeration.TaxonomyItemsSortOrder sortOrder = EkEnumeration.TaxonomyItemsSortOrder.Ordinal);
 
         [OperationContract(Action = "GetList", Name = "GetListByCriteria")]
         List<TaxonomyData> GetList(TaxonomyCriteria criteria);
