@@ -43,7 +43,7 @@ namespace Jallavik.Cms.Tests
         }
 
         [Fact]
-        public void ListLikeAndNullOperatorsWriteTheirOwnTests()
+        public void ListLikeNullAndSubSelectOperatorsWriteTheirOwnTests()
         {
             var criteria = new Criteria<FolderProperty>();
             criteria.AddFilter(FolderProperty.FolderType, CriteriaFilterOperator.In, new[] { 0, 1 });
@@ -51,21 +51,6 @@ namespace Jallavik.Cms.Tests
             criteria.AddFilter(FolderProperty.FolderName, CriteriaFilterOperator.Contains, "50%_off");
             criteria.AddFilter(FolderProperty.ParentId, CriteriaFilterOperator.EqualTo, null);
             criteria.AddFilter(FolderProperty.Id, CriteriaFilterOperator.IsNull, false);
-            var command = new SqlCommand();
-
-            string where, orderBy;
-            criteria.GenerateSql(command, FolderColumns, out where, out orderBy);
-
-            Assert.Equal("((folder_type IN (@p0, @p1)) AND (1 = 0) AND (folder_name LIKE @p2 ESCAPE '\\') AND (parent_id IS NULL) AND (folder_id IS NOT NULL))", where);
-            Assert.Equal(3, command.Parameters.Count);
-            Assert.Equal("%50\\%\\_off%", Param(command, "@p2"));
-            Assert.Equal("folder_id ASC", orderBy);
-        }
-
-        [Fact]
-        public void SubSelectsStayAsWrittenAndLikePatternsKeepTheirWildcards()
-        {
-            var criteria = new Criteria<FolderProperty>();
             criteria.AddFilter(FolderProperty.Id, CriteriaFilterOperator.StoredProcedure, "select folder_id from content_folder_tbl where private_content = 0");
             criteria.AddFilter(FolderProperty.FolderName, CriteriaFilterOperator.Like, "a_b%");
             var command = new SqlCommand();
@@ -73,8 +58,12 @@ namespace Jallavik.Cms.Tests
             string where, orderBy;
             criteria.GenerateSql(command, FolderColumns, out where, out orderBy);
 
-            Assert.Equal("((folder_id IN (select folder_id from content_folder_tbl where private_content = 0)) AND (folder_name LIKE @p0))", where);
-            Assert.Equal("a_b%", Param(command, "@p0"));
+            Assert.Equal("((folder_type IN (@p0, @p1)) AND (1 = 0) AND (folder_name LIKE @p2 ESCAPE '\\') AND (parent_id IS NULL) AND (folder_id IS NOT NULL)"
+                + " AND (folder_id IN (select folder_id from content_folder_tbl where private_content = 0)) AND (folder_name LIKE @p3))", where);
+            Assert.Equal(4, command.Parameters.Count);
+            Assert.Equal("%50\\%\\_off%", Param(command, "@p2"));
+            Assert.Equal("a_b%", Param(command, "@p3"));
+            Assert.Equal("folder_id ASC", orderBy);
         }
 
         [Fact]
@@ -103,15 +92,18 @@ namespace Jallavik.Cms.Tests
         }
 
         [Fact]
-        public void AFieldWithoutAColumnCannotBeFilteredOrSorted()
+        public void AFieldWithoutAColumnCannotBeFilteredAndGivesNoOrder()
         {
             var filtered = new Criteria<FolderProperty>();
             filtered.AddFilter(FolderProperty.FolderPath, CriteriaFilterOperator.EqualTo, "/");
             var sorted = new Criteria<FolderProperty>(FolderProperty.FolderPath);
+            sorted.PagingInfo = new PagingInfo(10, 1);
+            var command = new SqlCommand();
             string where, orderBy;
 
             Assert.Throws<ArgumentException>(() => filtered.GenerateSql(new SqlCommand(), FolderColumns, out where, out orderBy));
-            Assert.Throws<ArgumentException>(() => sorted.GenerateSql(new SqlCommand(), FolderColumns, out where, out orderBy));
+            sorted.PopulateCommand(command, FolderColumns, "content_folder_tbl");
+            Assert.StartsWith("SELECT * FROM (SELECT *, ROW_NUMBER() OVER (ORDER BY (SELECT NULL)) AS RowNumber FROM content_folder_tbl) AS PagedResults", command.CommandText);
         }
 
         [Fact]

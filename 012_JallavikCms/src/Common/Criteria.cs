@@ -122,7 +122,8 @@ namespace Jallavik.Cms.Common
 
         /// <summary>
         /// Writes the WHERE text (without WHERE; empty when nothing filters) and the ORDER BY text
-        /// (without ORDER BY), and puts the values on <paramref name="command"/>.
+        /// (without ORDER BY; empty when the map has no column for <see cref="OrderByField"/>), and
+        /// puts the values on <paramref name="command"/>.
         /// </summary>
         public virtual void GenerateSql(DbCommand command, Dictionary<T, string> columnMap, out string whereClause, out string orderByClause)
         {
@@ -165,8 +166,11 @@ namespace Jallavik.Cms.Common
             }
             whereClause = where.ToString();
 
-            orderByClause = CriteriaFilterGroup<T>.ColumnFor(columnMap, this.OrderByField)
-                + (this.OrderByDirection == EkEnumeration.OrderByDirection.Descending ? " DESC" : " ASC");
+            // A field without a column gives no order: the data layers then order by their key.
+            string orderColumn;
+            orderByClause = columnMap != null && columnMap.TryGetValue(this.OrderByField, out orderColumn)
+                ? orderColumn + (this.OrderByDirection == EkEnumeration.OrderByDirection.Descending ? " DESC" : " ASC")
+                : string.Empty;
 
             this.GenerateAdditionalCommandParameters(command);
         }
@@ -189,14 +193,14 @@ namespace Jallavik.Cms.Common
             {
                 AddParameter(command, "@StartRow", this.PagingInfo.StartRow);
                 AddParameter(command, "@EndRow", this.PagingInfo.EndRow);
-                sql.Append("SELECT * FROM (SELECT *, ROW_NUMBER() OVER (ORDER BY ").Append(orderByClause)
+                sql.Append("SELECT * FROM (SELECT *, ROW_NUMBER() OVER (ORDER BY ").Append(orderByClause.Length > 0 ? orderByClause : "(SELECT NULL)")
                     .Append(") AS RowNumber FROM ").Append(tableName).Append(where)
                     .AppendLine(") AS PagedResults WHERE RowNumber BETWEEN @StartRow AND @EndRow ORDER BY RowNumber;");
             }
             else
             {
                 sql.Append("SELECT * FROM ").Append(tableName).Append(where)
-                    .Append(" ORDER BY ").Append(orderByClause).AppendLine(";");
+                    .Append(orderByClause.Length > 0 ? " ORDER BY " + orderByClause : string.Empty).AppendLine(";");
             }
             sql.Append("SELECT COUNT(*) FROM ").Append(tableName).Append(where).Append(';');
 
