@@ -98,10 +98,7 @@ namespace Jallavik.Cms.Common
         /// </summary>
         public static RecurrenceData CreateMonthlyByDayRecurrence(int multiple, DateTime start)
         {
-            RecurrenceDayOfMonth week = start.Day + 7 > DateTime.DaysInMonth(start.Year, start.Month)
-                ? RecurrenceDayOfMonth.Last
-                : (RecurrenceDayOfMonth)((start.Day - 1) / 7 + 1);
-            return CreateMonthlyByDayRecurrence(multiple, week, ToDays(start.DayOfWeek));
+            return CreateMonthlyByDayRecurrence(multiple, Calendar.CalendarFunctions.GetRecurrenceDayOfWeek(start), ToDays(start.DayOfWeek));
         }
 
         /// <summary>On day <paramref name="dayOfMonth"/> of month <paramref name="month"/>, every <paramref name="multiple"/> years.</summary>
