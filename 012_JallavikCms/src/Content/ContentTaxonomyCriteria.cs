@@ -64,12 +64,6 @@ namespace Jallavik.Cms.Content
             this.TaxonomyGroupFilters = new List<ContentTaxonomyFilterGroup>();
         }
 
-        public ContentTaxonomyCriteria(ContentProperty orderByField, EkEnumeration.OrderByDirection orderByDirection)
-            : base(orderByField, orderByDirection)
-        {
-            this.TaxonomyGroupFilters = new List<ContentTaxonomyFilterGroup>();
-        }
-
         [DataMember]
         public List<ContentTaxonomyFilterGroup> TaxonomyGroupFilters { get; set; }
 
@@ -77,12 +71,6 @@ namespace Jallavik.Cms.Content
         public ContentTaxonomyFilterGroup AddFilter(long taxonomyId, bool recursive = false)
         {
             return this.AddFilter(ContentTaxonomyProperty.Id, CriteriaFilterOperator.EqualTo, taxonomyId, recursive);
-        }
-
-        /// <summary>Items in the taxonomy at <paramref name="taxonomyPath"/> (and its descendants when <paramref name="recursive"/>).</summary>
-        public ContentTaxonomyFilterGroup AddFilter(string taxonomyPath, bool recursive = false)
-        {
-            return this.AddFilter(ContentTaxonomyProperty.Path, CriteriaFilterOperator.EqualTo, taxonomyPath, recursive);
         }
 
         /// <summary>Items in a taxonomy whose <paramref name="taxonomyProperty"/> passes the test; one group per call.</summary>
@@ -101,35 +89,39 @@ namespace Jallavik.Cms.Content
             return group;
         }
 
-        protected override void GenerateAdditionalCommandParameters(DbCommand command)
-        {
-            foreach (ContentTaxonomyFilterGroup group in this.TaxonomyGroupFilters)
-            {
-                group.GenerateCommandParameters(command, TaxonomyColumnMap);
-            }
-        }
-
         public override void GenerateSql(DbCommand command, Dictionary<ContentProperty, string> columnMap, out string whereClause, out string orderByClause)
         {
             base.GenerateSql(command, columnMap, out whereClause, out orderByClause);
-            string joiner = this.Condition == LogicalOperation.Or ? " OR " : " AND ";
-            StringBuilder taxonomyWhere = new StringBuilder();
-            foreach (ContentTaxonomyFilterGroup group in this.TaxonomyGroupFilters)
+            whereClause = JoinGroups(whereClause, this.TaxonomyGroupFilters, TaxonomyColumnMap, command, this.Condition, "({0})");
+        }
+
+        /// <summary>
+        /// Joins <paramref name="whereClause"/> and the test of each group (written into
+        /// <paramref name="format"/>) by <paramref name="condition"/>; the groups put their values on
+        /// <paramref name="command"/>.
+        /// </summary>
+        internal static string JoinGroups<P, G>(string whereClause, List<G> groups, Dictionary<P, string> columnMap, DbCommand command, LogicalOperation condition, string format)
+            where G : CriteriaFilterGroup<P>
+        {
+            string joiner = condition == LogicalOperation.Or ? " OR " : " AND ";
+            StringBuilder groupsWhere = new StringBuilder();
+            foreach (G group in groups)
             {
-                string groupSql = group.GenerateSql(command, TaxonomyColumnMap);
+                string groupSql = group.GenerateSql(command, columnMap);
                 if (groupSql.Length > 0)
                 {
-                    if (taxonomyWhere.Length > 0)
+                    if (groupsWhere.Length > 0)
                     {
-                        taxonomyWhere.Append(joiner);
+                        groupsWhere.Append(joiner);
                     }
-                    taxonomyWhere.Append('(').Append(groupSql).Append(')');
+                    groupsWhere.AppendFormat(format, groupSql);
                 }
             }
-            if (taxonomyWhere.Length > 0)
+            if (groupsWhere.Length == 0)
             {
-                whereClause = whereClause.Length > 0 ? "(" + whereClause + ")" + joiner + taxonomyWhere : taxonomyWhere.ToString();
+                return whereClause;
             }
+            return whereClause.Length > 0 ? "(" + whereClause + ")" + joiner + groupsWhere : groupsWhere.ToString();
         }
 
         public override string ToCacheKey()
@@ -175,12 +167,6 @@ namespace Jallavik.Cms.Content
             this.MetadataFilterGroups = new List<ContentMetadataFilterGroup>();
         }
 
-        public ContentMetadataCriteria(ContentProperty orderByField, EkEnumeration.OrderByDirection orderByDirection)
-            : base(orderByField, orderByDirection)
-        {
-            this.MetadataFilterGroups = new List<ContentMetadataFilterGroup>();
-        }
-
         [DataMember]
         public List<ContentMetadataFilterGroup> MetadataFilterGroups { get; set; }
 
@@ -200,35 +186,11 @@ namespace Jallavik.Cms.Content
             return group;
         }
 
-        protected override void GenerateAdditionalCommandParameters(DbCommand command)
-        {
-            foreach (ContentMetadataFilterGroup group in this.MetadataFilterGroups)
-            {
-                group.GenerateCommandParameters(command, MetadataColumnMap);
-            }
-        }
-
         public override void GenerateSql(DbCommand command, Dictionary<ContentProperty, string> columnMap, out string whereClause, out string orderByClause)
         {
             base.GenerateSql(command, columnMap, out whereClause, out orderByClause);
-            string joiner = this.Condition == LogicalOperation.Or ? " OR " : " AND ";
-            StringBuilder metadataWhere = new StringBuilder();
-            foreach (ContentMetadataFilterGroup group in this.MetadataFilterGroups)
-            {
-                string groupSql = group.GenerateSql(command, MetadataColumnMap);
-                if (groupSql.Length > 0)
-                {
-                    if (metadataWhere.Length > 0)
-                    {
-                        metadataWhere.Append(joiner);
-                    }
-                    metadataWhere.Append("content_id IN (select content_id from cms_contentmetadatalistview where ").Append(groupSql).Append(')');
-                }
-            }
-            if (metadataWhere.Length > 0)
-            {
-                whereClause = whereClause.Length > 0 ? "(" + whereClause + ")" + joiner + metadataWhere : metadataWhere.ToString();
-            }
+            whereClause = ContentTaxonomyCriteria.JoinGroups(whereClause, this.MetadataFilterGroups, MetadataColumnMap, command, this.Condition,
+                "content_id IN (select content_id from cms_contentmetadatalistview where {0})");
         }
 
         public override string ToCacheKey()
