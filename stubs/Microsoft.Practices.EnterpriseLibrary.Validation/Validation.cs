@@ -10,21 +10,11 @@ namespace Microsoft.Practices.EnterpriseLibrary.Validation
     /// <summary>Validates objects by their rule attributes.</summary>
     public static class Validation
     {
-        /// <summary>Checks every rule of the default rule set on the target's public properties and fields.</summary>
+        /// <summary>Checks every rule on the public properties and fields of the target's own type.</summary>
         public static ValidationResults Validate<T>(T target)
-        {
-            return Validate(target, new string[0]);
-        }
-
-        /// <summary>
-        /// Checks the rules of the given rule sets (the default set when none is given) on the public
-        /// properties and fields of the target's own type.
-        /// </summary>
-        public static ValidationResults Validate<T>(T target, params string[] rulesets)
         {
             ValidationResults results = new ValidationResults();
             if (target == null) return results;
-            string[] sets = rulesets == null || rulesets.Length == 0 ? new[] { string.Empty } : rulesets;
             Type type = target.GetType();
             const BindingFlags flags = BindingFlags.Instance | BindingFlags.Public;
             foreach (MemberInfo member in type.GetProperties(flags).Cast<MemberInfo>().Concat(type.GetFields(flags)))
@@ -33,7 +23,6 @@ namespace Microsoft.Practices.EnterpriseLibrary.Validation
                 if (property != null && (property.GetIndexParameters().Length > 0 || !property.CanRead)) continue;
                 foreach (ValidatorAttribute attribute in Attribute.GetCustomAttributes(member, typeof(ValidatorAttribute), true))
                 {
-                    if (!sets.Contains(attribute.Ruleset ?? string.Empty)) continue;
                     object value = property != null ? property.GetValue(target, null) : ((FieldInfo)member).GetValue(target);
                     attribute.CreateValidator().DoValidate(value, target, member.Name, results);
                 }

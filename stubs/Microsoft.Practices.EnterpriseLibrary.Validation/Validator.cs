@@ -7,37 +7,15 @@ namespace Microsoft.Practices.EnterpriseLibrary.Validation
     {
         private string messageTemplate;
 
-        protected Validator(string messageTemplate, string tag)
-        {
-            this.messageTemplate = messageTemplate;
-            Tag = tag;
-        }
-
-        /// <summary>The failure text; {0} is the value, {1} the key, {2} the tag.</summary>
+        /// <summary>The failure text; {0} is the value, {1} the key.</summary>
         public string MessageTemplate
         {
             get { return messageTemplate ?? DefaultMessageTemplate; }
             set { messageTemplate = value; }
         }
 
-        public string Tag { get; set; }
-
         /// <summary>The text used when no template was given.</summary>
         protected abstract string DefaultMessageTemplate { get; }
-
-        /// <summary>Validates <paramref name="target"/> and gives the failures found.</summary>
-        public ValidationResults Validate(object target)
-        {
-            ValidationResults results = new ValidationResults();
-            Validate(target, results);
-            return results;
-        }
-
-        /// <summary>Validates <paramref name="target"/>, adding failures to <paramref name="validationResults"/>.</summary>
-        public void Validate(object target, ValidationResults validationResults)
-        {
-            DoValidate(target, target, null, validationResults);
-        }
 
         /// <summary>
         /// Checks <paramref name="objectToValidate"/>; <paramref name="currentTarget"/> is the object
@@ -47,12 +25,12 @@ namespace Microsoft.Practices.EnterpriseLibrary.Validation
 
         protected virtual string GetMessage(object objectToValidate, string key)
         {
-            return string.Format(System.Globalization.CultureInfo.CurrentCulture, MessageTemplate, objectToValidate, key, Tag);
+            return string.Format(System.Globalization.CultureInfo.CurrentCulture, MessageTemplate, objectToValidate, key);
         }
 
         protected void LogValidationResult(ValidationResults validationResults, string message, object target, string key)
         {
-            validationResults.AddResult(new ValidationResult(message, target, key, Tag, this));
+            validationResults.AddResult(new ValidationResult(message, target, key, null, this));
         }
     }
 }

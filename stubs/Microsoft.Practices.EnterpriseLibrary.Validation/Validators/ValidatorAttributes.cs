@@ -19,12 +19,7 @@ namespace Microsoft.Practices.EnterpriseLibrary.Validation.Validators
         /// <summary>The resource class that holds the failure text.</summary>
         public Type MessageTemplateResourceType { get; set; }
 
-        public string Tag { get; set; }
-
-        /// <summary>The rule set the rule belongs to; empty for the default set.</summary>
-        public string Ruleset { get; set; }
-
-        /// <summary>Makes the validator of the rule, with its message template and tag.</summary>
+        /// <summary>Makes the validator of the rule, with its message template.</summary>
         public Validator CreateValidator()
         {
             Validator validator = DoCreateValidator();
@@ -34,7 +29,6 @@ namespace Microsoft.Practices.EnterpriseLibrary.Validation.Validators
                 template = ResourceStringLoader.LoadString(MessageTemplateResourceType, MessageTemplateResourceName);
             }
             if (template != null) validator.MessageTemplate = template;
-            validator.Tag = Tag;
             return validator;
         }
 
@@ -82,7 +76,7 @@ namespace Microsoft.Practices.EnterpriseLibrary.Validation.Validators
 
         protected override Validator DoCreateValidator()
         {
-            return new StringLengthValidator(lowerBound, lowerBoundType, upperBound, upperBoundType, null, Negated);
+            return new StringLengthValidator(lowerBound, lowerBoundType, upperBound, upperBoundType, Negated);
         }
     }
 
@@ -101,7 +95,7 @@ namespace Microsoft.Practices.EnterpriseLibrary.Validation.Validators
 
         protected override Validator DoCreateValidator()
         {
-            return new RegexValidator(pattern, options, null, Negated);
+            return new RegexValidator(pattern, options, Negated);
         }
     }
 
@@ -137,7 +131,7 @@ namespace Microsoft.Practices.EnterpriseLibrary.Validation.Validators
 
         protected override Validator DoCreateValidator()
         {
-            return new RangeValidator(lowerBound, lowerBoundType, upperBound, upperBoundType, null, Negated);
+            return new RangeValidator(lowerBound, lowerBoundType, upperBound, upperBoundType, Negated);
         }
     }
 }

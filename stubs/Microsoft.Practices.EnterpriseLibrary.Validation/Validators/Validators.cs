@@ -19,8 +19,7 @@ namespace Microsoft.Practices.EnterpriseLibrary.Validation.Validators
     /// <summary>A validator of one value whose outcome can be negated.</summary>
     public abstract class ValueValidator : Validator
     {
-        protected ValueValidator(string messageTemplate, string tag, bool negated)
-            : base(messageTemplate, tag)
+        protected ValueValidator(bool negated)
         {
             Negated = negated;
         }
@@ -75,11 +74,7 @@ namespace Microsoft.Practices.EnterpriseLibrary.Validation.Validators
     /// <summary>Fails a null value.</summary>
     public class NotNullValidator : ValueValidator
     {
-        public NotNullValidator() : this(false) { }
-
-        public NotNullValidator(bool negated) : this(negated, null) { }
-
-        public NotNullValidator(bool negated, string messageTemplate) : base(messageTemplate, null, negated) { }
+        public NotNullValidator(bool negated) : base(negated) { }
 
         protected override string DefaultMessageTemplate
         {
@@ -93,32 +88,13 @@ namespace Microsoft.Practices.EnterpriseLibrary.Validation.Validators
     }
 
     /// <summary>Checks the length of a string; a null string fails.</summary>
-    public class StringLengthValidator : ValueValidator
+    public class StringLengthValidator : RangeValidator
     {
-        public StringLengthValidator(int upperBound)
-            : this(0, RangeBoundaryType.Ignore, upperBound, RangeBoundaryType.Inclusive, null, false)
-        {
-        }
-
-        public StringLengthValidator(int lowerBound, int upperBound)
-            : this(lowerBound, RangeBoundaryType.Inclusive, upperBound, RangeBoundaryType.Inclusive, null, false)
-        {
-        }
-
         public StringLengthValidator(int lowerBound, RangeBoundaryType lowerBoundType, int upperBound,
-            RangeBoundaryType upperBoundType, string messageTemplate, bool negated)
-            : base(messageTemplate, null, negated)
+            RangeBoundaryType upperBoundType, bool negated)
+            : base(lowerBound, lowerBoundType, upperBound, upperBoundType, negated)
         {
-            LowerBound = lowerBound;
-            LowerBoundType = lowerBoundType;
-            UpperBound = upperBound;
-            UpperBoundType = upperBoundType;
         }
-
-        public int LowerBound { get; private set; }
-        public RangeBoundaryType LowerBoundType { get; private set; }
-        public int UpperBound { get; private set; }
-        public RangeBoundaryType UpperBoundType { get; private set; }
 
         protected override string DefaultMessageTemplate
         {
@@ -128,18 +104,15 @@ namespace Microsoft.Practices.EnterpriseLibrary.Validation.Validators
         protected override bool IsValid(object objectToValidate)
         {
             string text = objectToValidate as string;
-            if (text == null) return false;
-            return RangeChecker.IsInRange(text.Length, LowerBound, LowerBoundType, UpperBound, UpperBoundType);
+            return text != null && base.IsValid(text.Length);
         }
     }
 
     /// <summary>Checks a string against a regular expression; a null string fails.</summary>
     public class RegexValidator : ValueValidator
     {
-        public RegexValidator(string pattern) : this(pattern, RegexOptions.None, null, false) { }
-
-        public RegexValidator(string pattern, RegexOptions options, string messageTemplate, bool negated)
-            : base(messageTemplate, null, negated)
+        public RegexValidator(string pattern, RegexOptions options, bool negated)
+            : base(negated)
         {
             Pattern = pattern;
             Options = options;
@@ -164,14 +137,8 @@ namespace Microsoft.Practices.EnterpriseLibrary.Validation.Validators
     public class RangeValidator : ValueValidator
     {
         public RangeValidator(IComparable lowerBound, RangeBoundaryType lowerBoundType, IComparable upperBound,
-            RangeBoundaryType upperBoundType)
-            : this(lowerBound, lowerBoundType, upperBound, upperBoundType, null, false)
-        {
-        }
-
-        public RangeValidator(IComparable lowerBound, RangeBoundaryType lowerBoundType, IComparable upperBound,
-            RangeBoundaryType upperBoundType, string messageTemplate, bool negated)
-            : base(messageTemplate, null, negated)
+            RangeBoundaryType upperBoundType, bool negated)
+            : base(negated)
         {
             LowerBound = lowerBound;
             LowerBoundType = lowerBoundType;
