@@ -40,12 +40,6 @@ namespace Jallavik.Cms.Common
             return this.Filters.Find(f => f != null && EqualityComparer<T>.Default.Equals(f.Field, field));
         }
 
-        /// <summary>Every filter on <paramref name="field"/>.</summary>
-        public List<CriteriaFilter<T>> FindAllFieldFilters(T field)
-        {
-            return this.Filters.FindAll(f => f != null && EqualityComparer<T>.Default.Equals(f.Field, field));
-        }
-
         /// <summary>
         /// The SQL test of the group (without the surrounding parentheses), its values put on
         /// <paramref name="command"/>. Empty when the group holds no filter.
