@@ -14,7 +14,7 @@ namespace Jallavik.Cms.Tests
     public class DataRulesTests
     {
         [Fact]
-        public void FolderNameMustBeGivenShortAndFreeOfPathCharacters()
+        public void FolderNeedsAShortNameFreeOfPathCharactersAndATemplateOfItsOwnWhenNotInheriting()
         {
             var folder = new FolderData { Name = new string('a', 100) };
             Assert.True(folder.Validate().IsValid);
@@ -28,16 +28,11 @@ namespace Jallavik.Cms.Tests
 
             folder.Name = "reports:2024";
             Assert.Contains("can't include", folder.Validate().Single().Message);
-        }
 
-        [Fact]
-        public void FolderWithOwnTemplateNeedsATemplateId()
-        {
-            var folder = new FolderData { Name = "news", IsTemplateInherited = false, TemplateId = 0 };
-
-            Assert.Single(folder.Validate());
-            folder.TemplateId = 4;
-            Assert.True(folder.Validate().IsValid);
+            var ownTemplate = new FolderData { Name = "news", IsTemplateInherited = false, TemplateId = 0 };
+            Assert.Single(ownTemplate.Validate());
+            ownTemplate.TemplateId = 4;
+            Assert.True(ownTemplate.Validate().IsValid);
         }
 
         [Fact]

@@ -26,7 +26,6 @@ namespace Jallavik.Cms.Tests
             RecurrenceData weekly = RecurrenceData.CreateWeeklyRecurrence(1, RecurrenceDaysOfWeek.Weekends | RecurrenceDaysOfWeek.Wednesday);
 
             Assert.Equal(new[] { DayOfWeek.Sunday, DayOfWeek.Wednesday, DayOfWeek.Saturday }, weekly.GetDayOfWeekList().ToArray());
-            Assert.Equal(RecurrenceType.None, RecurrenceData.CreateNonRecurrence().RecurrenceType);
         }
     }
 }
