@@ -9,8 +9,6 @@ namespace Jallavik.Cms.Commerce.Exceptions
     [Serializable]
     public class AuthorizationException : CommerceException
     {
-        public AuthorizationException() : base() { }
-
         public AuthorizationException(string message) : base(message) { }
 
         /// <summary>A gateway refusal: <paramref name="message"/> says why, <paramref name="gatewayMessage"/> is the gateway's own text.</summary>
@@ -34,8 +32,6 @@ namespace Jallavik.Cms.Commerce.Exceptions.Payment.CreditCard
     [Serializable]
     public class CardExpiredException : CommerceException
     {
-        public CardExpiredException() : base() { }
-
         public CardExpiredException(string message) : base(message) { }
     }
 
@@ -43,8 +39,6 @@ namespace Jallavik.Cms.Commerce.Exceptions.Payment.CreditCard
     [Serializable]
     public class InvalidCCIDException : CommerceException
     {
-        public InvalidCCIDException() : base() { }
-
         public InvalidCCIDException(string message) : base(message) { }
     }
 
@@ -52,8 +46,6 @@ namespace Jallavik.Cms.Commerce.Exceptions.Payment.CreditCard
     [Serializable]
     public class InvalidNumberException : CommerceException
     {
-        public InvalidNumberException() : base() { }
-
         public InvalidNumberException(string message) : base(message) { }
     }
 }
@@ -66,8 +58,6 @@ namespace Jallavik.Cms.Commerce.Exceptions.Payment.Check
     [Serializable]
     public class InvalidABARoutingException : CommerceException
     {
-        public InvalidABARoutingException() : base() { }
-
         public InvalidABARoutingException(string message) : base(message) { }
     }
 
@@ -75,8 +65,6 @@ namespace Jallavik.Cms.Commerce.Exceptions.Payment.Check
     [Serializable]
     public class InvalidAccountNumberException : CommerceException
     {
-        public InvalidAccountNumberException() : base() { }
-
         public InvalidAccountNumberException(string message) : base(message) { }
     }
 
@@ -84,8 +72,6 @@ namespace Jallavik.Cms.Commerce.Exceptions.Payment.Check
     [Serializable]
     public class InvalidBankNameException : CommerceException
     {
-        public InvalidBankNameException() : base() { }
-
         public InvalidBankNameException(string message) : base(message) { }
     }
 }
@@ -98,8 +84,6 @@ namespace Jallavik.Cms.Commerce.Exceptions.Payment.PayPal
     [Serializable]
     public class InvalidPayerIdException : CommerceException
     {
-        public InvalidPayerIdException() : base() { }
-
         public InvalidPayerIdException(string message) : base(message) { }
     }
 
@@ -107,8 +91,6 @@ namespace Jallavik.Cms.Commerce.Exceptions.Payment.PayPal
     [Serializable]
     public class InvalidTokenException : CommerceException
     {
-        public InvalidTokenException() : base() { }
-
         public InvalidTokenException(string message) : base(message) { }
     }
 }
