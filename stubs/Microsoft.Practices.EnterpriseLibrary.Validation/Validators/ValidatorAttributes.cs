@@ -116,11 +116,6 @@ namespace Microsoft.Practices.EnterpriseLibrary.Validation.Validators
         {
         }
 
-        public RangeValidatorAttribute(double lowerBound, RangeBoundaryType lowerBoundType, double upperBound, RangeBoundaryType upperBoundType)
-            : this((IComparable)lowerBound, lowerBoundType, upperBound, upperBoundType)
-        {
-        }
-
         private RangeValidatorAttribute(IComparable lowerBound, RangeBoundaryType lowerBoundType, IComparable upperBound, RangeBoundaryType upperBoundType)
         {
             this.lowerBound = lowerBound;

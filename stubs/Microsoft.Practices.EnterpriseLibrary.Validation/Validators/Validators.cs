@@ -37,18 +37,6 @@ namespace Microsoft.Practices.EnterpriseLibrary.Validation.Validators
 
         /// <summary>Whether the value passes the rule (before negation).</summary>
         protected abstract bool IsValid(object objectToValidate);
-
-        protected override string GetMessage(object objectToValidate, string key)
-        {
-            try
-            {
-                return base.GetMessage(objectToValidate, key);
-            }
-            catch (FormatException)
-            {
-                return MessageTemplate;
-            }
-        }
     }
 
     /// <summary>Checks that a value lies within bounds.</summary>
@@ -159,25 +147,7 @@ namespace Microsoft.Practices.EnterpriseLibrary.Validation.Validators
         protected override bool IsValid(object objectToValidate)
         {
             IComparable value = objectToValidate as IComparable;
-            if (value == null) return false;
-            try
-            {
-                return RangeChecker.IsInRange(value, LowerBound, LowerBoundType, UpperBound, UpperBoundType);
-            }
-            catch (InvalidCastException)
-            {
-                return false;
-            }
-            catch (OverflowException)
-            {
-                // A bound that the value's type cannot hold lies beyond every value of that type.
-                return RangeChecker.IsInRange(Convert.ToDecimal(value), ToDecimal(LowerBound), LowerBoundType, ToDecimal(UpperBound), UpperBoundType);
-            }
-        }
-
-        private static decimal ToDecimal(IComparable bound)
-        {
-            return bound == null ? 0m : Convert.ToDecimal(bound);
+            return value != null && RangeChecker.IsInRange(value, LowerBound, LowerBoundType, UpperBound, UpperBoundType);
         }
     }
 }
