@@ -29,11 +29,6 @@ namespace Jallavik.Cms.Common
             get { return this.zone.StandardName; }
         }
 
-        public string DaylightName
-        {
-            get { return this.zone.DaylightName; }
-        }
-
         /// <summary>The zone this machine runs in.</summary>
         public static TimeZoneInfo GetSystemTimeZone()
         {
@@ -140,7 +135,7 @@ namespace Jallavik.Cms.Common
             text.Append("TZOFFSETTO:").Append(FormatOffset(offsetTo)).Append("\r\n");
             if (yearly)
             {
-                int week = start.Day + 7 > DateTime.DaysInMonth(start.Year, start.Month) ? -1 : (start.Day - 1) / 7 + 1;
+                int week = (int)Calendar.CalendarFunctions.GetRecurrenceDayOfWeek(start);
                 text.Append("RRULE:FREQ=YEARLY;BYMONTH=").Append(start.Month)
                     .Append(";BYDAY=").Append(week).Append(start.DayOfWeek.ToString().Substring(0, 2).ToUpperInvariant())
                     .Append("\r\n");
