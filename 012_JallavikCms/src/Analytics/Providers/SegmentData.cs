@@ -34,15 +34,6 @@ namespace Jallavik.Cms.Analytics.Providers
     [DataContract]
     public class SegmentFilter
     {
-        public SegmentFilter() { }
-
-        public SegmentFilter(SegmentProperty field, SegmentFilterOperator filterOperator, string value)
-        {
-            this.Field = field;
-            this.Operator = filterOperator;
-            this.Value = value;
-        }
-
         [DataMember]
         public SegmentProperty Field { get; set; }
 

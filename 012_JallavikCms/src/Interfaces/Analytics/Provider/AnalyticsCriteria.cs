@@ -17,12 +17,6 @@ namespace Jallavik.Cms.Interfaces.Analytics.Provider
     public class AnalyticsCriteria : Criteria<AnalyticsSortableField>
     {
         public AnalyticsCriteria()
-            : this(default(AnalyticsSortableField), EkEnumeration.OrderByDirection.Ascending)
-        {
-        }
-
-        public AnalyticsCriteria(AnalyticsSortableField orderByField, EkEnumeration.OrderByDirection orderByDirection)
-            : base(orderByField, orderByDirection)
         {
             this.Dimensions = new List<Dimension>();
             this.DimensionFilters = new DimensionFilterGroup();
@@ -94,15 +88,6 @@ namespace Jallavik.Cms.Interfaces.Analytics.Provider
     [DataContract]
     public class MetricFilter
     {
-        public MetricFilter() { }
-
-        public MetricFilter(Metric field, MetricFilterOperator filterOperator, double value)
-        {
-            this.Field = field;
-            this.Operator = filterOperator;
-            this.Value = value;
-        }
-
         [DataMember]
         public Metric Field { get; set; }
 
@@ -119,12 +104,5 @@ namespace Jallavik.Cms.Interfaces.Analytics.Provider
     public class MetricFilterGroup : List<MetricFilter>
     {
         public LogicalOperation Condition { get; set; }
-
-        public MetricFilter AddFilter(Metric field, MetricFilterOperator filterOperator, double value)
-        {
-            MetricFilter filter = new MetricFilter(field, filterOperator, value);
-            this.Add(filter);
-            return filter;
-        }
     }
 }
