@@ -146,11 +146,6 @@ namespace Jallavik.Cms.Activity
     [DataContract]
     public class ActivityCriteria : Criteria<ActivityProperty>
     {
-        public ActivityCriteria() { }
-
-        public ActivityCriteria(ActivityProperty orderByField, EkEnumeration.OrderByDirection orderByDirection)
-            : base(orderByField, orderByDirection) { }
-
         /// <summary>Whether each activity comes with the count of its comments.</summary>
         [DataMember]
         public bool ReturnCommentCount { get; set; }
@@ -160,19 +155,11 @@ namespace Jallavik.Cms.Activity
     [DataContract]
     public class ActivityCommentCriteria : Criteria<ActivityCommentProperty>
     {
-        public ActivityCommentCriteria() { }
-
-        public ActivityCommentCriteria(ActivityCommentProperty orderByField, EkEnumeration.OrderByDirection orderByDirection)
-            : base(orderByField, orderByDirection) { }
     }
 
     [Serializable]
     [DataContract]
     public class ActivityTypeCriteria : Criteria<ActivityTypeProperty>
     {
-        public ActivityTypeCriteria() { }
-
-        public ActivityTypeCriteria(ActivityTypeProperty orderByField, EkEnumeration.OrderByDirection orderByDirection)
-            : base(orderByField, orderByDirection) { }
     }
 }

@@ -246,14 +246,10 @@ namespace Jallavik.Cms.Commerce
     [Serializable, DataContract]
     public class CouponEntryCriteria : Criteria<CouponEntryProperty>
     {
-        public CouponEntryCriteria() { }
-        public CouponEntryCriteria(CouponEntryProperty orderByField, EkEnumeration.OrderByDirection orderByDirection) : base(orderByField, orderByDirection) { }
     }
 
     [Serializable, DataContract]
     public class CustomerCriteria : Criteria<CustomerProperty>
     {
-        public CustomerCriteria() { }
-        public CustomerCriteria(CustomerProperty orderByField, EkEnumeration.OrderByDirection orderByDirection) : base(orderByField, orderByDirection) { }
     }
 }

@@ -71,10 +71,6 @@ namespace Jallavik.Cms
     [Serializable]
     public class TreePagingInfo : PagingInfo
     {
-        public TreePagingInfo() { }
-
-        public TreePagingInfo(int recordsPerPage) : base(recordsPerPage) { }
-
         /// <summary>How many levels below the root to read; 0 for all.</summary>
         public int Depth { get; set; }
     }
@@ -88,8 +84,6 @@ namespace Jallavik.Cms.Common
     [Serializable, DataContract]
     public class TemplateCriteria : Criteria<TemplateDataProperty>
     {
-        public TemplateCriteria() { }
-        public TemplateCriteria(TemplateDataProperty orderByField, EkEnumeration.OrderByDirection orderByDirection) : base(orderByField, orderByDirection) { }
     }
 
     /// <summary>Selects calendar events.</summary>

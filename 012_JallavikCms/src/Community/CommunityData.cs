@@ -458,43 +458,31 @@ namespace Jallavik.Cms.Community
     [Serializable, DataContract]
     public class TagCriteria : Criteria<TagProperty>
     {
-        public TagCriteria() { }
-        public TagCriteria(TagProperty orderByField, EkEnumeration.OrderByDirection orderByDirection) : base(orderByField, orderByDirection) { }
     }
 
     [Serializable, DataContract]
     public class MicroMessageCriteria : Criteria<MicroMessageProperty>
     {
-        public MicroMessageCriteria() { }
-        public MicroMessageCriteria(MicroMessageProperty orderByField, EkEnumeration.OrderByDirection orderByDirection) : base(orderByField, orderByDirection) { }
     }
 
     [Serializable, DataContract]
     public class FlagCriteria : Criteria<ObjectFlagDataProperty>
     {
-        public FlagCriteria() { }
-        public FlagCriteria(ObjectFlagDataProperty orderByField, EkEnumeration.OrderByDirection orderByDirection) : base(orderByField, orderByDirection) { }
     }
 
     [Serializable, DataContract]
     public class FriendsCriteria : Criteria<FriendsProperty>
     {
-        public FriendsCriteria() { }
-        public FriendsCriteria(FriendsProperty orderByField, EkEnumeration.OrderByDirection orderByDirection) : base(orderByField, orderByDirection) { }
     }
 
     [Serializable, DataContract]
     public class FavoriteItemCriteria : Criteria<FavoriteItemProperty>
     {
-        public FavoriteItemCriteria() { }
-        public FavoriteItemCriteria(FavoriteItemProperty orderByField, EkEnumeration.OrderByDirection orderByDirection) : base(orderByField, orderByDirection) { }
     }
 
     [Serializable, DataContract]
     public class RatingCriteria : Criteria<RatingProperty>
     {
-        public RatingCriteria() { }
-        public RatingCriteria(RatingProperty orderByField, EkEnumeration.OrderByDirection orderByDirection) : base(orderByField, orderByDirection) { }
     }
 
     [Serializable, DataContract]
@@ -507,22 +495,16 @@ namespace Jallavik.Cms.Community
     [Serializable, DataContract]
     public class PrivateMessageCriteria : Criteria<PrivateMessageProperty>
     {
-        public PrivateMessageCriteria() { }
-        public PrivateMessageCriteria(PrivateMessageProperty orderByField, EkEnumeration.OrderByDirection orderByDirection) : base(orderByField, orderByDirection) { }
     }
 
     [Serializable, DataContract]
     public class CommunityGroupCriteria : Criteria<CommunityGroupProperty>
     {
-        public CommunityGroupCriteria() { }
-        public CommunityGroupCriteria(CommunityGroupProperty orderByField, EkEnumeration.OrderByDirection orderByDirection) : base(orderByField, orderByDirection) { }
     }
 
     [Serializable, DataContract]
     public class UserToCommunityGroupCriteria : Criteria<UserToCommunityProperty>
     {
-        public UserToCommunityGroupCriteria() { }
-        public UserToCommunityGroupCriteria(UserToCommunityProperty orderByField, EkEnumeration.OrderByDirection orderByDirection) : base(orderByField, orderByDirection) { }
     }
 }
 

@@ -37,7 +37,5 @@ namespace Jallavik.Cms.Common.Calendar
     [Serializable, DataContract]
     public class WebCalendarCriteria : Criteria<WebCalendarProperty>
     {
-        public WebCalendarCriteria() { }
-        public WebCalendarCriteria(WebCalendarProperty orderByField, EkEnumeration.OrderByDirection orderByDirection) : base(orderByField, orderByDirection) { }
     }
 }
