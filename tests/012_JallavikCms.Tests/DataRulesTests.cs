@@ -49,28 +49,21 @@ namespace Jallavik.Cms.Tests
         }
 
         [Fact]
-        public void AttributeRulesOfADataClassAreChecked()
+        public void AttributeRulesOfDataClassesGiveTheMessageOfTheAttributeOrOfTheErrorResources()
         {
             var list = new TodoListData { Name = null };
             ValidationResult result = list.Validate().Single();
             Assert.Equal("Name", result.Key);
             Assert.Equal("Name is required and has a maximum length of 200 characters.", result.Message);
-
             list.Name = "Launch";
             Assert.True(list.Validate().IsValid);
             var collected = new ValidationResults();
             list.Name = new string('n', 201);
             Assert.False(list.IsValid(collected));
             Assert.Equal(1, collected.Count);
-        }
 
-        [Fact]
-        public void TierPriceRulesReadTheirMessagesFromTheErrorResources()
-        {
             var tier = new TierPriceData(0, -1m);
-
             var messages = tier.Validate().Select(r => r.Message).ToList();
-
             Assert.Equal(new[] { "Quantity must be positive.", "Pricing cannot be negative." }, messages);
             Assert.True(new TierPriceData(1, 0m).Validate().IsValid);
         }
