@@ -14,7 +14,7 @@ namespace Jallavik.Cms.Tests
     public class DataRulesTests
     {
         [Fact]
-        public void FolderNameMustBeGivenShortAndFreeOfPathCharacters()
+        public void FolderNeedsAShortNameFreeOfPathCharactersAndATemplateOfItsOwnWhenNotInheriting()
         {
             var folder = new FolderData { Name = new string('a', 100) };
             Assert.True(folder.Validate().IsValid);
@@ -28,16 +28,11 @@ namespace Jallavik.Cms.Tests
 
             folder.Name = "reports:2024";
             Assert.Contains("can't include", folder.Validate().Single().Message);
-        }
 
-        [Fact]
-        public void FolderWithOwnTemplateNeedsATemplateId()
-        {
-            var folder = new FolderData { Name = "news", IsTemplateInherited = false, TemplateId = 0 };
-
-            Assert.Single(folder.Validate());
-            folder.TemplateId = 4;
-            Assert.True(folder.Validate().IsValid);
+            var ownTemplate = new FolderData { Name = "news", IsTemplateInherited = false, TemplateId = 0 };
+            Assert.Single(ownTemplate.Validate());
+            ownTemplate.TemplateId = 4;
+            Assert.True(ownTemplate.Validate().IsValid);
         }
 
         [Fact]
@@ -54,28 +49,21 @@ namespace Jallavik.Cms.Tests
         }
 
         [Fact]
-        public void AttributeRulesOfADataClassAreChecked()
+        public void AttributeRulesOfDataClassesGiveTheMessageOfTheAttributeOrOfTheErrorResources()
         {
             var list = new TodoListData { Name = null };
             ValidationResult result = list.Validate().Single();
             Assert.Equal("Name", result.Key);
             Assert.Equal("Name is required and has a maximum length of 200 characters.", result.Message);
-
             list.Name = "Launch";
             Assert.True(list.Validate().IsValid);
             var collected = new ValidationResults();
             list.Name = new string('n', 201);
             Assert.False(list.IsValid(collected));
             Assert.Equal(1, collected.Count);
-        }
 
-        [Fact]
-        public void TierPriceRulesReadTheirMessagesFromTheErrorResources()
-        {
             var tier = new TierPriceData(0, -1m);
-
             var messages = tier.Validate().Select(r => r.Message).ToList();
-
             Assert.Equal(new[] { "Quantity must be positive.", "Pricing cannot be negative." }, messages);
             Assert.True(new TierPriceData(1, 0m).Validate().IsValid);
         }
