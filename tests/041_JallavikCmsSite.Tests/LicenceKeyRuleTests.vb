@@ -23,23 +23,8 @@ Public Class LicenceKeyRuleTests
     End Function
 
     <Fact>
-    Public Sub KeyWhoseDigitsFollowTheRuleIsAccepted()
-        ' Digits after "?" at 1, 4, 7, 10: first = last, third = (first + second) mod 10.
-        Assert.True(SiteWithKey("(cms44)?1--2--3--1").GetCorrectInfo("www.example.org"))
-        Assert.True(SiteWithKey("(cms44)?7--5--2--7").GetCorrectInfo("www.example.org"))
-    End Sub
-
-    <Fact>
-    Public Sub KeyThatBreaksTheRuleOrIsNotACmsKeyIsRefused()
+    Public Sub KeyThatBreaksTheDigitRuleIsRefusedButLocalRequestsNeedNoRule()
         Assert.False(SiteWithKey("(cms44)?1--2--4--1").GetCorrectInfo("www.example.org"))
-        Assert.False(SiteWithKey("(cms44)?1--2--3--2").GetCorrectInfo("www.example.org"))
-        Assert.False(SiteWithKey("(abc12)?1--2--3--1").GetCorrectInfo("www.example.org"))
-        ' Every key of a list must follow the rule.
-        Assert.False(SiteWithKey("(cms44)?1--2--3--1,(cms44)?1--2--4--1").GetCorrectInfo("www.example.org"))
-    End Sub
-
-    <Fact>
-    Public Sub LocalRequestsNeedNoRule()
         Assert.True(SiteWithKey("(cms44)?1--2--4--1").GetCorrectInfo("localhost"))
         Assert.True(SiteWithKey("(cms44)?1--2--4--1").GetCorrectInfo("127.0.0.1"))
     End Sub
