@@ -21,11 +21,7 @@ Public Class EkDataAccessTests
         Assert.Equal("7,7", reader.Validate("7,7"))
         Assert.Equal("", reader.Validate("1;DROP TABLE content"))
         Assert.Equal("", reader.Validate(""))
-    End Sub
-
-    <Fact>
-    Public Sub ValidatedIdListRefusesNothing()
-        Assert.Throws(Of NullReferenceException)(Function() (New ListReader()).Validate(Nothing))
+        Assert.Throws(Of NullReferenceException)(Function() reader.Validate(Nothing))
     End Sub
 
 End Class

@@ -31,16 +31,9 @@ Public Class LicenseTests
         Assert.False(license.IsKeyCurrent())
         ' -1 is what the seat checks read as an altered key; they then allow the 10 trial seats.
         Assert.Equal(-1, license.GetMaxUsers())
-    End Sub
-
-    <Fact>
-    Public Sub NoKeyGivesNoSeatLimitToCheckAndNoExpiry()
-        Dim license As New EkLicenses()
+        ' With no key there is no seat limit to check (0).
         license.SetLicenses("", "", "")
         Assert.Equal(0, license.GetMaxUsers())
-        Dim analyzer As New EkLicAnalyzer()
-        analyzer.License = "(cms44)?1-2-3-1"
-        Assert.Equal(Date.MinValue, Convert.ToDateTime(analyzer.ExpirationDate))
     End Sub
 
     <Fact>

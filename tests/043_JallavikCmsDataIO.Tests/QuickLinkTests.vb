@@ -16,13 +16,11 @@ Public Class QuickLinkTests
     End Function
 
     <Fact>
-    Public Sub ContentWithoutAStoredLinkGoesThroughLinkIt()
+    Public Sub QuicklinksGoThroughLinkItOrIntoTheAssetFolders()
         Assert.Equal("/site/workarea/LinkIt.aspx?ItemID=42&LinkIdentifier=id", QuickLinkRW.BuildQuicklink(Link(EkEnumeration.CMSContentType.Content, "")))
         Assert.Equal("/site/workarea/LinkIt.aspx?ItemID=42&LinkIdentifier=ekfrm", QuickLinkRW.BuildQuicklink(Link(EkEnumeration.CMSContentType.Forms, "")))
-    End Sub
 
-    <Fact>
-    Public Sub UnaliasedAssetLinksPointIntoTheAssetFolders()
+        ' Unaliased asset links point into the asset folders.
         Dim privateAsset As QuickLinkData = Link(CType(101, EkEnumeration.CMSContentType), "doc.pdf")
         privateAsset.IsPrivate = True
         QuickLinkRW.BuildQuicklink(privateAsset)
