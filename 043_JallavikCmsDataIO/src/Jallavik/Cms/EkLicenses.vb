@@ -11,72 +11,16 @@ Namespace Global.Jallavik.Cms.License
     ''' </summary>
     Public Class EkLicenses
 
-        Private m_Licenses As String = ""
-        Private m_ServerName As String = ""
-        Private m_VarStatus As String = ""
-        Private m_Coefficients As String = ""
-        Private m_TrialCoefficients As String = ""
-        Private m_LicenseType As LicenseType = LicenseType.MEDIR
-
         Public Sub SetLicenses(ByVal Licenses As String, ByVal Coefficients As String, ByVal TrialCoefficients As String)
             Me.Licenses = Licenses
-            If Not String.IsNullOrEmpty(Coefficients) Then m_Coefficients = Coefficients
-            If Not String.IsNullOrEmpty(TrialCoefficients) Then m_TrialCoefficients = TrialCoefficients
         End Sub
 
-        Public Property Licenses() As String
-            Get
-                Return m_Licenses
-            End Get
-            Set(ByVal value As String)
-                m_Licenses = If(value, "").Trim()
-            End Set
-        End Property
-
-        Public Property ServerName() As String
-            Get
-                Return m_ServerName
-            End Get
-            Set(ByVal value As String)
-                m_ServerName = If(value, "")
-            End Set
-        End Property
-
-        Public Property VarStatus() As String
-            Get
-                Return m_VarStatus
-            End Get
-            Set(ByVal value As String)
-                m_VarStatus = If(value, "")
-            End Set
-        End Property
-
-        Public Property Coefficients() As String
-            Get
-                Return m_Coefficients
-            End Get
-            Set(ByVal value As String)
-                m_Coefficients = value
-            End Set
-        End Property
-
-        Public Property TrialCoefficients() As String
-            Get
-                Return m_TrialCoefficients
-            End Get
-            Set(ByVal value As String)
-                m_TrialCoefficients = value
-            End Set
-        End Property
-
-        Public Property LicenseType() As LicenseType
-            Get
-                Return m_LicenseType
-            End Get
-            Set(ByVal value As LicenseType)
-                m_LicenseType = value
-            End Set
-        End Property
+        Public Property Licenses As String = ""
+        Public Property ServerName As String = ""
+        Public Property VarStatus As String = ""
+        Public Property Coefficients As String = ""
+        Public Property TrialCoefficients As String = ""
+        Public Property LicenseType As LicenseType = LicenseType.MEDIR
 
         ''' <summary>True only for a verified key.</summary>
         Public ReadOnly Property ValidLic() As Boolean
@@ -114,7 +58,7 @@ Namespace Global.Jallavik.Cms.License
 
         ''' <summary>0 with no key; -1 for a key that is not verified (the callers' "altered").</summary>
         Public Function GetMaxUsers() As Integer
-            If m_Licenses.Length = 0 Then
+            If String.IsNullOrEmpty(Licenses) Then
                 Return 0
             End If
             Return -1
@@ -133,16 +77,7 @@ Namespace Global.Jallavik.Cms.License
     ''' </summary>
     Public Class EkLicAnalyzer
 
-        Private m_License As String = ""
-
-        Public Property License() As String
-            Get
-                Return m_License
-            End Get
-            Set(ByVal value As String)
-                m_License = If(value, "")
-            End Set
-        End Property
+        Public Property License As String = ""
 
         Public ReadOnly Property ExpirationDate() As Date
             Get
