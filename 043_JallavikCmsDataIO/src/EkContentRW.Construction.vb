@@ -2,14 +2,14 @@ Imports Jallavik.Cms.Common
 
 Partial Public Class EkContentRW
 
+    ''' <summary>Set while a batch (several items at once) is processed: SetContentState then leaves the asset states to the batch.</summary>
+    Public Property MultiProcessed As Boolean = False
+
     ''' <summary>
     ''' Takes the request and the SQL dialect of its provider: on SQL Server scalar functions are
     ''' called through "dbo.", null values are replaced with isnull and reads take the nolock hint;
     ''' on Oracle NVL replaces nulls and neither prefix nor hint is used.
     ''' </summary>
-    ''' <summary>Set while a batch (several items at once) is processed: SetContentState then leaves the asset states to the batch.</summary>
-    Public Property MultiProcessed As Boolean = False
-
     Public Sub New(ByVal RequestInfo As EkRequestInformation)
         MyBase.New(RequestInfo)
         m_RequestInfo = RequestInfo
