@@ -18,12 +18,10 @@ Namespace LicenseManager
         End Sub
 
         Public Shared Function IsFeatureEnable(ByVal RequestInfo As EkRequestInformation, ByVal LicenseFeature As Feature, Optional ByVal RunTime As Boolean = True) As Boolean
-            Dim key As String = GetKey(RequestInfo)
-            If String.IsNullOrEmpty(key) Then
+            Dim license As Jallavik.Cms.License.EkLicenses = SiteLicenses(RequestInfo)
+            If license Is Nothing Then
                 Return False
             End If
-            Dim license As New Jallavik.Cms.License.EkLicenses
-            license.SetLicenses(key, "", "")
             license.ServerName = RequestInfo.HostUrl
             license.VarStatus = (New EkServerlicense()).CMSGetStatus()
             Return license.ValidLic AndAlso license.ValidLicDomain
@@ -31,13 +29,19 @@ Namespace LicenseManager
 
         ''' <summary>The key read through an eIntranet product: only a verified key can say so.</summary>
         Public Shared Function IsEIntranetKey(ByVal RequestInfo As EkRequestInformation) As Boolean
+            Dim license As Jallavik.Cms.License.EkLicenses = SiteLicenses(RequestInfo)
+            Return license IsNot Nothing AndAlso license.ValidLicWithModifier("E")
+        End Function
+
+        ''' <summary>The key the site settings hold, or Nothing when they hold none.</summary>
+        Private Shared Function SiteLicenses(ByVal RequestInfo As EkRequestInformation) As Jallavik.Cms.License.EkLicenses
             Dim key As String = GetKey(RequestInfo)
             If String.IsNullOrEmpty(key) Then
-                Return False
+                Return Nothing
             End If
             Dim license As New Jallavik.Cms.License.EkLicenses
             license.SetLicenses(key, "", "")
-            Return license.ValidLicWithModifier("E")
+            Return license
         End Function
 
         ''' <summary>The site runs as eIntranet only under a key that is verified as one.</summary>
