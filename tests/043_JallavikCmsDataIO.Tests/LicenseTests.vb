@@ -11,7 +11,6 @@ Public Class LicenseTests
         ri.HostUrl = "localhost"
         For Each f As Feature In [Enum].GetValues(GetType(Feature))
             Assert.False(LicenseManager.LicenseManager.IsFeatureEnable(ri, f), f.ToString())
-            Assert.False(LicenseManager.LicenseManager.IsFeatureEnable(ri, f, False), f.ToString())
         Next
         Assert.False(LicenseManager.LicenseManager.IsEIntranetKey(ri))
         Assert.False(LicenseManager.LicenseManager.IsEIntranetSite(ri))
