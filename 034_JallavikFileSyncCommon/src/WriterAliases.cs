@@ -42,4 +42,10 @@ namespace Jallavik.FileSync.Common
         public const int VERBOSE = LogLevel.Verbose;
         public const int INFO_MEDIUM = LogLevel.Verbose;
     }
+
+    /// <summary>Log categories, as named by the knowledge-file code.</summary>
+    public static class DebugCategory
+    {
+        public const string FileSync = WriterCategories.FileSync;
+    }
 }

@@ -207,6 +207,28 @@ namespace Microsoft.Synchronization
 
     public class ItemConflictingEventArgs : EventArgs { }
 
+    public class ItemChangingEventArgs : EventArgs
+    {
+        public ItemChangingEventArgs(ItemChange item) { Item = item; }
+        public ItemChange Item { get; private set; }
+    }
+
+    public class ItemChangeSkippedEventArgs : EventArgs
+    {
+        public ItemChangeSkippedEventArgs(ItemChange itemChange, SessionProgressStage stage) { ItemChange = itemChange; Stage = stage; }
+        public ItemChange ItemChange { get; private set; }
+        public SessionProgressStage Stage { get; private set; }
+    }
+
+    public class ItemConstraintEventArgs : EventArgs
+    {
+        public ItemConstraintEventArgs(ItemChange sourceChange, ItemChange destinationChange) { SourceChange = sourceChange; DestinationChange = destinationChange; }
+        public ItemChange SourceChange { get; private set; }
+        public ItemChange DestinationChange { get; private set; }
+    }
+
+    public class FullEnumerationNeededEventArgs : EventArgs { }
+
     public class SyncStagedProgressEventArgs : EventArgs
     {
         public SyncStagedProgressEventArgs(SyncProviderPosition reportingProvider, SessionProgressStage stage, uint completedWork, uint totalWork)
@@ -239,6 +261,10 @@ namespace Microsoft.Synchronization
     public class SyncCallbacks
     {
         public event EventHandler<ItemConflictingEventArgs> ItemConflicting;
+        public event EventHandler<ItemChangingEventArgs> ItemChanging;
+        public event EventHandler<ItemChangeSkippedEventArgs> ItemChangeSkipped;
+        public event EventHandler<ItemConstraintEventArgs> ItemConstraint;
+        public event EventHandler<FullEnumerationNeededEventArgs> FullEnumerationNeeded;
         public event EventHandler<SyncStagedProgressEventArgs> ProgressChanged;
 
         public void OnItemConflicting(ItemConflictingEventArgs args) { var h = ItemConflicting; if (h != null) h(this, args); }
