@@ -2,6 +2,9 @@ Imports Jallavik.Cms.Common
 
 Partial Public Class EkContentRW
 
+    ''' <summary>Set while a batch (several items at once) is processed: SetContentState then leaves the asset states to the batch.</summary>
+    Public Property MultiProcessed As Boolean = False
+
     ''' <summary>
     ''' Takes the request and the SQL dialect of its provider: on SQL Server scalar functions are
     ''' called through "dbo.", null values are replaced with isnull and reads take the nolock hint;

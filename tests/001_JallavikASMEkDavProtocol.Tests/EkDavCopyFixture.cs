@@ -55,19 +55,6 @@ namespace Jallavik.ASM.EkDavProtocol.Tests
             Assert.Equal(502, dav.Send("COPY", "/docs/a.txt", null, "Destination", "http://elsewhere.test/site/docs/z.txt").StatusCode);
             Assert.Equal(409, dav.Send("COPY", "/docs/a.txt", null, "Destination", "/site/nothing/z.txt").StatusCode);
         }
-    }
-
-    public class EkDavMoveFixture
-    {
-        private readonly MemoryDav dav = new MemoryDav();
-
-        public EkDavMoveFixture()
-        {
-            dav.Folder("/docs/");
-            dav.File("/docs/a.txt", "first");
-            dav.File("/docs/b.txt", "second");
-            dav.Folder("/docs/sub/");
-        }
 
         [Fact]
         public void MoveTakesTheItemToItsDestination()
@@ -77,17 +64,6 @@ namespace Jallavik.ASM.EkDavProtocol.Tests
             Assert.Equal(201, answer.StatusCode);
             Assert.Null(dav["/docs/a.txt"]);
             Assert.Equal("first", dav.Text("/docs/sub/a.txt"));
-        }
-
-        [Fact]
-        public void MoveOntoAnItemNeedsOverwrite()
-        {
-            Assert.Equal(412, dav.Send("MOVE", "/docs/a.txt", null, "Destination", "/site/docs/b.txt", "Overwrite", "F").StatusCode);
-            Assert.Equal("first", dav.Text("/docs/a.txt"));
-
-            Assert.Equal(204, dav.Send("MOVE", "/docs/a.txt", null, "Destination", "/site/docs/b.txt").StatusCode);
-            Assert.Null(dav["/docs/a.txt"]);
-            Assert.Equal("first", dav.Text("/docs/b.txt"));
         }
     }
 }

@@ -3,9 +3,6 @@ using Jallavik.Cms.Common;
 using Jallavik.Cms.Extensibility;
 using Xunit;
 
-// ObjectFactory reads its configuration sections once, when first used; the tests share it.
-[assembly: CollectionBehavior(DisableTestParallelization = true)]
-
 namespace Jallavik.Cms.Tests
 {
     /// <summary>
@@ -26,6 +23,28 @@ namespace Jallavik.Cms.Tests
     {
     }
 
+    /// <summary>
+    /// Has ObjectFactory read its sections (container and strategies), and the cache its provider,
+    /// before any test runs: under
+    /// Mono the first use of HttpRuntime (PBXmlSerializer's serializer cache, EkMessageHelper's
+    /// application path) hands ConfigurationManager over to the web configuration system, which
+    /// reads no App.config.
+    /// </summary>
+    public class ObjectFactoryFixture
+    {
+        public ObjectFactoryFixture()
+        {
+            ObjectFactory.GetStrategyList<TodoListStrategy>("TodoList");
+            var provider = Jallavik.Cms.Caching.Provider.CacheProviderManager.Provider;
+        }
+    }
+
+    [CollectionDefinition("ObjectFactory")]
+    public class ObjectFactoryCollection : ICollectionFixture<ObjectFactoryFixture>
+    {
+    }
+
+    [Collection("ObjectFactory")]
     public class ObjectFactoryTests
     {
         [Fact]
@@ -34,14 +53,8 @@ namespace Jallavik.Cms.Tests
             var strategies = ObjectFactory.GetStrategyList<TodoListStrategy>("TodoList");
 
             Assert.Equal(new[] { typeof(CmsTodoListStrategy), typeof(ExtraTodoListStrategy) }, strategies.Select(s => s.GetType()));
-        }
-
-        [Fact]
-        public void AnObjectWithoutConfiguredStrategiesGetsOnlyItsBuiltIns()
-        {
-            var strategies = ObjectFactory.GetStrategyList<TaskStrategy>("Task");
-
-            Assert.Equal(new[] { typeof(CmsTaskStrategy) }, strategies.Select(s => s.GetType()));
+            // An object that the section does not name gets only its built-ins.
+            Assert.Equal(new[] { typeof(CmsTaskStrategy) }, ObjectFactory.GetStrategyList<TaskStrategy>("Task").Select(s => s.GetType()));
         }
 
         [Fact]

@@ -117,6 +117,11 @@ Public Class EkEnumeration
         RedirectTask = 2
         DeleteTask = 4
         EditAlias = 8
+        ' Names the data layer (043) grants through user_permission; the powers of two go on.
+        AddContent = 16
+        EditContent = 32
+        PublishContent = 64
+        ReviewContent = 128
     End Enum
     Public Enum TaskChangeType
         Assignment = 1
@@ -686,8 +691,8 @@ Public Class EkEnumeration
         GroupName = 0
         DateCreated = 1
         ' Members other parts use (numbers follow the last one above unless a member names its like)
-        [Name] = 2
-        [CreatedDate] = 3
+        [Name] = 0
+        [CreatedDate] = 1
         [NameAsc] = 4
         [Newest] = 5
     End Enum
@@ -798,7 +803,7 @@ Public Class EkEnumeration
         [EditUserTag] = 49
         [SiteAdmin] = 50
         [Administrator] = 51
-        [CollectionAdmin] = 52
+        [CollectionAdmin] = 36
         [FolderSubmitWorkflow] = 53
         [TrustedEditor] = 54
         [AssetManager] = 55
@@ -817,32 +822,32 @@ Public Class EkEnumeration
         [UpdateCollections] = 68
         [UpdateSMTPConfiguration] = 69
         [Collections] = 70
-        [UrlAliasAdmins] = 71
+        [UrlAliasAdmins] = 27
         [Administrators] = 72
         [Calendar] = 73
         [Collaborator] = 74
         [EditCalendar] = 75
         [AdministratorsGroup] = 76
         [Community] = 77
-        [FolderUserAdmin] = 78
-        [MetadataAdmin] = 79
+        [FolderUserAdmin] = 8
+        [MetadataAdmin] = 6
         [ContentWorkflowSystemActor] = 80
         [LibraryAuthor] = 81
         [GeneralAdminUsers] = 82
         [Author] = 83
-        [UserAdmin] = 84
+        [UserAdmin] = 7
         [RuleSetAdministrators] = 85
         [AuthenticatedAdmin] = 86
         [UpdateCmsMessages] = 87
-        [IsAnalyticsViewer] = 88
+        [IsAnalyticsViewer] = 30
         [AdminsGroup] = 89
         [TasksAssignRoles] = 90
-        [TaxonomyMgr] = 91
+        [TaxonomyMgr] = 21
         [Editor] = 92
         [LibraryAdministrator] = 93
         [Reader] = 94
         [EditSettings] = 95
-        [MultivariateTesting] = 96
+        [MultivariateTesting] = 28
         [EditContentOnMultiTargettedTaxonomy] = 97
         [PersonalizationAdminWP] = 98
         [Personalizer] = 99
@@ -850,7 +855,7 @@ Public Class EkEnumeration
         [PersonalizationEditor] = 101
         [PersonalizationContributor] = 102
         [CommerceStores] = 103
-        [CommerceAdmins] = 104
+        [CommerceAdmins] = CommerceAdmin
         [AccessMenus] = 105
     End Enum
 
@@ -1164,9 +1169,9 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> [IsTrue] = 1
         <Xml.Serialization.XmlEnum()> [IsDefault] = 2
         ' Members other parts use (numbers follow the last one above unless a member names its like)
-        [Yes] = 3
-        [No] = 4
-        [Default] = 5
+        [Yes] = 1
+        [No] = 0
+        [Default] = 2
     End Enum
 #End Region
 
@@ -2527,7 +2532,7 @@ Public Class EkEnumeration
         [FriendInvite] = 65
         [CommunityGroupInviteUser] = 66
         [ActivateAccount] = 67
-        [RequestPasswordReset] = 68
+        [RequestPasswordReset] = 4
         [CheckedInContentMenusReady] = 69
         [CheckedInContentReady] = 70
         [CheckedInContentPages] = 71
@@ -2558,7 +2563,7 @@ Public Class EkEnumeration
         [CommunityRegisterationPending] = 96
         [NewBlogCommentNoCommunitySystemOnly] = 97
         [NewBlogCommentSystemOnly] = 98
-        [ResetPasswordRequest] = 99
+        [ResetPasswordRequest] = 4
         [UserRegistration] = 100
     End Enum
 

@@ -668,7 +668,7 @@ Public Class EkFunctions
     ''' it back. It is named by the alias, or by the column's name followed by "_date" when no
     ''' alias is given ("content.go_live" gives go_live_date).
     ''' </summary>
-    Public Shared Function GetDateRequest(ByVal ColumnName As String, ByVal AliasName As String, ByVal ProviderName As String) As String
+    Public Shared Function GetDateRequest(ByVal ColumnName As String, Optional ByVal AliasName As String = "", Optional ByVal ProviderName As String = "") As String
         If String.IsNullOrEmpty(AliasName) Then
             AliasName = ColumnName.Substring(ColumnName.LastIndexOf("."c) + 1) & "_date"
         End If
@@ -772,14 +772,14 @@ Public Class EkFunctions
     ''' <summary>
     ''' Fills the date formatting collection: "DateString" (the short date pattern),
     ''' "FormatString" (the long date pattern) and "MonthNameString" (the English month
-    ''' abbreviations, separated by commas).
+    ''' abbreviations, separated by commas, after an empty first entry so that entry n is month n).
     ''' </summary>
     Public Shared Function GetDateStrings(ByVal DateFormattingInfo As Collection) As Collection
         Dim result As New Collection
         Dim english As DateTimeFormatInfo = CultureInfo.GetCultureInfo("en-US").DateTimeFormat
         result.Add(english.ShortDatePattern, "DateString")
         result.Add(english.LongDatePattern, "FormatString")
-        Dim months As New List(Of String)
+        Dim months As New List(Of String) From {String.Empty}
         For i As Integer = 0 To 11
             months.Add(english.AbbreviatedMonthNames(i))
         Next
@@ -915,11 +915,10 @@ Public Class EkFunctions
         Return Regex.Replace(Regex.Replace(Value, "[\[\]\(\)\{\}\|\\\^~;]", " "), "\s+", " ").Trim()
     End Function
 
-    ''' <summary>The first words of the HTML's text, up to 50 words (the appSetting "ek_AutoSummaryWords" changes it), ending in "..." when cut.</summary>
+    ''' <summary>The first words of the HTML's text, up to 50 words, ending in "..." when cut.</summary>
     Public Shared Function AutoSummary(ByVal Html As String) As String
         Dim words As String() = StripHTML(Html).Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
-        Dim count As Integer = ReadDbWholeNumber(GetAppSettingsValue("ek_AutoSummaryWords"), 50)
-        If count <= 0 Then count = 50
+        Dim count As Integer = 50
         If words.Length <= count Then Return String.Join(" ", words)
         Return String.Join(" ", words, 0, count) & "..."
     End Function
@@ -1162,14 +1161,10 @@ Public Class EkFunctions
         Return EncryptSHA384(Password)
     End Function
 
-    ''' <summary>
-    ''' True when one value is the hash (either kind) of the other; callers hand the stored hash
-    ''' and the password in either order.
-    ''' </summary>
+    ''' <summary>True when First, the stored hash, is the hash (either kind) of Second, the password.</summary>
     Public Shared Function VerifyHash(ByVal First As String, ByVal Second As String) As Boolean
         If First Is Nothing OrElse Second Is Nothing Then Return False
-        Return First = HashPassword(Second, False) OrElse First = HashPassword(Second, True) OrElse _
-            Second = HashPassword(First, False) OrElse Second = HashPassword(First, True)
+        Return First = HashPassword(Second, False) OrElse First = HashPassword(Second, True)
     End Function
 
     ''' <summary>The xxHash64 of the text's UTF-8 bytes, as 16 hexadecimal digits.</summary>
