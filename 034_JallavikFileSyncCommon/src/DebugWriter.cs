@@ -150,6 +150,18 @@ namespace Jallavik.FileSync.Common
             MarkMethodCompletion(WriterCategories.Information);
         }
 
+        /// <summary>Marks the entry into the calling method with one value of it (its arguments, or what to show).</summary>
+        public static void MarkMethodEntry(string category, object parameterValue, [System.Runtime.CompilerServices.CallerLineNumber] int sourceLineNumber = 0)
+        {
+            MarkMethodEntry(category, 1, false, sourceLineNumber, parameterValue);
+        }
+
+        /// <summary>Marks the completion of the calling method with one value of it.</summary>
+        public static void MarkMethodCompletion(string category, object parameterValue, [System.Runtime.CompilerServices.CallerLineNumber] int sourceLineNumber = 0)
+        {
+            MarkMethodCompletion(category, 1, false, sourceLineNumber, parameterValue);
+        }
+
         public static void MarkMethodEntry(string category, int logLevel = 1, bool addCallStack = false, [System.Runtime.CompilerServices.CallerLineNumber] int sourceLineNumber = 0, params object[] parameterValues)
         {
             WriteLine(category, "Entered", addCallStack, logLevel, sourceLineNumber, parameterValues);

@@ -41,6 +41,11 @@ namespace Jallavik.FileSync.Common
         public static bool? NonSecureServicesInitialized { get; set; }
 
         /// <summary>
+        /// True when the file sync talks to the remote services over their non-SSL (Mtom) endpoints.
+        /// </summary>
+        public static bool EnableNonSSLEndpoints { get; set; }
+
+        /// <summary>
         /// Defines whether we are done attempting to start E-Sync or not
         /// </summary>
         public static bool? ServiceStartCompleted { get; set; }

@@ -1,6 +1,7 @@
 using System;
 using System.Configuration;
 using System.IO;
+using System.Security.AccessControl;
 using System.ServiceModel;
 
 namespace Jallavik.FileSync.Common
@@ -36,6 +37,72 @@ namespace Jallavik.FileSync.Common
             }
 
             return returnStream ? FileStreamCreator.Create(tempFilePath) : null;
+        }
+
+        /// <summary>
+        /// The folder that holds one kind of a synced folder's working files (metadata, temp files,
+        /// ...): a folder per synced path and kind under the temp folder, kept out of the synced
+        /// folder itself and the same on every run; created when missing.
+        /// </summary>
+        public static string GetPathTypeFromFolderPath(string folderPath, ISyncProfile profile, FolderToSync folderToSync, SyncPathType pathType = SyncPathType.Metadata)
+        {
+            string key = (folderPath ?? string.Empty).TrimEnd('\\', '/').ToLowerInvariant();
+            string folderName = folderToSync + "_" + BitConverter.ToString(
+                System.Security.Cryptography.MD5.Create().ComputeHash(System.Text.Encoding.UTF8.GetBytes(key))).Replace("-", string.Empty);
+            string path = Path.Combine(Path.Combine(Path.Combine(TempFileHelper.TempFilePath, "FileSync"), folderName), pathType.ToString());
+            Directory.CreateDirectory(path);
+            return path;
+        }
+
+        /// <summary>The replica id kept in idFilePath; a new one is written there when the file is missing or unreadable.</summary>
+        public static Guid GetReplicaId(string idFilePath)
+        {
+            Guid replicaId;
+            if (File.Exists(idFilePath) && Guid.TryParse(File.ReadAllText(idFilePath).Trim(), out replicaId))
+            {
+                return replicaId;
+            }
+
+            replicaId = Guid.NewGuid();
+            string folder = Path.GetDirectoryName(idFilePath);
+            if (!string.IsNullOrEmpty(folder))
+            {
+                Directory.CreateDirectory(folder);
+            }
+
+            File.WriteAllText(idFilePath, replicaId.ToString());
+            return replicaId;
+        }
+
+        /// <summary>Gives a folder that a sync created the access rules of the sync root.</summary>
+        public static void CopyDirectorySecurity(string directoryPath, string rootPath)
+        {
+            try
+            {
+                DirectorySecurity security = Directory.GetAccessControl(rootPath);
+                security.SetAccessRuleProtection(false, true);
+                Directory.SetAccessControl(directoryPath, security);
+            }
+            catch (Exception ex) when (ex is PlatformNotSupportedException || ex is NotImplementedException || ex is UnauthorizedAccessException)
+            {
+                DebugWriter.WriteLine("filesync", string.Format("Could not copy the security of {0} to {1}: {2}", rootPath, directoryPath, ex.Message));
+            }
+        }
+
+        /// <summary>Gives a file that a sync wrote the access rules of the sync root.</summary>
+        public static void ChangePermissions(string filePath, string rootPath)
+        {
+            try
+            {
+                DirectorySecurity rootSecurity = Directory.GetAccessControl(rootPath);
+                var security = new FileSecurity();
+                security.SetSecurityDescriptorBinaryForm(rootSecurity.GetSecurityDescriptorBinaryForm());
+                File.SetAccessControl(filePath, security);
+            }
+            catch (Exception ex) when (ex is PlatformNotSupportedException || ex is NotImplementedException || ex is UnauthorizedAccessException || ex is FileNotFoundException)
+            {
+                DebugWriter.WriteLine("filesync", string.Format("Could not change the permissions of {0}: {1}", filePath, ex.Message));
+            }
         }
 
         /// <summary>The binding the sync services talk over: HTTP with quotas for large messages.</summary>
@@ -74,6 +141,40 @@ namespace Jallavik.FileSync.Common
             BasicHttpBinding binding = FileSyncUtils.GetBindingForCommunication();
             binding.TransferMode = TransferMode.Streamed;
             return Open(binding, url);
+        }
+
+        /// <summary>
+        /// A channel to a sync service on serverName: over HTTPS with transport security, or over
+        /// plain HTTP when the url is http; streamed when asked.
+        /// </summary>
+        public T GetCustomChannel(string url, string serverName, bool streamed = false)
+        {
+            BasicHttpBinding binding = GetCustomBinding(url);
+            if (streamed)
+            {
+                binding.TransferMode = TransferMode.Streamed;
+            }
+
+            return Open(binding, url);
+        }
+
+        /// <summary>A channel as above whose messages use the given encoding (Mtom for the non-SSL endpoints).</summary>
+        public T GetCustomChannel(string url, string serverName, WSMessageEncoding messageEncoding)
+        {
+            BasicHttpBinding binding = GetCustomBinding(url);
+            binding.MessageEncoding = messageEncoding;
+            return Open(binding, url);
+        }
+
+        private static BasicHttpBinding GetCustomBinding(string url)
+        {
+            BasicHttpBinding binding = FileSyncUtils.GetBindingForCommunication();
+            if (url != null && url.StartsWith(Uri.UriSchemeHttps, StringComparison.OrdinalIgnoreCase))
+            {
+                binding.Security.Mode = BasicHttpSecurityMode.Transport;
+            }
+
+            return binding;
         }
 
         public void Close()

@@ -62,6 +62,11 @@ namespace Jallavik.FileSync.Common
         public const int Warning = Normal;
 
         /// <summary>
+        /// Diagnostic traces (method entry and completion, skipped steps) log at the verbose level.
+        /// </summary>
+        public const int Diagnostic = Verbose;
+
+        /// <summary>
         /// Determines whether the given log level is high enough to allow the resulting message to be logged
         /// </summary>
         public static bool Allowed(int logLevel)

@@ -36,6 +36,12 @@ namespace Jallavik.FileSync.Common
             return new NonVerboseWriter(displayIntervalMinutes, type);
         }
 
+        /// <summary>A debug writer, at the default interval, for the messages of a step that repeats while it lasts.</summary>
+        public static NonVerboseWriter GetNewInstance(PerformingStep step)
+        {
+            return new NonVerboseWriter(0, WriterType.Debug);
+        }
+
         public void WriteLine(string message, int level = 2)
         {
             // Nothing is written when running inside an ASP.NET request.

@@ -285,6 +285,14 @@ namespace Jallavik.FileSync.Common
 		NotableAction = 4,
 		[EnumMember]
 		ProgressIndicator = 5,
+		[EnumMember]
+		Status,
+		[EnumMember]
+		BatchStatus,
+		[EnumMember]
+		Info = Information,
+		[EnumMember]
+		Success,
 	}
 
 	/// <summary>
@@ -323,6 +331,11 @@ namespace Jallavik.FileSync.Common
 		Sync = 0,
 		ConflictLooser,
 		Temporary,
+		Metadata,
+		ReplicaTombstone,
+		FileTempDir,
+		FolderTunnelPathType,
+		FileTunnelPathType,
 	}
 
 	/// <summary>
@@ -476,6 +489,13 @@ namespace Jallavik.FileSync.Common
 		UploadingFileAttributes,
 		DownloadingFileAttributes,
 		SyncedItemInfo,
+		SyncUploadingFilesStarted,
+		RemoteFileAttributesWillBeSet,
+		HashCodesWillBeSet,
+		LocalSessionStatistics,
+		RemoteSessionStatistics,
+		DownloadCommunityStatistics_Success,
+		DownloadHashModeStatistics_Success,
 	}
 
 	/// <summary>

@@ -22,7 +22,7 @@ namespace Microsoft.Synchronization.Files.Extended
 
     public enum SkipReason { Unknown = 0, UnreadableFile = 1, ApplicationRequest = 2, ForceError = 3 }
 
-    public enum ChangeType { Create = 0, Update, Delete, Rename }
+    public enum ChangeType { Create = 0, Update, Delete, Rename, Overwrite, New }
 
     /// <summary>The metadata of a file or folder.</summary>
     [Serializable]
@@ -123,14 +123,18 @@ namespace Microsoft.Synchronization.Files.Extended
 
     public class SkippedFileDetectEventArgs : EventArgs
     {
-        public SkippedFileDetectEventArgs(string filePath, Exception exception)
+        public SkippedFileDetectEventArgs(string filePath, Exception exception) : this(filePath, exception, SkipReason.UnreadableFile) { }
+
+        public SkippedFileDetectEventArgs(string filePath, Exception exception, SkipReason skipReason)
         {
             FilePath = filePath;
             Exception = exception;
+            SkipReason = skipReason;
         }
 
         public string FilePath { get; private set; }
         public Exception Exception { get; private set; }
+        public SkipReason SkipReason { get; private set; }
     }
 
     public class DetectingChangesEventArgs : EventArgs
@@ -198,7 +202,6 @@ namespace Microsoft.Synchronization.Files.Extended
             MetadataFileName = metadataFileName;
             TempDirectoryPath = tempDirectoryPath;
             ConflictLoserDirectoryPath = pathToSaveConflictLoserFiles;
-            DestinationCallbacks = new SyncCallbacks();
             _knowledge = new SyncKnowledge(_idFormats, new SyncId(replicaId), 0);
         }
 
@@ -211,7 +214,6 @@ namespace Microsoft.Synchronization.Files.Extended
         public string TempDirectoryPath { get; private set; }
         public string ConflictLoserDirectoryPath { get; private set; }
         public bool PreviewMode { get; set; }
-        public SyncCallbacks DestinationCallbacks { get; private set; }
 
         public event EventHandler<ApplyingChangeEventArgs> ApplyingChange;
         public event EventHandler<AppliedChangeEventArgs> AppliedChange;

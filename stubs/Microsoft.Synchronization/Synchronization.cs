@@ -20,6 +20,44 @@ namespace Microsoft.Synchronization
 
     public enum ChangeKind { Deleted = 0, Update, UnknownItem, Ghost }
 
+    public enum ConflictResolutionAction { SkipChange = 0, DestinationWins, SourceWins, Merge, SaveConflict }
+
+    public enum ConstraintConflictReason { Other = 0, Collision, NoParent, Identity }
+
+    public enum FullEnumerationAction { Full = 0, Partial, Abort }
+
+    /// <summary>The version of a change: the replica that made it and its tick.</summary>
+    [Serializable]
+    public class SyncVersion
+    {
+        public SyncVersion(uint replicaKey, ulong tickCount) { ReplicaKey = replicaKey; TickCount = tickCount; }
+        public uint ReplicaKey { get; private set; }
+        public ulong TickCount { get; private set; }
+        public override string ToString() { return "(" + ReplicaKey + "," + TickCount + ")"; }
+    }
+
+    /// <summary>A change to one change unit of an item.</summary>
+    [Serializable]
+    public class ChangeUnitChange
+    {
+        public ChangeUnitChange(SyncIdFormatGroup idFormats, SyncId changeUnitId, SyncVersion changeUnitVersion)
+        {
+            ChangeUnitId = changeUnitId;
+            ChangeUnitVersion = changeUnitVersion;
+        }
+
+        public SyncId ChangeUnitId { get; private set; }
+        public SyncVersion ChangeUnitVersion { get; private set; }
+    }
+
+    /// <summary>The error recorded for a change that was skipped and can be retried.</summary>
+    public class RecoverableErrorData
+    {
+        public RecoverableErrorData(Exception exception) { Exception = exception; }
+        public Exception Exception { get; private set; }
+        public override string ToString() { return Exception == null ? string.Empty : Exception.Message; }
+    }
+
     /// <summary>The format of the ids a provider uses.</summary>
     [Serializable]
     public class SyncIdFormat
@@ -125,6 +163,16 @@ namespace Microsoft.Synchronization
         public SyncId SourceReplicaId { get; private set; }
         public SyncId ItemId { get; private set; }
         public ChangeKind ChangeKind { get; private set; }
+        public SyncId ReplicaId { get { return SourceReplicaId; } }
+        public SyncVersion ChangeVersion { get; set; }
+        public SyncVersion CreationVersion { get; set; }
+        public bool IsMergeTombstone { get; set; }
+        public SyncId MergeTombstoneWinnerId { get; set; }
+        public uint WorkEstimate { get; set; }
+        public IList<ChangeUnitChange> ChangeUnitChanges { get; } = new List<ChangeUnitChange>();
+        public bool AllChangeUnitsPresent { get { return ChangeUnitChanges.Count == 0; } }
+        public SyncKnowledge LearnedKnowledge { get; set; }
+        public SyncKnowledge MadeWithKnowledge { get; set; }
     }
 
     /// <summary>A batch of changes a source sends to a destination.</summary>
@@ -203,9 +251,36 @@ namespace Microsoft.Synchronization
 
         public SyncIdFormatGroup IdFormats { get; private set; }
         public SyncCallbacks Callbacks { get; private set; }
+
+        /// <summary>What the change applier of the session keeps between batches; the providers pass it across.</summary>
+        public byte[] ChangeApplierInfo { get; set; } = new byte[0];
+
+        /// <summary>A readable state of the session, when there is one to report.</summary>
+        public string SyncSessionStatus { get; set; }
+
+        public SyncId ForgottenKnowledgeRecoveryRangeLowerBound { get; set; }
+        public SyncId ForgottenKnowledgeRecoveryRangeUpperBound { get; set; }
     }
 
-    public class ItemConflictingEventArgs : EventArgs { }
+    /// <summary>A source change that conflicts with a change the destination holds.</summary>
+    public class ItemConflictingEventArgs : EventArgs
+    {
+        public ItemConflictingEventArgs(ItemChange sourceChange, object sourceChangeData, ItemChange destinationChange, object destinationChangeData)
+        {
+            SourceChange = sourceChange;
+            SourceChangeData = sourceChangeData;
+            DestinationChange = destinationChange;
+            DestinationChangeData = destinationChangeData;
+        }
+
+        public ItemChange SourceChange { get; private set; }
+        public object SourceChangeData { get; private set; }
+        public ItemChange DestinationChange { get; private set; }
+        public object DestinationChangeData { get; private set; }
+        public ConflictResolutionAction ResolutionAction { get; private set; }
+
+        public void SetResolutionAction(ConflictResolutionAction action) { ResolutionAction = action; }
+    }
 
     public class ItemChangingEventArgs : EventArgs
     {
@@ -215,9 +290,11 @@ namespace Microsoft.Synchronization
 
     public class ItemChangeSkippedEventArgs : EventArgs
     {
-        public ItemChangeSkippedEventArgs(ItemChange itemChange, SessionProgressStage stage) { ItemChange = itemChange; Stage = stage; }
+        public ItemChangeSkippedEventArgs(ItemChange itemChange, SessionProgressStage stage) : this(itemChange, stage, null) { }
+        public ItemChangeSkippedEventArgs(ItemChange itemChange, SessionProgressStage stage, RecoverableErrorData errorData) { ItemChange = itemChange; Stage = stage; ItemRecoverableErrorData = errorData; }
         public ItemChange ItemChange { get; private set; }
         public SessionProgressStage Stage { get; private set; }
+        public RecoverableErrorData ItemRecoverableErrorData { get; private set; }
     }
 
     public class ItemConstraintEventArgs : EventArgs
@@ -225,9 +302,19 @@ namespace Microsoft.Synchronization
         public ItemConstraintEventArgs(ItemChange sourceChange, ItemChange destinationChange) { SourceChange = sourceChange; DestinationChange = destinationChange; }
         public ItemChange SourceChange { get; private set; }
         public ItemChange DestinationChange { get; private set; }
+        public object SourceChangeData { get; set; }
+        public object DestinationChangeData { get; set; }
+        public ItemChange OriginalDestinationChange { get; set; }
+        public object DestinationOriginalChangeData { get; set; }
+        public ConstraintConflictReason ConstraintConflictReason { get; set; }
+        public bool IsTemporary { get; set; }
     }
 
-    public class FullEnumerationNeededEventArgs : EventArgs { }
+    /// <summary>Raised when the destination needs a full enumeration; Action says what to do.</summary>
+    public class FullEnumerationNeededEventArgs : EventArgs
+    {
+        public FullEnumerationAction Action { get; set; }
+    }
 
     public class SyncStagedProgressEventArgs : EventArgs
     {
@@ -284,6 +371,11 @@ namespace Microsoft.Synchronization
     /// <summary>A provider that synchronises through knowledge and change batches.</summary>
     public abstract class KnowledgeSyncProvider : SyncProvider
     {
+        private readonly SyncCallbacks _destinationCallbacks = new SyncCallbacks();
+
+        /// <summary>The callbacks this provider raises when it is the destination.</summary>
+        public SyncCallbacks DestinationCallbacks { get { return _destinationCallbacks; } }
+
         public abstract SyncIdFormatGroup IdFormats { get; }
         public abstract void BeginSession(SyncProviderPosition position, SyncSessionContext syncSessionContext);
         public abstract void EndSession(SyncSessionContext syncSessionContext);
@@ -351,8 +443,9 @@ namespace Microsoft.Synchronization
 
         private void Run(KnowledgeSyncProvider source, KnowledgeSyncProvider destination, SyncOperationStatistics stats, bool upload)
         {
-            var callbacks = new SyncCallbacks();
-            callbacks.ProgressChanged += (s, e) => { var h = SessionProgress; if (h != null) h(this, e); };
+            var callbacks = destination.DestinationCallbacks;
+            EventHandler<SyncStagedProgressEventArgs> progress = (s, e) => { var h = SessionProgress; if (h != null) h(this, e); };
+            callbacks.ProgressChanged += progress;
             var sourceContext = new SyncSessionContext(source.IdFormats, callbacks);
             var destinationContext = new SyncSessionContext(destination.IdFormats, callbacks);
             source.BeginSession(upload ? SyncProviderPosition.Local : SyncProviderPosition.Remote, sourceContext);
@@ -386,6 +479,7 @@ namespace Microsoft.Synchronization
             }
             finally
             {
+                callbacks.ProgressChanged -= progress;
                 destination.EndSession(destinationContext);
                 source.EndSession(sourceContext);
             }
