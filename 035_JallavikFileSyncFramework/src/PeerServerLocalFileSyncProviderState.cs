@@ -37,7 +37,7 @@ namespace Jallavik.FileSync.Framework
 
         public string RootDirectoryPath { get; set; }
 
-        public BasicSyncProfile BasicProfile { get; set; }
+        public ISyncProfile BasicProfile { get; set; }
 
         /// <summary>The change applier information of the session (a copy of the session context's).</summary>
         public byte[] ChangeApplierInfo { get; set; }
