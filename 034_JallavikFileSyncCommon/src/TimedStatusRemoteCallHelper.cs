@@ -17,7 +17,8 @@ namespace Jallavik.FileSync.Common
         {
             Unknown = 0,
             Success = 1,
-            BreakCallLoop = 2
+            BreakCallLoop = 2,
+            TimedOut = 3
         }
 
         public TimedStatusRemoteCallHelper(

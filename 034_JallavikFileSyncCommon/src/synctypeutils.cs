@@ -163,6 +163,7 @@ namespace Jallavik.FileSync.Common
 		DetectingChanges,
 		DetectedChanges,
 		SkippedChanges,
+		Remote,
 	}
 
 	public enum PackagedEntity
@@ -324,6 +325,8 @@ namespace Jallavik.FileSync.Common
 		download,
 		bidirectional,
 		unspecified,
+		Bidirectional = bidirectional,
+		Publish = upload,
 	}
 
 	public enum SyncPathType
