@@ -14,7 +14,7 @@ namespace Jallavik.ASM.AssetConfig
 
     public enum PurgeHistoryType { Document, AllHistory }
 
-    public enum ActionToPerform { tran, publish, tran_publish, distribute, dist, dist_to_pdf, Delete, actionDeleteFolder }
+    public enum ActionToPerform { tran, publish, tran_publish, distribute, dist, dist_to_pdf, Delete, actionDeleteFolder, Category, Forum_Notify, PDF_Manager_Write, Delete_Jallavik_Communities_Folder }
 
     public enum ConfigType
     {
