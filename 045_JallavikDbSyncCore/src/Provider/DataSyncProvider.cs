@@ -56,7 +56,15 @@ namespace Jallavik.DbSync.Core
             {
                 if (_scopeDescription == null)
                 {
-                    string schema = Convert.ToString(ExecuteScalar(NavigationScript.SelectSyncSchema, new SqlParameter("@scopename", Request.ScopeName)));
+                    string schema = null;
+                    try
+                    {
+                        schema = Convert.ToString(ExecuteScalar(NavigationScript.SelectSyncSchema, new SqlParameter("@scopename", Request.ScopeName ?? string.Empty)));
+                    }
+                    catch (SqlException)
+                    {
+                        // A database not yet provisioned has no scope_info table.
+                    }
                     _scopeDescription = Serializer.Deserialize<ScopeTableCollection>(schema);
                     if (_scopeDescription.Count == 0)
                         _scopeDescription = ReadScopeDescription(ScopeTables);
@@ -167,7 +175,8 @@ namespace Jallavik.DbSync.Core
                 case ScriptType.Recovery: return new[] { "Table", "Logic", "Audit", "HandleExisting" };
                 case ScriptType.Truncate: return new[] { "Truncate" };
                 case ScriptType.TruncateTracking: return new[] { "TruncateTracking" };
-                default: return new[] { "DeleteSchedulerRows" };
+                case ScriptType.DeleteSchedulerRows: return new[] { "DeleteSchedulerRows" };
+                default: return new string[0];
             }
         }
 
@@ -179,8 +188,7 @@ namespace Jallavik.DbSync.Core
                 new SqlParameter("@scope_description", Serializer.Serialize(description)),
                 new SqlParameter("@scope_name", scopeName));
             _scopeDescription = description;
-            if (_serverData != null)
-                _serverData.ScopeTable = scopeTable;
+            ServerData.ScopeTable = scopeTable;
         }
 
         /// <summary>Writes this server's index and the highest index of the sync group.</summary>
