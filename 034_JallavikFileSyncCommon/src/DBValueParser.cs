@@ -17,8 +17,6 @@ namespace Jallavik.FileSync.Common
             _reader = dataReader;
         }
 
-        protected IDataReader Reader { get { return _reader; } }
-
         /// <summary>True when the record has a column of that name (case-insensitive).</summary>
         public bool DbColumnExists(string columnName)
         {

@@ -82,8 +82,6 @@ namespace Jallavik.FileSync.Common.Scheduler.MethodManager
             }
         }
 
-        public Delegate f { get { return _f; } }
-
         public object Execute() { return _f.DynamicInvoke(GetParameterList(_f.Method)); }
 
         public object Execute(IParameterSetter Params) { return _f.DynamicInvoke(GetParameterList(_f.Method, Params)); }

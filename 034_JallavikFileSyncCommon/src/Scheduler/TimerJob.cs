@@ -68,7 +68,7 @@ namespace Jallavik.FileSync.Common.Scheduler
         private readonly System.Timers.Timer _timer;
         private readonly TimerJobList _jobs = new TimerJobList();
         private readonly object _sync = new object();
-        private IEventStorage _eventStorage = new LocalEventStorage();
+        private readonly IEventStorage _eventStorage = new LocalEventStorage();
         private volatile bool _stopped = true;
 
         public ScheduleTimerBase()
@@ -79,14 +79,6 @@ namespace Jallavik.FileSync.Common.Scheduler
         }
 
         public event ExceptionEventHandler Error;
-
-        public IEventStorage EventStorage
-        {
-            get { return _eventStorage; }
-            set { _eventStorage = value ?? new NullEventStorage(); }
-        }
-
-        public TimerJob[] Jobs { get { return _jobs.Jobs; } }
 
         public void AddJob(TimerJob Event)
         {

@@ -17,6 +17,10 @@ namespace Jallavik.Sync.Framework
         public string EncryptedString { get; set; }
         public byte[] EncryptedSymmetricKey { get; set; }
         public byte[] EncryptedSymmetricIV { get; set; }
+
+        // The plain key and IV of the values encrypted so far; they stay on this machine.
+        [NonSerialized] internal byte[] SymmetricKey;
+        [NonSerialized] internal byte[] SymmetricIV;
     }
 
     /// <summary>
@@ -27,8 +31,8 @@ namespace Jallavik.Sync.Framework
     public static class CryptoManager
     {
         /// <summary>
-        /// Encrypts detail.DecryptedString for serverName. The key and IV of the detail are used when
-        /// it holds them (so several values share one pair), else a new pair is made.
+        /// Encrypts detail.DecryptedString for serverName. The key and IV that an earlier call left on
+        /// the detail are used again (so several values share one pair), else a new pair is made.
         /// </summary>
         public static EncryptionDetail Encrypt(string serverName, EncryptionDetail detail)
         {
@@ -36,19 +40,17 @@ namespace Jallavik.Sync.Framework
             using (RSA rsa = certificate.GetRSAPublicKey())
             using (Aes aes = Aes.Create())
             {
-                if (Safe.List(detail.EncryptedSymmetricKey) && Safe.List(detail.EncryptedSymmetricIV))
+                if (Safe.List(detail.SymmetricKey) && Safe.List(detail.SymmetricIV))
                 {
-                    using (RSA privateKey = certificate.GetRSAPrivateKey())
-                    {
-                        if (privateKey == null) throw new CryptographicException("The certificate of " + serverName + " has no private key to reuse the symmetric key.");
-                        aes.Key = privateKey.Decrypt(detail.EncryptedSymmetricKey, RSAEncryptionPadding.OaepSHA1);
-                        aes.IV = privateKey.Decrypt(detail.EncryptedSymmetricIV, RSAEncryptionPadding.OaepSHA1);
-                    }
+                    aes.Key = detail.SymmetricKey;
+                    aes.IV = detail.SymmetricIV;
                 }
                 else
                 {
                     aes.GenerateKey();
                     aes.GenerateIV();
+                    detail.SymmetricKey = aes.Key;
+                    detail.SymmetricIV = aes.IV;
                     detail.EncryptedSymmetricKey = rsa.Encrypt(aes.Key, RSAEncryptionPadding.OaepSHA1);
                     detail.EncryptedSymmetricIV = rsa.Encrypt(aes.IV, RSAEncryptionPadding.OaepSHA1);
                 }

@@ -10,10 +10,8 @@ namespace Jallavik.Sync.Framework
     /// A task scheduler whose tasks run on background threads of the given priority (as many
     /// threads as processors), so that sync work gives way to the service's other work.
     /// </summary>
-    public class PriorityScheduler : TaskScheduler, IDisposable
+    public class PriorityScheduler : TaskScheduler
     {
-        public static readonly PriorityScheduler AboveNormal = new PriorityScheduler(ThreadPriority.AboveNormal);
-        public static readonly PriorityScheduler BelowNormal = new PriorityScheduler(ThreadPriority.BelowNormal);
         public static readonly PriorityScheduler Lowest = new PriorityScheduler(ThreadPriority.Lowest);
 
         private readonly BlockingCollection<Task> _tasks = new BlockingCollection<Task>();
@@ -70,11 +68,6 @@ namespace Jallavik.Sync.Framework
         {
             // Only a thread of this scheduler may run a task inline, so the task keeps its priority.
             return false;
-        }
-
-        public void Dispose()
-        {
-            _tasks.CompleteAdding();
         }
     }
 }
