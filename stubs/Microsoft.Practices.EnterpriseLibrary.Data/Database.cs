@@ -23,8 +23,6 @@ namespace Microsoft.Practices.EnterpriseLibrary.Data
             _factory = dbProviderFactory;
         }
 
-        public string ConnectionString { get { return _connectionString; } }
-
         public DbProviderFactory DbProviderFactory { get { return _factory; } }
 
         /// <summary>The connection string less its user id and password.</summary>
@@ -211,13 +209,5 @@ namespace Microsoft.Practices.EnterpriseLibrary.Data
             }
             return Create(section.DefaultDatabase);
         }
-    }
-
-    /// <summary>Static access to the default provider factory.</summary>
-    public static class DatabaseFactory
-    {
-        public static Database CreateDatabase() { return new DatabaseProviderFactory().CreateDefault(); }
-
-        public static Database CreateDatabase(string name) { return new DatabaseProviderFactory().Create(name); }
     }
 }

@@ -67,32 +67,5 @@ namespace Microsoft.Practices.EnterpriseLibrary.ExceptionHandling.PolicyInjectio
         public ExceptionCallHandlerAttribute(string policyName) { PolicyName = policyName; }
 
         public string PolicyName { get; private set; }
-
-        public int Order { get; set; }
-
-        public ExceptionCallHandler CreateHandler() { return new ExceptionCallHandler(PolicyName) { Order = Order }; }
-    }
-
-    /// <summary>Runs a call and hands an exception it throws to the named policy.</summary>
-    public class ExceptionCallHandler
-    {
-        public ExceptionCallHandler(string exceptionPolicyName) { ExceptionPolicyName = exceptionPolicyName; }
-
-        public string ExceptionPolicyName { get; private set; }
-
-        public int Order { get; set; }
-
-        public T Invoke<T>(Func<T> call)
-        {
-            try
-            {
-                return call();
-            }
-            catch (Exception ex)
-            {
-                if (ExceptionPolicy.HandleException(ex, ExceptionPolicyName)) throw;
-                return default(T);
-            }
-        }
     }
 }

@@ -38,11 +38,6 @@ namespace Microsoft.Practices.Unity.InterceptionExtension
         {
         }
 
-        public Interception SetInterceptorFor<T>(IInstanceInterceptor interceptor)
-        {
-            return SetInterceptorFor(typeof(T), null, interceptor);
-        }
-
         public Interception SetInterceptorFor<T>(string name, IInstanceInterceptor interceptor)
         {
             return SetInterceptorFor(typeof(T), name, interceptor);
@@ -54,13 +49,6 @@ namespace Microsoft.Practices.Unity.InterceptionExtension
             if (interceptor == null) throw new ArgumentNullException("interceptor");
             _interceptors[Tuple.Create(typeToIntercept, name)] = interceptor;
             return this;
-        }
-
-        /// <summary>The interceptor set for the type and name, or null.</summary>
-        public IInstanceInterceptor GetInterceptorFor(Type type, string name)
-        {
-            IInstanceInterceptor interceptor;
-            return _interceptors.TryGetValue(Tuple.Create(type, name), out interceptor) ? interceptor : null;
         }
     }
 }

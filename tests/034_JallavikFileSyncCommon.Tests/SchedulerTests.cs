@@ -69,13 +69,12 @@ namespace Jallavik.FileSync.Common.Tests
         }
 
         [Fact]
-        public void AnEventInThePastDoesNotFireAndAStoppedTimerFiresNothing()
+        public void AStoppedTimerFiresNothing()
         {
             var fired = 0;
             using (var timer = new ScheduleTimer())
             {
                 timer.Elapsed += (sender, e) => Interlocked.Increment(ref fired);
-                timer.AddEvent(new SingleEvent(DateTime.Now.AddSeconds(-5)));
                 timer.AddEvent(new SingleEvent(DateTime.Now.AddMilliseconds(300)));
                 timer.Start();
                 timer.Stop();

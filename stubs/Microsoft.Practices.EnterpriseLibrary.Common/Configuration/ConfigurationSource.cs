@@ -1,22 +1,16 @@
 // Stand-in for Microsoft.Practices.EnterpriseLibrary.Common (Enterprise Library): the configuration
-// source of the application, handing on to System.Configuration.
-using System.Configuration;
+// source of the application.
 
 namespace Microsoft.Practices.EnterpriseLibrary.Common.Configuration
 {
     /// <summary>Where Enterprise Library blocks read their configuration sections.</summary>
     public interface IConfigurationSource
     {
-        ConfigurationSection GetSection(string sectionName);
     }
 
     /// <summary>The application's own configuration file.</summary>
     public class SystemConfigurationSource : IConfigurationSource
     {
-        public ConfigurationSection GetSection(string sectionName)
-        {
-            return ConfigurationManager.GetSection(sectionName) as ConfigurationSection;
-        }
     }
 
     /// <summary>Makes the configuration source the application uses.</summary>
