@@ -101,21 +101,6 @@ namespace Jallavik.FileSync.Common
         }
     }
 
-    /// <summary>A content sync that creates the content on the other side (same criteria as a content sync).</summary>
-    [DataContract]
-    [Serializable]
-    public class CreateContentSyncEnvelope : ContentSyncEnvelope
-    {
-        public CreateContentSyncEnvelope()
-        {
-        }
-
-        public CreateContentSyncEnvelope(SyncProfileActions profile, List<ContentSyncCriteria> criteria)
-            : base(profile, criteria)
-        {
-        }
-    }
-
     /// <summary>A folder sync: the folders to sync.</summary>
     [DataContract]
     [Serializable]

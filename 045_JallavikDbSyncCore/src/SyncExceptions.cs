@@ -7,7 +7,6 @@ namespace Jallavik.DbSync.Core
     [Serializable]
     public class TableNotHandledForSyncException : ApplicationException
     {
-        public TableNotHandledForSyncException() { }
         public TableNotHandledForSyncException(string message) : base(message) { }
         protected TableNotHandledForSyncException(SerializationInfo info, StreamingContext context) : base(info, context) { }
     }
@@ -17,7 +16,6 @@ namespace Jallavik.DbSync.Core
     public class SyncFilterTemplateNotCreatedException : ApplicationException
     {
         public SyncFilterTemplateNotCreatedException() { }
-        public SyncFilterTemplateNotCreatedException(string message) : base(message) { }
         protected SyncFilterTemplateNotCreatedException(SerializationInfo info, StreamingContext context) : base(info, context) { }
     }
 
@@ -25,7 +23,6 @@ namespace Jallavik.DbSync.Core
     [Serializable]
     public class SyncCommandTextInvalidException : ApplicationException
     {
-        public SyncCommandTextInvalidException() { }
         public SyncCommandTextInvalidException(string message) : base(message) { }
         protected SyncCommandTextInvalidException(SerializationInfo info, StreamingContext context) : base(info, context) { }
     }
@@ -34,7 +31,6 @@ namespace Jallavik.DbSync.Core
     [Serializable]
     public class DataForEntityFilterNotConsistentException : ApplicationException
     {
-        public DataForEntityFilterNotConsistentException() { }
         public DataForEntityFilterNotConsistentException(string message) : base(message) { }
         protected DataForEntityFilterNotConsistentException(SerializationInfo info, StreamingContext context) : base(info, context) { }
     }
