@@ -16,7 +16,6 @@ namespace Jallavik.FileSync.Common
         [NonSerialized] private object _fileNameExcludesSyncLock = new object();
         [NonSerialized] private object _fileNameIncludesSyncLock = new object();
         [NonSerialized] private object _subdirectoryExcludesSyncLock = new object();
-        [NonSerialized] private object _subdirectoryIncludesSyncLock = new object();
         [NonSerialized] private object _attributeExcludeMaskSyncLock = new object();
 
         public EkFileSyncScopeFilter()
@@ -54,8 +53,6 @@ namespace Jallavik.FileSync.Common
         public object FileNameIncludesSyncLock { get { return Lock(ref _fileNameIncludesSyncLock); } }
 
         public object SubdirectoryExcludesSyncLock { get { return Lock(ref _subdirectoryExcludesSyncLock); } }
-
-        public object SubdirectoryIncludesSyncLock { get { return Lock(ref _subdirectoryIncludesSyncLock); } }
 
         public object AttributeExcludeMaskSyncLock { get { return Lock(ref _attributeExcludeMaskSyncLock); } }
 

@@ -12,20 +12,14 @@ namespace Jallavik.FileSync.Common.Scheduler
         {
             Schedule = schedule;
             Method = method;
-            Enabled = true;
         }
 
         public IScheduledItem Schedule { get; set; }
 
         public IMethodCall Method { get; set; }
 
-        public IResultFilter Filter { get; set; }
-
-        public bool Enabled { get; set; }
-
         public DateTime NextRunTime(DateTime time, bool IncludeStartTime)
         {
-            if (!Enabled) return DateTime.MaxValue;
             return Schedule.NextRunTime(time, IncludeStartTime);
         }
 
@@ -35,13 +29,8 @@ namespace Jallavik.FileSync.Common.Scheduler
         /// </summary>
         public void Execute(object sender, DateTime begin, DateTime end, ExceptionEventHandler error)
         {
-            if (!Enabled) return;
             List<DateTime> times = new List<DateTime>();
             Schedule.AddEventsInInterval(begin, end, times);
-            if (Filter != null)
-            {
-                Filter.FilterResultsInInterval(begin, end, times);
-            }
 
             foreach (DateTime time in times)
             {
