@@ -8,6 +8,10 @@ using System.Xml;
 using Jallavik.ASM.EkDavProtocol.Response;
 using Jallavik.ASM.EkDavProtocol.Server;
 
+// Locks and dead properties live in one process-wide store keyed by path, and the fixtures use the
+// same paths: they run one after another.
+[assembly: Xunit.CollectionBehavior(DisableTestParallelization = true)]
+
 namespace Jallavik.ASM.EkDavProtocol.Tests
 {
     /// <summary>
