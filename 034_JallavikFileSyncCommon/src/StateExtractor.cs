@@ -100,6 +100,11 @@ namespace Jallavik.FileSync.Common
             return valueBuilder.ToString();
         }
 
+        public static string GetPropertyValues(object statefulObject)
+        {
+            return GetPropertyValues(statefulObject, int.MaxValue, LogLevel.Normal);
+        }
+
         public static string GetPropertyValues(object statefulObject, int maxLength, int logLevel)
         {
             if (!LogLevel.Allowed(logLevel)) return "<increase log level>";

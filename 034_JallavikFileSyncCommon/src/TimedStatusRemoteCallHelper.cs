@@ -18,13 +18,15 @@ namespace Jallavik.FileSync.Common
             Unknown = 0,
             Success = 1,
             BreakCallLoop = 2,
-            TimedOut = 3
+            TimedOut = 3,
+            success = Success,
+            failed_with_error = TimedOut
         }
 
         public TimedStatusRemoteCallHelper(
             int minIntervalBetweenCallsSeconds,
             int maxIntervalBetweenCallsSeconds,
-            int? maxCallCount)
+            int? maxCallCount = null)
         {
             _minIntervalBetweenCallsSeconds = minIntervalBetweenCallsSeconds;
             _maxIntervalBetweenCallsSeconds = maxIntervalBetweenCallsSeconds;

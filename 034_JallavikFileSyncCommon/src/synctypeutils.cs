@@ -164,6 +164,11 @@ namespace Jallavik.FileSync.Common
 		DetectedChanges,
 		SkippedChanges,
 		Remote,
+		Applying = ApplyingChanges,
+		Applied = AppliedChanges,
+		Detecting = DetectingChanges,
+		Detected = DetectedChanges,
+		Skipped = SkippedChanges,
 	}
 
 	public enum PackagedEntity
@@ -327,6 +332,9 @@ namespace Jallavik.FileSync.Common
 		unspecified,
 		Bidirectional = bidirectional,
 		Publish = upload,
+		Download = download,
+		TwoWay = bidirectional,
+		LocalToRemote = upload,
 	}
 
 	public enum SyncPathType

@@ -27,7 +27,7 @@ namespace Jallavik.FileSync.Framework
 				}
 				catch (Exception ex)
 				{
-					ex.WriteToConsole();
+					ConsoleWriter.WriteLine(ex);
 				}
 			}
 		}
@@ -91,11 +91,11 @@ namespace Jallavik.FileSync.Framework
 					syncAgent.LocalProvider = sourceProvider as SyncProvider;
 					syncAgent.RemoteProvider = destinationProvider as SyncProvider;
 
-					// Source always means upload and download; a Publish profile without Source
-					// means upload only. Destination below overrides both.
-					if (syncDir == SyncDirection.Source || (_profile != null && _profile.SyncDirection == SyncDirection.Publish))
+					// Bidirectional always means upload and download; a Publish profile means
+					// upload only. Download below overrides both.
+					if (syncDir == SyncDirection.Bidirectional || (_profile != null && _profile.SyncDirection == SyncDirection.Publish))
 					{
-						if (syncDir == SyncDirection.Source)
+						if (syncDir == SyncDirection.Bidirectional)
 						{
 							syncAgent.Direction = SyncDirectionOrder.UploadAndDownload;
 						}
@@ -105,9 +105,9 @@ namespace Jallavik.FileSync.Framework
 						}
 					}
 
-					// If syncDir is neither Source nor Destination and the profile is not Publish,
+					// If syncDir is neither Bidirectional nor Download and the profile is not Publish,
 					// Direction keeps the orchestrator's default.
-					if (syncDir == SyncDirection.Destination)
+					if (syncDir == SyncDirection.Download)
 					{
 
 						// This is used for RemoteDownload
@@ -149,8 +149,8 @@ namespace Jallavik.FileSync.Framework
 				}
 				catch (Exception ex)
 				{
-					ex.WriteToConsole();
-					ExceptionPolicy.HandleException(ex, Constants.LogPolicy);
+					ConsoleWriter.WriteLine(ex);
+					ExceptionPolicy.HandleException(ex, "Log Policy");
 					throw;
 				}
 
@@ -396,7 +396,7 @@ namespace Jallavik.FileSync.Framework
 			}
 			catch (Exception ex)
 			{
-				ExceptionPolicy.HandleException(ex, Constants.LogPolicy);
+				ExceptionPolicy.HandleException(ex, "Log Policy");
 				throw;
 			}
 		}
@@ -420,7 +420,7 @@ namespace Jallavik.FileSync.Framework
 			}
 			catch (Exception ex)
 			{
-				ExceptionPolicy.HandleException(ex, Constants.LogPolicy);
+				ExceptionPolicy.HandleException(ex, "Log Policy");
 				throw;
 			}
 		}
@@ -556,7 +556,7 @@ namespace Jallavik.FileSync.Framework
 
 			if (args.Exception != null)
 			{
-				new InternalFileSyncException($"{warningMessage}. {args.Exception.ToString()}").WriteToConsole();
+				ConsoleWriter.WriteLine(new InternalFileSyncException($"{warningMessage}. {args.Exception.ToString()}"));
 			}
 		}
 
@@ -587,7 +587,7 @@ namespace Jallavik.FileSync.Framework
 
 			if (skipException != null)
 			{
-				new InternalFileSyncException($"{warningMessage}. {skipException.ToString()}").WriteToConsole();
+				ConsoleWriter.WriteLine(new InternalFileSyncException($"{warningMessage}. {skipException.ToString()}"));
 			}
 		}
 

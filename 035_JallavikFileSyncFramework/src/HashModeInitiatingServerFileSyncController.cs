@@ -103,11 +103,10 @@ namespace Jallavik.FileSync.Framework
 
                     syncAgent.LocalProvider = (SyncProvider)sourceProvider;
                     syncAgent.RemoteProvider = (SyncProvider)destinationProvider;
-                    // OneWay maps to DownloadAndUpload. A profile set to Download, with any
-                    // syncDir other than OneWay, maps to Download.
-                    if (syncDir == SyncDirection.OneWay || (_profile != null && _profile.SyncDirection == SyncDirection.Download))
+                    // A profile set to Download maps to Download.
+                    if (syncDir == SyncDirection.Bidirectional || (_profile != null && _profile.SyncDirection == SyncDirection.Download))
                     {
-                        if (syncDir == SyncDirection.OneWay)
+                        if (syncDir == SyncDirection.Bidirectional)
                         {
                             syncAgent.Direction = SyncDirectionOrder.DownloadAndUpload;
                         }

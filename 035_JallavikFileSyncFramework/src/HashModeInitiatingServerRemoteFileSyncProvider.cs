@@ -245,8 +245,8 @@ namespace Jallavik.FileSync.Framework
                     return;
                 }
 
-                if (_instanceState.BasicProfile.SyncDirection != SyncDirection.RemoteToLocal ||
-                    (_instanceState.BasicProfile.SyncDirection == SyncDirection.RemoteToLocal && _instanceState.SyncCountForBidirectional > 0))
+                if (_instanceState.BasicProfile.SyncDirection != SyncDirection.Bidirectional ||
+                    (_instanceState.BasicProfile.SyncDirection == SyncDirection.Bidirectional && _instanceState.SyncCountForBidirectional > 0))
                 {
                     if (_instanceState.BasicProfile.SyncDirection == SyncDirection.LocalToRemote)
                     {
@@ -583,7 +583,7 @@ namespace Jallavik.FileSync.Framework
             {
                 retriever.RemoteHashCodeRetrieverFunction = _instanceState.RemoteHashCodeRetrieverFunction;
                 retriever.RemoteFileAttributesRetrieverFunction = _instanceState.RemoteFileAttributesRetrieverFunction;
-                retriever.Profile = _instanceState.Profile;
+                retriever.Profile = (SyncProfileActions)_instanceState.Profile;
 
                 if (retriever.CacheData != null)
                 {

@@ -20,7 +20,7 @@ namespace Microsoft.Synchronization.Extended
 
     public enum ChangeKind { Deleted = 0, Update, UnknownItem, Ghost }
 
-    public enum ConflictResolutionAction { SkipChange = 0, DestinationWins, SourceWins, Merge, SaveConflict }
+    public enum ConflictResolutionAction { SkipChange = 0, DestinationWins, SourceWins, Merge, SaveConflict, BlindOperation, BlindOperationNoSkipOverwriteOnHashCollision }
 
     public enum ConstraintConflictReason { Other = 0, Collision, NoParent, Identity }
 
