@@ -1,12 +1,19 @@
-// Stand-in for Microsoft Sync Framework 2.1 (Microsoft.Synchronization.Files): a plain stand-in with
+// Stand-in for Microsoft Sync Framework 2.1 (Microsoft.Synchronization.Files; built with EXTENDED, also
+// Microsoft.Synchronization.Files.Extended, the same types): a plain stand-in with
 // the types and members the project's sync code calls. The file provider counts the files of its
 // folder when asked to detect changes and sends an empty last batch: it copies no files itself.
 using System;
 using System.Collections.Generic;
 using System.IO;
+#if EXTENDED
+using Microsoft.Synchronization.Extended;
+
+namespace Microsoft.Synchronization.Files.Extended
+#else
 using Microsoft.Synchronization;
 
 namespace Microsoft.Synchronization.Files
+#endif
 {
     [Flags]
     public enum FileSyncOptions : uint
@@ -176,6 +183,9 @@ namespace Microsoft.Synchronization.Files
         string RelativeDirectoryPath { get; }
         string AbsoluteSourceFilePath { get; }
         Stream FileStream { get; }
+#if EXTENDED
+        uint GetFileHash(ref byte[] fileHash, out uint fileHashLength);
+#endif
     }
 
     /// <summary>The file system provider of a folder.</summary>

@@ -1,4 +1,5 @@
-// Stand-in for Microsoft Sync Framework 2.1 (Microsoft.Synchronization): a plain stand-in with the
+// Stand-in for Microsoft Sync Framework 2.1 (Microsoft.Synchronization; built with EXTENDED, also
+// Microsoft.Synchronization.Extended, the same types): a plain stand-in with the
 // types and members the project's sync code calls. It runs no sync engine of its own: the
 // orchestrator hands the session to the two providers, batch by batch.
 using System;
@@ -6,7 +7,11 @@ using System.Collections.Generic;
 using System.IO;
 using System.Runtime.Serialization.Formatters.Binary;
 
+#if EXTENDED
+namespace Microsoft.Synchronization.Extended
+#else
 namespace Microsoft.Synchronization
+#endif
 {
     public enum SyncProviderPosition { Unknown = 0, Local, Remote }
 
@@ -20,7 +25,13 @@ namespace Microsoft.Synchronization
 
     public enum ChangeKind { Deleted = 0, Update, UnknownItem, Ghost }
 
-    public enum ConflictResolutionAction { SkipChange = 0, DestinationWins, SourceWins, Merge, SaveConflict }
+    public enum ConflictResolutionAction
+    {
+        SkipChange = 0, DestinationWins, SourceWins, Merge, SaveConflict,
+#if EXTENDED
+        BlindOperation, BlindOperationNoSkipOverwriteOnHashCollision
+#endif
+    }
 
     public enum ConstraintConflictReason { Other = 0, Collision, NoParent, Identity }
 
