@@ -335,6 +335,10 @@ namespace Jallavik.FileSync.Common
 		Download = download,
 		TwoWay = bidirectional,
 		LocalToRemote = upload,
+		Source = bidirectional,
+		Destination = download,
+		OneWay = upload,
+		RemoteToLocal = download,
 	}
 
 	public enum SyncPathType

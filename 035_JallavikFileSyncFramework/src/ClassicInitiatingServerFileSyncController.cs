@@ -91,11 +91,11 @@ namespace Jallavik.FileSync.Framework
 					syncAgent.LocalProvider = sourceProvider as SyncProvider;
 					syncAgent.RemoteProvider = destinationProvider as SyncProvider;
 
-					// Bidirectional always means upload and download; a Publish profile means
-					// upload only. Download below overrides both.
-					if (syncDir == SyncDirection.Bidirectional || (_profile != null && _profile.SyncDirection == SyncDirection.Publish))
+					// Source always means upload and download; a Publish profile without Source
+					// means upload only. Destination below overrides both.
+					if (syncDir == SyncDirection.Source || (_profile != null && _profile.SyncDirection == SyncDirection.Publish))
 					{
-						if (syncDir == SyncDirection.Bidirectional)
+						if (syncDir == SyncDirection.Source)
 						{
 							syncAgent.Direction = SyncDirectionOrder.UploadAndDownload;
 						}
@@ -105,9 +105,9 @@ namespace Jallavik.FileSync.Framework
 						}
 					}
 
-					// If syncDir is neither Bidirectional nor Download and the profile is not Publish,
+					// If syncDir is neither Source nor Destination and the profile is not Publish,
 					// Direction keeps the orchestrator's default.
-					if (syncDir == SyncDirection.Download)
+					if (syncDir == SyncDirection.Destination)
 					{
 
 						// This is used for RemoteDownload

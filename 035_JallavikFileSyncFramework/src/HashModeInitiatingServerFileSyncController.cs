@@ -103,10 +103,11 @@ namespace Jallavik.FileSync.Framework
 
                     syncAgent.LocalProvider = (SyncProvider)sourceProvider;
                     syncAgent.RemoteProvider = (SyncProvider)destinationProvider;
-                    // A profile set to Download maps to Download.
-                    if (syncDir == SyncDirection.Bidirectional || (_profile != null && _profile.SyncDirection == SyncDirection.Download))
+                    // OneWay maps to DownloadAndUpload. A profile set to Download, with any
+                    // syncDir other than OneWay, maps to Download.
+                    if (syncDir == SyncDirection.OneWay || (_profile != null && _profile.SyncDirection == SyncDirection.Download))
                     {
-                        if (syncDir == SyncDirection.Bidirectional)
+                        if (syncDir == SyncDirection.OneWay)
                         {
                             syncAgent.Direction = SyncDirectionOrder.DownloadAndUpload;
                         }

@@ -245,8 +245,8 @@ namespace Jallavik.FileSync.Framework
                     return;
                 }
 
-                if (_instanceState.BasicProfile.SyncDirection != SyncDirection.Bidirectional ||
-                    (_instanceState.BasicProfile.SyncDirection == SyncDirection.Bidirectional && _instanceState.SyncCountForBidirectional > 0))
+                if (_instanceState.BasicProfile.SyncDirection != SyncDirection.RemoteToLocal ||
+                    (_instanceState.BasicProfile.SyncDirection == SyncDirection.RemoteToLocal && _instanceState.SyncCountForBidirectional > 0))
                 {
                     if (_instanceState.BasicProfile.SyncDirection == SyncDirection.LocalToRemote)
                     {
