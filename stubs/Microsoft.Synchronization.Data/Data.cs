@@ -199,7 +199,6 @@ namespace Microsoft.Synchronization.Data
         public IDbCommand UpdateScopeInfoCommand { get; set; }
         public IDbCommand SelectTableMaxTimestampsCommand { get; set; }
         public IDbCommand SelectOverlappingScopesCommand { get; set; }
-        public IDbCommand UpdateScopeCleanupTimestampCommand { get; set; }
 
         public override SyncIdFormatGroup IdFormats { get { return _idFormats; } }
 

@@ -54,10 +54,7 @@ namespace Microsoft.Synchronization.MetadataStorage.Extended
     {
         internal ReplicaMetadata(string storePath)
         {
-            StorePath = storePath;
         }
-
-        public string StorePath { get; private set; }
 
         /// <summary>The number of items the replica tracks, and of those deleted (none here).</summary>
         public void GetItemCount(out uint totalItemCount, out uint deletedItemCount)

@@ -210,7 +210,6 @@ namespace Microsoft.Synchronization.Files
             MetadataDirectoryPath = metadataDirectoryPath;
             MetadataFileName = metadataFileName;
             TempDirectoryPath = tempDirectoryPath;
-            ConflictLoserDirectoryPath = pathToSaveConflictLoserFiles;
             _knowledge = new SyncKnowledge(_idFormats, new SyncId(replicaId), 0);
         }
 
@@ -221,7 +220,6 @@ namespace Microsoft.Synchronization.Files
         public string MetadataDirectoryPath { get; private set; }
         public string MetadataFileName { get; private set; }
         public string TempDirectoryPath { get; private set; }
-        public string ConflictLoserDirectoryPath { get; private set; }
         public bool PreviewMode { get; set; }
 
         public event EventHandler<ApplyingChangeEventArgs> ApplyingChange;

@@ -105,9 +105,6 @@ namespace Microsoft.Synchronization
 
         public bool IsVariableLength { get; private set; }
         public byte[] RawId { get { return (byte[])_raw.Clone(); } }
-        public Guid GetGuidId() { return new Guid(_raw); }
-        public string GetStringId() { return System.Text.Encoding.UTF8.GetString(_raw); }
-        public byte[] GetByteId() { return RawId; }
 
         public int CompareTo(SyncId other)
         {
