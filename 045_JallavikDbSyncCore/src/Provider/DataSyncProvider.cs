@@ -124,7 +124,6 @@ namespace Jallavik.DbSync.Core
                 }
             }
             data.NeedsScope = data.ScopeId == Guid.Empty;
-            data.HasAccess = true;
             return data;
         }
 
@@ -140,6 +139,7 @@ namespace Jallavik.DbSync.Core
                 case "batchsize": data.BatchSize = Convert.ToInt32(value); break;
                 case "minactiverowversion": data.MinActiveRowVersion = Convert.ToInt64(value); break;
                 case "isolationenabled": data.IsolationEnabled = Convert.ToBoolean(value); break;
+                case "hasaccess": data.HasAccess = Convert.ToBoolean(value); break;
                 case "tombstoneperiod": data.ConfigData.TombstonePeriod = Convert.ToInt32(value); break;
                 case "tombstoneunit": data.ConfigData.TombstoneUnit = (TombstoneUnit)Convert.ToInt32(value); break;
                 case "memorydatacachesize": data.ConfigData.MemoryDataCacheSize = Convert.ToUInt32(value); break;
