@@ -41,7 +41,7 @@ namespace Jallavik.DbSync.Core.Tests
             DbSyncAdapter adapter = provider.SyncAdapters.Single();
             string changes = adapter.SelectIncrementalChangesCommand.CommandText;
             Assert.Contains("content_folder_tbl_tracking", changes);
-            Assert.Contains("12", changes);
+            Assert.Contains("(12)", changes);
             Assert.Equal("sync_content_folder_tbl_byupdate", adapter.UpdateCommand.CommandText);
         }
     }
