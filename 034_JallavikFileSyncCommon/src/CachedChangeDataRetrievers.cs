@@ -24,7 +24,7 @@ namespace Jallavik.FileSync.Common
         public Func<List<SyncedFileAttributes>, ActionResult<SyncedFileAttributes>> RemoteFileAttributesRetrieverFunction;
 
         /// <summary>The profile of the sync the batch belongs to.</summary>
-        public SyncProfileActions Profile { get; set; }
+        public ISyncProfileActions Profile { get; set; }
 
         /// <summary>The synced folder on the source server.</summary>
         public string RootDirectoryPath { get; set; }

@@ -746,7 +746,7 @@ namespace Jallavik.FileSync.Framework
 
                 cachedRetriever.RemoteFileAttributesRetrieverFunction = this._instanceState.RemoteFileAttributesRetrieverFunction;
 
-                cachedRetriever.Profile = (SyncProfileActions)this._instanceState.Profile;
+                cachedRetriever.Profile = this._instanceState.Profile;
 
                 if (cachedRetriever.CacheData != null)
                 {

@@ -541,7 +541,7 @@ namespace Jallavik.FileSync.Framework
             {
                 retriever.RemoteHashCodeRetrieverFunction = _instanceState.RemoteHashCodeRetrieverFunction;
                 retriever.RemoteFileAttributesRetrieverFunction = _instanceState.RemoteFileAttributesRetrieverFunction;
-                retriever.Profile = (SyncProfileActions)_instanceState.Profile;
+                retriever.Profile = _instanceState.Profile;
 
                 // This set of loops assigns delegates which the server did not have a chance to do, since we're sending the retrievers over to them.
                 if (retriever.CacheData != null)

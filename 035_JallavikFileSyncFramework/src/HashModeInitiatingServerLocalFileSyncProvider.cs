@@ -422,7 +422,7 @@ namespace Jallavik.FileSync.Framework
             {
                 cachedRetriever.RemoteHashCodeRetrieverFunction = _instanceState.RemoteHashCodeRetrieverFunction;
                 cachedRetriever.RemoteFileAttributesRetrieverFunction = _instanceState.RemoteFileAttributesRetrieverFunction;
-                cachedRetriever.Profile = (SyncProfileActions)_instanceState.Profile;
+                cachedRetriever.Profile = _instanceState.Profile;
                 if (cachedRetriever.CacheData != null)
                 {
                     foreach (HashModeFileDataRetriever hashModeFileDataRetriever in cachedRetriever.CacheData.Values)

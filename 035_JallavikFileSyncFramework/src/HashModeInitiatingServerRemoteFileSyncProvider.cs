@@ -583,7 +583,7 @@ namespace Jallavik.FileSync.Framework
             {
                 retriever.RemoteHashCodeRetrieverFunction = _instanceState.RemoteHashCodeRetrieverFunction;
                 retriever.RemoteFileAttributesRetrieverFunction = _instanceState.RemoteFileAttributesRetrieverFunction;
-                retriever.Profile = (SyncProfileActions)_instanceState.Profile;
+                retriever.Profile = _instanceState.Profile;
 
                 if (retriever.CacheData != null)
                 {
