@@ -43,6 +43,20 @@ Public Class EkFunctionsTests
     End Sub
 
     <Fact>
+    Public Sub HtmlEncodeEscapesMarkupAndTakesNothing()
+        Assert.Equal("&lt;b&gt;&quot;x&quot; &amp; y&lt;/b&gt;", EkFunctions.HtmlEncode("<b>""x"" & y</b>"))
+        Assert.Equal(String.Empty, EkFunctions.HtmlEncode(Nothing))
+    End Sub
+
+    <Fact>
+    Public Sub RatioAndPercentOfZeroAreZero()
+        Assert.Equal(0.0, EkFunctions.GetRatio(10, 0))
+        Assert.Equal(0.0, EkFunctions.GetPercent(10, 0))
+        Assert.Equal(2.5, EkFunctions.GetRatio(5, 2))
+        Assert.Equal(25.0, EkFunctions.GetPercent(1, 4))
+    End Sub
+
+    <Fact>
     Public Sub PasswordHashVerifiesAgainstTheStoredHash()
         Dim stored As String = EkFunctions.HashPassword("secret", False)
         Assert.True(EkFunctions.VerifyHash(stored, "secret"))
