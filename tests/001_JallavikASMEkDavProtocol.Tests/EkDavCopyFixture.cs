@@ -65,5 +65,16 @@ namespace Jallavik.ASM.EkDavProtocol.Tests
             Assert.Null(dav["/docs/a.txt"]);
             Assert.Equal("first", dav.Text("/docs/sub/a.txt"));
         }
+
+        [Fact]
+        public void MoveOntoAnItemNeedsOverwrite()
+        {
+            Assert.Equal(412, dav.Send("MOVE", "/docs/a.txt", null, "Destination", "/site/docs/b.txt", "Overwrite", "F").StatusCode);
+            Assert.Equal("first", dav.Text("/docs/a.txt"));
+
+            Assert.Equal(204, dav.Send("MOVE", "/docs/a.txt", null, "Destination", "/site/docs/b.txt").StatusCode);
+            Assert.Null(dav["/docs/a.txt"]);
+            Assert.Equal("first", dav.Text("/docs/b.txt"));
+        }
     }
 }
