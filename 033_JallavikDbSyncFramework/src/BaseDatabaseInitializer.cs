@@ -1,7 +1,5 @@
 using Jallavik.DbSync.Core;
 using Jallavik.DbSync.Core.Provider;
-using Jallavik.DbSync.Core.Command;
-using Jallavik.DbSync.Framework.RunDCC;
 
 namespace Jallavik.DbSync.Framework
 {

@@ -6,6 +6,7 @@ using System.Text;
 using Jallavik.DbSync.Core;
 using Jallavik.FileSync.Common;
 using Jallavik.DbSync.Core.Provider;
+using Enum = Jallavik.DbSync.Core.Enum;
 
 namespace Jallavik.DbSync.Framework
 {

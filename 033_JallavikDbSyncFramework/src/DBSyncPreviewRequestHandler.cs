@@ -5,6 +5,7 @@ using Jallavik.DbSync.Core;
 using Microsoft.Synchronization.Data;
 using Microsoft.Synchronization;
 using Jallavik.FileSync.Common;
+using Enum = Jallavik.DbSync.Core.Enum;
 
 namespace Jallavik.DbSync.Framework
 {

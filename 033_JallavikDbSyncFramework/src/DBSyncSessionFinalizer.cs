@@ -4,6 +4,7 @@ using Jallavik.DbSync.Core;
 using Jallavik.FileSync.Common;
 using Microsoft.Synchronization;
 using Microsoft.Synchronization.Data;
+using Enum = Jallavik.DbSync.Core.Enum;
 
 namespace Jallavik.DbSync.Framework
 {

@@ -4,9 +4,7 @@ using System.Data;
 
 using Jallavik.DbSync.Core;
 using Jallavik.DbSync.Core.Provider;
-using Jallavik.DbSync.Core.Command;
 using Jallavik.DbSync.Core.Diagnostics;
-using Jallavik.DbSync.Framework.RunDCC;
 using Jallavik.FileSync.Common;
 namespace Jallavik.DbSync.Framework
 {

@@ -9,7 +9,6 @@ using Jallavik.DbSync.Core.Enum;
 using Jallavik.FileSync.Common;
 using Jallavik.Sync.Framework;
 using Jallavik.Sync.Entities;
-using Utility = Jallavik.DbSync.Core.Utility;
 
 namespace Jallavik.DbSync.Framework {
 	/// <summary>

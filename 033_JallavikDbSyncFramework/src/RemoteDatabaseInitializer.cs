@@ -3,7 +3,6 @@ using Jallavik.DbSync.Core;
 using Jallavik.DbSync.Core.Enum;
 using Jallavik.FileSync.Common;
 using Jallavik.Sync.Entities;
-using Utility = Jallavik.DbSync.Core.Utility;
 
 namespace Jallavik.DbSync.Framework {
 	class RemoteDatabaseInitializer : BaseDatabaseInitializer {

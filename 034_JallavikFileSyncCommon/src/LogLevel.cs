@@ -67,6 +67,11 @@ namespace Jallavik.FileSync.Common
         public const int Diagnostic = Verbose;
 
         /// <summary>
+        /// Whole argument dumps of failed database changes log at level 6.
+        /// </summary>
+        public const int TraceMessage = Abominable;
+
+        /// <summary>
         /// Determines whether the given log level is high enough to allow the resulting message to be logged
         /// </summary>
         public static bool Allowed(int logLevel)

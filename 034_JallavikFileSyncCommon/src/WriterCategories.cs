@@ -16,6 +16,7 @@ namespace Jallavik.FileSync.Common
         public const string Information = "info";
         public const string Error = "error";
         public const string Warning = "warning";
+        public const string WARNING = Warning;
         public const string Startup = "startup";
         public const string FileSync = "filesync";
         public const string RemoteFileSync = "remfilesync";

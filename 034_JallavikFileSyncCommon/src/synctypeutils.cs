@@ -511,6 +511,10 @@ namespace Jallavik.FileSync.Common
 		RemoteSessionStatistics,
 		DownloadCommunityStatistics_Success,
 		DownloadHashModeStatistics_Success,
+
+		// The names the database sync's data transform code gives two of the codes above.
+		StrategyProcessingError = StrategyExecutionError,
+		ProcessingDatabaseChanges = StrategyExecutionModifiedRows,
 	}
 
 	/// <summary>

@@ -14,8 +14,8 @@ namespace Jallavik.DbSync.Core
         #region Public Interface
 
         /// <summary>
-        /// Read-only and backed by a field that no code in this class assigns, so the value comes
-        /// only from deserialization.
+        /// The profile the sync runs for; the sync code sets it, and clears it before sending the
+        /// request to a service that only knows BasicSyncProfile.
         /// </summary>
         [DataMember]
         public BasicSyncProfile SyncProfile
@@ -23,6 +23,10 @@ namespace Jallavik.DbSync.Core
             get
             {
                 return _profile;
+            }
+            set
+            {
+                _profile = value;
             }
         }
 

@@ -11,6 +11,13 @@ namespace Jallavik.DbSync.Core
         DbChangesSelectedEventArgs = 2,
         SyncOrchestratorStateChangedEventArgs = 3,
         DbBatchAppliedEventArgs = 4,
-        DbBatchSpooledEventArgs = 5
+        DbBatchSpooledEventArgs = 5,
+
+        // The names 033 (Jallavik.DbSync.Framework) gives the same events.
+        ChangesApplied = DbChangesAppliedEventArgs,
+        ChangesSelected = DbChangesSelectedEventArgs,
+        OrchestratorStateChanged = SyncOrchestratorStateChangedEventArgs,
+        BatchApplied = DbBatchAppliedEventArgs,
+        BatchSpooled = DbBatchSpooledEventArgs
     }
 }

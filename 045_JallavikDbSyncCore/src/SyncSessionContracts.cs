@@ -95,6 +95,14 @@ namespace Jallavik.DbSync.Core
         /// <summary>Kilobytes.</summary>
         [DataMember]
         public uint ApplicationTransactionSize { get; set; }
+
+        /// <summary>How the other database is reached; Auto lets the sync probe it.</summary>
+        [DataMember]
+        public ConnectionMode ConnectionMode { get; set; }
+
+        /// <summary>Above 0, the databases are backed up before a sync.</summary>
+        [DataMember]
+        public int BackupOption { get; set; }
     }
 
     /// <summary>What a database says about itself before a sync: its versions, scope and server index.</summary>
@@ -106,6 +114,7 @@ namespace Jallavik.DbSync.Core
         {
             this.ConfigData = new ConfigurationData();
             this.ScopeTable = new string[0];
+            this.ScopeDescription = new ScopeTableCollection();
         }
 
         [DataMember]
@@ -128,6 +137,14 @@ namespace Jallavik.DbSync.Core
 
         [DataMember]
         public string[] ScopeTable { get; set; }
+
+        /// <summary>The columns of the scope's tables (empty before the scope is described).</summary>
+        [DataMember]
+        public ScopeTableCollection ScopeDescription { get; set; }
+
+        /// <summary>Identifies the database itself, so a sync of a database with itself is refused.</summary>
+        [DataMember]
+        public Guid DatabaseGuid { get; set; }
 
         [DataMember]
         public bool NeedsScope { get; set; }

@@ -67,8 +67,36 @@ namespace Microsoft.Synchronization.Data
         public DbSyncConflict Conflict { get; private set; }
         public DbSyncContext Context { get; private set; }
         public ApplyAction Action { get; set; }
+        public Exception Error { get; set; }
     }
 
+    /// <summary>Raised when the sync metadata of a change could not be written.</summary>
+    public class ApplyMetadataFailedEventArgs : EventArgs
+    {
+        public Exception Error { get; set; }
+    }
+
+    /// <summary>Raised when a batch of changes was written to a batch file.</summary>
+    public class DbBatchSpooledEventArgs : EventArgs
+    {
+        public DbBatchSpooledEventArgs(int currentBatchNumber, string batchFileName)
+        {
+            CurrentBatchNumber = currentBatchNumber;
+            BatchFileName = batchFileName;
+        }
+
+        public int CurrentBatchNumber { get; private set; }
+        public string BatchFileName { get; private set; }
+    }
+
+    /// <summary>Raised when a batch of changes was applied.</summary>
+    public class DbBatchAppliedEventArgs : EventArgs
+    {
+        public DbBatchAppliedEventArgs(int currentBatchNumber) { CurrentBatchNumber = currentBatchNumber; }
+        public int CurrentBatchNumber { get; private set; }
+    }
+
+    [Serializable]
     public class DbSyncTableProgress
     {
         public DbSyncTableProgress(string tableName) { TableName = tableName; }
@@ -81,6 +109,7 @@ namespace Microsoft.Synchronization.Data
         public int TotalChanges { get { return Inserts + Updates + Deletes; } }
     }
 
+    [Serializable]
     public class DbSyncScopeProgress
     {
         private readonly List<DbSyncTableProgress> _tables = new List<DbSyncTableProgress>();
@@ -167,6 +196,11 @@ namespace Microsoft.Synchronization.Data
         public event EventHandler<DbChangesAppliedEventArgs> ChangesApplied;
         public event EventHandler<DbApplyingChangesEventArgs> ApplyingChanges;
         public event EventHandler<DbSelectingChangesEventArgs> SelectingChanges;
+        // This stand-in neither batches changes nor writes metadata apart from the changes, so
+        // these three are never raised.
+        public event EventHandler<DbBatchSpooledEventArgs> BatchSpooled;
+        public event EventHandler<DbBatchAppliedEventArgs> BatchApplied;
+        public event EventHandler<ApplyMetadataFailedEventArgs> ApplyMetadataFailed;
 
         protected virtual void OnApplyChangeFailed(DbApplyChangeFailedEventArgs e) { var h = ApplyChangeFailed; if (h != null) h(this, e); }
         protected virtual void OnChangesSelected(DbChangesSelectedEventArgs e) { var h = ChangesSelected; if (h != null) h(this, e); }

@@ -8,6 +8,7 @@ namespace Jallavik.DbSync.Framework.ContentWebService {
     
     public partial class ContentSoapClient : System.ServiceModel.ClientBase<ContentSoap>, ContentSoap {
         
+#if REPEATS_CONTENTSOAPCLIENT_EVENTS // the field-like events of ContentSoapClient.cs, which the raising code names, are built
         /// <summary>
         /// Lock-free subscribe: the combined delegate is written to the field only if nobody
         /// changed it since it was read. On a lost race, CompareExchange returns the newer value
@@ -372,6 +373,7 @@ namespace Jallavik.DbSync.Framework.ContentWebService {
                     while ((inValue != comparand));
             }
         }
+#endif
         
         /// <summary>
         /// Explicit interface member taking the wrapped message contract. It forwards straight to
@@ -462,11 +464,11 @@ namespace Jallavik.DbSync.Framework.ContentWebService {
         private void OnCheckOutContentCompleted(object state) {
             // Guards against raising with no subscribers; invoking a null delegate would throw
             // NullReferenceException.
-            if ((this.ak != null)) {
+            if ((this.CheckOutContentCompleted != null)) {
                 System.ServiceModel.ClientBase<ContentSoap>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<ContentSoap>.InvokeAsyncCompletedEventArgs)(state));
                 // Error and Cancelled are copied through unchanged. Handlers must check Error
                 // before reading the result, since a failed call has no usable Results.
-                this.ak(this, new CheckOutContentCompletedEventArgs(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.CheckOutContentCompleted(this, new CheckOutContentCompletedEventArgs(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         
@@ -578,11 +580,11 @@ namespace Jallavik.DbSync.Framework.ContentWebService {
         /// error are dropped.
         /// </summary>
         private void OnSaveContentCompleted(object state) {
-            if ((this.al != null)) {
+            if ((this.SaveContentCompleted != null)) {
                 System.ServiceModel.ClientBase<ContentSoap>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<ContentSoap>.InvokeAsyncCompletedEventArgs)(state));
                 // Error and Cancelled are passed through as given, so handlers must check Error
                 // before reading the result.
-                this.al(this, new SaveContentCompletedEventArgs(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.SaveContentCompleted(this, new SaveContentCompletedEventArgs(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         

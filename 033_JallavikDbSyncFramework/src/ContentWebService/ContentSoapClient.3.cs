@@ -45,11 +45,11 @@ namespace Jallavik.DbSync.Framework.ContentWebService {
         private void OnCopyContentToFolderCompleted(object state) {
             // If this field is null the completion is dropped here. The result, any Error and the
             // cancel flag are not reported anywhere else in this method.
-            if ((this.am != null)) {
+            if ((this.CopyContentToFolderCompleted != null)) {
                 // InvokeAsync passes its own completion args as the state. This cast depends on
                 // this method being used only as the completion delegate for InvokeAsync.
                 System.ServiceModel.ClientBase<ContentSoap>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<ContentSoap>.InvokeAsyncCompletedEventArgs)(state));
-                this.am(this, new CopyContentToFolderCompletedEventArgs(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.CopyContentToFolderCompleted(this, new CopyContentToFolderCompletedEventArgs(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         
@@ -205,11 +205,11 @@ namespace Jallavik.DbSync.Framework.ContentWebService {
         /// Dropped without report when the checked field is null, as in the copy operation.
         /// </summary>
         private void OnAddContentCompleted(object state) {
-            if ((this.an != null)) {
+            if ((this.AddContentCompleted != null)) {
                 // The state is always the InvokeAsync completion args when this runs as the posted
                 // completion delegate.
                 System.ServiceModel.ClientBase<ContentSoap>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<ContentSoap>.InvokeAsyncCompletedEventArgs)(state));
-                this.an(this, new AddContentCompletedEventArgs(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.AddContentCompleted(this, new AddContentCompletedEventArgs(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         
@@ -366,9 +366,9 @@ namespace Jallavik.DbSync.Framework.ContentWebService {
         /// Dropped when the checked field is null.
         /// </summary>
         private void OnAddContent1Completed(object state) {
-            if ((this.ao != null)) {
+            if ((this.AddContent1Completed != null)) {
                 System.ServiceModel.ClientBase<ContentSoap>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<ContentSoap>.InvokeAsyncCompletedEventArgs)(state));
-                this.ao(this, new AddContent1CompletedEventArgs(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.AddContent1Completed(this, new AddContent1CompletedEventArgs(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         
@@ -517,9 +517,9 @@ namespace Jallavik.DbSync.Framework.ContentWebService {
         /// Dropped when the checked field is null.
         /// </summary>
         private void OnAddContent2Completed(object state) {
-            if ((this.ap != null)) {
+            if ((this.AddContent2Completed != null)) {
                 System.ServiceModel.ClientBase<ContentSoap>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<ContentSoap>.InvokeAsyncCompletedEventArgs)(state));
-                this.ap(this, new AddContent2CompletedEventArgs(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.AddContent2Completed(this, new AddContent2CompletedEventArgs(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         
@@ -666,9 +666,9 @@ namespace Jallavik.DbSync.Framework.ContentWebService {
         /// Dropped when the checked field is null.
         /// </summary>
         private void OnAddContent3Completed(object state) {
-            if ((this.aq != null)) {
+            if ((this.AddContent3Completed != null)) {
                 System.ServiceModel.ClientBase<ContentSoap>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<ContentSoap>.InvokeAsyncCompletedEventArgs)(state));
-                this.aq(this, new AddContent3CompletedEventArgs(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.AddContent3Completed(this, new AddContent3CompletedEventArgs(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         

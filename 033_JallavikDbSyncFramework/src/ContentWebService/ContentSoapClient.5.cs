@@ -6,8 +6,6 @@ namespace Jallavik.DbSync.Framework.ContentWebService {
     
     
     /// <remarks/>
-    [System.CodeDom.Compiler.GeneratedCodeAttribute("System.ServiceModel", "4.0.0.0")]
-    [System.Diagnostics.DebuggerStepThroughAttribute()]
     public partial class ContentSoapClient : System.ServiceModel.ClientBase<ContentSoap>, ContentSoap {
         [System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)]
         UpdateContentMetaDataResponse ContentSoap.EndUpdateContentMetaData(System.IAsyncResult result) {

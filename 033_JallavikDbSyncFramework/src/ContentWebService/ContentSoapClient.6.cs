@@ -8,8 +8,6 @@ namespace Jallavik.DbSync.Framework.ContentWebService
     using System.ServiceModel;
     using System.CodeDom.Compiler;
     
-    [System.CodeDom.Compiler.GeneratedCodeAttribute("System.ServiceModel", "4.0.0.0")]
-    [System.Diagnostics.DebuggerStepThroughAttribute()]
     public partial class ContentSoapClient : System.ServiceModel.ClientBase<ContentSoap>, ContentSoap {
         
         public void GetContentStateAsync(AuthenticationHeader AuthenticationHeader, RequestInfoParameters RequestInfoParameters, long ContentID, object userState) {

@@ -32,9 +32,9 @@ namespace Jallavik.DbSync.Framework.ContentWebService
         }
 
         private void OnUndoCheckoutCompleted(object state) {
-            if ((this.bl != null)) {
+            if ((this.UndoCheckoutCompleted != null)) {
                 System.ServiceModel.ClientBase<ContentSoap>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<ContentSoap>.InvokeAsyncCompletedEventArgs)(state));
-                this.bl(this, new UndoCheckoutCompletedEventArgs(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.UndoCheckoutCompleted(this, new UndoCheckoutCompletedEventArgs(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
 
@@ -108,9 +108,9 @@ namespace Jallavik.DbSync.Framework.ContentWebService
         }
 
         private void OnNotifySubscriptionForSynchronizedContentCompleted(object state) {
-            if ((this.bm != null)) {
+            if ((this.NotifySubscriptionForSynchronizedContentCompleted != null)) {
                 System.ServiceModel.ClientBase<ContentSoap>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<ContentSoap>.InvokeAsyncCompletedEventArgs)(state));
-                this.bm(this, new System.ComponentModel.AsyncCompletedEventArgs(e.Error, e.Cancelled, e.UserState));
+                this.NotifySubscriptionForSynchronizedContentCompleted(this, new System.ComponentModel.AsyncCompletedEventArgs(e.Error, e.Cancelled, e.UserState));
             }
         }
 
@@ -187,9 +187,9 @@ namespace Jallavik.DbSync.Framework.ContentWebService
         }
 
         private void OnNotifySubscriptionForSynchronizedContentByTypeCompleted(object state) {
-            if ((this.bn != null)) {
+            if ((this.NotifySubscriptionForSynchronizedContentByTypeCompleted != null)) {
                 System.ServiceModel.ClientBase<ContentSoap>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<ContentSoap>.InvokeAsyncCompletedEventArgs)(state));
-                this.bn(this, new System.ComponentModel.AsyncCompletedEventArgs(e.Error, e.Cancelled, e.UserState));
+                this.NotifySubscriptionForSynchronizedContentByTypeCompleted(this, new System.ComponentModel.AsyncCompletedEventArgs(e.Error, e.Cancelled, e.UserState));
             }
         }
 

@@ -16,5 +16,9 @@ namespace Jallavik.DbSync.Core.Enum
         // Summary:
         //     Specifies that the source (remote) row always wins a conflict.
         SourceWins = 2,
+
+        // The names 033 (Jallavik.DbSync.Framework) gives the same actions.
+        Stop = DestinationWins,
+        Continue = SourceWins,
     }
 }

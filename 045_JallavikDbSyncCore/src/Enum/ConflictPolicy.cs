@@ -23,5 +23,10 @@ namespace Jallavik.DbSync.Core.Enum
         //     Specifies that the source (remote) row always wins a conflict.
         [EnumMember]
         SourceWins = 2,
+
+        // The names 033 (Jallavik.DbSync.Framework) gives the same policies.
+        AppHandledConflict = ApplicationDefined,
+        ClientWins = DestinationWins,
+        ServerWins = SourceWins,
     }
 }

@@ -24,5 +24,17 @@ namespace Jallavik.DbSync.Core.Enum
         //     Specifies that the WebProxy object should use a specific proxy for the session.
         [EnumMember]
         Proxy = 2,
+
+        // The names 033 (Jallavik.DbSync.Framework) gives the same modes: Auto is resolved by
+        // probing the remote database, which is then reached directly (two-tier online, through
+        // its connection string) or through the data sync service (two-tier offline).
+        Auto = AutoDetect,
+        TwoTierOnline = Direct,
+        UsingLocalConnString = Direct,
+        Local = Direct,
+        TwoTierOffline = Proxy,
+        RemotePart = Proxy,
+        Web = Proxy,
+        WebService = Proxy,
     }
 }

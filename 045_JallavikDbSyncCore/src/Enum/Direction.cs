@@ -33,6 +33,28 @@ namespace Jallavik.DbSync.Core.Enum
         //     data store.
         [EnumMember]
         Download = 3,
+        //
+        // Summary:
+        //     Nothing is synchronized (a preview still looks at both directions).
+        [EnumMember]
+        DoNotSync = 4,
+
+        // The names 033 (Jallavik.DbSync.Framework) gives the same directions. Its
+        // GetDirectionOrder turns Down, Up and Bi into the orchestrator's UploadAndDownload,
+        // DownloadAndUpload and Download, value for value; Pull and Push name the side that
+        // receives the changes (the remote one for Pull).
+        Down = UploadAndDownload,
+        Up = DownloadAndUpload,
+        Bi = Download,
+        Bidirectional = UploadAndDownload,
+        BiDirectional = UploadAndDownload,
+        UpLoad = Upload,
+        SyncWinsUpload = Upload,
+        Pull = Upload,
+        DownLoad = Download,
+        SyncWinsDownload = Download,
+        ReceiveFromRemote = Download,
+        Push = Download,
     }
 }
 

@@ -9,6 +9,12 @@ namespace Jallavik.DbSync.Core.Enum
         /// Local is the first member and therefore the default value, 0.
         /// </summary>
         Local,
-        Remote
+        Remote,
+
+        // The names 033 (Jallavik.DbSync.Framework) gives the two sides.
+        LocalDatabase = Local,
+        LocalSite = Local,
+        RemoteDatabase = Remote,
+        RemoteSite = Remote
     }
 }

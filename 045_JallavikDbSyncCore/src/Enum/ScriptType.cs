@@ -28,6 +28,22 @@ namespace Jallavik.DbSync.Core.Enum
         [EnumMember]
         TruncateTracking,
         [EnumMember]
-        DeleteSchedulerRows
+        DeleteSchedulerRows,
+
+        // The names 033 (Jallavik.DbSync.Framework) gives the same scripts. Its script lists run
+        // the provisioning steps in this enum's order, and its DataLossProtector names the base
+        // table truncation (RemoteTruncate) and the scheduler and tracking table deletes
+        // (LocalDelete, RemoteDelete) that the receiving database's lists hold.
+        DeleteCMSContentData = CreateSyncScopeTables,
+        DeleteContentData = CreateSyncTrackingTables,
+        DeleteMetadataData = CreateSyncStoredProcs,
+        CreateAppTrigger = CreateSyncBaseTableTriggers,
+        DeleteModelData = PopulateSyncTrackingTables,
+        RemoteTruncate = Truncate,
+        DeleteContentFolder = Truncate,
+        RemoteDelete = TruncateTracking,
+        UpdateFolderStructurePaths = TruncateTracking,
+        LocalDelete = DeleteSchedulerRows,
+        CreateFolderStructure = DeleteSchedulerRows
     }
 }

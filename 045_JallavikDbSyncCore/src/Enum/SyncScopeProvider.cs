@@ -45,6 +45,25 @@ namespace Jallavik.DbSync.Core.Enum
         [EnumMember]
         GroupsSync,
         [EnumMember]
-        CollectionSync
+        CollectionSync,
+        // Providers 033 (Jallavik.DbSync.Framework) names apart from the ones above.
+        [EnumMember]
+        MultipleSync,
+        [EnumMember]
+        FilteringProvider,
+        [EnumMember]
+        FileSystem,
+        [EnumMember]
+        IsApp,
+        [EnumMember]
+        ModelAndContentAndFolder,
+        [EnumMember]
+        ModelOnly,
+
+        // The names 033 gives the providers above.
+        Preview = PreviewSync,
+        Default = FullSync,
+        UsersOnly = UsersSync,
+        CustomOnly = CustomSync
     }
 }

@@ -124,6 +124,8 @@ namespace Jallavik.DbSync.Core
                 }
             }
             data.NeedsScope = data.ScopeId == Guid.Empty;
+            _serverData = data;
+            data.ScopeDescription = ScopeDescription;
             return data;
         }
 
@@ -134,6 +136,7 @@ namespace Jallavik.DbSync.Core
                 case "databaseversion": data.DatabaseVersion = Convert.ToString(value); break;
                 case "cmsversion": data.CMSVersion = Convert.ToString(value); break;
                 case "scopeid": data.ScopeId = (Guid)value; break;
+                case "databaseguid": data.DatabaseGuid = (Guid)value; break;
                 case "serverindex": data.ServerIndex = Convert.ToInt32(value); break;
                 case "maxindex": data.MaxIndex = Convert.ToInt32(value); break;
                 case "batchsize": data.BatchSize = Convert.ToInt32(value); break;
