@@ -117,6 +117,13 @@ namespace Jallavik.FileSync.Common
             binding.ReceiveTimeout = TimeSpan.FromMinutes(30);
             return binding;
         }
+
+        /// <summary>The size of the file in bytes; 0 when there is no such file.</summary>
+        public static long GetFileInfo(string fileName)
+        {
+            FileInfo info = new FileInfo(fileName);
+            return info.Exists ? info.Length : 0;
+        }
     }
 
     /// <summary>Opens a client channel of a sync service and closes it (and its factory) again.</summary>

@@ -105,6 +105,11 @@ namespace Jallavik.FileSync.Common
             return GetPropertyValues(statefulObject, int.MaxValue, LogLevel.Normal);
         }
 
+        public static string GetPropertyValues(object statefulObject, int maxLength)
+        {
+            return GetPropertyValues(statefulObject, maxLength, LogLevel.Normal);
+        }
+
         public static string GetPropertyValues(object statefulObject, int maxLength, int logLevel)
         {
             if (!LogLevel.Allowed(logLevel)) return "<increase log level>";

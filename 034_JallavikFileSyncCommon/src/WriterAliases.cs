@@ -48,4 +48,10 @@ namespace Jallavik.FileSync.Common
     {
         public const string FileSync = WriterCategories.FileSync;
     }
+
+    /// <summary>Log categories, as named by the file helper service.</summary>
+    public static class DebugActivityTargetId
+    {
+        public const string FileTransfer = WriterCategories.FileTransfer;
+    }
 }

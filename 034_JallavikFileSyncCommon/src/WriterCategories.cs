@@ -19,6 +19,10 @@ namespace Jallavik.FileSync.Common
         public const string Startup = "startup";
         public const string FileSync = "filesync";
         public const string RemoteFileSync = "remfilesync";
+        public const string FILESYNC = FileSync;
+        public const string REMFILESYNC = RemoteFileSync;
+        public const string ESYNC = ESync;
+        public const string WARNING = Warning;
         public const string RemoteFileSyncClient = "remfilesyncclient";
         public const string DbSync = "dbsync";
         public const string ContentDependency = "contentdp";

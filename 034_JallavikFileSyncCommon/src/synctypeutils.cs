@@ -169,6 +169,11 @@ namespace Jallavik.FileSync.Common
 		Detecting = DetectingChanges,
 		Detected = DetectedChanges,
 		Skipped = SkippedChanges,
+		ApplyingChange = ApplyingChanges,
+		ChangeApplied = AppliedChanges,
+		DetectingChange = DetectingChanges,
+		DetectedChange = DetectedChanges,
+		SkippedChange = SkippedChanges,
 	}
 
 	public enum PackagedEntity
@@ -273,6 +278,9 @@ namespace Jallavik.FileSync.Common
 		SourceOlderThanTarget,
 		TargetOlderThanSource,
 		SameAge,
+		IsOlder = TargetOlderThanSource,
+		IsNewer = SourceOlderThanTarget,
+		IsEqual = SameAge,
 	}
 
 	[Serializable]
@@ -351,6 +359,9 @@ namespace Jallavik.FileSync.Common
 		FileTempDir,
 		FolderTunnelPathType,
 		FileTunnelPathType,
+		MetaPath = Metadata,
+		FilePath = Temporary,
+		StagingPath = ConflictLooser,
 	}
 
 	/// <summary>
@@ -599,6 +610,7 @@ namespace Jallavik.FileSync.Common
 	{
 		Debug = 0,
 		Console,
+		FileSync = Debug,
 	}
 }
 

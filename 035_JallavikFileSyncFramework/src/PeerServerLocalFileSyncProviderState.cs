@@ -16,6 +16,10 @@ namespace Jallavik.FileSync.Framework
         [NonSerialized]
         public Func<List<SyncedFileAttributes>, ActionResult<SyncedFileAttributes>> RemoteFileAttributesRetrieverFunction;
         [NonSerialized]
+        public Action<List<string>, List<FileHashCode>, List<string>> SetHashCodesForRemoteFilesAction;
+        [NonSerialized]
+        public Action<List<string>, List<SyncedFileAttributes>, List<string>> SetFileAttributesForRemoteFilesAction;
+        [NonSerialized]
         public Func<string, ActionResultBoolean> IsRemotePathFolder;
 
         public static event Action<string, DateTime, bool> FileSyncProviderEvent;

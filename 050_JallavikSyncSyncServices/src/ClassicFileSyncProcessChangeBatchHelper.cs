@@ -4,6 +4,7 @@ using Jallavik.FileSync.Framework;
 using Jallavik.Sync.Framework;
 using Microsoft.Practices.EnterpriseLibrary.ExceptionHandling;
 using Microsoft.Synchronization;
+using Microsoft.Synchronization.Files;
 using System;
 using System.Threading;
 

@@ -445,7 +445,7 @@ namespace Jallavik.Sync.SyncServices
 
                     var fileSyncScopeFilter =
                         new FileSyncScopeFilter(_service.SyncProfile.ScopeFilter.FileNameExcludes,
-                            _service.SyncProfile.ScopeFilter.SubdirectoryExcludes, FileAttributes.None,
+                            _service.SyncProfile.ScopeFilter.SubdirectoryExcludes, default(FileAttributes),
                             _service.SyncProfile.ScopeFilter.FileNameIncludes);
 
                     _internalFileSyncProvider = new HashModePeerServerLocalFileSyncProvider(replicaId,

@@ -1,7 +1,6 @@
 using System;
 using System.Collections.Generic;
 using Jallavik.FileSync.Common;
-using Jallavik.Sync.SyncServices.SyncServiceReference;
 using Jallavik.Sync.SyncServices.SyncLoadBalanceServiceReference;
 
 namespace Jallavik.Sync.SyncServices

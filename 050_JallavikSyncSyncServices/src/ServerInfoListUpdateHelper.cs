@@ -4,9 +4,7 @@ using System.Linq;
 using System.Runtime.Remoting.Messaging;
 using Jallavik.FileSync.Common;
 using Jallavik.Sync.SyncServices.SyncLoadBalanceServiceReference;
-using Jallavik.Sync.SyncServices.SyncServiceReference;
 using Jallavik.Sync.Entities;
-using SyncService = Jallavik.Sync.SyncServices.SyncServiceReference;
 
 namespace Jallavik.Sync.SyncServices
 {
@@ -236,7 +234,7 @@ namespace Jallavik.Sync.SyncServices
 
             // A cache hit with a null exception does not block the call; only a stored exception
             // stops it.
-            if (_updateRemoteServerInfoListExceptionCacheHelper.GetCachedItem(key, out ex))
+            if (_updateRemoteServerInfoListExceptionCacheHelper.GetCachedItem(key, ref ex))
             {
                 if (ex != null)
                 {

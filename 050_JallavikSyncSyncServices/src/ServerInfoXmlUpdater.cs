@@ -276,7 +276,7 @@ namespace Jallavik.Sync.SyncServices
                     // makes a new key and writes again.
                     string cacheKey = String.Format("database={0}&maxid={1}&servernumber{2}", currentSiteSettingsForServerInfoConnection.Database, serverInfo.MaxId, serverInfo.ServerNumber);
                     DateTime? cacheValue = null;
-                    if (_updateServerInfoCacheHelper.GetCachedItem(cacheKey, out cacheValue))
+                    if (_updateServerInfoCacheHelper.GetCachedItem(cacheKey, ref cacheValue))
                     {
                         // Only a cached non-null time skips the write, and AddToCache always
                         // stores UtcNow, so any hit found here skips.

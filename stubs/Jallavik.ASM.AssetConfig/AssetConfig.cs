@@ -14,7 +14,7 @@ namespace Jallavik.ASM.AssetConfig
 
     public enum PurgeHistoryType { Document, AllHistory }
 
-    public enum ActionToPerform { tran, publish, tran_publish, distribute, dist, dist_to_pdf, Delete, actionDeleteFolder, Category, Forum_Notify, PDF_Manager_Write, Delete_Jallavik_Communities_Folder }
+    public enum ActionToPerform { tran, publish, tran_publish, distribute, dist, dist_to_pdf, Delete, actionDeleteFolder, Category, Forum_Notify, PDF_Manager_Write, Delete_Jallavik_Communities_Folder, FolderSecurityChange }
 
     public enum ConfigType
     {
@@ -175,6 +175,27 @@ namespace Jallavik.ASM.AssetConfig
         {
             string mime = GetMimeTypeForExt(GetExtensionFromName(fileName));
             return mime.StartsWith("audio/", StringComparison.Ordinal) || mime.StartsWith("video/", StringComparison.Ordinal);
+        }
+    }
+}
+
+namespace Jallavik.ASM.AssetConfig
+{
+    /// <summary>The metadata of one asset file; the CMS code only keeps lists of them (FolderPathMetaList).</summary>
+    public class MetaDataForFile
+    {
+    }
+}
+
+namespace Jallavik.ASM.AssetConfig
+{
+    /// <summary>Conversions of values read from the database.</summary>
+    public static class DataUtil
+    {
+        /// <summary>The member of enumType that value names (case ignored).</summary>
+        public static object StringToEnum(Type enumType, string value)
+        {
+            return Enum.Parse(enumType, value.Trim(), true);
         }
     }
 }

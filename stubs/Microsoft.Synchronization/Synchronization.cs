@@ -19,7 +19,17 @@ namespace Microsoft.Synchronization
 
     public enum SyncDirectionOrder { Upload = 0, Download, UploadAndDownload, DownloadAndUpload }
 
-    public enum SyncOrchestratorState { Ready = 0, Uploading, Downloading, UploadingAndDownloading, DownloadingAndUploading, Canceling, Canceled }
+    /// <summary>
+    /// The orchestrator's states; the peer server's code also names them by session: a session
+    /// not yet transferring (NotStarted, Preparing, SessionStarted), one transferring (Executing,
+    /// SessionInProgress) and one being stopped (SessionPausing).
+    /// </summary>
+    public enum SyncOrchestratorState
+    {
+        Ready = 0, Uploading, Downloading, UploadingAndDownloading, DownloadingAndUploading, Canceling, Canceled,
+        NotStarted = Ready, Preparing = Ready, SessionStarted = Ready,
+        Executing = DownloadingAndUploading, SessionInProgress = DownloadingAndUploading, SessionPausing = Canceling
+    }
 
     public enum SessionProgressStage { ChangeDetection = 0, ChangeEnumeration, ChangeApplication }
 

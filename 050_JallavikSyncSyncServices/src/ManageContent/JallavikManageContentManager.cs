@@ -4,7 +4,6 @@ using System.Web.Services;
 using System.Web.Services.Protocols;
 using Jallavik.FileSync.Common;
 using Jallavik.FileSync.Common.DataConfiguration;
-using Jallavik.FileSync.Common.Util;
 using Jallavik.FileSync.Framework.Subscriber.NetFxClient;
 using Microsoft.Practices.Unity;
 using Microsoft.Practices.Unity.InterceptionExtension;

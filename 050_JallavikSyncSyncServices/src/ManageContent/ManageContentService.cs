@@ -5,7 +5,6 @@ using Microsoft.Practices.EnterpriseLibrary.PolicyInjection;
 using Microsoft.Practices.Unity;
 using Microsoft.Practices.Unity.InterceptionExtension;
 using Jallavik.ASM.AssetConfig;
-using Jallavik.ASM.ExtractPdfText;
 using Jallavik.Cloud.Common;
 using Jallavik.FileSync.Common;
 using Jallavik.FileSync.Common.DataConfiguration;
@@ -20,7 +19,6 @@ using System.IO;
 using System.Threading;
 using System.Threading.Tasks;
 using Jallavik.Cms;
-using Jallavik.Cms.ObjectFactory;
 
 namespace Jallavik.Sync.SyncServices.ManageContent
 {

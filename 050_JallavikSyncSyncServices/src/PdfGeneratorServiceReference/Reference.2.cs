@@ -105,7 +105,7 @@ namespace Jallavik.Sync.SyncServices.PdfGeneratorServiceReference {
         /// Creates the Pdf File
         /// </summary>
         /// <param name="getFileRequestStreaming">The file content to convert to PDF</param>
-        public bool CreatePdfFile(FileSync.Common.GetFileRequestStreaming getFileRequestStreaming) {
+        public bool CreatePdfFile(GetFileRequestStreaming getFileRequestStreaming) {
             CreatePdfFileRequest inValue = new CreatePdfFileRequest();
             inValue.getFileRequestStreaming = getFileRequestStreaming;
             return ((PdfGeneratorServiceSoap)(this)).CreatePdfFile(inValue).CreatePdfFileResult;
@@ -119,7 +119,7 @@ namespace Jallavik.Sync.SyncServices.PdfGeneratorServiceReference {
         /// <summary>
         /// Retrieve PDF file
         /// </summary>
-        public FileSync.Common.GetFileResponseStreaming RetrievePdfFile(DocumentData data, int Offset, int BufferSize) {
+        public GetFileResponseStreaming RetrievePdfFile(DocumentData data, int Offset, int BufferSize) {
             RetrievePdfFileRequest inValue = new RetrievePdfFileRequest();
             inValue.Body = new RetrievePdfFileRequestBody();
             inValue.Body.data = data;

@@ -3,7 +3,6 @@ using System.Web;
 using System.IO;
 using System.Text.RegularExpressions;
 using Jallavik.ASM.AssetConfig.Utilities;
-using Jallavik.ASM.ExtractPdfText;
 using Microsoft.Practices.EnterpriseLibrary.ExceptionHandling;
 
 namespace Jallavik.Sync.SyncServices.Publish

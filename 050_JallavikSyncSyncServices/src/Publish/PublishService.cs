@@ -14,7 +14,6 @@ using Jallavik.FileSync.Framework.Subscriber.NetFxClient;
 using Microsoft.Practices.EnterpriseLibrary.Data;
 using Microsoft.Practices.EnterpriseLibrary.ExceptionHandling;
 using Microsoft.Practices.Unity.InterceptionExtension;
-using Jallavik.ASM.ExtractPdfText;
 namespace Jallavik.Sync.SyncServices.Publish
 {
 	[Tag("Logger")]

@@ -27,7 +27,7 @@ namespace Jallavik.Sync.SyncServices.SyncPrivatePublish
 
             // A folder security change is handled entirely by MoveSpecificFolders and returns
             // early; it records no action result here and does not use the publish catalog.
-            if (serviceData.PerformAction == PerformActions.FolderSecurityChange)
+            if (serviceData.PerformAction == Jallavik.ASM.AssetConfig.ActionToPerform.FolderSecurityChange)
             {
                 SearchParam searchParam = new SearchParam();
                 searchParam.FolderId = serviceData.FolderId;
