@@ -2,9 +2,6 @@ using System;
 using System.Collections.Generic;
 using Jallavik.Cms.Search.MSCommon;
 using Jallavik.Cms.Search.Expressions;
-using Jallavik.Cms.Search.MSQuery;
-using Jallavik.Cms.Search.Provider;
-using Jallavik.Cms.Search.SpecialTerm;
 
 namespace Jallavik.Cms.Search
 {

@@ -2,13 +2,8 @@ using System.ServiceModel;
 using System.ServiceModel.Configuration;
 using System.ServiceModel.Description;
 using Jallavik.Cms.Instrumentation;
-using Jallavik.Cms.Framework.Settings;
 using System.ServiceModel.Syndication;
-using Jallavik.Cms.Search.Configuration;
 using Jallavik.Cms.Search.MSCommon;
-using Jallavik.Cms.Instrumentation.Message;
-using Jallavik.Cms.Instrumentation.System;
-using Jallavik.Cms.Instrumentation.Timing;
 using Jallavik.Cms.Search.Proxies.QueryService;
 using Jallavik.Cms.Search.Solr.Proxies;
 

@@ -42,6 +42,16 @@ namespace Jallavik.Cms.Search
 		/// </summary>
 		[EnumMember]
 		ImplicitOr = 1,
+		/// <summary>
+		/// The names the providers use: every term must match (And, AllKeywords, MatchAllWords; a
+		/// plain keyword, Normal or Include, is one of them), or any term (Or).
+		/// </summary>
+		And = ImplicitAnd,
+		AllKeywords = ImplicitAnd,
+		MatchAllWords = ImplicitAnd,
+		Normal = ImplicitAnd,
+		Include = ImplicitAnd,
+		Or = ImplicitOr,
 	}
 
 	/// <summary>
@@ -94,7 +104,33 @@ namespace Jallavik.Cms.Search
 		/// This metadata has no category.
 		/// </summary>
 		[EnumMember]
-		None = 4
+		None = 4,
+
+		/// <summary>
+		/// The names the index providers use. Solr: Content (c), Metadata (m), SmartForms (s), Core (b)
+		/// and Score (no prefix); SharePoint: CrawledProperty, ManagedProperty, MappedProperty,
+		/// RefinableProperty and Unspecified, with the same letters; ContentMetadata is the SmartForm
+		/// data of content.
+		/// </summary>
+		Content = Custom,
+		CrawledProperty = Custom,
+		ManagedProperty = Metadata,
+		SmartForms = SmartForm,
+		ContentMetadata = SmartForm,
+		MappedProperty = SmartForm,
+		RefinableProperty = Core,
+		Score = None,
+		Unspecified = None,
+
+		/// <summary>
+		/// Taxonomy data.
+		/// </summary>
+		Taxonomy = 5,
+
+		/// <summary>
+		/// User defined metadata that holds a single value.
+		/// </summary>
+		MetadataSingleValue = 6
 	}
 
 	/// <summary>
@@ -138,6 +174,17 @@ namespace Jallavik.Cms.Search
 		/// </summary>
 		[EnumMember]
 		Boolean = 5,
+
+		/// <summary>
+		/// The names the index providers use (Solr: String, Unknown; SharePoint: TextValue, Int,
+		/// Float, Unspecified).
+		/// </summary>
+		String = Text,
+		TextValue = Text,
+		Int = Integer,
+		Float = Decimal,
+		Unknown = None,
+		Unspecified = None,
 	}
 
 	/// <summary>
@@ -153,6 +200,10 @@ namespace Jallavik.Cms.Search
 		/// Query suggestions are sorted by their popularity
 		/// </summary>
 		Popular = 1,
+		/// <summary>
+		/// Query suggestions are sorted as the index holds them, by their text
+		/// </summary>
+		Index = Text,
 	}
 
 	/// <summary>
@@ -209,5 +260,12 @@ namespace Jallavik.Cms.Search
 		/// </summary>
 		[EnumMember]
 		Exclude = 4,
+		/// <summary>
+		/// The names of the similarity providers: only the similarity vector (Require), the vector
+		/// with the query (Include), or the query alone (Exclude).
+		/// </summary>
+		VectorOnly = Require,
+		VectorAndQuery = Include,
+		QueryOnly = Exclude,
 	}
 }

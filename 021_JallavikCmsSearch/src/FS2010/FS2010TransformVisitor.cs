@@ -2,7 +2,6 @@ namespace Jallavik.Cms.Search.FS2010
 {
     using System.Collections.Generic;
 
-    using Jallavik.Cms.Framework.InterSite;
     using Jallavik.Cms.Search.Expressions;
 
     /// <summary>

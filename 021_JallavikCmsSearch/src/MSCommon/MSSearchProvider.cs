@@ -6,8 +6,6 @@ using System.Text;
 
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Search.Proxies.QueryService;
-using Jallavik.Cms.Search.Proxies.SetupService;
-using Jallavik.Cms.Search.Proxies.StatusService;
 using Jallavik.Cms.Instrumentation;
 
 namespace Jallavik.Cms.Search.MSCommon
@@ -60,7 +58,7 @@ namespace Jallavik.Cms.Search.MSCommon
             }
         }
 
-        protected virtual KeywordQueryResponse KeywordQuery(KeywordQueryRequest request, Contracts.Permission permission)
+        protected virtual KeywordQueryResponse KeywordQuery(KeywordQueryRequest request, Permission permission)
         {
             KeywordQueryResponse response = null;
 
@@ -94,7 +92,7 @@ namespace Jallavik.Cms.Search.MSCommon
         /// <summary>
         /// Runs a full-text query built from the given query packet.
         /// </summary>
-        protected virtual FullTextQueryResponse FullTextQuery(QueryPacket packet, Contracts.Permission permission)
+        protected virtual FullTextQueryResponse FullTextQuery(QueryPacket packet, Permission permission)
         {
             FullTextQueryResponse response = null;
 
@@ -103,7 +101,7 @@ namespace Jallavik.Cms.Search.MSCommon
                 var request = new FullTextQueryRequest
                 {
                     QueryText = packet.Query.Context.QueryText.Content,
-                    PagingInfo = new PagingInfo {
+                    PagingInfo = new Proxies.QueryService.PagingInfo {
                         StartRow = packet.Query.Range.StartAt,
                         RecordsPerPage = packet.Query.Range.Count
                     },

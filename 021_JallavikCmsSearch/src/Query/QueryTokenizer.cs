@@ -1,4 +1,3 @@
-using Jallavik.Cms.Search.Query.Core;
 using System;
 using System.Collections.Generic;
 using System.Linq;

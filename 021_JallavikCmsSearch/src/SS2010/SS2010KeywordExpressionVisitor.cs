@@ -5,7 +5,6 @@ using System.Text;
 namespace Jallavik.Cms.Search.SS2010
 {
     using Jallavik.Cms.Search.Expressions;
-    using Jallavik.Cms.Search.Phrase;
 
     /// <summary>
     /// SS2010 keyword query expression visitor

@@ -5,7 +5,6 @@ namespace Jallavik.Cms.Search.SS2010
     using System.Data;
     using System.Text.RegularExpressions;
     using Jallavik.Cms.Search.Expressions;
-    using Resources = Jallavik.Cms.Search.SearchResource;
 
     /// <summary>
     /// The response builder class for SS2010.  This class

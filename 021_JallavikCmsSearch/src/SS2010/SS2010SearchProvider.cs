@@ -10,7 +10,6 @@ namespace Jallavik.Cms.Search.SS2010
     using Jallavik.Cms.Search.Validation;
     using Jallavik.Cms.Search.SS2010.Validation;
     using Jallavik.Cms.Search.Expressions;
-    using Jallavik.Cms.Search.ES20;
 
     /// <summary>
     /// SS2010 Search provider implementation

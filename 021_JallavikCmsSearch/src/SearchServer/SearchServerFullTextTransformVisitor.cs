@@ -1,7 +1,6 @@
 using System;
 using System.Collections.Generic;
 using Jallavik.Cms.Search;
-using Jallavik.Cms.Search.Analytics;
 using Jallavik.Cms.Search.Expressions;
 using Jallavik.Cms.Search.SearchServer.Expressions;
 

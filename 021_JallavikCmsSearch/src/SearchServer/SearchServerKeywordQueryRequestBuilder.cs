@@ -123,9 +123,9 @@ namespace Jallavik.Cms.Search.SearchServer
             // Only visit the query text tree if we were provided with one or generated one from the query text.
             if (queryTextTree != null)
             {
-                // Query text is rendered with isQueryText set; the expression tree below uses the
+                // Query text is rendered with explicit precedence set; the expression tree below uses the
                 // visitor defaults.
-                var expressionVisitor = new SearchServerKeywordExpressionVisitor(isQueryText: true, implicitAnd: this.ImplicitAnd);
+                var expressionVisitor = new SearchServerKeywordExpressionVisitor(explicitPrecedence: true, implicitAnd: this.ImplicitAnd);
                 queryTextTree.Accept(expressionVisitor);
 
                 requestQueryText = expressionVisitor.ToString();

@@ -6,7 +6,6 @@ namespace Jallavik.Cms.Search.Solr
     using System.Text.RegularExpressions;
 
     using Jallavik.Cms.Search.Expressions;
-    using Jallavik.Cms.Search.Property;
     #endregion
 
     /// <summary>

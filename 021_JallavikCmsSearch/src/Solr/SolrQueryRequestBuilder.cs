@@ -309,6 +309,16 @@ namespace Jallavik.Cms.Search.Solr
         }
 
         /// <summary>
+        /// Scopes are not used by the Solr service; the core id of the settings bounds the search.
+        /// </summary>
+        /// <param name="scope">The scopes.</param>
+        /// <returns>The request.</returns>
+        public IQueryRequestBuilder<SolrRequest> AddScope(List<ScopeExpression> scope)
+        {
+            return this;
+        }
+
+        /// <summary>
         /// Specifies similarity search parameters.
         /// </summary>
         /// <param name="similarityCriteria">

@@ -273,8 +273,8 @@ namespace Jallavik.Cms.Search.Solr
         /// </summary>
         private void Validate(SearchCriteria criteria)
         {
-                IValidationRule queryablePropertyRule = new QueryablePropertyValidationRule(criteria);
-                IValidationRule sortablePropertyRule = new SortablePropertyValidationRule(criteria);
+                ICriteriaValidationRule queryablePropertyRule = new QueryablePropertyValidationRule(criteria);
+                ICriteriaValidationRule sortablePropertyRule = new SortablePropertyValidationRule(criteria);
 
                 CriteriaValidator validator = new CriteriaValidator();
                 validator.AddRule(queryablePropertyRule);

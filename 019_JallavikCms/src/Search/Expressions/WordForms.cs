@@ -16,6 +16,13 @@ namespace Jallavik.Cms.Search.Expressions
 		/// <summary>
 		/// Any known alternate synonyms of the search term will be included in the search results.
 		/// </summary>
-		Synonyms = 2
+		Synonyms = 2,
+		/// <summary>
+		/// The names the providers use: Inflections, Synonyms (thesaurus expansion) and Exact (a phrase).
+		/// </summary>
+		Inflectional = Inflections,
+		SynonymExansion = Synonyms,
+		Thesaurus = Synonyms,
+		Phrase = Exact
 	}
 }

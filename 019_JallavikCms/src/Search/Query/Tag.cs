@@ -20,6 +20,13 @@ namespace Jallavik.Cms.Search.Query
 		/// <summary>
 		/// No more tags.
 		/// </summary>
-		Empty = 3
+		Empty = 3,
+		/// <summary>
+		/// The names the tokenizer and parser use: a plain word, a quoted phrase, the end of the text.
+		/// </summary>
+		String = Word,
+		QuotedString = Literal,
+		End = Empty,
+		EOF = Empty
 	}
 }

@@ -23,6 +23,10 @@ namespace Jallavik.Cms.Search.QueryStatistics
 		/// <summary>
 		/// The XML search
 		/// </summary>
-		XmlSearch
+		XmlSearch,
+		/// <summary>
+		/// A search of the web rather than of the site
+		/// </summary>
+		Web
 	}
 }
