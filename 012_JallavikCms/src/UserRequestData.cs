@@ -25,6 +25,17 @@ namespace Jallavik.Cms
     public class UserRequestData : PageRequestData
     {
         /// <summary>
+        /// The values of <see cref="Type"/>: -1 all users and groups, 1 users (the membership
+        /// provider lists members with it), 2 groups.
+        /// </summary>
+        public enum UserType
+        {
+            All = -1,
+            Member = 1,
+            Group = 2
+        }
+
+        /// <summary>
         /// Defaults to -1, which means all users and groups.
         /// </summary>
         private int m_intType = -1;

@@ -34,7 +34,7 @@ Partial Public Class EkUser
 
 #Region "User Service"
 
-    Private ReadOnly Property IUserService() As framework.User.IUser
+    Private ReadOnly Property IUserService() As IUser
         Get
             If (_iUserservice Is Nothing) Then
                 _iUserservice = ObjectFactory.GetUser()

@@ -84,11 +84,6 @@ Partial Public Class EkLibraryRW
         Return result
     End Function
 
-    ''' <summary>The user as EkUserRW reads it (FirstName, LastName, ...).</summary>
-    Public Function GetUserByID(ByVal Id As Long, Optional ByVal ReturnDeleted As Boolean = False, Optional ByVal GetPreference As Boolean = False) As Collection
-        Return (New EkUserRW(m_objRI)).GetUserByID(Id, ReturnDeleted, GetPreference)
-    End Function
-
 #End Region
 
 #Region "Asset types"
@@ -339,14 +334,6 @@ Partial Public Class EkLibraryRW
 
 #Region "Site"
 
-    ''' <summary>The request's content language, or the default one when the request names all (-1).</summary>
-    Friend Function GetValidContentLanguage() As Integer
-        If m_objRI.ContentLanguage <> EkConstants.ALL_CONTENT_LANGUAGES Then
-            Return m_objRI.ContentLanguage
-        End If
-        Return m_objRI.DefaultContentLanguage
-    End Function
-
     ''' <summary>The sites (domain folders) with their staging and production host names, as the site reader lists them.</summary>
     Protected Function GetMultiSiteList(Optional ByVal RevertLinks As Boolean = False) As List(Of FolderDomainData)
         Return (New EkSiteRW(m_objRI)).GetMultiSiteList(RevertLinks)
@@ -355,18 +342,6 @@ Partial Public Class EkLibraryRW
 #End Region
 
 #Region "Users, subscriptions, collections"
-
-    Public Function GetUserByIDv2_6(ByVal Id As Long, ByVal ReturnDeleted As Boolean, Optional ByVal GetPreferences As Boolean = False) As Collection
-        Return (New EkUserRW(m_objRI)).GetUserByIDv2_6(Id, ReturnDeleted, GetPreferences)
-    End Function
-
-    Public Function GetUserGroupByIDv2_0(ByVal UserGroupId As Long) As Collection
-        Return (New EkUserRW(m_objRI)).GetUserGroupByIDv2_0(UserGroupId)
-    End Function
-
-    Public Function GetGroupsUserIsInv2_0(ByVal UserId As Long, ByVal OrderBy As String) As Collection
-        Return (New EkUserRW(m_objRI)).GetGroupsUserIsInv2_0(UserId, OrderBy)
-    End Function
 
     Private Function ReadSubscriptions(ByVal ActiveOnly As Boolean) As Collection
         Return ReadLibraryRows(Function(dr)

@@ -11,11 +11,12 @@ Imports Jallavik.Cms.Common
 ''' Reads and writes the library: its items (table library, typed by libtype), the library
 ''' settings (the libtype rows of images, 1, and files, 2), the file-system library folders
 ''' (library_folder_tbl) and the load-balance paths (loadbalance_tbl). It is the base of the
-''' chain EkContentRW -> EkModuleRW -> EkLibraryRW -> EkDataAccess, so it also holds the helpers
-''' that the content and module readers share. Every value goes into the SQL as a parameter.
+''' chain EkContentRW -> EkModuleRW -> EkLibraryRW -> EkUserRW -> EkDataAccess, so it also holds the
+''' helpers that the content and module readers share (the user readers and the provider commands
+''' are EkUserRW's). Every value goes into the SQL as a parameter.
 ''' </summary>
 Partial Public Class EkLibraryRW
-    Inherits EkDataAccess
+    Inherits EkUserRW
 
     Protected Const LIB_TYPE_IMAGES As Integer = 1
     Protected Const LIB_TYPE_FILES As Integer = 2
@@ -508,27 +509,6 @@ Partial Public Class EkLibraryRW
         End If
         values.Add(value, key)
     End Sub
-
-#End Region
-
-#Region "Provider commands"
-
-    ''' <summary>A connection of the site's provider; returned closed, callers open and dispose it.</summary>
-    Protected Function GetDBConnection() As DbConnection
-        Dim connection As DbConnection = Provider.CreateConnection()
-        connection.ConnectionString = m_objRI.ConnectionString
-        Return connection
-    End Function
-
-    ''' <summary>A stored-procedure command on the connection; it also becomes Me.Command.</summary>
-    Protected Function GetDBCommand(ByVal connection As DbConnection, ByVal proc As String) As DbCommand
-        Me.Command = Provider.CreateCommand()
-        Me.Command.CommandType = CommandType.StoredProcedure
-        Me.Command.CommandText = proc
-        Me.Command.Connection = connection
-        Me.Command.Parameters.Clear()
-        Return Me.Command
-    End Function
 
 #End Region
 

@@ -16,6 +16,10 @@ namespace Jallavik.Cms.Common
         AssignedByUserId,
         AssignedToGroupId,
         DueDate,
-        ContentId
+        ContentId,
+        CreatedByUserID,
+        // Other names callers use for the same properties.
+        AssignedToId = AssignedToUserId,
+        CreatedById = CreatedByUserID
     }
 }
