@@ -7,9 +7,9 @@ Partial Public Class EkModuleRW
     ''' Writes one form validation rule, as a history row holds it (validation_id, content_id,
     ''' content_language, user_id, validation_type, min_value, max_value, validation_message,
     ''' date_modified, date_created), into the rules being edited: the row of that rule is
-    ''' replaced, or added when the form has none yet.
+    ''' replaced, or added when the form has none yet. True once it is written.
     ''' </summary>
-    Public Sub UpdateRule(ByVal ValidationData As Collection)
+    Public Function UpdateRule(ByVal ValidationData As Collection) As Boolean
         Const sql As String = "DELETE FROM form_validation_edit WHERE validation_id = @validation_id AND content_id = @content_id AND content_language = @content_language; " &
             "INSERT INTO form_validation_edit (validation_id, content_id, content_language, user_id, validation_type, min_value, max_value, validation_message, date_modified, date_created) " &
             "VALUES (@validation_id, @content_id, @content_language, @user_id, @validation_type, @min_value, @max_value, @validation_message, @date_modified, @date_created)"
@@ -27,6 +27,7 @@ Partial Public Class EkModuleRW
             conn.Open()
             command.ExecuteNonQuery()
         End Using
-    End Sub
+        Return True
+    End Function
 
 End Class

@@ -23,6 +23,11 @@ namespace Jallavik.Cms.Common
         /// <summary>The sender; empty for the configuration's sender.</summary>
         public string MailFrom { get; set; }
 
+        /// <summary>The copy and blind-copy recipients; several are separated by commas or semicolons.</summary>
+        public string MailCC { get; set; }
+
+        public string MailBCC { get; set; }
+
         public string MailSubject { get; set; }
 
         /// <summary>The body; a body with HTML tags is sent as HTML.</summary>
@@ -37,13 +42,9 @@ namespace Jallavik.Cms.Common
                 {
                     message.From = new MailAddress(this.MailFrom);
                 }
-                foreach (string address in (this.MailTo ?? string.Empty).Split(new[] { ',', ';' }, StringSplitOptions.RemoveEmptyEntries))
-                {
-                    if (address.Trim().Length > 0)
-                    {
-                        message.To.Add(address.Trim());
-                    }
-                }
+                AddAddresses(message.To, this.MailTo);
+                AddAddresses(message.CC, this.MailCC);
+                AddAddresses(message.Bcc, this.MailBCC);
                 if (message.To.Count == 0)
                 {
                     throw new InvalidOperationException("The mail has no recipient.");
@@ -54,6 +55,17 @@ namespace Jallavik.Cms.Common
                 using (SmtpClient client = new SmtpClient())
                 {
                     client.Send(message);
+                }
+            }
+        }
+
+        private static void AddAddresses(MailAddressCollection addresses, string list)
+        {
+            foreach (string address in (list ?? string.Empty).Split(new[] { ',', ';' }, StringSplitOptions.RemoveEmptyEntries))
+            {
+                if (address.Trim().Length > 0)
+                {
+                    addresses.Add(address.Trim());
                 }
             }
         }
