@@ -25,7 +25,7 @@ Partial Public Class EkModule
     ''' <remarks></remarks>
     Public Function SerializeFormData(ByVal FormInfo As FormData, _
         ByVal Data() As FormSubmittedData, _
-        ByVal FormFieldList As CMS.Modules.Framework.FormModule.FormFieldList, _
+        ByVal FormFieldList As FormFieldList, _
         ByVal aHistogram As ArrayList, _
         ByVal NumberFieldsAverage As ArrayList) As String
         Try
@@ -49,9 +49,9 @@ Partial Public Class EkModule
 
             If Not (IsNothing(flFormFieldList)) Then
                 If Not (IsNothing(flFormFieldList.Datalists)) Then
-                    For Each datalist As CMS.Modules.Framework.FormModule.FormFieldDatalist In flFormFieldList.Datalists
+                    For Each datalist As FormFieldDatalist In flFormFieldList.Datalists
                         If (Not (IsNothing(datalist.DatalistItems))) Then
-                            For Each datalistItem As CMS.Modules.Framework.FormModule.FormFieldDatalistItem In datalist.DatalistItems
+                            For Each datalistItem As FormFieldDatalistItem In datalist.DatalistItems
                                 ' Datalist values are rewritten in place before serializing. These
                                 ' decoded values are both written to strSerialized and compared
                                 ' against histogram values in the stats section.
@@ -84,7 +84,7 @@ Partial Public Class EkModule
             ' an empty string, even though bHasFields allows for it.
             Dim aNumberFields = From fd In flFormFieldList.Fields Where (fd.DataType = "number")
             Dim aChoiceFieldNames As List(Of String) = (From fd In flFormFieldList.Fields Where (fd.DataType = "selection" OrElse fd.DataType = "choice") Select fd.FieldName).ToList
-            Dim aStatsData As List(Of CMS.Modules.Framework.FormModule.FormFieldDefinition) = aNumberFields.ToList
+            Dim aStatsData As List(Of FormFieldDefinition) = aNumberFields.ToList
 
             ' xml produced here reflects what is in serverarea\workarea\CMS\Framework\Modules.asmx -- ektdesignpackage_form
             ' standard asset content XML is also added
@@ -192,10 +192,10 @@ Partial Public Class EkModule
                                     End If
                                 Next
                             End If
-                            Dim keyField As Framework.FormModule.FormFieldDefinition = flFormFieldList.Fields.FirstOrDefault(Function(x) x.Guid.Equals(field.Guid))
+                            Dim keyField As FormFieldDefinition = flFormFieldList.Fields.FirstOrDefault(Function(x) x.FieldName.Equals(field.FieldName))
                             ' Datalists is read without a Nothing check. If it is missing while
                             ' number fields exist, the method returns an empty string.
-                            Dim datalist As FormFieldDatalist = flFormFieldList.Datalists.FirstOrDefault(Function(x) keyField IsNot Nothing AndAlso x.Id.Equals(keyField.DatalistId))
+                            Dim datalist As FormFieldDatalist = flFormFieldList.Datalists.FirstOrDefault(Function(x) keyField IsNot Nothing AndAlso x.Name.Equals(keyField.DatalistName))
                             If Not IsNothing(datalist) AndAlso Not IsNothing(datalist.DatalistItems) Then
                                 For Each objdatalistitem As FormFieldDatalistItem In datalist.DatalistItems
                                     Dim blnDataFound As Boolean = False
