@@ -40,6 +40,10 @@ namespace Jallavik.FileSync.Common
         [DataMember]
         public bool SyncAssetLibrary { get; set; }
 
+        /// <summary>The sync request of a queued job (Jallavik.Sync.Entities.Job), as XML.</summary>
+        [DataMember]
+        public string SerializedParameterXml { get; set; }
+
         #endregion Members
 
         /// <summary>
