@@ -22,7 +22,7 @@ namespace Jallavik.Cms.RulesEngine
         private string _paramname = "";
         private string _sdefaultvalue = "";
         /// <summary>
-        /// Decides which rule Validate applies; YES_NO, DATETIME, NUMBER and TEXT are the types
+        /// Decides which rule Validate applies; Boolean, Date, Numeric and String are the types
         /// handled.
         /// </summary>
         private EkEnumeration.CustomAttributeValueTypes _eparamdatatype;
@@ -129,7 +129,7 @@ namespace Jallavik.Cms.RulesEngine
 
             switch (_eparamdatatype)
             {
-                case EkEnumeration.CustomAttributeValueTypes.YES_NO:
+                case EkEnumeration.CustomAttributeValueTypes.Boolean:
                     // Accepts "true" or "false" in any case, with surrounding spaces: " TRUE "
                     // passes, while "1" and "yes" fail. A null value throws.
                     if (svalue.ToLower().Trim() == "true" || svalue.ToLower().Trim() == "false")
@@ -138,18 +138,18 @@ namespace Jallavik.Cms.RulesEngine
                     }
                     break;
 
-                case EkEnumeration.CustomAttributeValueTypes.DATETIME:
+                case EkEnumeration.CustomAttributeValueTypes.Date:
                     // Uses DateTime.Parse under the current culture, so whether a value like
                     // "03/04/2020" passes and what date it means depend on the server's culture
                     // settings.
                     bValidated = __TemplateParam_IsDate(svalue);
                     break;
 
-                case EkEnumeration.CustomAttributeValueTypes.NUMBER:
+                case EkEnumeration.CustomAttributeValueTypes.Numeric:
                     bValidated = __TemplateParam_IsNumeric(svalue);
                     break;
 
-                case EkEnumeration.CustomAttributeValueTypes.TEXT:
+                case EkEnumeration.CustomAttributeValueTypes.String:
                     // Any text passes, including empty or null.
                     bValidated = true;
                     break;

@@ -470,11 +470,11 @@ namespace Jallavik.Cms.RulesEngine
             // Action, and is still sent to the store.
             string templatetype = "";
 
-            if (templateinfo.TemplateType == EkEnumeration.RuleTemplateType.ActionCondition)
+            if (templateinfo.TemplateType == EkEnumeration.RuleTemplateType.ActionTrue)
             {
                 templatetype = "T";     // T for Trigger Action; using old code to determine what is being passed to the database (bool: T or F)
             }
-            else if (templateinfo.TemplateType == EkEnumeration.RuleTemplateType.ActionAction)
+            else if (templateinfo.TemplateType == EkEnumeration.RuleTemplateType.ActionFalse)
             {
                 templatetype = "F";     // F for False Action; using old code to determine what is being passed to the database (bool: T or F)
             }
@@ -515,22 +515,22 @@ namespace Jallavik.Cms.RulesEngine
                 {
                     avalue = (string[])alist[i];
                     // Codes match those written by AddRuleParam: "C" for Condition, "T" for
-                    // ActionCondition, "F" for ActionAction, read without regard to case.
+                    // ActionTrue, "F" for ActionFalse, read without regard to case.
                     switch (avalue[5].ToLower())
                     {
                         case "c":
                             ruletemplatetype = EkEnumeration.RuleTemplateType.Condition;
                             break;
                         case "t":
-                            ruletemplatetype = EkEnumeration.RuleTemplateType.ActionCondition;
+                            ruletemplatetype = EkEnumeration.RuleTemplateType.ActionTrue;
                             break;
                         case "f":
-                            ruletemplatetype = EkEnumeration.RuleTemplateType.ActionAction;
+                            ruletemplatetype = EkEnumeration.RuleTemplateType.ActionFalse;
                             break;
                     }
-                    // Stored parameters come back typed as TEXT, so Validate accepts any value for
+                    // Stored parameters come back typed as String, so Validate accepts any value for
                     // them. Columns used: [2] template ID, [3] name, [4] value.
-                    atemplateparams[i] = new TemplateParam(System.Convert.ToInt64(avalue[2]), avalue[3], avalue[4], EkEnumeration.CustomAttributeValueTypes.TEXT, ruletemplatetype);
+                    atemplateparams[i] = new TemplateParam(System.Convert.ToInt64(avalue[2]), avalue[3], avalue[4], EkEnumeration.CustomAttributeValueTypes.String, ruletemplatetype);
                 }
             }
             else

@@ -1840,10 +1840,6 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> MultiSelectList = 8
         <Xml.Serialization.XmlEnum()> ThreadedDiscussion = 9
         ' Members other parts use (numbers follow the last one above unless a member names its like)
-        [YES_NO] = 10
-        [DATETIME] = 11
-        [NUMBER] = 12
-        [TEXT] = 13
         [BooleanType] = 14
         [DateTimeType] = 15
         [MultiSelect] = 16
@@ -1913,9 +1909,6 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> Action = 1
         <Xml.Serialization.XmlEnum()> ActionTrue = 2
         <Xml.Serialization.XmlEnum()> ActionFalse = 3
-        ' Members other parts use (numbers follow the last one above unless a member names its like)
-        [ActionCondition] = 4
-        [ActionAction] = 5
     End Enum
 
 #Region "LDAP Defs"
