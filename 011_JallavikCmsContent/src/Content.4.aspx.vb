@@ -2,7 +2,7 @@ Imports Jallavik.Cms
 Imports Jallavik.Cms.Common
 
 Partial Public Class EkContent
-    Inherits DataIO.IPermission
+    Implements DataIO.IPermission
 
 #Region " AddXmlConfiguration"
 

@@ -1,5 +1,5 @@
 Partial Public Class EkContent
-	Inherits DataIO.IPermission
+	Implements DataIO.IPermission
 
     Public Function SaveContentv2_0(ByVal contentEditData As ContentEditData) As Boolean
         Dim cContent As New Collection

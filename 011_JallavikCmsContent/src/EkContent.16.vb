@@ -448,7 +448,7 @@ Partial Public Class EkContent
         End Try
     End Function
 
-    Function UpdateFolderPreapproval(ByVal cFolder As Collection) As Boolean Implements DataIO.IPermission.UpdateFolderPreapproval
+    Function UpdateFolderPreapproval(ByVal cFolder As Collection) As Boolean Implements IPermission.UpdateFolderPreapproval
         Try
             ' Either the EditApprovals right or the folder role is enough.
             If ((IsAllowed(cFolder("FolderID"), 0, "folder", "EditApprovals", 0) = False) AndAlso (IsARoleMemberForFolder(8, cFolder("FolderID"), m_RequestInfo.CallerId, False) = False)) Then

@@ -12,8 +12,8 @@ Imports Jallavik.Cms.BusinessObjectsConfiguration
 Imports Jallavik.Cms.Framework.Content
 Imports Jallavik.Cms.Common.EkConstants
 Imports Jallavik.Cms.Library
-Imports Jallavik.Newtonsoft.Json
-Imports Jallavik.Newtonsoft.Json.Serialization
+Imports Newtonsoft.Json
+Imports Newtonsoft.Json.Serialization
 Imports SystemWeb = System.Web
 Imports SystemWebUI = System.Web.UI
 Imports SystemWebUIWebControls = System.Web.UI.WebControls

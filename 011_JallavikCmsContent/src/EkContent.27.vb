@@ -1,6 +1,5 @@
 Imports System.Web
 Imports Jallavik.Cms.Common
-Imports Jallavik.Cms.Common.Criteria
 Imports Jallavik.Cms.Content.EkContent
 Imports Jallavik.Cms.Common.EkConstants
 Imports Jallavik.Cms.Content.Resource
@@ -25,10 +24,8 @@ Imports Jallavik.Cms.Notifications.RegistrationQueue
 Imports Jallavik.Cms.Notifications
 Imports Jallavik.Cms.Framework.SearchValues
 Imports System.Web.Script.Serialization
-Imports Jallavik.Newtonsoft.Json
+Imports Newtonsoft.Json
 Imports ContentType = Jallavik.Cms.ContentType
-Imports TypeOfSearchContent = Jallavik.Cms.Common.Criteria.TypeOfSearchContent
-Imports TypeOfSearchContentPart = Jallavik.Cms.Common.Criteria.TypeOfSearchContentPart
 
 Partial Public Class EkContent
     Implements Jallavik.Cms.DataIO.IPermission

@@ -16,7 +16,7 @@ Imports Jallavik.Cms.BizObject
 Imports CMSContracts = Jallavik.Cms.Core.Contracts
 Imports Jallavik.Cms.Commerce
 Imports Jallavik.Cms.Client
-Imports Jallavik.Newtonsoft.Json
+Imports Newtonsoft.Json
 
 #End Region
 

@@ -393,7 +393,7 @@ Partial Public Class EkContent
 #End Region
 
 #Region "Public Methods Special Menu"
-    Public Function GetNextGenMenuDSByID(ByVal inMenuID As Long, ByVal inPreview) As MenuData
+    Public Function GetNextGenMenuDSByID(ByVal inMenuID As Long, ByVal inPreview As Object) As MenuData
         Dim blnSuppressAddEdit As Boolean = False
         ' Add and Edit Menu links are not suppressed.
         Return GetNextGenMenuDSByID(inMenuID, inPreview, False, 0, blnSuppressAddEdit)

@@ -4,7 +4,7 @@ Imports Jallavik.Cms.Common.EkEnumeration
 
 
 Partial Public Class EkContent
-    Inherits DataIO.IPermission
+    Implements DataIO.IPermission
 
     'Declare Private instance members
 

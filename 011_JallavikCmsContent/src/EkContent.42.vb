@@ -11,7 +11,7 @@ Imports Jallavik.Cms.Organization
 Imports Jallavik.Cms.Search
 Imports Jallavik.Cms.Settings.User
 Imports Jallavik.Cms.Widget
-Imports Jallavik.Newtonsoft.Json
+Imports Newtonsoft.Json
 Imports System.Runtime.Remoting.Messaging
 Imports System.Web
 

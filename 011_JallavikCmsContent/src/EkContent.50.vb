@@ -3,7 +3,7 @@
 Imports Jallavik.Cms.Search
 Imports Jallavik.Cms.Common
 Imports Jallavik.Cms.Framework.Search
-Imports Jallavik.Newtonsoft.Json
+Imports Newtonsoft.Json
 Imports Jallavik.Cms.Settings.UrlAliasing
 
 Imports System.Collections.Generic

@@ -14,7 +14,7 @@ Imports System.Linq
 Imports Jallavik.Cms.Services
 Imports Jallavik.Cms.Search
 
-Imports Jallavik.Newtonsoft.Json
+Imports Newtonsoft.Json
 #End Region
 
 Partial Public Class EkContent

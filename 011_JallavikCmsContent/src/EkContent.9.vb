@@ -13,7 +13,7 @@ Imports Jallavik.Cms.Framework.UI
 Imports Jallavik.Cms.Framework.UI.Controls.ZenteTo
 Imports Jallavik.Cms.Interfaces.Context
 Imports Jallavik.Cms.Preserved.Framework.DataAnnotations
-Imports Jallavik.Newtonsoft.Json
+Imports Newtonsoft.Json
 Imports HtmlAgilityPack
 Imports System.Data.Common
 Imports System.Runtime.CompilerServices

@@ -16,9 +16,9 @@ Imports Jallavik.Cms.Common.Behaviors.Content
     Private m_refMsg As Jallavik.Cms.Common.EkMessageHelper = Nothing
     Private m_MultiProcessed As Boolean = False
     Private lkMenu As Object = New Object()
-    Private m_aliasSettingsManager As UrlAliasing.IAliasSettingsManager
-    Private m_aliasSettings As UrlAliasing.DataObjects.AliasSettings
-    Private m_aliasManager As UrlAliasing.IAliasManager
+    Private m_aliasSettingsManager As Settings.UrlAliasing.IAliasSettingsManager
+    Private m_aliasSettings As Settings.UrlAliasing.DataObjects.AliasSettings
+    Private m_aliasManager As Settings.UrlAliasing.IAliasManager
 
     ''' <summary>
     ''' These parameterless defaults remain only when the empty constructor is used. The other

@@ -52,7 +52,7 @@ Partial Public Class EkContent
             Dim wc As New CookieAwareWebClient(m_RequestInfo)
             Dim b As Byte() = wc.DownloadData(url)
 
-            Dim doc As New Jallavik.ASM.SearchHelper.HtmlDocument()
+            Dim doc As New HtmlAgilityPack.HtmlDocument()
             doc.Load(New System.IO.MemoryStream(b), System.Text.Encoding.UTF8)
 
             Dim sb As New Text.StringBuilder()
@@ -79,30 +79,30 @@ Partial Public Class EkContent
 
     End Sub
 
-    Private Shared Sub ConvertTo(node As Jallavik.ASM.SearchHelper.HtmlNode, outText As System.IO.TextWriter)
+    Private Shared Sub ConvertTo(node As HtmlAgilityPack.HtmlNode, outText As System.IO.TextWriter)
 
         Select Case node.NodeType
-            Case Jallavik.ASM.SearchHelper.HtmlNodeType.Document
+            Case HtmlAgilityPack.HtmlNodeType.Document
                 ConvertContentTo(node, outText)
-            Case Jallavik.ASM.SearchHelper.HtmlNodeType.Text
+            Case HtmlAgilityPack.HtmlNodeType.Text
                 Select Case node.ParentNode.Name
                     Case "script", "style"
                         Return
                 End Select
 
                 ' script and style must not be output
-                Dim [text] As String = (CType(node, Jallavik.ASM.SearchHelper.HtmlTextNode)).Text
+                Dim [text] As String = (CType(node, HtmlAgilityPack.HtmlTextNode)).Text
 
                 ' is it in fact a special closing node output as text?
-                If Jallavik.ASM.SearchHelper.HtmlNode.IsOverlappedClosingElement([text]) Then
+                If HtmlAgilityPack.HtmlNode.IsOverlappedClosingElement([text]) Then
                     Return
                 End If
 
                 ' check the text is meaningful and not a bunch of whitespaces
                 If [text].Trim().Length > 0 Then
-                    outText.Write(Jallavik.ASM.SearchHelper.HtmlEntity.DeEntitize([text] & " "))
+                    outText.Write(HtmlAgilityPack.HtmlEntity.DeEntitize([text] & " "))
                 End If
-            Case Jallavik.ASM.SearchHelper.HtmlNodeType.Element
+            Case HtmlAgilityPack.HtmlNodeType.Element
                 Select Case node.Name
                     Case "p"
                         ' treat paragraphs as crlf
@@ -112,12 +112,12 @@ Partial Public Class EkContent
                 If node.HasChildNodes Then
                     ConvertContentTo(node, outText)
                 End If
-            Case Jallavik.ASM.SearchHelper.HtmlNodeType.Comment
+            Case HtmlAgilityPack.HtmlNodeType.Comment
         End Select
     End Sub
 
-    Private Shared Sub ConvertContentTo(node As Jallavik.ASM.SearchHelper.HtmlNode, outText As System.IO.TextWriter)
-        For Each subNode As Jallavik.ASM.SearchHelper.HtmlNode In node.ChildNodes
+    Private Shared Sub ConvertContentTo(node As HtmlAgilityPack.HtmlNode, outText As System.IO.TextWriter)
+        For Each subNode As HtmlAgilityPack.HtmlNode In node.ChildNodes
             ConvertTo(subNode, outText)
         Next
     End Sub

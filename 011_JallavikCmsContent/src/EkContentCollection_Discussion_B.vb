@@ -1,7 +1,7 @@
 Imports Jallavik.Cms.Common
 
 Partial Public Class EkContent
-    Inherits DataIO.IPermission
+    Implements DataIO.IPermission
 
 #Region "Private Functions"
 

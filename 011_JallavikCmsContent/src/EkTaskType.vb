@@ -3,7 +3,7 @@
 Imports Jallavik
 Imports Jallavik.Cms.Common.EkConstants
 Imports System.Runtime.InteropServices
-Imports Jallavik.Newtonsoft.Json
+Imports Newtonsoft.Json
 
 #End Region
 

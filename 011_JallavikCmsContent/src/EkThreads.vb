@@ -11,7 +11,7 @@ Imports Jallavik.Cms
 Imports Jallavik.Cms.Common
 Imports Jallavik.Cms.Contracts.Link
 Imports Jallavik.Cms.DataIO
-Imports Jallavik.Newtonsoft.Json
+Imports Newtonsoft.Json
 
 Public Class EkThreads
     Public Class URLCheckerClass

@@ -463,6 +463,14 @@ Public Class PrivateMessage
         End Try
     End Function
 
+    Public Sub AddAssetForImageTool(ByVal OldFilename As String, ByVal NewFilename As String) Implements DataIO.IPermission.AddAssetForImageTool
+        Call New EkLibraryRW(m_RequestInfo).AddAssetForImageTool(OldFilename, NewFilename)
+    End Sub
+
+    Public Sub DeleteAssetForImageTool(ByVal Filename As String) Implements DataIO.IPermission.DeleteAssetForImageTool
+        Call New EkLibraryRW(m_RequestInfo).DeleteAssetForImageTool(Filename)
+    End Sub
+
 #End Region
 
 #Region "Data Transfer Methods - Class to DataObject"

@@ -1,7 +1,6 @@
 Imports Jallavik.Cms
 Imports Jallavik.Cms.Interfaces.Context
 Imports Jallavik.Cms.Common
-Imports System.Collections.Generic.IEnumerable(Of Long)
 Imports Jallavik.Cms.Framework.Content
 Imports Jallavik.Cms.Framework.Catalog
 Imports Jallavik.Cms.Framework.Organization
@@ -11,7 +10,7 @@ Imports Jallavik.Cms.ContentAPI
 Imports Jallavik.Cms.Common.EkEnumeration
 Imports System.IO
 Imports System.Web.UI
-Imports Jallavik.Newtonsoft.Json
+Imports Newtonsoft.Json
 Imports System.Net.Mail
 
 ''' <summary>

@@ -52,7 +52,7 @@ Namespace Global.Jallavik.Cms
         ''' <param name="id"></param>
         ''' <returns></returns>
         ''' <remarks></remarks>
-        Public Function GetEmailMessageItem(ByVal id As Long) As EmailMessageData
+        Public Function GetEmailMessageItem(ByVal id As Long) As EmailMessageData Implements Messaging.IEmailMessage.GetEmailMessageItem
             ' Uses the language of the current request.
             Return Me.GetEmailMessageItem(id, CType(Me.m_refRequest.ContentLanguage, Long))
         End Function
@@ -63,7 +63,7 @@ Namespace Global.Jallavik.Cms
         ''' <param name="languageId"></param>
         ''' <returns></returns>
         ''' <remarks></remarks>
-        Public Function GetEmailMessageItem(ByVal id As Long, ByVal languageId As Long) As EmailMessageData
+        Public Function GetEmailMessageItem(ByVal id As Long, ByVal languageId As Long) As EmailMessageData Implements Messaging.IEmailMessage.GetEmailMessageItem
             Try
                 Dim emailMsgDef As New List(Of EmailMessageData)
                 Dim criteria As New Common.Criteria(Of EmailMessageProperty)()
