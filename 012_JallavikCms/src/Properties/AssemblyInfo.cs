@@ -5,3 +5,4 @@ using System.Runtime.CompilerServices;
 [assembly: InternalsVisibleTo("Jallavik.FileSync.Common")]
 // The database sync (033) fills the data transform context its strategies read.
 [assembly: InternalsVisibleTo("Jallavik.DbSync.Framework")]
+[assembly: InternalsVisibleTo("Jallavik.Sync.SyncServices")]
