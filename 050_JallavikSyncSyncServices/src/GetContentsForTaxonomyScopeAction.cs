@@ -2,7 +2,6 @@ using System.Data.Common;
 using System.Data.SqlClient;
 using Jallavik.FileSync.Common;
 using Microsoft.Practices.EnterpriseLibrary.Data;
-using Packages = Jallavik.Sync.Entities.Cms.Packages;
 using System.ServiceModel;
 using Jallavik.FileSync.Common.DataConfiguration;
 

@@ -13,6 +13,7 @@ namespace Jallavik.Sync.SyncServices.PdfFileManagerRead
     using Jallavik.Sync.SyncServices.PdfGeneratorServiceReference;
     using Microsoft.Practices.EnterpriseLibrary.ExceptionHandling.PolicyInjection;
     using Microsoft.Practices.Unity;
+    using Microsoft.Practices.Unity.InterceptionExtension;
 
     /// <summary>
     /// Service implementation of the PdfFileRead folder.
