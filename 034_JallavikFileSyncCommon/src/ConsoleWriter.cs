@@ -101,6 +101,14 @@ namespace Jallavik.FileSync.Common
             WriteLine(category, message, false, logLevel, sourceLineNumber, args);
         }
 
+        /// <summary>Writes a line in the category with the values it is about.</summary>
+        public static void WriteLine(string category, string message, object parameterValue, params object[] parameterValues)
+        {
+            var values = new List<object> { parameterValue };
+            if (parameterValues != null) values.AddRange(parameterValues);
+            WriteLine(category, message, LogLevel.Normal, 0, values.ToArray());
+        }
+
         /// <summary>
         /// Writes a line and exception data using the <see cref="WriterCategories.Error"/> category
         /// Output is sent to a daily log file.

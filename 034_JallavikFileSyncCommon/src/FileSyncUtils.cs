@@ -118,6 +118,42 @@ namespace Jallavik.FileSync.Common
             return binding;
         }
 
+        /// <summary>
+        /// Whether the files of the content's assets (AssetID: one id or a comma list) have
+        /// arrived in the site's public or private asset folder, so that they can be published;
+        /// true for a content without assets or a database without settings here.
+        /// </summary>
+        public static bool CheckAllCopiedFilesExists(ISiteDBCommonData siteDbCommonData, string database, ContentActionKey contentKey)
+        {
+            if (contentKey == null || string.IsNullOrEmpty(contentKey.AssetID))
+            {
+                return true;
+            }
+            DataConfiguration.SiteDbSettings settings = siteDbCommonData.SiteDbConfigList.Find(database);
+            if (settings == null)
+            {
+                return true;
+            }
+            foreach (string assetId in contentKey.AssetID.Split(new[] { ',' }, StringSplitOptions.RemoveEmptyEntries))
+            {
+                bool found = false;
+                foreach (string folder in new[] { settings.AssetLocation, settings.PrivateAssetLocation })
+                {
+                    if (!string.IsNullOrEmpty(folder) && Directory.Exists(folder)
+                        && Directory.GetFiles(folder, assetId.Trim() + "*", SearchOption.AllDirectories).Length > 0)
+                    {
+                        found = true;
+                        break;
+                    }
+                }
+                if (!found)
+                {
+                    return false;
+                }
+            }
+            return true;
+        }
+
         /// <summary>The size of the file in bytes; 0 when there is no such file.</summary>
         public static long GetFileInfo(string fileName)
         {
@@ -140,6 +176,12 @@ namespace Jallavik.FileSync.Common
         public T GetNonStreamedChannel(string url)
         {
             return Open(FileSyncUtils.GetBindingForCommunication(), url);
+        }
+
+        /// <summary>A channel, not streamed, to a sync service on serverName (see GetCustomChannel).</summary>
+        public T GetNonStreamedChannel(string url, string serverName)
+        {
+            return GetCustomChannel(url, serverName, false);
         }
 
         /// <summary>A channel that streams its messages (file content).</summary>

@@ -125,6 +125,8 @@ namespace Jallavik.FileSync.Common
 		Running,
 		Completed,
 		NotInitiated,
+		InProgress = Running,
+		NoInformation = NotInitiated,
 	}
 
 	public enum LoadParallelEntityScopeModelExecutionResult

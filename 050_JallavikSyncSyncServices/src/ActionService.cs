@@ -162,6 +162,18 @@ namespace Jallavik.Sync.SyncServices
             }
         }
 
+        /// <summary>The text of a (possibly long) column; empty when it is null.</summary>
+        protected static string ReadBlob(IDataReader dataReader, int index)
+        {
+            if (dataReader.IsDBNull(index))
+            {
+                return "";
+            }
+            object value = dataReader.GetValue(index);
+            byte[] bytes = value as byte[];
+            return bytes != null ? System.Text.Encoding.UTF8.GetString(bytes) : Convert.ToString(value);
+        }
+
         public virtual void DoWork(ServiceSpecificConfigData confData, ContentKey actionKey)
         {
         }

@@ -14,7 +14,7 @@ namespace Jallavik.ASM.AssetConfig
 
     public enum PurgeHistoryType { Document, AllHistory }
 
-    public enum ActionToPerform { tran, publish, tran_publish, distribute, dist, dist_to_pdf, Delete, actionDeleteFolder, Category, Forum_Notify, PDF_Manager_Write, Delete_Jallavik_Communities_Folder, FolderSecurityChange }
+    public enum ActionToPerform { tran, publish, tran_publish, distribute, dist, dist_to_pdf, Delete, actionDeleteFolder, Category, Forum_Notify, PDF_Manager_Write, Delete_Jallavik_Communities_Folder, FolderSecurityChange, DeleteLibrary }
 
     public enum ConfigType
     {
@@ -155,6 +155,7 @@ namespace Jallavik.ASM.AssetConfig
         public static string GetPublishAssetName(string storedName, string publishName) => string.IsNullOrEmpty(publishName) ? storedName ?? "" : publishName;
 
         public static string GetExtensionFromName(string fileName) => Path.GetExtension(fileName ?? "").TrimStart('.').ToLowerInvariant();
+        public static string GetExtensionFromNameWithDot(string fileName) => GetExtensionFromName(fileName).Length == 0 ? "" : "." + GetExtensionFromName(fileName);
 
         public static string GetMimeTypeForExt(string extension) => System.Web.MimeMapping.GetMimeMapping("file." + (extension ?? "").TrimStart('.'));
 

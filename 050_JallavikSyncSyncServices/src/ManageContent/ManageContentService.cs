@@ -111,7 +111,7 @@ namespace Jallavik.Sync.SyncServices.ManageContent
                     PublishMetaData pubData = new PublishMetaData(configData, contentKey);
                     switch (contentKey.PerformAction)
                     {
-                        case ActionToPerform.Publish:
+                        case ActionToPerform.publish:
                             {
 
                                 Task.Factory.StartNew(() => DoPublish(pubData),

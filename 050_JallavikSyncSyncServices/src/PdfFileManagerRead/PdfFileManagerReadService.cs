@@ -7,9 +7,7 @@ namespace Jallavik.Sync.SyncServices.PdfFileManagerRead
     using System.Threading;
     using Jallavik.FileSync.Common;
     using Jallavik.FileSync.Common.DataConfiguration;
-    using Jallavik.FileSync.Common.Localization;
     using Jallavik.Sync.Entities;
-    using Jallavik.Sync.Entities.Common.Pdf;
     using Jallavik.Sync.SyncServices.PdfGeneratorServiceReference;
     using Microsoft.Practices.EnterpriseLibrary.ExceptionHandling.PolicyInjection;
     using Microsoft.Practices.Unity;

@@ -51,6 +51,9 @@ namespace Jallavik.Sync.SyncServices.Publish {
         
         /// <remarks/>
         Blog = 1112,
+        
+        /// <remarks/>
+        Pdf = Documents,
     }
     
     /// <remarks/>

@@ -177,7 +177,7 @@ namespace Jallavik.Sync.SyncServices.RemoveContent
 
                         // A DeleteLibrary action keeps the library folder. Any other asset delete
                         // removes the whole AssetID folder under the library location.
-                        if (serviceData.PerformAction != ActionTypeEnum.DeleteLibrary) // don't remove the library file for library delete actions
+                        if (serviceData.PerformAction != Jallavik.ASM.AssetConfig.ActionToPerform.DeleteLibrary) // don't remove the library file for library delete actions
                         {
                             string sPathLibrary = sourceSiteDb.AssetLibraryLocation.EnsureTrailingSlash().Replace("/", "\\")
                                 + Path.DirectorySeparatorChar + serviceData.AssetID;
@@ -286,7 +286,7 @@ namespace Jallavik.Sync.SyncServices.RemoveContent
                             }
                         }
 
-                        if (serviceData.PerformAction != ActionTypeEnum.DeleteLibrary) // don't remove the library file for library delete actions
+                        if (serviceData.PerformAction != Jallavik.ASM.AssetConfig.ActionToPerform.DeleteLibrary) // don't remove the library file for library delete actions
                         {
                             string sPathLibrary = sourceSiteDb.AssetLibraryLocation.EnsureTrailingSlash().Replace("/", "\\")
                                     + Path.DirectorySeparatorChar + serviceData.AssetID;
