@@ -1,7 +1,6 @@
 using System;
 using System.Web;
 using System.Web.UI;
-using System.Web.UI.DesignTime;
 using System.Web.UI.WebControls;
 using System.Web.UI.HtmlControls;
 

@@ -1,4 +1,3 @@
-using Jallavik.Telerik.WebControls.RadEditorModules;
 
 namespace Jallavik.Telerik.WebControls.RadEditorConfigUtils
 {
