@@ -4,6 +4,7 @@ using System.Net.Sockets;
 using System.ServiceModel;
 using Jallavik.DbSync.Core;
 using Jallavik.DbSync.Framework.DataSyncService;
+using Microsoft.Synchronization;
 using Xunit;
 
 namespace Jallavik.DbSync.Framework.Tests
@@ -56,6 +57,17 @@ namespace Jallavik.DbSync.Framework.Tests
             DataSyncServiceClient client = Connect();
             FaultException<DataSyncFaultException> fault = Assert.Throws<FaultException<DataSyncFaultException>>(() => client.GetServerInfo());
             Assert.False(string.IsNullOrEmpty(fault.Detail.Message));
+            client.Abort();
+        }
+
+        [Fact]
+        public void OneWayApplyChangesReportsItsErrorWithTheNextStatisticsOnce()
+        {
+            DataSyncServiceClient client = Connect();
+            // No provider was set up for the session, so applying the batch fails on the service.
+            client.ApplyChanges(ConflictResolutionPolicy.SourceWins, new ChangeBatch(new SyncIdFormatGroup(), new SyncKnowledge(), new ForgottenKnowledge()), null);
+            Assert.False(string.IsNullOrEmpty(client.GetSessionStatistics().Error));
+            Assert.Null(client.GetSessionStatistics().Error);
             client.Abort();
         }
     }

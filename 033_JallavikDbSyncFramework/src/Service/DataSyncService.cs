@@ -171,13 +171,13 @@ namespace Jallavik.DbSync.Service
             Run(() => _syncProvider.EndSession(_syncSessionContext));
         }
 
-        /// <summary>What happened since the last call; the events and the error are handed out once.</summary>
+        /// <summary>What happened since the last call: each count, event and error is handed out once.</summary>
         public DataSyncSessionStatistics GetSessionStatistics()
         {
             return Run(() =>
             {
                 DataSyncSessionStatistics statistics = _statistics;
-                _statistics = new DataSyncSessionStatistics { ChangesApplied = statistics.ChangesApplied, ChangesFailed = statistics.ChangesFailed };
+                _statistics = new DataSyncSessionStatistics();
                 return statistics;
             });
         }
