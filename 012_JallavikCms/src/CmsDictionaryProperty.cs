@@ -6,6 +6,9 @@ namespace Jallavik.Cms
         /// Used as the criteria property enum for ICmsDictionary through IBaseCMSAPI.
         /// </summary>
         Id,
-        Name
+        Name,
+        VariableId,
+        VariableName,
+        VariableVal
     }
 }

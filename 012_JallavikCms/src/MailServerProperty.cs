@@ -21,6 +21,8 @@ namespace Jallavik.Cms
         SMTPPort,
         SMTPSSL,
         Type,
+        POPPassword,
+        SMTPPassword,
     }
     #endregion
 }

@@ -248,7 +248,7 @@ Partial Public Class EkLibraryRW
     End Function
 
     ''' <summary>The URL of a content item's quicklink, built the way QuickLinkRW builds them.</summary>
-    Protected Function GetQuicklink(ByVal Link As String, ByVal ContentId As Long, ByVal LanguageId As Integer, ByVal ContentType As Integer, ByVal Host As String, ByVal StagingHost As String, ByVal ProductionHost As String, ByVal IsPrivate As Boolean, ByVal AliasFileName As String) As String
+    Public Function GetQuicklink(ByVal Link As String, ByVal ContentId As Long, ByVal LanguageId As Integer, ByVal ContentType As Integer, ByVal Host As String, ByVal StagingHost As String, ByVal ProductionHost As String, ByVal IsPrivate As Boolean, ByVal AliasFileName As String) As String
         Dim data As New QuickLinkData()
         data.Link = If(Link, "")
         data.ContentId = ContentId

@@ -1,7 +1,6 @@
 #region Using Directives
 
 using Jallavik.Cms.Common;
-using Jallavik.Cms.DataAccess;
 using Jallavik.Cms.Instrumentation;
 using System.Xml.Serialization;
 using System.Data.Common;

@@ -1,7 +1,6 @@
 namespace Jallavik.Cms.DataIO
 {
     using System.Data.Common;
-    using ConnectionManager = Jallavik.Cms.DataAccess.DataConnectionManager;
     using CmsCommon = Jallavik.Cms.Common;
 
     /// <summary>

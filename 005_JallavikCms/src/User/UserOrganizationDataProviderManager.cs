@@ -1,4 +1,3 @@
-using Jallavik.Cms.UserOrganizationModule;
 using System.Configuration;
 using System.Configuration.Provider;
 using System.Web.Configuration;

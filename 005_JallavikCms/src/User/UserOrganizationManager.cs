@@ -1,5 +1,4 @@
 using Jallavik.Cms.Extensibility;
-using Jallavik.Cms.UserOrganizationModule;
 using Jallavik.Cms.Common;
 
 namespace Jallavik.Cms.User

@@ -24,6 +24,15 @@ namespace Jallavik.Cms.Localization
         /// Indiciates that the language has been enabled for the current site
         /// See also Active.
         /// </summary>
-        SiteEnabled = 3
+        SiteEnabled = 3,
+        /// <summary>
+        /// The names the locale DAL gives Defined and Active.
+        /// </summary>
+        Installed = Defined,
+        Enabled = Active,
+        /// <summary>
+        /// A locale of the .NET cultures that the database does not define.
+        /// </summary>
+        System = 4
     }
 }

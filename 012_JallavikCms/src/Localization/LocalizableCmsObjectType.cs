@@ -23,6 +23,31 @@ namespace Jallavik.Cms.Localization
         /// <summary>
         /// Content of an asset content type (a file), exported apart from other content.
         /// </summary>
-        Asset
+        Asset,
+        /// <summary>
+        /// Kinds that the localization export, import and taxonomy lists name.
+        /// </summary>
+        None,
+        Unknown,
+        ContentHtml,
+        ContentXml,
+        ContentVersion,
+        ContentMetadata,
+        DmsAssetVersion,
+        ImageAsset,
+        MediaAsset,
+        Analytics,
+        Folder,
+        FolderHtml,
+        FolderXml,
+        Form,
+        SmartForm,
+        StaticXmlConfig,
+        DynamicWidget,
+        StaticWidget,
+        MenuSystem,
+        MenuUser,
+        Module,
+        TaxonomySystem
     };
 }

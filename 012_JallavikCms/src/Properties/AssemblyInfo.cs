@@ -6,3 +6,5 @@ using System.Runtime.CompilerServices;
 // The database sync (033) fills the data transform context its strategies read.
 [assembly: InternalsVisibleTo("Jallavik.DbSync.Framework")]
 [assembly: InternalsVisibleTo("Jallavik.Sync.SyncServices")]
+// The business objects (005) implement the internal content workflow contracts.
+[assembly: InternalsVisibleTo("Jallavik.Cms.BusinessObjects")]

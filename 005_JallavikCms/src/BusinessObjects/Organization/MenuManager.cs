@@ -2,7 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using Jallavik.Cms.Common;
-using Jallavik.Cms.Common.EkEnumeration;
+using static Jallavik.Cms.Common.EkEnumeration;
 using Jallavik.Cms.Content;
 using Jallavik.Cms.Organization;
 using Jallavik.Cms.BusinessObjects.Organization.DataIO;

@@ -11,7 +11,7 @@ using System.Text;
 using System.Linq;
 using Jallavik.Cms.BusinessObjects.Organization.DataIO;
 using Jallavik.Cms.Common;
-using Jallavik.Cms.Common.EkEnumeration;
+using static Jallavik.Cms.Common.EkEnumeration;
 using Jallavik.Cms.Content;
 using Jallavik.Cms.Extensibility;
 using Jallavik.Cms.Instrumentation;

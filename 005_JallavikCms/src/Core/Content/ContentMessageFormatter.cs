@@ -2,7 +2,7 @@ using System;
 using Jallavik.Cms.Activity;
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Content;
-using Jallavik.Cms.Common.EkEnumeration;
+using static Jallavik.Cms.Common.EkEnumeration;
 using Jallavik.Cms.Community;
 
 using Microsoft.Practices.EnterpriseLibrary.Validation;

@@ -1,6 +1,6 @@
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Content;
-using Jallavik.Cms.Common.EkEnumeration;
+using static Jallavik.Cms.Common.EkEnumeration;
 using Microsoft.Practices.EnterpriseLibrary.Validation;
 using Microsoft.Practices.EnterpriseLibrary.Validation.Validators;
 using Jallavik.Cms.Messaging.MessageFormatting;

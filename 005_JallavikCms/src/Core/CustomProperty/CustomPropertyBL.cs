@@ -1,8 +1,8 @@
 namespace Jallavik.Cms.Core.CustomProperty
 {
     using System;
-    using System.Collections.Generic;
-    using System.Reflection;
+    using global::System.Collections.Generic;
+    using global::System.Reflection;
 
     using Jallavik.Cms.Extensibility;
 

@@ -21,5 +21,17 @@ namespace Jallavik.Cms.BusinessObjects.Localization
         FolderId,
         LanguageId,
         Locale,
+        AuthorFirstName,
+        AuthorLastName,
+        ContentType,
+        ContentSubType,
+        FolderPath,
+        SmartformId,
+        SmartformTitle,
+        TemplateId,
+        TemplateFileName,
+        TemplateType,
+        TemplateSubType,
+        TemplateIsPageBuilder,
     }
 }

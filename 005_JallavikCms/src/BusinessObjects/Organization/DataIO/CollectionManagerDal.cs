@@ -4,7 +4,6 @@ using System.Data.Common;
 using System.Data.SqlClient;
 using System.Data.SqlTypes;
 
-using Jallavik.Cms.DataRW;
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Organization;
 

@@ -12,6 +12,8 @@ namespace Jallavik.Cms.BusinessObjects.Organization.DataIO
     using Jallavik.Cms.DataIO;
     using Jallavik.Cms.Instrumentation;
     using Jallavik.Cms.Organization;
+    using MenuData = Jallavik.Cms.Organization.MenuData;
+    using MenuItemData = Jallavik.Cms.Organization.MenuItemData;
 
     using Microsoft.Practices.EnterpriseLibrary.Common.Utility;
 

@@ -4,23 +4,19 @@ namespace Jallavik.Cms.Core.Content.DataIO
     using Jallavik.ASM.AssetConfig;
     using Jallavik.Cms.BusinessObjects.Content.DAL;
     using Jallavik.Cms.Common;
-    using Jallavik.Cms.Common.EkEnumeration;
+    using static Jallavik.Cms.Common.EkEnumeration;
     using Jallavik.Cms.Content;
     using Jallavik.Cms.DataIO;
-    using Jallavik.Cms.DataIO.Content;
-    using Jallavik.Cms.DataIO.SelectBuilder;
-    using Jallavik.Cms.DataIO.SelectBuilder.Criteria;
     using Jallavik.Cms.Interfaces.Context;
-    using Microsoft.Practices.ObjectBuilder2;
-    using System;
-    using System.Collections.Generic;
-    using System.Data;
-    using System.Data.Common;
-    using System.Data.SqlClient;
-    using System.Linq;
-    using System.Linq.Expressions;
-    using System.Text;
-    using System.Xml.Serialization;
+    using global::System;
+    using global::System.Collections.Generic;
+    using global::System.Data;
+    using global::System.Data.Common;
+    using global::System.Data.SqlClient;
+    using global::System.Linq;
+    using global::System.Linq.Expressions;
+    using global::System.Text;
+    using global::System.Xml.Serialization;
 
     /// <summary>
     /// Provides support for retrieving content data

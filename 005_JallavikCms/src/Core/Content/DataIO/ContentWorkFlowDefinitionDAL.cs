@@ -1,9 +1,9 @@
 namespace Jallavik.Cms.Core.Content.DataIO
 {
     using System;
-    using System.Collections.Generic;
-    using System.Data.Common;
-    using System.Data.SqlClient;
+    using global::System.Collections.Generic;
+    using global::System.Data.Common;
+    using global::System.Data.SqlClient;
 
     using Jallavik.Cms.Common;
     using Jallavik.Cms.Contracts.Common;

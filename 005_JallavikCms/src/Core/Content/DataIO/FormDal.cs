@@ -528,7 +528,7 @@ namespace Jallavik.Cms.Core.Content.DataIO
 
         #region Mapping
 
-        private FormSubmittedData GetSubmittedFormDataFromReader(System.Data.Common.DbDataReader reader)
+        private FormSubmittedData GetSubmittedFormDataFromReader(global::System.Data.Common.DbDataReader reader)
         {
             var formSubmittedData = new FormSubmittedData();
             // These are direct casts, so a DBNull in any of these columns throws
@@ -541,7 +541,7 @@ namespace Jallavik.Cms.Core.Content.DataIO
 
             return formSubmittedData;
         }
-        private FormData GetFormDataFromReader(System.Data.Common.DbDataReader reader)
+        private FormData GetFormDataFromReader(global::System.Data.Common.DbDataReader reader)
         {
             var formData = new FormData();
             formData.DateCreated = EkFunctions.ReadDbDate(reader["date_created"]);
@@ -564,7 +564,7 @@ namespace Jallavik.Cms.Core.Content.DataIO
             return formData;
         }
 
-        private FormFieldDataItem GetFormDataItemFromReader(System.Data.Common.DbDataReader reader)
+        private FormFieldDataItem GetFormDataItemFromReader(global::System.Data.Common.DbDataReader reader)
         {
             var formDataItem = new FormFieldDataItem();
             // Calling ToString on a DBNull value gives an empty string, so null field values come

@@ -1,9 +1,9 @@
 namespace Jallavik.Cms.Core.Folder.DataIO
 {
-    using System.Collections.Generic;
-    using System.Data;
-    using System.Data.Common;
-    using System.Data.SqlClient;
+    using global::System.Collections.Generic;
+    using global::System.Data;
+    using global::System.Data.Common;
+    using global::System.Data.SqlClient;
 
     using Jallavik.Cms.Common;
     using Jallavik.Cms.DataIO;

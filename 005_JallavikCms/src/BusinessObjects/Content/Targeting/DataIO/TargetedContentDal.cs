@@ -1,7 +1,6 @@
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Content.Targeting;
 using Jallavik.Cms.DataIO;
-using Jallavik.Cms.Framework.Extensions;
 using Jallavik.Cms.PageBuilder;
 using Jallavik.Cms.Search.Expressions;
 using Newtonsoft.Json;
