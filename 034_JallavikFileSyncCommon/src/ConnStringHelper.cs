@@ -80,7 +80,7 @@ namespace Jallavik.FileSync.Common
     /// Returns the Database value of the matching entry. When no entry is found, the output is null
     /// and the result is false.
     /// </summary>
-    public static bool GetConnStringName(ISiteDBCommonData siteDbCommonData, string connectionInfo, string sitePath, out string connStringName)
+    public static bool GetConnStringName(this ISiteDBCommonData siteDbCommonData, string connectionInfo, string sitePath, out string connStringName)
     {
       if ((siteDbCommonData != null) && (siteDbCommonData.SiteDbConfigList != null))
       {

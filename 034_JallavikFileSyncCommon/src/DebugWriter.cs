@@ -15,6 +15,21 @@ namespace Jallavik.FileSync.Common
             public const string LOADBALANCE = WriterCategories.LoadBalancer;
         }
 
+        /// <summary>Categories and levels, as named by the load balancing queue.</summary>
+        public const string LOADBAL = WriterCategories.LoadBalancer;
+        public const string WARNING = WriterCategories.Warning;
+        public const int INFO = LogLevel.Normal;
+        public const int DEVELOPER = LogLevel.Extreme;
+
+        /// <summary>Marks the entry into the calling method when the given level is logged.</summary>
+        public static void MarkMethodEntryIfAllowed(string category, int logLevel)
+        {
+            if (LogLevel.Allowed(logLevel))
+            {
+                MarkMethodEntry(category, logLevel);
+            }
+        }
+
         #region Event Generators
 
         public static event Action<string> DebugLineGeneratedEvent;

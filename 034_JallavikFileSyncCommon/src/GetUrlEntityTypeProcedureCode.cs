@@ -32,7 +32,10 @@ namespace Jallavik.FileSync.Common {
             /// Adding a member after this one without raising MaxValue would leave it outside the
             /// range the indexes describe.
             /// </summary>
-            AssetOrPrivateAsset = EntityTypeIndexes.MaxValue
+            AssetOrPrivateAsset = EntityTypeIndexes.MaxValue,
+            // The names 038 gives the types.
+            AssetData = AssetOrPrivateAsset,
+            ContentDesigner = Library,
         }
 
         /// <summary>

@@ -66,6 +66,17 @@ namespace Jallavik.FileSync.Common
         /// </summary>
         public const int Diagnostic = Verbose;
 
+        /// <summary>Detailed traces log at the extreme level.</summary>
+        public const int Detail = Extreme;
+        public const int DETAIL = Extreme;
+        public const int DEBUG = Extreme;
+
+        /// <summary>The levels under the names the load balancer code gives them.</summary>
+        public static class Levels
+        {
+            public const int Detail = Extreme;
+        }
+
         /// <summary>
         /// Determines whether the given log level is high enough to allow the resulting message to be logged
         /// </summary>

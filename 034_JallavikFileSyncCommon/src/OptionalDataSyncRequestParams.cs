@@ -202,7 +202,9 @@ namespace Jallavik.FileSync.Common
             None,
             Content,
             Folder,
-            UserGeneratedContent
+            UserGeneratedContent,
+            /// <summary>The package's own outgoing sync.</summary>
+            OutgoingSync,
         }
 
         public enum EntitySyncStatusCode
@@ -212,7 +214,9 @@ namespace Jallavik.FileSync.Common
             /// </summary>
             None,
             SyncInProgress,
-            SyncCompleted
+            SyncCompleted,
+            RunInProgress = SyncInProgress,
+            RunCompleted = SyncCompleted,
         }
     }
 }

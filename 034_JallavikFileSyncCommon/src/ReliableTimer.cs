@@ -18,6 +18,12 @@ namespace Jallavik.FileSync.Common
         private int _interval = 0;
         #endregion
         
+        /// <summary>Start delays, in milliseconds, by name: CONSTANT starts the timer at once.</summary>
+        public static class TIMER_TYPE
+        {
+            public const int CONSTANT = 0;
+        }
+
         public ReliableTimer(int startDelayTime) 
         {
             _startDelayTime = startDelayTime;

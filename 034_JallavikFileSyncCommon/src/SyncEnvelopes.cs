@@ -95,6 +95,20 @@ namespace Jallavik.FileSync.Common
             return this.CriteriaList.Select(p => APITypeConverter.Convert(p)).ToList();
         }
 
+        /// <summary>
+        /// Takes back the contents the sync strategies left in the details; an explicit false in
+        /// PropagateStateChanges keeps the envelope as it is.
+        /// </summary>
+        public void UpdateState(Jallavik.Cms.CoreService.SyncSpecificDetails details)
+        {
+            if (details == null || details.PropagateStateChanges == false || details.SyncedContents == null)
+            {
+                return;
+            }
+
+            this.CriteriaList = details.SyncedContents.Select(p => APITypeConverter.Convert(p)).ToList();
+        }
+
         public object Clone()
         {
             return this.MemberwiseClone();
@@ -118,9 +132,27 @@ namespace Jallavik.FileSync.Common
             this.Initialize();
         }
 
+        /// <summary>Set once the global sync flag of the folders has been checked (and to its result).</summary>
+        [DataMember]
+        public bool? GlobalFlagValidated { get; set; }
+
         public List<Jallavik.Cms.CoreService.FolderIdentifier> CreateFolderIdentifiers()
         {
             return this.CriteriaList.Select(p => APITypeConverter.Convert(p)).ToList();
+        }
+
+        /// <summary>
+        /// Takes back the folders the sync strategies left in the details; an explicit false in
+        /// PropagateStateChanges keeps the envelope as it is.
+        /// </summary>
+        public void UpdateState(Jallavik.Cms.CoreService.SyncSpecificDetails details)
+        {
+            if (details == null || details.PropagateStateChanges == false || details.SyncedFolders == null)
+            {
+                return;
+            }
+
+            this.CriteriaList = details.SyncedFolders.Select(p => APITypeConverter.Convert(p)).ToList();
         }
 
         public object Clone()
@@ -183,6 +215,22 @@ namespace Jallavik.FileSync.Common
             }
 
             return identifiers;
+        }
+
+        /// <summary>
+        /// Takes back the template files the sync strategies left in the details; an explicit
+        /// false in PropagateStateChanges keeps the envelope as it is.
+        /// </summary>
+        public void UpdateState(Jallavik.Cms.CoreService.SyncSpecificDetails details)
+        {
+            if (details == null || details.PropagateStateChanges == false || details.SyncedTemplateFiles == null)
+            {
+                return;
+            }
+
+            this.CriteriaList.Clear();
+            this.Criteria.LocalFilePaths = new List<string>(details.SyncedTemplateFiles.LocalFilePaths ?? new List<string>());
+            this.Criteria.LocalFolderPaths = new List<string>(details.SyncedTemplateFiles.LocalFolderPaths ?? new List<string>());
         }
 
         public object Clone()

@@ -356,6 +356,12 @@ namespace Jallavik.FileSync.Common
         /// This records one status event and saves the list. A null profile leaves both the list
         /// and the file untouched.
         /// </summary>
+        /// <summary>Saves a status given by its code's number.</summary>
+        public static void SaveSyncInformation(ISyncProfile syncParams, int syncStatusCode, SyncStatusInfoList instance, StatusType statusType, string statusMessage, string errorMessage)
+        {
+            SaveSyncInformation(syncParams, (SyncStatusCode)syncStatusCode, instance, statusType, statusMessage, errorMessage);
+        }
+
         public static void SaveSyncInformation(ISyncProfile syncParams, SyncStatusCode syncStatusCode, SyncStatusInfoList instance, StatusType statusType = StatusType.Information, string statusMessage = "", string errorMessage = "")
         {
             if (syncParams == null)

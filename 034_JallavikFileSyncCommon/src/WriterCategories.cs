@@ -23,6 +23,13 @@ namespace Jallavik.FileSync.Common
         public const string REMFILESYNC = RemoteFileSync;
         public const string ESYNC = ESync;
         public const string WARNING = Warning;
+        public const string esync = ESync;
+        public const string warning = Warning;
+        public const string loadbalance = LoadBalancer;
+        public const string LoadBalance = LoadBalancer;
+        public const string LOAD_BALANCING = LoadBalancer;
+        public const string Content = ContentDependency;
+        public const string JallavikSync = FileSync;
         public const string RemoteFileSyncClient = "remfilesyncclient";
         public const string DbSync = "dbsync";
         public const string ContentDependency = "contentdp";

@@ -1,0 +1,59 @@
+using System.Collections.Generic;
+using System.Runtime.Serialization;
+
+namespace Jallavik.FileSync.Common
+{
+    /// <summary>
+    /// A multi-site sync: the profile's actions, with the multi-site folder and the folders the
+    /// two sites share.
+    /// </summary>
+    [DataContract]
+    public class MultiSiteSyncParameters : SyncProfileActions
+    {
+        [DataMember]
+        public long MultiSiteId { get; set; }
+
+        [DataMember]
+        public string MultiSiteFolderPath { get; set; }
+
+        [DataMember]
+        public List<long> CommonFolderIds { get; set; }
+
+        [DataMember]
+        public List<string> CommonFolderPaths { get; set; }
+
+        /// <summary>The multi-site folder and the shared folders, as the sync strategies see them.</summary>
+        public Jallavik.Cms.CoreService.MultiSiteIdentifier CreateMultiSiteIdentifier()
+        {
+            var identifier = new Jallavik.Cms.CoreService.MultiSiteIdentifier();
+            identifier.MultiSiteId = this.MultiSiteId;
+            identifier.MultiSiteFolderPath = this.MultiSiteFolderPath;
+            identifier.CommonFolderIds = this.CommonFolderIds == null ? new List<long>() : new List<long>(this.CommonFolderIds);
+            identifier.CommonFolderPaths = this.CommonFolderPaths == null ? new List<string>() : new List<string>(this.CommonFolderPaths);
+            return identifier;
+        }
+
+        /// <summary>
+        /// Takes back the multi-site folder and shared folders the sync strategies left in the
+        /// details; an explicit false in PropagateStateChanges keeps them as they are.
+        /// </summary>
+        public void UpdateState(Jallavik.Cms.CoreService.SyncSpecificDetails details)
+        {
+            if (details == null || details.PropagateStateChanges == false || details.SyncedMultiSite == null)
+            {
+                return;
+            }
+
+            this.MultiSiteId = details.SyncedMultiSite.MultiSiteId ?? 0;
+            this.MultiSiteFolderPath = details.SyncedMultiSite.MultiSiteFolderPath;
+            this.CommonFolderIds = details.SyncedMultiSite.CommonFolderIds;
+            this.CommonFolderPaths = details.SyncedMultiSite.CommonFolderPaths;
+        }
+
+        /// <summary>A copy of the profile's actions alone, without the multi-site folders.</summary>
+        public SyncProfileActions GetSyncProfileActionsCopy()
+        {
+            return BaseOrChildObjectMergeHelper<MultiSiteSyncParameters, SyncProfileActions>.CreateNewBaseObject(this);
+        }
+    }
+}
