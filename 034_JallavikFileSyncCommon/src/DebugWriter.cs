@@ -177,6 +177,18 @@ namespace Jallavik.FileSync.Common
             MarkMethodCompletion(category, 1, false, sourceLineNumber, parameterValue);
         }
 
+        /// <summary>Marks the entry into the calling method with the values it was called with.</summary>
+        public static void MarkMethodEntry(string category, bool addCallStack, params object[] parameterValues)
+        {
+            MarkMethodEntry(category, 1, addCallStack, 0, parameterValues);
+        }
+
+        /// <summary>Marks the entry into the calling method at the given level, with the values it was called with.</summary>
+        public static void MarkMethodEntry(string category, int logLevel, bool addCallStack, params object[] parameterValues)
+        {
+            MarkMethodEntry(category, logLevel, addCallStack, 0, parameterValues);
+        }
+
         public static void MarkMethodEntry(string category, int logLevel = 1, bool addCallStack = false, [System.Runtime.CompilerServices.CallerLineNumber] int sourceLineNumber = 0, params object[] parameterValues)
         {
             WriteLine(category, "Entered", addCallStack, logLevel, sourceLineNumber, parameterValues);

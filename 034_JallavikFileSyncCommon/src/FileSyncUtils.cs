@@ -105,6 +105,52 @@ namespace Jallavik.FileSync.Common
             }
         }
 
+        /// <summary>
+        /// The machines a site's libraries are load-balanced on: the hosts of the UNC paths of its
+        /// load-balance table (\\host\share\...), from the database of the given connection
+        /// string name (the default database when none is named).
+        /// </summary>
+        public static System.Collections.Generic.List<string> GetLoadBalMachineList(string database)
+        {
+            var machines = new System.Collections.Generic.List<string>();
+            var factory = new Microsoft.Practices.EnterpriseLibrary.Data.DatabaseProviderFactory();
+            var db = string.IsNullOrEmpty(database) ? factory.CreateDefault() : factory.Create(database);
+            using (var reader = db.ExecuteReader(db.GetSqlStringCommand("SELECT DISTINCT loadbalance_path FROM loadbalance_tbl")))
+            {
+                while (reader.Read())
+                {
+                    string host = GetUncHost(reader.IsDBNull(0) ? null : reader.GetString(0));
+                    if (host != null && !machines.Exists(m => string.Equals(m, host, StringComparison.OrdinalIgnoreCase)))
+                    {
+                        machines.Add(host);
+                    }
+                }
+            }
+
+            return machines;
+        }
+
+        /// <summary>The host of a UNC path (\\host\share), or null for any other path.</summary>
+        internal static string GetUncHost(string path)
+        {
+            if (string.IsNullOrEmpty(path) || !path.StartsWith(@"\\", StringComparison.Ordinal))
+            {
+                return null;
+            }
+
+            string rest = path.Substring(2);
+            int end = rest.IndexOf('\\');
+            string host = end < 0 ? rest : rest.Substring(0, end);
+            return host.Length == 0 ? null : host;
+        }
+
+        /// <summary>Records that a load-balanced machine of the site's database could not be reached, and why.</summary>
+        public static void UpdateLoadBalMachineStatus(string database, string server, string status)
+        {
+            DebugWriter.WriteLine(WriterCategories.Join(WriterCategories.LoadBalancer, WriterCategories.Warning),
+                string.Format("Load-balanced machine {0} of {1}: {2}", server, database, status));
+        }
+
         /// <summary>The binding the sync services talk over: HTTP with quotas for large messages.</summary>
         public static BasicHttpBinding GetBindingForCommunication()
         {

@@ -1,12 +1,13 @@
-using System.Collections.Generic;
+using System;
 using System.Runtime.Serialization;
 
 namespace Jallavik.FileSync.Common
 {
     /// <summary>
-    /// A multi-site sync: the profile's actions, with the multi-site folder and the folders the
-    /// two sites share.
+    /// A multi-site sync: the profile of the sync, the multi-site folder and the folders the two
+    /// sites have in common (the successor of SyncMultiSiteParameters).
     /// </summary>
+    [Serializable]
     [DataContract]
     public class MultiSiteSyncParameters : SyncProfileActions
     {
@@ -17,10 +18,10 @@ namespace Jallavik.FileSync.Common
         public string MultiSiteFolderPath { get; set; }
 
         [DataMember]
-        public List<long> CommonFolderIds { get; set; }
+        public long[] CommonFolderIds { get; set; }
 
         [DataMember]
-        public List<string> CommonFolderPaths { get; set; }
+        public string[] CommonFolderPaths { get; set; }
 
         /// <summary>The multi-site folder and the shared folders, as the sync strategies see them.</summary>
         public Jallavik.Cms.CoreService.MultiSiteIdentifier CreateMultiSiteIdentifier()
@@ -28,8 +29,8 @@ namespace Jallavik.FileSync.Common
             var identifier = new Jallavik.Cms.CoreService.MultiSiteIdentifier();
             identifier.MultiSiteId = this.MultiSiteId;
             identifier.MultiSiteFolderPath = this.MultiSiteFolderPath;
-            identifier.CommonFolderIds = this.CommonFolderIds == null ? new List<long>() : new List<long>(this.CommonFolderIds);
-            identifier.CommonFolderPaths = this.CommonFolderPaths == null ? new List<string>() : new List<string>(this.CommonFolderPaths);
+            identifier.CommonFolderIds = new System.Collections.Generic.List<long>(this.CommonFolderIds ?? new long[0]);
+            identifier.CommonFolderPaths = new System.Collections.Generic.List<string>(this.CommonFolderPaths ?? new string[0]);
             return identifier;
         }
 
@@ -46,8 +47,8 @@ namespace Jallavik.FileSync.Common
 
             this.MultiSiteId = details.SyncedMultiSite.MultiSiteId ?? 0;
             this.MultiSiteFolderPath = details.SyncedMultiSite.MultiSiteFolderPath;
-            this.CommonFolderIds = details.SyncedMultiSite.CommonFolderIds;
-            this.CommonFolderPaths = details.SyncedMultiSite.CommonFolderPaths;
+            this.CommonFolderIds = details.SyncedMultiSite.CommonFolderIds == null ? null : details.SyncedMultiSite.CommonFolderIds.ToArray();
+            this.CommonFolderPaths = details.SyncedMultiSite.CommonFolderPaths == null ? null : details.SyncedMultiSite.CommonFolderPaths.ToArray();
         }
 
         /// <summary>A copy of the profile's actions alone, without the multi-site folders.</summary>

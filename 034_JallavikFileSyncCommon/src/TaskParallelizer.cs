@@ -86,7 +86,7 @@ namespace Jallavik.FileSync.Common
         /// Both tasks start before either is awaited, so they overlap. If action1 faults, action2
         /// is not waited on before the exception propagates.
         /// </summary>
-        public static void ExecuteInParallel(Action action1, Action action2, TaskCreationOptions options, bool followConfigRule = true)
+        public static void ExecuteInParallel(Action action1, Action action2, TaskCreationOptions options = TaskCreationOptions.None, bool followConfigRule = true)
         {
             DebugWriter.WriteLine(DebugLogLevels._PARALLEL, string.Format("Executing for: {0} and {1}", action1.Method.Name, action2.Method.Name));
             

@@ -467,6 +467,8 @@ namespace Jallavik.FileSync.Common
 		Remote = bidirectional,
 		Upstream = bidirectional,
 		Backup = bidirectional,
+		Outbound = upload,
+		PullOnly = download,
 	}
 
 	public enum SyncPathType

@@ -1,4 +1,5 @@
 using Jallavik.FileSync.Common;
+using DataConfiguration = Jallavik.FileSync.Common.DataConfiguration;
 using Jallavik.Sync.Communication.SiteCommunicationServiceReference;
 using Jallavik.Sync.SyncServices;
 using System;

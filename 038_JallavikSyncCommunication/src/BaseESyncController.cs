@@ -5,7 +5,6 @@ using Jallavik.FileSync.Common;
 using Jallavik.WindowsServices.Common;
 using Microsoft.Synchronization;
 using Microsoft.Synchronization.Files;
-using Jallavik.FileSync.Common.Azure;
 using Jallavik.Cms.Extensibility;
 using Jallavik.Sync.Common;
 
@@ -188,7 +187,7 @@ namespace Jallavik.Sync.Communication
                 if (!isSyncable)
                 {
                     SyncStatusInfoList.SaveSyncInformation(_profileActions, SyncStatusCode.LicenseKeyValidationFailed, _profileActions.RequestState.StatusInfo,
-                        StatusType.Error, details: @"There was an error reading/validating the eSync license key, please check the Jallavik Windows Service log for more information.");
+                        StatusType.Error, errorMessage: @"There was an error reading/validating the eSync license key, please check the Jallavik Windows Service log for more information.");
                     throw new ESyncLicenseValidationException(
                         @"There was an error reading/validating the eSync license key, please check the Jallavik Windows Service log for more information.");
                 }
@@ -223,7 +222,7 @@ namespace Jallavik.Sync.Communication
             LastSyncRunResultsUpdateHandler.UpdateSyncProfileInDB(profile.SyncID, profile.LocalSiteConnString, message,
                                                                   _isInitialSync, profile.SyncAssets || profile.SyncDatabase, true, profile.SitePath, profile);
             SyncStatusInfoList.SaveSyncInformation(profile, SyncStatusCode.GeneralFailure,
-                                                    profile.RequestState.StatusInfo, StatusType.Error, details: message);
+                                                    profile.RequestState.StatusInfo, StatusType.Error, errorMessage: message);
         }
         #endregion Public
 
@@ -293,7 +292,7 @@ namespace Jallavik.Sync.Communication
                         ConsoleWriter.WriteLine(ex);
 
                         SyncStatusInfoList.SaveSyncInformation(_profileActions, SyncStatusCode.LoadBalanceTriggerFailure,
-                            _profileActions.RequestState.StatusInfo, StatusType.Error, details: ex.Message);
+                            _profileActions.RequestState.StatusInfo, StatusType.Error, errorMessage: ex.Message);
                         // The failure is recorded with the load-balance trigger status and
                         // rethrown, which stops the run before the file sync.
                         throw;
@@ -475,7 +474,7 @@ namespace Jallavik.Sync.Communication
                     // Every failure in this block, including a missing site or a version mismatch,
                     // is recorded with the licence-validation status code before it is rethrown.
                     SyncStatusInfoList.SaveSyncInformation(_profileActions, SyncStatusCode.LicenseKeyValidationFailed,
-                        _profileActions.RequestState.StatusInfo, StatusType.Error, details: ex.Message);
+                        _profileActions.RequestState.StatusInfo, StatusType.Error, errorMessage: ex.Message);
                     throw;
                 }
             }

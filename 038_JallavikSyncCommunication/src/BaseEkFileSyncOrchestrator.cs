@@ -1,6 +1,7 @@
 using Jallavik.Cms;
 using Jallavik.Cms.Contracts;
 using Jallavik.FileSync.Common;
+using SyncDirection = Jallavik.FileSync.Common.SyncDirection;
 using Jallavik.FileSync.Framework;
 using Jallavik.Sync.Entities;
 using Jallavik.Sync.SyncServices;

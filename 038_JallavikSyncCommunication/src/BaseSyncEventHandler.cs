@@ -1,5 +1,4 @@
 using Jallavik.FileSync.Common;
-using Jallavik.Sync.Communication.EventHandlers;
 using System;
 
 namespace Jallavik.Sync.Communication

@@ -1,16 +1,10 @@
 using System;
 using Jallavik.FileSync.Common;
-using Jallavik.DbSync.Entities;
-using Jallavik.DbSync.Framework;
-using Jallavik.DbSync.Framework.SqlBuilder;
-using Jallavik.DbSync.Core.Config;
-using Jallavik.DbSync.Core.DataProvider;
 using Jallavik.WindowsServices.Common;
 
 namespace Jallavik.Sync.Communication
 {
-    [Serializable]
-    abstract class BaseUgcSyncHandler
+    abstract partial class BaseUgcSyncHandler
     {
 
         /// <summary>
@@ -24,10 +18,5 @@ namespace Jallavik.Sync.Communication
                 throw new NullReferenceException("localSiteConnectionStringName cannot be NULL");
             _localSiteConnectionStringName = localSiteConnectionStringName;
         }
-
-        protected CoreScopeESyncController _basicController;
-        protected string _localSiteConnectionStringName;
-
-        internal abstract void ExecuteSync();
     }
 }

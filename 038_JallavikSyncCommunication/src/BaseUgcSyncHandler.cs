@@ -7,22 +7,12 @@ namespace Jallavik.Sync.Communication
     /// controller's profile and the local connection string.
     /// </summary>
     [Serializable]
-    abstract class BaseUgcSyncHandler
+    abstract partial class BaseUgcSyncHandler
     {
         #region Fields
 
         protected CoreScopeESyncController _basicController;
         protected string _localSiteConnectionStringName;
-
-        #endregion
-
-        #region Constructor
-
-        protected BaseUgcSyncHandler(CoreScopeESyncController controller, string localSiteConnectionStringName)
-        {
-            this._basicController = controller;
-            this._localSiteConnectionStringName = localSiteConnectionStringName;
-        }
 
         #endregion
 

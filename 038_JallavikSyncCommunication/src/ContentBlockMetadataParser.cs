@@ -4,8 +4,6 @@ using System.Linq;
 using Jallavik.FileSync.Common;
 using Jallavik.DbSync.Core;
 using Jallavik.DbSync.Core.Enum;
-using Jallavik.Cloud.Common.Entities;
-using Jallavik.FileSync.framework;
 using Jallavik.Sync.SyncServices;
 
 namespace Jallavik.Sync.Communication
@@ -13,7 +11,6 @@ namespace Jallavik.Sync.Communication
     using SiteCommunicationServiceReference;
     using Jallavik.Sync.SyncServices;
     using System.ServiceModel;
-    using Jallavik.FileSync.FileSystem;
 
     /// <summary>
     /// Turns the metadata of one content item into dependency links: numeric values become content

@@ -5,8 +5,6 @@ using System.Text;
 using Jallavik.FileSync.Common;
 using Jallavik.DbSync.Core;
 using Jallavik.DbSync.Core.Enum;
-using Jallavik.Cloud.Common.Entities;
-using Jallavik.FileSync.framework;
 using Jallavik.Sync.SyncServices;
 
 namespace Jallavik.Sync.Communication
@@ -14,10 +12,8 @@ namespace Jallavik.Sync.Communication
     using SiteCommunicationServiceReference;
     using Jallavik.Sync.SyncServices;
     using System.ServiceModel;
-    using Jallavik.FileSync.FileSystem;
     using Jallavik.Sync.Framework;
     using Jallavik.Cms.Common;
-    using Jallavik.FileSync.Framework.Configuration;
 
     /// <summary>
     /// One id and language pair that the content database sync will act on.

@@ -1,4 +1,5 @@
 using Jallavik.FileSync.Common;
+using DataConfiguration = Jallavik.FileSync.Common.DataConfiguration;
 
 namespace Jallavik.Sync.Communication
 {

@@ -4,7 +4,6 @@ using System.Linq;
 
 using Jallavik.Cms.CoreService;
 using Jallavik.Cms.DataIO.LicenseManager;
-using Jallavik.Cms.DataIO.LicenseManager.EntityObjects;
 using Jallavik.FileSync.Common;
 using Jallavik.Cms.Extensibility;
 using Jallavik.FileSync.Framework;

@@ -3,7 +3,6 @@ using System.Linq;
 
 using Jallavik.Cms.Extensibility;
 using Jallavik.Cms.DataIO.LicenseManager;
-using Jallavik.Cms.DataIO.LicenseManager.EntityObjects;
 using Jallavik.FileSync.Common;
 using Jallavik.FileSync.Framework;
 using Jallavik.Cms.Common;

@@ -11,7 +11,6 @@ namespace Jallavik.Sync.Communication
     using System.Diagnostics;
     using System.ServiceModel.Description;
     using System.Xml.Serialization;
-    using Jallavik.Cms.ObjectFactory;
     using Microsoft.Synchronization;
     using Microsoft.Synchronization.Files;
 

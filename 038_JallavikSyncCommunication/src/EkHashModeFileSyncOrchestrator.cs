@@ -197,7 +197,7 @@ namespace Jallavik.Sync.Communication
         /// </summary>
         private FileSyncResult ExecuteActualFileSync(string localFolderPath, string remoteFolderPath, ISyncProfileActions profileActions, FolderToSync folderToSync, FileSyncResult result, HashModeInitiatingServerFileSyncController fileSyncController, DetectChangesHelper.ChangeResponse changeDetectionResponse)
         {
-            var syncFilter = new Microsoft.Synchronization.Files.Extended.FileSyncScopeFilter(profileActions.ScopeFilter.FileNameExcludes, profileActions.ScopeFilter.SubdirectoryExcludes, FileAttributes.None, profileActions.ScopeFilter.FileNameIncludes);
+            var syncFilter = new Microsoft.Synchronization.Files.Extended.FileSyncScopeFilter(profileActions.ScopeFilter.FileNameExcludes, profileActions.ScopeFilter.SubdirectoryExcludes, (FileAttributes)0, profileActions.ScopeFilter.FileNameIncludes);
             LogSyncScopeFilter(profileActions.ScopeFilter, localFolderPath, remoteFolderPath, folderToSync, profileActions.SourceServerName, profileActions.RemoteServerName);
             var strategyParam = new HashModeFolderSyncNotificationStrategyParam()
             {
@@ -230,14 +230,14 @@ namespace Jallavik.Sync.Communication
                 localProvider.SetUp(
                     replicaId: replicaId,
                     rootDirectoryPath: localFolderPath,
-                    filter: syncFilter,
-                    options: options,
-                    profile: profileActions,
+                    scopeFilter: syncFilter,
+                    fileSyncOptions: options,
+                    syncParams: profileActions,
                     folderToSync: folderToSync);
 
                 remoteProvider = new HashModeInitiatingServerRemoteFileSyncProvider(
-                    rootDirectoryPath: remoteFolderPath,
-                    profileActions: profileActions,
+                    remoteFolderPath: remoteFolderPath,
+                    _basicProfile: profileActions,
                     localProvider: localProvider);
                 // This needs options, so it must run after ConfigureFileSyncOptions; the delegates
                 // must be in place before Initialize below.

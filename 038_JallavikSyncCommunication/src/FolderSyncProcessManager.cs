@@ -12,7 +12,6 @@ namespace Jallavik.Sync.Communication
     using Jallavik.Sync.Framework;
     using FileSync.Common;
     using SyncServices;
-    using Sync.Client.Proxy;
 
     /// <summary>
     /// Folder sync runs in this order: validation, then the database records, then pre-sync load

@@ -4,6 +4,7 @@ using System.Linq;
 using Jallavik.Sync.Communication.SiteCommunicationServiceReference;
 using Jallavik.Sync.SyncServices;
 using Jallavik.FileSync.Common;
+using DataConfiguration = Jallavik.FileSync.Common.DataConfiguration;
 
 namespace Jallavik.Sync.Communication
 {

@@ -5,6 +5,7 @@ using Jallavik.Sync.Communication.SiteCommunicationServiceReference;
 using Jallavik.Sync.SyncServices;
 using Microsoft.Practices.EnterpriseLibrary.Data;
 using Jallavik.FileSync.Common;
+using DataConfiguration = Jallavik.FileSync.Common.DataConfiguration;
 
 namespace Jallavik.Sync.Communication
 {

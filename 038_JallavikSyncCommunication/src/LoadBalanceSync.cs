@@ -2,12 +2,12 @@ namespace Jallavik.Sync.Communication
 {
     using Microsoft.Practices.EnterpriseLibrary.ExceptionHandling.PolicyInjection;
     using Microsoft.Practices.Unity.InterceptionExtension;
-    using Jallavik.Cms.ObjectFactory;
     using Jallavik.FileSync.Common;
     using Jallavik.FileSync.Framework;
     using Jallavik.Sync.Communication.SyncLoadBalanceServiceReference;
     using Jallavik.Sync.Entities;
     using Jallavik.WindowsServices.Common;
+    using ServiceConfiguration = Jallavik.WindowsServices.Common.ServiceConfiguration;
     using System;
     using System.Collections.Generic;
     using System.Data;
@@ -16,7 +16,6 @@ namespace Jallavik.Sync.Communication
     using System.Net;
     using System.ServiceModel;
     using System.Threading;
-    using ISynchronizationConfigProvider = Jallavik.Sync.Framework.ISynchronizationConfigProvider;
 
     [Tag("Logger")]
     [ExceptionCallHandler("Log Policy")]

@@ -3,10 +3,10 @@ using System.Collections.Generic;
 using System.Linq;
 using System.Net;
 using System.Threading;
-using Microsoft.Practices.EnterpriseLibrary.ExceptionHandling.Configuration;
 using Jallavik.FileSync.Common;
 using Jallavik.Sync.Framework;
 using Jallavik.WindowsServices.Common;
+using ServiceConfiguration = Jallavik.WindowsServices.Common.ServiceConfiguration;
 using System.ServiceModel;
 
 namespace Jallavik.Sync.Communication

@@ -5,6 +5,7 @@ namespace Jallavik.Sync.Communication
     using System;
     using System.Collections.Generic;
     using Jallavik.Cms.CoreService;
+    using ESyncType = Jallavik.Cms.CoreService.ESyncType;
     using Jallavik.FileSync.Common;
     using Jallavik.Sync.Framework;
 

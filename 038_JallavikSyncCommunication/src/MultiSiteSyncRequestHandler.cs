@@ -7,7 +7,7 @@ namespace Jallavik.Sync.Communication
     using Jallavik.FileSync.Framework;
     using Jallavik.Sync.Entities;
     using Jallavik.Sync.Framework;
-    using Jallavik.Sync.Utilities;
+    using Jallavik.WindowsServices.Common;
     using System;
     using System.Collections.Generic;
     using System.Linq;

@@ -1,5 +1,6 @@
 using System.Collections.Generic;
 using Jallavik.Cms.CoreService;
+using ESyncType = Jallavik.Cms.CoreService.ESyncType;
 using Jallavik.Cms.Extensibility;
 using Jallavik.FileSync.Common;
 using Jallavik.Sync.Framework;

@@ -4,7 +4,6 @@ using System.Linq;
 
 using Jallavik.FileSync.Common;
 using Jallavik.Sync.Common;
-using Jallavik.Cms.Contracts.CommunicationSystem;
 using Jallavik.Sync.Communication.SiteCommunicationServiceReference;
 using Jallavik.Sync.Entities;
 

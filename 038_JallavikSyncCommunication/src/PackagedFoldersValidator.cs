@@ -1,4 +1,3 @@
-using Jallavik.Cms.Contracts.CommunicationSystem;
 using Jallavik.FileSync.Common;
 using Jallavik.Sync.Common;
 using Jallavik.Sync.Communication.SiteCommunicationServiceReference;

@@ -4,6 +4,7 @@ using Jallavik.FileSync.Common;
 using Jallavik.Cms.Extensibility;
 using Jallavik.Sync.Framework;
 using Jallavik.Cms.CoreService;
+using ESyncType = Jallavik.Cms.CoreService.ESyncType;
 
 namespace Jallavik.Sync.Communication
 {

@@ -3,7 +3,6 @@ using Jallavik.DbSync.Core.Enum;
 using Jallavik.FileSync.Common;
 using Jallavik.Sync.Entities;
 using Jallavik.Sync.Framework;
-using Jallavik.Sync.Framework.ExceptionHandling;
 using Jallavik.WindowsServices.Common;
 
 namespace Jallavik.Sync.Communication

@@ -1,6 +1,5 @@
 using System.Collections.Generic;
 using Jallavik.FileSync.Framework;
-using Jallavik.Sync.Communication.Entities;
 using Jallavik.FileSync.Common;
 
 namespace Jallavik.Sync.Communication

@@ -2,6 +2,7 @@ using Jallavik.Cms.Extensibility;
 using Jallavik.FileSync.Common;
 using System.Collections.Generic;
 using Jallavik.Cms.CoreService;
+using ESyncType = Jallavik.Cms.CoreService.ESyncType;
 using Jallavik.Sync.Framework;
 
 namespace Jallavik.Sync.Communication

@@ -10,8 +10,6 @@ using Jallavik.Cms.Extensibility;
 using Jallavik.FileSync.Common;
 using Jallavik.FileSync.Framework;
 using Jallavik.Sync.SyncServices;
-using Jallavik.Sync.Communication.PostProcessActions;
-using Jallavik.Sync.Communication.Commands;
 using Jallavik.WindowsServices.Common;
 #endregion
 

@@ -38,6 +38,11 @@ namespace Microsoft.Practices.Unity.InterceptionExtension
         {
         }
 
+        public Interception SetInterceptorFor<T>(IInstanceInterceptor interceptor)
+        {
+            return SetInterceptorFor(typeof(T), null, interceptor);
+        }
+
         public Interception SetInterceptorFor<T>(string name, IInstanceInterceptor interceptor)
         {
             return SetInterceptorFor(typeof(T), name, interceptor);

@@ -48,6 +48,14 @@ namespace Jallavik.Cms.CoreService
         /// Multi Site Config
         /// </summary>
         [EnumMember]
-        MultiSite
+        MultiSite,
+
+        // The names the sync service's strategy routers (Jallavik.Sync.Communication) give the
+        // types above.
+        SyncAll = Content,
+        SyncProfile = Profile,
+        SyncPackage = Package,
+        FolderBased = Folder,
+        SyncTemplateFile = TemplateFile,
     }
 }

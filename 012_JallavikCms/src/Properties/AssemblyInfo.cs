@@ -4,3 +4,4 @@ using System.Runtime.CompilerServices;
 // internal setters (LoadBalanceProfile's SendingServerName, ...).
 [assembly: InternalsVisibleTo("Jallavik.FileSync.Common")]
 [assembly: InternalsVisibleTo("Jallavik.Sync.SyncServices")]
+[assembly: InternalsVisibleTo("Jallavik.Sync.Communication")]

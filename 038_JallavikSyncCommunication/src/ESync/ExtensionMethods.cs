@@ -1,5 +1,6 @@
 using Jallavik.Cms.CoreService;
 using Jallavik.FileSync.Common;
+using SyncDirection = Jallavik.FileSync.Common.SyncDirection;
 using System;
 using System.Data.SqlClient;
 

@@ -23,5 +23,8 @@ namespace Jallavik.DbSync.Core.Enum
         //     Specifies that the source (remote) row always wins a conflict.
         [EnumMember]
         SourceWins = 2,
+        // The names 038 gives the policies (the uploading side is the local one, the destination).
+        UploadAlwaysWins = DestinationWins,
+        DownloadAlwaysWins = SourceWins,
     }
 }

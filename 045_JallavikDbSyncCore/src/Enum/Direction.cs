@@ -33,6 +33,9 @@ namespace Jallavik.DbSync.Core.Enum
         //     data store.
         [EnumMember]
         Download = 3,
+        // The names 038 gives the one-way directions.
+        UploadOnly = Upload,
+        DownloadOnly = Download,
     }
 }
 

@@ -45,6 +45,39 @@ namespace Jallavik.DbSync.Core.Enum
         [EnumMember]
         GroupsSync,
         [EnumMember]
-        CollectionSync
+        CollectionSync,
+        // Providers 038 (Jallavik.Sync.Communication) loads a scope model for, apart from the ones above.
+        [EnumMember]
+        LanguageScopeProvider,
+        [EnumMember]
+        GlobalizationScopeProvider,
+        [EnumMember]
+        SearchScopeProvider,
+        [EnumMember]
+        ForumScopeProvider,
+        [EnumMember]
+        FolderThemeScopeProvider,
+        // The names 038 gives the providers above.
+        Initial = FullInitialSync,
+        Eksync = FullSync,
+        Advanced = DomainInitialSync,
+        Simple = DomainSync,
+        Dne = BackupRestoreSync,
+        Search = SearchScopeProvider,
+        Jallavik = FolderSync,
+        DirectoryScopeProvider = FolderSync,
+        Groups = GroupsSync,
+        UserSyncProvider = UsersSync,
+        UGCVersion811 = UserGeneratedContentSync,
+        MenuOnlyDBScope = MenuSync,
+        MenuScopeProvider = MenuSync,
+        PackageDefinitionOnlyDBScope = PackageDefinitionSync,
+        TaxonomyOnlyDBScope = TaxonomySync,
+        TaxonomyScopeProvider = TaxonomySync,
+        MiscOptionalConfigurationScope = CollectionSync,
+        CollectionsScopeProvider = CollectionSync,
+        DependencyPreview = PreviewSync,
+        CorrectDependentContent = ContentSync,
+        ContentScopeProvider = ContentSync,
     }
 }

@@ -1,0 +1,48 @@
+namespace Jallavik.Sync.Communication
+{
+    using Jallavik.FileSync.Common;
+    using Jallavik.Sync.Communication.SiteCommunicationServiceReference;
+
+    /// <summary>
+    /// Runs a named action on a peer's site communication service (SiteCommunicationService2.svc):
+    /// the arguments travel as a binary-serialized object array, and the result comes back the
+    /// same way.
+    /// </summary>
+    internal static class RemotePeerCallHelper
+    {
+        internal const string GET_HASH_CODES_FOR_FILESYNC_METHOD = "GetHashCodesForFileSync";
+        internal const string GET_HASH_CODES_FOR_FILES_METHOD = SiteCommService.ExecuteActionOnPeerService.GetHashCodesForFiles;
+        internal const string HANDLE_FILE_SYNC_JUNK_FILES_METHOD = SiteCommService.ExecuteOneWayActionOnPeerService.HandleFileSyncJunkFiles;
+
+        /// <summary>Runs the action on the peer at url and returns its result.</summary>
+        internal static T GetResultFromRemoteSiteCommService<T>(string identifier, object[] parameters, string url) where T : class
+        {
+            ChannelManager<ISiteCommunicationChannel> channelManager = new ChannelManager<ISiteCommunicationChannel>();
+            try
+            {
+                ISiteCommunicationChannel channel = channelManager.GetNonStreamedChannel(url);
+                byte[] result = channel.ExecuteActionOnPeerService(identifier, BinaryObjectSerializer<object>.Serialize(parameters));
+                return BinaryObjectSerializer<T>.Deserialize(result);
+            }
+            finally
+            {
+                channelManager.Close();
+            }
+        }
+
+        /// <summary>Starts the action on the peer at url without waiting for its result.</summary>
+        internal static void MakeOneWayCallToSiteCommService(string identifier, object[] parameters, string url)
+        {
+            ChannelManager<ISiteCommunicationChannel> channelManager = new ChannelManager<ISiteCommunicationChannel>();
+            try
+            {
+                ISiteCommunicationChannel channel = channelManager.GetNonStreamedChannel(url);
+                channel.ExecuteOneWayActionOnPeerService(identifier, BinaryObjectSerializer<object>.Serialize(parameters));
+            }
+            finally
+            {
+                channelManager.Close();
+            }
+        }
+    }
+}
