@@ -324,7 +324,7 @@ Partial Public Class EkContent
 
         Dim sTaskTitle As String = ""
         Dim m_refSiteApi As Jallavik.Cms.DataIO.EkSiteRW
-        Dim siteVariables As SiteVariableData
+        Dim siteVariables As Hashtable
         Dim sBaseTitle As String = reqData("ContentTitle")
 
         ReDim resVersion(resData.Length - 1)
@@ -507,7 +507,7 @@ Partial Public Class EkContent
                                     task.TaskTitle = sTaskTitle
                                     task.AssignToUserGroupID = iContApprovalUserGrpID
                                     task.AssignedByUserID = m_RequestInfo.UserId
-                                    task.State = TaskStates.Assigned
+                                    task.State = TaskState.Assigned
                                     task.ContentID = newid
                                     task.Priority = TaskPriority.Medium
                                     task.CreatedByUserID = m_RequestInfo.UserId

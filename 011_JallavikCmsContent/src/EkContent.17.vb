@@ -60,7 +60,7 @@ Partial Public Class EkContent
         parameters.Add(j, "LoadBalanceFileCount")
 
         'Blogs
-        If (Request.FolderType = FolderType.BlogRoot) Then
+        If (Request.FolderType = FolderType.Blog) Then
             parameters.Add(True, "IsBlog")
         End If
 

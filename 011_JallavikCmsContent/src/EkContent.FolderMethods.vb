@@ -75,19 +75,19 @@ Partial Public Class EkContent
             ' the parent has neither, its own parent is checked, so only two levels are looked
             ' at.
             If strFolderType.LastIndexOf("_g") <> -1 Then
-                folderType = ContentAPI.FolderType.CommunityGroups
+                folderType = EkEnumeration.TemplateType.Group
             ElseIf strFolderType.LastIndexOf("_u") <> -1 Then
-                folderType = ContentAPI.FolderType.CommunityMembers
+                folderType = EkEnumeration.TemplateType.User
             Else
                 inheritFromId = GetParentIdByFolderId(parentFolder)
                 strFolderType = ReadFolder(inheritFromId).Name
 
                 If strFolderType.LastIndexOf("_g") <> -1 Then
-                    folderType = ContentAPI.FolderType.CommunityGroups
+                    folderType = EkEnumeration.TemplateType.Group
                 ElseIf strFolderType.LastIndexOf("_u") <> -1 Then
-                    folderType = ContentAPI.FolderType.CommunityMembers
+                    folderType = EkEnumeration.TemplateType.User
                 Else
-                    folderType = ContentAPI.FolderType.Normal
+                    folderType = EkEnumeration.TemplateType.Default
                 End If
             End If
 

@@ -144,7 +144,7 @@ Public Class EkTask
         MyBase.AssignedToUserID = -1
         MyBase.AssignToUserGroupID = -1
         MyBase.AssignedByUserID = -1
-        MyBase.State = TaskData.States.NotStarted
+        MyBase.State = TaskState.NotStarted
         MyBase.ContentID = -1
         MyBase.Status = 0
         MyBase.Priority = EkEnumeration.TaskPriority.Normal
@@ -221,11 +221,11 @@ Public Class EkTask
             End If
             objDA.AddSerializeData(Me)
 
-            If (MyBase.TaskTypeID = 13 AndAlso MyBase.State = TaskData.States.Pending AndAlso MyBase.ContentTitle <> "") Then
+            If (MyBase.TaskTypeID = 13 AndAlso MyBase.State = TaskState.Pending AndAlso MyBase.ContentTitle <> "") Then
                 oSContent = New EkContent(m_RequestInfo)
                 oSContent.UpdateFileAttachments(Me)
                 oSContent.NotifyModerators(Me, "add")
-            ElseIf (MyBase.TaskTypeID = 13 AndAlso MyBase.State = TaskData.States.Comment) Then
+            ElseIf (MyBase.TaskTypeID = 13 AndAlso MyBase.State = TaskState.Comment) Then
                 oSContent = New EkContent(m_RequestInfo)
                 oSContent.UpdateFileAttachments(Me)
                 If (MyBase.CommentDisplayName.ToLower() <> "anonymous") Then
@@ -256,7 +256,7 @@ Public Class EkTask
                 If (MyBase.ContentTitle = "") Then
                     MyBase.ContentTitle = strSContentTitle
                 End If
-                If (MyBase.State = TaskData.States.Comment) Then
+                If (MyBase.State = TaskState.Comment) Then
                     oSContent.NotifyWatchUsersforComment(Me)
                 End If
 
@@ -264,45 +264,45 @@ Public Class EkTask
             End If
 
             objTaskHistory = New EkTaskHistory(m_RequestInfo)
-            objTaskHistory.MakeHistoryObject(MyBase.TaskID, objRequestCallerId, TaskHistoryTypes.TaskCreated, 0, "")
+            objTaskHistory.MakeHistoryObject(MyBase.TaskID, objRequestCallerId, TaskHistoryType.TaskCreated, 0, "")
             AddTask = objTaskHistory.AddTaskHistory()
 
             If Not MyBase.AssignedByUserID = MyBase.AssignedToUserID And Not MyBase.AssignedToUserID = -1 Then
-                objTaskHistory.MakeHistoryObject(MyBase.TaskID, objRequestCallerId, TaskHistoryTypes.ReassignedToUser, MyBase.AssignedToUserID, "")
+                objTaskHistory.MakeHistoryObject(MyBase.TaskID, objRequestCallerId, TaskHistoryType.ReassignedToUser, MyBase.AssignedToUserID, "")
                 AddTask = objTaskHistory.AddTaskHistory()
             ElseIf Not MyBase.AssignToUserGroupID = -1 And Not MyBase.AssignToUserGroupID = 0 Then
-                objTaskHistory.MakeHistoryObject(MyBase.TaskID, objRequestCallerId, TaskHistoryTypes.ReassignedToUser, MyBase.AssignToUserGroupID, "Group")
+                objTaskHistory.MakeHistoryObject(MyBase.TaskID, objRequestCallerId, TaskHistoryType.ReassignedToUser, MyBase.AssignToUserGroupID, "Group")
                 AddTask = objTaskHistory.AddTaskHistory()
             ElseIf MyBase.AssignToUserGroupID = 0 And Not MyBase.AssignToUserGroupID = -1 Then
-                objTaskHistory.MakeHistoryObject(MyBase.TaskID, objRequestCallerId, TaskHistoryTypes.AssignedToAllAuthors, MyBase.AssignToUserGroupID, "Task Assigned to All Authors")
+                objTaskHistory.MakeHistoryObject(MyBase.TaskID, objRequestCallerId, TaskHistoryType.AssignedToAllAuthors, MyBase.AssignToUserGroupID, "Task Assigned to All Authors")
                 AddTask = objTaskHistory.AddTaskHistory()
             End If
             If MyBase.ContentID <> -1 Then
-                objTaskHistory.MakeHistoryObject(MyBase.TaskID, objRequestCallerId, TaskHistoryTypes.ContentAssignedToContent, MyBase.ContentID, MyBase.LanguageID)
+                objTaskHistory.MakeHistoryObject(MyBase.TaskID, objRequestCallerId, TaskHistoryType.ContentAssignedToContent, MyBase.ContentID, MyBase.LanguageID)
                 AddTask = objTaskHistory.AddTaskHistory()
             End If
             If MyBase.StartDate <> "" Then
-                objTaskHistory.MakeHistoryObject(MyBase.TaskID, objRequestCallerId, TaskHistoryTypes.StartDateChanged, 0, "Date Set to " & MyBase.StartDate)
+                objTaskHistory.MakeHistoryObject(MyBase.TaskID, objRequestCallerId, TaskHistoryType.StartDateChanged, 0, "Date Set to " & MyBase.StartDate)
                 AddTask = objTaskHistory.AddTaskHistory()
             End If
             If MyBase.DueDate <> "" Then
-                objTaskHistory.MakeHistoryObject(MyBase.TaskID, objRequestCallerId, TaskHistoryTypes.DueDateChanged, 0, "Date Set to " & MyBase.DueDate)
+                objTaskHistory.MakeHistoryObject(MyBase.TaskID, objRequestCallerId, TaskHistoryType.DueDateChanged, 0, "Date Set to " & MyBase.DueDate)
                 AddTask = objTaskHistory.AddTaskHistory()
             End If
             If Not MyBase.Priority = EkEnumeration.TaskPriority.Normal Then
-                objTaskHistory.MakeHistoryObject(MyBase.TaskID, objRequestCallerId, TaskHistoryTypes.PriorityChanged, CType(MyBase.Priority, Integer), "")
+                objTaskHistory.MakeHistoryObject(MyBase.TaskID, objRequestCallerId, TaskHistoryType.PriorityChanged, CType(MyBase.Priority, Integer), "")
                 AddTask = objTaskHistory.AddTaskHistory()
             End If
             If MyBase.ContentID <> -1 Then
-                objTaskHistory.MakeHistoryObject(MyBase.TaskID, objRequestCallerId, TaskHistoryTypes.ContentLanguageChanged, MyBase.LanguageID, "")
+                objTaskHistory.MakeHistoryObject(MyBase.TaskID, objRequestCallerId, TaskHistoryType.ContentLanguageChanged, MyBase.LanguageID, "")
                 AddTask = objTaskHistory.AddTaskHistory()
             End If
             If MyBase.LanguageID <> 1 Then
-                objTaskHistory.MakeHistoryObject(MyBase.TaskID, objRequestCallerId, TaskHistoryTypes.LanguageChanged, MyBase.LanguageID, "")
+                objTaskHistory.MakeHistoryObject(MyBase.TaskID, objRequestCallerId, TaskHistoryType.LanguageChanged, MyBase.LanguageID, "")
                 AddTask = objTaskHistory.AddTaskHistory()
             End If
             If MyBase.TaskTitle <> "" Then
-                objTaskHistory.MakeHistoryObject(MyBase.TaskID, objRequestCallerId, TaskHistoryTypes.TaskNameChanged, 0, MyBase.TaskTitle)
+                objTaskHistory.MakeHistoryObject(MyBase.TaskID, objRequestCallerId, TaskHistoryType.TaskNameChanged, 0, MyBase.TaskTitle)
                 AddTask = objTaskHistory.AddTaskHistory()
             End If
 
@@ -313,10 +313,10 @@ Public Class EkTask
             Else
                 strTaskTypeName = m_cstrUnassignedTaskType
             End If
-            objTaskHistory.MakeHistoryObject(MyBase.TaskID, objRequestCallerId, TaskHistoryTypes.ChangedTaskType, MyBase.TaskTypeID, strTaskTypeName)
+            objTaskHistory.MakeHistoryObject(MyBase.TaskID, objRequestCallerId, TaskHistoryType.ChangedTaskType, MyBase.TaskTypeID, strTaskTypeName)
             AddTask = objTaskHistory.AddTaskHistory()
 
-            If MyBase.TaskTypeID <> 12 And MyBase.TaskTypeID <> 13 AndAlso MyBase.State <> TaskData.States.Pending Then
+            If MyBase.TaskTypeID <> 12 And MyBase.TaskTypeID <> 13 AndAlso MyBase.State <> TaskState.Pending Then
                 AddTask = SendEmailOnOperateTask(MyBase.TaskID, False, -1)
             End If
             Return AddTask
@@ -375,7 +375,7 @@ Public Class EkTask
             End If
 
             currenttask = Me.GetTaskByID(MyBase.TaskID)
-            If MyBase.TaskTypeID = 12 AndAlso MyBase.State = TaskData.States.Comment Then
+            If MyBase.TaskTypeID = 12 AndAlso MyBase.State = TaskState.Comment Then
                 OnBeforeUpdateBlogComment(Me, Nothing)
             End If
 
@@ -394,7 +394,7 @@ Public Class EkTask
             Dim objDA As EkModuleRW = New EkModuleRW(m_RequestInfo)
             'Add a forum start Reaction Notification 
             If MyBase.TaskTypeID = 13 AndAlso MyBase.ParentID < 0 Then
-                If MyBase.State = TaskData.States.Comment Then
+                If MyBase.State = TaskState.Comment Then
                     blnAddReactionNotification = True
                 End If
                 'Update white-out value to normal value
@@ -409,7 +409,7 @@ Public Class EkTask
 
             objDA.UpdateSerializeData(Me)
 
-            If (MyBase.TaskTypeID = 13) AndAlso (Not ((currenttask.State = TaskData.States.Pending) And (MyBase.State = TaskData.States.Comment))) Then
+            If (MyBase.TaskTypeID = 13) AndAlso (Not ((currenttask.State = TaskState.Pending) And (MyBase.State = TaskState.Comment))) Then
                 Dim siteapi As EkContent = New EkContent(m_RequestInfo)
                 siteapi.UpdateFileAttachments(Me)
             End If
@@ -420,11 +420,11 @@ Public Class EkTask
                 If blnAddReactionNotification Then
                     content.NotifyWatchUsersforPost(Me)
                 End If
-                If (MyBase.State = TaskData.States.Pending) Then
+                If (MyBase.State = TaskState.Pending) Then
                     content.UpdateFileAttachments(Me)
                     content.NotifyModerators(Me, "update")
                 End If
-            ElseIf (MyBase.TaskTypeID = 12 AndAlso MyBase.State = TaskData.States.Comment) AndAlso (currenttask.State <> MyBase.State) Then
+            ElseIf (MyBase.TaskTypeID = 12 AndAlso MyBase.State = TaskState.Comment) AndAlso (currenttask.State <> MyBase.State) Then
                 Dim content As New EkContent(m_RequestInfo)
                 If (Me.URLpath = "" Or Me.HostURL = "") Then
                     Dim objFolderData As FolderData = Nothing
@@ -444,21 +444,21 @@ Public Class EkTask
 
             objTaskHistory = New EkTaskHistory(m_RequestInfo)
             If currenttask.State <> MyBase.State Then
-                objTaskHistory.MakeHistoryObject(MyBase.TaskID, objRequestCallerId, TaskHistoryTypes.ChangedTaskState, CType(MyBase.State, Long), "")
+                objTaskHistory.MakeHistoryObject(MyBase.TaskID, objRequestCallerId, TaskHistoryType.ChangedTaskState, CType(MyBase.State, Long), "")
                 UpdateTask = objTaskHistory.AddTaskHistory()
             End If
             If Not currenttask.AssignedToUserID = MyBase.AssignedToUserID And Not MyBase.AssignedToUserID = -1 Then
-                objTaskHistory.MakeHistoryObject(MyBase.TaskID, objRequestCallerId, TaskHistoryTypes.ReassignedToUser, MyBase.AssignedToUserID, "")
+                objTaskHistory.MakeHistoryObject(MyBase.TaskID, objRequestCallerId, TaskHistoryType.ReassignedToUser, MyBase.AssignedToUserID, "")
                 UpdateTask = objTaskHistory.AddTaskHistory()
             ElseIf Not currenttask.AssignToUserGroupID = MyBase.AssignToUserGroupID And Not MyBase.AssignToUserGroupID = -1 And Not MyBase.AssignToUserGroupID = 0 Then
-                objTaskHistory.MakeHistoryObject(MyBase.TaskID, objRequestCallerId, TaskHistoryTypes.ReassignedToUser, MyBase.AssignToUserGroupID, "Group")
+                objTaskHistory.MakeHistoryObject(MyBase.TaskID, objRequestCallerId, TaskHistoryType.ReassignedToUser, MyBase.AssignToUserGroupID, "Group")
                 UpdateTask = objTaskHistory.AddTaskHistory()
             ElseIf MyBase.AssignToUserGroupID = 0 And Not MyBase.AssignToUserGroupID = -1 And Not currenttask.AssignToUserGroupID = MyBase.AssignToUserGroupID Then
-                objTaskHistory.MakeHistoryObject(MyBase.TaskID, objRequestCallerId, TaskHistoryTypes.AssignedToAllAuthors, MyBase.AssignToUserGroupID, "Task Assigned to All Authors")
+                objTaskHistory.MakeHistoryObject(MyBase.TaskID, objRequestCallerId, TaskHistoryType.AssignedToAllAuthors, MyBase.AssignToUserGroupID, "Task Assigned to All Authors")
                 UpdateTask = objTaskHistory.AddTaskHistory()
             End If
             If Not currenttask.ContentID = MyBase.ContentID And Not MyBase.ContentID = -1 Then
-                objTaskHistory.MakeHistoryObject(MyBase.TaskID, objRequestCallerId, TaskHistoryTypes.ContentAssignedToContent, MyBase.ContentID, MyBase.LanguageID)
+                objTaskHistory.MakeHistoryObject(MyBase.TaskID, objRequestCallerId, TaskHistoryType.ContentAssignedToContent, MyBase.ContentID, MyBase.LanguageID)
                 UpdateTask = objTaskHistory.AddTaskHistory()
             End If
             Dim strCurDate As String
@@ -466,30 +466,30 @@ Public Class EkTask
             strCurDate = Jallavik.Cms.Common.EkFunctions.FormatDisplayDate(currenttask.StartDate, Me.GetValidContentLanguage(), m_RequestInfo.UserTimeZone)
             strStateDisplayName = Jallavik.Cms.Common.EkFunctions.FormatDisplayDate(MyBase.StartDate, Me.GetValidContentLanguage(), m_RequestInfo.UserTimeZone)
             If Not strCurDate = strStateDisplayName Then
-                objTaskHistory.MakeHistoryObject(MyBase.TaskID, objRequestCallerId, TaskHistoryTypes.StartDateChanged, 0, "Date Set to " & MyBase.StartDate)
+                objTaskHistory.MakeHistoryObject(MyBase.TaskID, objRequestCallerId, TaskHistoryType.StartDateChanged, 0, "Date Set to " & MyBase.StartDate)
                 UpdateTask = objTaskHistory.AddTaskHistory()
             End If
 
             strCurDate = Jallavik.Cms.Common.EkFunctions.FormatDisplayDate(currenttask.DueDate, Me.GetValidContentLanguage(), m_RequestInfo.UserTimeZone)
             strStateDisplayName = Jallavik.Cms.Common.EkFunctions.FormatDisplayDate(MyBase.DueDate, Me.GetValidContentLanguage(), m_RequestInfo.UserTimeZone)
             If Not strCurDate = strStateDisplayName Then
-                objTaskHistory.MakeHistoryObject(MyBase.TaskID, objRequestCallerId, TaskHistoryTypes.DueDateChanged, 0, "Date Set to " & MyBase.DueDate)
+                objTaskHistory.MakeHistoryObject(MyBase.TaskID, objRequestCallerId, TaskHistoryType.DueDateChanged, 0, "Date Set to " & MyBase.DueDate)
                 UpdateTask = objTaskHistory.AddTaskHistory()
             End If
             If Not currenttask.Priority = MyBase.Priority Then
-                objTaskHistory.MakeHistoryObject(MyBase.TaskID, objRequestCallerId, TaskHistoryTypes.PriorityChanged, CType(MyBase.Priority, Integer), "")
+                objTaskHistory.MakeHistoryObject(MyBase.TaskID, objRequestCallerId, TaskHistoryType.PriorityChanged, CType(MyBase.Priority, Integer), "")
                 UpdateTask = objTaskHistory.AddTaskHistory()
             End If
             If Not currenttask.LanguageID = MyBase.LanguageID And Not MyBase.ContentID = -1 Then
-                objTaskHistory.MakeHistoryObject(MyBase.TaskID, objRequestCallerId, TaskHistoryTypes.ContentLanguageChanged, MyBase.LanguageID, "")
+                objTaskHistory.MakeHistoryObject(MyBase.TaskID, objRequestCallerId, TaskHistoryType.ContentLanguageChanged, MyBase.LanguageID, "")
                 UpdateTask = objTaskHistory.AddTaskHistory()
             End If
             If Not currenttask.LanguageID = MyBase.LanguageID And Not MyBase.LanguageID = 1 Then
-                objTaskHistory.MakeHistoryObject(MyBase.TaskID, objRequestCallerId, TaskHistoryTypes.LanguageChanged, MyBase.LanguageID, "")
+                objTaskHistory.MakeHistoryObject(MyBase.TaskID, objRequestCallerId, TaskHistoryType.LanguageChanged, MyBase.LanguageID, "")
                 UpdateTask = objTaskHistory.AddTaskHistory()
             End If
             If currenttask.TaskTitle <> MyBase.TaskTitle Then
-                objTaskHistory.MakeHistoryObject(MyBase.TaskID, objRequestCallerId, TaskHistoryTypes.TaskNameChanged, 0, MyBase.TaskTitle)
+                objTaskHistory.MakeHistoryObject(MyBase.TaskID, objRequestCallerId, TaskHistoryType.TaskNameChanged, 0, MyBase.TaskTitle)
                 UpdateTask = objTaskHistory.AddTaskHistory()
             End If
             If currenttask.TaskTypeID <> MyBase.TaskTypeID Then
@@ -499,15 +499,15 @@ Public Class EkTask
                 Else
                     strStateDisplayName = m_cstrUnassignedTaskType
                 End If
-                objTaskHistory.MakeHistoryObject(MyBase.TaskID, objRequestCallerId, TaskHistoryTypes.ChangedTaskType, MyBase.TaskTypeID, strStateDisplayName)
+                objTaskHistory.MakeHistoryObject(MyBase.TaskID, objRequestCallerId, TaskHistoryType.ChangedTaskType, MyBase.TaskTypeID, strStateDisplayName)
                 UpdateTask = objTaskHistory.AddTaskHistory()
             End If
 
-            If MyBase.TaskTypeID <> 12 And MyBase.TaskTypeID <> 13 AndAlso MyBase.State <> TaskData.States.Pending Then
+            If MyBase.TaskTypeID <> 12 And MyBase.TaskTypeID <> 13 AndAlso MyBase.State <> TaskState.Pending Then
                 UpdateTask = SendEmailOnOperateTask(MyBase.TaskID, True, AssignToUserGroupID)
             End If
             OnAfterUpdateTask(Me)
-            If MyBase.TaskTypeID = 12 AndAlso MyBase.State = TaskData.States.Comment Then
+            If MyBase.TaskTypeID = 12 AndAlso MyBase.State = TaskState.Comment Then
                 OnAfterUpdateBlogComment(Me, Nothing)
             End If
         Catch ex As Exception
@@ -584,14 +584,14 @@ Public Class EkTask
                 End If
             End If
 
-            If CurState = TaskData.States.Deleted Then
+            If CurState = TaskState.Deleted Then
                 If bUserIsAdmin OrElse ForceDelete Then
                     blnReturn = objDA.DeleteTasks(TaskIDs)
                 Else
-                    blnReturn = Me.SetStateForTasks(TaskIDs, TaskData.States.Deleted)
+                    blnReturn = Me.SetStateForTasks(TaskIDs, TaskState.Deleted)
                 End If
             Else
-                blnReturn = Me.SetStateForTasks(TaskIDs, TaskData.States.Deleted)
+                blnReturn = Me.SetStateForTasks(TaskIDs, TaskState.Deleted)
             End If
 
             ' deal with possible blogs for rank updates.
@@ -969,7 +969,7 @@ Public Class EkTask
         Else
             comment.UserID = Me.AssignedByUserID
         End If
-        comment.IsPending = task.State = TaskData.States.Pending
+        comment.IsPending = task.State = TaskState.Pending
         Return comment
 
     End Function
@@ -1410,7 +1410,7 @@ Public Class EkTask
                         TaskArray = Split(TaskIDs, ",")
                         objTaskHistory = New EkTaskHistory(m_RequestInfo)
                         For x = 0 To UBound(TaskArray)
-                            objTaskHistory.MakeHistoryObject(CLng(TaskArray(x)), objRequestCallerId, TaskHistoryTypes.ChangedTaskState, NewTaskState, "")
+                            objTaskHistory.MakeHistoryObject(CLng(TaskArray(x)), objRequestCallerId, TaskHistoryType.ChangedTaskState, NewTaskState, "")
                             objTaskHistory.AddTaskHistory()
                         Next x
                     Else
@@ -1521,7 +1521,7 @@ Public Class EkTask
             If Not TaskIDs.Length = 0 Then
                 If objDA.SetUserForTasks(TaskIDs, UserType, User, iAssignedByUserId) = 0 Then
                     Dim objTaskHistory As EkTaskHistory = New EkTaskHistory(m_RequestInfo)
-                    SetUserForTasks = objTaskHistory.AddHistoryAndNoteForTasks(TaskIDs, iAssignedByUserId, TaskHistoryTypes.ReassignedToUser, User, IIf(UserType = EkEnumeration.AssignToType.AssignToGroup, "Group", ""))
+                    SetUserForTasks = objTaskHistory.AddHistoryAndNoteForTasks(TaskIDs, iAssignedByUserId, TaskHistoryType.ReassignedToUser, User, IIf(UserType = EkEnumeration.AssignToType.AssignToGroup, "Group", ""))
                 Else
                     SetUserForTasks = True
                 End If
@@ -1558,7 +1558,7 @@ Public Class EkTask
                     TaskArray = Split(TaskIDs, ",")
                     objTaskHistory = New EkTaskHistory(m_RequestInfo)
                     For x = 0 To UBound(TaskArray)
-                        objTaskHistory.MakeHistoryObject(CLng(TaskArray(x)), objRequestCallerId, TaskHistoryTypes.ContentUnassigned, ContentID, "Assigned content was deleted")
+                        objTaskHistory.MakeHistoryObject(CLng(TaskArray(x)), objRequestCallerId, TaskHistoryType.ContentUnassigned, ContentID, "Assigned content was deleted")
                         UnAssignContentForTasks = objTaskHistory.AddTaskHistory()
                     Next x
                 Else
@@ -1718,23 +1718,23 @@ Public Class EkTask
             End Select
             str_Message = str_Message & "<br>Priority: " & int_priority
             Select Case MyBase.State
-                Case TaskData.States.NotStarted
+                Case TaskState.NotStarted
                     str_taskstate_type = "Not Started"
-                Case TaskData.States.Active
+                Case TaskState.Active
                     str_taskstate_type = "Active"
-                Case TaskData.States.AwaitingData
+                Case TaskState.AwaitingData
                     str_taskstate_type = "Awaiting Data"
-                Case TaskData.States.OnHold
+                Case TaskState.OnHold
                     str_taskstate_type = "OnHold"
-                Case TaskData.States.Pending
+                Case TaskState.Pending
                     str_taskstate_type = "Pending"
-                Case TaskData.States.Reopened
+                Case TaskState.Reopened
                     str_taskstate_type = "Reopened"
-                Case TaskData.States.Completed
+                Case TaskState.Completed
                     str_taskstate_type = "Completed"
-                Case TaskData.States.Archived
+                Case TaskState.Archived
                     str_taskstate_type = "Archived"
-                Case TaskData.States.Deleted
+                Case TaskState.Deleted
                     str_taskstate_type = "Deleted"
             End Select
             str_Message = str_Message & "<br>State: " & str_taskstate_type

@@ -11,11 +11,11 @@ Imports Jallavik.Cms.Common
 ''' Reads and writes the library: its items (table library, typed by libtype), the library
 ''' settings (the libtype rows of images, 1, and files, 2), the file-system library folders
 ''' (library_folder_tbl) and the load-balance paths (loadbalance_tbl). It is the base of the
-''' chain EkContentRW -> EkModuleRW -> EkLibraryRW -> EkDataAccess, so it also holds the helpers
+''' chain EkContentRW -> EkModuleRW -> EkLibraryRW -> EkUserRW -> EkDataAccess, so it also holds the helpers
 ''' that the content and module readers share. Every value goes into the SQL as a parameter.
 ''' </summary>
 Partial Public Class EkLibraryRW
-    Inherits EkDataAccess
+    Inherits EkUserRW
 
     Protected Const LIB_TYPE_IMAGES As Integer = 1
     Protected Const LIB_TYPE_FILES As Integer = 2

@@ -23,6 +23,7 @@ namespace Jallavik.Cms.Localization
         /// <summary>
         /// Content of an asset content type (a file), exported apart from other content.
         /// </summary>
-        Asset
+        Asset,
+        ImageAsset
     };
 }

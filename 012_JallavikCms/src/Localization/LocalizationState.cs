@@ -12,6 +12,8 @@ namespace Jallavik.Cms.Localization
         DoNotTranslate        = 3,
         NeedsTranslation      = 4,
         OutForTranslation     = 5,
-        Translated            = 6
+        Translated            = 6,
+        Enabled               = 7,
+        TranslationAdded      = 8
     }
 }

@@ -63,6 +63,7 @@ Public Class EkEnumeration
         [Assigned] = 16
         [postPendSet] = 17
         [postPosted] = 18
+        [Comment] = 19
     End Enum
     ''' <summary>
     ''' The values start at 2; 0 and 1 are not members, so an unset TaskType holds no named type.
@@ -2922,6 +2923,19 @@ Public Class EkEnumeration
     End Enum
     Public Enum TaskHistoryType
         AssignUserGroup = 0
+        TaskCreated = 1
+        ReassignedToUser = 2
+        AssignedToAllAuthors = 3
+        ChangedTaskState = 4
+        ChangedTaskType = 5
+        PriorityChanged = 6
+        DueDateChanged = 7
+        StartDateChanged = 8
+        TaskNameChanged = 9
+        LanguageChanged = 10
+        ContentLanguageChanged = 11
+        ContentAssignedToContent = 12
+        ContentUnassigned = 13
     End Enum
     ''' <summary>Whether a task's assignee is a user or a user group.</summary>
     Public Enum TaskUserType

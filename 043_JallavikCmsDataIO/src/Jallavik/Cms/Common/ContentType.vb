@@ -9,6 +9,7 @@ Namespace Global.Jallavik.Cms.Common
         ManagedFiles = 102
         PDF = 105
         Images = 106
+        Assets = EkEnumeration.CMSContentType.Assets
     End Enum
 
 End Namespace
