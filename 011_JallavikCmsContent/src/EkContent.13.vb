@@ -427,7 +427,7 @@ Partial Public Class EkContent
         checkDirtyPermission = True
         Dim oContReader As EkContentRW
         Dim oSiteReader As EkSiteRW
-        Dim cSiteProperties As Collection
+        Dim cSiteProperties As Hashtable
         Dim contentView As Boolean
 
         Try

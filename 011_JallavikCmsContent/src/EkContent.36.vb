@@ -61,7 +61,7 @@ Partial Public Class EkContent
             col.Add(htmlTmpl, "ItemImage")
             col.Add(CInt(ItemObj("ImageOverride")), "ImageOverride")
             Dim existingMenuItemColl As Collection = GetMenuItemByID(0, CLng(ItemObj("ItemID")), False)
-            Dim itemData As MenuItemData = New MenuItemData()
+            Dim itemData As Organization.MenuItemData = New Organization.MenuItemData()
 
             Select Case Convert.ToInt32(existingMenuItemColl.Item("ItemType"))
                 Case 1

@@ -172,7 +172,7 @@ Partial Public Class EkContent
     End Function
     Public Function DoesTaskExistForContent(ByVal ContentID As Long) As Boolean
         Dim bRetVal As Boolean
-        Dim colTasks As System.Collections.Generic.List(Of EkTask)
+        Dim colTasks As EkTasks
         Dim cTasks As EkTasks
         Dim cTask As New EkTask(m_RequestInfo)
 

@@ -191,7 +191,7 @@ Partial Public Class EkContent
                     Dim tempColl As New Collection
                     Try
                         contentInfo.Add(Common.EkFunctions.CreateSearchText(cContent & " " & contentInfo("ContentTeaser")), "SearchText")
-                        Dim tmpContentInfo As Collection = GetContentForEditing(cId)
+                        Dim tmpContentInfo As ContentEditData = GetContentForEditing(cId)
                         ' The order matters: save the rewritten HTML, check the item in, then
                         ' submit it again from its original folder. Any failure in these steps
                         ' is swallowed and publishing continues.

@@ -113,9 +113,9 @@ Partial Public Class EkContentRW
         Return item
     End Function
 
-    ''' <summary>Deletes the definition's options whose ids the comma list names.</summary>
-    Public Sub DeleteFlaggingItems(ByVal itemIds As String, ByVal definitionId As Long)
-        ExecLibrarySql("DELETE FROM flag_item_tbl WHERE flag_def_id = @def AND flag_item_id IN (SELECT id FROM dbo.splitid(@ids, ','))", "@def", definitionId, "@ids", If(itemIds, ""))
+    ''' <summary>Deletes the definition's options whose ids are listed.</summary>
+    Public Sub DeleteFlaggingItems(ByVal itemIds As Long(), ByVal definitionId As Long)
+        ExecLibrarySql("DELETE FROM flag_item_tbl WHERE flag_def_id = @def AND flag_item_id IN (SELECT id FROM dbo.splitid(@ids, ','))", "@def", definitionId, "@ids", String.Join(",", If(itemIds, New Long() {})))
     End Sub
 
     Public Sub DeleteFlaggingDefinition(ByVal id As Long)

@@ -145,7 +145,7 @@ Partial Public Class EkContentRW
         Next
     End Sub
 
-    Protected Sub OnAfterUpdateContent(ByVal data As ContentData)
+    Public Sub OnAfterUpdateContent(ByVal data As ContentData)
         For Each strategy As ContentStrategy In GetStrategies(Of ContentStrategy)("Content")
             strategy.OnAfterUpdateContent(data, StrategyArgs(data.Id))
         Next

@@ -329,7 +329,7 @@ Partial Public Class EkLibraryRW
     ''' EditorFname, EditorLname, Comment, LastEditDate, Approvers) as a new row of
     ''' content_history, written by cms_InsertIntoHistoryTbl like the save and edit rows.
     ''' </summary>
-    Protected Function InsertIntoHistoryTbl(ByVal ContObj As Collection) As Long
+    Public Function InsertIntoHistoryTbl(ByVal ContObj As Collection) As Long
         Dim historyId As Long = GetTableMaxID("content_history", 1)
         Using conn As New SqlConnection(m_objRI.ConnectionString), command As New SqlCommand("cms_InsertIntoHistoryTbl", conn)
             command.CommandType = CommandType.StoredProcedure

@@ -107,7 +107,7 @@ Partial Public Class EkLibraryRW
     ''' Sets ContentType to the asset supertype whose asset types list the extension of
     ''' AssetFilename; it stays as it is when no type lists it.
     ''' </summary>
-    Protected Sub DetermineAssetSupertype(ByVal ContObj As Collection)
+    Public Sub DetermineAssetSupertype(ByVal ContObj As Collection)
         Dim extension As String = IO.Path.GetExtension(CStr(ContObj("AssetFilename"))).TrimStart("."c).ToLowerInvariant()
         If extension.Length = 0 Then Return
         For Each supertype As AssetInfoData In (New EkSiteRW(m_objRI)).GetAssetMgtInfo(True)
@@ -174,13 +174,16 @@ Partial Public Class EkLibraryRW
         Return languages
     End Function
 
-    ''' <summary>Files the item under each taxonomy of the comma-separated list, in the request's language.</summary>
-    Public Sub AddDirectoryItem(ByVal TaxonomyIds As String, ByVal ItemId As Long, ByVal ItemType As EkEnumeration.TaxonomyItemType)
+    ''' <summary>Files each item of the comma-separated ItemList under each taxonomy of the comma-separated list, in the request's language.</summary>
+    Public Sub AddDirectoryItem(ByVal TaxonomyIds As String, ByVal ItemList As String, ByVal ItemType As EkEnumeration.TaxonomyItemType)
         For Each id As String In GetValididatedLongIntList(If(TaxonomyIds, "")).Split(","c)
             If id.Length = 0 Then Continue For
-            ExecLibrarySql("IF NOT EXISTS (SELECT 1 FROM taxonomy_item_tbl WHERE taxonomy_id = @taxonomy_id AND taxonomy_item_id = @item_id AND taxonomy_item_type = @item_type AND taxonomy_item_language = @language) " &
-                           "INSERT INTO taxonomy_item_tbl (taxonomy_id, taxonomy_item_id, taxonomy_item_type, taxonomy_item_language, taxonomy_language_id) VALUES (@taxonomy_id, @item_id, @item_type, @language, @language)",
-                           "@taxonomy_id", CLng(id), "@item_id", ItemId, "@item_type", CInt(ItemType), "@language", GetValidLanguage(m_objRI.ContentLanguage))
+            For Each itemId As String In GetValididatedLongIntList(If(ItemList, "")).Split(","c)
+                If itemId.Length = 0 Then Continue For
+                ExecLibrarySql("IF NOT EXISTS (SELECT 1 FROM taxonomy_item_tbl WHERE taxonomy_id = @taxonomy_id AND taxonomy_item_id = @item_id AND taxonomy_item_type = @item_type AND taxonomy_item_language = @language) " &
+                               "INSERT INTO taxonomy_item_tbl (taxonomy_id, taxonomy_item_id, taxonomy_item_type, taxonomy_item_language, taxonomy_language_id) VALUES (@taxonomy_id, @item_id, @item_type, @language, @language)",
+                               "@taxonomy_id", CLng(id), "@item_id", CLng(itemId), "@item_type", CInt(ItemType), "@language", GetValidLanguage(m_objRI.ContentLanguage))
+            Next
         Next
     End Sub
 
