@@ -11,8 +11,9 @@ Imports Jallavik.Cms.Common
 ''' Reads and writes the library: its items (table library, typed by libtype), the library
 ''' settings (the libtype rows of images, 1, and files, 2), the file-system library folders
 ''' (library_folder_tbl) and the load-balance paths (loadbalance_tbl). It is the base of the
-''' chain EkContentRW -> EkModuleRW -> EkLibraryRW -> EkUserRW -> EkDataAccess, so it also holds the helpers
-''' that the content and module readers share. Every value goes into the SQL as a parameter.
+''' chain EkContentRW -> EkModuleRW -> EkLibraryRW -> EkUserRW -> EkDataAccess, so it also holds the
+''' helpers that the content and module readers share (the user readers and the provider commands
+''' are EkUserRW's). Every value goes into the SQL as a parameter.
 ''' </summary>
 Partial Public Class EkLibraryRW
     Inherits EkUserRW
@@ -160,13 +161,9 @@ Partial Public Class EkLibraryRW
                                End Function, "SELECT libtype_id, lib_type, extensions, make_relative FROM libtype ORDER BY " & orderColumn)
     End Function
 
-    ''' <summary>How many library items of each type a folder holds: the count under each type's name (e.g. "images").</summary>
-    Public Function GetLibraryTypeCount(ByVal FolderId As Long) As Collection
-        Dim counts As New Collection
-        For Each row As Collection In ReadLibraryRows(Function(dr) New Collection From {{EkFunctions.ReadDbString(dr("lib_type")), "Type"}, {EkFunctions.ReadDbLong(dr("item_count")), "Count"}}, "SELECT t.lib_type, COUNT(*) AS item_count FROM library l INNER JOIN libtype t ON t.libtype_id = l.libtype_id WHERE l.parent_id = @parent_id GROUP BY t.lib_type", "@parent_id", FolderId)
-            counts.Add(row("Count"), CStr(row("Type")))
-        Next
-        Return counts
+    ''' <summary>How many library items of each type a folder holds, all types together.</summary>
+    Public Function GetLibraryTypeCount(ByVal FolderId As Long) As Long
+        Return EkFunctions.ReadDbLong(ExecLibraryScalar("SELECT COUNT(*) FROM library WHERE parent_id = @parent_id", "@parent_id", FolderId))
     End Function
 
 #End Region
@@ -512,27 +509,6 @@ Partial Public Class EkLibraryRW
         End If
         values.Add(value, key)
     End Sub
-
-#End Region
-
-#Region "Provider commands"
-
-    ''' <summary>A connection of the site's provider; returned closed, callers open and dispose it.</summary>
-    Protected Function GetDBConnection() As DbConnection
-        Dim connection As DbConnection = Provider.CreateConnection()
-        connection.ConnectionString = m_objRI.ConnectionString
-        Return connection
-    End Function
-
-    ''' <summary>A stored-procedure command on the connection; it also becomes Me.Command.</summary>
-    Protected Function GetDBCommand(ByVal connection As DbConnection, ByVal proc As String) As DbCommand
-        Me.Command = Provider.CreateCommand()
-        Me.Command.CommandType = CommandType.StoredProcedure
-        Me.Command.CommandText = proc
-        Me.Command.Connection = connection
-        Me.Command.Parameters.Clear()
-        Return Me.Command
-    End Function
 
 #End Region
 

@@ -1,197 +1,109 @@
-Imports System.Data.SqlClient
+Imports Jallavik.Cms.Common
 
 ''' <summary>
-''' Tasks (tasks, with their attachments in attachment_tbl and the replies' ranks in
-''' user_rank_tbl) and their history (task_history, task_history_note), as EkTask, EkTasks and
-''' EkTaskHistory read and write them. The task objects build their own insert and update through
-''' ISerializeData; the lists are handed to IGetTasks / IGetTaskHistoryCol as open readers.
+''' Reads and writes the tasks module's rows of the tasks table (and their task_history rows on
+''' delete). A task Collection is keyed TaskID, TaskTitle, AssignedToUserID,
+''' AssignedToUserGroupID, AssignedByUserID, ContentID, ContentLanguage, Priority, Status,
+''' Description, StartDate, DueDate, State, TaskType, LanguageID, CreatedBy and DateCreated; an
+''' id column that is NULL reads as -1, a date that is NULL as "". Every value goes into the SQL
+''' as a parameter.
 ''' </summary>
 Partial Public Class EkModuleRW
 
-    Private Const TaskSelect As String = "SELECT 1 AS valid, t.task_id, t.task_title, t.assigned_to_user_id, t.assigned_to_usergroup_id, t.assigned_by_user_id, t.content_id, t.priority, t.status, t.description, t.start_date, t.due_date, t.date_created, t.date_modified, t.state, t.created_by, t.language_id, t.content_language, t.display_name, t.email, t.uri, t.parentid, t.folder_id, t.task_type_id, t.current_reply_count, c.content_title, c.content_type, l.language_name, au.user_name AS assignedtousername, ab.user_name AS assignedbyusername, cb.user_name AS createdbyusername, g.usergroup_name AS assignedtogroupname, t.description AS comment_text, a.attachment_id, a.file_name AS File_name, a.file_path AS File_path, a.file_size, a.mime_type FROM tasks t LEFT JOIN content c ON c.content_id = t.content_id AND c.content_language = t.content_language LEFT JOIN language_type l ON l.language_id = t.language_id LEFT JOIN users au ON au.user_id = t.assigned_to_user_id LEFT JOIN users ab ON ab.user_id = t.assigned_by_user_id LEFT JOIN users cb ON cb.user_id = t.created_by LEFT JOIN usergroups g ON g.usergroup_id = t.assigned_to_usergroup_id LEFT JOIN attachment_tbl a ON a.reply_id = t.task_id "
+    Private Const TaskSelect As String = "SELECT task_id, task_title, assigned_to_user_id, assigned_to_usergroup_id, assigned_by_user_id, content_id, content_language, priority, status, description, start_date, due_date, state, task_type_id, language_id, created_by, date_created FROM tasks "
 
-    ''' <summary>Runs the object's own insert (SerializeAddSqlData fills the command).</summary>
-    Public Sub AddSerializeData(ByVal data As ISerializeData)
-        RunSerialized(AddressOf data.SerializeAddSqlData)
-    End Sub
-
-    ''' <summary>Runs the object's own update (SerializeUpdateSqlData fills the command).</summary>
-    Public Sub UpdateSerializeData(ByVal data As ISerializeData)
-        RunSerialized(AddressOf data.SerializeUpdateSqlData)
-    End Sub
-
-    Private Delegate Sub SerializeCommand(ByRef cmd As SqlCommand)
-
-    Private Sub RunSerialized(ByVal fill As SerializeCommand)
-        Using conn As New SqlConnection(m_objRI.ConnectionString)
-            Dim cmd As New SqlCommand() With {.Connection = conn, .CommandTimeout = Me.CommandTimeout}
-            fill(cmd)
-            cmd.Connection = conn
-            conn.Open()
-            cmd.ExecuteNonQuery()
-        End Using
-    End Sub
+    ''' <summary>The task, or an empty Collection when no task has this id.</summary>
+    Public Function GetTaskByID(ByVal TaskID As Long) As Collection
+        Return ReadLibraryRow(AddressOf ReadTask, TaskSelect & "WHERE task_id = @task_id", "@task_id", TaskID)
+    End Function
 
     ''' <summary>
-    ''' The where-clause of a task list: ReturnType.Tasks takes the task (secondId) or the tasks
-    ''' assigned to a user (firstId); ContentTasks the tasks of a content item (firstId) in a state
-    ''' (secondId, a number or a comma list) and of a user (thirdId); the group kinds the tasks of the
-    ''' groups listed (with thirdId as state for the WithState kinds, and secondId as the user for the
-    ''' AssignedToMe kinds); AssignedToUserForPreApproval a content item's tasks assigned to a user;
-    ''' BlogPosts the blog comments (task type 12); any other kind a content item's tasks of that type.
+    ''' Stores a new task from the keys of TaskObj (TaskTitle, ContentID, AssignedToUserID,
+    ''' AssignedToUserGroupID, AssignedByUserID, Priority, Status, StartDate, DueDate,
+    ''' Description), not started, created by the caller, and gives its id.
     ''' </summary>
-    Private Shared Function TaskFilter(ByVal firstId As Long, ByVal secondId As Object, ByVal thirdId As Long, ByVal groups As String, ByVal itemType As Integer, ByVal parameters As List(Of Object)) As String
-        Dim second As String = Convert.ToString(secondId)
-        parameters.AddRange({"@first", firstId, "@second", second, "@third", thirdId, "@groups", If(groups, "")})
-        Const states As String = "(@second = '' OR @second = '-1' OR t.state IN (SELECT id FROM dbo.splitid(@second, ',')))"
-        Select Case itemType
-            Case EkEnumeration.ReturnType.Tasks
-                Return "WHERE ((@second <> '-1' AND t.task_id = CAST(@second AS bigint)) OR (@second = '-1' AND (@first = -1 OR t.assigned_to_user_id = @first))) AND (@third = -1 OR t.state = @third)"
-            Case EkEnumeration.ReturnType.ContentTasks
-                Return "WHERE t.content_id = @first AND " & states & " AND (@third = -1 OR t.assigned_to_user_id = @third)"
-            Case EkEnumeration.ReturnType.GroupTasks, EkEnumeration.ReturnType.GroupTasksWithState
-                Return "WHERE t.assigned_to_usergroup_id IN (SELECT id FROM dbo.splitid(@groups, ',')) AND (@third = -1 OR t.state = @third)"
-            Case EkEnumeration.ReturnType.GroupTasksAssignedToMe, EkEnumeration.ReturnType.GroupTasksAssignedToMeWithState
-                Return "WHERE (t.assigned_to_user_id = CAST(@second AS bigint) OR t.assigned_to_usergroup_id IN (SELECT id FROM dbo.splitid(@groups, ','))) AND (@third = -1 OR t.state = @third)"
-            Case EkEnumeration.ReturnType.AssignedToUserForPreApproval
-                Return "WHERE t.content_id = @first AND t.assigned_to_user_id = CAST(@second AS bigint) AND (@third = -1 OR t.state = @third)"
-            Case EkEnumeration.ReturnType.BlogPosts
-                Return "WHERE t.task_type_id = 12 AND (@first = -1 OR t.content_id = @first)"
-            Case Else
-                parameters.AddRange({"@type", itemType})
-                Return "WHERE t.content_id = @first AND t.task_type_id = @type AND " & states
-        End Select
+    Public Function AddTask(ByVal TaskObj As Collection) As Long
+        Dim taskId As Long = GetTableMaxID("tasks", 1)
+        Dim contentId As Object = TaskIdValue(TaskObj, "ContentID")
+        ExecLibrarySql("INSERT INTO tasks (task_id, task_title, assigned_to_user_id, assigned_to_usergroup_id, assigned_by_user_id, content_id, content_language, priority, status, description, start_date, due_date, state, language_id, created_by, date_created, date_modified) " &
+                       "VALUES (@task_id, @task_title, @assigned_to_user_id, @assigned_to_usergroup_id, @assigned_by_user_id, @content_id, @content_language, @priority, @status, @description, @start_date, @due_date, @state, @language_id, @created_by, @date_created, @date_created)",
+                       "@task_id", taskId, "@task_title", TaskText(TaskObj, "TaskTitle"),
+                       "@assigned_to_user_id", TaskIdValue(TaskObj, "AssignedToUserID"), "@assigned_to_usergroup_id", TaskIdValue(TaskObj, "AssignedToUserGroupID"),
+                       "@assigned_by_user_id", TaskIdValue(TaskObj, "AssignedByUserID"), "@content_id", contentId,
+                       "@content_language", If(IsDBNull(contentId), CObj(DBNull.Value), GetValidLanguage(m_RequestInfo.ContentLanguage)),
+                       "@priority", TaskText(TaskObj, "Priority"), "@status", TaskText(TaskObj, "Status"), "@description", TaskText(TaskObj, "Description"),
+                       "@start_date", TaskDate(TaskObj, "StartDate"), "@due_date", TaskDate(TaskObj, "DueDate"),
+                       "@state", CInt(EkEnumeration.TaskState.NotStarted), "@language_id", GetValidLanguage(m_RequestInfo.ContentLanguage),
+                       "@created_by", m_RequestInfo.CallerId, "@date_created", DateTime.UtcNow)
+        Return taskId
     End Function
 
-    ''' <summary>Hands the tasks the filter selects (one row per attachment) to the list, in the given order.</summary>
-    Public Sub GetTaskCollection(ByVal firstId As Long, ByVal secondId As Long, ByVal thirdId As Long, ByVal groups As String, ByVal tasks As IGetTasks, ByVal itemType As Integer, ByVal orderBy As String, ByVal pageData As PageRequestData, ByVal folderIdList As String)
-        Dim parameters As New List(Of Object)
-        Dim sql As String = TaskSelect & TaskFilter(firstId, secondId, thirdId, groups, itemType, parameters)
-        If Not String.IsNullOrEmpty(folderIdList) Then
-            sql &= " AND t.folder_id IN (SELECT id FROM dbo.splitid(@folders, ','))"
-            parameters.AddRange({"@folders", folderIdList})
-        End If
-        sql &= " ORDER BY " & If(String.Equals(orderBy, "date", StringComparison.OrdinalIgnoreCase), "t.date_created DESC", "t.task_id") & ", a.attachment_id"
-        ReadTasks(sql, parameters, Sub(dr) tasks.GetTasksCollection(dr, m_objRI.UserId, False))
-    End Sub
-
-    Private Sub ReadTasks(ByVal sql As String, ByVal parameters As List(Of Object), ByVal handOn As Action(Of IDataReader))
-        Using conn As New SqlConnection(m_objRI.ConnectionString), cmd As New SqlCommand(sql, conn)
-            cmd.CommandTimeout = Me.CommandTimeout
-            For i As Integer = 0 To parameters.Count - 2 Step 2
-                cmd.Parameters.AddWithValue(CStr(parameters(i)), If(parameters(i + 1), DBNull.Value))
-            Next
-            conn.Open()
-            Using dr As SqlDataReader = cmd.ExecuteReader()
-                handOn(dr)
-            End Using
-        End Using
-    End Sub
-
-    ''' <summary>The ids (a comma list) of the tasks the filter selects; contentOnly keeps the tasks of content items.</summary>
-    Public Function GetTaskIDs(ByVal firstId As Long, ByVal secondId As Object, ByVal thirdId As Long, ByVal itemType As Integer, ByVal contentOnly As Boolean) As String
-        Dim parameters As New List(Of Object)
-        Dim sql As String = "SELECT t.task_id FROM tasks t " & TaskFilter(firstId, secondId, thirdId, "", itemType, parameters) & If(contentOnly, " AND t.content_id > 0", "") & " ORDER BY t.task_id"
-        Dim ids As New List(Of String)
-        ReadTasks(sql, parameters, Sub(dr)
-                                       While dr.Read()
-                                           ids.Add(Convert.ToString(dr(0)))
-                                       End While
-                                   End Sub)
-        Return String.Join(",", ids)
+    ''' <summary>Writes the keys of TaskObj (as AddTask takes them) over the task TaskObj("TaskID").</summary>
+    Public Function UpdateTaskByID(ByVal TaskObj As Collection) As Boolean
+        Return ExecLibrarySql("UPDATE tasks SET task_title = @task_title, assigned_to_user_id = @assigned_to_user_id, assigned_to_usergroup_id = @assigned_to_usergroup_id, assigned_by_user_id = @assigned_by_user_id, " &
+                              "content_id = @content_id, priority = @priority, status = @status, description = @description, start_date = @start_date, due_date = @due_date, date_modified = @date_modified WHERE task_id = @task_id",
+                              "@task_title", TaskText(TaskObj, "TaskTitle"),
+                              "@assigned_to_user_id", TaskIdValue(TaskObj, "AssignedToUserID"), "@assigned_to_usergroup_id", TaskIdValue(TaskObj, "AssignedToUserGroupID"),
+                              "@assigned_by_user_id", TaskIdValue(TaskObj, "AssignedByUserID"), "@content_id", TaskIdValue(TaskObj, "ContentID"),
+                              "@priority", TaskText(TaskObj, "Priority"), "@status", TaskText(TaskObj, "Status"), "@description", TaskText(TaskObj, "Description"),
+                              "@start_date", TaskDate(TaskObj, "StartDate"), "@due_date", TaskDate(TaskObj, "DueDate"),
+                              "@date_modified", DateTime.UtcNow, "@task_id", CLng(TaskObj("TaskID"))) > 0
     End Function
 
-    ''' <summary>The task as a Collection (TaskID, TaskTitle, ContentID, State, ...), empty when there is none.</summary>
-    Public Function GetTaskByID(ByVal taskId As Long) As Collection
-        Return ReadLibraryRow(Function(r) New Collection From {{Num(r, "task_id"), "TaskID"}, {Text(r, "task_title"), "TaskTitle"}, {Num(r, "content_id"), "ContentID"}, {Num(r, "content_language"), "ContentLanguage"}, {Num(r, "state"), "State"}, {Num(r, "assigned_to_user_id"), "AssignedToUserID"}, {Num(r, "assigned_to_usergroup_id"), "AssignedToUserGroupID"}, {Num(r, "task_type_id"), "TaskTypeID"}},
-            "SELECT task_id, task_title, content_id, content_language, state, assigned_to_user_id, assigned_to_usergroup_id, task_type_id FROM tasks WHERE task_id = @id", "@id", taskId)
-    End Function
-
-    Private Shared Function Num(ByVal r As IDataRecord, ByVal name As String) As Long
-        Return EkFunctions.ReadDbLong(r(name))
-    End Function
-
-    Private Shared Function Text(ByVal r As IDataRecord, ByVal name As String) As String
-        Return EkFunctions.ReadDbString(r(name))
-    End Function
-
-    Public Function DeleteTasks(ByVal taskIds As String) As Boolean
-        ExecLibrarySql("DELETE FROM attachment_tbl WHERE reply_id IN (SELECT id FROM dbo.splitid(@ids, ',')); DELETE FROM task_history WHERE task_id IN (SELECT id FROM dbo.splitid(@ids, ',')); DELETE FROM tasks WHERE task_id IN (SELECT id FROM dbo.splitid(@ids, ','))", "@ids", If(taskIds, ""))
+    ''' <summary>Deletes the tasks of the comma-separated id list, with their history.</summary>
+    Public Function DeleteTasks(ByVal TaskIDs As String) As Boolean
+        Dim ids As String = GetValididatedLongIntList(If(TaskIDs, ""))
+        ExecLibrarySql("DELETE FROM task_history WHERE task_id IN (SELECT id FROM SplitId(@task_ids, ',')); DELETE FROM tasks WHERE task_id IN (SELECT id FROM SplitId(@task_ids, ','))", "@task_ids", ids)
         Return True
     End Function
 
-    Public Function SetStateForTasks(ByVal taskIds As String, ByVal state As Integer) As Boolean
-        Return ExecLibrarySql("UPDATE tasks SET state = @state, date_modified = GETUTCDATE() WHERE task_id IN (SELECT id FROM dbo.splitid(@ids, ','))", "@state", state, "@ids", If(taskIds, "")) > 0
+    Private Shared Function ReadTask(ByVal dr As IDataRecord) As Collection
+        Dim task As New Collection
+        task.Add(CLng(dr("task_id")), "TaskID")
+        task.Add(EkFunctions.ReadDbString(dr("task_title")), "TaskTitle")
+        task.Add(ReadTaskId(dr("assigned_to_user_id")), "AssignedToUserID")
+        task.Add(ReadTaskId(dr("assigned_to_usergroup_id")), "AssignedToUserGroupID")
+        task.Add(ReadTaskId(dr("assigned_by_user_id")), "AssignedByUserID")
+        task.Add(ReadTaskId(dr("content_id")), "ContentID")
+        task.Add(ReadTaskId(dr("content_language")), "ContentLanguage")
+        task.Add(EkFunctions.ReadDbString(dr("priority")), "Priority")
+        task.Add(EkFunctions.ReadDbString(dr("status")), "Status")
+        task.Add(EkFunctions.ReadDbString(dr("description")), "Description")
+        task.Add(If(IsDBNull(dr("start_date")), "", CStr(dr("start_date"))), "StartDate")
+        task.Add(If(IsDBNull(dr("due_date")), "", CStr(dr("due_date"))), "DueDate")
+        task.Add(ReadTaskId(dr("state")), "State")
+        task.Add(ReadTaskId(dr("task_type_id")), "TaskType")
+        task.Add(ReadTaskId(dr("language_id")), "LanguageID")
+        task.Add(ReadTaskId(dr("created_by")), "CreatedBy")
+        task.Add(dr("date_created"), "DateCreated")
+        Return task
     End Function
 
-    ''' <summary>Assigns the tasks to a user (userType 0) or a group (1); gives the rows changed.</summary>
-    Public Function SetUserForTasks(ByVal taskIds As String, ByVal userType As Integer, ByVal user As Long, ByVal assignedBy As Long) As Integer
-        Dim column As String = If(userType = EkEnumeration.TaskUserType.IsGroup, "assigned_to_usergroup_id = @user, assigned_to_user_id = NULL", "assigned_to_user_id = @user, assigned_to_usergroup_id = NULL")
-        Return ExecLibrarySql("UPDATE tasks SET " & column & ", assigned_by_user_id = @by, date_modified = GETUTCDATE() WHERE task_id IN (SELECT id FROM dbo.splitid(@ids, ','))", "@user", user, "@by", assignedBy, "@ids", If(taskIds, ""))
+    Private Shared Function ReadTaskId(ByVal value As Object) As Long
+        Return If(IsDBNull(value), -1L, Convert.ToInt64(value))
     End Function
 
-    Public Function UnAssignContentForTasks(ByVal taskIds As String) As Integer
-        Return ExecLibrarySql("UPDATE tasks SET content_id = -1, date_modified = GETUTCDATE() WHERE task_id IN (SELECT id FROM dbo.splitid(@ids, ','))", "@ids", If(taskIds, ""))
-    End Function
-
-    ''' <summary>Marks the topic as just edited and counts its replies.</summary>
-    Public Sub UpdateLastEditForTopic(ByVal topicId As Long, ByVal languageId As Integer)
-        ExecLibrarySql("UPDATE content SET last_edit_date = GETUTCDATE() WHERE content_id = @id AND content_language = @language; UPDATE tasks SET current_reply_count = (SELECT COUNT(*) FROM tasks r WHERE r.content_id = @id AND r.task_type_id = 13) WHERE content_id = @id AND task_type_id = 13", "@id", topicId, "@language", languageId)
-    End Sub
-
-    ''' <summary>
-    ''' A page of a topic's replies (the page holding messageId when it is above 0), with each reply's
-    ''' attachments and its author's rank, handed to the list; moderated leaves out unapproved replies.
-    ''' </summary>
-    Public Sub GetTopicReplies(ByVal topicId As Long, ByVal boardId As Long, ByRef currentPage As Integer, ByVal messageId As Long, ByVal pageSize As Integer, ByRef totalPages As Integer, ByVal moderated As Boolean, ByVal replies As IGetTasks, ByVal languageId As Integer)
-        Dim total As Long = EkFunctions.ReadDbLong(ExecLibraryScalar("SELECT COUNT(*) FROM tasks WHERE content_id = @topic AND task_type_id = 13 AND (@language = 0 OR content_language = @language) AND (@moderated = 0 OR state <> @pending)", "@topic", topicId, "@language", languageId, "@moderated", moderated, "@pending", CInt(EkEnumeration.TaskState.Pending)))
-        If pageSize <= 0 Then pageSize = Math.Max(1, CInt(total))
-        totalPages = CInt(Math.Max(1, Math.Ceiling(total / pageSize)))
-        If messageId > 0 Then
-            Dim position As Long = EkFunctions.ReadDbLong(ExecLibraryScalar("SELECT COUNT(*) FROM tasks WHERE content_id = @topic AND task_type_id = 13 AND task_id <= @message", "@topic", topicId, "@message", messageId))
-            currentPage = CInt(Math.Max(1, Math.Ceiling(position / pageSize)))
+    ''' <summary>A numeric id of zero or more, else NULL (no user, group or content).</summary>
+    Private Shared Function TaskIdValue(ByVal TaskObj As Collection, ByVal Key As String) As Object
+        If EkFunctions.DoesKeyExist(TaskObj, Key) AndAlso EkFunctions.IsNumeric(TaskObj(Key)) AndAlso CLng(TaskObj(Key)) >= 0 Then
+            Return CLng(TaskObj(Key))
         End If
-        currentPage = Math.Min(Math.Max(1, currentPage), totalPages)
-        Dim sql As String = "SELECT p.task_id, p.task_title, p.assigned_to_user_id, p.assigned_to_usergroup_id, p.assigned_by_user_id, p.content_id, p.priority, p.status, p.description, p.start_date AS start_date_date, p.due_date AS due_date_date, p.date_created AS date_created_date, p.date_modified AS date_modified_date, p.state, p.created_by, p.language_id, p.content_language, p.display_name, p.email, p.uri, p.parentid, p.current_reply_count, r.user_rank_id, r.rank_name, r.icon_image, a.attachment_id, a.file_name AS File_name, a.file_path AS File_path, a.file_size, a.mime_type " &
-            "FROM (SELECT *, ROW_NUMBER() OVER (ORDER BY task_id) AS row_number FROM tasks WHERE content_id = @topic AND task_type_id = 13 AND (@language = 0 OR content_language = @language) AND (@moderated = 0 OR state <> @pending)) p " &
-            "LEFT JOIN applies_to_tbl x ON x.obj_id = p.created_by AND x.obj_type = @user_type AND x.target_type = @rank_type AND x.target_id IN (SELECT b.obj_id FROM applies_to_tbl b WHERE b.obj_type = @rank_type AND b.target_id = @board) LEFT JOIN user_rank_tbl r ON r.user_rank_id = x.target_id " &
-            "LEFT JOIN attachment_tbl a ON a.reply_id = p.task_id WHERE p.row_number BETWEEN @first AND @last ORDER BY p.task_id, a.attachment_id"
-        Dim parameters As New List(Of Object) From {"@topic", topicId, "@language", languageId, "@moderated", moderated, "@pending", CInt(EkEnumeration.TaskState.Pending), "@user_type", CInt(EkEnumeration.CMSObjectTypes.User), "@rank_type", CInt(EkEnumeration.CMSObjectTypes.UserRank), "@board", boardId, "@first", (currentPage - 1) * pageSize + 1, "@last", currentPage * pageSize}
-        ReadTasks(sql, parameters, Sub(dr) replies.GetTopicReplies(dr))
-    End Sub
-
-#Region "History"
-    ''' <summary>Stores a history note and gives its id (-1 for an empty note).</summary>
-    Public Function AddTaskHitoryChangeNote(ByVal note As String) As Long
-        If String.IsNullOrEmpty(note) Then Return -1
-        Dim id As Long = GetTableMaxID("task_history_note", 1)
-        ExecLibrarySql("INSERT INTO task_history_note (entry_id, history_note) VALUES (@id, @note)", "@id", id, "@note", note)
-        Return id
+        Return DBNull.Value
     End Function
 
-    ''' <summary>One history entry (with the note, when there is one) for each task listed.</summary>
-    Public Sub AddHistoryAndNoteForTasks(ByVal taskIds As String, ByVal actionById As Long, ByVal changeType As Integer, ByVal changeData As Long, ByVal note As String)
-        Dim noteId As Long = AddTaskHitoryChangeNote(note)
-        For Each taskId As String In (If(taskIds, "")).Split(","c).Where(Function(s) s.Trim().Length > 0)
-            ExecLibrarySql("INSERT INTO task_history (entry_id, task_id, action_by_id, change_type, change_data, change_date, change_note_id) VALUES (@entry, @task, @by, @type, @data, GETUTCDATE(), @note)",
-                "@entry", GetTableMaxID("task_history", 1), "@task", CLng(taskId.Trim()), "@by", actionById, "@type", changeType, "@data", changeData, "@note", noteId)
-        Next
-    End Sub
-
-    Public Function DeleteTaskHistory(ByVal taskId As Long) As Boolean
-        ExecLibrarySql("DELETE FROM task_history WHERE task_id = @id", "@id", taskId)
-        Return True
+    Private Shared Function TaskText(ByVal TaskObj As Collection, ByVal Key As String) As String
+        If EkFunctions.DoesKeyExist(TaskObj, Key) Then
+            Return EkFunctions.GetDbString(CStr(TaskObj(Key)), -1, False)
+        End If
+        Return ""
     End Function
 
-    ''' <summary>Hands the task's history, in the given order (default: by date), to the list.</summary>
-    Public Sub GetTaskHistoryForTaskID(ByVal taskId As Long, ByVal history As IGetTaskHistoryCol, ByVal orderBy As String)
-        Dim order As String = If(String.Equals(orderBy, "change_type", StringComparison.OrdinalIgnoreCase), "change_type", If(String.Equals(orderBy, "action_by_id", StringComparison.OrdinalIgnoreCase), "action_by_id", "change_date"))
-        ReadTasks("SELECT entry_id, task_id, action_by_id, change_type, change_data, change_date, change_note_id FROM task_history WHERE task_id = @id ORDER BY " & order, New List(Of Object) From {"@id", taskId}, Sub(dr) history.GetTaskHistoryCollection(dr))
-    End Sub
-#End Region
-
-    ''' <summary>The content item's title in the request's language, "" when there is none.</summary>
-    Public Function GetContentTitle(ByVal contentId As Long) As String
-        Return EkFunctions.ReadDbString(ExecLibraryScalar("SELECT content_title FROM content WHERE content_id = @id AND content_language = @language", "@id", contentId, "@language", m_objRI.ContentLanguage))
+    Private Shared Function TaskDate(ByVal TaskObj As Collection, ByVal Key As String) As Object
+        Dim value As DateTime
+        If EkFunctions.DoesKeyExist(TaskObj, Key) AndAlso DateTime.TryParse(CStr(TaskObj(Key)), value) Then
+            Return value
+        End If
+        Return DBNull.Value
     End Function
+
 End Class
