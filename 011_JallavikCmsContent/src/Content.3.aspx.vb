@@ -181,7 +181,7 @@ Partial Public Class EkContent
 			ResultXML &= "<rss xmlns:xsd=""http://www.w3.org/2001/XMLSchema"" xmlns:xsi=""http://www.w3.org/2001/XMLSchema-instance"" version=""2.0"">"
 			ResultXML &= "<channel>"
 
-			cCollection = pGetEcmCollection(CType(cCol("ColId"), Long), False, False, False, True, , False, "", False, Nothing, Nothing, "", "")
+			cCollection = pGetEcmCollection(CType(cCol("ColId"), Long), False, False, False, True, ContentResultType.Published, False, "", False, Nothing, Nothing, "", "")
 
 			If cCollection.Count <> 0 Then
 				ResultXML &= "<title>" & pEscapeChar(cCollection("CollectionTitle")) & "</title>"

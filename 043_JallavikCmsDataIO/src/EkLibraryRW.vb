@@ -161,9 +161,13 @@ Partial Public Class EkLibraryRW
                                End Function, "SELECT libtype_id, lib_type, extensions, make_relative FROM libtype ORDER BY " & orderColumn)
     End Function
 
-    ''' <summary>How many library items of each type a folder holds, all types together.</summary>
-    Public Function GetLibraryTypeCount(ByVal FolderId As Long) As Long
-        Return EkFunctions.ReadDbLong(ExecLibraryScalar("SELECT COUNT(*) FROM library WHERE parent_id = @parent_id", "@parent_id", FolderId))
+    ''' <summary>How many library items of each type a folder holds: the count under each type's name (e.g. "images").</summary>
+    Public Function GetLibraryTypeCount(ByVal FolderId As Long) As Collection
+        Dim counts As New Collection
+        For Each row As Collection In ReadLibraryRows(Function(dr) New Collection From {{EkFunctions.ReadDbString(dr("lib_type")), "Type"}, {EkFunctions.ReadDbLong(dr("item_count")), "Count"}}, "SELECT t.lib_type, COUNT(*) AS item_count FROM library l INNER JOIN libtype t ON t.libtype_id = l.libtype_id WHERE l.parent_id = @parent_id GROUP BY t.lib_type", "@parent_id", FolderId)
+            counts.Add(row("Count"), CStr(row("Type")))
+        Next
+        Return counts
     End Function
 
 #End Region

@@ -10,6 +10,10 @@ Namespace Common
             Return List.Add(item)
         End Function
 
+        Public Sub Remove(ByVal index As Integer)
+            List.RemoveAt(index)
+        End Sub
+
         Default Public ReadOnly Property Item(ByVal index As Integer) As ContentBase
             Get
                 Return CType(List(index), ContentBase)
