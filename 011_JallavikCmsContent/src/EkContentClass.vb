@@ -246,7 +246,7 @@ Partial Public Class EkContent
                 approvalMethod = contentapprovals("ApprovalMethod")
             End If
 
-            If approvalMethod = Approval.ApprovalType.Consecutive Then
+            If approvalMethod = EkEnumeration.FolderApprovalType.ForceAll Then
                 allowCheck = pIsUserInContentApprovalChain(cId, m_iCallerId)
             End If
 

@@ -185,14 +185,34 @@ Partial Public Class EkContentRW
         Return ReadList(AddressOf ReadMetaType, "SELECT meta_type_id, meta_name, meta_language, meta_required FROM metadata_type WHERE meta_language = @language AND (@folder = 0 OR meta_type_id IN (SELECT custom_field_id FROM custom_field_folder_tbl WHERE folder_id = @folder)) ORDER BY " & If(String.Equals(orderBy, "id", StringComparison.OrdinalIgnoreCase), "meta_type_id", "meta_name"), "@language", m_objRI.ContentLanguage, "@folder", folderId).ToArray()
     End Function
 
-    Public Function AddMetadataType(ByVal data As ContentMetaData, ByVal transaction As System.Data.Common.DbTransaction) As Long
+    Private Shared ReadOnly MetaColumns As New Dictionary(Of String, String) From {
+        {"MetaTypeName", "meta_name"}, {"MetaTagType", "meta_tag_type"}, {"MetaNameTitle", "meta_name_title"}, {"MetaDisplay", "meta_display"}, {"MetaRequired", "meta_required"},
+        {"MetaEditable", "meta_editable"}, {"MetaDefault", "meta_default"}, {"MetaSeparator", "meta_separator"}, {"MetaCaseSensitive", "meta_case_sensitive"}, {"MetaRemoveDuplicates", "meta_remove_dup"},
+        {"MetaSelectableText", "meta_selectable_text"}, {"SelectableOnly", "selectable_only"}, {"AllowMulti", "allow_multi"}, {"MetaAllowSearch", "meta_allow_search"}, {"ObjectType", "object_type"}}
+
+    ''' <summary>Adds the metadata type the Collection describes (MetaTypeName, MetaLanguage, MetaTagType, ...) and gives its id.</summary>
+    Public Function AddMetadataType(ByVal data As Collection, ByVal transaction As System.Data.Common.DbTransaction) As Long
         Dim id As Long = GetTableMaxID("metadata_type", 1)
-        ExecLibrarySql("INSERT INTO metadata_type (meta_type_id, meta_name, meta_language, meta_required, meta_tag_type) VALUES (@id, @name, @language, @required, 0)", "@id", id, "@name", If(data.TypeName, ""), "@language", If(data.Language > 0, data.Language, m_objRI.ContentLanguage), "@required", data.Required)
+        Dim columns As New List(Of String) From {"meta_type_id", "meta_language"}
+        Dim parameters As New List(Of Object) From {"@meta_type_id", id, "@meta_language", If(data.Contains("MetaLanguage"), data("MetaLanguage"), m_objRI.ContentLanguage)}
+        For Each pair In MetaColumns.Where(Function(p) data.Contains(p.Key))
+            columns.Add(pair.Value)
+            parameters.AddRange({"@" & pair.Value, If(data(pair.Key), DBNull.Value)})
+        Next
+        ExecLibrarySql("INSERT INTO metadata_type (" & String.Join(", ", columns) & ") VALUES (" & String.Join(", ", columns.Select(Function(c) "@" & c)) & ")", parameters.ToArray())
         Return id
     End Function
 
-    Public Function UpdateMetadataTypeByID(ByVal data As ContentMetaData, ByVal transaction As System.Data.Common.DbTransaction) As Boolean
-        Return ExecLibrarySql("UPDATE metadata_type SET meta_name = @name, meta_required = @required WHERE meta_type_id = @id AND meta_language = @language", "@id", data.TypeId, "@name", If(data.TypeName, ""), "@language", If(data.Language > 0, data.Language, m_objRI.ContentLanguage), "@required", data.Required) > 0
+    ''' <summary>Saves the values the Collection carries over the metadata type MetaTypeID in MetaLanguage.</summary>
+    Public Function UpdateMetadataTypeByID(ByVal data As Collection, ByVal transaction As System.Data.Common.DbTransaction) As Boolean
+        Dim sets As New List(Of String)
+        Dim parameters As New List(Of Object) From {"@id", CLng(data("MetaTypeID")), "@language", If(data.Contains("MetaLanguage"), data("MetaLanguage"), m_objRI.ContentLanguage)}
+        For Each pair In MetaColumns.Where(Function(p) data.Contains(p.Key))
+            sets.Add(pair.Value & " = @" & pair.Value)
+            parameters.AddRange({"@" & pair.Value, If(data(pair.Key), DBNull.Value)})
+        Next
+        If sets.Count = 0 Then Return False
+        Return ExecLibrarySql("UPDATE metadata_type SET " & String.Join(", ", sets) & " WHERE meta_type_id = @id AND meta_language = @language", parameters.ToArray()) > 0
     End Function
 #End Region
 

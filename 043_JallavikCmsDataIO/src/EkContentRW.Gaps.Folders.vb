@@ -258,3 +258,23 @@ Partial Public Class EkContentRW
 #End Region
 
 End Class
+
+Partial Public Class EkContentRW
+    ''' <summary>
+    ''' Moves the content item (every language, and its library entry) to the folder; an item that
+    ''' inherits permissions then inherits the new folder's. setOriginalFolder keeps the old folder
+    ''' as the item's original folder.
+    ''' </summary>
+    Public Sub MoveContentToFolder(ByVal contentId As Long, ByVal folderId As Long, ByVal setOriginalFolder As Boolean)
+        ExecLibrarySql("UPDATE content SET original_folder_id = CASE WHEN @keep = 1 THEN folder_id ELSE original_folder_id END, folder_id = @folder, inherit_permissions_from = CASE WHEN inherit_permissions = 1 THEN (SELECT CASE WHEN f.inherit_permissions = 1 THEN f.inherit_permissions_from ELSE f.folder_id END FROM content_folder_tbl f WHERE f.folder_id = @folder) ELSE inherit_permissions_from END WHERE content_id = @id; UPDATE library SET parent_id = @folder WHERE content_id = @id",
+            "@id", contentId, "@folder", folderId, "@keep", Convert.ToInt32(setOriginalFolder))
+    End Sub
+End Class
+
+Partial Public Class EkContentRW
+    ''' <summary>Saves the template's file name, kind, sub kind and description.</summary>
+    Public Sub UpdateTemplate(ByVal template As TemplateData)
+        ExecLibrarySql("UPDATE templates_tbl SET template_filename = @file, type = @type, subtype = @subtype, description = @description WHERE template_id = @id",
+            "@id", template.Id, "@file", If(template.FileName, ""), "@type", CInt(template.Type), "@subtype", CInt(template.SubType), "@description", If(template.Description, ""))
+    End Sub
+End Class

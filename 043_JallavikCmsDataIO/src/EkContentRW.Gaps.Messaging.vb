@@ -240,9 +240,13 @@ Partial Public Class EkContentRW
         {"OverwriteLib", "extra1_pvlg"}, {"AddFolders", "add_folders"}, {"EditFolders", "edit_folders"}, {"DeleteFolders", "delete_folders"},
         {"Collections", "navigation"}, {"EditProperties", "edit_properties"}, {"EditApprovals", "edit_approvals"}, {"EditQlinks", "edit_qlinks"}, {"TransverseFolder", "transverse_folder"}}
 
-    Private Shared Function Key(ByVal row As Hashtable, ByVal name As String) As Object
-        For Each k As Object In row.Keys
-            If String.Equals(Convert.ToString(k), name, StringComparison.OrdinalIgnoreCase) Then Return row(k)
+    ''' <summary>The value under the key (any case) of a permission row, a Hashtable or a keyed Collection.</summary>
+    Private Shared Function Key(ByVal row As Object, ByVal name As String) As Object
+        Dim keyed As Collection = TryCast(row, Collection)
+        If keyed IsNot Nothing Then Return If(keyed.Contains(name), keyed(name), Nothing)
+        Dim table As Hashtable = CType(row, Hashtable)
+        For Each k As Object In table.Keys
+            If String.Equals(Convert.ToString(k), name, StringComparison.OrdinalIgnoreCase) Then Return table(k)
         Next
         Return Nothing
     End Function
@@ -253,7 +257,7 @@ Partial Public Class EkContentRW
     End Function
 
     ''' <summary>The where-clause naming the row's item (FolderId or ContentId) and holder (UserID or UserGroupID).</summary>
-    Private Shared Function PermissionRow(ByVal row As Hashtable, ByVal parameters As List(Of Object)) As String
+    Private Shared Function PermissionRow(ByVal row As Object, ByVal parameters As List(Of Object)) As String
         parameters.AddRange({"@folder", IdOrNull(Key(row, "FolderId")), "@content", IdOrNull(Key(row, "ContentId")), "@user", IdOrNull(Key(row, "UserID")), "@group", IdOrNull(Key(row, "UserGroupID"))})
         Return "ISNULL(folder_id, -1) = ISNULL(@folder, -1) AND ISNULL(content_id, -1) = ISNULL(@content, -1) AND ISNULL(user_id, -1) = ISNULL(@user, -1) AND ISNULL(usergroup_id, -1) = ISNULL(@group, -1)"
     End Function
@@ -275,12 +279,13 @@ Partial Public Class EkContentRW
         Return ExecLibrarySql("DELETE FROM permissions_tbl WHERE " & PermissionRow(row, parameters), parameters.ToArray()) > 0
     End Function
 
-    Public Function DeleteItemPermissionv2_0(ByVal row As Hashtable) As Boolean
-        Return DeleteItemPermission(row)
+    Public Function DeleteItemPermissionv2_0(ByVal row As Collection) As Boolean
+        Dim parameters As New List(Of Object)
+        Return ExecLibrarySql("DELETE FROM permissions_tbl WHERE " & PermissionRow(row, parameters), parameters.ToArray()) > 0
     End Function
 
-    ''' <summary>Writes the flags the Hashtable carries over its row.</summary>
-    Public Function UpdateItemPermissionv2_0(ByVal row As Hashtable) As Boolean
+    ''' <summary>Writes the flags the row (FolderId or ContentId, UserID or UserGroupID, the flags by name) carries.</summary>
+    Public Function UpdateItemPermissionv2_0(ByVal row As Collection) As Boolean
         Dim parameters As New List(Of Object)
         Dim where As String = PermissionRow(row, parameters)
         Dim sets As New List(Of String)
@@ -299,7 +304,7 @@ Partial Public Class EkContentRW
         ExecLibrarySql(If(objectType = EkEnumeration.CMSObjectTypes.UserGroup, "DELETE FROM permissions_tbl WHERE usergroup_id = @id", "DELETE FROM permissions_tbl WHERE user_id = @id"), "@id", id)
     End Sub
 
-    Private Shared Function ToPermissionData(ByVal row As Hashtable) As PermissionData
+    Private Shared Function ToPermissionData(ByVal row As Object) As PermissionData
         Dim data As New PermissionData()
         data.CanAdd = EkFunctions.ReadDbBool(If(Key(row, "Add"), False))
         data.CanEdit = EkFunctions.ReadDbBool(If(Key(row, "Edit"), False))
@@ -310,7 +315,7 @@ Partial Public Class EkContentRW
         Return data
     End Function
 
-    Public Sub OnBeforeUpdatePermission(ByVal row As Hashtable)
+    Public Sub OnBeforeUpdatePermission(ByVal row As Collection)
         For Each strategy As PermissionStrategy In GetStrategies(Of PermissionStrategy)("Permission")
             Dim args As CmsEventArgs = StrategyArgs(0)
             strategy.OnBeforeUpdatePermissionData(ToPermissionData(row), args)
@@ -318,13 +323,13 @@ Partial Public Class EkContentRW
         Next
     End Sub
 
-    Public Sub OnAfterUpdatePermission(ByVal row As Hashtable)
+    Public Sub OnAfterUpdatePermission(ByVal row As Collection)
         For Each strategy As PermissionStrategy In GetStrategies(Of PermissionStrategy)("Permission")
             strategy.OnAfterUpdatePermissionData(ToPermissionData(row), StrategyArgs(0))
         Next
     End Sub
 
-    Public Sub OnBeforeDeletePermission(ByVal row As Hashtable)
+    Public Sub OnBeforeDeletePermission(ByVal row As Collection)
         For Each strategy As PermissionStrategy In GetStrategies(Of PermissionStrategy)("Permission")
             Dim args As CmsEventArgs = StrategyArgs(0)
             strategy.OnBeforeDeletePermissionData(ToPermissionData(row), args)
@@ -332,7 +337,7 @@ Partial Public Class EkContentRW
         Next
     End Sub
 
-    Public Sub OnAfterDeletePermission(ByVal row As Hashtable)
+    Public Sub OnAfterDeletePermission(ByVal row As Collection)
         For Each strategy As PermissionStrategy In GetStrategies(Of PermissionStrategy)("Permission")
             strategy.OnAfterDeletePermissionData(ToPermissionData(row), StrategyArgs(0))
         Next

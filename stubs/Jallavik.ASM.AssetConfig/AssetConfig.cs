@@ -143,6 +143,14 @@ namespace Jallavik.ASM.AssetConfig
 
         /// <summary>1 when the setting ek_LoadBalanced says the site runs on several servers.</summary>
         public int LoadBalanced => System.Configuration.ConfigurationManager.AppSettings["ek_LoadBalanced"] == "1" ? 1 : 0;
+
+        /// <summary>The folder uploaded assets are written to (attribute webSharePath), rooted or under the application.</summary>
+        [System.Configuration.ConfigurationProperty("webSharePath", DefaultValue = "assets\\")]
+        public string WebSharePath => (string)this["webSharePath"];
+
+        /// <summary>The file types the asset library takes, as a comma list of patterns (attribute fileTypes).</summary>
+        [System.Configuration.ConfigurationProperty("fileTypes", DefaultValue = "*.doc,*.docx,*.xls,*.xlsx,*.ppt,*.pptx,*.pdf,*.txt,*.rtf,*.jpg,*.jpeg,*.gif,*.png,*.zip")]
+        public string FileTypes => (string)this["fileTypes"];
     }
 
     /// <summary>File-type knowledge of the asset server.</summary>
@@ -197,6 +205,20 @@ namespace Jallavik.ASM.AssetConfig
         public static object StringToEnum(Type enumType, string value)
         {
             return Enum.Parse(enumType, value.Trim(), true);
+        }
+    }
+}
+
+namespace Jallavik.ASM.AssetConfig.Utilities
+{
+    /// <summary>Paths of the running application.</summary>
+    public static class UrlHelper
+    {
+        /// <summary>The application's physical root folder, ending in a separator.</summary>
+        public static string GetAppPhysicalPath()
+        {
+            string root = System.Web.HttpRuntime.AppDomainAppPath ?? System.AppDomain.CurrentDomain.BaseDirectory;
+            return root.EndsWith(System.IO.Path.DirectorySeparatorChar.ToString()) ? root : root + System.IO.Path.DirectorySeparatorChar;
         }
     }
 }
