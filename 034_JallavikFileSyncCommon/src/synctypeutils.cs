@@ -149,6 +149,7 @@ namespace Jallavik.FileSync.Common
 		InsertOrUpdate,
 		ComplexOperations,
 		DBObjectCreation,
+		LoadParallelEntityScopeModel,
 	}
 
 	public enum NonQueryStoredProcSampleExecutionResult
