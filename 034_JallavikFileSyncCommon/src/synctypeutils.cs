@@ -156,6 +156,8 @@ namespace Jallavik.FileSync.Common
 		Running,
 		Completed,
 		NotInitiated,
+		InProgress = Running,
+		NoInformation = NotInitiated,
 		Failed,
 	}
 
@@ -179,7 +181,8 @@ namespace Jallavik.FileSync.Common
 		InsertOrUpdate,
 		ComplexOperations,
 		DBObjectCreation,
-		ExecuteNonQueryStoredProc = ComplexOperations,
+		LoadParallelEntityScopeModel,
+		ExecuteNonQueryStoredProc = LoadParallelEntityScopeModel,
 	}
 
 	public enum NonQueryStoredProcSampleExecutionResult
@@ -644,6 +647,7 @@ namespace Jallavik.FileSync.Common
 		RemoteSessionStatistics,
 		DownloadCommunityStatistics_Success,
 		DownloadHashModeStatistics_Success,
+
 		// Codes 038 (Jallavik.Sync.Communication) reports besides the ones above.
 		AssetConfigInfoEnded,
 		AssetConfigInfoErrored,
@@ -698,6 +702,9 @@ namespace Jallavik.FileSync.Common
 		SyncProfileIssue,
 		UpdatedServerSyncDetail,
 		UpdatingLoadBalanceConfiguration,
+		// The names the database sync's data transform code gives two of the codes above.
+		StrategyProcessingError = StrategyExecutionError,
+		ProcessingDatabaseChanges = StrategyExecutionModifiedRows,
 		// The names 038 gives codes above.
 		AssetEnded = SyncAssetsEnded,
 		AssetErrored = SyncAssetsFailed,

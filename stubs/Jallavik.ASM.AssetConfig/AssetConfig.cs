@@ -14,7 +14,7 @@ namespace Jallavik.ASM.AssetConfig
 
     public enum PurgeHistoryType { Document, AllHistory }
 
-    public enum ActionToPerform { tran, publish, tran_publish, distribute, dist, dist_to_pdf, Delete, actionDeleteFolder, Category, Forum_Notify, PDF_Manager_Write, Delete_Jallavik_Communities_Folder, FolderSecurityChange }
+    public enum ActionToPerform { tran, publish, tran_publish, distribute, dist, dist_to_pdf, Delete, actionDeleteFolder, Category, Forum_Notify, PDF_Manager_Write, Delete_Jallavik_Communities_Folder, FolderSecurityChange, DeleteLibrary }
 
     public enum ConfigType
     {
@@ -143,6 +143,14 @@ namespace Jallavik.ASM.AssetConfig
 
         /// <summary>1 when the setting ek_LoadBalanced says the site runs on several servers.</summary>
         public int LoadBalanced => System.Configuration.ConfigurationManager.AppSettings["ek_LoadBalanced"] == "1" ? 1 : 0;
+
+        /// <summary>The folder uploaded assets are written to (attribute webSharePath), rooted or under the application.</summary>
+        [System.Configuration.ConfigurationProperty("webSharePath", DefaultValue = "assets\\")]
+        public string WebSharePath => (string)this["webSharePath"];
+
+        /// <summary>The file types the asset library takes, as a comma list of patterns (attribute fileTypes).</summary>
+        [System.Configuration.ConfigurationProperty("fileTypes", DefaultValue = "*.doc,*.docx,*.xls,*.xlsx,*.ppt,*.pptx,*.pdf,*.txt,*.rtf,*.jpg,*.jpeg,*.gif,*.png,*.zip")]
+        public string FileTypes => (string)this["fileTypes"];
     }
 
     /// <summary>File-type knowledge of the asset server.</summary>
@@ -155,6 +163,7 @@ namespace Jallavik.ASM.AssetConfig
         public static string GetPublishAssetName(string storedName, string publishName) => string.IsNullOrEmpty(publishName) ? storedName ?? "" : publishName;
 
         public static string GetExtensionFromName(string fileName) => Path.GetExtension(fileName ?? "").TrimStart('.').ToLowerInvariant();
+        public static string GetExtensionFromNameWithDot(string fileName) => GetExtensionFromName(fileName).Length == 0 ? "" : "." + GetExtensionFromName(fileName);
 
         public static string GetMimeTypeForExt(string extension) => System.Web.MimeMapping.GetMimeMapping("file." + (extension ?? "").TrimStart('.'));
 
@@ -196,6 +205,20 @@ namespace Jallavik.ASM.AssetConfig
         public static object StringToEnum(Type enumType, string value)
         {
             return Enum.Parse(enumType, value.Trim(), true);
+        }
+    }
+}
+
+namespace Jallavik.ASM.AssetConfig.Utilities
+{
+    /// <summary>Paths of the running application.</summary>
+    public static class UrlHelper
+    {
+        /// <summary>The application's physical root folder, ending in a separator.</summary>
+        public static string GetAppPhysicalPath()
+        {
+            string root = System.Web.HttpRuntime.AppDomainAppPath ?? System.AppDomain.CurrentDomain.BaseDirectory;
+            return root.EndsWith(System.IO.Path.DirectorySeparatorChar.ToString()) ? root : root + System.IO.Path.DirectorySeparatorChar;
         }
     }
 }

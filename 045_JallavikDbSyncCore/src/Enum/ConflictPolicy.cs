@@ -23,6 +23,11 @@ namespace Jallavik.DbSync.Core.Enum
         //     Specifies that the source (remote) row always wins a conflict.
         [EnumMember]
         SourceWins = 2,
+
+        // The names 033 (Jallavik.DbSync.Framework) gives the same policies.
+        AppHandledConflict = ApplicationDefined,
+        ClientWins = DestinationWins,
+        ServerWins = SourceWins,
         // The names 038 gives the policies (the uploading side is the local one, the destination).
         UploadAlwaysWins = DestinationWins,
         DownloadAlwaysWins = SourceWins,

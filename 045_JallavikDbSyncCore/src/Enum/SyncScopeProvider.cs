@@ -46,6 +46,20 @@ namespace Jallavik.DbSync.Core.Enum
         GroupsSync,
         [EnumMember]
         CollectionSync,
+        // Providers 033 (Jallavik.DbSync.Framework) names apart from the ones above.
+        [EnumMember]
+        MultipleSync,
+        [EnumMember]
+        FilteringProvider,
+        [EnumMember]
+        FileSystem,
+        [EnumMember]
+        IsApp,
+        [EnumMember]
+        ModelAndContentAndFolder,
+        [EnumMember]
+        ModelOnly,
+
         // Providers 038 (Jallavik.Sync.Communication) loads a scope model for, apart from the ones above.
         [EnumMember]
         LanguageScopeProvider,
@@ -57,6 +71,11 @@ namespace Jallavik.DbSync.Core.Enum
         ForumScopeProvider,
         [EnumMember]
         FolderThemeScopeProvider,
+        // The names 033 gives the providers above.
+        Preview = PreviewSync,
+        Default = FullSync,
+        UsersOnly = UsersSync,
+        CustomOnly = CustomSync,
         // The names 038 gives the providers above.
         Initial = FullInitialSync,
         Eksync = FullSync,
