@@ -24,6 +24,7 @@ namespace Jallavik.Cms.Localization
         /// Content of an asset content type (a file), exported apart from other content.
         /// </summary>
         Asset,
+        ImageAsset,
         /// <summary>
         /// Kinds that the localization export, import and taxonomy lists name.
         /// </summary>
@@ -34,7 +35,6 @@ namespace Jallavik.Cms.Localization
         ContentVersion,
         ContentMetadata,
         DmsAssetVersion,
-        ImageAsset,
         MediaAsset,
         Analytics,
         Folder,
