@@ -197,9 +197,9 @@ Partial Public Class EkModule
                         ' Inherited content takes its permissions from the folder it inherits
                         ' from, so the users are read from that folder.
                         If ContentData("Inherited") Then
-                            GroupUsers = UserBase.GetUsersWithPermission(ContentData("InheritedFrom"), "folder", "edit")
+                            GroupUsers = ContentBase.GetUsersWithPermission(ContentData("InheritedFrom"), "folder", "edit")
                         Else
-                            GroupUsers = UserBase.GetUsersWithPermission(TaskObj("ContentID"), "content", "edit")
+                            GroupUsers = ContentBase.GetUsersWithPermission(TaskObj("ContentID"), "content", "edit")
                         End If
                         For Each UsersWithPermission In GroupUsers
                             ' Rows with an empty user id are skipped, as is the assigner.

@@ -51,9 +51,11 @@ Partial Public Class EkModule
     ''' A calendar permission of the user: IsAdmin (Id 0) is the admin right; Edit (Id an event)
     ''' is edit permission on the event's folder (its content's, or the calendar's root folder);
     ''' EventTypes (Id a calendar) is edit permission on the calendar's root folder; CalendarID and
-    ''' NewEvent (Id a calendar) are add permission there. An unknown calendar or event gives False.
+    ''' NewEvent (Id a calendar) are add permission there. An unknown calendar or event, or a user
+    ''' who is not logged in (0), gives False.
     ''' </summary>
     Private Function DoesUserHavePermissions(ByVal Id As Long, ByVal PermissionType As String, ByVal UserId As Long) As Boolean
+        If UserId <= 0 Then Return False
         Dim moduleData As New EkModuleRW(m_RequestInfo)
         Select Case LCase(PermissionType)
             Case "isadmin"

@@ -179,9 +179,9 @@ Partial Public Class EkModule
                     ' Content that inherits permissions has no rights of its own, so editors are
                     ' read from the folder named in InheritedFrom.
                     If ContentRs("Inherited") Then
-                        Users = ObjEkUser.GetUsersWithPermission(ContentRs("InheritedFrom"), "folder", "edit")
+                        Users = ObjEkContent.GetUsersWithPermission(ContentRs("InheritedFrom"), "folder", "edit")
                     Else
-                        Users = ObjEkUser.GetUsersWithPermission(TaskObj("ContentID"), "content", "edit")
+                        Users = ObjEkContent.GetUsersWithPermission(TaskObj("ContentID"), "content", "edit")
                     End If
                     For Each UserRs In Users
                         ' Rows with an empty UserID are skipped. IDs are compared as strings, so
@@ -246,9 +246,9 @@ Partial Public Class EkModule
             If EkFunctions.IsNumeric(ContentID) And CStr(ContentID) <> "0" Then
                 ContentRs = ObjEkContent.GetContentByID(ContentID, False, False, True)
                 If ContentRs("Inherited") Then
-                    Users = ObjEkUser.GetUsersWithPermission(ContentRs("InheritedFrom"), "folder", "edit")
+                    Users = ObjEkContent.GetUsersWithPermission(ContentRs("InheritedFrom"), "folder", "edit")
                 Else
-                    Users = ObjEkUser.GetUsersWithPermission(ContentID, "content", "edit")
+                    Users = ObjEkContent.GetUsersWithPermission(ContentID, "content", "edit")
                 End If
                 For Each User In Users
                     If ADIntegration = 0 Or (User.Item("Domain") = "") Then

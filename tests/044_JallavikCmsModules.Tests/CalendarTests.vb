@@ -1,0 +1,46 @@
+Imports System.Reflection
+Imports Jallavik.Cms.Common
+Imports Jallavik.Cms.Modules
+Imports Xunit
+
+''' <summary>
+''' Adding a calendar event: the checks that run before any database is reached, and the
+''' recurrence rule that spreads a recurring event over its dates.
+''' </summary>
+Public Class CalendarTests
+
+    Private Shared Function NewEvent(ByVal startTime As DateTime, ByVal endTime As DateTime) As Collection
+        Dim calendarEvent As New Collection()
+        calendarEvent.Add(3L, "CalendarID")
+        calendarEvent.Add(startTime, "StartTime")
+        calendarEvent.Add(endTime, "EndTime")
+        calendarEvent.Add(0L, "RecursionID")
+        Return calendarEvent
+    End Function
+
+    <Fact>
+    Public Sub AnEventEndingBeforeItStartsIsRefused()
+        Dim calendar As New EkModule(New EkRequestInformation())
+        Dim refused As Exception = Assert.ThrowsAny(Of Exception)(Function() calendar.AddCalendarEvent(NewEvent(New DateTime(2024, 5, 2, 10, 0, 0), New DateTime(2024, 5, 1, 9, 0, 0))))
+        Assert.Contains("Start Date should be before End Date.", refused.Message)
+        Assert.Contains("Start Time should be before End Time.", refused.Message)
+    End Sub
+
+    <Fact>
+    Public Sub AVisitorWhoIsNotLoggedInMayNotAddEvents()
+        Dim calendar As New EkModule(New EkRequestInformation())
+        Dim refused As Exception = Assert.ThrowsAny(Of Exception)(Function() calendar.AddCalendarEvent(NewEvent(New DateTime(2024, 5, 1, 9, 0, 0), New DateTime(2024, 5, 1, 10, 0, 0))))
+        Assert.Equal("The current user does not have permissions for this request", refused.Message)
+    End Sub
+
+    <Fact>
+    Public Sub MonthlyByWeekdayRepeatsTheSameWeekdayOfTheSameWeek()
+        ' 14 May 2024 is the second Tuesday of May: the event recurs on the second Tuesday of
+        ' each month until the end date.
+        Dim dates As String = CStr(GetType(EkModule).GetMethod("DateList_MonthlyByWeekday", BindingFlags.NonPublic Or BindingFlags.Instance) _
+            .Invoke(New EkModule(New EkRequestInformation()), New Object() {New DateTime(2024, 5, 14), New DateTime(2024, 8, 31)}))
+        Assert.Equal(New DateTime() {New DateTime(2024, 5, 14), New DateTime(2024, 6, 11), New DateTime(2024, 7, 9), New DateTime(2024, 8, 13)},
+                     dates.Split(","c).Select(Function(d) DateTime.Parse(d)).ToArray())
+    End Sub
+
+End Class

@@ -1,0 +1,114 @@
+Imports System.Xml
+Imports Jallavik.Cms
+Imports Jallavik.Cms.Common
+Imports Jallavik.Cms.Modules
+Imports Xunit
+
+''' <summary>
+''' The form results that SerializeFormData and CreateHistogramFormDataXml write, from a field
+''' list, submissions and histogram rows handed in, so no database is reached.
+''' </summary>
+Public Class FormResultsTests
+
+    Private Shared Function Field(ByVal name As String, ByVal type As String, Optional ByVal datalist As String = Nothing) As FormFieldDefinition
+        Dim definition As New FormFieldDefinition()
+        definition.FieldName = name
+        definition.Datatype = type
+        definition.DatalistName = datalist
+        Return definition
+    End Function
+
+    Private Shared Function Answer(ByVal name As String, ByVal value As String) As FormFieldDataItem
+        Dim item As New FormFieldDataItem()
+        item.FieldName = name
+        item.DataValue = value
+        Return item
+    End Function
+
+    ''' <summary>A histogram row: the field name, then "value" plus five characters, "," and "hits/total" for each answer.</summary>
+    Private Shared Function Histogram(ByVal ParamArray entries() As String) As ArrayList
+        Return New ArrayList() From {New ArrayList(entries)}
+    End Function
+
+    Private Shared Function Form() As FormData
+        Dim data As New FormData()
+        data.Title = "Survey"
+        data.Description = "Tell us"
+        Return data
+    End Function
+
+    <Fact>
+    Public Sub SubmissionsAreWrittenOneElementAnAnswerWithTheFieldList()
+        Dim fields As New FormFieldList()
+        fields.Fields = New FormFieldDefinition() {Field("Colors", "choice"), Field("Name", "string")}
+        Dim submission As New FormSubmittedData()
+        submission.FormDataID = 7
+        submission.DateSubmitted = New DateTime(2024, 3, 1)
+        submission.DataItems = New FormFieldDataItem() {Answer("Colors", "red,blue"), Answer("Name", "Ann & Bob")}
+
+        Dim xml As New XmlDocument()
+        xml.LoadXml(New EkModule(New EkRequestInformation()).SerializeFormData(Form(), New FormSubmittedData() {submission}, fields))
+
+        Assert.Equal("Survey", xml.SelectSingleNode("/Form/Title").InnerText)
+        Dim data As XmlNode = xml.SelectSingleNode("/Form/SubmittedData/Data[@form_data_id='7']")
+        ' A choice field's answers are split on commas, one element each; other values stay whole.
+        Assert.Equal(2, data.SelectNodes("Colors").Count)
+        Assert.Equal("blue", data.SelectNodes("Colors")(1).InnerText)
+        Assert.Equal("Ann & Bob", data.SelectSingleNode("Name").InnerText)
+        Assert.NotNull(xml.SelectSingleNode("/Form/ektdesignpackage_list/fieldlist/field[@name='Colors']"))
+    End Sub
+
+    <Fact>
+    Public Sub NumberFieldStatisticsListEveryOptionOfItsDatalist()
+        Dim fields As New FormFieldList()
+        fields.Fields = New FormFieldDefinition() {Field("Rating", "number", "stars"), Field("Other", "number", "other")}
+        Dim stars As New FormFieldDatalist()
+        stars.Name = "stars"
+        Dim one As New FormFieldDatalistItem()
+        one.DataValue = "1"
+        Dim two As New FormFieldDatalistItem()
+        two.DataValue = "2"
+        stars.DatalistItems = New FormFieldDatalistItem() {one, two}
+        Dim other As New FormFieldDatalist()
+        other.Name = "other"
+        fields.Datalists = New FormFieldDatalist() {other, stars}
+
+        Dim xml As New XmlDocument()
+        xml.LoadXml(New EkModule(New EkRequestInformation()).SerializeFormData(Form(), Nothing, fields, Histogram("rating", "200001,3/10"), Nothing))
+
+        ' The histogram row is matched to the field whatever its case, the field to its own
+        ' datalist by name, and an option no one chose is listed with zero counts.
+        Dim items As XmlNodeList = xml.SelectNodes("/Form/StatsData/Rating/item")
+        Assert.Equal(2, items.Count)
+        Assert.Equal("1", items(0).Attributes("value").Value)
+        Assert.Equal("0", items(0).Attributes("hitCount").Value)
+        Assert.Equal("2", items(1).Attributes("value").Value)
+        Assert.Equal("3", items(1).Attributes("hitCount").Value)
+        Assert.Equal("10", items(1).Attributes("totalCount").Value)
+    End Sub
+
+    <Fact>
+    Public Sub PollReportCountsEachAnswerAndTheRespondentsWhoChoseNone()
+        Dim poll As New Collection()
+        poll.Add(12L, "FormID")
+        poll.Add("Favourite", "FormTitle")
+        poll.Add("", "FormDescription")
+        poll.Add("2024-03-01", "LastEditDate")
+        Dim questions As New Hashtable()
+        questions("Color") = "Which color?"
+
+        Dim xml As New XmlDocument()
+        xml.LoadXml(New EkModule(New EkRequestInformation()).CreateHistogramFormDataXml(poll, 0, Histogram("Color", "Red00001,3/10", "Blue00002,5/10"), questions))
+
+        Dim data As XmlNode = xml.SelectSingleNode("/Form/SubmittedData/Data")
+        Assert.Equal("10", data.Attributes("totalCount").Value)
+        Dim items As XmlNodeList = data.SelectNodes("Color/item")
+        Assert.Equal(3, items.Count)
+        Assert.Equal("Red", items(0).Attributes("value").Value)
+        Assert.Equal("5", items(1).Attributes("totalCount").Value)
+        ' Ten responded and eight chose a color: two chose none.
+        Assert.Equal("2", items(2).Attributes("totalCount").Value)
+        Assert.Equal("Which color?", xml.SelectSingleNode("/Form/ektdesignpackage_list/fieldlist/field[@name='Color']/@title").Value)
+    End Sub
+
+End Class
