@@ -1,0 +1,42 @@
+Imports System.Reflection
+Imports System.Xml
+Imports Jallavik.Cms
+Imports Jallavik.Cms.Common
+Imports Jallavik.Cms.Content
+Imports Xunit
+
+Public Class ContentTests
+
+    Private Shared Function NewContent() As EkContent
+        Return New EkContent(New EkRequestInformation())
+    End Function
+
+    <Fact>
+    Public Sub ContentHtmlIsCleanedIntoXhtml()
+        Dim xhtml As String = NewContent().ConvertHtmlContenttoXHTML("<P>Fish &amp; chips<br>caf&eacute; &nbsp;<img src=a.gif><p>two")
+        Dim doc As New XmlDocument()
+        doc.LoadXml("<root>" & xhtml & "</root>")
+        Assert.Equal(2, doc.GetElementsByTagName("p").Count)
+        Assert.Contains("<br />", xhtml)
+        Assert.Contains("&#233;", xhtml)
+        Assert.Contains("<img src=""a.gif"" />", xhtml)
+    End Sub
+
+    <Fact>
+    Public Sub RelativeLinksGetTheInsertedPathAndOthersStay()
+        Dim html As String = "<img src=""a b.gif""><img src=""http://x.org/y.gif""><img alt=""none"">"
+        Dim result As String = NewContent().ModifyAttributeValue(html, "img", "src", "site/")
+        Assert.Equal("<img src=""site/a_b.gif""><img src=""http://x.org/y.gif""><img alt=""none"">", result)
+    End Sub
+
+    ''' <summary>The names ObjectFactory loads the content, blog and forum strategies by resolve to 011's classes.</summary>
+    <Theory>
+    <InlineData("Jallavik.Cms.Content.CmsContentStrategy, Jallavik.Cms.Content", GetType(CmsContentStrategy))>
+    <InlineData("Jallavik.Cms.Content.CmsBlogStrategy, Jallavik.Cms.Content", GetType(CmsBlogStrategy))>
+    <InlineData("Jallavik.Cms.Content.CmsForumStrategy, Jallavik.Cms.Content", GetType(CmsForumStrategy))>
+    Public Sub StrategiesLoadByTheNamesObjectFactoryGives(ByVal typeName As String, ByVal expected As Type)
+        Dim load As MethodInfo = GetType(ObjectFactory).GetMethod("LoadStrategy", BindingFlags.NonPublic Or BindingFlags.Static).MakeGenericMethod(GetType(Object))
+        Assert.IsType(expected, load.Invoke(Nothing, New Object() {typeName}))
+    End Sub
+
+End Class
