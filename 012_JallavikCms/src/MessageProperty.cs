@@ -12,7 +12,22 @@ namespace Jallavik.Cms
         Subject,
         FolderId,
         RecipientUserId,
-        IsRead
+        IsRead,
+        /// <summary>
+        /// The names the private message DAL uses: the first ones name the members above, the others are columns of the message views.
+        /// </summary>
+        DateCreated = Date,
+        FolderID = FolderId,
+        ToUserID = RecipientUserId,
+        FromUserID = FromUserId,
+        ReadStatus = IsRead,
+        FromUserDisplayName = IsRead + 1,
+        FromUserDeleted,
+        ToUserDisplayName,
+        RecipientId,
+        Ext_Values,
+        Message,
+        RecipientExt_Values
     }
 
     #endregion

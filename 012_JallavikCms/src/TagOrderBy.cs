@@ -6,6 +6,11 @@ namespace Jallavik.Cms
         /// TaggedCount is 0 and the default.
         /// </summary>
         TaggedCount,
-        Text
+        Text,
+        /// <summary>
+        /// The names the tag list callers use.
+        /// </summary>
+        Usage = TaggedCount,
+        Tag = Text
     }
 }

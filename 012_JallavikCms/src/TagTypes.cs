@@ -17,6 +17,14 @@ namespace Jallavik.Cms
         /// <value>4</value>
         LibraryDefault = 4,
         /// <value>8</value>
-        ContentDefault = 8
+        ContentDefault = 8,
+        /// <summary>
+        /// The tag kinds by the object type they tag.
+        /// </summary>
+        Undefined = All,
+        User = UserDefault,
+        CommunityGroup = GroupDefault,
+        Content = ContentDefault,
+        Calendar = 16
     }
 }

@@ -62,9 +62,9 @@ namespace Jallavik.Cms.DataIO
             return this.Content.GetQuicklink(link, contentId, contentLanguage, contentType, host, stagingDomain, productionDomain, isPrivate, string.Empty);
         }
 
-        protected string GetQuicklink(string link, long contentId, Int32 contentLanguage, Int32 contentType, String host, bool isPrivate, string productionDomain, string stagingDomain, string aliasLink)
+        protected string GetQuicklink(string filename, long contentId, Int32 languageId, Int32 contentType, String hostUrl, bool isPrivate, string productionHostDomainName, string stagingHostDomainName, string contentAlias)
         {
-            return this.Content.GetQuicklink(link, contentId, contentLanguage, contentType, host, stagingDomain, productionDomain, isPrivate, aliasLink);
+            return this.Content.GetQuicklink(filename, contentId, languageId, contentType, hostUrl, stagingHostDomainName, productionHostDomainName, isPrivate, contentAlias);
         }
 
         /// <summary>

@@ -37,6 +37,11 @@ namespace Jallavik.Cms.Commerce
         /// Indicates whether the item is enabled.
         /// </summary>
         , IsEnabled
+        /// <summary>
+        /// The names the targeting rule's country list uses.
+        /// </summary>
+        , Active = IsEnabled
+        , Order = IsEnabled + 1
     }
 	#endregion
 }

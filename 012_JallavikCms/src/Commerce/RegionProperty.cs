@@ -11,6 +11,10 @@ namespace Jallavik.Cms.Commerce
         CountryId,
         AlphaCode,
         Name,
-        IsEnabled
+        IsEnabled,
+        /// <summary>
+        /// The name the targeting rule's region list uses.
+        /// </summary>
+        Active = IsEnabled
     }
 }

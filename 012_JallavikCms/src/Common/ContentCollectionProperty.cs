@@ -24,6 +24,14 @@ namespace Jallavik.Cms.Common
         IsPublished,
         IsApprovalRequired,
         [Browsable(false), EditorBrowsable(EditorBrowsableState.Never)]
-        HasBeenPublished
+        HasBeenPublished,
+        /// <summary>
+        /// The names the collection DAL uses.
+        /// </summary>
+        Published = IsPublished,
+        Recursive = HasBeenPublished + 1,
+        EditorFName,
+        EditorLName,
+        DynamicReplicationMethod
     }
 }

@@ -45,7 +45,21 @@ namespace Jallavik.Cms.Common
         ProduvtionDomainName,
         LastEditDate,
         InheritedFrom,
-        FolderPath
+        FolderPath,
+        /// <summary>
+        /// The names the content DAL uses: the first ones name the members above, the others are columns of the content views.
+        /// </summary>
+        EditorFirstName = LastEditorFirstName,
+        EditorLastName = LastEditorLastName,
+        StagingHostDomainName = StagingDomainName,
+        ProductionHostDomainName = ProduvtionDomainName,
+        EndDateAction = EndDateActionType,
+        XmlInheritedFrom = InheritedFrom,
+        CollectionOrder = FolderPath + 1,
+        ExpireAction,
+        IsPermissionsInherited,
+        TemplateName,
+        TemplateFileName
     }
 
 }

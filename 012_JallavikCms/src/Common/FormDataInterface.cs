@@ -9,7 +9,17 @@ namespace Jallavik.Cms.Common
     {
         Id, LangId, SubmissionsLimited, AllowedNumberOfSubmissions,
         DateCreated, Title, FolderId, ContentStatus, MailTo, MailFrom,
-        MailCC, MailSubject, AutoFill
+        MailCC, MailSubject, AutoFill,
+        /// <summary>
+        /// The names the form DAL uses: the first ones name the members above, the others are columns of the form view.
+        /// </summary>
+        FormId = Id,
+        LanguageId = LangId,
+        Autofill = AutoFill,
+        LiveOnly = SubmissionsLimited,
+        NumberOfSubmissions = AllowedNumberOfSubmissions,
+        ContentTeaser = AutoFill + 1,
+        StoreDataTo
     }
 
     /// <summary>
@@ -18,5 +28,10 @@ namespace Jallavik.Cms.Common
     public enum FormSubmittedProperty
     {
         FormDataId, FormId, UserId, DateSubmitted,
+        /// <summary>
+        /// The names the form DAL uses.
+        /// </summary>
+        Id = FormDataId,
+        LanguageId = DateSubmitted + 1
     }
 }

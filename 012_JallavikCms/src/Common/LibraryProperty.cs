@@ -19,6 +19,23 @@ namespace Jallavik.Cms.Common
         ParentId,
         LanguageId,
         Searchable,
-        LibType
+        LibType,
+        /// <summary>
+        /// The names the library DAL uses: the first ones name the members above, the others are columns of the library view.
+        /// </summary>
+        DateCreated = CreatedDate,
+        Type = LibType,
+        Title = LibType + 1,
+        FileName,
+        EditorFirstName,
+        EditorLastName,
+        LockContentLink,
+        OriginalLibraryId,
+        ContentSubType,
+        Relative,
+        FolderName,
+        IsPrivate,
+        Teaser,
+        Html
     }
 }

@@ -18,6 +18,33 @@ namespace Jallavik.Cms.Common
         IsEnabled,
         LanguageId,
         TaxonomyLanguageId,
-        TaxonomyDisplayOrder
+        TaxonomyDisplayOrder,
+        /// <summary>
+        /// The names the taxonomy DAL uses: the first ones name the members above, the others are the taxonomy's own columns.
+        /// </summary>
+        PropertyId = Id,
+        PropertyName = Name,
+        PropertyValue = Value,
+        DataType = ValueType,
+        PropertyStyleType = DisplayValueType,
+        TaxonomyLanguage = TaxonomyLanguageId,
+        BaseId = TaxonomyDisplayOrder + 1,
+        TaxonomyParentId,
+        TaxonomyLevel,
+        TaxonomyName,
+        TaxonomyPath,
+        TaxonomyType,
+        TaxonomyCreateDate,
+        TaxonomyItemCount,
+        TaxonomyIdPath,
+        TaxonomyDescription,
+        TemplateId,
+        TemplateInherited,
+        TemplateInheritedFrom,
+        FolderId,
+        Image,
+        CategoryUrl,
+        Visible,
+        HasChildren
     }
 }

@@ -38,6 +38,24 @@ namespace Jallavik.Cms.Common
         UserCount,
         // Names the data layer (043) sorts groups by.
         Path,
-        MembershipGroup
+        MembershipGroup,
+        /// <summary>
+        /// The names the user group DAL uses for the members above.
+        /// </summary>
+        UserName = Username,
+        FirstName = UserFirstName,
+        LastName = UserLastName,
+        Email = UserEmailAddress1,
+        DisplayName = UserDisplayName,
+        Avatar = UserAvatar,
+        Address = UserAddress,
+        Latitude = UserLatitude,
+        Longitude = UserLongtitude,
+        MemberShipUser = IsMembershipUser,
+        Count = UserCount,
+        GroupPath = UserGroupPath,
+        UserGroupDescription = GroupDescription,
+        IsMemberShipGroup = IsMembershipGroup,
+        MemberShipGroup = MembershipGroup
     }
 }

@@ -24,6 +24,24 @@ namespace Jallavik.Cms.Content
         /// <summary>
         /// The type of object the metadata is applied to
         /// </summary>
-        ObjectType
+        ObjectType,
+        /// <summary>
+        /// The names the metadata type DAL uses: the first ones name the members above, the others are columns of the metadata type view.
+        /// </summary>
+        Required = Requried,
+        MetaDataObjectType = ObjectType,
+        Title = ObjectType + 1,
+        DefaultValue,
+        TagType,
+        IsEditable,
+        Separator,
+        CaseSensitive,
+        RemoveDuplicate,
+        IsSearchAllowed,
+        IsDisplayable,
+        IsSelectableOnly,
+        AllowMultiple,
+        SelectableText,
+        MetaDataVisibility
     }
 }

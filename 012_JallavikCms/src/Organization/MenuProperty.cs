@@ -14,7 +14,12 @@ namespace Jallavik.Cms.Organization
         AssociatedFolders,
         AssociatedTemplates,
         LanguageId,
-        ImageOverride
+        ImageOverride,
+        /// <summary>
+        /// The names the menu DAL uses.
+        /// </summary>
+        Lang = LanguageId,
+        FolderId = ImageOverride + 1
     }
 
     /// <summary>
@@ -29,6 +34,34 @@ namespace Jallavik.Cms.Organization
         MenuId,
         MenuName,
         LanguageId,
-        ItemDescription
+        ItemDescription,
+        /// <summary>
+        /// The names the menu DAL uses: the first ones name the members above, the others are columns of the menu item view.
+        /// </summary>
+        Id = ItemId,
+        Language = LanguageId,
+        ParentMenuName = MenuName,
+        ParentId = ItemDescription + 1,
+        OrderLocation,
+        Href,
+        Target,
+        ImagePath,
+        ImageOverride,
+        MenuImagePath,
+        MenuImageOverride,
+        FolderId,
+        Template,
+        AssociatedFolderIds,
+        AssociatedTemplateNames,
+        ContentTitle,
+        FileName,
+        Private,
+        AliasPageName,
+        FileName2,
+        LinkType,
+        LibTitle,
+        ContentType,
+        ProductionHost,
+        StagingHost
     }
 }

@@ -134,7 +134,28 @@ namespace Jallavik.Cms.Organization
         DateCreated,
         ItemCount,
         HasChildren,
-        TaxonomyDisplayOrder
+        TaxonomyDisplayOrder,
+        /// <summary>
+        /// The names the taxonomy DAL uses: the first ones name the members above, the others are columns of its views.
+        /// </summary>
+        BaseId = Id,
+        TaxonomyParentId = ParentId,
+        TaxonomyLevel = Level,
+        TaxonomyLanguage = LanguageId,
+        TaxonomyName = Name,
+        TaxonomyPath = Path,
+        TaxonomyType = Type,
+        TaxonomyCreateDate = DateCreated,
+        TaxonomyItemCount = ItemCount,
+        RecursiveParentId = TaxonomyDisplayOrder + 1,
+        TaxonomyIdPath,
+        TaxonomyDescription,
+        TemplateInherited,
+        TemplateInheritedFrom,
+        FolderId,
+        Image,
+        CategoryUrl,
+        Visible
     }
 
     /// <summary>
@@ -155,6 +176,17 @@ namespace Jallavik.Cms.Organization
         DateCreated,
         DateModified,
         Title,
-        TaxonomyItemDisplayOrder
+        TaxonomyItemDisplayOrder,
+        /// <summary>
+        /// The names the taxonomy item DAL uses: the first ones name the members above; ParentId is the item's taxonomy apart from TaxonomyId, which the recursive list maps to the ancestor.
+        /// </summary>
+        ContentLanguage = LanguageId,
+        AddedByUserId = AssignedByUserId,
+        TaxonomyTitle = TaxonomyName,
+        TaxonomyContentLanguage = TaxonomyLanguageId,
+        ReferenceOrder = TaxonomyItemDisplayOrder,
+        ParentId = TaxonomyItemDisplayOrder + 1,
+        ContentType,
+        ContentSubtype
     }
 }

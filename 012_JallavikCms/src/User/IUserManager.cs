@@ -523,7 +523,19 @@ namespace Jallavik.Cms.User
 		/// Whether the account has been activated. ActivateUserAccount changes this state for
 		/// pending registrations.
 		/// </summary>
-		IsActivated
+		IsActivated,
+		/// <summary>
+		/// The names the user DAL uses: the first ones name the members above, the others are columns of the user view.
+		/// </summary>
+		Username = UserName,
+		HashSalt = LoginIdentification,
+		IsAcceptedTerms = AcceptedTerms,
+		IsCommunityMember = IsMemberShip,
+		DisableMessaging = IsDisableMessage,
+		AuthenticationTokenExpires = IsActivated + 1,
+		LastPasswordChangeDate,
+		Description,
+		DateModified
 	}
 	/// <summary>
 	/// Names the fields that a UserCustomPropertyFilter can match on: the property Id, its Name, or

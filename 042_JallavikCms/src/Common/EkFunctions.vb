@@ -757,6 +757,14 @@ Public Class EkFunctions
         Return FormatDisplayDate(Value, CultureInfo.CurrentCulture.LCID, TimeZone)
     End Function
 
+    ''' <summary>A date for display in the user's time zone, in the given format (the current culture's when empty); empty for no date.</summary>
+    Public Shared Function FormatDisplayDate(ByVal Value As Object, ByVal TimeZone As String, ByVal Format As String) As String
+        If String.IsNullOrEmpty(Format) Then Return FormatDisplayDate(Value, TimeZone)
+        Dim result As DateTime = ReadDbDate(Value)
+        If result = DateTime.MinValue OrElse result = DateTime.MaxValue Then Return String.Empty
+        Return ConvertDateTimeUtcToClient(result, TimeZone).ToString(Format)
+    End Function
+
     ''' <summary>A date as an XML element: its ISO text, with year, month, day, hour, minute and second attributes.</summary>
     Public Shared Function GetDateXML(ByVal Value As DateTime, ByVal TagName As String) As String
         Return String.Format(CultureInfo.InvariantCulture, "<{0} year=""{1}"" month=""{2}"" day=""{3}"" hour=""{4}"" minute=""{5}"" second=""{6}"">{7}</{0}>", _

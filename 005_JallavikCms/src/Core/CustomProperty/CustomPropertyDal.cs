@@ -7,6 +7,7 @@ using Jallavik.Cms.Common;
 
 namespace Jallavik.Cms.Core.CustomProperty
 {
+    using System = global::System;
     /// <summary>
     /// Data access for custom properties and their per-language value lists, all through stored
     /// procedures. Each read opens and closes its own connection. The Ordinal_ fields below are

@@ -58,7 +58,7 @@ namespace Jallavik.Cms.Core.System
         /// </summary>
         private TemplateData GetTemplate(EkEnumeration.TemplateType type, EkEnumeration.TemplateSubType subType)
         {
-            var content = new Content.EkContent(RequestInformation);
+            var content = new Jallavik.Cms.Content.EkContent(RequestInformation);
             var templateList = content.GetCommunityTemplate(type);
 
             foreach (var template in templateList)

@@ -18,6 +18,10 @@ namespace Jallavik.Cms.Content.Targeting
         /// <summary>
         /// Indicates whether the Segment is global
         /// </summary>
-        IsGlobal
+        IsGlobal,
+        /// <summary>
+        /// The segment's rules, stored as JSON.
+        /// </summary>
+        Data
     }
 }

@@ -17,5 +17,9 @@ namespace Jallavik.Cms.Content.Targeting
         /// Flag to determine if this targeted content is tied to a specific page.
         /// </summary>
         IsGlobal,
+        /// <summary>
+        /// The page layout of the targeted content, stored as XML.
+        /// </summary>
+        PageData
     }
 }

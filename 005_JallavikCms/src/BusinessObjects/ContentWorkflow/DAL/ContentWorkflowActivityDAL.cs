@@ -287,10 +287,10 @@ namespace Jallavik.Cms.BusinessObjects.ContentWorkflow.DAL
             // so a row never names both.
             switch (activityData.UserType)
             {
-                case ContentWorkflowUserType.USER:
+                case ContentWorkflowUserType.User:
                     set_usergroup = "user_id = " + entity_id + "  , usergroup_id = null";
                     break;
-                case ContentWorkflowUserType.GROUP:
+                case ContentWorkflowUserType.Group:
                     set_usergroup = "usergroup_id = " + entity_id + "  , user_id = null";
                     break;
             }
@@ -299,7 +299,7 @@ namespace Jallavik.Cms.BusinessObjects.ContentWorkflow.DAL
             set_taskorder = "set approval_order = " + activityData.ApprovalOrder;
             // Only the row with the same approval order is updated, and it keeps that order;
             // last_edit_date is set to the current UTC time.
-            sql += "update approval_tbl " + set_taskorder + " ,  " + set_usergroup + " ,  last_edit_date = " + EkFunctions.FormatDate(System.DateTime.UtcNow.ToString(), this.RequestInformation.ProviderInvariantName) +
+            sql += "update approval_tbl " + set_taskorder + " ,  " + set_usergroup + " ,  last_edit_date = " + EkFunctions.FormatDate(System.DateTime.UtcNow, this.RequestInformation.ProviderInvariantName.ToString()) +
                                 "  where " + where + " and  approval_order = " + activityData.ApprovalOrder;
 
             try

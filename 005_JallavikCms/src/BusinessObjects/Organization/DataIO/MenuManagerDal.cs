@@ -254,7 +254,7 @@ namespace Jallavik.Cms.BusinessObjects.Organization.DataIO
                                     // curItem, is what ends up in the tree. The indexer throws
                                     // KeyNotFoundException if the first set held no menu with that
                                     // id.
-                                    if (curItem.Type == EkEnumeration.MenuItemType.Submenu)
+                                    if (curItem.Type == EkEnumeration.MenuItemType.SubMenu)
                                     {
                                         menuItems[curItem.ItemId].Id = curItem.Id;
                                         menuItems[curItem.ItemId].ItemId = curItem.ItemId;
@@ -624,7 +624,7 @@ namespace Jallavik.Cms.BusinessObjects.Organization.DataIO
             menuItemData.ImageOverride = EkFunctions.ReadDbBool(reader["mti_item_image_override"]);
             // For submenu items, Id is replaced with the target menu's id (ItemId), so the item
             // can be matched with the menu record it points to.
-            if (EkFunctions.ReadDbWholeNumber(reader["mti_item_type"]) == Convert.ToInt32(EkEnumeration.MenuItemType.Submenu))
+            if (EkFunctions.ReadDbWholeNumber(reader["mti_item_type"]) == Convert.ToInt32(EkEnumeration.MenuItemType.SubMenu))
             {
                 menuItemData.Id = menuItemData.ItemId;
             }
@@ -760,7 +760,7 @@ namespace Jallavik.Cms.BusinessObjects.Organization.DataIO
 
             switch (menuItemType)
             {
-                case EkEnumeration.MenuItemType.Submenu:
+                case EkEnumeration.MenuItemType.SubMenu:
                     var itemType = typeof(T);
                     menuItemData = GetSubMenuItemFromReader(reader);
                     // Id is swapped for the target menu id only when the caller asks for
@@ -1108,7 +1108,7 @@ namespace Jallavik.Cms.BusinessObjects.Organization.DataIO
 
                     return linkMenuItemData;
 
-                case EkEnumeration.MenuItemType.Submenu:
+                case EkEnumeration.MenuItemType.SubMenu:
                     var subMenuItemData = new SubMenuData();
                     PopulateMenuItemProperties(reader, subMenuItemData);
                     return subMenuItemData;

@@ -35,7 +35,7 @@ namespace Jallavik.Cms.Content.Targeting.Rules {
 			Community.ITag api = ObjectFactory.GetTag();
 			// Tags are fetched for the current user's id as a User object type, then scanned for
 			// the chosen tag id.
-			TagData[] userTags = api.GetObjectTags(api.RequestInformation.UserId, EkEnumeration.CMSObjectTypes.User);
+			TagData[] userTags = api.GetObjectTags(api.RequestInformation.UserId, EkEnumeration.CMSObjectTypes.User).ToArray();
 			foreach (TagData currentTag in userTags) {
 				if (tagId == currentTag.Id) {
 					return true;

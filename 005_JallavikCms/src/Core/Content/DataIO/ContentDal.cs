@@ -1059,7 +1059,7 @@ namespace Jallavik.Cms.Core.Content.DataIO
                 // Outside an HTTP request, the asset service is not called and the extension taken
                 // from the handle stays. Inside a request, the service result overwrites the
                 // extension and sets the icon, image and MIME type.
-                if (System.Web.HttpContext.Current != null)
+                if (global::System.Web.HttpContext.Current != null)
                 {
                     AssetManagement.AssetManagementService service = new AssetManagement.AssetManagementService();
                     AssetFileInformation fileInformation = service.GetFileInformation(dataObject.AssetData.Version);

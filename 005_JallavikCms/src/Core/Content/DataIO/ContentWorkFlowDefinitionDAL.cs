@@ -1,6 +1,7 @@
 namespace Jallavik.Cms.Core.Content.DataIO
 {
-    using System;
+    using global::System;
+    using System = global::System;
     using global::System.Collections.Generic;
     using global::System.Data.Common;
     using global::System.Data.SqlClient;

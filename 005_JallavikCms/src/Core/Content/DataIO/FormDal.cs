@@ -468,10 +468,10 @@ namespace Jallavik.Cms.Core.Content.DataIO
                     for (int fieldIndex = lastIndex; fieldIndex >= 0; fieldIndex--)
                     {
                         // count the number of collection items and sum the string lengths
-                        if (submittedData.DataItems[fieldIndex].DataValue is System.Collections.IEnumerable)
+                        if (submittedData.DataItems[fieldIndex].DataValue is global::System.Collections.IEnumerable)
                         {
                             // cast the value to a string array:
-                            var items = ((System.Collections.IEnumerable)submittedData.DataItems[fieldIndex].DataValue).Cast<object>().Select(x => x.ToString()).ToArray();
+                            var items = ((global::System.Collections.IEnumerable)submittedData.DataItems[fieldIndex].DataValue).Cast<object>().Select(x => x.ToString()).ToArray();
 
                             // Create a string builder so the items can be joined together.
                             int arraySize = items.Length;

@@ -55,7 +55,7 @@ namespace Jallavik.Cms.Content.Targeting.Rules
         {
         }
         /// <summary />
-        public NumericOperatorField(string value, string caption, string localeRef) : base(new LocalizableValue(value, caption, localeRef))
+        public NumericOperatorField(string value, string caption, string localeRef = "") : base(new LocalizableValue(value, caption, localeRef))
         {
             AddOperator("EQ", ekmsg.GetMessage("generic is"), "is");
             AddOperator("NE", ekmsg.GetMessage("generic isnot"), "is not");

@@ -137,7 +137,7 @@ namespace Jallavik.Cms.Content.Targeting.Rules
         }
 
         /// <summary />
-        public virtual StringField AddStringField(string key, string name, string localeRef)
+        public virtual StringField AddStringField(string key, string name, string localeRef = "")
         {
             // The key is both the dictionary key and the field's Value, so it must be unique
             // within Fields or Add throws.
@@ -155,7 +155,7 @@ namespace Jallavik.Cms.Content.Targeting.Rules
         }
 
         /// <summary />
-        public virtual NumericField AddNumericField(string key, string name, string localeRef)
+        public virtual NumericField AddNumericField(string key, string name, string localeRef = "")
         {
             var field = new NumericField(new LocalizableValue(key, name, localeRef));
             this.Fields.Add(key, field);

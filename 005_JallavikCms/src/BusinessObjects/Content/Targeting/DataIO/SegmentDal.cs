@@ -166,7 +166,7 @@ namespace Jallavik.Cms.BusinessObjects.Content.Targeting.DataIO
             segment.Name = EkFunctions.ReadDbString(reader["Name"]);
             // A DBNull column gives an empty string here, and Newtonsoft returns null for empty
             // input, which leaves Rules null rather than an empty list.
-            segment.Rules = JsonConvert.DeserializeObject<List<Rules.Rule>>(reader["data"].ToString());
+            segment.Rules = JsonConvert.DeserializeObject<List<Jallavik.Cms.Content.Targeting.Rules.Rule>>(reader["data"].ToString());
             segment.IsGlobal = EkFunctions.ReadDbBool(reader["IsGlobal"]);
             return segment;
         }

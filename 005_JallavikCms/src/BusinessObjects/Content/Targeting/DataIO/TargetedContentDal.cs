@@ -202,7 +202,7 @@ namespace Jallavik.Cms.BusinessObjects.Content.Targeting.DataIO
             SegmentData segment = new SegmentData();
             segment.Id = EkFunctions.ReadDbLong(reader["SegmentId"]);
             segment.Name = EkFunctions.ReadDbString(reader["SegmentName"]);
-            segment.Rules = JsonConvert.DeserializeObject<List<Rules.Rule>>(reader["SegmentData"].ToString());
+            segment.Rules = JsonConvert.DeserializeObject<List<Jallavik.Cms.Content.Targeting.Rules.Rule>>(reader["SegmentData"].ToString());
             segment.IsGlobal = EkFunctions.ReadDbBool(reader["SegmentIsGlobal"]);
             return segment;
         }

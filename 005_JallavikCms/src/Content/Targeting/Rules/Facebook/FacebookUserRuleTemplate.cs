@@ -9,6 +9,7 @@ using Jallavik.Facebook.Graph;
 
 namespace Jallavik.Cms.Content.Targeting.Rules.Facebook
 {
+    using Utilities = Jallavik.Facebook.Graph.Utilities;
     /// <summary>
     /// Shared base for rules on the signed-in user's social profile. It sets up the operator field,
     /// group, text and title from the property type.
