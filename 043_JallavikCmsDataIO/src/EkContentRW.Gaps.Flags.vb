@@ -73,7 +73,7 @@ Partial Public Class EkContentRW
     ''' <summary>How often each option was chosen for the object, most first.</summary>
     Public Function GetFlaggedRank(ByVal objectId As Long) As FlaggedRankData()
         Return ReadList(Function(r) New FlaggedRankData With {.FlagItemId = Num(r, "flag_item_id"), .FlagItemName = Text(r, "flag_item_name"), .Count = CInt(Num(r, "flag_count"))},
-            "SELECT o.flag_item_id, MAX(i.flag_item_name) AS flag_item_name, COUNT(*) AS flag_count FROM flag_object_tbl o LEFT JOIN flag_item_tbl i ON i.flag_item_id = o.flag_item_id GROUP BY o.flag_item_id, o.flag_object_id HAVING o.flag_object_id = @id ORDER BY COUNT(*) DESC", "@id", objectId).ToArray()
+            "SELECT o.flag_item_id, MAX(i.flag_item_name) AS flag_item_name, COUNT(*) AS flag_count FROM flag_object_tbl o LEFT JOIN flag_item_tbl i ON i.flag_item_id = o.flag_item_id WHERE o.flag_object_id = @id GROUP BY o.flag_item_id ORDER BY COUNT(*) DESC", "@id", objectId).ToArray()
     End Function
 
     ''' <summary>The definition (all when id is -1) in the request's language, with its options when asked.</summary>
