@@ -31,7 +31,7 @@ namespace Jallavik.FileSync.Common
             _writerType = type;
         }
 
-        public static NonVerboseWriter GetNewInstance(int displayIntervalMinutes, WriterType type)
+        public static NonVerboseWriter GetNewInstance(int displayIntervalMinutes, WriterType type = WriterType.Debug)
         {
             return new NonVerboseWriter(displayIntervalMinutes, type);
         }

@@ -110,7 +110,7 @@ namespace Jallavik.FileSync.Common
             return GetPropertyValues(statefulObject, maxLength, LogLevel.Normal);
         }
 
-        public static string GetPropertyValues(object statefulObject, int maxLength, int logLevel)
+        public static string GetPropertyValues(object statefulObject, int maxLength = int.MaxValue, int logLevel = LogLevel.Normal)
         {
             if (!LogLevel.Allowed(logLevel)) return "<increase log level>";
 

@@ -169,7 +169,7 @@ namespace Jallavik.FileSync.Common
         /// <summary>
         /// Copies profile related properties from this instance to the passed in SyncProfile instance.
         /// </summary>
-        public void CopyTo(BasicSyncProfile profile, bool local)
+        public void CopyTo(BasicSyncProfile profile, bool local = true)
         {
             //This method is used to retrieve local/remote site configuration.
             try

@@ -322,7 +322,7 @@ namespace Jallavik.FileSync.Common
         /// <param name="isMultisiteStaged">bool to set on returned object</param>
         /// <param name="isSyncRunning">bool to set on returned object</param>
         /// <returns>An SyncServerInfo object, persumably to be put on the remote server's data relationship list</returns>
-        public static SyncServerInfo CreateInstanceForRemoteServer(SyncServerInfo remoteServerInfo, BasicSyncProfile syncParams, bool isMultisiteStaged, bool isSyncRunning)
+        public static SyncServerInfo CreateInstanceForRemoteServer(SyncServerInfo remoteServerInfo, BasicSyncProfile syncParams, bool isMultisiteStaged = false, bool isSyncRunning = false)
         {
             var result = new SyncServerInfo();
 
@@ -451,7 +451,7 @@ namespace Jallavik.FileSync.Common
         /// <param name="isMultisiteStaged">bool to set on returned object</param>
         /// <param name="isSyncRunning">bool to set on returned object</param>
         /// <returns>An SyncServerInfo object, persumably to be put on the local server's data relationship list</returns>
-        public static SyncServerInfo CreateInstanceForLocalServer(SyncServerInfo remoteServerInfo, BasicSyncProfile syncParams, bool isMultisiteStaged, bool isSyncRunning)
+        public static SyncServerInfo CreateInstanceForLocalServer(SyncServerInfo remoteServerInfo, BasicSyncProfile syncParams, bool isMultisiteStaged = false, bool isSyncRunning = false)
         {
             var result = new SyncServerInfo();
 

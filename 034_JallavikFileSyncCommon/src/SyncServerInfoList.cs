@@ -150,7 +150,7 @@ namespace Jallavik.FileSync.Common
 		/// Filters on the local database as above and also on the remote database. Entries with an
 		/// empty RemoteConnectionInfo are kept whatever remoteConnectionInfo is.
 		/// </summary>
-		public void Load(string sitePath, string connectionInfo, string remoteConnectionInfo, List<SiteConfigurationData> siteConfigEntries)
+		public void Load(string sitePath, string connectionInfo, string remoteConnectionInfo, List<SiteConfigurationData> siteConfigEntries = null)
 		{
 			DebugWriter.WriteLine("serverinfo", string.Format("Loading based on sitePath={0}, connectionInfo={1} and remoteConnectionInfo={2}", sitePath, ConnStringParser.GetSecureString(connectionInfo), ConnStringParser.GetSecureString(remoteConnectionInfo)), 2);
 			XDocument xDocument = null;

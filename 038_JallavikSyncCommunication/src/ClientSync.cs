@@ -59,17 +59,17 @@ namespace Jallavik.Sync.Communication
         /// The returned ids are passed back to the after-run update, so the two calls belong to one
         /// run.
         /// </summary>
-        EntitySyncStatusIds UpdateSyncDetailsInDatabaseBeforeSyncRun(BasicSyncProfile profile, ISiteDBCommonData siteDbCommonData, bool updateSyncStatus);
+        EntitySyncStatusIds UpdateSyncDetailsInDatabaseBeforeSyncRun(BasicSyncProfile profile, ISiteDBCommonData siteDbCommonData, bool updateSyncStatus = false);
 
-        void UpdateSyncDetailsInDatabaseAfterSyncRun(BasicSyncProfile profile, EntitySyncStatusIds entitySyncStatusIds, ISiteDBCommonData siteDbCommonData, bool updateSyncStatus);
+        void UpdateSyncDetailsInDatabaseAfterSyncRun(BasicSyncProfile profile, EntitySyncStatusIds entitySyncStatusIds, ISiteDBCommonData siteDbCommonData, bool updateSyncStatus = false);
 
-        void UpdateSyncDetailsInDatabaseOnError(BasicSyncProfile profile, Exception ex, bool updateSyncStatus);
+        void UpdateSyncDetailsInDatabaseOnError(BasicSyncProfile profile, Exception ex, bool updateSyncStatus = false);
 
         /// <summary>
         /// The ref flags tell the caller whether watcher enabling and indexing pause ran, so the
         /// later cleanup undoes only what was done.
         /// </summary>
-        void ExecuteSyncActivities(T envelope, bool? hasJallavikScope, SiteConfigurationData remoteSiteConfigData, SiteConfigurationData siteConfigData, ref bool enableLoadBalanceWatchersExecuted, ref bool pauseContinueIndexingExecuted, bool executePreSyncLoadBalancerActions);
+        void ExecuteSyncActivities(T envelope, bool? hasJallavikScope, SiteConfigurationData remoteSiteConfigData, SiteConfigurationData siteConfigData, ref bool enableLoadBalanceWatchersExecuted, ref bool pauseContinueIndexingExecuted, bool executePreSyncLoadBalancerActions = false);
 
         /// <summary>
         /// Takes the original direction, because the direction in effect may have changed during

@@ -130,7 +130,7 @@ namespace Jallavik.Sync.Communication
                 bool hasForms = false;
 
                 // hasAssets and hasForms are set by the call but not used afterwards.
-                processManager.ExecuteSyncActivities(localEnvelope, _collectionSyncHandler.HasJallavikScope, _collectionSyncHandler.RemoteSiteConfigData, _collectionSyncHandler.SiteConfigData, out hasAssets, out hasForms);
+                processManager.ExecuteSyncActivities(localEnvelope, _collectionSyncHandler.HasJallavikScope, _collectionSyncHandler.RemoteSiteConfigData, _collectionSyncHandler.SiteConfigData, ref hasAssets, ref hasForms);
 
                 processManager.UpdateSyncDetailsInDatabaseAfterSyncRun(_collectionSyncHandler.Envelope.SyncProfile, entitySyncStatusIds, SiteDBCommonData.GetInstance());
             }

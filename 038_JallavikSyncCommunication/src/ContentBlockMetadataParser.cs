@@ -37,7 +37,7 @@ namespace Jallavik.Sync.Communication
                 return;
             }
 
-            SiteConfigurationData siteConfigData = siteDbCommonData.SiteDbConfigList;
+            var siteConfigData = siteDbCommonData.SiteDbConfigList;
 
             List<ContentDependencyLink> extraLinks = new List<ContentDependencyLink>();
 

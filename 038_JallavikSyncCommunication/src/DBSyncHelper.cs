@@ -49,7 +49,7 @@ namespace Jallavik.Sync.Communication
         /// Once the class with SYNCRHONIZE is called, we'll have some data to work with. 
         /// </summary>
         /// <returns>Changes synchronized for devices and anchors.</returns>
-        internal static DataSyncStatisticsList RunDataSync(DataSyncRequest dataSyncRequest, ISyncProfile profile, string scopeName)
+        internal static DataSyncStatisticsList RunDataSync(DataSyncRequest dataSyncRequest, ISyncProfile profile, string scopeName = null)
         {
             DebugWriter.MarkMethodEntry("dbsync");
             

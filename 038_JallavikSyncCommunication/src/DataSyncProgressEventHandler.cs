@@ -1,6 +1,5 @@
 using Jallavik.DbSync.Core;
 using Jallavik.FileSync.Common;
-using Jallavik.FileSync.Common.EventArgument;
 
 namespace Jallavik.Sync.Communication
 {

@@ -264,8 +264,8 @@ namespace Jallavik.Sync.Communication
             contentBlockLink.ContentLinkDetail.SyncDetail.SyncProfile = new SyncProfileActions(parameters.Clone(parameters.RequestState) as BasicSyncProfile);
 
             // Only the first record is used; any further records are ignored.
-            contentBlockLink.ContentLinkDetail.SyncDetail.AddCriteria(contentId: result.Records[0].ContentId, contentLanguage: result.Records[0].LanguageId, physicalRelFolderPath: result.Records[0].PhysicalRelativeFolderPath,
-                                                                        isAsset: result.Records[0].IsAsset, assetId: result.Records[0].AssetId, assetVersion: result.Records[0].AssetVersion);
+            contentBlockLink.ContentLinkDetail.SyncDetail.AddCriteria(contentId: result.Records[0].ContentId, contentLanguage: result.Records[0].LanguageId, folderId: null, folderPath: result.Records[0].PhysicalRelativeFolderPath,
+                                                                        isAsset: result.Records[0].IsAsset, assetID: result.Records[0].AssetId, assetVersion: result.Records[0].AssetVersion, parentFolderIds: null, fileFolderType: null, fileRelativeUrl: null);
 
             DebugWriter.WriteLine("contentdp", string.Format("The ContentBlockDetail.SyncParameters is: {0}", StateExtractor.GetPropertyValues(contentBlockLink.ContentLinkDetail.SyncDetail, 300, 2)), LogLevels.Detailed);
         }

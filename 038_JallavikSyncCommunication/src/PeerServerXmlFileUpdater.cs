@@ -146,8 +146,8 @@ namespace Jallavik.Sync.Communication
             var remoteConnection = siteComClient.GetServerInfoSecured(
                 ServiceConfiguration.GetHostName(),
                 info.RemoteConnectionInfo,
-                isTypeLocal: false,
-                syncDirection: SyncDirection.Upload,
+                isLocal: false,
+                direction: SyncDirection.Upload,
                 sitePath: info.RemoteSiteAddress);
             if (remoteConnection != null)
             {

@@ -46,3 +46,33 @@ namespace Jallavik.Sync.Communication
         }
     }
 }
+
+namespace Jallavik.Sync.Communication
+{
+    using Jallavik.FileSync.Common;
+    using Jallavik.Sync.Communication.SyncCommunicationServiceReference;
+
+    /// <summary>Names of the actions a peer's site communication service runs (RemotePeerCallHelper's identifiers).</summary>
+    internal static class RemoteCallFunctions
+    {
+        internal const string GetContentRelUrlByAssetId = SiteCommService.ExecuteActionOnPeerService.GetContentRelUrlByAssetId;
+    }
+
+    /// <summary>Asks another server's scheduled sync communication service about its sites.</summary>
+    internal static class SecureSyncComm
+    {
+        /// <summary>The CMS sites of the server whose schedule service is at scheduleServiceUrl.</summary>
+        internal static RemoteSiteConfigurationData[] GetAllCMSSitesInformation(string scheduleServiceUrl, string siteAddress)
+        {
+            ChannelManager<SyncCommunicationScheduleChannel> channelManager = new ChannelManager<SyncCommunicationScheduleChannel>();
+            try
+            {
+                return channelManager.GetNonStreamedChannel(scheduleServiceUrl).GetAllCMSSitesInformation(scheduleServiceUrl, siteAddress);
+            }
+            finally
+            {
+                channelManager.Close();
+            }
+        }
+    }
+}

@@ -95,7 +95,7 @@ namespace Jallavik.Sync.Communication
 			{
                 // When nothing is stored, the record is explicitly flagged as not local. The
                 // branch below relies on the default value of that flag.
-                virtualRemoteServerInfo = SyncServerInfo.CreateInstanceForRemoteServer(remoteServerInfo, basicProfile, isLocalServer: false);
+                virtualRemoteServerInfo = SyncServerInfo.CreateInstanceForRemoteServer(remoteServerInfo, basicProfile, isMultisiteStaged: false);
 			}
 			else
 			{
@@ -482,8 +482,7 @@ namespace Jallavik.Sync.Communication
 
 			// The new record is built from the fetched info with sync marked as not running. It is
 			// added to the in-memory list and then the whole list is saved.
-			localInfo = SyncServerInfo.CreateInstanceForLocalServer(remoteInfo, basicProfile, isSyncRunning: false, 
-				setLastSyncInfo: true);
+			localInfo = SyncServerInfo.CreateInstanceForLocalServer(remoteInfo, basicProfile, isSyncRunning: false);
 
 			basicProfile.RequestState.ServerInfo.Add(localInfo);
 			DebugWriter.WriteLine(SyncStep.serverinfo.ToString(), string.Format("Added new server info to XML document.\r\n It is: {0}\r\n", StateExtractor.GetPropertyValues(localInfo, 1000, 1)));

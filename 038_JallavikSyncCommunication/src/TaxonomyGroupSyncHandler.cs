@@ -5,6 +5,7 @@ using System.Linq;
 using System.Text;
 using Jallavik.Sync.SyncServices;
 using Jallavik.FileSync.Common;
+using ContentPackageSet = Jallavik.FileSync.Common.PackageEntity;
 using System.Xml.Linq;
 using Jallavik.FileSync.Framework;
 using Jallavik.Sync.Framework;

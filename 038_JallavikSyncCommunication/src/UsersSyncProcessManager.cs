@@ -1,6 +1,7 @@
 #region
 
 using Jallavik.DbSync.Core;
+using Core = Jallavik.DbSync.Core;
 using Jallavik.FileSync.Common;
 using Jallavik.Sync.Framework;
 using Jallavik.Sync.SyncServices;
