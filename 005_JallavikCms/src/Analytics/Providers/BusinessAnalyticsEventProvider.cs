@@ -1,6 +1,5 @@
 namespace Jallavik.Cms.Analytics.Providers
 {
-    using Jallavik.Cms.ObjectFactory;
     using Jallavik.Cms.Framework.Analytics.BusinessAnalytics;
     using Jallavik.Cms.Analytics.InternalSupport.DAL;
 	using System;

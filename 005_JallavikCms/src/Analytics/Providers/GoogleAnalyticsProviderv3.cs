@@ -11,11 +11,11 @@ using Jallavik.Cms.Analytics.Providers.Google.OAuth2;
 
 using Jallavik.Cms.Common;
 
-using IAnalytics = Jallavik.Cms.Interfaces.Analytics.Provider;
 
 
 namespace Jallavik.Cms.Analytics.Providers
 {
+    using IAnalytics = Jallavik.Cms.Interfaces.Analytics.Provider;
     /// <summary>
     /// The Google API Provider for Version 3.0
     /// </summary>
@@ -1213,7 +1213,7 @@ namespace Jallavik.Cms.Analytics.Providers
             {
             switch (segmentFilter.Field)
             {
-                case IAnalytics.SegmentProperty.AnalyticsSegment:
+                case SegmentProperty.AnalyticsSegment:
 
                     // This looks up the segment list through GetSegments on every call, which goes
                     // to the feed each time. When no id matches, the empty SegmentData is kept.
@@ -1226,21 +1226,21 @@ namespace Jallavik.Cms.Analytics.Providers
                         }
                     }
                     break;
-                case IAnalytics.SegmentProperty.CampaignId:
+                case SegmentProperty.CampaignId:
                     // For id-based filters, the label is built locally from the filter value, for
                     // example "Member 42", and no service call is made.
                     report = new SegmentData(segmentFilter.Value, "Campaign " + segmentFilter.Value, SegmentType.Custom);
                     break;
-                case IAnalytics.SegmentProperty.MemberId:
+                case SegmentProperty.MemberId:
                     report = new SegmentData(segmentFilter.Value, "Member " + segmentFilter.Value, SegmentType.Custom);
                     break;
-                case IAnalytics.SegmentProperty.SubscriberId:
+                case SegmentProperty.SubscriberId:
                     report = new SegmentData(segmentFilter.Value, "Subscriber " + segmentFilter.Value, SegmentType.Custom);
                     break;
-                case IAnalytics.SegmentProperty.UserId:
+                case SegmentProperty.UserId:
                     report = new SegmentData(segmentFilter.Value, "User " + segmentFilter.Value, SegmentType.Custom);
                     break;
-                case IAnalytics.SegmentProperty.VisitorId:
+                case SegmentProperty.VisitorId:
                     report = new SegmentData(segmentFilter.Value, "Visitor " + segmentFilter.Value, SegmentType.Custom);
                     break;
             }

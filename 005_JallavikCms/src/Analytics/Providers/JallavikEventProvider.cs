@@ -2,7 +2,6 @@ namespace Jallavik.Cms.Analytics.Providers
 {
     using Jallavik.Cms.Analytics.InternalSupport.DAL;
     using Jallavik.Cms.Framework.Analytics.BusinessAnalytics;
-    using Jallavik.Cms.ObjectFactory;
 
     using System.Configuration.Provider;
     using System.Web;

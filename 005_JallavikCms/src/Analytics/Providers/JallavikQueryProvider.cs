@@ -4,7 +4,6 @@ namespace Jallavik.Cms.Analytics.Providers
     using System.Collections.Generic;
     using Jallavik.Cms.Analytics.InternalSupport.DAL;
     using Jallavik.Cms.Framework.Analytics.BusinessAnalytics;
-    using Jallavik.Cms.ObjectFactory;
 
     /// <summary>
     /// Forwards every call to BusinessAnalyticsQueryDal, which must be assigned before use; nothing

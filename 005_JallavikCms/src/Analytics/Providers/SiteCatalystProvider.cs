@@ -280,7 +280,7 @@ namespace Jallavik.Cms.Analytics.Providers
         /// <summary>
         /// No segments are offered, so the list is always empty.
         /// </summary>
-        public override List<Jallavik.Cms.Analytics.SegmentData> GetSegments()
+        public override List<Jallavik.Cms.Analytics.Providers.SegmentData> GetSegments()
         {
             return new List<SegmentData>();
         }
@@ -665,22 +665,22 @@ namespace Jallavik.Cms.Analytics.Providers
             // Two equality filters on the same medium dimension. How they combine depends on the
             // filter collection. The intent is that direct and self-referred traffic both count as
             // direct.
-            criteria.DimensionFilters.AddFilter(_dimensions.medium, DimensionFilterOperator.Equals, _DIRECT);
-            criteria.DimensionFilters.AddFilter(_dimensions.medium, DimensionFilterOperator.Equals, _SELF);
+            criteria.DimensionFilters.AddFilter(_dimensions.medium, DimensionFilterOperator.EqualTo, _DIRECT);
+            criteria.DimensionFilters.AddFilter(_dimensions.medium, DimensionFilterOperator.EqualTo, _SELF);
             return GetSiteReport(startDate, endDate, criteria);
         }
 
         public override AnalyticsReportData GetReferringSites(DateTime startDate, DateTime endDate, AnalyticsCriteria criteria)
         {
             criteria.Dimensions.Add(_dimensions.source);
-            criteria.DimensionFilters.AddFilter(_dimensions.medium, DimensionFilterOperator.Equals, _REFERRAL);
+            criteria.DimensionFilters.AddFilter(_dimensions.medium, DimensionFilterOperator.EqualTo, _REFERRAL);
             return GetSiteReport(startDate, endDate, criteria);
         }
 
         public override AnalyticsReportData GetSearchEngines(DateTime startDate, DateTime endDate, AnalyticsCriteria criteria)
         {
             criteria.Dimensions.Add(_dimensions.source);
-            criteria.DimensionFilters.AddFilter(_dimensions.medium, DimensionFilterOperator.Equals, _ORGANIC);
+            criteria.DimensionFilters.AddFilter(_dimensions.medium, DimensionFilterOperator.EqualTo, _ORGANIC);
             return GetSiteReport(startDate, endDate, criteria);
         }
 

@@ -30,7 +30,7 @@ namespace Jallavik.Cms.Analytics.Providers
         private string _endpoint = string.Empty;
         private string _analyticstrackingcodepath = string.Empty;
         private string _siteurl = string.Empty;
-        private Jallavik.Cms.Analytics.Providers.WebTrends.ReportRequestor wtReport = null;
+        private Jallavik.Cms.Analytics.Providers.WebTrends.ReportRequestorV3 wtReport = null;
         private Jallavik.Cms.Analytics.Providers.WebTrends.FeedRequestor wtFeed = null;
         private const string _DIRECT = "Direct Traffic";
         private const string _ORGANIC = "organic";
@@ -162,7 +162,7 @@ namespace Jallavik.Cms.Analytics.Providers
         /// moment, and it is kept afterwards. Initialize must therefore run before the first report
         /// call, because later changes to the fields do not reach the cached requestor.
         /// </summary>
-        public Jallavik.Cms.Analytics.Providers.WebTrends.ReportRequestor WebTrendsReport
+        public Jallavik.Cms.Analytics.Providers.WebTrends.ReportRequestorV3 WebTrendsReport
         {
             get
             {
@@ -171,7 +171,7 @@ namespace Jallavik.Cms.Analytics.Providers
                     // The argument order here is account, user, password, endpoint. FeedRequestor
                     // below takes the same values in a different order, so check both constructors
                     // before reordering anything.
-                    wtReport = new Jallavik.Cms.Analytics.Providers.WebTrends.ReportRequestor(_useraccount, _username, _password, _endpoint);
+                    wtReport = new Jallavik.Cms.Analytics.Providers.WebTrends.ReportRequestorV3(_useraccount, _username, _password, _endpoint);
                 }
                 return wtReport;
             }
@@ -889,6 +889,39 @@ namespace Jallavik.Cms.Analytics.Providers
         #endregion
 
         #region spec pages
+
+        // The platform, Flash, landing, exit and next-page reports ask for the matching dimensions,
+        // as the other reports of this provider do.
+        public override Jallavik.Cms.Analytics.Reporting.AnalyticsReportData GetPlatforms(DateTime startDate, DateTime endDate, AnalyticsCriteria criteria)
+        {
+            criteria.Dimensions.Add(_dimensions.browser);
+            criteria.Dimensions.Add(_dimensions.operatingSystem);
+            return GetSiteReport(startDate, endDate, criteria);
+        }
+
+        public override Jallavik.Cms.Analytics.Reporting.AnalyticsReportData GetFlashVersions(DateTime startDate, DateTime endDate, AnalyticsCriteria criteria)
+        {
+            criteria.Dimensions.Add(_dimensions.flashVersion);
+            return GetSiteReport(startDate, endDate, criteria);
+        }
+
+        public override Jallavik.Cms.Analytics.Reporting.AnalyticsReportData GetTopLandingPages(DateTime startDate, DateTime endDate, AnalyticsCriteria criteria)
+        {
+            criteria.Dimensions.Add(_dimensions.landingPagePath);
+            return GetPageReport(startDate, endDate, criteria);
+        }
+
+        public override Jallavik.Cms.Analytics.Reporting.AnalyticsReportData GetTopExitPages(DateTime startDate, DateTime endDate, AnalyticsCriteria criteria)
+        {
+            criteria.Dimensions.Add(_dimensions.exitPagePath);
+            return GetPageReport(startDate, endDate, criteria);
+        }
+
+        public override Jallavik.Cms.Analytics.Reporting.AnalyticsReportData GetNextPagePaths(DateTime startDate, DateTime endDate, AnalyticsCriteria criteria)
+        {
+            criteria.Dimensions.Add(_dimensions.nextPagePath);
+            return GetPageReport(startDate, endDate, criteria);
+        }
 
         public override Jallavik.Cms.Analytics.Reporting.AnalyticsReportData GetTopContent(DateTime startDate, DateTime endDate, AnalyticsCriteria criteria)
         {

@@ -15,8 +15,6 @@ namespace Jallavik.Cms.Analytics.Providers
     using Jallavik.Cms.Analytics.Providers.WebTrends;
     using Jallavik.Cms.Analytics.Reporting;
     using Jallavik.Cms.Common;
-    using Jallavik.Cms.Contracts.Resource;
-    using Jallavik.Cms.DataObjects;
     using Jallavik.Cms.Instrumentation;
     using Jallavik.Cms.Localization;
     using Jallavik.Cms.Interfaces.Analytics.Provider;
@@ -669,6 +667,40 @@ namespace Jallavik.Cms.Analytics.Providers
             criteria.ReportGUID = _dimensions.pages.Name;
             criteria.Dimensions.Add(_dimensions.pages);
             criteria.Dimensions.Add(_dimensions.date);
+            return GetPageReport(startDate, endDate, criteria);
+        }
+
+
+        // The platform, Flash, landing, exit and next-page reports ask for the matching dimensions,
+        // as the other reports of this provider do.
+        public override AnalyticsReportData GetPlatforms(DateTime startDate, DateTime endDate, AnalyticsCriteria criteria)
+        {
+            criteria.Dimensions.Add(_dimensions.browser);
+            criteria.Dimensions.Add(_dimensions.operatingSystem);
+            return GetSiteReport(startDate, endDate, criteria);
+        }
+
+        public override AnalyticsReportData GetFlashVersions(DateTime startDate, DateTime endDate, AnalyticsCriteria criteria)
+        {
+            criteria.Dimensions.Add(_dimensions.flashVersion);
+            return GetSiteReport(startDate, endDate, criteria);
+        }
+
+        public override AnalyticsReportData GetTopLandingPages(DateTime startDate, DateTime endDate, AnalyticsCriteria criteria)
+        {
+            criteria.Dimensions.Add(_dimensions.landingPagePath);
+            return GetPageReport(startDate, endDate, criteria);
+        }
+
+        public override AnalyticsReportData GetTopExitPages(DateTime startDate, DateTime endDate, AnalyticsCriteria criteria)
+        {
+            criteria.Dimensions.Add(_dimensions.exitPagePath);
+            return GetPageReport(startDate, endDate, criteria);
+        }
+
+        public override AnalyticsReportData GetNextPagePaths(DateTime startDate, DateTime endDate, AnalyticsCriteria criteria)
+        {
+            criteria.Dimensions.Add(_dimensions.nextPagePath);
             return GetPageReport(startDate, endDate, criteria);
         }
 

@@ -28,6 +28,13 @@ namespace Jallavik.Cms.Analytics.Providers
         [DataMember]
         public SegmentType SegmentType { get; set; }
     }
+}
+
+namespace Jallavik.Cms.Interfaces.Analytics.Provider
+{
+    using System;
+    using System.Runtime.Serialization;
+    using Jallavik.Cms.Analytics.Providers;
 
     /// <summary>Limits a report to the visitors whose segment property has a value.</summary>
     [Serializable]

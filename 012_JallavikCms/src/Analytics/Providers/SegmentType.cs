@@ -11,5 +11,11 @@ namespace Jallavik.Cms.Analytics.Providers
         Default,
         Custom,
         CMS,
+
+        // The names the analytics providers of part 005 give these values.
+        Product = Default,
+        BuiltIn = Default,
+        ProfileSegment = Custom,
+        Dynamic = CMS,
     }
 }

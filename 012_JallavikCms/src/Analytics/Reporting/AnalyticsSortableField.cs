@@ -21,6 +21,22 @@ namespace Jallavik.Cms.Analytics.Reporting
         ExitRate=12,
         PageViewsPerVisit=13,
         PercentNewVisits=14,
+
+        // The names the analytics providers of part 005 give these fields.
+        None = Name,
+        NoSortOrder = Name,
+        Pageviews = PageViews,
+        UniquePageviews = UniqueViews,
+        UniquePageViews = UniqueViews,
+        PageviewsUnique = UniqueViews,
+        AvgPageviews = PageViewsPerVisit,
+        PageviewsPerVisit = PageViewsPerVisit,
+        AvgTimeOnSite = AverageTimeOnSite,
+        TimeOnSitePerVisit = AverageTimeOnSite,
+        AvgTimeOnPage = AverageTimeOnPage,
+        TimeOnPagePerVisit = AverageTimeOnPage,
+        AvgBounceRate = BounceRate,
+        AvgOutboundPages = ExitRate,
         
 
     }

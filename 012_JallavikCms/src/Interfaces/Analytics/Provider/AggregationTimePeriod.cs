@@ -13,6 +13,12 @@ namespace Jallavik.Cms.Interfaces.Analytics.Provider
         /// <summary>
         /// Aggregated by day
         /// </summary>
-        ByDay = 1
+        ByDay = 1,
+
+        // The names the analytics providers of part 005 give these values.
+        None = EntireDateRange,
+        All = EntireDateRange,
+        Unrefined = EntireDateRange,
+        Daily = ByDay
     }
 }

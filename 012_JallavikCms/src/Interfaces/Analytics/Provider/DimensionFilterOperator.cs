@@ -9,6 +9,18 @@ namespace Jallavik.Cms.Interfaces.Analytics.Provider {
         StartsWith,
         EndsWith,
         Contains,
-        DoesNotContain
+        DoesNotContain,
+
+        // The names the analytics providers of part 005 give these values.
+        Equal = EqualTo,
+        Exact = EqualTo,
+        Is = EqualTo,
+        NotEqual = NotEqualTo,
+        DoesNotEqual = NotEqualTo,
+        BeginsWith = StartsWith,
+        BeginWith = StartsWith,
+        EndWith = EndsWith,
+        ExcludesString = DoesNotContain,
+        NotContaining = DoesNotContain
     }
 }

@@ -10,6 +10,12 @@ namespace Jallavik.Cms.Interfaces.Analytics.Provider {
         GreaterThan,
         LessThan,
         GreaterThanOrEqualTo,
-        LessThanOrEqualTo
+        LessThanOrEqualTo,
+
+        // The names the analytics providers of part 005 give these values.
+        Equal = EqualTo,
+        NotEqual = NotEqualTo,
+        GreaterThanOrEqual = GreaterThanOrEqualTo,
+        LessThanOrEqual = LessThanOrEqualTo
     }
 }

@@ -5,6 +5,9 @@ namespace Jallavik.Cms.Interfaces.Analytics.Provider {
     /// metric filter operators.
     /// </summary>
     public enum SegmentFilterOperator {
-        EqualTo
+        EqualTo,
+
+        // The names the analytics providers of part 005 give these values.
+        Equal = EqualTo
     }
 }
