@@ -15,6 +15,21 @@ namespace Jallavik.FileSync.Common
             public const string LOADBALANCE = WriterCategories.LoadBalancer;
         }
 
+        /// <summary>Categories and levels, as named by the load balancing queue.</summary>
+        public const string LOADBAL = WriterCategories.LoadBalancer;
+        public const string WARNING = WriterCategories.Warning;
+        public const int INFO = LogLevel.Normal;
+        public const int DEVELOPER = LogLevel.Extreme;
+
+        /// <summary>Marks the entry into the calling method when the given level is logged.</summary>
+        public static void MarkMethodEntryIfAllowed(string category, int logLevel)
+        {
+            if (LogLevel.Allowed(logLevel))
+            {
+                MarkMethodEntry(category, logLevel);
+            }
+        }
+
         #region Event Generators
 
         public static event Action<string> DebugLineGeneratedEvent;
@@ -160,6 +175,18 @@ namespace Jallavik.FileSync.Common
         public static void MarkMethodCompletion(string category, object parameterValue, [System.Runtime.CompilerServices.CallerLineNumber] int sourceLineNumber = 0)
         {
             MarkMethodCompletion(category, 1, false, sourceLineNumber, parameterValue);
+        }
+
+        /// <summary>Marks the entry into the calling method with the values it was called with.</summary>
+        public static void MarkMethodEntry(string category, bool addCallStack, params object[] parameterValues)
+        {
+            MarkMethodEntry(category, 1, addCallStack, 0, parameterValues);
+        }
+
+        /// <summary>Marks the entry into the calling method at the given level, with the values it was called with.</summary>
+        public static void MarkMethodEntry(string category, int logLevel, bool addCallStack, params object[] parameterValues)
+        {
+            MarkMethodEntry(category, logLevel, addCallStack, 0, parameterValues);
         }
 
         public static void MarkMethodEntry(string category, int logLevel = 1, bool addCallStack = false, [System.Runtime.CompilerServices.CallerLineNumber] int sourceLineNumber = 0, params object[] parameterValues)
