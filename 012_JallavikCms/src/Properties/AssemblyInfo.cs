@@ -7,3 +7,5 @@ using System.Runtime.CompilerServices;
 [assembly: InternalsVisibleTo("Jallavik.DbSync.Framework")]
 [assembly: InternalsVisibleTo("Jallavik.Sync.SyncServices")]
 [assembly: InternalsVisibleTo("Jallavik.Sync.Communication")]
+// The business objects (005) implement the internal content workflow contracts.
+[assembly: InternalsVisibleTo("Jallavik.Cms.BusinessObjects")]
