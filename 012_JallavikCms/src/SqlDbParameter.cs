@@ -8,6 +8,14 @@ namespace Jallavik.Cms
     /// </summary>
     public static class SqlDbParameter
     {
+        /// <summary>Parameter sizes, named by the SQL type and size they stand for.</summary>
+        public const int s_Size_Bit_1 = 1;
+        public const int s_Size_Integer_4 = 4;
+        public const int s_Size_Long_8 = 8;
+        public const int s_Size_String_200 = 200;
+        public const int s_Size_String_510 = 510;
+        public const int s_Size_String_4000 = 4000;
+
         /// <summary>
         /// Creates an input parameter.
         /// </summary>

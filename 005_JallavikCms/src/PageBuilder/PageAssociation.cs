@@ -1,7 +1,7 @@
 using Jallavik.Cms.Common;
+using Jallavik.Cms.Instrumentation;
 using Jallavik.Cms.Content;
 using Jallavik.Cms.PageBuilder.DataIO;
-using Jallavik.Cms.Site.Constants;
 using System.Collections.Generic;
 
 namespace Jallavik.Cms.PageBuilder

@@ -3,8 +3,6 @@ using Jallavik.Cms.BusinessObjects.ContentWorkflow;
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Content;
 using Jallavik.Cms.ContentWorkflow;
-using Jallavik.Cms.ObjectFactory;
-using Jallavik.Cms.Site.Constants;
 using System.Collections.Generic;
 
 namespace Jallavik.Cms.PageBuilder
@@ -283,7 +281,7 @@ namespace Jallavik.Cms.PageBuilder
             // Keeps only the first association for each object id; later duplicates are removed.
             associations.RemoveAll(o => associations.IndexOf(o) != associations.FindIndex(d => o.ObjectId == d.ObjectId));
 
-            var pageAssociationManager = ObjectFactory.ObjectFactory.GetPageAssociation(RequestInformation);
+            var pageAssociationManager = ObjectFactory.GetPageAssociation(RequestInformation);
             pageAssociationManager.Update(pageinfo.pageID, pageinfo.languageID, associations);
         }
 

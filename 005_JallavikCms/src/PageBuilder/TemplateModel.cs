@@ -3,7 +3,7 @@ using Jallavik.Cms;
 using System.Data.SqlClient;
 using Microsoft.VisualBasic;
 using Jallavik.Cms.Common;
-using Jallavik.Cms.Common.EkEnumeration;
+using static Jallavik.Cms.Common.EkEnumeration;
 using Jallavik.Cms.Content;
 using Jallavik.Cms.Library;
 using Jallavik.Cms.DataIO;

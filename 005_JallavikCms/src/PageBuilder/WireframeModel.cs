@@ -4,7 +4,7 @@ using System.IO;
 using System.Data.SqlClient;
 using Jallavik.Cms;
 using Jallavik.Cms.Common;
-using Jallavik.Cms.Common.EkEnumeration;
+using static Jallavik.Cms.Common.EkEnumeration;
 using Jallavik.Cms.Content;
 using Jallavik.Cms.Widget;
 using System.Resources;

@@ -29,5 +29,21 @@ namespace Jallavik.Cms.Common
         ViewportOffsetY, // The y coordinate of the viewport.
         Width, // The width.
         IsTemplate, // If true, then this preview is a template's.
+        // Other names callers use for the same properties (the device table's column names).
+        DeviceEnableSw = Enabled,
+        DeviceLandscapeSw = HasLandscape,
+        DeviceHeight = Height,
+        DevicePreviewDeviceId = Id,
+        DeviceImgPath = ImagePath,
+        DeviceModel = Model,
+        DeviceOs = Os,
+        DevicePreviewTemplateId = TemplateId,
+        DeviceThumbPath = ThumbnailPath,
+        DeviceUserAgent = UserAgent,
+        FrameHeight = ViewportHeight,
+        FrameWidth = ViewportWidth,
+        FrameOffsetX = ViewportOffsetX,
+        FrameOffsetY = ViewportOffsetY,
+        WebBrowserWidth = Width,
     }
 }

@@ -15,6 +15,8 @@ namespace Jallavik.Cms.Common
         UserId,
         VisitorId,
         RatingState,
-        LanguageId
+        LanguageId,
+        UserRating,
+        UserComments
     }
 }

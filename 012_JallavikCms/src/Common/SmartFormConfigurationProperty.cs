@@ -36,6 +36,14 @@ namespace Jallavik.Cms.Common
         SecondType,
         FieldList,
         PackageXslt,
-        PackageDisplayXslt
+        PackageDisplayXslt,
+        // Other names callers use for the same properties.
+        Xslt1 = DisplatyXslt1,
+        Xslt2 = DisplatyXslt2,
+        Xslt3 = DisplatyXslt3,
+        Xslt4 = DisplatyXslt4,
+        Xslt5 = DisplatyXslt5,
+        XmlNamespace = XmlNameSpace,
+        TypeDetail = XmlAdvConfig
     }
 }

@@ -10,6 +10,8 @@ namespace Jallavik.Cms.Common
         /// </summary>
         Id,
         Title,
-        Active
+        Active,
+        // Another name callers use for the same property.
+        IsActive = Active
     }
 }

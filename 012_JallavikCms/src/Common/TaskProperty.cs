@@ -18,8 +18,31 @@ namespace Jallavik.Cms.Common
         DueDate,
         ContentId,
         CreatedByUserID,
+        ContentLanguage,
+        LanguageId,
+        StartDate,
+        DateCreated,
+        DateModified,
+        State,
+        TaskTypeID,
+        CommentDisplayName,
+        CommentEmail,
+        CommentURI,
+        ParentId,
+        FolderId,
+        CreatedByUser,
+        AssignedByUser,
+        AssignedToUser,
+        AssignedToUserGroup,
+        ContentTitle,
+        Language,
+        LastComment,
+        LastCommentUserID,
         // Other names callers use for the same properties.
         AssignedToId = AssignedToUserId,
-        CreatedById = CreatedByUserID
+        CreatedById = CreatedByUserID,
+        TaskId = Id,
+        AssignToUserGroupId = AssignedToGroupId,
+        AssignedByUserID = AssignedByUserId
     }
 }

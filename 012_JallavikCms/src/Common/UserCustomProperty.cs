@@ -15,6 +15,17 @@ namespace Jallavik.Cms.Common
         ValueType,
         DisplayValueType,
         IsRequired,
-        LanguageId
+        LanguageId,
+        MaxValue,
+        MinValue,
+        ValidationType,
+        ValidationMsg,
+        PostJSCall,
+        ValueString,
+        // Other names callers use for the same properties.
+        ID = Id,
+        Label = Name,
+        Required = IsRequired,
+        ContentLanguage = LanguageId
     }
 }

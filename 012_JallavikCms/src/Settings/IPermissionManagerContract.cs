@@ -154,7 +154,25 @@ namespace Jallavik.Cms.Settings
         IsReadOnly,
         CanAdd,
         CanEdit,
-        CanDelete
+        CanDelete,
+        CanRestore,
+        IsReadOnlyLib,
+        CanAddToImageLib,
+        CanAddToFileLib,
+        CanAddToHyperlinkLib,
+        CanAddFolders,
+        CanEditFolders,
+        CanDeleteFolders,
+        CanEditProperties,
+        CanEditApprovals,
+        CanEditQLinks,
+        CanTraverseFolders,
+        CanOverwriteLib,
+        // Other names callers use for the same properties.
+        Add = CanAdd,
+        Edit = CanEdit,
+        Delete = CanDelete,
+        GroupId = UserGroupId
     }
 
     /// <summary>

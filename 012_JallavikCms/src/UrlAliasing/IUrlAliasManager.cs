@@ -122,7 +122,14 @@ namespace Jallavik.Cms.UrlAliasing
         /// <summary>
         /// IsEnabled property of the Url item
         /// </summary>
-        IsEnabled
+        IsEnabled,
+
+        // Other names callers use for the same properties.
+        ExpressionId = Id,
+        ExpressionText = Expression,
+        ExpressionTransformedUrl = TransformedUrl,
+        IsExpressionEnabled = IsEnabled,
+        ExpressionPriority = SortOrder
     }
 
     /// <summary>

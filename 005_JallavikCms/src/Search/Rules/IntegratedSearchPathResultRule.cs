@@ -1,6 +1,4 @@
 using Jallavik.Cms.Common;
-using Jallavik.Cms.Framework.Settings;
-using Jallavik.Cms.ObjectFactory;
 using Jallavik.Cms.Search.Expressions;
 using System.Collections.Generic;
 using System.Linq;
@@ -30,7 +28,7 @@ namespace Jallavik.Cms.Search.Rules
             {
                 if (_mappingManager == null)
                 {
-                    _mappingManager = ObjectFactory.ObjectFactory.GetIntegratedSearchMapping();
+                    _mappingManager = ObjectFactory.GetIntegratedSearchMapping();
                 }
                 return _mappingManager;
             }
@@ -78,7 +76,7 @@ namespace Jallavik.Cms.Search.Rules
                         // leading prefix.
                         segments.Add(path.ToLower().Replace(match.StartAddress.ToLower(), string.Empty).Trim('/', '\\'));
 						// Single site returns just the path.
-						if (ObjectFactory.ObjectFactory.GetSite(RequestInformation).IsMultiSite() == false)
+						if (ObjectFactory.GetSite(RequestInformation).IsMultiSite() == false)
 						{
 							if (result.HasColumn(SearchContentProperty.Path))
 							{

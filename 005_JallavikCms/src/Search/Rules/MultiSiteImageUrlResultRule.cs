@@ -34,7 +34,7 @@ namespace Jallavik.Cms.Search.Rules
                 }
                 urlSegments.Add(imageUrl);
 				// Single site returns just the path.
-				if (ObjectFactory.ObjectFactory.GetSite(RequestInformation).IsMultiSite() == false)
+				if (ObjectFactory.GetSite(RequestInformation).IsMultiSite() == false)
 				{
 					// Example: site path "/shop/" with image "/img/a.png" gives "/shop/img/a.png".
 					result[SearchECommerceProperty.ImageUrl] = "/" + string.Join("/", urlSegments);

@@ -34,7 +34,7 @@ namespace Jallavik.Cms.Search.Rules
                 // on a single site.
                 urlSegments.Add(quickLink.TrimStart('/'));
 				// Single site returns just the path.
-				if (ObjectFactory.ObjectFactory.GetSite(RequestInformation).IsMultiSite() == false)
+				if (ObjectFactory.GetSite(RequestInformation).IsMultiSite() == false)
 				{
 					result[SearchContentProperty.QuickLink] = "/" + string.Join("/", urlSegments);
 				}

@@ -1,10 +1,8 @@
 using System.Linq;
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Content;
-using Jallavik.Cms.ObjectFactory;
 using Jallavik.Cms.Site;
 using System.Web;
-using Jallavik.Cms.Site.Constants;
 
 namespace Jallavik.Cms.Search.Rules
 {
@@ -61,7 +59,7 @@ namespace Jallavik.Cms.Search.Rules
             // production domains.
             if (result == null)
             {
-                var siteData = ObjectFactory.ObjectFactory.GetFolder().GetItem(siteId, false);
+                var siteData = ObjectFactory.GetFolder().GetItem(siteId, false);
                 result = new MultiSiteRuleData
                 {
                     StagingDomain = siteData.DomainStaging,

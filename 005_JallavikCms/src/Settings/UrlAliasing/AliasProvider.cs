@@ -189,6 +189,14 @@ namespace Jallavik.Cms.Settings.UrlAliasing
             this.InvalidateAliasCache(data.Id, data.TargetId, data.TargetType, data.LanguageId);
         }
 
+        /// <summary>
+        /// Removes every alias mapping.
+        /// </summary>
+        public void DeleteAll()
+        {
+            AliasDal.DeleteAll();
+        }
+
         public AliasData GetTarget(Uri url, long LanguageId)
         {
             // The site is resolved from the request host, and only the alias part of the path is

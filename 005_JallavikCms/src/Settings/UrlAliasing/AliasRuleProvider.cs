@@ -4,7 +4,6 @@ namespace Jallavik.Cms.Settings.UrlAliasing
     using Jallavik.Cms.Commerce;
     using Jallavik.Cms.Content;
     using Jallavik.Cms.Extensibility;
-    using Jallavik.Cms.Framework.UI;
     using Jallavik.Cms.Interfaces.Context;
     using Jallavik.Cms.ObjectStrategies.Interfaces.UrlAliasing;
     using Jallavik.Cms.Settings.UrlAliasing.Dal;
@@ -19,7 +18,6 @@ namespace Jallavik.Cms.Settings.UrlAliasing
     using System.Web;
 
     using Jallavik.Cms;
-    using Jallavik.Cms.Caching.EF;
     using Jallavik.Cms.DataIO;
 
     /// <summary>

@@ -3,7 +3,6 @@ namespace Jallavik.Cms.Settings.UrlAliasing
     using Jallavik.Cms.Common;
     using Jallavik.Cms.Commerce;
     using Jallavik.Cms.Extensibility;
-    using Jallavik.Cms.Framework.UI;
     using Jallavik.Cms.Interfaces.Context;
     using Jallavik.Cms.ObjectStrategies.Interfaces.UrlAliasing;
     using Jallavik.Cms.Settings.UrlAliasing.Dal;
@@ -14,7 +13,6 @@ namespace Jallavik.Cms.Settings.UrlAliasing
     using System.Web;
 
     using Jallavik.Cms;
-    using Jallavik.Cms.Caching.EF;
     using Jallavik.Cms.DataIO;
 
     /// <summary>

@@ -99,7 +99,7 @@ namespace Jallavik.Cms.Settings.UrlAliasing
         {
             if (Jallavik.Cms.ObjectFactory.GetAliasSettingsManager(RequestInformation).Get().IsURLRedirectEnabled
                 && Utilities.HasAuthorPermissions(RequestInformation)
-                && ObjectFactory.GetRedirectDataValidator(RequestInformation).validate(data, EkEnumeration.CRUDMode.update))
+                && ObjectFactory.GetRedirectDataValidator(RequestInformation).validate(data, EkEnumeration.CRUDMode.Update))
             {
                 // The stored row is read before saving, because the Active transition is decided
                 // by comparing it with the incoming data.
@@ -146,7 +146,7 @@ namespace Jallavik.Cms.Settings.UrlAliasing
                 && Utilities.HasAuthorPermissions(RequestInformation))
             {  
                 var data = Jallavik.Cms.ObjectFactory.GetRedirectManager(RequestInformation).GetItem(RedirectId);
-                if (ObjectFactory.GetRedirectDataValidator(RequestInformation).validate(data, EkEnumeration.CRUDMode.delete))
+                if (ObjectFactory.GetRedirectDataValidator(RequestInformation).validate(data, EkEnumeration.CRUDMode.Delete))
                 {
                     this.OnBeforeDeleteRedirect(data);
                     RedirectDal.Delete(RedirectId);
@@ -174,7 +174,7 @@ namespace Jallavik.Cms.Settings.UrlAliasing
         /// </summary>
         public RedirectData GetTarget(Uri url)
         {
-            long siteID = Utilities.GetSiteId(Utilities.GetHost(url,null));
+            long siteID = Utilities.GetSiteId(Utilities.GetHost(url));
             string urlAlias = Utilities.GetAliasPart(url, true);
             AliasSettings asm = Jallavik.Cms.ObjectFactory.GetAliasSettingsManager(RequestInformation).Get(siteID);
             // When redirects are off for that site the caller gets an empty RedirectData, never

@@ -61,7 +61,7 @@ namespace Jallavik.Cms.Settings.UrlAliasing
                 if (Utilities.HasAdminPermissions())
                 {
                     characterMap = Jallavik.Cms.ObjectFactory.GetReplacementCharacterValidator(RequestInformation).validate(characterMap, EkEnumeration.CRUDMode.Create);
-                    AliasRuleManager ruleProvider = Jallavik.Cms.ObjectFactory.GetAliasRuleManager(RequestInformation);
+                    IAliasRuleManager ruleProvider = Jallavik.Cms.ObjectFactory.GetAliasRuleManager(RequestInformation);
                     characterMap = ReplacementCharacterDal.Save(characterMap);
                 }
             }
@@ -135,7 +135,7 @@ namespace Jallavik.Cms.Settings.UrlAliasing
             {
                 if (Utilities.HasAdminPermissions())
                 {
-                    ReplacementCharacterValidator validator = Jallavik.Cms.ObjectFactory.GetReplacementCharacterValidator(RequestInformation);
+                    Validation.IReplacementCharacterValidator validator = Jallavik.Cms.ObjectFactory.GetReplacementCharacterValidator(RequestInformation);
                     AliasRuleData data = Jallavik.Cms.ObjectFactory.GetAliasRuleManager(RequestInformation).GetItem(ConfigId);
                     OnBeforeUpdateConfiguration(data);
                     ReplacementCharacterDal.DeleteCharacters(ConfigId);

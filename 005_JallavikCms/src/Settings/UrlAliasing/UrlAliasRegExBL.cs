@@ -89,7 +89,7 @@ namespace Jallavik.Cms.Settings.UrlAliasing
             EkEnumeration.RegExOrderBy orderBy)
         {
             string where = string.Empty;
-            string contentLang = Utilities.GetContentLanguage(_RequestInfo);
+            string contentLang = Utilities.GetContentLanguage(_RequestInfo).ToString();
 
             where = "SiteId = " + SiteId;
            
@@ -106,7 +106,7 @@ namespace Jallavik.Cms.Settings.UrlAliasing
         public UrlAliasRegExData GetItem(long regExId)
         {
             string where = string.Empty;
-            string contentLang = Utilities.GetContentLanguage(_RequestInfo);
+            string contentLang = Utilities.GetContentLanguage(_RequestInfo).ToString();
             List<UrlAliasRegExData> dataList;
             PagingInfo paging = new PagingInfo();
 
@@ -156,7 +156,7 @@ namespace Jallavik.Cms.Settings.UrlAliasing
                 {
                     throw (new System.Data.DataException("Regular Expression(RegEx) Aliasing is disabled"));
                 }
-                ValidateRow(EkEnumeration.EditMode.add, data, null);
+                ValidateRow(EkEnumeration.EditMode.Add, data, null);
                 OnBeforeAddAlias(data);
                 _UrlAliasRegExDal.CreateRecord(data);
                 OnAfterAddAlias(data);
@@ -188,7 +188,7 @@ namespace Jallavik.Cms.Settings.UrlAliasing
                     throw (new System.Data.DataException("Regular Expression(RegEx) Aliasing is disabled"));
                 }
                 currentData = this.GetItem(data.RegExId);
-                ValidateRow(EkEnumeration.EditMode.update, data, currentData);
+                ValidateRow(EkEnumeration.EditMode.Update, data, currentData);
                 OnBeforeUpdateAlias(data);
                 // The after-update hook runs only when the data layer reports that at least one
                 // row changed.
@@ -244,7 +244,7 @@ namespace Jallavik.Cms.Settings.UrlAliasing
                 throw (new System.Data.DataException(Jallavik.Cms.BusinessObjects.Settings.RegExAliasing.ErrorMessages.DisableRegEx));
             }
             currentData = this.GetItem(regExId);
-            ValidateRow(EkEnumeration.EditMode.delete, null, currentData);
+            ValidateRow(EkEnumeration.EditMode.Delete, null, currentData);
             OnBeforeDeleteAlias(regExId);
             // The after-delete hook runs only if a row was actually removed.
             if ((_UrlAliasRegExDal.Delete(currentData) > 0))
@@ -451,7 +451,7 @@ namespace Jallavik.Cms.Settings.UrlAliasing
         /// </summary>
         public string GetTargetUrl(Uri url)
         {
-            long siteID = Utilities.GetSiteId(Utilities.GetHost(url,null));
+            long siteID = Utilities.GetSiteId(Utilities.GetHost(url));
             string urlAlias = Utilities.GetAliasPart(url);
             string retUrl = string.Empty;
             List<UrlAliasRegExData> dataList = new List<UrlAliasRegExData>();
@@ -518,14 +518,14 @@ namespace Jallavik.Cms.Settings.UrlAliasing
         {
             // Update and delete need an existing row; the placeholder from GetItem has id 0 and is
             // rejected here.
-            if (editMode == EkEnumeration.EditMode.update || editMode == EkEnumeration.EditMode.delete)
+            if (editMode == EkEnumeration.EditMode.Update || editMode == EkEnumeration.EditMode.Delete)
             {
                 if (oldRow.RegExId == 0)
                 {
                     throw (new System.Data.DataException("Cannot have a null value for Id"));
                 }
             }
-            if (editMode == EkEnumeration.EditMode.add || editMode == EkEnumeration.EditMode.update)
+            if (editMode == EkEnumeration.EditMode.Add || editMode == EkEnumeration.EditMode.Update)
             {
 
                 if (string.IsNullOrEmpty(newRow.Expression))

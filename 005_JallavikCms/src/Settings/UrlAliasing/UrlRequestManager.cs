@@ -9,8 +9,6 @@ namespace Jallavik.Cms.Settings.UrlAliasing
     using Jallavik.Cms.Instrumentation;
     using Jallavik.Cms.ObjectStrategies.Interfaces.UrlAliasing;
     using Jallavik.Cms.Content;
-    using Jallavik.Cms.Framework.Content;
-    using Jallavik.Cms.Framework.Content.UrlAliasing;
     using Jallavik.Cms.Settings.UrlAliasing.Dal;
     using Jallavik.Cms.Settings.UrlAliasing.DataObjects;
     using Jallavik.Cms.Framework;
@@ -27,7 +25,7 @@ namespace Jallavik.Cms.Settings.UrlAliasing
 
         public AliasData GetTarget(Uri url, long LanguageId)
         {
-            AliasSettingsManager aliasSettingsProvider = Jallavik.Cms.ObjectFactory.GetAliasSettingsManager(RequestInformation);
+            IAliasSettingsManager aliasSettingsProvider = Jallavik.Cms.ObjectFactory.GetAliasSettingsManager(RequestInformation);
             AliasSettings settings = aliasSettingsProvider.Get();
             IAliasManager aliasProvider = Jallavik.Cms.ObjectFactory.GetAliasManager(RequestInformation);
             AliasData results = new AliasData();

@@ -19,7 +19,6 @@ namespace Jallavik.Cms.Settings.UrlAliasing
 
     using Newtonsoft.Json;
 
-    using Jallavik.Cms.Settings.UrlAliasing.DataAccess;
 
     internal class Utilities
     {
@@ -285,7 +284,7 @@ namespace Jallavik.Cms.Settings.UrlAliasing
             return false;
         }
 
-        public static string GetAliasPart(Uri url, Boolean includeQuery, EkRequestInformation ekRequestInfo = null)
+        public static string GetAliasPart(Uri url, Boolean includeQuery = false, EkRequestInformation ekRequestInfo = null)
         {
             ekRequestInfo = ekRequestInfo ?? ObjectFactory.GetRequestInfoProvider().GetRequestInformation();
             return GetAlias(url, ekRequestInfo.SitePath, includeQuery);
@@ -377,7 +376,7 @@ namespace Jallavik.Cms.Settings.UrlAliasing
             return host;
         }
 
-        public static string InvalidCharacters(bool tildaSeperated)
+        public static string InvalidCharacters(bool tildaSeperated = false)
         {
             if (tildaSeperated)
             {

@@ -13,7 +13,10 @@ namespace Jallavik.Cms.Settings.DxH
         ConnectionName,
         EndPoint,
         CreateDate,
-        ModifiedDate
+        ModifiedDate,
+        SupportedObjectDefinitionIdList,
+        // Another name callers use for the same property.
+        ID = Id
     }
 
     /// <summary>
@@ -59,6 +62,9 @@ namespace Jallavik.Cms.Settings.DxH
         MappingTaskId,
         DateCreated,
         WorkFlowId,
-        WorkFlowName
+        WorkFlowName,
+        // Other names callers use for the same properties.
+        ID = Id,
+        WorkflowId = WorkFlowId
     }
 }

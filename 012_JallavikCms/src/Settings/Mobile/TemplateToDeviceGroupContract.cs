@@ -73,6 +73,8 @@ namespace Jallavik.Cms.Settings.Mobile
         TemplateId,
         DeviceGroupID,
         TemplateFileName,
-        Enabled
+        Enabled,
+        // Another name callers use for the same property.
+        DeviceGroupId = DeviceGroupID
     }
 }

@@ -34,7 +34,7 @@ namespace Jallavik.Cms.Settings.UrlAliasing.Dal
         /// <param name="where">Where Clause</param>
         /// <param name="orderBy">Order By Clause</param>
         /// <returns> List of RegEx sample</returns>
-        public List<RegExSampleData> Fetch(string where, string orderBy)
+        public List<RegExSampleData> Fetch(string where, string orderBy = "")
         {
             string selectQuery = string.Empty;
             List<RegExSampleData> regExSampleDataList = new List<RegExSampleData>();

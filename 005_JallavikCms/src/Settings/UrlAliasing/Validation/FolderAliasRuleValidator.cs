@@ -1,17 +1,11 @@
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Content;
 using Jallavik.Cms.DataIO.LicenseManager ;
-using Jallavik.Cms.Extensions;
-using Jallavik.Cms.Framework.Organization;
-using Jallavik.Cms.Membership;
 using Jallavik.Cms.Organization;
 using Jallavik.Cms.Settings;
 using Jallavik.Cms.Settings.UrlAliasing;
 using Jallavik.Cms.Settings.UrlAliasing.DataObjects;
 using Jallavik.Cms.Settings.UrlAliasing.Exceptions;
-using Jallavik.Cms.Settings.UrlAliasing.Repositories;
-using Jallavik.Cms.Settings.UrlAliasing.Providers;
-using Jallavik.Cms.Settings.UrlAliasing.Websites;
 using System;
 using System.Collections.Generic;
 using System.Linq;

@@ -1,12 +1,8 @@
 using Jallavik.Cms.Common;
 using Jallavik.Cms.DataIO.LicenseManager;
-using Jallavik.Cms.Extensions;
 using Jallavik.Cms.Settings;
 using Jallavik.Cms.Settings.UrlAliasing.DataObjects;
 using Jallavik.Cms.Settings.UrlAliasing.Exceptions;
-using Jallavik.Cms.Settings.UrlAliasing.Repositories;
-using Jallavik.Cms.Settings.UrlAliasing.Providers;
-using Jallavik.Cms.Settings.UrlAliasing.Websites;
 using System;
 using System.Collections.Generic;
 using System.Linq;

@@ -1,7 +1,6 @@
 using System;
 using System.Collections.Generic;
 using System.Linq;
-using Jallavik.Cms.ContentAPI.Filter;
 using Jallavik.Cms.Content;
 using Jallavik.Cms.Settings.UrlAliasing.DataObjects;
 using Jallavik.Cms.Settings.UrlAliasing.Exceptions;

@@ -22,6 +22,9 @@ namespace Jallavik.Cms.Settings.UrlAliasing.DataObjects
         IsDefault,
         QueryString,
         QueryStringAction,
-        IsEnabled
+        IsEnabled,
+        // Other names callers use for the same properties.
+        TargetURL = Target,
+        Language = LanguageId
     }
 }

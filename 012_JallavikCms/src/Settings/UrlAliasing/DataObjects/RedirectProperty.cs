@@ -12,6 +12,8 @@ namespace Jallavik.Cms.Settings.UrlAliasing.DataObjects
         SiteId,
         SourceURL,
         Target,
-        StatusCode
+        StatusCode,
+        // Another name callers use for the same property.
+        TargetURL = Target
     }
 }
