@@ -6,3 +6,4 @@ using System.Runtime.CompilerServices;
 // The database sync (033) fills the data transform context its strategies read.
 [assembly: InternalsVisibleTo("Jallavik.DbSync.Framework")]
 [assembly: InternalsVisibleTo("Jallavik.Sync.SyncServices")]
+[assembly: InternalsVisibleTo("Jallavik.Sync.Communication")]

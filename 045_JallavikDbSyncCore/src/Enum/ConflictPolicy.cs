@@ -28,5 +28,8 @@ namespace Jallavik.DbSync.Core.Enum
         AppHandledConflict = ApplicationDefined,
         ClientWins = DestinationWins,
         ServerWins = SourceWins,
+        // The names 038 gives the policies (the uploading side is the local one, the destination).
+        UploadAlwaysWins = DestinationWins,
+        DownloadAlwaysWins = SourceWins,
     }
 }

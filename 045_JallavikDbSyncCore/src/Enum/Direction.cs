@@ -55,6 +55,9 @@ namespace Jallavik.DbSync.Core.Enum
         SyncWinsDownload = Download,
         ReceiveFromRemote = Download,
         Push = Download,
+        // The names 038 gives the one-way directions.
+        UploadOnly = Upload,
+        DownloadOnly = Download,
     }
 }
 
