@@ -82,8 +82,8 @@ namespace Jallavik.Cms.Analytics.DataIO
             var aliasManager = ObjectFactory.GetAliasManager(this.RequestInformation);
             
             var aliasCriteria = new AliasCriteria();
-            aliasCriteria.AddFilter(AliasProperty.ContentId, CriteriaFilterOperator.EqualTo, contentId);
-            aliasCriteria.AddFilter(AliasProperty.ContentLanguage, CriteriaFilterOperator.EqualTo, contentLanguage);
+            aliasCriteria.AddFilter(AliasProperty.TargetId, CriteriaFilterOperator.EqualTo, contentId);
+            aliasCriteria.AddFilter(AliasProperty.LanguageId, CriteriaFilterOperator.EqualTo, contentLanguage);
             var aliases = aliasManager.GetList(aliasCriteria);
             if (aliases != null)
             {
