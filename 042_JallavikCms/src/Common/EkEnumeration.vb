@@ -2936,6 +2936,7 @@ Public Class EkEnumeration
         ContentLanguageChanged = 11
         ContentAssignedToContent = 12
         ContentUnassigned = 13
+        DeleteUser = 14
     End Enum
     ''' <summary>Whether a task's assignee is a user or a user group.</summary>
     Public Enum TaskUserType
