@@ -24,6 +24,30 @@ namespace Jallavik.Cms.Localization
         /// Content of an asset content type (a file), exported apart from other content.
         /// </summary>
         Asset,
-        ImageAsset
+        ImageAsset,
+        /// <summary>
+        /// Kinds that the localization export, import and taxonomy lists name.
+        /// </summary>
+        None,
+        Unknown,
+        ContentHtml,
+        ContentXml,
+        ContentVersion,
+        ContentMetadata,
+        DmsAssetVersion,
+        MediaAsset,
+        Analytics,
+        Folder,
+        FolderHtml,
+        FolderXml,
+        Form,
+        SmartForm,
+        StaticXmlConfig,
+        DynamicWidget,
+        StaticWidget,
+        MenuSystem,
+        MenuUser,
+        Module,
+        TaxonomySystem
     };
 }
