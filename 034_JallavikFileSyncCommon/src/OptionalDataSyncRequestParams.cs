@@ -217,6 +217,8 @@ namespace Jallavik.FileSync.Common
             SyncCompleted,
             RunInProgress = SyncInProgress,
             RunCompleted = SyncCompleted,
+            InProgress = SyncInProgress,
+            Success = SyncCompleted,
         }
     }
 }

@@ -1,7 +1,7 @@
 namespace Jallavik.Sync.SyncServices
 {
 	using Jallavik.FileSync.Common;
-	using Jallavik.FileSync.Common.Packages;
+	using static Jallavik.FileSync.Common.Packages;
 	using System;
 
 	internal class UpdateEntitySyncStatusInDBAfterSyncRunAction
