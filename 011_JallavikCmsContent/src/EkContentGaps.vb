@@ -81,7 +81,7 @@ Partial Public Class EkContent
     End Function
 
     ''' <summary>The site's email templates of a type, one per language.</summary>
-    Private Function GetNotifyMessagesByType(ByVal type As EkEnumeration.EmailMessageTypes) As EmailMessagesData
+    Public Function GetNotifyMessagesByType(ByVal type As EkEnumeration.EmailMessageTypes) As EmailMessagesData
         Dim criteria As New Criteria(Of EmailMessageProperty)()
         criteria.AddFilter(EmailMessageProperty.Type, CriteriaFilterOperator.EqualTo, CLng(type))
         Return New EmailMessagesData(New EmailMessages(m_RequestInfo).GetEmailMessageList(criteria))
@@ -118,19 +118,3 @@ Partial Public Class EkContent
     End Class
 End Class
 
-Namespace Global.Jallavik.Cms
-''' <summary>The templates of one email type, one per language.</summary>
-Public Class EmailMessagesData
-    Private ReadOnly m_messages As List(Of EmailMessageData)
-
-    Public Sub New(ByVal messages As List(Of EmailMessageData))
-        m_messages = If(messages, New List(Of EmailMessageData))
-    End Sub
-
-    ''' <summary>The language's template, else the default one, else an empty message (Id 0).</summary>
-    Public Function GetMessage(ByVal languageId As Integer) As EmailMessageData
-        Return If(m_messages.FirstOrDefault(Function(m) m.LanguageId = languageId),
-               If(m_messages.FirstOrDefault(Function(m) m.IsDefault), New EmailMessageData()))
-    End Function
-End Class
-End Namespace

@@ -1499,7 +1499,7 @@ Public Class EkTask
     ''' <param name="AssignByUserID">This parameter is included to allow for a hook up to a workflow event.  All workflow tasks are normally assigned by Internal Admind. Because of hook up to a workflow event this model cannot provide for the ability for the active worklow content to perform the assignment.  Thus by default the Task Create By field wil show as Internal Admin.  We in turn provided this paramenter to be delivered by the Workflow ENgine as contained in the Content File.  Likewise the QaUser Administraiton pages caonot reference the content file if it is not check out to the user.  Thus this workaround was provided.</param>
     ''' <returns>boolean</returns>
     ''' <remarks></remarks>
-    Public Function SetUserForTasks(ByVal TaskIDs As String, ByVal UserType As Integer, ByVal User As Long, Optional ByVal AssignByUserID As Long = 0) As Boolean
+    Public Function SetUserForTasks(ByVal TaskIDs As String, ByVal UserType As Integer, ByVal User As Long, Optional ByVal AssignByUserID As Long = 0, Optional ByVal CallerFlag As Boolean = False) As Boolean
         Dim iAssignedByUserId As Long = m_iCallerId
         Dim objDA As EkModuleRW
         Dim content As EkContent
