@@ -2,7 +2,6 @@ namespace Jallavik.Cms.Activity
 {
     using System;
     using System.Collections.Generic;
-    using Jallavik.Cms.BusinessObjectsHelper;
     using Jallavik.Cms.Common;
     using Jallavik.Cms.Instrumentation;
     using Jallavik.Cms.Activity.DataIO;

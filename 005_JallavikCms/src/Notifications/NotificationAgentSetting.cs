@@ -10,7 +10,6 @@ using Jallavik.Cms.Search.Expressions;
 using Jallavik.Cms.Community;
 using Jallavik.Cms.Framework;
 using Jallavik.Cms.User;
-using Jallavik.Cms.Framework.Organization;
 using Jallavik.Cms.Notifications.Provider;
 using Jallavik.Cms.Notifications.DataIO;
 using Jallavik.Cms.Interfaces.Context;

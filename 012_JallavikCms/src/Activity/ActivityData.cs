@@ -146,9 +146,9 @@ namespace Jallavik.Cms.Activity
     [DataContract]
     public class ActivityCriteria : Criteria<ActivityProperty>
     {
-        /// <summary>Whether each activity comes with the count of its comments.</summary>
+        /// <summary>How many of its comments each activity comes with; 0 for none.</summary>
         [DataMember]
-        public bool ReturnCommentCount { get; set; }
+        public int ReturnCommentCount { get; set; }
     }
 
     [Serializable]

@@ -36,7 +36,19 @@ namespace Jallavik.Cms.Activity
         SiteId,
         CommentCount,
         CanComment,
-        UniqueId
+        UniqueId,
+
+        // The names the business objects of part 005 give these properties.
+        UserId,
+        ActionUserAvatar,
+        ActivityId = Id,
+        CreatedDate = Date,
+        ObjectTypeId = ObjectType,
+        ActionScope = ScopeObjectType,
+        ActivityScopeId = ScopeObjectType,
+        CreatedBy = ActionUserId,
+        LanguageID = LanguageId,
+        Guid = UniqueId
     }    
 
     public enum ActivityTypeProperty : int

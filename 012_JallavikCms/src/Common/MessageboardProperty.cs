@@ -22,6 +22,9 @@ namespace Jallavik.Cms.Common
         IsModerated,
         MessageId,
         ReplyCount,
-        UserName
+        UserName,
+
+        // The names the business objects of part 005 give these properties.
+        CreatedDate = DateCreated
     }
 }

@@ -16,6 +16,10 @@ namespace Jallavik.Cms.Messaging
         MessageTypeId, 
         MessageTypeScope, 
         MessageTypeName, 
-        SiteId
+        SiteId,
+
+        // The names the business objects of part 005 give these properties.
+        MessageType = MessageTypeId,
+        IsDefaultMessage = IsDefault
     }
 }

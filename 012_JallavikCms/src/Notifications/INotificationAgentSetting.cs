@@ -23,7 +23,11 @@ namespace Jallavik.Cms.Notifications
         /// TypeName is stored as a string naming the agent's type.
         /// </summary>
         TypeName,
-        IsEnabled
+        IsEnabled,
+
+        // The names the business objects of part 005 give these properties.
+        AgentId = Id,
+        Type = TypeName
     }
     /// <summary>
     /// Interface for the NotificationAgentSetting Business Logic Layer.

@@ -27,7 +27,11 @@ namespace Jallavik.Cms.Notifications
         /// <summary>
         /// ActionSourceId is the last field; new members go after it.
         /// </summary>
-        ActionSourceId
+        ActionSourceId,
+
+        // The names the business objects of part 005 give these properties.
+        ActionType = ActivityActionType,
+        ActionScope = ActionSource
     }
 
     /// <summary>

@@ -20,7 +20,13 @@ namespace Jallavik.Cms.Notifications
         UserId,
         AgentId,
         VerificationCode,
-        IsEnabled
+        IsEnabled,
+
+        // The names the business objects of part 005 give these properties.
+        AgentSettings,
+        AgentType,
+        AgentName,
+        UserSettingId = Id
     }
 
     /// <summary>

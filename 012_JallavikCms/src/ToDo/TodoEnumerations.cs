@@ -49,7 +49,10 @@ namespace Jallavik.Cms.ToDo
         AssignedTo,
         Comments,
         ObjectType,
-        ObjectId        
+        ObjectId,
+
+        // The names the business objects of part 005 give these properties.
+        DueDate = EndDate
     }
 
     /// <summary>

@@ -2372,6 +2372,35 @@ Public Class EkEnumeration
         [GroupDocumentComment] = 79
         [GroupForumPost] = 80
         [GroupForumReply] = 81
+        [ContentNewItemUnapproved] = 82
+        [ContentAddedAssetToCart] = 83
+        [ContentCheckedOut] = 84
+        [ContentApproved] = 85
+        [ContentCheckedIn] = 86
+        [ContentDecline] = 87
+        [ContentSubmittedForApproval] = 88
+        [ContentUsedAsAsset] = 89
+        [ReportScheduledReportCreated] = 90
+        [ReportScheduledReportFailed] = 91
+        [ReportScheduledReportUpdated] = 92
+        [ReportGenerateFailed] = 93
+        [CalendarEventCanceled] = 94
+        [CalendarEventDeleted] = 95
+        [CalendarEventPublished] = 96
+        [CalendarEventUnpublished] = 97
+        [ContentError] = 98
+        [ReportError] = 99
+        [CalendarEventError] = 100
+        [ContentWorkAlertResponse] = 101
+        [ReportScheduled] = 102
+        [ContentAddedToBookmarks] = 103
+        [CalendarEventCreated] = 104
+        [ContentDeleted] = 105
+        [CalendarEventUpdated] = 106
+        [ContentUpdated] = 107
+        [ContentAliasCreated] = 108
+        [ContentAliasUpdated] = 109
+        [ContentUpdatedNonMajorVersion] = 110
     End Enum
     Public Enum ActivityScope
         None = 0

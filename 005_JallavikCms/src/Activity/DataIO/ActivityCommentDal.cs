@@ -6,7 +6,6 @@ namespace Jallavik.Cms.Activity.DataIO
     using System.Data.Common;
     using System.Data.SqlClient;
 
-    using Jallavik.Cms.BusinessObjectsHelper;
     using Jallavik.Cms.Common;
     using Jallavik.Cms.DataIO;
     using Jallavik.Cms.Instrumentation;
