@@ -32,9 +32,9 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
         /// discarded.
         /// </summary>
         private void OnUndoCheckOutCompleted(object state) {
-            if ((this.UndoCheckOutCompleted != null)) {
+            if ((this.py != null)) {
                 System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs)(state));
-                this.UndoCheckOutCompleted(this, new UndoCheckOutCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.py(this, new UndoCheckOutCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         
@@ -148,9 +148,9 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
         /// result and any error are dropped without notice.
         /// </summary>
         private void OnPublishContentCompleted(object state) {
-            if ((this.PublishContentCompleted != null)) {
+            if ((this.pz != null)) {
                 System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs)(state));
-                this.PublishContentCompleted(this, new PublishContentCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.pz(this, new PublishContentCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         
@@ -259,9 +259,9 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
         }
         
         private void OnGetChildContentCompleted(object state) {
-            if ((this.GetChildContentCompleted != null)) {
+            if ((this.qa != null)) {
                 System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs)(state));
-                this.GetChildContentCompleted(this, new GetChildContentCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.qa(this, new GetChildContentCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         
@@ -357,9 +357,9 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
         /// subscribed, it is lost.
         /// </summary>
         private void OnDoLoginForUploadCompleted(object state) {
-            if ((this.DoLoginForUploadCompleted != null)) {
+            if ((this.qb != null)) {
                 System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs)(state));
-                this.DoLoginForUploadCompleted(this, new DoLoginForUploadCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.qb(this, new DoLoginForUploadCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         
@@ -455,9 +455,9 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
         /// any error are dropped.
         /// </summary>
         private void OnGetForumChildContentCompleted(object state) {
-            if ((this.GetForumChildContentCompleted != null)) {
+            if ((this.qc != null)) {
                 System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs)(state));
-                this.GetForumChildContentCompleted(this, new GetForumChildContentCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.qc(this, new GetForumChildContentCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         
@@ -539,9 +539,9 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
         }
         
         private void OnRemoveTaskCompleted(object state) {
-            if ((this.RemoveTaskCompleted != null)) {
+            if ((this.qd != null)) {
                 System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs)(state));
-                this.RemoveTaskCompleted(this, new RemoveTaskCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.qd(this, new RemoveTaskCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         
@@ -626,9 +626,9 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
         /// Without subscribers, the favorites result and any error from the call are discarded.
         /// </summary>
         private void OnGetFavoritesContentCompleted(object state) {
-            if ((this.GetFavoritesContentCompleted != null)) {
+            if ((this.qe != null)) {
                 System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs)(state));
-                this.GetFavoritesContentCompleted(this, new GetFavoritesContentCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.qe(this, new GetFavoritesContentCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         
@@ -710,9 +710,9 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
         /// Handlers get the LanguageData array as Results[0], or an exception in Error.
         /// </summary>
         private void OnGetAllLanguagesCompleted(object state) {
-            if ((this.GetAllLanguagesCompleted != null)) {
+            if ((this.qf != null)) {
                 System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs)(state));
-                this.GetAllLanguagesCompleted(this, new GetAllLanguagesCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.qf(this, new GetAllLanguagesCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         

@@ -12,9 +12,9 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
         }
         
         private void OnSolraRexNewFolderCompleted(object state) {
-            if ((this.qu != null)) {
+            if ((this.solraRexNewFolderCompleted != null)) {
                 InvokeAsyncCompletedEventArgs e = ((InvokeAsyncCompletedEventArgs)(state));
-                this.qu(this, new SolraRexNewFolderCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.solraRexNewFolderCompleted(this, new SolraRexNewFolderCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
 

@@ -366,12 +366,12 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
         private void OnDoLoginCompleted(object state) {
             // With no subscriber attached, the result and any error of the call are dropped
             // without notice.
-            if ((this.doLoginCompleted != null)) {
+            if ((this.DoLoginCompleted != null)) {
                 // state comes from InvokeAsync as an InvokeAsyncCompletedEventArgs. Its Results is
                 // the array returned by OnEndDoLogin, so index 0 holds the login bool, and it
                 // carries no value when Error is set.
                 InvokeAsyncCompletedEventArgs e = ((InvokeAsyncCompletedEventArgs)(state));
-                this.doLoginCompleted(this, new DoLoginCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.DoLoginCompleted(this, new DoLoginCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         
@@ -451,12 +451,12 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
         }
         
         private void OnFirePreSyncStrategiesCompleted(object state) {
-            if ((this.firePreSyncStrategiesCompleted != null)) {
+            if ((this.FirePreSyncStrategiesCompleted != null)) {
                 InvokeAsyncCompletedEventArgs e = ((InvokeAsyncCompletedEventArgs)(state));
                 // There is no return value, so plain AsyncCompletedEventArgs carries only Error,
                 // Cancelled and UserState. Subscribers must check Error themselves to learn that
                 // the call failed.
-                this.firePreSyncStrategiesCompleted(this, new System.ComponentModel.AsyncCompletedEventArgs(e.Error, e.Cancelled, e.UserState));
+                this.FirePreSyncStrategiesCompleted(this, new System.ComponentModel.AsyncCompletedEventArgs(e.Error, e.Cancelled, e.UserState));
             }
         }
         
@@ -532,9 +532,9 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
         
         private void OnDoLogoutCompleted(object state) {
             // As with login, a call made with no subscriber attached ends without any notice.
-            if ((this.doLogoutCompleted != null)) {
+            if ((this.DoLogoutCompleted != null)) {
                 InvokeAsyncCompletedEventArgs e = ((InvokeAsyncCompletedEventArgs)(state));
-                this.doLogoutCompleted(this, new DoLogoutCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.DoLogoutCompleted(this, new DoLogoutCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         
@@ -622,9 +622,9 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
         
         private void OnGetContentCompleted(object state) {
             // As with the other completions, the result is dropped when nothing is subscribed.
-            if ((this.getContentCompleted != null)) {
+            if ((this.GetContentCompleted != null)) {
                 InvokeAsyncCompletedEventArgs e = ((InvokeAsyncCompletedEventArgs)(state));
-                this.getContentCompleted(this, new GetContentCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.GetContentCompleted(this, new GetContentCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         

@@ -635,10 +635,10 @@ namespace Jallavik.Sync.Communication.ContentServiceReference
         private void OnDeleteContentCompleted(object state)
         {
             // Without a subscriber, the delete result and any error are dropped.
-            if ((this.DeleteContentCompleted != null))
+            if ((this.pm != null))
             {
                 System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs)(state));
-                this.DeleteContentCompleted(this, new DeleteContentCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.pm(this, new DeleteContentCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
 
@@ -750,10 +750,10 @@ namespace Jallavik.Sync.Communication.ContentServiceReference
         private void OnDeleteFolderCompleted(object state)
         {
             // Without a subscriber, the result of the folder delete is lost.
-            if ((this.DeleteFolderCompleted != null))
+            if ((this.pn != null))
             {
                 System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs)(state));
-                this.DeleteFolderCompleted(this, new DeleteFolderCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.pn(this, new DeleteFolderCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
 
@@ -870,10 +870,10 @@ namespace Jallavik.Sync.Communication.ContentServiceReference
 
         private void OnRenameContentCompleted(object state)
         {
-            if ((this.RenameContentCompleted != null))
+            if ((this.po != null))
             {
                 System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs)(state));
-                this.RenameContentCompleted(this, new RenameContentCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.po(this, new RenameContentCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
 
@@ -990,10 +990,10 @@ namespace Jallavik.Sync.Communication.ContentServiceReference
         private void OnApproveContentCompleted(object state)
         {
             // Without a subscriber, the approval result and any error are discarded.
-            if ((this.ApproveContentCompleted != null))
+            if ((this.pp != null))
             {
                 System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs)(state));
-                this.ApproveContentCompleted(this, new ApproveContentCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.pp(this, new ApproveContentCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
 

@@ -80,13 +80,13 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
         private void OnRestoreHistroyCompleted(object state) {
             // If no handler is attached, the outcome is dropped, and so is any error in e.Error. A
             // fire-and-forget call then gives no sign that it failed.
-            if ((this.RestoreHistroyCompleted != null)) {
+            if ((this.pq != null)) {
                 // ClientBase passes its InvokeAsyncCompletedEventArgs as the state object. Any
                 // other state would make this cast throw.
                 System.ServiceModel.ClientBase<Jallavik.Sync.Communication.ContentServiceReference.ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<Jallavik.Sync.Communication.ContentServiceReference.ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs)(state));
                 // Error and Cancelled are passed through unchanged, so a handler has to check them
                 // before it trusts the result taken from e.Results.
-                this.RestoreHistroyCompleted(this, new Jallavik.Sync.Communication.ContentServiceReference.RestoreHistroyCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.pq(this, new Jallavik.Sync.Communication.ContentServiceReference.RestoreHistroyCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         
@@ -193,9 +193,9 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
         
         private void OnDeclineContentCompleted(object state) {
             // Without a handler, the result and any error are discarded.
-            if ((this.DeclineContentCompleted != null)) {
+            if ((this.pr != null)) {
                 System.ServiceModel.ClientBase<Jallavik.Sync.Communication.ContentServiceReference.ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<Jallavik.Sync.Communication.ContentServiceReference.ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs)(state));
-                this.DeclineContentCompleted(this, new Jallavik.Sync.Communication.ContentServiceReference.DeclineContentCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.pr(this, new Jallavik.Sync.Communication.ContentServiceReference.DeclineContentCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         
@@ -287,9 +287,9 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
         
         private void OnRenameFolderCompleted(object state) {
             // If no handler is attached, the outcome and any error are dropped.
-            if ((this.RenameFolderCompleted != null)) {
+            if ((this.ps != null)) {
                 System.ServiceModel.ClientBase<Jallavik.Sync.Communication.ContentServiceReference.ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<Jallavik.Sync.Communication.ContentServiceReference.ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs)(state));
-                this.RenameFolderCompleted(this, new Jallavik.Sync.Communication.ContentServiceReference.RenameFolderCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.ps(this, new Jallavik.Sync.Communication.ContentServiceReference.RenameFolderCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         
@@ -385,9 +385,9 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
         
         private void OnMoveContentCompleted(object state) {
             // If no handler is attached, the moved content's data and any error are discarded.
-            if ((this.MoveContentCompleted != null)) {
+            if ((this.pt != null)) {
                 System.ServiceModel.ClientBase<Jallavik.Sync.Communication.ContentServiceReference.ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<Jallavik.Sync.Communication.ContentServiceReference.ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs)(state));
-                this.MoveContentCompleted(this, new Jallavik.Sync.Communication.ContentServiceReference.MoveContentCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.pt(this, new Jallavik.Sync.Communication.ContentServiceReference.MoveContentCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         
@@ -481,9 +481,9 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
         
         private void OnCopyContentCompleted(object state) {
             // If no handler is attached, the result and any error are dropped.
-            if ((this.CopyContentCompleted != null)) {
+            if ((this.pu != null)) {
                 System.ServiceModel.ClientBase<Jallavik.Sync.Communication.ContentServiceReference.ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<Jallavik.Sync.Communication.ContentServiceReference.ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs)(state));
-                this.CopyContentCompleted(this, new Jallavik.Sync.Communication.ContentServiceReference.CopyContentCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.pu(this, new Jallavik.Sync.Communication.ContentServiceReference.CopyContentCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         
@@ -572,9 +572,9 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
         
         private void OnCheckContentOutCompleted(object state) {
             // If no handler is attached, the result and any error are discarded.
-            if ((this.CheckContentOutCompleted != null)) {
+            if ((this.pv != null)) {
                 System.ServiceModel.ClientBase<Jallavik.Sync.Communication.ContentServiceReference.ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<Jallavik.Sync.Communication.ContentServiceReference.ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs)(state));
-                this.CheckContentOutCompleted(this, new Jallavik.Sync.Communication.ContentServiceReference.CheckContentOutCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.pv(this, new Jallavik.Sync.Communication.ContentServiceReference.CheckContentOutCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         
@@ -661,9 +661,9 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
         
         private void OnIsContentCheckedOutCompleted(object state) {
             // If no handler is attached, the answer and any error are dropped.
-            if ((this.IsContentCheckedOutCompleted != null)) {
+            if ((this.pw != null)) {
                 System.ServiceModel.ClientBase<Jallavik.Sync.Communication.ContentServiceReference.ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<Jallavik.Sync.Communication.ContentServiceReference.ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs)(state));
-                this.IsContentCheckedOutCompleted(this, new Jallavik.Sync.Communication.ContentServiceReference.IsContentCheckedOutCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.pw(this, new Jallavik.Sync.Communication.ContentServiceReference.IsContentCheckedOutCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         
@@ -748,9 +748,9 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
         
         private void OnCanAddToFolderCompleted(object state) {
             // If no handler is attached, the answer and any error are discarded.
-            if ((this.CanAddToFolderCompleted != null)) {
+            if ((this.px != null)) {
                 System.ServiceModel.ClientBase<Jallavik.Sync.Communication.ContentServiceReference.ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<Jallavik.Sync.Communication.ContentServiceReference.ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs)(state));
-                this.CanAddToFolderCompleted(this, new Jallavik.Sync.Communication.ContentServiceReference.CanAddToFolderCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.px(this, new Jallavik.Sync.Communication.ContentServiceReference.CanAddToFolderCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         

@@ -1,6 +1,4 @@
 namespace Jallavik.Sync.Communication.ContentServiceReference {
-    [System.Diagnostics.DebuggerStepThroughAttribute()]
-    [System.CodeDom.Compiler.GeneratedCodeAttribute("System.ServiceModel", "4.0.0.0")]
     public partial class ContentServiceHttpGetClient : System.ServiceModel.ClientBase<ContentServiceHttpGet>, ContentServiceHttpGet {
         [System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)]
         SolraRexGetAllLanguagesResponse ContentServiceHttpGet.EndSolraRexGetAllLanguages(System.IAsyncResult result) {
@@ -24,9 +22,9 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
         }
         
         private void OnSolraRexGetAllLanguagesCompleted(object state) {
-            if ((this.SolraRexGetAllLanguagesCompleted != null)) {
+            if ((this.qg != null)) {
                 System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs)(state));
-                this.SolraRexGetAllLanguagesCompleted(this, new SolraRexGetAllLanguagesCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.qg(this, new SolraRexGetAllLanguagesCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         
@@ -94,9 +92,9 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
         }
         
         private void OnQuickDeployContentCompleted(object state) {
-            if ((this.QuickDeployContentCompleted != null)) {
+            if ((this.qh != null)) {
                 System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs)(state));
-                this.QuickDeployContentCompleted(this, new QuickDeployContentCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.qh(this, new QuickDeployContentCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         
@@ -165,9 +163,9 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
         }
         
         private void OnSolraRexGetChildFoldersCompleted(object state) {
-            if ((this.SolraRexGetChildFoldersCompleted != null)) {
+            if ((this.qi != null)) {
                 System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs)(state));
-                this.SolraRexGetChildFoldersCompleted(this, new SolraRexGetChildFoldersCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.qi(this, new SolraRexGetChildFoldersCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         
@@ -239,9 +237,9 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
         }
         
         private void OnSolraRexGetChildDocumentsCompleted(object state) {
-            if ((this.SolraRexGetChildDocumentsCompleted != null)) {
+            if ((this.solraRexGetChildDocumentsCompleted != null)) {
                 System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs)(state));
-                this.SolraRexGetChildDocumentsCompleted(this, new SolraRexGetChildDocumentsCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.solraRexGetChildDocumentsCompleted(this, new SolraRexGetChildDocumentsCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         
@@ -317,9 +315,9 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
         }
         
         private void OnSolraRexGetFoldersAndDocumentsCompleted(object state) {
-            if ((this.SolraRexGetFoldersAndDocumentsCompleted != null)) {
+            if ((this.solraRexGetFoldersAndDocumentsCompleted != null)) {
                 System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs)(state));
-                this.SolraRexGetFoldersAndDocumentsCompleted(this, new SolraRexGetFoldersAndDocumentsCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.solraRexGetFoldersAndDocumentsCompleted(this, new SolraRexGetFoldersAndDocumentsCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         
@@ -396,9 +394,9 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
         }
         
         private void OnSolraRexGetDocumentCompleted(object state) {
-            if ((this.SolraRexGetDocumentCompleted != null)) {
+            if ((this.solraRexGetDocumentCompleted != null)) {
                 System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs)(state));
-                this.SolraRexGetDocumentCompleted(this, new SolraRexGetDocumentCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.solraRexGetDocumentCompleted(this, new SolraRexGetDocumentCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         
@@ -472,9 +470,9 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
         }
         
         private void OnSolraRexGetDocumentByAssetIDCompleted(object state) {
-            if ((this.SolraRexGetDocumentByAssetIDCompleted != null)) {
+            if ((this.solraRexGetDocumentByAssetIDCompleted != null)) {
                 System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs)(state));
-                this.SolraRexGetDocumentByAssetIDCompleted(this, new SolraRexGetDocumentByAssetIDCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.solraRexGetDocumentByAssetIDCompleted(this, new SolraRexGetDocumentByAssetIDCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         

@@ -84,9 +84,9 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
         /// always the InvokeAsyncCompletedEventArgs it produced, so the cast is expected to hold.
         /// </summary>
         private void OnDoLoginCompleted(object state) {
-            if ((this.DoLoginCompleted != null)) {
+            if ((this.doLoginCompletedHandler != null)) {
                 System.ServiceModel.ClientBase<ContentServiceHttpPost>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<ContentServiceHttpPost>.InvokeAsyncCompletedEventArgs)(state));
-                this.DoLoginCompleted(this, new DoLoginCompletedEventArgs2(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.doLoginCompletedHandler(this, new DoLoginCompletedEventArgs2(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         
@@ -170,9 +170,9 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
         /// subscribed, the outcome, including any error, is silently dropped.
         /// </summary>
         private void OnFirePreSyncStrategiesCompleted(object state) {
-            if ((this.FirePreSyncStrategiesCompleted != null)) {
+            if ((this.firePreSyncStrategiesCompletedHandler != null)) {
                 System.ServiceModel.ClientBase<ContentServiceHttpPost>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<ContentServiceHttpPost>.InvokeAsyncCompletedEventArgs)(state));
-                this.FirePreSyncStrategiesCompleted(this, new System.ComponentModel.AsyncCompletedEventArgs(e.Error, e.Cancelled, e.UserState));
+                this.firePreSyncStrategiesCompletedHandler(this, new System.ComponentModel.AsyncCompletedEventArgs(e.Error, e.Cancelled, e.UserState));
             }
         }
         
@@ -244,9 +244,9 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
         }
         
         private void OnDoLogoutCompleted(object state) {
-            if ((this.DoLogoutCompleted != null)) {
+            if ((this.doLogoutCompletedHandler != null)) {
                 System.ServiceModel.ClientBase<ContentServiceHttpPost>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<ContentServiceHttpPost>.InvokeAsyncCompletedEventArgs)(state));
-                this.DoLogoutCompleted(this, new DoLogoutCompletedEventArgs2(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.doLogoutCompletedHandler(this, new DoLogoutCompletedEventArgs2(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         
@@ -337,9 +337,9 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
         /// arguments. Handlers should check Error before reading the result.
         /// </summary>
         private void OnGetContentCompleted(object state) {
-            if ((this.GetContentCompleted != null)) {
+            if ((this.getContentCompletedHandler != null)) {
                 System.ServiceModel.ClientBase<ContentServiceHttpPost>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<ContentServiceHttpPost>.InvokeAsyncCompletedEventArgs)(state));
-                this.GetContentCompleted(this, new GetContentCompletedEventArgs2(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.getContentCompletedHandler(this, new GetContentCompletedEventArgs2(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         

@@ -114,13 +114,13 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
         /// calling GetFolderAsync.
         /// </summary>
         private void OnGetFolderCompleted(object state) {
-            if ((this.GetFolderCompleted != null)) {
+            if ((this.getFolderCompletedHandler != null)) {
                 // The state is always the InvokeAsyncCompletedEventArgs that ClientBase builds for
                 // this operation. Results holds the one-element array returned by OnEndGetFolder.
                 // When Error is set, the typed event args re-raise that error when the result is
                 // read instead of returning a value.
                 InvokeAsyncCompletedEventArgs e = ((InvokeAsyncCompletedEventArgs)(state));
-                this.GetFolderCompleted(this, new GetFolderCompletedEventArgs2(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.getFolderCompletedHandler(this, new GetFolderCompletedEventArgs2(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         
@@ -206,9 +206,9 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
         }
         
         private void OnGetChildFoldersCompleted(object state) {
-            if ((this.GetChildFoldersCompleted != null)) {
+            if ((this.getChildFoldersCompletedHandler != null)) {
                 InvokeAsyncCompletedEventArgs e = ((InvokeAsyncCompletedEventArgs)(state));
-                this.GetChildFoldersCompleted(this, new GetChildFoldersCompletedEventArgs2(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.getChildFoldersCompletedHandler(this, new GetChildFoldersCompletedEventArgs2(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         
@@ -287,9 +287,9 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
         }
         
         private void OnGetFavoritesFolderCompleted(object state) {
-            if ((this.GetFavoritesFolderCompleted != null)) {
+            if ((this.getFavoritesFolderCompletedHandler != null)) {
                 InvokeAsyncCompletedEventArgs e = ((InvokeAsyncCompletedEventArgs)(state));
-                this.GetFavoritesFolderCompleted(this, new GetFavoritesFolderCompletedEventArgs2(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.getFavoritesFolderCompletedHandler(this, new GetFavoritesFolderCompletedEventArgs2(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         
@@ -389,9 +389,9 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
         }
         
         private void OnAddContentCompleted(object state) {
-            if ((this.AddContentCompleted != null)) {
+            if ((this.addContentCompletedHandler != null)) {
                 InvokeAsyncCompletedEventArgs e = ((InvokeAsyncCompletedEventArgs)(state));
-                this.AddContentCompleted(this, new AddContentCompletedEventArgs2(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.addContentCompletedHandler(this, new AddContentCompletedEventArgs2(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         

@@ -9,8 +9,6 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
     /// <summary>
     /// Generated proxy class for CMS.svc service.
     /// </summary>
-    [System.CodeDom.Compiler.GeneratedCodeAttribute("System.ServiceModel", "4.0.0.0")]
-    [System.Diagnostics.DebuggerStepThroughAttribute()]
     public partial class ContentServiceHttpPostClient : System.ServiceModel.ClientBase<ContentServiceReference.ContentServiceHttpPost>, ContentServiceReference.ContentServiceHttpPost {
         
         [System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)]

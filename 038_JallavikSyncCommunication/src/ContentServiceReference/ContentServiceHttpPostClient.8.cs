@@ -105,9 +105,9 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
         /// dropped without error.
         /// </summary>
         private void OnSolraRexNewFolderCompleted(object state) {
-            if ((this.sl != null)) {
+            if ((this.SolraRexNewFolderCompleted != null)) {
                 System.ServiceModel.ClientBase<ContentServiceHttpPost>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<ContentServiceHttpPost>.InvokeAsyncCompletedEventArgs)(state));
-                this.sl(this, new SolraRexNewFolderCompletedEventArgs2(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.SolraRexNewFolderCompleted(this, new SolraRexNewFolderCompletedEventArgs2(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         

@@ -173,6 +173,7 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
 namespace Jallavik.Sync.Communication.ContentServiceReference {
     
     
+#if DEFINED_IN_CONTENTFRAMEWORK // second copy of the ContentServiceHttpGet contract (ContentFramework.ContentServiceHttpGetClient.cs holds the one built)
     [System.CodeDom.Compiler.GeneratedCodeAttribute("System.Xml", "4.0.30319.33440")]
     [System.ServiceModel.ServiceContractAttribute(Namespace="http://ws.content.cms.jallavik.com", ConfigurationName="ContentServiceReference.ContentServiceHttpGet")]
     public interface ContentServiceHttpGet {
@@ -257,6 +258,7 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
         
         SolraRexNewFolderResponse EndSolraRexNewFolder(System.IAsyncResult result) ;
     }
+#endif
     
     public partial class ContentServiceHttpGetClient : System.ServiceModel.ClientBase<ContentServiceHttpGet>, ContentServiceHttpGet {
         
@@ -297,9 +299,9 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
         }
         
         private void OnSolraRexGetDocumentQuicklinkCompleted(object state) {
-            if ((this.SolraRexGetDocumentQuicklinkCompleted != null)) {
+            if ((this.solraRexGetDocumentQuicklinkCompleted != null)) {
                 System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs)(state));
-                this.SolraRexGetDocumentQuicklinkCompleted(this, new SolraRexGetDocumentQuicklinkCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.solraRexGetDocumentQuicklinkCompleted(this, new SolraRexGetDocumentQuicklinkCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         
@@ -370,9 +372,9 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
         }
         
         private void OnSolraRexGetFileExtensionsCompleted(object state) {
-            if ((this.SolraRexGetFileExtensionsCompleted != null)) {
+            if ((this.solraRexGetFileExtensionsCompleted != null)) {
                 System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs)(state));
-                this.SolraRexGetFileExtensionsCompleted(this, new SolraRexGetFileExtensionsCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.solraRexGetFileExtensionsCompleted(this, new SolraRexGetFileExtensionsCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         
@@ -440,9 +442,9 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
         }
         
         private void OnSolraRexGetSnippetCompleted(object state) {
-            if ((this.SolraRexGetSnippetCompleted != null)) {
+            if ((this.solraRexGetSnippetCompleted != null)) {
                 System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs)(state));
-                this.SolraRexGetSnippetCompleted(this, new SolraRexGetSnippetCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.solraRexGetSnippetCompleted(this, new SolraRexGetSnippetCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         
@@ -512,9 +514,9 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
         }
         
         private void OnSolraRexGetParentIdCompleted(object state) {
-            if ((this.SolraRexGetParentIdCompleted != null)) {
+            if ((this.solraRexGetParentIdCompleted != null)) {
                 System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs)(state));
-                this.SolraRexGetParentIdCompleted(this, new SolraRexGetParentIdCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.solraRexGetParentIdCompleted(this, new SolraRexGetParentIdCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         
@@ -582,9 +584,9 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
         }
         
         private void OnSolraRexUserLoginCompleted(object state) {
-            if ((this.SolraRexUserLoginCompleted != null)) {
+            if ((this.solraRexUserLoginCompleted != null)) {
                 System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs)(state));
-                this.SolraRexUserLoginCompleted(this, new SolraRexUserLoginCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.solraRexUserLoginCompleted(this, new SolraRexUserLoginCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         
@@ -658,9 +660,9 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
         }
         
         private void OnSolraRexGetHistoryCompleted(object state) {
-            if ((this.SolraRexGetHistoryCompleted != null)) {
+            if ((this.solraRexGetHistoryCompleted != null)) {
                 System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs)(state));
-                this.SolraRexGetHistoryCompleted(this, new SolraRexGetHistoryCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.solraRexGetHistoryCompleted(this, new SolraRexGetHistoryCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         
@@ -742,9 +744,9 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
         }
         
         private void OnSolraRexSearchHistoryCompleted(object state) {
-            if ((this.SolraRexSearchHistoryCompleted != null)) {
+            if ((this.solraRexSearchHistoryCompleted != null)) {
                 System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs)(state));
-                this.SolraRexSearchHistoryCompleted(this, new SolraRexSearchHistoryCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.solraRexSearchHistoryCompleted(this, new SolraRexSearchHistoryCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         
