@@ -4,7 +4,6 @@ using Jallavik.Cms.Common;
 using Jallavik.Cms.Community.Data;
 using Jallavik.Cms.Extensibility;
 using Jallavik.Cms.Instrumentation;
-using Jallavik.Cms.Settings.User;
 
 namespace Jallavik.Cms.BusinessObjects.Community
 {

@@ -8,9 +8,7 @@ namespace Jallavik.Cms.BusinessObjects.Content
     using Jallavik.Cms.Common;
     using Jallavik.Cms.Content;
     using Jallavik.Cms.DataIO;
-    using Jallavik.Cms.DataRW.Extensions;
     using Jallavik.Cms.Instrumentation;
-    using Jallavik.Cms.Globalization;
     using Jallavik.Cms.Services;
 
     public class AssetManager : CmsBusinessObject, Jallavik.Cms.Content.IAssetManager

@@ -17,7 +17,7 @@ namespace Jallavik.Cms.BusinessObjects.Organization
     public class FolderManager : CmsBusinessObject, IFolderManager
     {
         private FolderDal _folderDalInstance;
-        private Content.EkContent _ekcontent;
+        private Jallavik.Cms.Content.EkContent _ekcontent;
         private List<Extensibility.FolderStrategy> _strategyList = null;
 
         #region constructor

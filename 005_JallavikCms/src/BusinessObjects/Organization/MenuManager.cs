@@ -6,6 +6,8 @@ using static Jallavik.Cms.Common.EkEnumeration;
 using Jallavik.Cms.Content;
 using Jallavik.Cms.Organization;
 using Jallavik.Cms.BusinessObjects.Organization.DataIO;
+using MenuData = Jallavik.Cms.Organization.MenuData;
+using MenuItemData = Jallavik.Cms.Organization.MenuItemData;
 
 namespace Jallavik.Cms.BusinessObjects.Organization
 {

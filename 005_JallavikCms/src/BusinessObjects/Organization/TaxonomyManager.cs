@@ -30,7 +30,7 @@ using System.ServiceModel;
         #region Declarations and Constructors
 
         TaxonomyManagerDal _taxonomyManagerDal;
-        Content.EkContent _ekContent = null;
+        Jallavik.Cms.Content.EkContent _ekContent = null;
         List<TaxonomyStrategy> _TaxonomyStrategyList;
 
         /// <summary>
@@ -59,7 +59,7 @@ using System.ServiceModel;
             }
         }
 
-        Content.EkContent EkContent
+        Jallavik.Cms.Content.EkContent EkContent
         {
             get
             {

@@ -1,6 +1,6 @@
 namespace Jallavik.Cms.Core.CustomProperty
 {
-    using System;
+    using global::System;
     using global::System.Collections.Generic;
     using global::System.Reflection;
 

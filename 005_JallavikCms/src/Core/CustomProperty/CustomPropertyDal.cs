@@ -5,7 +5,7 @@ using System.Data.SqlClient;
 using System.Linq;
 using Jallavik.Cms.Common;
 
-namespace Jallavik.Cms.Core.CustomProperty
+namespace Jallavik.Cms.Core.CustomProperty.DataIO
 {
     using System = global::System;
     /// <summary>

@@ -13,8 +13,6 @@ using Jallavik.Cms.BusinessObjects;
 using Jallavik.Cms.Settings;
 using Jallavik.Cms.Search;
 
-using EkAttachment = Jallavik.Cms.Common.Attachment;
-using Jallavik.Cms.Core.EventLog;
 
 #region Jallavik.Cms.Core.CustomProperty
 namespace Jallavik.Cms.Core.CustomProperty

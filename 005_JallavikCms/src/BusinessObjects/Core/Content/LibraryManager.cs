@@ -1,4 +1,3 @@
-using Jallavik.Cms.API.Settings;
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Instrumentation;
 using Jallavik.Cms.Library;
@@ -10,12 +9,10 @@ using System.IO;
 
 namespace Jallavik.Cms.BusinessObjects.Core.Content
 {
-    using Jallavik.Cms.API.Content;
     using Jallavik.Cms.Common;
     using Jallavik.Cms.Content;
     using Jallavik.Cms.DataIO;
     using Jallavik.Cms.Localization;
-    using Jallavik.Cms.BusinessObjects.Data;
 
     /// <summary>
     /// LibraryManager class used to manage library.

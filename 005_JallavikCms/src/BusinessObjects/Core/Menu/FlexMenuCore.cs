@@ -12,7 +12,6 @@ using System.Diagnostics;
 using Jallavik.Cms.Common;
 using Jallavik.Cms.DataIO;
 using Jallavik.Cms.Content;
-using Jallavik.Cms.Framework.Settings;
 
 namespace Jallavik.Cms.BusinessObjects.Core.Menu
 {
