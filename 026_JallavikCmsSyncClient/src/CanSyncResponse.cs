@@ -1,7 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.Runtime.Serialization;
-using Jallavik.FileSync.Common.ContentOrFolderSync;
+using static Jallavik.FileSync.Common.ContentOrFolderSync;
 
 namespace Jallavik.Cms.Sync.Client
 {

@@ -1,7 +1,6 @@
 using System;
 using Jallavik.FileSync.Common;
 using Jallavik.Sync.Entities;
-using Jallavik.Cloud.Common.Helpers;
 
 namespace Jallavik.Cms.Sync.Client
 {

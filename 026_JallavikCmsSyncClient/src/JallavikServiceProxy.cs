@@ -12,15 +12,14 @@ using Jallavik.Cloud.Common;
 using Jallavik.FileSync.Common;
 using Jallavik.WindowsServices.Common;
 using Jallavik.Sync.Entities;
-using Cd = Jallavik.DbSync.Core.ChangeDescriptor;
-using Cs = Jallavik.DbSync.Core.Service;
-using CoreTypes = Jallavik.DbSync.Core.CoreTypes;
 using Jallavik.Cms.Sync.Client.SyncCommunicationScheduleServiceReference;
 using Jallavik.Cms.Sync.Client.SyncScheduleServiceReference;
 using System.Runtime.Caching;
 
 namespace Jallavik.Cms.Sync.Client
 {
+    using ServiceConfiguration = Jallavik.WindowsServices.Common.ServiceConfiguration;
+    using SyncDirection = Jallavik.FileSync.Common.SyncDirection;
     public class JallavikServiceProxy : IJallavikServiceProxy
     {
         public class ServiceEndpoints

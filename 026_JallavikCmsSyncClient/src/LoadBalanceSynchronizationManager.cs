@@ -9,6 +9,8 @@ using Jallavik.Cms.Sync.Client.SiteCommunicationService;
 
 namespace Jallavik.Cms.Sync.Client
 {
+    using ServiceConfiguration = Jallavik.WindowsServices.Common.ServiceConfiguration;
+    using SyncDirection = Jallavik.FileSync.Common.SyncDirection;
     /// <summary>
     /// Starts load-balance syncs against the local sync services on port 8732 and reads or resets
     /// their status.

@@ -5,9 +5,7 @@ using System.Text.RegularExpressions;
 using System.IO;
 using Jallavik.DbSync.Core;
 using Jallavik.FileSync.Common;
-using Jallavik.Cloud.Common.RestConnector.Asset.Model.Response;
-using Jallavik.FileSync.Common.ManufacturedSyncObjects;
-using Jallavik.FileSync.Common.ContentOrFolderSync;
+using static Jallavik.FileSync.Common.ContentOrFolderSync;
 
 namespace Jallavik.Cms.Sync.Client
 {

@@ -5,6 +5,7 @@ using Jallavik.FileSync.Common;
 
 namespace Jallavik.Cms.Sync.Client
 {
+	using SyncDirection = Jallavik.FileSync.Common.SyncDirection;
 	internal static class ProfileSyncPreviewHelper
 	{
 		#region Methods

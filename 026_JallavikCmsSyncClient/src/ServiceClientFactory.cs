@@ -1,5 +1,6 @@
 namespace Jallavik.Cms.Sync.Client
 {
+    using ServiceConfiguration = Jallavik.WindowsServices.Common.ServiceConfiguration;
     using System;
     using System.ServiceModel;
     using System.ServiceModel.Channels;

@@ -13,6 +13,7 @@ using System.Data;
 
 namespace Jallavik.Cms.Sync.Client
 {
+    using ServiceConfiguration = Jallavik.WindowsServices.Common.ServiceConfiguration;
     /// <summary>
     /// Data access for the scheduler, sync_settings, scope_config_locker and sync_resolve_tbl
     /// tables. Each public call opens its own connection from LegacySyncConfig.ConnectionString and
@@ -1626,14 +1627,14 @@ namespace Jallavik.Cms.Sync.Client
             history.SyncDate = LegacyDataParser.GetDateTime(reader["date_created"], DateTime.UtcNow);
             history.SyncStartTime = LegacyDataParser.GetDateTime(reader["sync_start_time"], DateTime.UtcNow);
             history.SyncEndTime = LegacyDataParser.GetDateTime(reader["sync_end_time"], DateTime.UtcNow);
-            history.UserId = LegacyDataParser.GetInt64(reader["sync_user_id"], -1L);
+            history.UserId = LegacyDataParser.GetInt64(reader["sync_user_id"], -1);
             history.SyncScopePosition = LegacyDataParser.GetInt32(reader["sync_scope_position"], -1);
             history.SyncScopeId = LegacyDataParser.GetString(reader["sync_scope_id"], string.Empty);
             // Casts directly to byte[], so a null sync_scope_conflict throws InvalidCastException.
             history.SyncScopeConflict = Encoding.UTF8.GetString((byte[])reader["sync_scope_conflict"]);
             history.SyncDirection = LegacyDataParser.GetInt32(reader["sync_scope_direction"], -1);
-            history.ProfileId = LegacyDataParser.GetInt64(reader["sync_profile_id"], -1L);
-            long parentid = LegacyDataParser.GetInt64(reader["parentsyncid"], -1L);
+            history.ProfileId = LegacyDataParser.GetInt64(reader["sync_profile_id"], -1);
+            long parentid = LegacyDataParser.GetInt64(reader["parentsyncid"], -1);
             string scheduleName = LegacyDataParser.GetString(reader["schedulename"], string.Empty);
             // For relationship rows the schedule name is parsed as a connection string, and its
             // database name is shown as the profile name.

@@ -98,6 +98,20 @@ namespace Jallavik.FileSync.Common
 
             ContentSyncDatabaseCheckFailed  = 1000,
             FolderSyncDatabaseCheckFailed   = 1001,
+
+            // The names 026 (Jallavik.Cms.Sync.Client) gives the impediments, and the two it
+            // adds: the folder itself missing on the peer, and the peer check failing.
+            PROFILEID_NOTEXIST = ProfileIsNull,
+            INVALIDCONTENTID = ContentIdLessThanOne,
+            INVALIDLANGUAGEID = LanguageIdLessThanOne,
+            NOT_SYNCHRONIZEABLE = ProfileDoesNotSyncDatabase,
+            SYNC_NEEVER = FullSyncHasNeverBeenRunBefore,
+            DIRECTION_NOT_SUPPORTED = ProfileDirectionIsNotBiDirOrUpload,
+            MULTISITE_NOT_IN_LIST = IsMultiSiteProfileButFolderIsNotInMultisite,
+            INVALIDFOLDER_ID = FolderIdLessThanOne,
+            PARENTFOLDER_NOEXIST = ParentFolderHasNotBeenSyncedYet,
+            CURRENTFOLDER_NOT_EXIST = 23,
+            ERROR_OCCURRED = 1002,
         }
 
         public enum ImpedimentSuggestion
@@ -111,6 +125,16 @@ namespace Jallavik.FileSync.Common
             SelectFolderWithinMultisite = 6,
             CannotRunSpecifiedSync = 7,
             SyncParentFolderFirst = 8,
+
+            // The names 026 (Jallavik.Cms.Sync.Client) gives the suggestions, and the two it adds.
+            CHECK_PROFILEID = CannotRunSpecifiedSync,
+            MANUAL_FOLDER_SYNC = SelectDatabaseSyncProfile,
+            INITIALIZE_PROFILE = RunSuccessfulSyncFirst,
+            SET_DIRECTION_BIDIRECTIONAL = SelectProfileWithValidSyncDirection,
+            INSPECT_MULTISITE_CONFIG = SelectFolderWithinMultisite,
+            PARENTFOLDER_SYNC_SOLUTION_NEEDED = SyncParentFolderFirst,
+            CREATE_CURRENT_FOLDER = 9,
+            CONTACT_TECHNICAL_SUPPORT = 10,
         }
     }
 }

@@ -261,6 +261,12 @@ namespace Jallavik.FileSync.Common
             return Open(binding, url);
         }
 
+        /// <summary>A channel as above, to the given endpoint address (its URI and identity).</summary>
+        public T GetCustomChannel(string url, string serverName, EndpointAddress endpointAddress)
+        {
+            return Open(GetCustomBinding(url), endpointAddress);
+        }
+
         private static BasicHttpBinding GetCustomBinding(string url)
         {
             BasicHttpBinding binding = FileSyncUtils.GetBindingForCommunication();
@@ -282,8 +288,13 @@ namespace Jallavik.FileSync.Common
 
         private T Open(BasicHttpBinding binding, string url)
         {
+            return Open(binding, new EndpointAddress(url));
+        }
+
+        private T Open(BasicHttpBinding binding, EndpointAddress address)
+        {
             Close();
-            _factory = new ChannelFactory<T>(binding, new EndpointAddress(url));
+            _factory = new ChannelFactory<T>(binding, address);
             _channel = _factory.CreateChannel();
             return _channel;
         }

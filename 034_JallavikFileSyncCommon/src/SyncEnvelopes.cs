@@ -79,8 +79,8 @@ namespace Jallavik.FileSync.Common
         }
 
         /// <summary>Adds a content item to sync; the arguments are those of ContentSyncCriteria.CreateInstance.</summary>
-        public void AddCriteria(long? contentId, int? contentLanguage, long? folderId, string folderPath, bool? isAsset, string assetID,
-            string assetVersion, List<long> parentFolderIds, FolderToSync? fileFolderType, string fileRelativeUrl)
+        public void AddCriteria(long? contentId, int? contentLanguage, long? folderId, string folderPath, bool? isAsset = null, string assetID = null,
+            string assetVersion = null, List<long> parentFolderIds = null, FolderToSync? fileFolderType = null, string fileRelativeUrl = null)
         {
             this.Initialize();
             _criteriaList.Add(ContentSyncCriteria.CreateInstance(contentId, contentLanguage, folderId, folderPath, isAsset, assetID, assetVersion, parentFolderIds, fileFolderType, fileRelativeUrl));
@@ -130,6 +130,13 @@ namespace Jallavik.FileSync.Common
             this.SyncProfile = profile;
             this.CriteriaList = criteria;
             this.Initialize();
+        }
+
+        /// <summary>Adds a folder to sync.</summary>
+        public void AddCriteria(long? folderId, string folderPath)
+        {
+            this.Initialize();
+            _criteriaList.Add(FolderSyncCriteria.CreateInstance(folderId, folderPath));
         }
 
         /// <summary>Set once the global sync flag of the folders has been checked (and to its result).</summary>
@@ -195,6 +202,15 @@ namespace Jallavik.FileSync.Common
                 }
 
                 return this.CriteriaList[0];
+            }
+        }
+
+        /// <summary>Adds template files to sync, by local path.</summary>
+        public void AddCriteria(List<string> files)
+        {
+            if (files != null)
+            {
+                this.Criteria.LocalFilePaths.AddRange(files);
             }
         }
 

@@ -58,6 +58,10 @@ namespace Jallavik.FileSync.Common
 		SearchProperties,
 		Forum,
 		FolderTheme,
+		// What 026 asks of the model procedure around a scope change: drop the schema change
+		// triggers (Remove) and put them back (Add).
+		Remove,
+		Add,
 	};
 
 	/// <summary>
@@ -99,13 +103,21 @@ namespace Jallavik.FileSync.Common
 		CollectionData = collections,
 		CollectionConfiguration = collections,
 		DBScopeNotificationData = notification,
+		// The names 026 (Jallavik.Cms.Sync.Client) gives the scopes; ASSETS_ONLY marks a profile
+		// that syncs the assets of content and folders.
+		UGC = ugc,
+		ASSETS_ONLY = 17,
 	}
 
     public enum ProfileStatus
 	{
 		Deleted = 0,
 		Active,
-		Paused
+		Paused,
+		// The names 026 and 025 give the states (a deleted relationship is inactive).
+		Inactive = Deleted,
+		Enabled = Active,
+		NotVerified,
 	}
 
 	/// <summary>
@@ -285,6 +297,19 @@ namespace Jallavik.FileSync.Common
 		Azure,
 		Amazon,
 		Cloud = Amazon,
+		// The names 026 (Jallavik.Cms.Sync.Client) and 025 give the types; the filtered file syncs
+		// have their own.
+		Standard = OnPremise,
+		StandardTwoWay = OnPremise,
+		SelfHosted = OnPremise,
+		All = OnPremise,
+		CloudBound = Azure,
+		JallavikCloud = Azure,
+		AmazonBound = Amazon,
+		CloudSync = Amazon,
+		DatabaseCloud = Amazon,
+		Filtered,
+		FilteredFromServerSide,
 	}
 
 	/// <summary>
@@ -299,6 +324,13 @@ namespace Jallavik.FileSync.Common
 		Daily = 'D',
 		Weekly = 'W',
 		Monthly = 'M',
+		// The names 026 (Jallavik.Cms.Sync.Client) gives the intervals.
+		Never = None,
+		OnDemand = OneTime,
+		Hour = Hourly,
+		Day = Daily,
+		Week = Weekly,
+		MonthlyRecurrence = Monthly,
 	}
 
 	public enum ServerStatus
@@ -399,6 +431,8 @@ namespace Jallavik.FileSync.Common
 		Complete = Success,
 		Completion = Success,
 		Synced = Success,
+		// The name 026 (Jallavik.Cms.Sync.Client) gives the type.
+		StatusError = Error,
 	}
 
 	/// <summary>
@@ -410,6 +444,18 @@ namespace Jallavik.FileSync.Common
 		Upload = 1,
 		Download = 2,
 		Bidirectional = 4,
+		// The names 026 (Jallavik.Cms.Sync.Client) and 025 give the directions.
+		Unknown = None,
+		Disabled = None,
+		Up = Upload,
+		Push = Upload,
+		Down = Download,
+		Pull = Download,
+		From = Download,
+		FromRemote = Download,
+		PassiveDown = 8,
+		ForcedPush = 16,
+		PushToParent = 32,
 	}
 
 	public enum SyncConflictType
@@ -419,6 +465,9 @@ namespace Jallavik.FileSync.Common
 		User,
 		Metadata,
 		Message,
+		// The names 026 and 025 give the types.
+		Email = Message,
+		Unknown,
 	}
 
 	/// <summary>
@@ -472,6 +521,7 @@ namespace Jallavik.FileSync.Common
 		Backup = bidirectional,
 		Outbound = upload,
 		PullOnly = download,
+		ForcedPush = upload,
 	}
 
 	public enum SyncPathType
@@ -816,6 +866,9 @@ namespace Jallavik.FileSync.Common
 		WorkAreaEnded = SyncWorkareaEnded,
 		WorkAreaErrored = SyncWorkareaFailed,
 		WorkAreaStarted = SyncWorkareaStarted,
+		// The name 026 (Jallavik.Cms.Sync.Client) gives the code it records when the service finds no
+		// certificate for the client.
+		NoClientWithSameCertificatePath = RemoteServerCertificateNotFound,
 	}
 
 	/// <summary>
