@@ -11,13 +11,14 @@ namespace Jallavik.Cms.Analytics.Providers.SiteCatalyst
     using System.Threading;
     using Jallavik.Cms.Common;
     using Jallavik.Cms.Interfaces.Analytics.Provider;
-    using Newtonsoft.Json.Linq;
+    using Newtonsoft.Json;
 
     /// <summary>
     /// Requests a report from the SiteCatalyst web services (the REST endpoint of the provider's
     /// configuration): queues an "overtime", "ranked" or "trended" report with the dimensions as
     /// elements, waits until the service has it ready, and reads it into an
-    /// OmnitureSiteCatalystReport. Every call is signed with the user's WSSE token.
+    /// OmnitureSiteCatalystReport. The calls carry the JSON types of Json.cs and are signed with
+    /// the user's WSSE token.
     /// </summary>
     public class ReportRequestor
     {
@@ -40,75 +41,74 @@ namespace Jallavik.Cms.Analytics.Providers.SiteCatalyst
         /// </summary>
         public OmnitureSiteCatalystReport RequestReport(string reportSuiteId, Dimension[] dimensions, Metric[] metrics, DateTime startDate, DateTime endDate, AnalyticsCriteria criteria, string reportType)
         {
-            JObject description = BuildReportDescription(reportSuiteId, dimensions, metrics, startDate, endDate, criteria, reportType);
+            bool overtime = string.Equals(reportType, "overtime", StringComparison.OrdinalIgnoreCase);
+            List<Dimension> elements = GetElements(dimensions, criteria, overtime);
+            reportDescription description = BuildReportDescription(reportSuiteId, elements, metrics, startDate, endDate, criteria, overtime);
             string method = "Report.Queue" + CultureInfo.InvariantCulture.TextInfo.ToTitleCase(reportType.ToLowerInvariant());
-            JObject queued = JObject.Parse(Post(method, new JObject(new JProperty("reportDescription", description)).ToString()));
-            string reportId = (string)queued["reportID"];
-            if (string.IsNullOrEmpty(reportId))
+            reportQueueResponse queued = JsonConvert.DeserializeObject<reportQueueResponse>(Post(method, JsonConvert.SerializeObject(new { reportDescription = description })));
+            if (queued == null || queued.reportID == 0)
             {
-                throw new CmsException("SiteCatalyst did not queue the report: " + (string)queued["statusMsg"]);
+                throw new CmsException("SiteCatalyst did not queue the report: " + (queued == null ? string.Empty : queued.statusMsg));
             }
 
-            JObject idRequest = new JObject(new JProperty("reportID", reportId));
+            string idRequest = JsonConvert.SerializeObject(new { reportID = queued.reportID });
             for (int poll = 0; poll < _MAXPOLLS; poll++)
             {
-                string status = ((string)JObject.Parse(Post("Report.GetStatus", idRequest.ToString()))["status"] ?? string.Empty).ToLowerInvariant();
-                if (status == "done" || status == "ready")
+                report_status status = JsonConvert.DeserializeObject<report_status>(Post("Report.GetStatus", idRequest));
+                string state = (status.status ?? string.Empty).ToLowerInvariant();
+                if (state == "done" || state == "ready")
                 {
-                    return ParseReport(Post("Report.GetReport", idRequest.ToString()), dimensions, metrics, reportType);
+                    reportResponse response = JsonConvert.DeserializeObject<reportResponse>(Post("Report.GetReport", idRequest));
+                    return ParseReport(response.report, overtime ? dimensions[0] : default(Dimension), elements, metrics);
                 }
-                if (status == "failed" || status == "error")
+                if (state == "failed" || state == "error")
                 {
-                    throw new CmsException("SiteCatalyst report " + reportId + " failed.");
+                    throw new CmsException("SiteCatalyst report " + queued.reportID + " failed: " + status.error_msg);
                 }
                 Thread.Sleep(_POLLINTERVAL);
             }
-            throw new CmsException("SiteCatalyst report " + reportId + " was not ready in time.");
+            throw new CmsException("SiteCatalyst report " + queued.reportID + " was not ready in time.");
         }
 
         /// <summary>
-        /// The report description of the queue call: suite, dates, the metrics and elements the
-        /// service offers (those without a name are left out), the element filters and the page.
+        /// The elements of the report: the requested dimensions the service offers (an over-time
+        /// report is broken down by date, its first dimension, through its granularity, not by an
+        /// element), then the dimensions that only the criteria's filters name, so that their
+        /// searches apply.
         /// </summary>
-        internal static JObject BuildReportDescription(string reportSuiteId, Dimension[] dimensions, Metric[] metrics, DateTime startDate, DateTime endDate, AnalyticsCriteria criteria, string reportType)
+        internal static List<Dimension> GetElements(Dimension[] dimensions, AnalyticsCriteria criteria, bool overtime)
         {
-            bool overtime = string.Equals(reportType, "overtime", StringComparison.OrdinalIgnoreCase);
-            JObject description = new JObject(
-                new JProperty("reportSuiteID", reportSuiteId),
-                new JProperty("dateFrom", startDate.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture)),
-                new JProperty("dateTo", endDate.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture)),
-                new JProperty("metrics", new JArray(metrics.Where(m => m.Name != null).Select(m => new JObject(new JProperty("id", m.Name))))));
-
-            if (overtime)
+            List<Dimension> elements = dimensions.Skip(overtime ? 1 : 0).Where(d => d.Name != null).ToList();
+            if (criteria != null && criteria.DimensionFilters != null)
             {
-                description.Add("dateGranularity", "day");
+                elements.AddRange(criteria.DimensionFilters.Select(f => f.Field).Where(d => d.Name != null && !elements.Contains(d)).Distinct().ToList());
             }
+            return elements;
+        }
 
-            JArray elements = new JArray();
-            // An over-time report is broken down by date (its first dimension) through its
-            // granularity, not by an element.
-            foreach (Dimension dimension in dimensions.Skip(overtime ? 1 : 0))
+        /// <summary>
+        /// The report description of the queue call: suite, dates, the metrics the service offers
+        /// (those without a name are left out), the elements with their filters, and the page on
+        /// the first element.
+        /// </summary>
+        internal static reportDescription BuildReportDescription(string reportSuiteId, List<Dimension> elements, Metric[] metrics, DateTime startDate, DateTime endDate, AnalyticsCriteria criteria, bool overtime)
+        {
+            reportDescription description = new reportDescription
             {
-                if (dimension.Name == null)
-                {
-                    continue;
-                }
-                JObject element = new JObject(new JProperty("id", dimension.Name));
-                if (criteria != null && criteria.PagingInfo != null && criteria.PagingInfo.RecordsPerPage > 0 && elements.Count == 0)
-                {
-                    element.Add("top", criteria.PagingInfo.RecordsPerPage);
-                    element.Add("startingWith", criteria.PagingInfo.StartRow);
-                }
-                JObject search = BuildSearch(dimension, criteria);
-                if (search != null)
-                {
-                    element.Add("search", search);
-                }
-                elements.Add(element);
-            }
+                reportSuiteID = reportSuiteId,
+                dateFrom = startDate.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture),
+                dateTo = endDate.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture),
+                dateGranularity = overtime ? "day" : string.Empty,
+                metrics = metrics.Where(m => m.Name != null).Select(m => new reportDefinitionMetric { id = m.Name }).ToArray()
+            };
             if (elements.Count > 0)
             {
-                description.Add("elements", elements);
+                description.elements = elements.Select(d => new reportDefinitionElement { id = d.Name, search = BuildSearch(d, criteria) }).ToArray();
+                if (criteria != null && criteria.PagingInfo != null && criteria.PagingInfo.RecordsPerPage > 0)
+                {
+                    description.elements[0].top = criteria.PagingInfo.RecordsPerPage.ToString(CultureInfo.InvariantCulture);
+                    description.elements[0].startingWith = criteria.PagingInfo.StartRow.ToString(CultureInfo.InvariantCulture);
+                }
             }
             return description;
         }
@@ -116,9 +116,10 @@ namespace Jallavik.Cms.Analytics.Providers.SiteCatalyst
         /// <summary>
         /// The criteria's filters on one dimension as the element's keyword search: an equal test
         /// matches the whole value, starts/ends with anchor it, a negative test makes the search a
-        /// "not" search; the filter group's condition joins the keywords.
+        /// "not" search; equal tests are alternatives, other tests are joined by the filter
+        /// group's condition.
         /// </summary>
-        private static JObject BuildSearch(Dimension dimension, AnalyticsCriteria criteria)
+        private static reportDefinitionSearch BuildSearch(Dimension dimension, AnalyticsCriteria criteria)
         {
             if (criteria == null || criteria.DimensionFilters == null)
             {
@@ -130,7 +131,7 @@ namespace Jallavik.Cms.Analytics.Providers.SiteCatalyst
                 return null;
             }
             bool negative = filters.Any(f => f.Operator == DimensionFilterOperator.NotEqualTo || f.Operator == DimensionFilterOperator.DoesNotContain);
-            JArray keywords = new JArray();
+            List<string> keywords = new List<string>();
             foreach (DimensionFilter filter in filters)
             {
                 switch (filter.Operator)
@@ -150,72 +151,70 @@ namespace Jallavik.Cms.Analytics.Providers.SiteCatalyst
                         break;
                 }
             }
-            string type = negative ? "not" : (criteria.DimensionFilters.Condition == LogicalOperation.Or ? "or" : "and");
-            return new JObject(new JProperty("type", type), new JProperty("keywords", keywords));
+            bool alternatives = criteria.DimensionFilters.Condition == LogicalOperation.Or || filters.All(f => f.Operator == DimensionFilterOperator.EqualTo);
+            string type = negative ? "not" : (alternatives ? "or" : "and");
+            return new reportDefinitionSearch { type = type, keywords = keywords.ToArray() };
         }
 
         /// <summary>
-        /// Reads the answer of Report.GetReport: one entry a row (the rows of a breakdown flattened,
+        /// Reads a report of Report.GetReport: one entry a row (the rows of a breakdown flattened,
         /// each with the values of the elements along its path), the metric counts of the row, and
-        /// the report's totals as aggregates. An over-time row's date is given as yyyyMMdd under the
-        /// first requested dimension.
+        /// the report's totals as aggregates. The rows of an over-time report are days, given as
+        /// yyyyMMdd under the date dimension.
         /// </summary>
-        internal static OmnitureSiteCatalystReport ParseReport(string json, Dimension[] dimensions, Metric[] metrics, string reportType)
+        internal static OmnitureSiteCatalystReport ParseReport(report report, Dimension dateDimension, List<Dimension> elements, Metric[] metrics)
         {
-            JObject report = (JObject)JObject.Parse(json)["report"] ?? new JObject();
-            bool overtime = string.Equals(reportType, "overtime", StringComparison.OrdinalIgnoreCase);
-
-            List<Metric> metricIds = report["metrics"] is JArray reportMetrics
-                ? reportMetrics.Select(m => (Metric)(string)m["id"]).ToList()
+            report = report ?? new report();
+            bool overtime = dateDimension.Name != null;
+            List<Metric> metricIds = report.metrics != null
+                ? report.metrics.Select(m => (Metric)m.id).ToList()
                 : metrics.Where(m => m.Name != null).ToList();
-            List<Dimension> elementIds = dimensions.Skip(overtime ? 1 : 0).Where(d => d.Name != null).ToList();
 
             List<GenericEntry> entries = new List<GenericEntry>();
-            AddEntries(report["data"] as JArray, new List<KeyValuePair<Dimension, string>>(), 0, overtime, dimensions.Length > 0 ? dimensions[0] : default(Dimension), elementIds, metricIds, entries);
+            AddEntries(report.data, new List<KeyValuePair<Dimension, string>>(), overtime ? -1 : 0, dateDimension, elements, metricIds, entries);
 
             List<Aggregate> aggregates = new List<Aggregate>();
-            if (report["totals"] is JArray totals)
+            for (int i = 0; report.totals != null && i < report.totals.Length && i < metricIds.Count; i++)
             {
-                for (int i = 0; i < totals.Count && i < metricIds.Count; i++)
-                {
-                    aggregates.Add(new Aggregate(metricIds[i], EkFunctions.ReadDoubleValue((string)totals[i], 0)));
-                }
+                aggregates.Add(new Aggregate(metricIds[i], report.totals[i]));
             }
 
-            int totalResults = report["totalCount"] != null ? (int)report["totalCount"] : entries.Count;
-            return new OmnitureSiteCatalystReport { TotalResults = totalResults, Aggregates = aggregates, Entries = entries };
+            return new OmnitureSiteCatalystReport { TotalResults = entries.Count, Aggregates = aggregates, Entries = entries };
         }
 
-        private static void AddEntries(JArray rows, List<KeyValuePair<Dimension, string>> path, int level, bool overtime, Dimension dateDimension, List<Dimension> elementIds, List<Metric> metricIds, List<GenericEntry> entries)
+        /// <summary>
+        /// Level -1 is the days of an over-time report, 0 and on the elements in order.
+        /// </summary>
+        private static void AddEntries(reportData[] rows, List<KeyValuePair<Dimension, string>> path, int element, Dimension dateDimension, List<Dimension> elements, List<Metric> metricIds, List<GenericEntry> entries)
         {
             if (rows == null)
             {
                 return;
             }
-            foreach (JObject row in rows)
+            foreach (reportData row in rows)
             {
                 List<KeyValuePair<Dimension, string>> rowPath = new List<KeyValuePair<Dimension, string>>(path);
-                if (overtime && level == 0)
+                if (element < 0)
                 {
-                    DateTime date = new DateTime((int)row["year"], (int)row["month"], (int)row["day"]);
-                    rowPath.Add(new KeyValuePair<Dimension, string>(dateDimension, date.ToString("yyyyMMdd", CultureInfo.InvariantCulture)));
+                    rowPath.Add(new KeyValuePair<Dimension, string>(dateDimension, new DateTime(row.year, row.month, row.day).ToString("yyyyMMdd", CultureInfo.InvariantCulture)));
                 }
-                else if (level - (overtime ? 1 : 0) < elementIds.Count)
+                else if (element < elements.Count)
                 {
-                    rowPath.Add(new KeyValuePair<Dimension, string>(elementIds[level - (overtime ? 1 : 0)], (string)row["name"]));
+                    rowPath.Add(new KeyValuePair<Dimension, string>(elements[element], row.name));
                 }
 
-                if (row["breakdown"] is JArray breakdown && breakdown.Count > 0)
+                // A row broken down is counted in its sub-rows only (an empty breakdown: none of
+                // them passed the element's search).
+                if (row.breakdown != null)
                 {
-                    AddEntries(breakdown, rowPath, level + 1, overtime, dateDimension, elementIds, metricIds, entries);
+                    AddEntries(row.breakdown, rowPath, element + 1, dateDimension, elements, metricIds, entries);
                     continue;
                 }
 
                 List<KeyValuePair<Metric, string>> values = new List<KeyValuePair<Metric, string>>();
-                JArray counts = row["counts"] as JArray ?? new JArray();
-                for (int i = 0; i < counts.Count && i < metricIds.Count; i++)
+                for (int i = 0; row.counts != null && i < row.counts.Length && i < metricIds.Count; i++)
                 {
-                    values.Add(new KeyValuePair<Metric, string>(metricIds[i], (string)counts[i]));
+                    values.Add(new KeyValuePair<Metric, string>(metricIds[i], row.counts[i].ToString()));
                 }
                 entries.Add(new GenericEntry { Dimensions = rowPath, Metrics = values });
             }
