@@ -21,8 +21,15 @@ namespace Jallavik.Cms
         files = 2,
         hyperlinks = 3,
 		quicklinks = 4,
-        forms = 5
-
+        forms = 5,
+        /// <summary>
+        /// The names the library manager uses.
+        /// </summary>
+        Image = images,
+        File = files,
+        HyperLink = hyperlinks,
+        QuickLink = quicklinks,
+        Form = forms
 	}
 
 	#endregion

@@ -27,7 +27,14 @@ namespace Jallavik.Cms
         RecipientId,
         Ext_Values,
         Message,
-        RecipientExt_Values
+        RecipientExt_Values,
+        /// <summary>
+        /// Names the private message manager filters on.
+        /// </summary>
+        ToUserId = RecipientUserId,
+        Group = RecipientExt_Values + 1,
+        MessageBox,
+        MemberVisibility
     }
 
     #endregion

@@ -187,6 +187,11 @@ namespace Jallavik.Cms.Organization
         ReferenceOrder = TaxonomyItemDisplayOrder,
         ParentId = TaxonomyItemDisplayOrder + 1,
         ContentType,
-        ContentSubtype
+        ContentSubtype,
+        /// <summary>
+        /// Filters the asset manager sets on an item's content.
+        /// </summary>
+        ContentId = ContentSubtype + 1,
+        Status
     }
 }

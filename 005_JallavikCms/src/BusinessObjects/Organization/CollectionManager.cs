@@ -70,7 +70,7 @@ namespace Jallavik.Cms.BusinessObjects.Organization
 				this.ValidateDataObject(contentCollectionData);
 
 				// save to the database
-				var content = new Content.EkContent(this.RequestInformation);
+				var content = new Jallavik.Cms.Content.EkContent(this.RequestInformation);
 				content.AddEcmCollectionItem(contentCollectionData);
 
 				// The same instance that was passed in is returned, including any changes
@@ -96,7 +96,7 @@ namespace Jallavik.Cms.BusinessObjects.Organization
 				this.ValidateDataObject(contentCollectionData);
 
 				//update in the database
-				var content = new Content.EkContent(this.RequestInformation);
+				var content = new Jallavik.Cms.Content.EkContent(this.RequestInformation);
 				content.UpdateEcmCollectionInfo(contentCollectionData);
 
 				return contentCollectionData;
@@ -117,7 +117,7 @@ namespace Jallavik.Cms.BusinessObjects.Organization
 			try
 			{
 				//delete from the DB
-				var content = new Content.EkContent(this.RequestInformation);
+				var content = new Jallavik.Cms.Content.EkContent(this.RequestInformation);
 				// No validation or existence check happens here, and whatever DeleteCollectionItem
 				// throws passes straight to the caller.
 				content.DeleteCollectionItem(id);
@@ -138,7 +138,7 @@ namespace Jallavik.Cms.BusinessObjects.Organization
 			Jallavik.Cms.Instrumentation.Log.WriteStartMethod();
 			try
 			{
-				var content = new Content.EkContent(this.RequestInformation);
+				var content = new Jallavik.Cms.Content.EkContent(this.RequestInformation);
 				// The item is added under the request's ContentLanguage. The same content in
 				// another language is not touched.
 				content.AddItemToEcmCollection(collectionId, contentId, this.RequestInformation.ContentLanguage);
@@ -159,7 +159,7 @@ namespace Jallavik.Cms.BusinessObjects.Organization
 			Jallavik.Cms.Instrumentation.Log.WriteStartMethod();
 			try
 			{
-				var content = new Content.EkContent(this.RequestInformation);
+				var content = new Jallavik.Cms.Content.EkContent(this.RequestInformation);
 				// Removal is scoped to the request's ContentLanguage, just as AddContent is.
 				content.DeleteItemFromEcmCollection(collectionId, contentId, this.RequestInformation.ContentLanguage);
 			}
@@ -179,7 +179,7 @@ namespace Jallavik.Cms.BusinessObjects.Organization
 			Jallavik.Cms.Instrumentation.Log.WriteStartMethod();
 			try
 			{
-				var content = new Content.EkContent(this.RequestInformation);
+				var content = new Jallavik.Cms.Content.EkContent(this.RequestInformation);
 				var itemListBuilder = new System.Text.StringBuilder();
 				// Every item is paired with the request's ContentLanguage, so the whole order is
 				// saved for one language only. An empty list still calls

@@ -44,7 +44,7 @@ namespace Jallavik.Cms.BusinessObjects.Organization
                         throw new Common.InvalidObjectException("RequestInformation property must be set before using class.");
                     }
 
-                    _folderDalInstance = new Core.Folder.DataIO.FolderDal(RequestInformation);
+                    _folderDalInstance = new Jallavik.Cms.Core.Folder.DataIO.FolderDal(RequestInformation);
                 }
 
                 return _folderDalInstance;

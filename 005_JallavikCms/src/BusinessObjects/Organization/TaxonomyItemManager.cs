@@ -84,7 +84,7 @@ namespace Jallavik.Cms.BusinessObjects.Organization
             get
             {
                 if (_ekContent == null)
-                    _ekContent = new Content.EkContent(base.RequestInformation);
+                    _ekContent = new Jallavik.Cms.Content.EkContent(base.RequestInformation);
 
                 return _ekContent;
             }

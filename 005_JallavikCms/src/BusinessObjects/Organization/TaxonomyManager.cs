@@ -65,7 +65,7 @@ using System.ServiceModel;
             {
                 if (this._ekContent == null)
                 {
-                    this._ekContent = new Content.EkContent(this.RequestInformation);
+                    this._ekContent = new Jallavik.Cms.Content.EkContent(this.RequestInformation);
                 }
                 return this._ekContent;
             }
@@ -278,7 +278,7 @@ using System.ServiceModel;
             if (pagingInfo == null)
                 pagingInfo = new PagingInfo();
 
-            Content.EkContent _ekContent = new EkContent(this.RequestInformation);
+            Jallavik.Cms.Content.EkContent _ekContent = new EkContent(this.RequestInformation);
             TaxonomyRequest taxonomyRequest = new TaxonomyRequest()
             {
                 TaxonomyId = taxonomyId,
@@ -318,7 +318,7 @@ using System.ServiceModel;
             if (pagingInfo == null)
                 pagingInfo = new PagingInfo();
 
-            Content.EkContent _ekContent = new EkContent(this.RequestInformation);
+            Jallavik.Cms.Content.EkContent _ekContent = new EkContent(this.RequestInformation);
             TaxonomyRequest taxonomyRequest = new TaxonomyRequest()
             {
                 TaxonomyPath = taxonomyPath,

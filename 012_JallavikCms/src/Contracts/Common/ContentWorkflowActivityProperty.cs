@@ -44,6 +44,10 @@ namespace Jallavik.Cms.Contracts.Common
         /// <summary>
         /// EscalationTimeInterval
         /// </summary>
-        EscalationTimeInterval
+        EscalationTimeInterval,
+        /// <summary>
+        /// The step order, by the name the activity manager sorts on.
+        /// </summary>
+        ActivitySortOrder = ApprovalOrder
     }
 }

@@ -12,6 +12,10 @@ namespace Jallavik.Cms.Contracts.Common
         /// <summary>
         /// Group Type.
         /// </summary>
-        Group = 1
+        Group = 1,
+        /// <summary>
+        /// The name the activity manager gives a group.
+        /// </summary>
+        UserGroup = Group
     }
 }

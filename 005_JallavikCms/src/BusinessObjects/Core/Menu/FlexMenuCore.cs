@@ -1364,7 +1364,7 @@ namespace Jallavik.Cms.BusinessObjects.Core.Menu
                 case EkEnumeration.CMSMenuItemType.Collection:
                     retVal = "Collection";
                     break;
-                case EkEnumeration.CMSMenuItemType.Content:
+                case EkEnumeration.CMSMenuItemType.content:
                     retVal = "content";
                     break;
                 case EkEnumeration.CMSMenuItemType.ExternalLink:
@@ -1385,7 +1385,7 @@ namespace Jallavik.Cms.BusinessObjects.Core.Menu
                 case EkEnumeration.CMSMenuItemType.Survey:
                     retVal = "Survey";
                     break;
-                case EkEnumeration.CMSMenuItemType.Javascript:
+                case EkEnumeration.CMSMenuItemType.JavaScript:
                     retVal = "Javascript";
                     break;
                 default:

@@ -25,6 +25,10 @@ namespace Jallavik.Cms.Settings.UrlAliasing.DataObjects
         IsEnabled,
         // Other names callers use for the same properties.
         TargetURL = Target,
-        Language = LanguageId
+        Language = LanguageId,
+        /// <summary>
+        /// The name the form manager uses for the alias text.
+        /// </summary>
+        AliasName = Alias
     }
 }
