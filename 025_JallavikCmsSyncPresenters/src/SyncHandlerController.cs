@@ -5,8 +5,7 @@ using Jallavik.Cms.Common;
 using Jallavik.Cms.Sync.Client;
 using Jallavik.FileSync.Common;
 
-using Jallavik.Cms.ObjectFactory;
-using Jallavik.Cms.ObjectFactory.Package;
+using Jallavik.Cms.Contracts.Packaging;
 
 namespace Jallavik.Cms.Sync.Presenters
 {
@@ -575,7 +574,7 @@ namespace Jallavik.Cms.Sync.Presenters
 					}
 
 					// Verify the Package exists.
-					PackageManager packageManager = ObjectFactory.GetPackageManager();
+					IPackageManager packageManager = ObjectFactory.GetPackageManager();
 					// The result is discarded. The call serves only as an existence check, and any
 					// exception it throws becomes UnknownError.
 					packageManager.GetItem(profile.PackageId);
@@ -733,15 +732,15 @@ namespace Jallavik.Cms.Sync.Presenters
 						            
 						            if (newRelationship != null)
 						            {
-										// Fixed means a new relationship. SleepForever means an
+										// New means a new relationship. Resurrected means an
 										// earlier one was revived. Any other state is reported as
 										// UnknownError.
 										switch (newRelationship.State)
 										{
-											case RelationshipState.Fixed:
+											case RelationshipState.New:
 												result = CreateRelationshipResult.Success;
 												break;
-											case RelationshipState.SleepForever:
+											case RelationshipState.Resurrected:
 												result = CreateRelationshipResult.RelationshipResurrected;
 												break;
 											default:
@@ -866,10 +865,10 @@ namespace Jallavik.Cms.Sync.Presenters
 						{
 							switch (newRelationship.State)
 							{
-								case RelationshipState.Fixed:
+								case RelationshipState.New:
 									result = CreateRelationshipResult.Success;
 									break;
-								case RelationshipState.SleepForever:
+								case RelationshipState.Resurrected:
 									result = CreateRelationshipResult.RelationshipResurrected;
 									break;
 								default:
@@ -977,10 +976,10 @@ namespace Jallavik.Cms.Sync.Presenters
 						{
 							switch (newRelationship.State)
 							{
-								case RelationshipState.Fixed:
+								case RelationshipState.New:
 									result = CreateRelationshipResult.Success;
 									break;
-								case RelationshipState.SleepForever:
+								case RelationshipState.Resurrected:
 									result = CreateRelationshipResult.RelationshipResurrected;
 									break;
 								default:
@@ -1209,7 +1208,7 @@ namespace Jallavik.Cms.Sync.Presenters
 			// Always sync the ROOT folder
 			relationship.MultiSite.CommonFolderIds.Add(0);
 
-			FolderData[] allMultisiteFolders = contentAPI.GetChildFolders(0, true);
+			FolderData[] allMultisiteFolders = contentAPI.GetChildFolders(0, true, EkEnumeration.FolderOrderBy.Name);
 
 			if (allMultisiteFolders != null)
 			{

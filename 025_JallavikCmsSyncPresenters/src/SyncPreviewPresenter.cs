@@ -25,7 +25,7 @@ namespace Jallavik.Cms.Sync.Presenters
         {
             // Unknown direction and type keep the profile's stored settings, and the cached
             // preview is preferred.
-            Initialize(id, SyncClientSyncDirection.Unknown, SyncPreviewType.Unknown, true);
+            Initialize(id, SyncClientSyncDirection.Unknown, SyncPreviewType.None, true);
         }
 
         public void Initialize(long id, SyncClientSyncDirection direction, SyncPreviewType type, bool fromCache)
@@ -40,7 +40,7 @@ namespace Jallavik.Cms.Sync.Presenters
                 {
                     profile.Direction = direction;
                 }
-                if (type != SyncPreviewType.Unknown)
+                if (type != SyncPreviewType.None)
                 {
                     profile.PreviewType = type;
                 }

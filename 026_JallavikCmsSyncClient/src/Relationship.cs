@@ -45,6 +45,10 @@ namespace Jallavik.Cms.Sync.Client
         {
             var syncDAO = DataProviderFactory.Create();
             var relationship = syncDAO.GetRelationship(id);
+            if (relationship == null)
+            {
+                return null;
+            }
             
             // Upgrades run on every read, so callers always get the upgraded form.
             RelationshipUpgradeManager.Instance.Upgrade(relationship);
