@@ -73,6 +73,12 @@ namespace Jallavik.FileSync.Common
             }
         }
 
+        /// <summary>Writes a line under the category named by the message type (e.g. "error").</summary>
+        public static void WriteLine(string message, Jallavik.Cloud.Common.ConsoleMessageType messageType)
+        {
+            WriteLine(messageType.ToString().ToLowerInvariant(), message);
+        }
+
         /// <summary>
         /// Writes a line similar to Console.WriteLine
         /// Output is sent to a daily log file.

@@ -16,7 +16,7 @@ namespace Jallavik.FileSync.Common
         /// <typeparam name="T">A generic type.</typeparam>
         /// <param name="collection">The collection that is of type List(*).</param>
         /// <param name="work">The work.</param>
-        public static void ExecuteInParallel<T>(ICollection collection, System.Action<T> work)
+        public static void ExecuteInParallel<T>(this ICollection collection, System.Action<T> work)
             where T : class
         {
             // The items are cut into one slice per configured thread, then handed to

@@ -9,7 +9,6 @@ namespace Jallavik.Cloud.Amazon
 	using global::Amazon.CloudFormation.Model;
 
 	using Jallavik.Cloud.Common;
-	using Jallavik.FileSync.Common.AWS;
 
 	public class CloudFormationManager : AWSAPIBase
 	{

@@ -7,7 +7,6 @@ using System.Threading;
 using System.Threading.Tasks;
 using Jallavik.Cloud.Amazon.Deployment;
 using Jallavik.Cloud.Azure.Installer;
-using Jallavik.Cloud.Azure.Logger;
 using Jallavik.Cloud.Azure.Package;
 using Jallavik.Cloud.Azure.ServiceManagement;
 using Jallavik.Cloud.Common;

@@ -46,7 +46,7 @@ namespace Jallavik.Cloud.Azure
 		{
 			// Subscribers are stored in an EventHandlerList keyed by EventProgressChanged rather
 			// than in a field, so this reads the combined delegate for that key.
-			var handler = (EventHandler<Azure.CloudCommandProgressEventArgs>)Events[EventProgressChanged];
+			var handler = (EventHandler<CloudCommandProgressEventArgs>)Events[EventProgressChanged];
 
 			// No subscribers means the message is dropped silently.
 			if ( null != handler )

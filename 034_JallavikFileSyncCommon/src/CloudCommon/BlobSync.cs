@@ -31,12 +31,12 @@ namespace Jallavik.Cloud.Common
 
     /// <summary>
     /// The blob sync service of the cloud a container configuration names: "amazon" gives the S3
-    /// sync manager, any other name the Azure one. Both are in the cloud assembly (Jallavik.Cloud),
+    /// sync manager, any other name the Azure one. Both are in the cloud assembly (Jallavik.Cloud.Azure),
     /// which sits above this one, so they are created by their type names.
     /// </summary>
     public class BlobSyncClient : IDisposable
     {
-        internal const string CloudAssembly = "Jallavik.Cloud";
+        internal const string CloudAssembly = "Jallavik.Cloud.Azure";
         private const string AmazonSyncManager = "Jallavik.Cloud.Amazon.BlobSync.S3SyncManager";
         private const string AzureSyncManager = "Jallavik.Cloud.Azure.Sync.AzureBlobSyncManager";
 

@@ -10,7 +10,7 @@ namespace Jallavik.Cloud.Common
     }
 
     /// <summary>
-    /// Hands out the cloud provisioning service of the cloud assembly (Jallavik.Cloud), which
+    /// Hands out the cloud provisioning service of the cloud assembly (Jallavik.Cloud.Azure), which
     /// serves both Azure and Amazon; it is created by its type name, as that assembly sits above
     /// this one.
     /// </summary>

@@ -13,7 +13,6 @@ using System.Threading;
 
 using Jallavik.Cloud.Common;
 using Jallavik.Cloud.Amazon;
-using Jallavik.Cloud.Amazon.Diagnostics;
 
 using Jallavik.Cloud.Azure.Installer;
 using OptionsParser = Mono.Options;

@@ -8,6 +8,7 @@ namespace Jallavik.Cloud.Azure.Package
     using Jallavik.Cloud.Azure.Installer;
     using Jallavik.Cloud.Common;
     using Jallavik.WindowsServices.Common;
+    using Jallavik.FileSync.Common;
 
     public class MultipleSitePackage : PackageHelper, ICloudAppPackage
     {

@@ -7,8 +7,6 @@ using Amazon.ElasticLoadBalancing;
 using Amazon.ElasticLoadBalancing.Model;
 using Jallavik.Cloud.Amazon.Storage;
 using Jallavik.Cloud.Common;
-using Jallavik.Cloud.Diagnostics;
-using Jallavik.Cloud.Exceptions;
 using Jallavik.Cloud.Properties;
 using Jallavik.FileSync.Common;
 using System;

@@ -2,6 +2,7 @@ namespace Jallavik.Cloud.Amazon.Deployment.RDS
 {
     using Jallavik.Cloud.Amazon.Deployment;
     using Jallavik.Cloud.Azure;
+    using Jallavik.Cloud.Common;
     using global::Amazon;
     using global::Amazon.RDS;
     using global::Amazon.RDS.Model;
