@@ -5,8 +5,9 @@ using System.Data.SqlClient;
 using System.Linq;
 using Jallavik.Cms.Common;
 
-namespace Jallavik.Cms.Core.CustomProperty
+namespace Jallavik.Cms.Core.CustomProperty.DataIO
 {
+    using System = global::System;
     /// <summary>
     /// Data access for custom properties and their per-language value lists, all through stored
     /// procedures. Each read opens and closes its own connection. The Ordinal_ fields below are
