@@ -12,9 +12,7 @@ namespace Jallavik.Cms.BusinessObjects.CampaignManagement
     using Jallavik.Cms.BusinessObjects.CampaignManagement.LandingPageResolvers;
     using Jallavik.Cms.BusinessObjects.Content;
     using Jallavik.Cms.Common;
-    using Jallavik.Cms.Common.DataValidators;
     using Jallavik.Cms.Contracts.CampaignManagement;
-    using Jallavik.Cms.DataIO.CampaignManagement;
     using Jallavik.Cms.Instrumentation;
     using Jallavik.Cms.PageBuilder;
     using Jallavik.Cms.Organization;

@@ -6,7 +6,6 @@ using System.Data.SqlClient;
 using Microsoft.VisualBasic;
 
 using Jallavik.Cms;
-using Jallavik.Cms.API;
 using Jallavik.Cms.BusinessObjects;
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Localization;

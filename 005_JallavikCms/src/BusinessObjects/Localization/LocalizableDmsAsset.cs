@@ -16,7 +16,6 @@ using Jallavik.Cms.Common;
 using Jallavik.Cms.Localization;
 using Jallavik.Cms.LocalizationJobDataSetTableAdapters;
 
-using Jallavik.Cms.Taxonomy;
 
 #endregion
 

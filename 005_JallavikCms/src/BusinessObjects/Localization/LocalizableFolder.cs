@@ -2,7 +2,6 @@ using System.Collections.Generic;
 using System.Xml.XPath;
 using Jallavik.Cms;
 using Jallavik.Cms.Localization;
-using Jallavik.Cms.DataIO.LocalizationJob;
 using Jallavik.Cms.Common;
 
 namespace Jallavik.Cms.BusinessObjects.Localization

@@ -3,7 +3,6 @@ namespace Jallavik.Cms.BusinessObjects.Localization
     using Jallavik.Cms;
     using Jallavik.Cms.Commerce;
     using Jallavik.Cms.Common;
-    using Jallavik.Cms.Content.Localization;
     using Jallavik.Cms.DataIO.LicenseManager;
     using Jallavik.Cms.Localization;
     using Jallavik.Cms.Site;
@@ -12,8 +11,6 @@ namespace Jallavik.Cms.BusinessObjects.Localization
     using System.Linq;
     using System.Text;
     using System.Xml.XPath;
-    using Jallavik.Cms.Common.EkXliff;
-    using Jallavik.Cms.PageBuilder.Localization;
 
     internal class LocalizableProduct : LocalizableContent
     {

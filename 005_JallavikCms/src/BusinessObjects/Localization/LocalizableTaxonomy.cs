@@ -6,7 +6,6 @@ using System.Data.SqlClient;
 using System.Xml.XPath;
 using Jallavik.Cms;
 using Jallavik.Cms.Localization;
-using Jallavik.Cms.DataIO.LocalizationJob;
 using Jallavik.Cms.Common;
 
 namespace Jallavik.Cms.BusinessObjects.Localization

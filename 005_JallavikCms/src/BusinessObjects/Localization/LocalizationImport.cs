@@ -10,12 +10,12 @@ using System.Xml.XPath;
 using Jallavik.Cms;
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Instrumentation;
-using Jallavik.Cms.LocalizationJobDataSet;
+using static Jallavik.Cms.LocalizationJobDataSet;
 using Jallavik.Cms.Localization;
 using Jallavik.Cms.Xslt;
 using Jallavik.Cms.DataIO.LicenseManager;
 using Jallavik.Cms.Extensibility;
-using Jallavik.Cms.Extensibility.LocalizationStrategy;
+using static Jallavik.Cms.Extensibility.LocalizationStrategy;
 
 namespace Jallavik.Cms.BusinessObjects.Localization
 {
@@ -784,13 +784,13 @@ namespace Jallavik.Cms.BusinessObjects.Localization
 
         private void UnzipFiles(long jobId, string zipFilePath, string path, LocalizationJobFileRow parentFile)
         {
-            SharpZipLib2.SharpZipLib.Zip.ZipInputStream zipInputStream = null;
-            SharpZipLib2.SharpZipLib.Zip.ZipEntry zipEntry = null;
+            ICSharpCode.SharpZipLib.Zip.ZipInputStream zipInputStream = null;
+            ICSharpCode.SharpZipLib.Zip.ZipEntry zipEntry = null;
             string fileName = null;
 
             try
             {
-                zipInputStream = new SharpZipLib2.SharpZipLib.Zip.ZipInputStream(File.OpenRead(zipFilePath));
+                zipInputStream = new ICSharpCode.SharpZipLib.Zip.ZipInputStream(File.OpenRead(zipFilePath));
 
                 do
                 {
@@ -856,7 +856,7 @@ namespace Jallavik.Cms.BusinessObjects.Localization
             }
         }
 
-        private static void UnzipCurrentFile(SharpZipLib2.SharpZipLib.Zip.ZipInputStream zipStream, string filePath)
+        private static void UnzipCurrentFile(ICSharpCode.SharpZipLib.Zip.ZipInputStream zipStream, string filePath)
         {
             FileStream outputFile = null;
             try

@@ -7,15 +7,9 @@ namespace Jallavik.Cms.BusinessObjects.Localization
     using System.Linq;
 
     using Jallavik.Cms.Common;
-    using Jallavik.Cms.Common.Search;
     using Jallavik.Cms.Extensibility;
-    using Jallavik.Cms.Framework.BusinessObject;
     using Jallavik.Cms.Instrumentation;
     using Jallavik.Cms.Localization;
-    using Jallavik.Cms.Localization.Framework;
-    using Jallavik.Cms.SearchIndex.Internal;
-    using Jallavik.Cms.Settings.Framework;
-    using Jallavik.Cms.Settings.Framework.Interpreters;
 
     using LocalizableCmsObjectType = Jallavik.Cms.Localization.LocalizableCmsObjectType;
     #endregion Using
