@@ -56,6 +56,28 @@ namespace Jallavik.ASM.AssetConfig
 
         /// <summary>Callers that keep the answer as text get the asset's handle.</summary>
         public static implicit operator string(AssetData data) => data?.Handle ?? "";
+
+        /// <summary>
+        /// Fills this from the asset's row of AssetDataTable in the site database (connection string
+        /// Jallavik.DbConnection); nothing changes when the asset has no row.
+        /// </summary>
+        public void AssetDataFromAssetID(string assetID)
+        {
+            var db = new Microsoft.Practices.EnterpriseLibrary.Data.DatabaseProviderFactory().Create("Jallavik.DbConnection");
+            var cmd = db.GetSqlStringCommand("SELECT ID, Name, Handle, PublishName, Storage, Version FROM AssetDataTable WHERE ID = @id");
+            db.AddInParameter(cmd, "id", System.Data.DbType.String, assetID);
+            using (System.Data.IDataReader reader = db.ExecuteReader(cmd))
+            {
+                if (!reader.Read())
+                    return;
+                ID = Convert.ToString(reader[0]);
+                Name = Convert.ToString(reader[1]);
+                Handle = Convert.ToString(reader[2]);
+                PublishName = Convert.ToString(reader[3]);
+                Storage = Convert.ToString(reader[4]);
+                Version = Convert.ToString(reader[5]);
+            }
+        }
     }
 
     /// <summary>What a client hands the asset server to create or update an asset.</summary>
@@ -156,6 +178,9 @@ namespace Jallavik.ASM.AssetConfig
     /// <summary>File-type knowledge of the asset server.</summary>
     public static class ConfigManager
     {
+        /// <summary>The separator between a storage folder and a file name.</summary>
+        public static readonly char pathChar = Path.DirectorySeparatorChar;
+
         /// <summary>The name this server's asset store goes by: the document server id.</summary>
         public static string GetNameForStore() => DocumentManagerData.Instance.ServerID;
 

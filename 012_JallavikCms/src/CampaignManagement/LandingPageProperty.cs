@@ -41,5 +41,27 @@ namespace Jallavik.Cms.CampaignManagement
         KeywordsMetadata,
         IsSearchable,
         ResultPageManifestId,
+
+        // Further columns of the landing page views that the DAL maps.
+        EndDateAction,
+        FolderPath,
+        StagingHostDomainName,
+        ProductionHostDomainName,
+        InheritsPermissions,
+        TemplateName,
+        TemplateFileName,
+        Screenshot,
+        SocialChannels,
+        ResultPageId,
+
+        // The DAL's names of members above.
+        ContentLanguage = LanguageId,
+        ContentType = Type,
+        Published = IsPublished,
+        LastEditDate = DateModified,
+        LastEditLastName = LastEditorLastName,
+        LastEditFirstName = LastEditorFirstName,
+        GoLive = GoLiveDate,
+        Searchable = IsSearchable,
     }
 }

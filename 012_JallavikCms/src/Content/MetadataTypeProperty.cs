@@ -42,6 +42,11 @@ namespace Jallavik.Cms.Content
         IsSelectableOnly,
         AllowMultiple,
         SelectableText,
-        MetaDataVisibility
+        MetaDataVisibility,
+
+        // The landing page manager's names: the language, and the object type a definition is
+        // constrained to (0: content).
+        LanguageId = Language,
+        ConstraintType = ObjectType
     }
 }

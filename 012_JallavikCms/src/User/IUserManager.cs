@@ -535,7 +535,10 @@ namespace Jallavik.Cms.User
 		AuthenticationTokenExpires = IsActivated + 1,
 		LastPasswordChangeDate,
 		Description,
-		DateModified
+		DateModified,
+		// ExactTarget's names: the account's deleted flag (0: active) and its membership flag.
+		AccountStatus = IsDeleted,
+		UserMemberShipType = IsMemberShip
 	}
 	/// <summary>
 	/// Names the fields that a UserCustomPropertyFilter can match on: the property Id, its Name, or

@@ -25,6 +25,9 @@ End Enum
 Public Interface ILogWriter
     Sub WriteError(ByVal message As String)
     Sub WriteError(ByVal ex As Exception)
+    Sub WriteWarning(ByVal message As String)
+    Sub WriteStartMethod()
+    Sub WriteEndMethod()
 End Interface
 
 ''' <summary>
@@ -38,6 +41,16 @@ Public Class LogWriter
     End Sub
     Public Sub WriteError(ByVal ex As Exception) Implements ILogWriter.WriteError
         Log.WriteError(ex)
+    End Sub
+    Public Sub WriteWarning(ByVal message As String) Implements ILogWriter.WriteWarning
+        Log.WriteWarning(message)
+    End Sub
+    ''' <summary>As Log.WriteStartMethod, naming the method that called this writer.</summary>
+    Public Sub WriteStartMethod() Implements ILogWriter.WriteStartMethod
+        If Log.IsEnabled(LogLevel.Trace) Then Log.Write(LogLevel.Trace, "Trace", "Start " & Log.CallerName(2), Nothing)
+    End Sub
+    Public Sub WriteEndMethod() Implements ILogWriter.WriteEndMethod
+        If Log.IsEnabled(LogLevel.Trace) Then Log.Write(LogLevel.Trace, "Trace", "End " & Log.CallerName(2), Nothing)
     End Sub
 End Class
 

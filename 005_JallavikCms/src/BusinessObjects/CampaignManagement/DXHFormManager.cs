@@ -170,7 +170,7 @@ namespace Jallavik.Cms.BusinessObjects.CampaignManagement
             // source object id.
             if (workflow != null)
             {
-                criteria.AddFilter(DxhObjectMapProperty.WorkflowName, CriteriaFilterOperator.EqualTo, workflow.WorkflowName);
+                criteria.AddFilter(DxhObjectMapProperty.WorkFlowName, CriteriaFilterOperator.EqualTo, workflow.WorkflowName);
                 existingMappings = mapManager.GetList(criteria);
             }
             if (workflow == null)

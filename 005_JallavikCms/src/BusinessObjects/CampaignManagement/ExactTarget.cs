@@ -5,7 +5,7 @@ namespace Jallavik.Cms.BusinessObjects.CampaignManagement
     using Jallavik.Cms.Common;
     using System;
     using System.Linq;
-    using User;
+    using global::Jallavik.Cms.User;
 
     /// <summary>
     /// Exact target Manager
@@ -165,7 +165,7 @@ namespace Jallavik.Cms.BusinessObjects.CampaignManagement
         /// <param name="requestInformation">Mocked request information provider</param>
         /// <param name="userManager">Mocked user manager</param>
         /// <param name="mockAuthenticator">Mocked authenticator</param>
-        internal ExactTarget(IRequestInfoProvider requestInformation, User.IUser userManager,IETAuthenticator mockAuthenticator)
+        internal ExactTarget(IRequestInfoProvider requestInformation, IUser userManager,IETAuthenticator mockAuthenticator)
         {
             RequestInformation = requestInformation.GetRequestInformation();
             _userManager = userManager;

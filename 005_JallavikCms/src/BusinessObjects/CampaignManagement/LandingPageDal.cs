@@ -164,7 +164,7 @@ namespace Jallavik.Cms.BusinessObjects.CampaignManagement
             try
             {
                 string viewName = isPreviewMode ? View_Landing_Pages_Preview : View_Landing_Pages;
-                landingPageDataList = this.GetList(criteria, false, viewName, columnMap, LandingPageProperty.FolderId, LandingPageProperty.ContentLanguage, LandingPageProperty.ContentType, LandingPageProperty.Published, LandingPageProperty.IsArchived, true, isPreviewMode, this.GetLandingPageDataFromReader, false);
+                landingPageDataList = this.GetList<LandingPageData, LandingPageProperty>(criteria, false, viewName, columnMap, LandingPageProperty.FolderId, LandingPageProperty.ContentLanguage, LandingPageProperty.ContentType, LandingPageProperty.Published, LandingPageProperty.IsArchived, true, isPreviewMode, this.GetLandingPageDataFromReader, false);
                 // Only runs the form lookup when the first entry is non-null, since ProcessList
                 // reads every entry.
                 if (landingPageDataList != null && landingPageDataList.Any() && landingPageDataList[0] != null)

@@ -10,6 +10,7 @@ namespace Jallavik.Cms.CampaignManagement
     using System.Xml.Serialization;
     using Jallavik.Cms.Common;
     using Jallavik.Cms.Settings.DxH;
+    using Jallavik.Cms.Core;
 
     /// <summary>
     /// Helpers that campaign management's managers share: title and alias rules, XML
@@ -65,16 +66,38 @@ namespace Jallavik.Cms.CampaignManagement
         }
 
         /// <summary>
-        /// The object written as XML by XmlSerializer.
+        /// The object written as XML by XmlSerializer; the types that its type names as
+        /// ServiceKnownType (e.g. the action types of a call to action) may stand in its members.
         /// </summary>
         public static string XmlSerialize<T>(T value)
         {
-            XmlSerializer serializer = new XmlSerializer(value.GetType());
+            XmlSerializer serializer = new XmlSerializer(value.GetType(), KnownTypes(value.GetType()));
             using (StringWriter writer = new StringWriter())
             {
                 serializer.Serialize(writer, value);
                 return writer.ToString();
             }
+        }
+
+        /// <summary>
+        /// The object that XmlSerialize wrote.
+        /// </summary>
+        public static T XmlDeserialize<T>(string xml)
+        {
+            XmlSerializer serializer = new XmlSerializer(typeof(T), KnownTypes(typeof(T)));
+            using (StringReader reader = new StringReader(xml))
+            {
+                return (T)serializer.Deserialize(reader);
+            }
+        }
+
+        private static Type[] KnownTypes(Type type)
+        {
+            return type.GetCustomAttributes(typeof(System.ServiceModel.ServiceKnownTypeAttribute), true)
+                .Cast<System.ServiceModel.ServiceKnownTypeAttribute>()
+                .Where(a => a.Type != null && !a.Type.IsAbstract)
+                .Select(a => a.Type)
+                .ToArray();
         }
 
         /// <summary>

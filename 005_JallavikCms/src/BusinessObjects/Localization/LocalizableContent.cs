@@ -167,7 +167,7 @@ namespace Jallavik.Cms.BusinessObjects.Localization
                             {
                                 try
                                 {
-                                    contentData = contentApi.GetContentById(Id, EkContent.ContentResultType.Default);
+                                    contentData = contentApi.GetContentById(Id, EkContent.ContentResultType.Published);
                                 }
                                 catch { }
                             }
@@ -1069,7 +1069,7 @@ namespace Jallavik.Cms.BusinessObjects.Localization
                                 // the caller's rights. A result in a different language, as from a
                                 // fallback, is discarded, so null means "no version in this
                                 // language". Errors also yield null.
-                                objContentData = contentApi.GetContentById(contentId, EkContent.ContentResultType.Default);
+                                objContentData = contentApi.GetContentById(contentId, EkContent.ContentResultType.Published);
                                 if (objContentData != null && languageId != objContentData.LanguageId)
                                 {
                                     objContentData = null;
@@ -1371,7 +1371,7 @@ namespace Jallavik.Cms.BusinessObjects.Localization
                                             LocalizationCommon.UsingPreviewLanguage(requestInfo, this.LanguageId,
                                                 delegate()
                                                 {
-                                                    assocContentData = contentApi.GetContentById(assocId, EkContent.ContentResultType.Default);
+                                                    assocContentData = contentApi.GetContentById(assocId, EkContent.ContentResultType.Published);
                                                 }
                                                 );
 

@@ -498,7 +498,7 @@ namespace Jallavik.Cms.BusinessObjects.Localization
             }
         }
 
-        internal long GetValueAsLong(XPathNavigator nav, string xpath, long defaultValue)
+        internal long GetValueAsLong(XPathNavigator nav, string xpath, long defaultValue = 0)
         {
             try
             {
@@ -510,7 +510,7 @@ namespace Jallavik.Cms.BusinessObjects.Localization
             }
         }
 
-        internal string GetValueAsString(XPathNavigator nav, string xpath, string defaultValue)
+        internal string GetValueAsString(XPathNavigator nav, string xpath, string defaultValue = "")
         {
             try
             {

@@ -42,7 +42,9 @@ namespace Jallavik.Cms.Settings.DxH
         ObjectType,
         ObjectId,
         LanguageId,
-        ExternalObjectId
+        ExternalObjectId,
+        // The form manager's name for the external object a link names (empty for a form's own link).
+        Title = ExternalObjectId
     }
 
     /// <summary>

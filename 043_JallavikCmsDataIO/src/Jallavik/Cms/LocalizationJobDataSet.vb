@@ -66,6 +66,17 @@ Namespace Global.Jallavik.Cms
             Public Sub SetErrorMessage(ByVal Message As String)
                 Me.ErrorMessage = LimitErrorMessage(Message, Me.tableLocalizationJobFile.ErrorMessageColumn)
             End Sub
+
+            Public Sub SetErrorMessage(ByVal ex As Exception)
+                SetErrorMessage(ex.Message & Environment.NewLine & ex.StackTrace)
+            End Sub
+
+            ''' <summary>The job the file belongs to, from the same data set (Nothing when it is not there).</summary>
+            Public ReadOnly Property LocalizationJobRow() As LocalizationJobRow
+                Get
+                    Return CType(Me.Table.DataSet, LocalizationJobDataSet).LocalizationJob.FindByJobID(Me.JobID)
+                End Get
+            End Property
         End Class
 
         Partial Public Class LocalizationSkeletonRow
@@ -125,6 +136,10 @@ Namespace Global.Jallavik.Cms
 
             Public Sub SetErrorMessage(ByVal Message As String)
                 Me.ErrorMessage = LimitErrorMessage(Message, Me.tableLocalizationTarget.ErrorMessageColumn)
+            End Sub
+
+            Public Sub SetErrorMessage(ByVal ex As Exception)
+                SetErrorMessage(ex.Message & Environment.NewLine & ex.StackTrace)
             End Sub
         End Class
 

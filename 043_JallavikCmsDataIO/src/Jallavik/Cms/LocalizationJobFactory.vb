@@ -158,6 +158,23 @@ Namespace Global.Jallavik.Cms
             Return dr
         End Function
 
+        ''' <summary>
+        ''' A job entry that starts in the given state, with no steps counted yet (an export job
+        ''' counts its steps as it goes).
+        ''' </summary>
+        Public Function CreateJobEntry(
+            ByVal JobType As LocalizationJobDataSet.LocalizationJobRow.Types,
+            ByVal Title As String,
+            ByVal State As LocalizationJobDataSet.LocalizationJobRow.States
+        ) As LocalizationJobDataSet.LocalizationJobRow
+            Dim dr As LocalizationJobDataSet.LocalizationJobRow = CreateJobEntry(JobType, Title, 0)
+            If dr IsNot Nothing AndAlso dr.State <> State Then
+                dr.State = State
+                Update(dr)
+            End If
+            Return dr
+        End Function
+
         Public Function CreateSubJobEntry(
             ByVal ParentJob As LocalizationJobDataSet.LocalizationJobRow,
             ByVal JobType As LocalizationJobDataSet.LocalizationJobRow.Types,

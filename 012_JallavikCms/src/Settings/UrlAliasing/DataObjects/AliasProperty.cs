@@ -25,6 +25,7 @@ namespace Jallavik.Cms.Settings.UrlAliasing.DataObjects
         IsEnabled,
         // Other names callers use for the same properties.
         TargetURL = Target,
-        Language = LanguageId
+        Language = LanguageId,
+        AliasType = Type
     }
 }
