@@ -17,7 +17,7 @@ namespace Jallavik.Cms.BusinessObjects.Organization
     public class FolderManager : CmsBusinessObject, IFolderManager
     {
         private FolderDal _folderDalInstance;
-        private Content.EkContent _ekcontent;
+        private Jallavik.Cms.Content.EkContent _ekcontent;
         private List<Extensibility.FolderStrategy> _strategyList = null;
 
         #region constructor
@@ -44,7 +44,7 @@ namespace Jallavik.Cms.BusinessObjects.Organization
                         throw new Common.InvalidObjectException("RequestInformation property must be set before using class.");
                     }
 
-                    _folderDalInstance = new Core.Folder.DataIO.FolderDal(RequestInformation);
+                    _folderDalInstance = new Jallavik.Cms.Core.Folder.DataIO.FolderDal(RequestInformation);
                 }
 
                 return _folderDalInstance;
