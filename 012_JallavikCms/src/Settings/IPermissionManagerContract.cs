@@ -172,7 +172,9 @@ namespace Jallavik.Cms.Settings
         Add = CanAdd,
         Edit = CanEdit,
         Delete = CanDelete,
-        GroupId = UserGroupId
+        GroupId = UserGroupId,
+        // The content item a permission row belongs to, as the content manager filters it.
+        ParentId = ContentId
     }
 
     /// <summary>

@@ -197,7 +197,7 @@ namespace Jallavik.Cms.BusinessObjects.Content
         private void ValidateAddRules(ContentAssetData asset)
         {
             // type & contType validations are just to ensure limitation that Assets types must be defaulted as asset type and no funny contType to work.. proper ways of defining asset types to come
-            if (asset.AssetData.Type != EkEnumeration.AssetType.Default || asset.ContType != 0)
+            if (asset.AssetData.Type != (int)EkEnumeration.AssetType.Default || asset.ContType != 0)
             {
                 // Only default-typed assets with a ContType of 0 can be added; any other type or
                 // ContType is rejected here, before anything is written.

@@ -17,6 +17,7 @@ using Jallavik.Cms.Extensibility;
 using System.Text;
 using Jallavik.Cms.Core.Content;
 using Jallavik.Cms.BusinessObjects.Organization;
+using Jallavik.Cms.BusinessObjects.Settings;
 
 namespace Jallavik.Cms.BusinessObjects.Content
 {

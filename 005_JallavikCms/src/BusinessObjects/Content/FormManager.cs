@@ -299,11 +299,11 @@ namespace Jallavik.Cms.BusinessObjects.Content
             Log.WriteStartMethod();
             try
             {
-                string Response;
+                string Response = null;
                 // Know content language of the form
                 _ekmodule = new Jallavik.Cms.Modules.EkModule(RequestInformation);
                 FormData form_data = GetItem(Formid, RequestInformation.ContentLanguage);
-                _ekmodule.SubmitFormFieldData(Formid, submitData, true, out Response, ref form_data);
+                _ekmodule.SubmitFormFieldData(Formid, submitData, true, ref Response, ref form_data);
                 return DisplayFormResponse(form_data.Teaser, Response, Formid, form_data);
             }
             finally
@@ -766,7 +766,7 @@ namespace Jallavik.Cms.BusinessObjects.Content
                 FormPostBackData = request.PostBackData;
                 FormFieldList fl = request.FieldList; // not used?
                 FormFieldDataItem[] pfd = request.PreFillFielddata; // not used?
-                NameValueCollection FieldPost = request.FieldPost; // not used?
+                string FieldPost = request.FieldPost; // not used?
                 
                 // Data store
                 string to = data.StoreDataTo;
@@ -1360,7 +1360,7 @@ namespace Jallavik.Cms.BusinessObjects.Content
                 Html = new System.Text.StringBuilder();
                 fieldlist = request.FieldList;
                 response = request.PreFillFielddata;
-                NameValueCollection fieldData = request.FieldPost;
+                string fieldData = request.FieldPost;
                 autofill = request.AutoFill;
 
                 // With no form data, only the validation script is built, and data.Validation
