@@ -456,7 +456,7 @@ namespace Jallavik.Cms.Content.Calendar
         {
             // Edit rights are checked on the "content" item type with the "Edit" action for the
             // current user. The 0 argument is passed through as it stands.
-            return EkContentRef.IsAllowed(calendarId, 0L, "content", "Edit", RequestInformation.UserId);
+            return EkContentRef.IsAllowed(calendarId, 0, "content", "Edit", RequestInformation.UserId);
         }
 
         private static FolderRequest BuildFolderRequest(WebCalendarData calendarData)

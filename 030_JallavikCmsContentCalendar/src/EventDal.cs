@@ -40,7 +40,7 @@ namespace Jallavik.Cms.Content.Calendar
     #region Event Data Layer
 
     [Serializable]
-    public class EventDal : DataIO.EkDataAccess
+    public class EventDal : EkDataAccess
     {
         private const string Proc_GetVarianceIdList = "cms_GetWebCalendarEventVarianceIds";
         private const string Proc_SaveWebEventData = "cms_SaveWebEvent";
@@ -1864,7 +1864,7 @@ namespace Jallavik.Cms.Content.Calendar
             // Only admins or members of the EditCalendar role for this event change inheritance or
             // privacy. For anyone else, the settings already stored are left as they are.
             bool isAdmin = _ekContent.IsAllowed( eventData.Id, 0, "users", "IsAdmin", 0 ) || _ekContent.IsARoleMemberForContent( (long)EkEnumeration.CmsRoleIds.EditCalendar, eventData.Id, RequestInformation.CallerId, false );
-            var oldContentData = _ekContent.GetContentById(eventData.Id, EkContent.ContentResultType.Default);
+            var oldContentData = _ekContent.GetContentById(eventData.Id, EkContent.ContentResultType.Published);
 
             if ( isAdmin && !eventData.IsPermissionsInherited )
             {

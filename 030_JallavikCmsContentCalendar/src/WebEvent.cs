@@ -59,7 +59,7 @@ namespace Jallavik.Cms.Content.Calendar
             this.requestInformation = requestInformation;
             // Fields are copied from the given data into this instance, so later edits to this
             // event do not go through the source object.
-            WebEventData.CopyEventData(eventData, this);
+            CopyEventData(eventData, this);
         }
 
         /// <summary>
@@ -71,7 +71,7 @@ namespace Jallavik.Cms.Content.Calendar
             // Without explicit request information, the one for the current request is fetched
             // from the provider.
             requestInformation = ObjectFactory.GetRequestInfoProvider().GetRequestInformation();
-            WebEventData.CopyEventData(eventData, this);
+            CopyEventData(eventData, this);
         }
 
         #endregion Constructors
@@ -155,7 +155,7 @@ namespace Jallavik.Cms.Content.Calendar
             List<WebEventData> variances=new List<WebEventData>();
             // Variances are only loaded for a recurring master event; single events and variances
             // export with none.
-            if (Recurrence.RecurrenceType!=RecurrenceType.Unknown && !IsVariance)
+            if (Recurrence.RecurrenceType!=RecurrenceType.None && !IsVariance)
             {
                 variances = EventDal.GetVarianceList(Id);
             }
@@ -295,7 +295,7 @@ namespace Jallavik.Cms.Content.Calendar
             {
                 // Recurring timed events skip this block; their DTSTART and DTEND come later from
                 // the first computed occurrence.
-                if (Recurrence.RecurrenceType == RecurrenceType.Unknown)
+                if (Recurrence.RecurrenceType == RecurrenceType.None)
                 {
                     iCalendar.AppendLine("DTSTART;TZID=\"" + OriginalTimeZone.DisplayName + "\":" + OriginalTimeZone.ConvertUtcToTimeZone(this.EventStartUtc).ToString("yyyyMMddTHHmmss"));
                     iCalendar.AppendLine("DTEND;TZID=\"" + OriginalTimeZone.DisplayName + "\":" + OriginalTimeZone.ConvertUtcToTimeZone(this.EventEndUtc).ToString("yyyyMMddTHHmmss"));
@@ -339,7 +339,7 @@ namespace Jallavik.Cms.Content.Calendar
                 iCalendar.AppendLine("CLASS:PUBLIC");
             }
 
-            if (IsVariance == false && this.Recurrence.RecurrenceType != RecurrenceType.Unknown) // use recurrence rules
+            if (IsVariance == false && this.Recurrence.RecurrenceType != RecurrenceType.None) // use recurrence rules
             {
                 RecurrenceManager recurranceSelfManager = null;
 
@@ -354,8 +354,8 @@ namespace Jallavik.Cms.Content.Calendar
                         recurranceSelfManager = new WeeklyRecurrenceManager();
                         break;
 
-                    case RecurrenceType.Monthly:
-                    case RecurrenceType.MonthlyByDayOfWeek:
+                    case RecurrenceType.MonthlyByDate:
+                    case RecurrenceType.MonthlyByDay:
                         // Both monthly forms use one manager, which tells them apart by
                         // RecurrenceType.
                         recurranceSelfManager = new MonthlyRecurrenceManager();
@@ -504,8 +504,8 @@ namespace Jallavik.Cms.Content.Calendar
                     monthlyRecurranceManager = new WeeklyRecurrenceManager();
                     break;
 
-                case RecurrenceType.Monthly:
-                case RecurrenceType.MonthlyByDayOfWeek:
+                case RecurrenceType.MonthlyByDate:
+                case RecurrenceType.MonthlyByDay:
                     monthlyRecurranceManager = new MonthlyRecurrenceManager();
                     break;
                 case RecurrenceType.Yearly:

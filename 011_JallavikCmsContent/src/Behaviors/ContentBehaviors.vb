@@ -90,6 +90,11 @@ Namespace Behaviors
             MyBase.New(RI)
         End Sub
 
+        ''' <summary>Deletes the item outside a transaction (030's events).</summary>
+        Public Sub Delete(ByVal id As Long)
+            Delete(id, Nothing)
+        End Sub
+
         Public Sub Delete(ByVal id As Long, ByVal transaction As System.Data.IDbTransaction) Implements IDeleteBehavior.Delete
             Try
                 Dim content As EkContent = Demand(id, "content", "Delete")

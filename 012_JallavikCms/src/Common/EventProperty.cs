@@ -25,6 +25,30 @@ namespace Jallavik.Cms.Common
         DateCreated,
         DateModified,
         LastEditorLastName,
-        LastEditorFirstName
+        LastEditorFirstName,
+
+        // The calendar's names: the same fields under another name share their value.
+        EventId = Id,
+        FolderId = CalendarId,
+        EditorLastName = LastEditorLastName,
+        EditorFirstName = LastEditorFirstName,
+        StartTimeUtc = StartUtc,
+        EndTimeUtc = EndUtc,
+        EventStartTime = StartUtc,
+        EventEndTime = EndUtc,
+        EndDate = RecurrenceEndDate,
+        ReccurrenceType = RecurrenceType,
+        Multiple = LastEditorFirstName + 1,
+        OriginatingTimeZone,
+        EditorComment,
+        EndDate1,
+        StartTimeLocal,
+        EventData,
+        IsPublished,
+        UserId,
+        XMLConfigurationId,
+        Teaser,
+        TemplateConfigurationId,
+        Image
     }
 }

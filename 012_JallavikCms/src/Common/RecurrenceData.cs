@@ -55,6 +55,9 @@ namespace Jallavik.Cms.Common
         [DataMember]
         public DateTime EndDateUtc { get; set; }
 
+        /// <summary>The time zone the recurrence was set in, from which its days are counted.</summary>
+        public TimeZoneInfo OriginatingTimeZone { get; set; }
+
         /// <summary>Something that happens once.</summary>
         public static RecurrenceData CreateNonRecurrence()
         {

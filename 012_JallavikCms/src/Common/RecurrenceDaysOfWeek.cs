@@ -34,6 +34,12 @@ namespace Jallavik.Cms.Common
         /// <summary>
         /// All seven bits set: 127.
         /// </summary>
-        EveryDay = Sunday | Monday | Tuesday | Wednesday | Thursday | Friday | Saturday
+        EveryDay = Sunday | Monday | Tuesday | Wednesday | Thursday | Friday | Saturday,
+
+        /// <summary>
+        /// The calendar's names for <see cref="None"/> and <see cref="EveryDay"/>.
+        /// </summary>
+        NoDays = None,
+        All = EveryDay
     }
 }

@@ -46,6 +46,11 @@ namespace Jallavik.Cms.Common
         /// Quarterly occurrence.
         /// The calendar will recur every quarter by day-of-month only.
         /// </summary>
-        Quarterly = 6
+        Quarterly = 6,
+
+        /// <summary>
+        /// The calendar's name for <see cref="None"/>: an event that happens once.
+        /// </summary>
+        NonRecurring = None
     }
 }

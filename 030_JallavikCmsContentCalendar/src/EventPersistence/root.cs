@@ -308,7 +308,7 @@ namespace Jallavik.Cms.Content.Calendar.EventPersistence {
                             daysDaily.Value = ((int)65).ToString();
                             daysDailyList.Add(daysDaily);
                             break;
-                        case Jallavik.Cms.Common.RecurrenceDaysOfWeek.Weekday_Friday_Saturday_Sunday:
+                        case Jallavik.Cms.Common.RecurrenceDaysOfWeek.All:
                             daysDaily.Value = ((int)127).ToString();
                             daysDailyList.Add(daysDaily);
                             break;
@@ -348,7 +348,7 @@ namespace Jallavik.Cms.Content.Calendar.EventPersistence {
                             daysWeekly.Value = ((int)65).ToString();
                             daysWeeklyList.Add(daysWeekly);
                             break;
-                        case Jallavik.Cms.Common.RecurrenceDaysOfWeek.Weekday_Friday_Saturday_Sunday:
+                        case Jallavik.Cms.Common.RecurrenceDaysOfWeek.All:
                             daysWeekly.Value = ((int)127).ToString();
                             daysWeeklyList.Add(daysWeekly);
                             break;
@@ -392,7 +392,7 @@ namespace Jallavik.Cms.Content.Calendar.EventPersistence {
                             daysMonthly.Value = ((int)65).ToString();
                             daysMonthlyList.Add(daysMonthly);
                             break;
-                        case Jallavik.Cms.Common.RecurrenceDaysOfWeek.Weekday_Friday_Saturday_Sunday:
+                        case Jallavik.Cms.Common.RecurrenceDaysOfWeek.All:
                             daysMonthly.Value = ((int)127).ToString();
                             daysMonthlyList.Add(daysMonthly);
                             break;
@@ -433,7 +433,7 @@ namespace Jallavik.Cms.Content.Calendar.EventPersistence {
                             daysYearly.Value = ((int)65).ToString();
                             daysYearlyList.Add(daysYearly);
                             break;
-                        case Jallavik.Cms.Common.RecurrenceDaysOfWeek.Weekday_Friday_Saturday_Sunday:
+                        case Jallavik.Cms.Common.RecurrenceDaysOfWeek.All:
                             daysYearly.Value = ((int)127).ToString();
                             daysYearlyList.Add(daysYearly);
                             break;
