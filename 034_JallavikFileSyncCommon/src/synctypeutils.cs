@@ -889,6 +889,24 @@ namespace Jallavik.FileSync.Common
 		LoadBalancerControlSetProcess,
 		LoadBalancerControlSetEnableProcessCompleted,
 		LoadBalancerControlSetDisableProcessCompleted,
+		// The sub types 039's diagnostics events give.
+		Attempt,
+		AttemptRecoveryOnBadStateScenario,
+		CheckFileSystemStatus,
+		ConfigurationChangeCheck,
+		Disabled,
+		DoWorkStart,
+		Enabled,
+		End,
+		FileReadError,
+		FileRecoveryCopy,
+		GracePeriodCheck,
+		LoadBalanceConfigError,
+		NoBadStateScenario,
+		QueueNotEmpty,
+		SyncAborted,
+		SyncFinished,
+		UpdateCheckOnly,
 	}
 
 	public enum VisualizedItemType
@@ -911,6 +929,23 @@ namespace Jallavik.FileSync.Common
 		LoadBalancerQueuedWaitingDataCountChanged,
 		PeerServerSyncWork,
 		LoadBalancerControlSet,
+		// The item types 039's diagnostics events give.
+		DoWorkEnd,
+		DoWorkEvent,
+		DoWorkStart,
+		EnableOrDisableLoadBalancing,
+		ErrorCondition,
+		FileWatcher,
+		GetListOfFilesMetaData,
+		LoadBalanceProgress,
+		LoadBalanceQueue,
+		LoadBalanceSync,
+		LoadBalanceSyncComplete,
+		PausedQueue,
+		QueueTaskPaused,
+		RemoteGetListOfFilesMetaData,
+		RemoteSendSyncData,
+		RemoteSync,
 	}
 
 	public enum WriterType

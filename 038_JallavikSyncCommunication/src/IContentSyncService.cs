@@ -470,6 +470,22 @@ namespace Jallavik.Sync.Communication
         /// unchanged.
         /// </summary>
         WaitingForQueueToFillUp,
+        // The events 039's diagnostics handler tells apart.
+        ConfigurationChangeCheck,
+        ConfigurationChangeCheckUpdateCheckOnly,
+        FileReadError,
+        CheckFileSystemStatus,
+        OtherFileSystemProblem,
+        AttemptRecoveryOnBadStateScenario,
+        FileRecoveryCopy,
+        LoadBalanceConfigError,
+        NoBadStateScenario,
+        DoWorkEnd,
+        DoWorkException,
+        DoWorkStart,
+        GracePeriodCheck,
+        QueueNotEmpty,
+        QueueTaskPaused,
     }
 
 }

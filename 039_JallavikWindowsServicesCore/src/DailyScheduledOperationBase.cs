@@ -4,7 +4,6 @@ using System.Threading;
 using System.ServiceModel;
 using System.ServiceModel.Channels;
 using System.ServiceModel.Configuration;
-using Microsoft.Practices.EnterpriseLibrary.Logging;
 using Jallavik.DbSync.Service;
 
 

@@ -1,6 +1,5 @@
 using Jallavik.DbSync.Service;
 using Jallavik.FileSync.Common;
-using Jallavik.WindowsServiceManager;
 using System.IO;
 using System.Reflection;
 using System.Security.Principal;

@@ -3,6 +3,8 @@ using System.Runtime.InteropServices;
 
 namespace Jallavik.WindowsServices.Core
 {
+    using VarEnum = System.Runtime.InteropServices.VarEnum;
+
     /// <summary>
     /// Base metadata value. Strings start empty, not null. Language starts at 1033, the data type
     /// is 4-byte int, and the JallavikMetaData flag is true.

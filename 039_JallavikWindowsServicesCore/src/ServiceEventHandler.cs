@@ -82,7 +82,7 @@ namespace Jallavik.WindowsServices.Core
                 // result is computed while the lock is held and returned after the finally
                 // releases it.
                 Monitor.Enter(_diagnosticsDetailsSyncLock, ref lockAcquired);
-                return Sync.Framework.Safe.List(_diagnosticsDetails);
+                return global::Jallavik.Sync.Framework.Safe.List(_diagnosticsDetails);
             }
             finally
             {

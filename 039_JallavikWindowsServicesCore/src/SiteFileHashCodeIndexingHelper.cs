@@ -1,4 +1,5 @@
 using Jallavik.FileSync.Common;
+using DataConfiguration = Jallavik.FileSync.Common.DataConfiguration;
 using Jallavik.WindowsServices.Common;
 using System;
 using System.Collections.Generic;

@@ -51,7 +51,7 @@ namespace Jallavik.WindowsServices.Core
 
                         string matchingHashCode = fileHash.GenerateMatchingHashCode();
 
-                        PersistentFileHashStorage storage = PersistentFileHashStorage.GetState(fileHash.FullFileName);
+                        FileHashState storage = PersistentFileHashStorage.GetState(fileHash.FullFileName);
                         FileHashCode found = null;
                         if (storage != null)
                         {

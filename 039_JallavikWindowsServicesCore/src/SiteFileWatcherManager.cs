@@ -5,6 +5,7 @@ using System.Linq;
 using System.Threading;
 using System.Threading.Tasks;
 using Jallavik.FileSync.Common;
+using DataConfiguration = Jallavik.FileSync.Common.DataConfiguration;
 
 /*
     Summary:

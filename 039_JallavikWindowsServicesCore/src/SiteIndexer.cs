@@ -4,10 +4,10 @@ using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using Jallavik.FileSync.Common;
+using DataConfiguration = Jallavik.FileSync.Common.DataConfiguration;
 using Jallavik.WindowsServices.Common;
 using System.Threading;
 using Jallavik.Sync.Framework;
-using Jallavik.Sync.Server;
 using Jallavik.Sync.Communication;
 
 namespace Jallavik.WindowsServices.Core

@@ -1,5 +1,6 @@
 namespace Jallavik.WindowsServices.Core.CmsHelperServiceReference {
     using System;
+    using Jallavik.Sync.SyncServices;
     
     
     [System.CodeDom.Compiler.GeneratedCodeAttribute("System.ServiceModel", "4.0.0.0")]

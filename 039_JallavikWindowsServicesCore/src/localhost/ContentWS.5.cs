@@ -7,11 +7,6 @@ namespace Jallavik.WindowsServices.Core.localhost {
     
     
     /// <remarks/>
-    [System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.0.30319.1")]
-    [System.Diagnostics.DebuggerStepThroughAttribute()]
-    [System.ComponentModel.DesignerCategoryAttribute("code")]
-    [System.Web.Services.WebServiceBindingAttribute(Name="ContentWSSoap", Namespace="http://www.jallavik.com/cms/WebService/ContentWS")]
-    [System.Xml.Serialization.XmlIncludeAttribute(typeof(Result))]
     public partial class ContentWS : System.Web.Services.Protocols.SoapHttpClientProtocol {
         
         private void OnGenerateHTMLMenuOperationCompleted(object arg) {

@@ -5,7 +5,7 @@ using Microsoft.Practices.Unity;
 using Microsoft.Practices.Unity.InterceptionExtension;
 using Jallavik.FileSync.Common.DataConfiguration;
 using Jallavik.Sync.SyncServices;
-using Jallavik.Sync.SyncServices.ActionService;
+using static Jallavik.Sync.SyncServices.ActionService;
 using Jallavik.FileSync.Common;
 
 namespace Jallavik.WindowsServices.Core.ProcessContent.ExpiredContent

@@ -8,7 +8,7 @@ using Microsoft.Practices.EnterpriseLibrary.Data;
 using Microsoft.Practices.Unity;
 using Microsoft.Practices.Unity.InterceptionExtension;
 using Jallavik.Sync.SyncServices;
-using Jallavik.Sync.SyncServices.ActionService;
+using static Jallavik.Sync.SyncServices.ActionService;
 
 namespace Jallavik.WindowsServices.Core.ProcessContent.RunCMSJobManager
 {
