@@ -5,22 +5,19 @@ using System.Linq;
 using System.Web;
 using System.IO;
 using Jallavik.Cms.Common;
-using Jallavik.Cms.Framework.Context;
 using Jallavik.Cms.Interfaces.Context;
-using JallavikCrypto;
 using Jallavik.Cms;
 using Jallavik.Cms.Content;
 using Jallavik.Cms.Instrumentation;
 using Jallavik.Cms.DataIO;
-using Jallavik.Cms.ContentValidationService;
 using Jallavik.Cms.Settings;
 using Jallavik.Cms.Core;
 using System.Data.SqlClient;
 using Jallavik.Cms.Extensibility;
-using Jallavik.Cms.Content.RelatedContent;
 using System.Text;
 using Jallavik.Cms.Core.Content;
 using Jallavik.Cms.BusinessObjects.Organization;
+using Jallavik.Cms.BusinessObjects.Settings;
 
 namespace Jallavik.Cms.BusinessObjects.Content
 {

@@ -30,7 +30,7 @@ using System.ServiceModel;
         #region Declarations and Constructors
 
         TaxonomyManagerDal _taxonomyManagerDal;
-        Content.EkContent _ekContent = null;
+        Jallavik.Cms.Content.EkContent _ekContent = null;
         List<TaxonomyStrategy> _TaxonomyStrategyList;
 
         /// <summary>
@@ -59,13 +59,13 @@ using System.ServiceModel;
             }
         }
 
-        Content.EkContent EkContent
+        Jallavik.Cms.Content.EkContent EkContent
         {
             get
             {
                 if (this._ekContent == null)
                 {
-                    this._ekContent = new Content.EkContent(this.RequestInformation);
+                    this._ekContent = new Jallavik.Cms.Content.EkContent(this.RequestInformation);
                 }
                 return this._ekContent;
             }
@@ -278,7 +278,7 @@ using System.ServiceModel;
             if (pagingInfo == null)
                 pagingInfo = new PagingInfo();
 
-            Content.EkContent _ekContent = new EkContent(this.RequestInformation);
+            Jallavik.Cms.Content.EkContent _ekContent = new EkContent(this.RequestInformation);
             TaxonomyRequest taxonomyRequest = new TaxonomyRequest()
             {
                 TaxonomyId = taxonomyId,
@@ -318,7 +318,7 @@ using System.ServiceModel;
             if (pagingInfo == null)
                 pagingInfo = new PagingInfo();
 
-            Content.EkContent _ekContent = new EkContent(this.RequestInformation);
+            Jallavik.Cms.Content.EkContent _ekContent = new EkContent(this.RequestInformation);
             TaxonomyRequest taxonomyRequest = new TaxonomyRequest()
             {
                 TaxonomyPath = taxonomyPath,
