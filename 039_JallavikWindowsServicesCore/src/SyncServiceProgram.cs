@@ -71,6 +71,7 @@ namespace Jallavik.WindowsServices.Core
             container.AddNewExtension<Interception>();
             new SyncQueueService().Init(container);
             new ServiceEventHandler().Start();
+            ServiceWideTimer.Start();
 
             foreach (Type serviceType in ServiceTypes)
             {
@@ -101,6 +102,7 @@ namespace Jallavik.WindowsServices.Core
         /// <summary>Closes the hosts that Start opened.</summary>
         public static void Stop(List<ServiceHost> hosts)
         {
+            ServiceWideTimer.Stop();
             foreach (ServiceHost host in hosts)
             {
                 try
