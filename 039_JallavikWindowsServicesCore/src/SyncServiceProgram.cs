@@ -6,6 +6,7 @@ using System.ServiceModel.Description;
 using System.Threading;
 using Jallavik.DbSync.Service;
 using Jallavik.FileSync.Common;
+using Jallavik.FileSync.Common.DataConfiguration;
 using Jallavik.Sync.Communication;
 using Jallavik.Sync.SyncServices;
 using Jallavik.WindowsServices.Core.Sync;
@@ -31,6 +32,9 @@ namespace Jallavik.WindowsServices.Core
             typeof(EkFileHelperSyncService),
             typeof(SyncQueueService),
             typeof(DataSyncService),
+            typeof(ScheduleService),
+            typeof(SyncCommunicationScheduledService),
+            typeof(SyncLoadBalanceService),
         };
 
         public static int Main(string[] args)
@@ -67,9 +71,22 @@ namespace Jallavik.WindowsServices.Core
                 ConsoleWriter.WriteLine("startup", "No certificates: the hosts keep the credentials of their configuration.");
             }
 
+            try
+            {
+                new ReadCMSConfigInfo().SaveCMSConfigInfo();
+                EWSStartupHelper.IConfigurationHandlerInitialized = true;
+            }
+            catch (Exception e)
+            {
+                ConsoleWriter.WriteLine("startup", "The sites' configuration was not read: " + e.Message);
+            }
+
             IUnityContainer container = new UnityContainer();
             container.AddNewExtension<Interception>();
             new SyncQueueService().Init(container);
+            new ScheduleService().Init(container);
+            new SyncCommunicationScheduledService().Init(container);
+            new SyncLoadBalanceService().Init(container);
             new ServiceEventHandler().Start();
             ServiceWideTimer.Start();
 
@@ -96,13 +113,47 @@ namespace Jallavik.WindowsServices.Core
                 }
             }
 
+            EwsMemoryState.NonSecureServicesInitialized = hosts.Count == ServiceTypes.Length;
+            if (EWSStartupHelper.IConfigurationHandlerInitialized)
+            {
+                StartContentSchedules(container);
+            }
             return hosts;
+        }
+
+        /// <summary>Starts the scheduled content jobs: the weekly CMS job, the daily expiry and go-live passes.</summary>
+        private static void StartContentSchedules(IUnityContainer container)
+        {
+            try
+            {
+                lock (ScheduleService.ContentScheduleManagers)
+                {
+                    ScheduleService.ContentScheduleManagers.Add(new ProcessContent.RunCMSJobManager.JobManager(container));
+                    ScheduleService.ContentScheduleManagers.Add(new ProcessContent.ExpiredContent.ExpiredDataManager(container));
+                    ScheduleService.ContentScheduleManagers.Add(new ProcessContent.GoLiveData.GoLiveDataManager(container));
+                    foreach (JallavikServiceEventManager manager in ScheduleService.ContentScheduleManagers)
+                    {
+                        manager.StartService();
+                    }
+                }
+            }
+            catch (Exception e)
+            {
+                ConsoleWriter.WriteLine("startup", "The content schedules did not start: " + e.Message);
+            }
         }
 
         /// <summary>Closes the hosts that Start opened.</summary>
         public static void Stop(List<ServiceHost> hosts)
         {
             ServiceWideTimer.Stop();
+            lock (ScheduleService.ContentScheduleManagers)
+            {
+                foreach (JallavikServiceEventManager manager in ScheduleService.ContentScheduleManagers)
+                {
+                    manager.StopService();
+                }
+            }
             foreach (ServiceHost host in hosts)
             {
                 try
