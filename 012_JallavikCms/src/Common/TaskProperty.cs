@@ -43,6 +43,9 @@ namespace Jallavik.Cms.Common
         CreatedById = CreatedByUserID,
         TaskId = Id,
         AssignToUserGroupId = AssignedToGroupId,
-        AssignedByUserID = AssignedByUserId
+        AssignedByUserID = AssignedByUserId,
+        DateId = DateCreated,
+        TaskIdParent = ParentId,
+        DescriptionDecoded = Description
     }
 }

@@ -1,6 +1,7 @@
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Content;
 using static Jallavik.Cms.Common.EkEnumeration;
+using ActivityType = Jallavik.Cms.Common.EkEnumeration.ActivityType;
 using Microsoft.Practices.EnterpriseLibrary.Validation;
 using Microsoft.Practices.EnterpriseLibrary.Validation.Validators;
 using Jallavik.Cms.Messaging.MessageFormatting;

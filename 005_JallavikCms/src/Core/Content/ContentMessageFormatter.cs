@@ -3,6 +3,7 @@ using Jallavik.Cms.Activity;
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Content;
 using static Jallavik.Cms.Common.EkEnumeration;
+using ActivityType = Jallavik.Cms.Common.EkEnumeration.ActivityType;
 using Jallavik.Cms.Community;
 
 using Microsoft.Practices.EnterpriseLibrary.Validation;
