@@ -13,7 +13,7 @@ namespace Jallavik.Sync.Communication
     /// These methods, defined under the 'SyncCommunication' namespace, provide functionality for data syncronization.
     /// </summary>
     [DataContractFormat] 
-    [ServiceContract(Namespace = "http://vendor.example/synccommunicationservice", Name = "SyncCommunicationSchedule")]
+    [ServiceContract(Namespace = "http://jallavik.com/synccommunicationservice", Name = "SyncCommunicationSchedule")]
     public interface ISyncCommunicationScheduledService
     {
         /// <summary>
@@ -362,7 +362,7 @@ namespace Jallavik.Sync.Communication
     /// Namespace and Name form part of the contract identity. Changing either breaks existing
     /// clients of the load balancing service.
     /// </summary>
-    [ServiceContract(Namespace = "http://vendor.example/syncloadbalanceservice", Name = "SyncLoadBalance")]
+    [ServiceContract(Namespace = "http://jallavik.com/syncloadbalanceservice", Name = "SyncLoadBalance")]
     [DataContractFormat]
     public interface ISyncLoadBalanceService
     {
