@@ -1,6 +1,7 @@
 using System;
 using Jallavik.Cms.BusinessObjects.ContentWorkflow;
 using Jallavik.Cms.Common;
+using static Jallavik.Cms.Common.EkEnumeration;
 using Jallavik.Cms.Content;
 using Jallavik.Cms.ContentWorkflow;
 using System.Collections.Generic;
@@ -186,7 +187,7 @@ namespace Jallavik.Cms.PageBuilder
 
                     data.Html = pageinfo.ToXML();
                     data.Title = pageinfo.title;
-                    EkContentInstance.SaveContent(data);
+                    EkContentInstance.SaveContentv2_0(data);
 
                     EkContentInstance.CheckIn(pageinfo.pageID, "");
                 }
@@ -298,7 +299,7 @@ namespace Jallavik.Cms.PageBuilder
                 ContentEditData data = EkContentInstance.GetContentForEditing(pageinfo.pageID);
                 data.Html = pageinfo.ToXML();
                 data.Title = pageinfo.title;
-                EkContentInstance.SaveContent(data);
+                EkContentInstance.SaveContentv2_0(data);
                 return true;
             }
             catch (Exception ex)
@@ -319,7 +320,7 @@ namespace Jallavik.Cms.PageBuilder
             {
                 ContentEditData data = null;
                 ContentData csData = null;
-                csData = EkContentInstance.GetContentById(pageinfo.pageID, Content.EkContent.ContentResultType.Published);
+                csData = EkContentInstance.GetContentById(pageinfo.pageID, EkContent.ContentResultType.Published);
                 // When someone else has the page checked out, ownership is taken first so the
                 // check-out below can succeed.
                 if ((csData != null) && (csData.UserId != RequestInformation.UserId) && (csData.Status == "O"))

@@ -1510,7 +1510,9 @@ Public Class EkEnumeration
         ' Members other parts use (numbers follow the last one above unless a member names its like)
         [MultilingualCopy] = 6
         [EmailArchive] = 7
-        [PageBuilderPage] = 8
+        ' A page builder page and its master layout are stored as page builder data and master data.
+        [PageBuilderPage] = PageBuilderData
+        [PageMasterLayout] = PageBuilderMasterData
         [CTA] = 9
         [PT_Template_ContentBlock] = 10
         [Album] = 11
