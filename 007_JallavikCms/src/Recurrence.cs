@@ -2,7 +2,6 @@ namespace Jallavik.Cms
 {
     using System;
     using System.Collections.Generic;
-    using System.Configuration.Providers;
     using Jallavik.Cms.Commerce;
     using Jallavik.Cms.Common;
     using Jallavik.Cms.Search;

@@ -41,6 +41,10 @@ namespace Jallavik.Cms
         /// The thumbnail height.
         /// </summary>
         [EnumMember]
-        Height
+        Height,
+        /// <summary>
+        /// The names the commerce data layer (Jallavik.Cms.Commerce) uses: the aliases name the members above, the others are columns of its own.
+        /// </summary>
+        [EnumMember] DisplayOrder
     }
 }

@@ -146,7 +146,7 @@ namespace Jallavik.Cms.Commerce
         {
             if (null == _requestInformationInstance) return;
 
-            if (!(LicenseManager.IsFeatureEnable(_requestInformationInstance, Feature.Commerce)))
+            if (!(LicenseManager.IsFeatureEnable(_requestInformationInstance, Feature.eCommerce)))
             {
                 throw new Exception("eCommerce module is not enabled.  Please check your license key."); 
             }

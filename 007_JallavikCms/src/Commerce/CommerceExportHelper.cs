@@ -5,7 +5,6 @@ namespace Jallavik.Cms.Commerce
     using System.Threading;
 
     using Jallavik.Cms;
-    using Jallavik.Cms.Commerce.Localization;
     using Jallavik.Cms.Common;
     using Jallavik.Cms.Common.Export;
 

@@ -73,7 +73,7 @@ namespace Jallavik.Cms.Commerce
         {
             // Reports whether the ECommerce feature is enabled in the license; none of the Can
             // methods call it.
-            return DataIO.LicenseManager.LicenseManager.IsFeatureEnable(requestInfo, DataIO.LicenseManager.Feature.ECommerce);
+            return DataIO.LicenseManager.LicenseManager.IsFeatureEnable(requestInfo, DataIO.LicenseManager.Feature.eCommerce);
         }
         #endregion
     }

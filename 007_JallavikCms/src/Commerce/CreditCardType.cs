@@ -7,7 +7,6 @@ namespace Jallavik.Cms.Commerce
 
     using Jallavik.Cms.Common;
     using Jallavik.Cms.Commerce.Data;
-    using Jallavik.Cms.Extensions.Linq;
 
     /// <summary>
     /// Represents a credit card type

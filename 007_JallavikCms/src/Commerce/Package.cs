@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using Jallavik.Cms.Commerce.Data;
 using Jallavik.Cms.Common;
-using Jallavik.Cms.Framework.Commerce;
 
 namespace Jallavik.Cms.Commerce
 {

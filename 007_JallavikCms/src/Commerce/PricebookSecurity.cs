@@ -71,7 +71,7 @@ namespace Jallavik.Cms.Commerce
 
         protected static bool IsLicenseValid(EkRequestInformation requestInfo)
         {
-            return LicenseManager.IsFeatureEnable(requestInfo, Feature.Commerce);
+            return LicenseManager.IsFeatureEnable(requestInfo, Feature.eCommerce);
         }
     }
 }

@@ -250,7 +250,7 @@ namespace Jallavik.Cms.Commerce
         /// </summary>
         /// <param name="entryId">The id of the commerce entry</param>
         /// <param name="transaction">Database transaction.  This determines when the checkout is committed to the database.</param>
-        internal void CheckoutEntryPrices(long entryId, DbTransaction transaction)
+        internal void CheckoutEntryPrices(long entryId, DbTransaction transaction = null)
         {
             // Reads the edit pricing without the transaction, so it does not see uncommitted
             // changes made in the same transaction.

@@ -1,7 +1,6 @@
 using System;
 using Jallavik.Cms.Commerce.Data;
 using Jallavik.Cms.Common;
-using Jallavik.Cms.Framework.Commerce;
 using Jallavik.Cms.PageBuilder;
 
 
@@ -305,7 +304,7 @@ namespace Jallavik.Cms.Commerce
                 case EkEnumeration.RecommendationType.CrossSell:
                     groupId = RecommendationDal.GetCrossSellGroup(entryId).Id;
                     break;
-                case EkEnumeration.RecommendationType.UpSell:
+                case EkEnumeration.RecommendationType.Upsell:
                     groupId = RecommendationDal.GetUpSellGroup(entryId).Id;
                     break;
             }
@@ -322,7 +321,7 @@ namespace Jallavik.Cms.Commerce
             //Assume cross-sell as default
             int returnValue = EkEnumeration.EntryGroupType.CrossSell.GetHashCode();
 
-            if (type == EkEnumeration.RecommendationType.UpSell)
+            if (type == EkEnumeration.RecommendationType.Upsell)
                 returnValue = EkEnumeration.EntryGroupType.UpSell.GetHashCode();
 
             return returnValue;

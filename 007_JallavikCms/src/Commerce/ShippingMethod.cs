@@ -4,7 +4,6 @@ using System.Collections.Generic;
 using Jallavik.Cms.Commerce.Data;
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Exceptions;
-using Jallavik.Cms.Framework.Commerce;
 
 namespace Jallavik.Cms.Commerce
 {

@@ -39,7 +39,21 @@ namespace Jallavik.Cms.Commerce
         [EnumMember]
         Validated,
         [EnumMember]
-        IsCommercial
+        IsCommercial,
+        /// <summary>
+        /// The names the commerce data layer (Jallavik.Cms.Commerce) uses: the aliases name the members above, the others are columns of its own.
+        /// </summary>
+        [EnumMember] AddressLine1,
+        [EnumMember] AddressLine2,
+        [EnumMember] CountryName,
+        [EnumMember] ShortIsoCode,
+        [EnumMember] LongIsoCode,
+        [EnumMember] CountryEnabled,
+        [EnumMember] RegionName,
+        [EnumMember] AlphaCode,
+        [EnumMember] RegionEnabled,
+        [EnumMember] Phone,
+        IsValidated = Validated
     }
 
     #endregion

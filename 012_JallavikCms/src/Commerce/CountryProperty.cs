@@ -42,6 +42,10 @@ namespace Jallavik.Cms.Commerce
         /// </summary>
         , Active = IsEnabled
         , Order = IsEnabled + 1
+        /// <summary>
+        /// The names the commerce data layer (Jallavik.Cms.Commerce) uses: the aliases name the members above, the others are columns of its own.
+        /// </summary>
+        , Enabled = IsEnabled
     }
 	#endregion
 }

@@ -31,6 +31,12 @@ namespace Jallavik.Cms.Commerce
 		/// Indicates whether the item is accepted.
 		/// </summary>
 		, IsAccepted
+		/// <summary>
+		/// The names the commerce data layer (Jallavik.Cms.Commerce) uses: the aliases name the members above, the others are columns of its own.
+		/// </summary>
+		, Image
+		, Regex
+		, IsEnabled = IsAccepted
 	}
 	#endregion
 

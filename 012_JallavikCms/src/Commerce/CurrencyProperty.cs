@@ -39,6 +39,12 @@ namespace Jallavik.Cms.Commerce
 		/// The cultureCode of the item.
 		/// </summary>
 		, CultureCode
+		/// <summary>
+		/// The names the commerce data layer (Jallavik.Cms.Commerce) uses: the aliases name the members above, the others are columns of its own.
+		/// </summary>
+		, DisplayOrder
+		, LanguageId
+		, IsActive = Enabled
 	}
 	#endregion
 

@@ -75,6 +75,13 @@ namespace Jallavik.Cms.Commerce
         /// The dateCreated of the item.
         /// </summary>
         , DateCreated
+        /// <summary>
+        /// The names the commerce data layer (Jallavik.Cms.Commerce) uses: the aliases name the members above, the others are columns of its own.
+        /// </summary>
+        , Username
+        , Email = EmailAddress
+        , Language = LanguageId
+        , OrderValue = TotalOrderValue
     }
 	#endregion
 

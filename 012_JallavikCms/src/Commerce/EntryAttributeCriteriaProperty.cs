@@ -115,5 +115,18 @@ namespace Jallavik.Cms.Commerce
         /// Adds support for IsSearchable in EntryAttributeCriteria
         /// </summary>
         , IsSearchable
+        /// <summary>
+        /// The names the commerce data layer (Jallavik.Cms.Commerce) uses: the aliases name the members above, the others are columns of its own.
+        /// </summary>
+        , AttributeTypeId = AttributeId
+        , Buyable = IsBuyable
+        , CategoryId = CatalogId
+        , Discontinued = IsArchived
+        , EntryLastEditFirstName = LastEditorFirstName
+        , EntryLastEditLastName = LastEditorLastName
+        , Published = IsPublished
+        , Searchable = IsSearchable
+        , SkuNumber = Sku
+        , TaxClass = TaxClassId
     }
 }

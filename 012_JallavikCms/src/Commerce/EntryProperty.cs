@@ -171,6 +171,35 @@ namespace Jallavik.Cms.Commerce
         /// </summary>
         , [EnumMember]
         IsSearchable
+		/// <summary>
+		/// The names the commerce data layer (Jallavik.Cms.Commerce) uses: the aliases name the members above, the others are columns of its own.
+		/// </summary>
+		, [EnumMember] AttributeDataType
+		, [EnumMember] AttributeDisplayOrder
+		, [EnumMember] AttributeValue
+		, [EnumMember] CategoryDisplayOrder
+		, [EnumMember] MainEntryId
+		, [EnumMember] TypeId
+		, [EnumMember] XmlConfig
+		, Buyable = IsBuyable
+		, CategoryId = CatalogId
+		, ContentLanguage = LanguageId
+		, ContentRatingAverage = AverageRating
+		, ContentRatingCount = NumberRated
+		, ContentViewCount = ViewCount
+		, Discontinued = IsArchived
+		, DisplayDate = GoLive
+		, EntryStatus = Status
+		, ExpireDate = EndDate
+		, FolderId = CatalogId
+		, Published = IsPublished
+		, SKU = Sku
+		, Searchable = IsSearchable
+		, SkuNumber = Sku
+		, TaxClass = TaxClassId
+		, TaxonomyItemDisplayOrder = TaxItemsDisplayOrder
+		, Teaser = Summary
+		, XmlConfigId = ProductTypeId
 	}
 	#endregion
 }

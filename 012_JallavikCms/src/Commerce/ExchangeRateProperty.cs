@@ -32,6 +32,10 @@ namespace Jallavik.Cms.Commerce
         /// Value of the exchange.
         /// </summary>
         , Rate = 3
+        /// <summary>
+        /// The names the commerce data layer (Jallavik.Cms.Commerce) uses: the aliases name the members above, the others are columns of its own.
+        /// </summary>
+        , TargetCurrencyId = ExchangeCurrencyId
     }
 
     #endregion

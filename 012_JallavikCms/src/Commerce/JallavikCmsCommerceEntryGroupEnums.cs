@@ -68,6 +68,10 @@ namespace Jallavik.Cms.Commerce
 		/// </summary>
 		, [EnumMember]
         Type
+		/// <summary>
+		/// The names the commerce data layer (Jallavik.Cms.Commerce) uses: the aliases name the members above, the others are columns of its own.
+		/// </summary>
+		, GroupTypeId = Type
     }
 	#endregion
 }

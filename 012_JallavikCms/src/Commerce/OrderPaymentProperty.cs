@@ -20,6 +20,11 @@ namespace Jallavik.Cms.Commerce
         Last4Digits,
         CurrencyId,
         SettledDate,
-        VoidedDate
+        VoidedDate,
+        /// <summary>
+        /// The names the commerce data layer (Jallavik.Cms.Commerce) uses: the aliases name the members above, the others are columns of its own.
+        /// </summary>
+        PaymentId = Id,
+        AuthCode = AuthReceived
     }
 }

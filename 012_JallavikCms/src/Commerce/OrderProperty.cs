@@ -50,6 +50,36 @@ namespace Jallavik.Cms.Commerce
         CustomerDateCreated,
         WorkflowId,
         ProductId,
-        HasTangibleItems
+        HasTangibleItems,
+        /// <summary>
+        /// The names the commerce data layer (Jallavik.Cms.Commerce) uses: the aliases name the members above, the others are columns of its own.
+        /// </summary>
+        CurrencyIdShadow,
+        CurrencyNameShadow,
+        CurrencyAlphaIsoCodeShadow,
+        CurrencyEnabledShadow,
+        CurrencyCultureCodeShadow,
+        OrderId = Id,
+        CreateDate = DateCreated,
+        CreatedDate = DateCreated,
+        SubmittedTime = DateCreated,
+        RequiredDate = DateRequired,
+        CompletedDate = DateCompleted,
+        OrderStatus = Status,
+        OrderTotal = Total,
+        HttpHost = Site,
+        Instrux = SpecialInstructions,
+        ClientIp = ClientIP,
+        UsesCoupon = CouponUsed,
+        SubtotalAmount = Subtotal,
+        ShippingCharge = TotalShipping,
+        ShippingTaxAmount = TotalShippingTaxes,
+        HandlingCharge = TotalHandling,
+        TaxAmount = TotalTaxes,
+        CouponAmount = TotalCoupons,
+        CustomerEmail1 = CustomerEmailAddress,
+        CustomerEmail2 = CustomerEmailAddress2,
+        CustomerEmail3 = CustomerEmailAddress3,
+        CustomerMemberShipUser = CustomerMembershipUser
     }
 }

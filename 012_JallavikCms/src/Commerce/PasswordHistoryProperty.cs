@@ -8,6 +8,10 @@ namespace Jallavik.Cms.Commerce
         Id,
         UserId,
         PasswordHash,
-        ChangeDate
+        ChangeDate,
+        /// <summary>
+        /// The names the commerce data layer (Jallavik.Cms.Commerce) uses: the aliases name the members above, the others are columns of its own.
+        /// </summary>
+        DateCreated = ChangeDate
     }
 }

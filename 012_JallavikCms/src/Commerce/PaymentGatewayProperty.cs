@@ -10,6 +10,15 @@ namespace Jallavik.Cms.Commerce
         Id,
         IsDefault,
         Name,
-        AllowsCheckPayments
+        AllowsCheckPayments,
+        /// <summary>
+        /// The names the commerce data layer (Jallavik.Cms.Commerce) uses: the aliases name the members above, the others are columns of its own.
+        /// </summary>
+        UserId,
+        Password,
+        IsCustom,
+        CustomFieldOne,
+        CustomFieldTwo,
+        AllowsCreditCardPayments
     }
 }

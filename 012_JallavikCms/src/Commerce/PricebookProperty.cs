@@ -14,6 +14,13 @@ namespace Jallavik.Cms.Commerce
         IsEnabled,
         PricebookName,
         DateCreated,
-        DateModified
+        DateModified,
+        /// <summary>
+        /// The names the commerce data layer (Jallavik.Cms.Commerce) uses: the aliases name the members above, the others are columns of its own.
+        /// </summary>
+        PricebookId = Id,
+        Name = PricebookName,
+        Enabled = IsEnabled,
+        LastEditDate = DateModified
     }
 }

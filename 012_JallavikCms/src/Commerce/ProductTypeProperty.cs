@@ -64,6 +64,16 @@ namespace Jallavik.Cms.Commerce
         [EnumMember]
         SecondaryConfig,
         [EnumMember]
-        SubscriptionProvider
+        SubscriptionProvider,
+        /// <summary>
+        /// The names the commerce data layer (Jallavik.Cms.Commerce) uses: the aliases name the members above, the others are columns of its own.
+        /// </summary>
+        XmlNameSpace = XmlNamespace,
+        DateModified = LastEditDate,
+        LastEditFirstName = EditorFirstName,
+        LastEditLastName = EditorLastName,
+        Fieldlist = FieldList,
+        ConfigurationType = ConfigClass,
+        SecondaryConfigurationType = SecondaryConfig
     }
 }

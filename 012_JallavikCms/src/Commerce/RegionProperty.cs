@@ -15,6 +15,11 @@ namespace Jallavik.Cms.Commerce
         /// <summary>
         /// The name the targeting rule's region list uses.
         /// </summary>
-        Active = IsEnabled
+        Active = IsEnabled,
+        /// <summary>
+        /// The names the commerce data layer (Jallavik.Cms.Commerce) uses: the aliases name the members above, the others are columns of its own.
+        /// </summary>
+        Code = AlphaCode,
+        Enabled = IsEnabled
     }
 }

@@ -11,6 +11,10 @@ namespace Jallavik.Cms.Commerce
         Name,
         IsActive,
         ProviderService,
-        DisplayOrder
+        DisplayOrder,
+        /// <summary>
+        /// The names the commerce data layer (Jallavik.Cms.Commerce) uses: the aliases name the members above, the others are columns of its own.
+        /// </summary>
+        id = Id
     }
 }

@@ -8,6 +8,10 @@ namespace Jallavik.Cms.Commerce
     public enum TaxClassProperty
     {
         Id,
-        Name
+        Name,
+        /// <summary>
+        /// The names the commerce data layer (Jallavik.Cms.Commerce) uses: the aliases name the members above, the others are columns of its own.
+        /// </summary>
+        TaxClassId = Id
     }
 }

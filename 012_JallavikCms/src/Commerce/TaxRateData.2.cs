@@ -30,6 +30,14 @@ namespace Jallavik.Cms.Commerce
         RegionId,
         Region,
         CountryId,
-        Country
+        Country,
+        /// <summary>
+        /// The names the commerce data layer (Jallavik.Cms.Commerce) uses: the aliases name the members above, the others are columns of its own.
+        /// </summary>
+        Id = RateId,
+        TaxRateId = RateId,
+        TypeItemId = TaxTypeItemId,
+        RegionName = Region,
+        CountryName = Country
     }
 }

@@ -9,6 +9,10 @@ namespace Jallavik.Cms.Commerce
     {
         Id,
         Name,
-        Precedence
+        Precedence,
+        /// <summary>
+        /// The names the commerce data layer (Jallavik.Cms.Commerce) uses: the aliases name the members above, the others are columns of its own.
+        /// </summary>
+        TaxTypeId = Id
     }
 }

@@ -24,6 +24,13 @@ namespace Jallavik.Cms.Commerce
         [EnumMember]
         IsFloatedPrice,
         [EnumMember]
-        RecurrenceId
+        RecurrenceId,
+        /// <summary>
+        /// The names the commerce data layer (Jallavik.Cms.Commerce) uses: the aliases name the members above, the others are columns of its own.
+        /// </summary>
+        PriceId = Id,
+        TierPriceId = Id,
+        Quantity = TierQuantity,
+        AlphaIsoCode = CurrencyAlphaIsoCode
     }
 }

@@ -26,6 +26,14 @@ namespace Jallavik.Cms.Commerce
         Phone,
         IsValidated,
         IsDefault,
-        IsCommercial
+        IsCommercial,
+        /// <summary>
+        /// The names the commerce data layer (Jallavik.Cms.Commerce) uses: the aliases name the members above, the others are columns of its own.
+        /// </summary>
+        Company = AddressCompanyName,
+        Validated = IsValidated,
+        RegionCode = RegionAlphaCode,
+        CountryLongCode = CountryLongIsoCode,
+        CountryShortCode = CountryShortIsoCode
     }
 }

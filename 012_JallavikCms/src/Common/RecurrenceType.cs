@@ -46,6 +46,11 @@ namespace Jallavik.Cms.Common
         /// Quarterly occurrence.
         /// The calendar will recur every quarter by day-of-month only.
         /// </summary>
-        Quarterly = 6
+        Quarterly = 6,
+
+        /// <summary>
+        /// Daily on the chosen days of the week only (commerce recurrences store it with their day-of-week mask).
+        /// </summary>
+        DailyByWeekday = 7
     }
 }

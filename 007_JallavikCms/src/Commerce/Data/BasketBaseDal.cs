@@ -5,7 +5,6 @@ using System.Data;
 using System.Data.Common;
 using System.Data.SqlClient;
 using Jallavik.Cms.Common;
-using Jallavik.Cms.DataIO.LightWeight;
 
 namespace Jallavik.Cms.Commerce.Data
 {

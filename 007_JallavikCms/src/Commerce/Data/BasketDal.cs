@@ -5,10 +5,6 @@ using System.Data.Common;
 using System.Data.SqlClient;
 using System.Web;
 using Jallavik.Cms.Common;
-using Jallavik.Cms.Compatibility;
-using Jallavik.Cms.Framework.Settings.Currency;
-using Jallavik.Cms.Settings.Shipping;
-using Jallavik.Cms.Settings.Tax;
 
 namespace Jallavik.Cms.Commerce.Data
 {

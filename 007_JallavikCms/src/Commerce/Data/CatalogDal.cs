@@ -1041,7 +1041,7 @@ namespace Jallavik.Cms.Commerce.Data
         /// </summary>
         /// <param name="entryId"></param>
         /// <param name="userId"></param>
-        public void CheckOutEntry(long entryId, long userId, IDbTransaction transaction)
+        public void CheckOutEntry(long entryId, long userId, IDbTransaction transaction = null)
         {
             long checkOutId = 0;
             long saveId = 0;

@@ -8,7 +8,6 @@ using System.Data.SqlClient;
 using Jallavik.Cms.DataIO;
 using Jallavik.Cms.DataIO.LicenseManager;
 using Jallavik.Cms.Common;
-using Jallavik.Cms.Framework.Commerce.Shipping;
 
 namespace Jallavik.Cms.Commerce.Data
 {
@@ -320,7 +319,7 @@ namespace Jallavik.Cms.Commerce.Data
         /// </summary>
         protected bool IsCommerceEnabled()
         {
-            return LicenseManager.IsFeatureEnable(RequestInformation, Feature.Commerce);
+            return LicenseManager.IsFeatureEnable(RequestInformation, Feature.eCommerce);
         }
 
         #endregion

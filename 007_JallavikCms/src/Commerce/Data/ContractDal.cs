@@ -3,8 +3,6 @@ using System.Collections.Generic;
 using System.Data;
 using System.Data.Common;
 using Jallavik.Cms.Common;
-using Jallavik.Cms.Commerce.Common;
-using Jallavik.Cms.Commerce.Settings;
 
 namespace Jallavik.Cms.Commerce.Data
 {
@@ -25,7 +23,7 @@ namespace Jallavik.Cms.Commerce.Data
         /// <param name="contract">The contract to add</param>
         /// <param name="transaction">Optional DB transaction</param>
         /// <returns>The new contractId</returns>
-        public long AddContract(ContractData contract, IDbTransaction transaction)
+        public long AddContract(ContractData contract, IDbTransaction transaction = null)
         {
             // A null transaction means this method owns the connection; the name does not mean a
             // transaction is begun.
@@ -81,7 +79,7 @@ namespace Jallavik.Cms.Commerce.Data
         /// </summary>
         /// <param name="contract">The contract to update</param>
         /// <param name="transaction">Optional transaction</param>
-        public void UpdateContract(ContractData contract, IDbTransaction transaction)
+        public void UpdateContract(ContractData contract, IDbTransaction transaction = null)
         {
             // Same connection and transaction rules as AddContract: a null transaction means this
             // method opens and disposes its own connection.
@@ -120,7 +118,7 @@ namespace Jallavik.Cms.Commerce.Data
         /// </summary>
         /// <param name="contractId">The contractId to delete</param>
         /// <param name="transaction">Optional transaction</param>
-        public void DeleteContract(long contractId, IDbTransaction transaction)
+        public void DeleteContract(long contractId, IDbTransaction transaction = null)
         {
             // Same connection and transaction rules as AddContract.
             bool startedTransaction = (transaction == null);

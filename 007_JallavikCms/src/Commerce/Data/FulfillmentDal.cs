@@ -638,7 +638,7 @@ namespace Jallavik.Cms.Commerce.Data
         /// With no transaction, the update runs on its own connection. A zero Id is replaced by a
         /// new table id, so the update then targets an id that no existing row has yet.
         /// </summary>
-        public OrderData UpdateOrder(OrderData orderData, DbTransaction transaction)
+        public OrderData UpdateOrder(OrderData orderData, DbTransaction transaction = null)
         {
             if (!IsCommerceEnabled())
             {
@@ -740,7 +740,7 @@ namespace Jallavik.Cms.Commerce.Data
         /// <summary>
         /// Updates one part by PartId. The supplier id is sent here but not on create.
         /// </summary>
-        public OrderPartData UpdateOrderPart(OrderPartData partData, DbTransaction transaction)
+        public OrderPartData UpdateOrderPart(OrderPartData partData, DbTransaction transaction = null)
         {
             if (!IsCommerceEnabled())
             {
@@ -797,7 +797,7 @@ namespace Jallavik.Cms.Commerce.Data
         /// Reads order_status directly. A missing row, or a null status, comes back as -1 and is
         /// reported as "order not found".
         /// </summary>
-        public EkEnumeration.OrderStatus GetOrderStatus(long orderId, IDbTransaction transaction)
+        public EkEnumeration.OrderStatus GetOrderStatus(long orderId, IDbTransaction transaction = null)
         {
             long logCode = -1;
             bool hasTransaction = transaction == null;
@@ -842,7 +842,7 @@ namespace Jallavik.Cms.Commerce.Data
         /// Returns every part of the order, in the order the query returns them. When a transaction
         /// is given, the query runs on its connection inside that transaction.
         /// </summary>
-        public List<OrderPartData> GetOrderPartList(long orderid, IDbTransaction transaction)
+        public List<OrderPartData> GetOrderPartList(long orderid, IDbTransaction transaction = null)
         {
             List<OrderPartData> list = new List<OrderPartData>();
             bool hasTransaction = transaction == null;
@@ -929,7 +929,7 @@ namespace Jallavik.Cms.Commerce.Data
         /// Removes the order through its stored procedure, which decides what dependent rows are
         /// deleted with it.
         /// </summary>
-        public void DeleteOrder(long orderId, DbTransaction transaction)
+        public void DeleteOrder(long orderId, DbTransaction transaction = null)
         {
             if (!IsCommerceEnabled())
             {
@@ -1004,7 +1004,7 @@ namespace Jallavik.Cms.Commerce.Data
         /// paymentId is an in/out parameter. The procedure's output replaces payment.Id, and a null
         /// output becomes 0.
         /// </summary>
-        public long CreateOrderPayment(OrderPaymentData payment, DbTransaction transaction)
+        public long CreateOrderPayment(OrderPaymentData payment, DbTransaction transaction = null)
         {
             bool hasTransaction = transaction == null;
             if (!IsCommerceEnabled())
@@ -1076,7 +1076,7 @@ namespace Jallavik.Cms.Commerce.Data
         /// Updates a payment by Id, with the same optional-date rules as CreateOrderPayment. The
         /// order id is not sent, so the payment stays on its order.
         /// </summary>
-        public void UpdateOrderPayment(OrderPaymentData payment, DbTransaction transaction)
+        public void UpdateOrderPayment(OrderPaymentData payment, DbTransaction transaction = null)
         {
             bool hasTransaction = transaction == null;
             if (!IsCommerceEnabled())

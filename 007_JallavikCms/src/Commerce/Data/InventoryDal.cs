@@ -5,7 +5,6 @@ using System.Collections.Generic;
 using System.Data.Common;
 using Jallavik.Cms.Common;
 using Jallavik.Cms.DataIO;
-using Jallavik.Cms.Membership;
 
 #endregion
 

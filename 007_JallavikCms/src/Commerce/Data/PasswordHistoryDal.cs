@@ -7,7 +7,6 @@ using System.Data.SqlClient;
 using System.Linq;
 using Jallavik.Cms.Common;
 using Jallavik.Cms.DataIO;
-using Jallavik.Cms.Membership;
 using System.Data;
 
 #endregion

@@ -33,7 +33,7 @@ namespace Jallavik.Cms.Commerce.Data
         /// Creates a price book, writes the new id into pricebookData and returns it. Description
         /// and PricebookName must not be null, since their lengths set the parameter sizes.
         /// </summary>
-        public long Add (PricebookData pricebookData, IDbTransaction transaction)
+        public long Add (PricebookData pricebookData, IDbTransaction transaction = null)
         {
             if (!IsCommerceEnabled ())
             {
@@ -82,7 +82,7 @@ namespace Jallavik.Cms.Commerce.Data
         /// Updates the name, description and enabled flag of the price book with pricebookData.Id.
         /// The same null rules as Add apply.
         /// </summary>
-        public void UpDate (PricebookData pricebookData, IDbTransaction transaction)
+        public void UpDate (PricebookData pricebookData, IDbTransaction transaction = null)
         {
             if (!IsCommerceEnabled ())
             {
@@ -123,7 +123,7 @@ namespace Jallavik.Cms.Commerce.Data
         /// <summary>
         /// Deletes one price book, optionally inside the caller's transaction.
         /// </summary>
-        public void Delete (long pricebookId, IDbTransaction transaction)
+        public void Delete (long pricebookId, IDbTransaction transaction = null)
         {
             if (!IsCommerceEnabled ())
             {

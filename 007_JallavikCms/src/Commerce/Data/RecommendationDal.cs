@@ -388,9 +388,9 @@ namespace Jallavik.Cms.Commerce.Data
         /// </summary>
         private EkEnumeration.RecommendationType TranslateRecommendationType(int type)
         {
-            if (type == (int)EkEnumeration.EntryGroupType.Crosssell)
+            if (type == (int)EkEnumeration.EntryGroupType.CrossSell)
             {
-                return EkEnumeration.RecommendationType.Crosssell;
+                return EkEnumeration.RecommendationType.CrossSell;
             }
             else
             {
@@ -443,13 +443,13 @@ namespace Jallavik.Cms.Commerce.Data
         /// <returns>An int for DB operations.</returns>
         private int TranslateRecommendationType(EkEnumeration.RecommendationType type)
         {
-            if (type == EkEnumeration.RecommendationType.Crosssell)
+            if (type == EkEnumeration.RecommendationType.CrossSell)
             {
-                return EkEnumeration.EntryGroupType.Crosssell.GetHashCode();
+                return EkEnumeration.EntryGroupType.CrossSell.GetHashCode();
             }
             else
             {
-                return EkEnumeration.EntryGroupType.Upsell.GetHashCode();
+                return EkEnumeration.EntryGroupType.UpSell.GetHashCode();
             }
         }
     }

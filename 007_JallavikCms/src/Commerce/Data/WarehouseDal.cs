@@ -29,7 +29,7 @@ namespace Jallavik.Cms.Commerce.Data
         /// <param name="warehouseData">The warehouse to add to the database, including all settings, but not the numeric ID, since it doesn't exist yet.</param>
         /// <param name="transaction">The transaction to use for database access, or null to use a new one.</param>
         /// <returns>The new warehouse's ID.</returns>
-        public long AddWarehouse(WarehouseData warehouseData, IDbTransaction transaction)
+        public long AddWarehouse(WarehouseData warehouseData, IDbTransaction transaction = null)
         {
             if (IsCommerceEnabled() == false)
             {
@@ -95,7 +95,7 @@ namespace Jallavik.Cms.Commerce.Data
         /// </summary>
         /// <param name="warehouseData">The warehouse to store in the DB.</param>
         /// <param name="transaction">The transaction object or null to use a new one.</param>
-        public void UpdateWarehouse(WarehouseData warehouseData, IDbTransaction transaction)
+        public void UpdateWarehouse(WarehouseData warehouseData, IDbTransaction transaction = null)
         {
             if (IsCommerceEnabled() == false)
             {
@@ -149,7 +149,7 @@ namespace Jallavik.Cms.Commerce.Data
         /// </summary>
         /// <param name="warehouseId">The id of the warehouse to delete.</param>
         /// <param name="transaction">The transaction object or null to use a new one.</param>
-        public void DeleteWarehouse(long warehouseId, IDbTransaction transaction)
+        public void DeleteWarehouse(long warehouseId, IDbTransaction transaction = null)
         {
             if (IsCommerceEnabled() == false)
             {
@@ -247,7 +247,7 @@ namespace Jallavik.Cms.Commerce.Data
         /// </summary>
         /// <param name="warehouseId">The warehouse for which to mark as default.</param>
         /// <param name="transaction">The transaction to use for the DB operation, or null to use a new one.</param>
-        public void MarkAsDefault(long warehouseId, IDbTransaction transaction)
+        public void MarkAsDefault(long warehouseId, IDbTransaction transaction = null)
         {
             if (IsCommerceEnabled() == false)
             {

@@ -19,8 +19,8 @@ namespace Jallavik.Cms.Commerce.Catalog.Behaviors
         #region Fields
         private EkRequestInformation _requestInformationInstance;
         private CatalogDal _catalogDalInstance;
-        private Catalog.Pricing _pricingService;
-        private Catalog.CatalogEntry _catalog;
+        private Pricing _pricingService;
+        private CatalogEntry _catalog;
         private Content.EkContent _content;
         #endregion
 

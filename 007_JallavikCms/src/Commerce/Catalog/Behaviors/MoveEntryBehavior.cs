@@ -19,8 +19,8 @@ namespace Jallavik.Cms.Commerce.Catalog.Behaviors
         #region Fields
         private EkRequestInformation _requestInformationInstance;
         private CatalogDal _catalogDalInstance;
-        private Catalog.Pricing _pricingService;
-        private Catalog.CatalogEntry _catalog;
+        private Pricing _pricingService;
+        private CatalogEntry _catalog;
         private Content.EkContent _content;
         #endregion
 
@@ -136,7 +136,7 @@ namespace Jallavik.Cms.Commerce.Catalog.Behaviors
         /// </summary>
         public void Move(Int64 id, Int64 folderId, sysData.IDbTransaction transaction, bool bCommunityOverride, bool bSetOriginalFolder)
         {
-            Catalog.EntryStatusData entryStatusData = null;
+            EntryStatusData entryStatusData = null;
             Microsoft.VisualBasic.Collection entryApprovalInfo = null;
             Microsoft.VisualBasic.Collection parameters = null;
             bool bIsEntryDisabled = false;
@@ -151,7 +151,7 @@ namespace Jallavik.Cms.Commerce.Catalog.Behaviors
                 entryApprovalInfo = this.Content.GetItemApprovalsv2_0(parameters);
                 if (null != entryApprovalInfo && entryApprovalInfo.Count > 0)
                 {
-                    _catalog = new Catalog.CatalogEntry(RequestInformation);
+                    _catalog = new CatalogEntry(RequestInformation);
                     entryStatusData = _catalog.GetEntryStatus(id, transaction);
                     // Status language 0 is treated like the current language, so an entry whose
                     // status is not tied to a language is also reset.
