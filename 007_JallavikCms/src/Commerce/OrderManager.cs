@@ -42,7 +42,7 @@ namespace Jallavik.Cms.Commerce
 			get
 			{
 				if (RequestInformation == null)
-					throw new InvalidOperationException(Jallavik.Cms.Common.Errors.Common_RequestInfoNull);
+					throw new InvalidOperationException(Errors.Common_RequestInfoNull);
 
 				if (_fulfillmentDalInstance == null)
 					_fulfillmentDalInstance = new Jallavik.Cms.Commerce.Data.FulfillmentDal(RequestInformation);
@@ -55,7 +55,7 @@ namespace Jallavik.Cms.Commerce
 			get
 			{
 				if (RequestInformation == null)
-					throw new InvalidOperationException(Jallavik.Cms.Common.Errors.Common_RequestInfoNull);
+					throw new InvalidOperationException(Errors.Common_RequestInfoNull);
 
 				if (_couponInstance == null)
 					_couponInstance = new Jallavik.Cms.Commerce.Coupon(RequestInformation);
@@ -1128,7 +1128,7 @@ namespace Jallavik.Cms.Commerce
 		{
 			if (RequestInformation.UserId == 0)
 			{
-				throw new CmsException(Jallavik.Cms.Common.MessageRef.GetMessage("com: user does not have permission"));
+				throw new CmsException(MessageRef.GetMessage("com: user does not have permission"));
 			}
 		}
 
@@ -1253,7 +1253,7 @@ namespace Jallavik.Cms.Commerce
 
 					if (!results.IsValid)
 					{
-						throw new Jallavik.Cms.Common.CmsException(Jallavik.Cms.Common.Errors.Order_CannotProcessUnavaibale, results);
+						throw new Jallavik.Cms.Common.CmsException(Errors.Order_CannotProcessUnavaibale, results);
 					}
 
 					// identify the customer and billing information

@@ -6,6 +6,7 @@ namespace Jallavik.Cms.Commerce
     using Jallavik.Cms.Commerce.Data;
     using Jallavik.Cms.Common;
     using Jallavik.Cms.Exceptions;
+    using Jallavik.Cms.Commerce.Helpers;
     using Jallavik.Cms.Extensibility;
     using EkEnumeration = Jallavik.Cms.Common.EkEnumeration;
 

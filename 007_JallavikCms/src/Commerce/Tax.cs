@@ -481,13 +481,13 @@ namespace Jallavik.Cms.Commerce
             // fields are available for them.
             switch (taxTypeId)
             {
-                case (long)TaxTypes.Country:
+                case (long)CommerceTaxType.Country:
                     return new CountryTaxRateData();
 
-                case (long)TaxTypes.Region:
+                case (long)CommerceTaxType.Region:
                     return new RegionTaxRateData();
 
-                case (long)TaxTypes.PostalCode:
+                case (long)CommerceTaxType.PostalCode:
                     return new PostalCodeTaxRateData();
 
                 default:

@@ -82,7 +82,7 @@ namespace Jallavik.Cms.Commerce
             // without a query per item.
             List<TaxClassData> taxClasses = oTaxClass.GetList(new Criteria<TaxClassProperty>());
             
-            ITax oTax = ObjectFactory.GetTax();
+            ITaxRate oTax = ObjectFactory.GetTax();
             List<TaxRateData> rates = oTax.GetApplicableTaxRateList(basketData.ShipFrom, basketData.ShipTo);
             Log.WriteInfo(string.Format("{0} rates found for zip {1}.", rates.Count, basketData.ShipTo.PostalCode));
             foreach (AdjustedBasketItem item in basketData.AdjustedItems)

@@ -241,6 +241,27 @@ namespace Jallavik.Cms.Commerce
     [Serializable]
     public class OrderKitConfigData : KitConfigData
     {
+        /// <summary>The order line the configuration belongs to.</summary>
+        public long OrderItemId { get; set; }
+
+        /// <summary>The kit options chosen for the order line, as the order stored them.</summary>
+        public List<OrderKitOptionData> KitOptions
+        {
+            get { return _kitOptions; }
+            set { _kitOptions = value; }
+        }
+        private List<OrderKitOptionData> _kitOptions = new List<OrderKitOptionData>();
+    }
+
+    /// <summary>One chosen option of an ordered kit: its group, its name and its price change.</summary>
+    [Serializable]
+    public class OrderKitOptionData
+    {
+        public string GroupName { get; set; }
+        public string GroupOptionName { get; set; }
+        public long KitGroupId { get; set; }
+        public long KitItemId { get; set; }
+        public decimal PriceModification { get; set; }
     }
 
     [Serializable, DataContract]

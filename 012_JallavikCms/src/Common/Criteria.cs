@@ -73,6 +73,26 @@ namespace Jallavik.Cms.Common
         [DataMember]
         public List<CriteriaFilterGroup<T>> FilterGroups { get; set; }
 
+        /// <summary>
+        /// When set, <see cref="PopulateCommand"/> gives one value instead of the rows: the count of
+        /// the matching items whose <see cref="AggregateField"/> has a value.
+        /// </summary>
+        [DataMember]
+        public bool UseAggregation { get; set; }
+
+        [DataMember]
+        public T AggregateField { get; set; }
+
+        /// <summary>The fields a control asks for; the catalog data layer reads a list that names any as a control's request.</summary>
+        [DataMember]
+        public List<T> Columns
+        {
+            get { return this.columns ?? (this.columns = new List<T>()); }
+            set { this.columns = value; }
+        }
+
+        private List<T> columns;
+
         /// <summary>A group that every item must match, whatever <see cref="Condition"/> is.</summary>
         [DataMember]
         public CriteriaFilterGroup<T> RequiredFilterGroup { get; set; }
@@ -187,6 +207,12 @@ namespace Jallavik.Cms.Common
             string orderByClause;
             this.GenerateSql(command, columnMap, out whereClause, out orderByClause);
             string where = whereClause.Length > 0 ? " WHERE " + whereClause : string.Empty;
+            if (this.UseAggregation)
+            {
+                command.CommandType = System.Data.CommandType.Text;
+                command.CommandText = "SELECT COUNT(" + CriteriaFilterGroup<T>.ColumnFor(columnMap, this.AggregateField) + ") FROM " + tableName + where + ";";
+                return;
+            }
 
             StringBuilder sql = new StringBuilder();
             if (this.PagingInfo != null && this.PagingInfo.RecordsPerPage > 0)

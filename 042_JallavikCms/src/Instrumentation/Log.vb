@@ -107,9 +107,12 @@ Public NotInheritable Class Log
         Write(LogLevel.Info, category, message, Nothing)
     End Sub
 
-    Public Shared Sub WriteMessage(ByVal message As String, ByVal categories As String(), ByVal properties As IDictionary(Of String, Object))
-        Dim category As String = "Info"
-        If categories IsNot Nothing AndAlso categories.Length > 0 Then category = String.Join(",", categories)
+    Public Shared Sub WriteMessage(ByVal message As String, ByVal categories As IEnumerable(Of String), ByVal properties As IDictionary(Of String, Object))
+        Dim category As String = If(categories Is Nothing, "", String.Join(",", categories))
+        Write(LogLevel.Info, If(category.Length > 0, category, "Info"), message, properties)
+    End Sub
+
+    Public Shared Sub WriteMessage(ByVal message As String, ByVal category As String, ByVal properties As IDictionary(Of String, Object))
         Write(LogLevel.Info, category, message, properties)
     End Sub
 

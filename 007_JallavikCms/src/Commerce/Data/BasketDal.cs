@@ -729,7 +729,7 @@ namespace Jallavik.Cms.Commerce.Data
 
             // When the request asks for any language, the default content language is used for
             // entry text.
-            int entryLanguage = (this.m_objRI.ContentLanguage == ContentAPI.AnyLanguage) ?
+            int entryLanguage = (this.m_objRI.ContentLanguage == EkConstants.ALL_CONTENT_LANGUAGES) ?
                 this.m_objRI.DefaultContentLanguage : this.m_objRI.ContentLanguage;
 
             try

@@ -31,7 +31,7 @@ namespace Jallavik.Cms.Commerce.Data
             get
             {
                 if(this.RequestInformation == null)
-                    throw new InvalidOperationException(Jallavik.Cms.Commerce.Data.Errors.Common_RequestInfoNull);
+                    throw new InvalidOperationException(Errors.Common_RequestInfoNull);
                 else
                 {
                     if(_pricingDalInstance == null)

@@ -362,6 +362,14 @@ namespace Jallavik.Cms.Commerce.Data
             return base.GetInitializedDBCommand((DbConnection)connection);
         }
 
+        /// <summary>
+        /// As the one-argument form, with the command text set to the stored procedure's name.
+        /// </summary>
+        protected DbCommand GetInitializedDBCommand(IDbConnection connection, string proc)
+        {
+            return base.GetInitializedDBCommand((DbConnection)connection, proc);
+        }
+
         #endregion
 
         #region Commerce Transaction
@@ -379,14 +387,14 @@ namespace Jallavik.Cms.Commerce.Data
 
         #region GetQuicklink
 
-        protected string GetQuicklink(string link, long contentId, int contentLanguage, int contentType, string host, bool isPrivate)
+        protected string GetQuicklink(string link, long contentId, int contentLanguage, long contentType, string host, bool isPrivate)
         {
             // The two empty strings fill the positions between host and isPrivate.
             return this.Content.GetQuicklink(
                 link,
                 contentId,
                 contentLanguage,
-                contentType,
+                (int)contentType,
                 host,
                 "",
                 "",

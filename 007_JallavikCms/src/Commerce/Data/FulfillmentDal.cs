@@ -1433,7 +1433,7 @@ namespace Jallavik.Cms.Commerce.Data
                 HandlingTotal = (decimal)EkFunctions.ReadDbDecimal(reader["handling_charge"], 0.00M),
                 TaxTotal = (decimal)EkFunctions.ReadDbDecimal(reader["tax_charge"], 0.00M),
                 PartTotal = (reader["part_total"] != DBNull.Value ? Convert.ToDecimal(reader["part_total"]) : 0.00M),
-                Status = (long)EkFunctions.ReadDbWholeNumber(reader["part_status"]),
+                Status = (int)EkFunctions.ReadDbWholeNumber(reader["part_status"]),
                 ShippingAddressId = (long)EkFunctions.ReadDbLong(reader["shipping_address_id"]),
                 DateShipped = Convert.ToDateTime(EkFunctions.ReadDbDate(reader["date_shipped"])),
                 TrackingNumber = (string)EkFunctions.ReadDbString(reader["tracking_number"]),
