@@ -1319,10 +1319,11 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> LeastExpensiveItem
         <Xml.Serialization.XmlEnum()> AllItems
         ' Members other parts use (numbers follow the last one above unless a member names its like)
-        [Basket]
-        [AllItem]
-        [MostExpensive]
-        [LeastExpensive]
+        ' The commerce calculator and its handlers name the four types so: the same values.
+        [Basket] = BasketLevel
+        [AllItem] = AllItems
+        [MostExpensive] = MostExpensiveItem
+        [LeastExpensive] = LeastExpensiveItem
     End Enum
 
     Public Enum CouponDiscountType
@@ -1334,9 +1335,10 @@ Public Class EkEnumeration
         ''' </summary>
         <Obsolete()> <Xml.Serialization.XmlEnum()> FreeShipping
         ' Members other parts use (numbers follow the last one above unless a member names its like)
-        [Percentage]
-        [Shipping]
-        [FixedAmount]
+        ' The commerce coupon handlers name the three types so: the same values.
+        [Percentage] = Percent
+        [Shipping] = FreeShipping
+        [FixedAmount] = Amount
     End Enum
     Public Enum EntryGroupType
         <Xml.Serialization.XmlEnum()> Kit = 0

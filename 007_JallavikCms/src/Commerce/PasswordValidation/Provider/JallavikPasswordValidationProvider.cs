@@ -64,7 +64,8 @@ namespace Jallavik.Cms.Commerce.PasswordValidation.Provider
         public override bool UserMustChangePasswordAtFirstLogon(EkEnumeration.UserTypes userType)
         {
             string types = _config["changeAtFirstLogon"] ?? string.Empty;
-            return types.Split(',').Select(type => type.Trim()).Any(type => string.Equals(type, userType.ToString(), StringComparison.OrdinalIgnoreCase));
+            EkEnumeration.UserTypes listed;
+            return types.Split(',').Any(type => Enum.TryParse(type.Trim(), true, out listed) && listed == userType);
         }
 
         public override bool ValidatePasswordHistory(long userId)
