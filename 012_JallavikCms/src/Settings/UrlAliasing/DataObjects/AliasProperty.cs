@@ -26,6 +26,7 @@ namespace Jallavik.Cms.Settings.UrlAliasing.DataObjects
         // Other names callers use for the same properties.
         TargetURL = Target,
         Language = LanguageId,
+        AliasType = Type,
         /// <summary>
         /// The name the form manager uses for the alias text.
         /// </summary>
