@@ -20,20 +20,42 @@ namespace Jallavik.Cms.BusinessObjects.Tests
             };
         }
 
+        /// <summary>
+        /// Renders a call to action's raw html in an application domain of its own: rendering web
+        /// controls makes Mono's System.Web take over the domain's configuration, which the other
+        /// tests read.
+        /// </summary>
+        public class RawHtmlRenderer : MarshalByRefObject
+        {
+            public string Render(string version, bool withCampaign)
+            {
+                var campaign = withCampaign ? new CustomCampaignData { Source = "mail", Medium = "news letter", CTAUrlReferrer = "http://127.0.0.1/a b" } : null;
+                var cta = version == "none" ? null : ButtonCallToAction();
+                return new CTAEmbedManager(TestRequestInfo.Request()).GetRawHtml(cta, version == "none" ? CTAVersion.One : (CTAVersion)Enum.Parse(typeof(CTAVersion), version), campaign);
+            }
+        }
+
         [Fact]
         public void TheRawHtmlLinksTheDestinationWithTheCampaignOnlyForTheFirstVersion()
         {
-            var embed = new CTAEmbedManager(TestRequestInfo.Request());
-            var cta = ButtonCallToAction();
+            AppDomain domain = AppDomain.CreateDomain("TestsDCampaign", null, AppDomain.CurrentDomain.SetupInformation);
+            try
+            {
+                var renderer = (RawHtmlRenderer)domain.CreateInstanceAndUnwrap(typeof(RawHtmlRenderer).Assembly.FullName, typeof(RawHtmlRenderer).FullName);
 
-            string html = embed.GetRawHtml(cta, CTAVersion.ExistingBeahviour, new CustomCampaignData { Source = "mail", Medium = "news letter", CTAUrlReferrer = "http://127.0.0.1/a b" });
+                string html = renderer.Render("ExistingBeahviour", true);
 
-            Assert.Contains("href=\"http://127.0.0.1:8080/lp/spring?x=1&amp;calltoaction_id=42&amp;calltoaction_title=Spring+sale&amp;utm_source=mail&amp;utm_medium=news+letter&amp;utm_term=&amp;utm_content=&amp;utm_campaign=&amp;urlreferrer=http%3a%2f%2f127.0.0.1%2fa+b\"", html);
-            Assert.Contains("<button title=\"Buy now\">Buy now</button>", html);
-            // The names of the first version give the same html; no version set gives none.
-            Assert.Equal(html, embed.GetRawHtml(cta, CTAVersion.Latest, new CustomCampaignData { Source = "mail", Medium = "news letter", CTAUrlReferrer = "http://127.0.0.1/a b" }));
-            Assert.Equal(string.Empty, embed.GetRawHtml(cta, CTAVersion.NotSet));
-            Assert.Equal(string.Empty, embed.GetRawHtml(null, CTAVersion.One));
+                Assert.Contains("href=\"http://127.0.0.1:8080/lp/spring?x=1&amp;calltoaction_id=42&amp;calltoaction_title=Spring+sale&amp;utm_source=mail&amp;utm_medium=news+letter&amp;utm_term=&amp;utm_content=&amp;utm_campaign=&amp;urlreferrer=http%3a%2f%2f127.0.0.1%2fa+b\"", html);
+                Assert.Contains("<button title=\"Buy now\">Buy now</button>", html);
+                // The names of the first version give the same html; no version set gives none.
+                Assert.Equal(html, renderer.Render("Latest", true));
+                Assert.Equal(string.Empty, renderer.Render("NotSet", false));
+                Assert.Equal(string.Empty, renderer.Render("none", false));
+            }
+            finally
+            {
+                AppDomain.Unload(domain);
+            }
         }
 
         [Fact]
