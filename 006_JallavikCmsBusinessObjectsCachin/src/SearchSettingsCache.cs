@@ -1,7 +1,7 @@
 namespace Jallavik.Cms.BusinessObjects.Caching
 {
     using Jallavik.Cms;
-    using Jallavik.Cms.ObjectFactory;
+    using static Jallavik.Cms.ObjectFactory;
     using Jallavik.Cms.Search;
 
     /// <summary>

@@ -28,8 +28,14 @@ namespace Jallavik.Cms.BusinessObjects.Caching
             get { return "suggestedResult:"; }
         }
 
-        public List<SuggestedResultSet> GetList()
+        public List<SuggestedResultSet> GetList(bool loadPublishedOnly = true)
         {
+            // Only the published entries, which the site reads, are cached.
+            if (!loadPublishedOnly)
+            {
+                return base.Service.GetList(false);
+            }
+
             // Key 0 holds the full list. Add, Update and Delete each clear it.
             string cacheKey = GetCacheKey(0);
             var cachedList = this[cacheKey] as List<SuggestedResultSet>;
@@ -41,8 +47,13 @@ namespace Jallavik.Cms.BusinessObjects.Caching
             return cachedList;
         }
 
-        public SuggestedResultSet GetItem(Guid id)
+        public SuggestedResultSet GetItem(Guid id, bool loadPublishedOnly = true)
         {
+            if (!loadPublishedOnly)
+            {
+                return base.Service.GetItem(id, false);
+            }
+
             // The Guid is reduced to its 32-bit hash, widened to long, so two ids with equal
             // hashes share an entry.
             string cacheKey = GetCacheKey(GetCacheId(id));
@@ -55,8 +66,13 @@ namespace Jallavik.Cms.BusinessObjects.Caching
             return suggestedResultSet;
         }
 
-        public SuggestedResultSet GetItem(string phrase)
+        public SuggestedResultSet GetItem(string phrase, bool loadPublishedOnly = true)
         {
+            if (!loadPublishedOnly)
+            {
+                return base.Service.GetItem(phrase, false);
+            }
+
             // The phrase must not be null, because its hash code is taken. Update and Delete clear
             // only the id and list keys, so entries cached by phrase expire by time.
             string cacheKey = GetCacheKey(GetCacheId(phrase));

@@ -1,7 +1,7 @@
 using System;
 using System.Collections.Generic;
 using Jallavik.Cms.Search;
-using Factory = Jallavik.Cms.ObjectFactory.Factory;
+using Factory = Jallavik.Cms.ObjectFactory;
 
 namespace Jallavik.Cms.BusinessObjects.Caching
 {
@@ -156,6 +156,14 @@ namespace Jallavik.Cms.BusinessObjects.Caching
             Service.Delete(id, languageId);
             this.CacheManager.Invalidate(GetCacheKey(GetCacheId(id, languageId)));
             this.CacheManager.Invalidate(GetCacheKey((long)languageId));
+        }
+
+        /// <summary>
+        /// Synchronizes the synonym table with the search engine; the sets themselves are unchanged.
+        /// </summary>
+        public void Sync()
+        {
+            Service.Sync();
         }
 
         /// <summary>

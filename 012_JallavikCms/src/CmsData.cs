@@ -7,7 +7,7 @@ namespace Jallavik.Cms
     /// <summary>The base of the data classes of stored CMS objects, which have an id.</summary>
     [Serializable]
     [DataContract]
-    public abstract class CmsData<T> : BaseData<T>
+    public abstract class CmsData<T> : BaseData<T>, ICmsDataObject
         where T : class
     {
         private long id;

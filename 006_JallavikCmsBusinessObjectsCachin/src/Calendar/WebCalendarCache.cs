@@ -4,7 +4,7 @@ using Jallavik.Cms.Common;
 using Jallavik.Cms.Common.Calendar;
 
 using Jallavik.Cms.Interfaces.Context;
-using Jallavik.Cms.ObjectFactory;
+using static Jallavik.Cms.ObjectFactory;
 
 namespace Jallavik.Cms.BusinessObjects.Caching.Calendar
 {

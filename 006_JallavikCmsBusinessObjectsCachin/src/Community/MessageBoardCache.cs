@@ -1,7 +1,7 @@
 using System;
 using System.Collections.Generic;
 using Jallavik.Cms.Community;
-using Jallavik.Cms.Framework.Cache;
+using Jallavik.Cms.Caching;
 
 namespace Jallavik.Cms.BusinessObjects.Caching.Community
 {

@@ -2,7 +2,7 @@ using System.Collections.Generic;
 
 using Jallavik.Cms.Community;
 using Jallavik.Cms.Common;
-using Jallavik.Cms.ObjectFactory;
+using static Jallavik.Cms.ObjectFactory;
 
 namespace Jallavik.Cms.BusinessObjects.Caching.Community
 {

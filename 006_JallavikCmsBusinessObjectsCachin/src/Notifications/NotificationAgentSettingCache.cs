@@ -1,7 +1,7 @@
 using System.Collections.Generic;
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Notifications;
-using Jallavik.Cms.Framework.Cache;
+using Jallavik.Cms.Caching;
 
 namespace Jallavik.Cms.BusinessObjects.Caching.Notifications
 {

@@ -1,6 +1,6 @@
 using System.Collections.Generic;
 using Jallavik.Cms.Notifications;
-using Jallavik.Cms.Framework.Cache;
+using Jallavik.Cms.Caching;
 
 
 namespace Jallavik.Cms.BusinessObjects.Caching.Notifications

@@ -2,7 +2,7 @@ using System.Collections.Generic;
 
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Interfaces.Context;
-using Jallavik.Cms.ObjectFactory;
+using static Jallavik.Cms.ObjectFactory;
 using Jallavik.Cms.Notifications;
 
 namespace Jallavik.Cms.BusinessObjects.Caching.Notifications

@@ -5,7 +5,7 @@ using System.Collections.Generic;
 using System.Linq;
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Interfaces.Context;
-using Jallavik.Cms.ObjectFactory;
+using static Jallavik.Cms.ObjectFactory;
 using Jallavik.Cms.Organization;
 
 #endregion

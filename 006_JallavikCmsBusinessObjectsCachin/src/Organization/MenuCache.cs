@@ -7,6 +7,8 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Organization
 {
     using Jallavik.Cms.Common;
     using Jallavik.Cms.Organization;
+    using MenuData = Jallavik.Cms.Organization.MenuData;
+    using MenuItemData = Jallavik.Cms.Organization.MenuItemData;
 
     /// <summary>
     /// Defines a menu cache class.

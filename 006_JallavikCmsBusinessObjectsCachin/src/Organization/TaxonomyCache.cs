@@ -3,7 +3,7 @@ using System.Linq;
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Interfaces.Context;
 using Jallavik.Cms.Organization;
-using Jallavik.Cms.ObjectFactory;
+using static Jallavik.Cms.ObjectFactory;
 
 namespace Jallavik.Cms.BusinessObjects.Caching.Organization
 {

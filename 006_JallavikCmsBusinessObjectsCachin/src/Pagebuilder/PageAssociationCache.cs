@@ -1,8 +1,8 @@
 using Jallavik.Cms.BusinessObjects;
 using Jallavik.Cms.Common;
-using Jallavik.Cms.Framework.BaseClasses;
+using Jallavik.Cms.BusinessObjects.Caching;
 using Jallavik.Cms.PageBuilder;
-using Jallavik.Cms.Framework.Cache;
+using Jallavik.Cms.Caching;
 using System.Collections.Generic;
 
 namespace Jallavik.Cms.BusinessObjects.Caching.Pagebuilder
@@ -11,7 +11,7 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Pagebuilder
     /// Caches page associations per page and language; Update and Delete clear that page's segment
     /// after the service call.
     /// </summary>
-    public class PageAssociationCache : Jallavik.Cms.Framework.BaseClasses.CacheService<IPageAssociation>, IPageAssociation
+    public class PageAssociationCache : Jallavik.Cms.BusinessObjects.Caching.CacheService<IPageAssociation>, IPageAssociation
     {
         #region constructors
         

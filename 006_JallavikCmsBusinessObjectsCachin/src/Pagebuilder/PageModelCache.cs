@@ -2,8 +2,8 @@ using Jallavik.Cms.BusinessObjects;
 using Jallavik.Cms.BusinessObjects.Caching.Pagebuilder;
 using Jallavik.Cms.Common;
 using Jallavik.Cms.PageBuilder;
-using Jallavik.Cms.Framework.Cache;
-using Jallavik.Cms.Framework.BaseClasses;
+using Jallavik.Cms.Caching;
+using Jallavik.Cms.BusinessObjects.Caching;
 using System.Collections.Generic;
 
 namespace Jallavik.Cms.BusinessObjects.Caching.Pagebuilder
@@ -12,7 +12,7 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Pagebuilder
     /// Caches page info and content per page, language and preview flag; every write except Copy
     /// clears the page's segment after the service call.
     /// </summary>
-    public class PageModelCache : Jallavik.Cms.Framework.BaseClasses.CacheService<IPageModel>, IPageModel
+    public class PageModelCache : Jallavik.Cms.BusinessObjects.Caching.CacheService<IPageModel>, IPageModel
     {
         #region constructors
         public PageModelCache()

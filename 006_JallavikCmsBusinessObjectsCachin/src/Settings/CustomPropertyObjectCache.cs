@@ -7,7 +7,7 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Settings
     /// <summary>
     /// Provides caching functions for CustomPropertyObject.
     /// </summary>
-    public class CustomPropertyObjectCache : CacheService<Core.CustomProperty.ICustomPropertyObject>, Core.CustomProperty.ICustomPropertyObject
+    public class CustomPropertyObjectCache : CacheService<Jallavik.Cms.Core.CustomProperty.ICustomPropertyObject>, Jallavik.Cms.Core.CustomProperty.ICustomPropertyObject
     {
         /// <summary>
         /// Initializes a new instance of the CustomPropertyObjectCache class.

@@ -3,6 +3,7 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Settings
     using Jallavik.Cms.Settings;
     using System.Collections;
     using System.Collections.Generic;
+    using Jallavik.Cms.Common;
 
     public class SiteCache: CacheService<ISite>,ISite
     {
@@ -109,5 +110,42 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Settings
 
             return sortedVal;
         }
+
+        // The rest of the site service (EkSite): passed to the wrapped service, nothing cached.
+        public LanguageData GetLanguageDataById(int Id) { return base.Service.GetLanguageDataById(Id); }
+        public Hashtable GetSiteVariables() { return base.Service.GetSiteVariables(); }
+        public Hashtable GetSiteVariables(bool FlushCache) { return base.Service.GetSiteVariables(FlushCache); }
+        public Hashtable GetSiteVariables(object CallerId, bool FlushCache = false) { return base.Service.GetSiteVariables(CallerId, FlushCache); }
+        public SettingsData GetSiteSettings(long Id, bool flushcache) { return base.Service.GetSiteSettings(Id, flushcache); }
+        public List<FolderData> GetSites() { return base.Service.GetSites(); }
+        public List<FolderDomainData> GetMultiSiteList(bool RevertLinks) { return base.Service.GetMultiSiteList(RevertLinks); }
+        public void UpdateSiteVariables(long CallerId, Hashtable Items) { base.Service.UpdateSiteVariables(CallerId, Items); }
+        public string CMSGetStatus() { return base.Service.CMSGetStatus(); }
+        public string EncryptString(bool bEncrypt, string szText) { return base.Service.EncryptString(bEncrypt, szText); }
+        public string GetEditorInternal() { return base.Service.GetEditorInternal(); }
+        public byte[] GetEditorInternal(int type) { return base.Service.GetEditorInternal(type); }
+        public string GetInternal() { return base.Service.GetInternal(); }
+        public bool GetCorrectInfo(string Info) { return base.Service.GetCorrectInfo(Info); }
+        public Hashtable GetLanguageByID(int LanguageId) { return base.Service.GetLanguageByID(LanguageId); }
+        public Hashtable GetAllActiveLanguages() { return base.Service.GetAllActiveLanguages(); }
+        public void UpdateSiteEnabledLanguages(string LanguageIDs) { base.Service.UpdateSiteEnabledLanguages(LanguageIDs); }
+        public void UpdatePaymentOptions(PaymentSettingsData paymentOptions) { base.Service.UpdatePaymentOptions(paymentOptions); }
+        public bool SetTaskPermission(long ID, int UserType, int PermissionType) { return base.Service.SetTaskPermission(ID, UserType, PermissionType); }
+        public long GetTaskPermission(long ID, int UserType) { return base.Service.GetTaskPermission(ID, UserType); }
+        public bool IsTaskPermissionInherited(long ID) { return base.Service.IsTaskPermissionInherited(ID); }
+        public bool BreakTaskPermissionInherit(long ID) { return base.Service.BreakTaskPermissionInherit(ID); }
+        public bool IsSyncReviewPending() { return base.Service.IsSyncReviewPending(); }
+        public List<SyncResolveData> GetSyncConflictList(EkEnumeration.CMSObjectTypes objectType, bool reviewed) { return base.Service.GetSyncConflictList(objectType, reviewed); }
+        public List<SyncResolveData> GetSyncConflictList(bool reviewed) { return base.Service.GetSyncConflictList(reviewed); }
+        public void UpdateConflictReview(List<SyncResolveData> data) { base.Service.UpdateConflictReview(data); }
+        public void ResolveSyncConflicts() { base.Service.ResolveSyncConflicts(); }
+        public bool SyncConflictsExist() { return base.Service.SyncConflictsExist(); }
+        public bool IsValidVersion() { return base.Service.IsValidVersion(); }
+        public System.Data.DataSet GetAllSynchedRows(string tableName) { return base.Service.GetAllSynchedRows(tableName); }
+        public List<global::SyncLogData> GetSyncLog() { return base.Service.GetSyncLog(); }
+        public global::SyncLogData GetSyncLog(int logId) { return base.Service.GetSyncLog(logId); }
+        public List<string> GetAllCustomEntities() { return base.Service.GetAllCustomEntities(); }
+        public string GetWorkflowType(EkEnumeration.WorkflowType flowType) { return base.Service.GetWorkflowType(flowType); }
+        public void UpdateWorkflowType(string typeName, EkEnumeration.WorkflowType flowType) { base.Service.UpdateWorkflowType(typeName, flowType); }
     }
 }

@@ -1,6 +1,6 @@
 using System.Collections.Generic;
 using Jallavik.Cms.Settings;
-using Jallavik.Cms.ObjectFactory;
+using static Jallavik.Cms.ObjectFactory;
 
 namespace Jallavik.Cms.BusinessObjects.Caching.Settings
 {

@@ -7,11 +7,8 @@ namespace Jallavik.Cms
     /// <summary>A page template: the file that renders content, its kind and its page layout.</summary>
     [Serializable]
     [DataContract]
-    public class TemplateData
+    public class TemplateData : CmsData<TemplateData>
     {
-        [DataMember]
-        public long Id { get; set; }
-
         /// <summary>The template file's path, relative to the site.</summary>
         [DataMember]
         public string FileName { get; set; }

@@ -44,11 +44,14 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Settings.UrlAliasing
             this.Service.Delete(regExId);
         }
 
+#if REGEX_ALIAS_BY_SITE_AND_EXPRESSION
         public void Delete(long siteId, string expression)
         {
             this.ClearCache();
             this.Service.Delete(siteId, expression);
         }
+
+#endif
 
         public UrlAliasRegExData GetItem(long regExId)
         {
@@ -69,6 +72,7 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Settings.UrlAliasing
             return data;
         }
 
+#if REGEX_ALIAS_BY_SITE_AND_EXPRESSION
         public UrlAliasRegExData GetItem(long siteId, string expression)
         {
             // Lookups by site and expression get their own key, separate from lookups by id.
@@ -87,6 +91,8 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Settings.UrlAliasing
 
             return data;
         }
+
+#endif
 
         public List<UrlAliasRegExData> GetList(RegExAliasCriteria criteria)
         {
