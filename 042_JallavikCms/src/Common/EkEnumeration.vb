@@ -1319,10 +1319,11 @@ Public Class EkEnumeration
         <Xml.Serialization.XmlEnum()> LeastExpensiveItem
         <Xml.Serialization.XmlEnum()> AllItems
         ' Members other parts use (numbers follow the last one above unless a member names its like)
-        [Basket]
-        [AllItem]
-        [MostExpensive]
-        [LeastExpensive]
+        ' The commerce calculator and its handlers name the four types so: the same values.
+        [Basket] = BasketLevel
+        [AllItem] = AllItems
+        [MostExpensive] = MostExpensiveItem
+        [LeastExpensive] = LeastExpensiveItem
     End Enum
 
     Public Enum CouponDiscountType
@@ -1334,9 +1335,10 @@ Public Class EkEnumeration
         ''' </summary>
         <Obsolete()> <Xml.Serialization.XmlEnum()> FreeShipping
         ' Members other parts use (numbers follow the last one above unless a member names its like)
-        [Percentage]
-        [Shipping]
-        [FixedAmount]
+        ' The commerce coupon handlers name the three types so: the same values.
+        [Percentage] = Percent
+        [Shipping] = FreeShipping
+        [FixedAmount] = Amount
     End Enum
     Public Enum EntryGroupType
         <Xml.Serialization.XmlEnum()> Kit = 0
@@ -1510,7 +1512,9 @@ Public Class EkEnumeration
         ' Members other parts use (numbers follow the last one above unless a member names its like)
         [MultilingualCopy] = 6
         [EmailArchive] = 7
-        [PageBuilderPage] = 8
+        ' A page builder page and its master layout are stored as page builder data and master data.
+        [PageBuilderPage] = PageBuilderData
+        [PageMasterLayout] = PageBuilderMasterData
         [CTA] = 9
         [PT_Template_ContentBlock] = 10
         [Album] = 11
