@@ -7,6 +7,7 @@ using Xunit;
 
 namespace Jallavik.Cms.BusinessObjects.Tests
 {
+    [Collection("TestsD")]
     public class TestsDCampaign
     {
         private static CallToActionData ButtonCallToAction()

@@ -1,0 +1,94 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using Jallavik.Cms.BusinessObjects.Localization;
+using Jallavik.Cms.Common;
+using Jallavik.Cms.Localization;
+using Jallavik.Cms.Settings.UrlAliasing;
+using Jallavik.Cms.Settings.UrlAliasing.DataObjects;
+using Xunit;
+
+namespace Jallavik.Cms.BusinessObjects.Tests
+{
+    /// <summary>
+    /// The URL aliases in place of their SQL Server store (App.config registers this class for
+    /// IAliasManager): content 12 has one user-defined alias.
+    /// </summary>
+    public class TestAliasManager : IAliasManager
+    {
+        public EkRequestInformation RequestInformation { get; set; }
+        public List<AliasData> GetList(AliasCriteria criteria)
+        {
+            return new List<AliasData> { new AliasData { Id = 31, Alias = "spring/sale", IsDefault = true, IsEnabled = true, TargetId = 12, LanguageId = 1033 } };
+        }
+        public AliasData GetTarget(Uri url, long LanguageId) { throw new NotSupportedException(); }
+        public AliasData Add(AliasData data) { throw new NotSupportedException(); }
+        public AliasData Update(AliasData data) { throw new NotSupportedException(); }
+        public void Delete(long AliasId) { throw new NotSupportedException(); }
+        public void DeleteAll() { throw new NotSupportedException(); }
+        public AliasData GetItem(long AliasId) { throw new NotSupportedException(); }
+        public List<AliasData> GetListRef(ref AliasCriteria criteria) { throw new NotSupportedException(); }
+        public AliasData GetAlias(long TargetId, int LanguageId, EkEnumeration.TargetType targetType) { throw new NotSupportedException(); }
+        public void SetDefault(long TargetId, int LanguageId, EkEnumeration.TargetType targetType, long defaultAliasId) { throw new NotSupportedException(); }
+        public bool IsValidJallavikAlias(string AliasName) { throw new NotSupportedException(); }
+        public void UpdateAliasForContentExpire(long theTargetId, int theLanguageId, bool isRestored = false) { throw new NotSupportedException(); }
+    }
+
+    /// <summary>
+    /// Part D's tests reach ObjectFactory's container, which is built once for the process: they
+    /// run apart from the tests of other collections.
+    /// </summary>
+    [CollectionDefinition("TestsD", DisableParallelization = true)]
+    public class TestsDCollection { }
+
+    [Collection("TestsD")]
+    public class TestsDLocalization
+    {
+        static TestsDLocalization()
+        {
+            // Mono's System.Web reads its encoder from the web configuration the first time it
+            // encodes markup, and so takes over the configuration of the whole process, which
+            // ObjectFactory and the other tests read: it is given its default encoder first.
+            System.Web.Util.HttpEncoder.Current = System.Web.Util.HttpEncoder.Default;
+        }
+
+        [Fact]
+        public void AContentItemExportedToXliffIsImportedInTheTargetLanguage()
+        {
+            EkRequestInformation request = TestRequestInfo.Request();
+            string folder = Path.Combine(Path.GetTempPath(), "TestsDLocalization");
+            var source = new LocalizableContent(request, LocalizableCmsObjectType.Content, 12, 1033);
+            source.contentData = new ContentData
+            {
+                Id = 12,
+                LanguageId = 1033,
+                FolderId = 5,
+                Title = "Spring <sale>",
+                Html = "<p>Hello &amp; <b>welcome</b></p>",
+                Teaser = "<p>Short</p>",
+                Status = "A",
+                Type = 1,
+            };
+
+            string xliff = new XliffSkeleton(request, folder, folder).Serialize(source, new DateTime(2024, 5, 1));
+
+            Assert.Contains("<xlf:group resname=\"31\" isdefault=\"True\" isenable=\"True\"><skeleton>spring/sale</skeleton></xlf:group>", xliff);
+
+            var skeleton = new XliffSkeleton(request, folder, folder);
+            skeleton.DeserializeHeader(xliff);
+            Assert.Equal(LocalizableCmsObjectType.Content, skeleton.TranslatableType);
+            Assert.Equal(1033, skeleton.SourceLanguageID);
+
+            var target = new LocalizableContent(request, skeleton.TranslatableType, -1, 1036);
+            target.DeserializeXliffSkeleton(skeleton);
+
+            Assert.Equal(12, target.Id);
+            Assert.Equal(1036, target.LanguageId);
+            Assert.Equal(5, target.contentData.FolderId);
+            Assert.Equal("Spring &lt;sale&gt;", target.Title);
+            Assert.Equal("<p>Hello &amp; <b>welcome</b></p>", target.contentData.Html);
+            Assert.Equal("<p>Short</p>", target.contentData.Teaser);
+            Assert.Equal("A", target.contentData.Status);
+        }
+    }
+}
