@@ -86,7 +86,7 @@ Public Class AnalyticsPageSummary
     Private Function Wrap() As Boolean
         ' And does not short-circuit, so the membership lookup runs even when UserId is 0.
         If Me.cAPI.RequestInformationRef.UserId <> 0 And Not Me.IsMembershipUser Then
-            Dim menuObj As ToolBar.EkWebMenu = cAPI.CreateToolbarObj()
+            Dim menuObj As Object = cAPI.CreateToolbarObj()
             menuObj.MenuContent.Append(_Info)
             menuObj.ObjectInformation.ObjectTitle = Path
             menuObj.ObjectInformation.ObjectLanguage = Me.cAPI.RequestInformationRef.ContentLanguage

@@ -20,7 +20,7 @@ Imports Jallavik.Cms.Interfaces.Environment
 
 Partial Public Class CommonApi
 	Inherits CommonApiBase
-	Implements Interfaces.Context.IRequestInfoProvider
+	Implements IRequestInfoProvider
 	#Region "Help"
 
 	''' <summary>
@@ -39,7 +39,7 @@ Partial Public Class CommonApi
 
 		Dim sLanguage As String = ""
 		Dim defLangId As Integer
-		Dim lang As Jallavik.Cms.Common.LanguageData
+		Dim lang As Jallavik.Cms.LanguageData
 
 		If EkFunctions.IsContextValid() Then
 			_helpPath = System.Web.HttpContext.Current.Request.PhysicalApplicationPath
@@ -555,6 +555,7 @@ Partial Public Class CommonApi
 				End If
 				_Blog = ObjContent.pGetBlog(ID, StartDate, maxEntry, LanguageID, blogRange, 0, 0, False, sCategory)
 				If Not (_Blog Is Nothing) Then
+					_Blog.CurrentDate = d
 
 					For i As Integer = 0 To _Blog.Content.Length - 1
 						Dim insert As Boolean = False

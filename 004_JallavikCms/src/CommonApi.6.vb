@@ -356,7 +356,7 @@ Partial Public Class CommonApi
     End Function
 #End Region
 #Region "Return currently set EkRequestInformation"
-    Public Function GetRequestInformation() As EkRequestInformation
+    Public Function GetRequestInformation() As EkRequestInformation Implements IRequestInfoProvider.GetRequestInformation
         Return RequestInformationRef
     End Function
 #End Region
@@ -475,15 +475,15 @@ Partial Public Class CommonApi
     ''' Every read builds a new EkWebMenu and replaces m_EkWebMenu. Settings made on an earlier
     ''' instance do not carry over.
     ''' </summary>
-    Public ReadOnly Property EkToolbarRef() As ToolBar.EkWebMenu
+    Public ReadOnly Property EkToolbarRef() As Object
         Get
-            m_EkWebMenu = New ToolBar.EkWebMenu(m_RequestInformation)
+            m_EkWebMenu = Activator.CreateInstance(Type.GetType("Jallavik.Cms.ToolBar.EkWebMenu, Jallavik.Cms.ToolBar", True), m_RequestInformation)
             EkToolbarRef = m_EkWebMenu
         End Get
     End Property
 
-    Public Function CreateToolbarObj() As ToolBar.EkWebMenu
-        Dim toolbar As ToolBar.EkWebMenu = Nothing
+    Public Function CreateToolbarObj() As Object
+        Dim toolbar As Object = Nothing
         Try
             toolbar = Me.EkToolbarRef
             toolbar.Height = CType(ecmCookie("height"), Integer)

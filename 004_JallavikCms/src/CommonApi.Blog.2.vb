@@ -678,7 +678,7 @@ Partial Public Class CommonApi
 
 
         Catch ex As Exception
-            Me.EkException.ThrowException(ex)
+            EkException.ThrowException(ex)
 
 
         Finally

@@ -532,11 +532,11 @@ Partial Public Class CommonApi
                 '             actually returned. When getting all the blog posts for
                 '             blog, some may not be returned due to settings and logic
                 '             in this method.
-                If False = _Blog Is Nothing Then
+                If False = (_Blog Is Nothing) Then
                     If Not _Blog.Content Is Nothing Then
                         Dim retList As New ArrayList
                         For Each big As BlogPostData In _Blog.Content
-                            If False = big Is Nothing Then
+                            If False = (big Is Nothing) Then
                                 retList.Add(big)
                             End If
                         Next

@@ -40,7 +40,7 @@ Partial Public Class CommonApi
     Private m_iUniqueId As Integer = 0
     Private m_strCookiePath As String = ""
     Private m_iUserCulture As Integer = 1033
-    Private m_EkWebMenu As Jallavik.Cms.ToolBar.EkWebMenu = Nothing
+    Private m_EkWebMenu As Object = Nothing
     Private m_strConnType As String = ""   ' connection type (ftp/http)
     Private m_strRemoteHost As String = ""   ' remote host name / ip
     Private m_strSMTPServerName As String = "localhost"

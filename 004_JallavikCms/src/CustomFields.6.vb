@@ -422,13 +422,13 @@ Partial Public Class CustomFields
                 ' Dates are parsed in the current user's culture, so day and month order follows
                 ' that culture. An empty or unparseable value leaves the bound as Nothing, which
                 ' is DateTime.MinValue.
-                If (PoastBackData.Item("ecmDateCreatedMin") <> "" AndAlso DateTime.TryParse(PoastBackData.Item("ecmDateCreatedMin").ToString(), New System.Globalization.CultureInfo(m_siteRef.RequestInformationRef.UserCulture).DateTimeFormat, Globalization.DateTimeStyles.AllowInnerWhite, createdDate)) Then
+                If (PoastBackData.Item("ecmDateCreatedMin") <> "" AndAlso DateTime.TryParse(PoastBackData.Item("ecmDateCreatedMin").ToString(), New System.Globalization.CultureInfo(m_siteRef.RequestInformationRef.UserCulture).DateTimeFormat, System.Globalization.DateTimeStyles.AllowInnerWhite, createdDate)) Then
                     searchAssetRequest.DateCreated_MinSearchDate = createdDate
                 Else
                     searchAssetRequest.DateCreated_MinSearchDate = Nothing
                 End If
                 createdDate = Nothing
-                If (PoastBackData.Item("ecmDateCreatedMax") <> "" AndAlso DateTime.TryParse(PoastBackData.Item("ecmDateCreatedMax").ToString(), New System.Globalization.CultureInfo(m_siteRef.RequestInformationRef.UserCulture).DateTimeFormat, Globalization.DateTimeStyles.AllowInnerWhite, createdDate)) Then
+                If (PoastBackData.Item("ecmDateCreatedMax") <> "" AndAlso DateTime.TryParse(PoastBackData.Item("ecmDateCreatedMax").ToString(), New System.Globalization.CultureInfo(m_siteRef.RequestInformationRef.UserCulture).DateTimeFormat, System.Globalization.DateTimeStyles.AllowInnerWhite, createdDate)) Then
                     searchAssetRequest.DateCreated_MaxSearchDate = createdDate
                 Else
                     searchAssetRequest.DateCreated_MaxSearchDate = Nothing
@@ -446,13 +446,13 @@ Partial Public Class CustomFields
                     Case Else
                         searchAssetRequest.DateModified_SearchType = SearchTypesMinMax.IsNotNull
                 End Select
-                If (PoastBackData.Item("ecmDateModifiedMin") <> "" AndAlso DateTime.TryParse(PoastBackData.Item("ecmDateModifiedMin").ToString(), New System.Globalization.CultureInfo(m_siteRef.RequestInformationRef.UserCulture).DateTimeFormat, Globalization.DateTimeStyles.AllowInnerWhite, modifiedDate)) Then
+                If (PoastBackData.Item("ecmDateModifiedMin") <> "" AndAlso DateTime.TryParse(PoastBackData.Item("ecmDateModifiedMin").ToString(), New System.Globalization.CultureInfo(m_siteRef.RequestInformationRef.UserCulture).DateTimeFormat, System.Globalization.DateTimeStyles.AllowInnerWhite, modifiedDate)) Then
                     searchAssetRequest.DateModified_MinSearchDate = modifiedDate
                 Else
                     searchAssetRequest.DateModified_MinSearchDate = Nothing
                 End If
                 modifiedDate = Nothing
-                If (PoastBackData.Item("ecmDateModifiedMax") <> "" AndAlso DateTime.TryParse(PoastBackData.Item("ecmDateModifiedMax").ToString(), New System.Globalization.CultureInfo(m_siteRef.RequestInformationRef.UserCulture).DateTimeFormat, Globalization.DateTimeStyles.AllowInnerWhite, modifiedDate)) Then
+                If (PoastBackData.Item("ecmDateModifiedMax") <> "" AndAlso DateTime.TryParse(PoastBackData.Item("ecmDateModifiedMax").ToString(), New System.Globalization.CultureInfo(m_siteRef.RequestInformationRef.UserCulture).DateTimeFormat, System.Globalization.DateTimeStyles.AllowInnerWhite, modifiedDate)) Then
                     searchAssetRequest.DateModified_MaxSearchDate = modifiedDate
                 Else
                     searchAssetRequest.DateModified_MaxSearchDate = Nothing

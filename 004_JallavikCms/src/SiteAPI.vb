@@ -25,7 +25,7 @@ Public Class SiteAPI
             ' Active languages only, ordered by English name ascending; URLs are resolved on
             ' the array before it is returned.
             Dim localizationManager As New BusinessObjects.Localization.L10nManager(Me.RequestInformationRef)
-            Dim languages = EkSiteRef.GetLanguages(Jallavik.Cms.DataIO.LanguageDataSet.LanguageState.Active, DataIO.LanguageDataSet.SortBy.English, LanguageDataSet.SortDirection.Ascending).ConvertToLanguageData()
+            Dim languages = EkSiteRef.GetLanguages(Jallavik.Cms.LanguageDataSet.LanguageState.Activated, LanguageDataSet.SortBy.LanguageName, LanguageDataSet.SortDirection.Asc).ConvertToLanguageData()
             localizationManager.ResolveUrls(languages)
             Return languages
         Catch ex As Exception
@@ -63,13 +63,13 @@ Public Class SiteAPI
     'Default value is Order by name and ASC
     Public Function GetAllLanguages() As LanguageData()
         ' Defaults to language name order, ascending.
-        Return GetAllLanguages(LanguageDataSet.SortBy.Language, LanguageDataSet.SortDirection.Ascending)
+        Return GetAllLanguages(LanguageDataSet.SortBy.LanguageName, LanguageDataSet.SortDirection.Asc)
     End Function
 
-    Public Function GetAllLanguages(ByVal OrderBy As DataIO.LanguageDataSet.SortBy, ByVal direction As LanguageDataSet.SortDirection) As LanguageData()
+    Public Function GetAllLanguages(ByVal OrderBy As LanguageDataSet.SortBy, ByVal direction As LanguageDataSet.SortDirection) As LanguageData()
         Try
             Dim localizationManager As New BusinessObjects.Localization.L10nManager(Me.RequestInformationRef)
-            Dim languages = EkSiteRef.GetLanguages(Jallavik.Cms.DataIO.LanguageDataSet.LanguageState.All, OrderBy, direction).ConvertToLanguageData()
+            Dim languages = EkSiteRef.GetLanguages(Jallavik.Cms.LanguageDataSet.LanguageState.AllActivated, OrderBy, direction).ConvertToLanguageData()
             localizationManager.ResolveUrls(languages)
             Return languages
         Catch ex As Exception
@@ -79,7 +79,7 @@ Public Class SiteAPI
     End Function
 
     '''// <include file='JallavikAPIDoc.xml' path='API[@name="alllanguages"]/*'/>
-    Public Function GetLanguages(ByVal State As DataIO.LanguageDataSet.LanguageState, Optional ByVal SortBy As DataIO.LanguageDataSet.SortBy = DataIO.LanguageDataSet.SortBy.BitValue, Optional ByVal SortDirection As DataIO.LanguageDataSet.SortDirection = DataIO.LanguageDataSet.SortDirection.Ascending) As Jallavik.Cms.DataIO.LanguageDataSet.LanguageDataTable
+    Public Function GetLanguages(ByVal State As LanguageDataSet.LanguageState, Optional ByVal SortBy As LanguageDataSet.SortBy = LanguageDataSet.SortBy.Undefined, Optional ByVal SortDirection As LanguageDataSet.SortDirection = LanguageDataSet.SortDirection.Asc) As Jallavik.Cms.LanguageDataSet.LanguageDataTable
         ' Returns the raw data table; unlike the other language getters, no URL resolution is
         ' applied.
         Return EkSiteRef.GetLanguages(State, SortBy, SortDirection)

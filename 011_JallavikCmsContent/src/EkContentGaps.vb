@@ -40,6 +40,16 @@ Partial Public Class EkContent
         Return New EkContentRW(m_RequestInfo).GetFileAttachments(replyId)
     End Function
 
+    ''' <summary>The user's (or, with groupId above 0, the group's) watch of the object.</summary>
+    Public Function GetWatch(ByVal targetId As Long, ByVal targetType As EkEnumeration.CMSObjectTypes, ByVal userId As Long, ByVal groupId As Long) As ObjectWatch
+        Return New EkContentRW(m_RequestInfo).GetWatch(targetId, targetType, userId, groupId)
+    End Function
+
+    ''' <summary>Sets the watch of the object to watchType; an unsubscribing type removes it.</summary>
+    Public Sub AddWatch(ByVal targetId As Long, ByVal targetType As EkEnumeration.CMSObjectTypes, ByVal userId As Long, ByVal groupId As Long, ByVal watchType As EkEnumeration.NotificationType)
+        Call New EkContentRW(m_RequestInfo).AddWatch(targetId, targetType, userId, groupId, watchType)
+    End Sub
+
     ''' <summary>Mails the users who watch the reply's topic (not its author) that a post was added.</summary>
     Public Sub NotifyWatchUsersforPost(ByVal reply As EkTask)
         MailWatchers(reply.ContentID, EkEnumeration.CMSObjectTypes.Content, reply.CreatedByUserID, reply.ContentTitle, reply.Description)

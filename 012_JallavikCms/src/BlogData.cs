@@ -299,6 +299,12 @@ namespace Jallavik.Cms
         }
 
         /// <summary>
+        /// The date the blog is shown from (CommonApi.LoadBlog's start date); posts are picked
+        /// against it.
+        /// </summary>
+        public DateTime CurrentDate { get; set; }
+
+        /// <summary>
         /// Starts as an empty list. PostMonths and PostYears assume dates of the same month or year
         /// sit next to each other, as in a sorted list.
         /// </summary>

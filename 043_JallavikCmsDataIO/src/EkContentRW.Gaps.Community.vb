@@ -131,6 +131,38 @@ Partial Public Class EkContentRW
         Return ReadList(Function(r) Text(r, "email_address1"), "SELECT DISTINCT u.email_address1 FROM watch_tbl w INNER JOIN users u ON u.user_id = w.user_id WHERE w.target_id = @target_id AND w.target_type = @target_type AND w.user_id <> @author_id", "@target_id", targetId, "@target_type", CInt(targetType), "@author_id", authorId)
     End Function
 
+    ''' <summary>
+    ''' The watch_tbl row of the target for the group (groupId above 0) or else for the user; DoesExist
+    ''' stays False when there is none.
+    ''' </summary>
+    Public Function GetWatch(ByVal targetId As Long, ByVal targetType As EkEnumeration.CMSObjectTypes, ByVal userId As Long, ByVal groupId As Long) As ObjectWatch
+        Dim watch As New ObjectWatch With {.TargetID = targetId, .TargetType = targetType, .UserID = userId, .GroupID = groupId}
+        For Each row As Long() In ReadList(Function(r) New Long() {Num(r, "watch_id"), Num(r, "watch_type")}, "SELECT TOP 1 watch_id, watch_type FROM watch_tbl WHERE target_id = @target_id AND target_type = @target_type AND " & WatchOwner(groupId), "@target_id", targetId, "@target_type", CInt(targetType), "@user_id", userId, "@group_id", groupId)
+            watch.SetID(row(0))
+            watch.WatchType = CType(row(1), EkEnumeration.ActivityActionType)
+            watch.DoesExist = True
+        Next
+        Return watch
+    End Function
+
+    ''' <summary>
+    ''' Replaces the group's (groupId above 0) or else the user's watch of the target; the types Never,
+    ''' Deleted, IGOff, Unsubscribe and None only remove it.
+    ''' </summary>
+    Public Sub AddWatch(ByVal targetId As Long, ByVal targetType As EkEnumeration.CMSObjectTypes, ByVal userId As Long, ByVal groupId As Long, ByVal watchType As EkEnumeration.NotificationType)
+        Dim parameters() As Object = {"@target_id", targetId, "@target_type", CInt(targetType), "@user_id", userId, "@group_id", Math.Max(groupId, 0), "@watch_type", CInt(watchType)}
+        ExecLibrarySql("DELETE FROM watch_tbl WHERE target_id = @target_id AND target_type = @target_type AND " & WatchOwner(groupId), parameters)
+        Select Case watchType
+            Case EkEnumeration.NotificationType.Never, EkEnumeration.NotificationType.Deleted, EkEnumeration.NotificationType.IGOff, EkEnumeration.NotificationType.Unsubscribe, EkEnumeration.NotificationType.None
+            Case Else
+                ExecLibrarySql("INSERT INTO watch_tbl (target_id, target_type, user_id, group_id, watch_type) VALUES (@target_id, @target_type, @user_id, @group_id, @watch_type)", parameters)
+        End Select
+    End Sub
+
+    Private Shared Function WatchOwner(ByVal groupId As Long) As String
+        Return If(groupId > 0, "group_id = @group_id", "user_id = @user_id AND group_id < 1")
+    End Function
+
     ''' <summary>Queues the content for the subscription notifier (an unprocessed sync_notification_data row).</summary>
     Public Sub QueueSubscriptionNotification(ByVal contentId As Long, ByVal languageId As Integer)
         ExecLibrarySql("IF NOT EXISTS (SELECT 1 FROM sync_notification_data WHERE object_id = @content_id AND language_id = @language_id AND processed = 0) INSERT INTO sync_notification_data (object_id, language_id, processed) VALUES (@content_id, @language_id, 0)", "@content_id", contentId, "@language_id", languageId)
