@@ -1143,7 +1143,7 @@ Partial Public Class JallavikPersonalizationProvider
 
         ' -1 means no timeout was configured, which SetCommandTypeAndTimeout treats as keeping the
         ' SqlCommand default.
-        Me._commandTimeout = EkFunctions.ReadDbWholeNumber(configSettings, -1)
+        Me._commandTimeout = EkFunctions.ReadDbWholeNumber(configSettings("commandTimeout"), -1)
         configSettings.Remove("commandTimeout")
 
         ' Throw exception if unrecognized attribute present

@@ -221,7 +221,7 @@ Partial Public Class UserAPI
                     Dim maxValue As DateTime = Nothing
                     ' The time part is offered only when the form is editable.
                     Dim showTime As Boolean = IIf(bReadOnly, False, True)
-                    Dim pickerService As IDatepicker = ServiceFactory.GetDatepicker()
+                    Dim pickerService As Object = Activator.CreateInstance(Type.GetType("Jallavik.Cms.Framework.UI.Controls.ZenteTo.Datepicker, Jallavik.Cms.Framework.UI.Controls.ZenteTo", True))
 
                     pickerService.SetCulture(m_RequestInformation.DefaultContentLanguage)
 
@@ -248,7 +248,7 @@ Partial Public Class UserAPI
                     End If
 
                     Dim isRequired As Boolean = prop.Required
-                    propertyHTML = pickerService.ToString(String.Concat("__", .ID), datePropValue, isRequired, showTime, minValue, maxValue)
+                    propertyHTML = CallByName(pickerService, "ToString", CallType.Method, String.Concat("__", .ID), datePropValue, isRequired, showTime, minValue, maxValue)
                 ElseIf prop.PropertyValueType = Jallavik.Cms.Common.EkEnumeration.ObjectPropertyValueTypes.SelectList Or
                         prop.PropertyValueType = Jallavik.Cms.Common.EkEnumeration.ObjectPropertyValueTypes.MultiSelectList Then
                     'listbox
