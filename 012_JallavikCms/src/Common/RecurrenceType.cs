@@ -51,6 +51,11 @@ namespace Jallavik.Cms.Common
         /// <summary>
         /// Daily on the chosen days of the week only (commerce recurrences store it with their day-of-week mask).
         /// </summary>
-        DailyByWeekday = 7
+        DailyByWeekday = 7,
+
+        /// <summary>
+        /// The calendar's name for <see cref="None"/>: an event that happens once.
+        /// </summary>
+        NonRecurring = None
     }
 }
