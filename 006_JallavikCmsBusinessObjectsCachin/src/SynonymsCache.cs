@@ -86,9 +86,9 @@ namespace Jallavik.Cms.BusinessObjects.Caching
         public void Update(SynonymSet data)
         {
             Service.Update(data);
-            // Clears the item entry for this id and language, then the language list that may hold
-            // the set.
-            this.CacheManager.Invalidate(GetCacheKey(GetCacheId(data.Id, data.LanguageId)));
+            // Clears the item entry for this id (the key GetItem reads), then the language list that
+            // may hold the set.
+            this.CacheManager.Invalidate(GetCacheKey(GetCacheId(data.Id)));
             this.CacheManager.Invalidate(GetCacheKey((long)data.LanguageId));
         }
 
@@ -107,7 +107,7 @@ namespace Jallavik.Cms.BusinessObjects.Caching
             // Sets that share a language clear the same list key once per set.
             foreach (SynonymSet set in data)
             {
-                this.CacheManager.Invalidate(GetCacheKey(GetCacheId(set.Id, set.LanguageId)));
+                this.CacheManager.Invalidate(GetCacheKey(GetCacheId(set.Id)));
                 this.CacheManager.Invalidate(GetCacheKey((long)set.LanguageId));
             }
         }
@@ -154,7 +154,7 @@ namespace Jallavik.Cms.BusinessObjects.Caching
         {
             // If the service throws, the entries below stay cached.
             Service.Delete(id, languageId);
-            this.CacheManager.Invalidate(GetCacheKey(GetCacheId(id, languageId)));
+            this.CacheManager.Invalidate(GetCacheKey(GetCacheId(id)));
             this.CacheManager.Invalidate(GetCacheKey((long)languageId));
         }
 

@@ -31,7 +31,7 @@ namespace Jallavik.Cms
         /// <summary>
         /// Gets or sets the external file id.
         /// </summary>
-        public long Id
+        public override long Id
         {
             get
             {

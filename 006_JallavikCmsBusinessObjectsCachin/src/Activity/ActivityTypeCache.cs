@@ -76,8 +76,7 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Activity
         /// <returns>ActivityTypeData object.</returns>
         public ActivityTypeData Update(ActivityTypeData activityTypeData)
         {
-            // This forwards to Service.Add rather than Service.Update.
-            return Service.Add(activityTypeData);
+            return Service.Update(activityTypeData);
         }
 
         /// <summary>

@@ -14,7 +14,7 @@ namespace Jallavik.Cms.Messaging
         /// <summary>
         /// Gets or sets the message type's id.
         /// </summary>
-        public long Id { get; set; }
+        public override long Id { get; set; }
 
         /// <summary>
         /// Gets or sets the message scope.

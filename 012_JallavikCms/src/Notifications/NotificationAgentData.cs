@@ -56,7 +56,7 @@ namespace Jallavik.Cms.Notifications
         /// <summary>
         /// Gets or sets the id of the notification agent using a long integer.
         /// </summary>
-        public long Id
+        public override long Id
         {
             get { return _id; }
             set { _id = value; }

@@ -15,7 +15,7 @@ namespace Jallavik.Cms.Settings.DxH
         /// <summary>
         /// The Connection Id consumed for WCF calls and database I/O
         /// </summary>
-        public long Id 
+        public override long Id 
         { 
             // Id has no default beyond 0, which is the value of an unsaved connection.
             get; 

@@ -13,7 +13,7 @@ namespace Jallavik.Cms.Settings.DxH
         /// <summary>
         /// The Id of this DxHUserConnection record in the database
         /// </summary>
-        public long Id { get; set; }
+        public override long Id { get; set; }
 
         /// <summary>
         /// The unique ID representing what Visitor/User in Jallavik CMS this 

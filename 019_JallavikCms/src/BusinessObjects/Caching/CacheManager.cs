@@ -163,7 +163,8 @@ namespace Jallavik.Cms.BusinessObjects.Caching
     
         /// <summary>
         /// Items are stored under itemKeyPrefix plus Id with the required segments, and the list
-        /// key holds only the List&lt;long&gt; of ids with cacheSegmentKeys.
+        /// key holds only the List&lt;string&gt; of those item keys with cacheSegmentKeys, which either
+        /// GetCachedList reads.
         /// </summary>
         public void CacheList<T>(IEnumerable<T> list, string listKey, string itemKeyPrefix, string[] requiredSegmentKeys, string[] cacheSegmentKeys = null)
         where T : class, ICmsDataObject
@@ -221,9 +222,8 @@ namespace Jallavik.Cms.BusinessObjects.Caching
         {
             List<T> list = null;
 
-            // Reads the id list written by InternalCacheList; a key list of strings does not match
-            // here and yields null.
-            var idList = this[listKey] as List<long>;
+            // Reads the item keys written by InternalCacheList (itemKeyPrefix plus id).
+            var idList = this[listKey] as List<string>;
 
             if (idList != null)
             {
@@ -231,7 +231,7 @@ namespace Jallavik.Cms.BusinessObjects.Caching
 
                 foreach (var id in idList)
                 {
-                    var item = this[itemKeyPrefix + id] as T;
+                    var item = this[id] as T;
 
                     // A single missing item makes the whole read return null, so callers reload
                     // the full list rather than getting a partial one.
@@ -367,11 +367,11 @@ namespace Jallavik.Cms.BusinessObjects.Caching
         {
             // Ids are collected in the order the sequence is enumerated, so a cached read returns
             // items in that same order.
-            var idList = new List<long>();
+            var idList = new List<string>();
 
             foreach (var item in list)
             {
-                idList.Add(item.Id);
+                idList.Add(itemKeyPrefix + item.Id);
 
                 var detailKey = itemKeyPrefix + item.Id;
 
@@ -400,11 +400,11 @@ namespace Jallavik.Cms.BusinessObjects.Caching
         private void InternalCacheList<T>(IEnumerable<T> list, string listKey, string itemKeyPrefix, DateTime? absoluteExpiration, string[] requiredSegmentKeys, string[] cacheSegmentKeys)
         where T : class, ICmsDataObject
         {
-            var idList = new List<long>();
+            var idList = new List<string>();
 
             foreach (var item in list)
             {
-                idList.Add(item.Id);
+                idList.Add(itemKeyPrefix + item.Id);
 
                 var detailKey = itemKeyPrefix + item.Id;
 

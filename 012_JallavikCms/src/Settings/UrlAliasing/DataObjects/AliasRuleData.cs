@@ -32,7 +32,7 @@ namespace Jallavik.Cms.Settings.UrlAliasing.DataObjects
 
         #region Public Properties
         // shared
-        public long Id { get; set; }
+        public override long Id { get; set; }
         public EkEnumeration.AliasRuleType Type { get; set; }
         public int LanguageId { get; set; }
         public long SourceId { get; set; }

@@ -1,0 +1,104 @@
+using System;
+using Xunit;
+
+namespace Jallavik.Cms.BusinessObjects.Caching.Tests
+{
+    public class CachedManagerTests : IClassFixture<SiteDomain>
+    {
+        private readonly Site site;
+
+        public CachedManagerTests(SiteDomain siteDomain)
+        {
+            site = siteDomain.Site;
+            site.Reset();
+        }
+
+        [Fact]
+        public void ASecondReadComesFromTheCacheAndIsReadAgainOnceAChangeDropsIt()
+        {
+            Assert.Equal(typeof(SynonymsCache).FullName, site.SynonymsHandedOut());
+            site.StoreSynonyms(1033, "car", "automobile");
+
+            Assert.Equal(new[] { "car,automobile" }, site.ReadSynonyms(1033));
+            // Another server stores a set; this site's second read is its cache's.
+            Guid stored = site.StoreSynonyms(1033, "bike", "bicycle");
+            Assert.Equal(new[] { "car,automobile" }, site.ReadSynonyms(1033));
+            Assert.Equal(1, site.SynonymReads);
+
+            // A set added here drops the language's list, which is read again.
+            site.AddSynonyms(1033, "film", "movie");
+            Assert.Equal(new[] { "car,automobile", "bike,bicycle", "film,movie" }, site.ReadSynonyms(1033));
+            Assert.Equal(2, site.SynonymReads);
+
+            // One set: cached on its first read, read again after an update drops it.
+            Assert.Equal("bike,bicycle", site.ReadSynonymSet(stored));
+            Assert.Equal("bike,bicycle", site.ReadSynonymSet(stored));
+            Assert.Equal(3, site.SynonymReads);
+            site.UpdateSynonyms(stored, 1033, "bike", "cycle");
+            Assert.Equal("bike,cycle", site.ReadSynonymSet(stored));
+            Assert.Equal(4, site.SynonymReads);
+        }
+
+        [Fact]
+        public void EveryCacheTheSiteNamesIsHandedOutOverTheBusinessObjectOfItsInterface()
+        {
+            string[] registrations = site.CachingRegistrations();
+
+            Assert.True(registrations.Length > 30);
+            foreach (string registration in registrations)
+            {
+                Assert.Matches(@"^\w+ -> Jallavik\.Cms\.BusinessObjects\.Caching\.[\w.]+Cache over [\w.]+$", registration);
+                Assert.DoesNotMatch(@" over (nothing|[\w.]+Cache)$", registration);
+            }
+            Assert.Contains("ISynonyms -> Jallavik.Cms.BusinessObjects.Caching.SynonymsCache over " + typeof(InMemorySynonyms).FullName, registrations);
+        }
+
+        [Fact]
+        public void ACallerChangingWhatItReadLeavesTheCachedCopyAsItWas()
+        {
+            site.StoreSynonyms(1033, "car", "automobile");
+            site.ReadSynonyms(1033);
+
+            site.ChangeWhatWasRead(1033, "motorcar");
+
+            Assert.Equal(new[] { "car,automobile" }, site.ReadSynonyms(1033));
+            Assert.Equal(1, site.SynonymReads);
+        }
+
+        [Fact]
+        public void InPreviewEveryReadGoesToTheBusinessObjectAndNothingIsKept()
+        {
+            site.StoreSynonyms(1033, "car", "automobile");
+            site.Preview(true);
+            site.ReadSynonyms(1033);
+            site.ReadSynonyms(1033);
+            Assert.Equal(2, site.SynonymReads);
+
+            site.Preview(false);
+            site.ReadSynonyms(1033);
+            site.ReadSynonyms(1033);
+            Assert.Equal(3, site.SynonymReads);
+        }
+
+        [Fact]
+        public void AListIsCachedItemByItemAndReadAgainWholeWhenOneItemOrItsSegmentIsDropped()
+        {
+            long welcome = site.StoreMessageType("Welcome");
+            site.StoreMessageType("Reminder");
+
+            Assert.Equal(new[] { "1 Welcome", "2 Reminder" }, site.ReadMessageTypes());
+            Assert.Equal(new[] { "1 Welcome", "2 Reminder" }, site.ReadMessageTypes());
+            Assert.Equal(1, site.MessageTypeReads);
+
+            site.Drop("cmsMessageTypeCache:" + welcome);
+            site.ReadMessageTypes();
+            Assert.Equal(2, site.MessageTypeReads);
+
+            // The items were put with the segment all cached business objects share.
+            site.Drop("Segment:Jallavik");
+            site.StoreMessageType("Invitation");
+            Assert.Equal(new[] { "1 Welcome", "2 Reminder", "3 Invitation" }, site.ReadMessageTypes());
+            Assert.Equal(3, site.MessageTypeReads);
+        }
+    }
+}

@@ -1,0 +1,336 @@
+using System;
+using System.Collections.Generic;
+using System.Configuration;
+using System.IO;
+using System.Linq;
+using System.Reflection;
+using Jallavik.Cms.Caching.Provider;
+using Jallavik.Cms.Common;
+using Jallavik.Cms.Messaging;
+using Jallavik.Cms.Search;
+using Microsoft.Practices.Unity.Configuration;
+
+namespace Jallavik.Cms.BusinessObjects.Caching.Tests
+{
+    /// <summary>
+    /// The site in an application domain of its own, configured from 029's Web.config as the site
+    /// runs it. The site's request information (the HTTP request and SQL Server) and the two
+    /// business objects the tests read through their caches (SQL Server) are not here: the copy of
+    /// Web.config the domain reads maps them to the in-memory ones below, and nothing else.
+    /// </summary>
+    public sealed class SiteDomain : IDisposable
+    {
+        private readonly AppDomain domain;
+        private readonly string configFile;
+
+        public SiteDomain()
+        {
+            string bin = AppDomain.CurrentDomain.BaseDirectory;
+            string root = Path.GetFullPath(Path.Combine(bin, "../../../../.."));
+            string webConfig = File.ReadAllText(Path.Combine(root, "029_JallavikCmsUXSiteWeb/Web.config"));
+            foreach (var inner in new[]
+            {
+                new[] { "Jallavik.Cms.BusinessObjects.RequestInformationManager, Jallavik.Cms.ObjectFactory", typeof(TestRequestInfoProvider).FullName },
+                new[] { "Jallavik.Cms.Search.CmsSynonyms, Jallavik.Cms.Search", typeof(InMemorySynonyms).FullName },
+                new[] { "Jallavik.Cms.Messaging.CmsMessageType, Jallavik.Cms.BusinessObjects", typeof(InMemoryMessageTypes).FullName },
+            })
+            {
+                string mapTo = "mapTo=\"" + inner[0] + "\"";
+                if (!webConfig.Contains(mapTo))
+                {
+                    throw new InvalidOperationException("Web.config maps nothing to " + inner[0]);
+                }
+                webConfig = webConfig.Replace(mapTo, "mapTo=\"" + inner[1] + ", " + typeof(SiteDomain).Assembly.GetName().Name + "\"");
+            }
+            configFile = Path.Combine(Path.GetTempPath(), "006-site-" + Guid.NewGuid().ToString("N") + ".config");
+            File.WriteAllText(configFile, webConfig);
+            domain = AppDomain.CreateDomain("site", null, new AppDomainSetup { ApplicationBase = bin, ConfigurationFile = configFile });
+            Site = (Site)domain.CreateInstanceAndUnwrap(typeof(Site).Assembly.FullName, typeof(Site).FullName);
+            Site.Start(root, Path.GetFileName(Path.GetDirectoryName(bin.TrimEnd('/', '\\'))));
+        }
+
+        public Site Site { get; private set; }
+
+        public void Dispose()
+        {
+            AppDomain.Unload(domain);
+            File.Delete(configFile);
+        }
+    }
+
+    /// <summary>The calls the tests make in the site's domain.</summary>
+    public class Site : MarshalByRefObject
+    {
+        private string[] builtFolders = new string[0];
+        private UnityConfigurationSection unity;
+        private DependencyContainer inner;
+
+        /// <summary>
+        /// Finds the parts that Web.config names where the build put them (as the start lays out
+        /// the site's bin), then has ObjectFactory and the cache read their sections before
+        /// HttpRuntime is first used: under Mono that use hands ConfigurationManager over to the
+        /// web configuration system.
+        /// </summary>
+        public void Start(string root, string configuration)
+        {
+            builtFolders = Directory.GetDirectories(root).Concat(Directory.GetDirectories(Path.Combine(root, "stubs")))
+                .Select(part => Path.Combine(part, "src", "bin", configuration, "net48"))
+                .Concat(Directory.GetDirectories(Path.Combine(root, "stubs")).Select(stub => Path.Combine(stub, "bin", configuration, "net48")))
+                .Where(Directory.Exists).ToArray();
+            AppDomain.CurrentDomain.AssemblyResolve += (sender, args) =>
+            {
+                string file = new AssemblyName(args.Name).Name + ".dll";
+                string found = builtFolders.Select(folder => Path.Combine(folder, file)).FirstOrDefault(File.Exists);
+                return found == null ? null : Assembly.LoadFrom(found);
+            };
+            foreach (string section in new[] { "jallavik.framework.services/framework", "objectFactory", "jallavik.cacheProvider" })
+            {
+                ConfigurationManager.GetSection(section);
+            }
+            unity = (UnityConfigurationSection)ConfigurationManager.GetSection("jallavik.framework.services/unity");
+            inner = DependencyContainer.LoadChildContainer();
+            var container = ObjectFactory.Container;
+            var provider = CacheProviderManager.Provider;
+            // The caches' inner objects come from the child container, which a cache loads at its
+            // first call to its inner object (a write, here, which touches no cache).
+            ObjectFactory.GetSynonyms().Sync();
+        }
+
+        /// <summary>
+        /// For each registration of the site's Caching container: the class ObjectFactory's
+        /// container hands out for the interface, and the class the cache's inner object is.
+        /// </summary>
+        public string[] CachingRegistrations()
+        {
+            var found = new List<string>();
+            foreach (RegisterElement register in unity.Containers["Caching"].Registrations)
+            {
+                string typeName = unity.TypeAliases.Where(a => a.Alias == register.TypeName).Select(a => a.TypeName).FirstOrDefault() ?? register.TypeName;
+                Type type = Type.GetType(typeName, true);
+                try
+                {
+                    object handedOut = typeof(DependencyContainer).GetMethod("Get", Type.EmptyTypes).MakeGenericMethod(type).Invoke(ObjectFactory.Container, null);
+                    Type innerType = inner.GetMappedType(type);
+                    found.Add(type.Name + " -> " + handedOut.GetType().FullName + " over " + (innerType == null ? "nothing" : innerType.FullName));
+                }
+                catch (TargetInvocationException ex)
+                {
+                    found.Add(type.Name + ": " + ex.InnerException.Message);
+                }
+            }
+            return found.ToArray();
+        }
+
+        public string SynonymsHandedOut()
+        {
+            return ObjectFactory.GetSynonyms().GetType().FullName;
+        }
+
+        /// <summary>Empties the store of synonyms and message types, and the site's cache.</summary>
+        public void Reset()
+        {
+            InMemorySynonyms.Sets.Clear();
+            InMemorySynonyms.Reads = 0;
+            InMemoryMessageTypes.Types.Clear();
+            InMemoryMessageTypes.Reads = 0;
+            TestRequestInfoProvider.PreviewMode = false;
+            ObjectFactory.GetCacheManager().Clear();
+        }
+
+        public void Preview(bool on)
+        {
+            TestRequestInfoProvider.PreviewMode = on;
+        }
+
+        public int SynonymReads
+        {
+            get { return InMemorySynonyms.Reads; }
+        }
+
+        public int MessageTypeReads
+        {
+            get { return InMemoryMessageTypes.Reads; }
+        }
+
+        /// <summary>Stores a synonym set as another server would: past this site's cache.</summary>
+        public Guid StoreSynonyms(int languageId, params string[] terms)
+        {
+            var set = InMemorySynonyms.NewSet(languageId, terms);
+            InMemorySynonyms.Sets.Add(set);
+            return set.Id;
+        }
+
+        /// <summary>The terms of each set of the language, read through the factory's synonyms.</summary>
+        public string[] ReadSynonyms(int languageId)
+        {
+            return ObjectFactory.GetSynonyms().GetList(languageId).Select(Terms).ToArray();
+        }
+
+        /// <summary>Reads the sets of the language and adds a term to the first set read.</summary>
+        public void ChangeWhatWasRead(int languageId, string term)
+        {
+            ObjectFactory.GetSynonyms().GetList(languageId)[0].Terms.Add(new SynonymSetTerm { Term = term });
+        }
+
+        public string ReadSynonymSet(Guid id)
+        {
+            return Terms(ObjectFactory.GetSynonyms().GetItem(id));
+        }
+
+        public void AddSynonyms(int languageId, params string[] terms)
+        {
+            ObjectFactory.GetSynonyms().Add(InMemorySynonyms.NewSet(languageId, terms));
+        }
+
+        public void UpdateSynonyms(Guid id, int languageId, params string[] terms)
+        {
+            var set = InMemorySynonyms.NewSet(languageId, terms);
+            set.Id = id;
+            ObjectFactory.GetSynonyms().Update(set);
+        }
+
+        public long StoreMessageType(string name)
+        {
+            var type = new CmsMessageTypeData { Id = InMemoryMessageTypes.Types.Count + 1, Name = name };
+            InMemoryMessageTypes.Types.Add(type);
+            return type.Id;
+        }
+
+        public string[] ReadMessageTypes()
+        {
+            return ObjectFactory.GetCmsMessageType().GetList(new CmsMessageTypeCriteria()).Select(t => t.Id + " " + t.Name).ToArray();
+        }
+
+        public void Drop(string key)
+        {
+            ObjectFactory.GetCacheManager().InvalidateCacheSegment(key);
+        }
+
+        private static string Terms(SynonymSet set)
+        {
+            return set == null ? null : string.Join(",", set.Terms.Select(t => t.Term));
+        }
+    }
+
+    /// <summary>The site's request: the content language 1033, and preview as a test sets it.</summary>
+    public class TestRequestInfoProvider : IRequestInfoProvider
+    {
+        public static bool PreviewMode;
+
+        public EkRequestInformation GetRequestInformation()
+        {
+            return new EkRequestInformation { ContentLanguage = 1033, PreviewMode = PreviewMode };
+        }
+    }
+
+    /// <summary>The synonym sets in memory (the site keeps them in SQL Server); counts the reads.</summary>
+    public class InMemorySynonyms : ISynonyms
+    {
+        public static readonly List<SynonymSet> Sets = new List<SynonymSet>();
+        public static int Reads;
+
+        public static SynonymSet NewSet(int languageId, string[] terms)
+        {
+            var set = new SynonymSet { Id = Guid.NewGuid(), LanguageId = languageId };
+            set.Terms.AddRange(terms.Select(t => new SynonymSetTerm { Id = Guid.NewGuid(), Term = t }));
+            return set;
+        }
+
+        public List<SynonymSet> GetList(int languageId)
+        {
+            Reads++;
+            return Sets.Where(s => s.LanguageId == languageId).Select(Copy).ToList();
+        }
+
+        public SynonymSet GetItem(Guid id)
+        {
+            Reads++;
+            return Sets.Where(s => s.Id == id).Select(Copy).FirstOrDefault();
+        }
+
+        public void Update(SynonymSet data)
+        {
+            Sets[Sets.FindIndex(s => s.Id == data.Id)] = Copy(data);
+        }
+
+        public void Update(List<SynonymSet> data)
+        {
+            data.ForEach(Update);
+        }
+
+        public SynonymSet Add(SynonymSet data)
+        {
+            Sets.Add(Copy(data));
+            return data;
+        }
+
+        public List<SynonymSet> Add(List<SynonymSet> data)
+        {
+            return data.Select(Add).ToList();
+        }
+
+        public void Delete(Guid id, int languageId)
+        {
+            Sets.RemoveAll(s => s.Id == id);
+        }
+
+        public void Sync()
+        {
+        }
+
+        private static SynonymSet Copy(SynonymSet set)
+        {
+            var copy = new SynonymSet { Id = set.Id, LanguageId = set.LanguageId };
+            copy.Terms.AddRange(set.Terms.Select(t => new SynonymSetTerm { Id = t.Id, Term = t.Term }));
+            return copy;
+        }
+    }
+
+    /// <summary>The message types in memory (the site keeps them in SQL Server); counts the reads.</summary>
+    public class InMemoryMessageTypes : ICmsMessageType
+    {
+        public static readonly List<CmsMessageTypeData> Types = new List<CmsMessageTypeData>();
+        public static int Reads;
+
+        public EkRequestInformation RequestInformation { get; set; }
+
+        public CmsMessageTypeData Add(CmsMessageTypeData messageType)
+        {
+            Types.Add(messageType);
+            return messageType;
+        }
+
+        public CmsMessageTypeData Update(CmsMessageTypeData messageType)
+        {
+            Types[Types.FindIndex(t => t.Id == messageType.Id)] = messageType;
+            return messageType;
+        }
+
+        public void Delete(long id)
+        {
+            Types.RemoveAll(t => t.Id == id);
+        }
+
+        public CmsMessageTypeData GetItem(long id)
+        {
+            Reads++;
+            return Types.FirstOrDefault(t => t.Id == id);
+        }
+
+        public List<CmsMessageTypeData> GetList(CmsMessageTypeCriteria criteria)
+        {
+            Reads++;
+            return Types.Select(t => new CmsMessageTypeData { Id = t.Id, Name = t.Name }).ToList();
+        }
+
+        public List<CmsMessageTypeData> GetListRef(ref CmsMessageTypeCriteria criteria)
+        {
+            return GetList(criteria);
+        }
+
+        public List<string> GetTokenList(long messageTypeId)
+        {
+            return new List<string>();
+        }
+    }
+}
