@@ -25,11 +25,12 @@ Partial Public Class EkContent
         Return New EkContentRW(m_RequestInfo).AddContentv2_0(ContObj)
     End Function
 
-    ''' <summary>Hands the content (in the request's language) to the subscription notification queue.</summary>
-    Private Sub NotifySubscriptionSubsystem(ByVal contentId As Long)
-        If m_RequestInfo.DisableWebAlerts Then Return
+    ''' <summary>Hands the content (in the request's language) to the subscription notification queue; False when web alerts are off.</summary>
+    Public Function NotifySubscriptionSubsystem(ByVal contentId As Long) As Boolean
+        If m_RequestInfo.DisableWebAlerts Then Return False
         Call New EkContentRW(m_RequestInfo).QueueSubscriptionNotification(contentId, m_RequestInfo.ContentLanguage)
-    End Sub
+        Return True
+    End Function
 
     ''' <summary>Stores the reply's file attachments (their names and paths) against the reply.</summary>
     Public Sub UpdateFileAttachments(ByVal reply As EkTask)

@@ -28,24 +28,24 @@ Namespace API
 #Region " Instance Variables "
 
         'properties instances
-        Protected contentAPI As Jallavik.Cms.API.Content.ContentAPI
-        Protected calendarAPI As Jallavik.Cms.API.Calendar.CalendarAPI
-        Protected siteAPI As Jallavik.Cms.API.Site.SiteAPI
-        Protected userAPI As Jallavik.Cms.API.User.UserAPI
+        Protected contentAPI As Jallavik.Cms.ContentAPI
+        Protected calendarAPI As Jallavik.Cms.CalendarAPI
+        Protected siteAPI As Jallavik.Cms.SiteAPI
+        Protected userAPI As Jallavik.Cms.UserAPI
         Protected customFieldAPI As CustomFieldsApi
-        Protected localizationAPI As Jallavik.Cms.API.Localization.LocalizationAPI
+        Protected localizationAPI As Jallavik.Cms.LocalizationAPI
         Protected fileIOAPI As EkFileIO
         Protected dateTimeSelectorAPI As EkDTSelector
         Protected commonAPI As Jallavik.Cms.CommonApi
-        Protected calendarEvtAPI As Jallavik.Cms.API.Calendar.CalendarEventAPI
+        Protected calendarEvtAPI As Jallavik.Cms.CalendarEventAPI
         Protected customFieldsAPI As CustomFieldsApi
         Protected dateTimeSelector As EkDTSelector
 
-        Protected analyticsAPI As Jallavik.Cms.API.Analytics.AnalyticsAPI
-        Protected calendarEvtTypeAPI As Jallavik.Cms.API.Calendar.CalendarEventTypeAPI
-        Protected searchAPI As Jallavik.Cms.Search.SearchManager
+        Protected analyticsAPI As Jallavik.Cms.AnalyticsAPI
+        Protected calendarEvtTypeAPI As Jallavik.Cms.CalendarEventTypeAPI
+        Protected searchAPI As Jallavik.Cms.SearchManager
         Protected customFields As Jallavik.Cms.API.CustomFields
-        Protected taskAPI As Jallavik.Cms.API.TaskAPI
+        Protected taskAPI As Jallavik.Cms.TaskAPI
 
         Protected communityGroupAPI As Jallavik.Cms.Community.CommunityGroupAPI
         Protected favoritesAPI As Jallavik.Cms.Community.FavoritesAPI
@@ -210,10 +210,10 @@ Namespace API
         ''' Same pattern. The first fetch of any helper changes what UserId returns, so the order in
         ''' which helpers are first used matters.
         ''' </summary>
-        Protected ReadOnly Property SearchAPIInstance() As Search.SearchManager
+        Protected ReadOnly Property SearchAPIInstance() As Jallavik.Cms.SearchManager
             Get
                 If searchAPI Is Nothing Then
-                    searchAPI = New Search.SearchManager()
+                    searchAPI = New Jallavik.Cms.SearchManager()
                     ' Set the APIs actual user/unique ID
                     actualUserID = searchAPI.RequestInformationRef.UserId
                     actualUniqueID = searchAPI.RequestInformationRef.UniqueId
@@ -228,10 +228,10 @@ Namespace API
             End Get
         End Property
 
-        Protected ReadOnly Property CalendarEvtTypeAPIInstance() As Calendar.CalendarEventTypeAPI
+        Protected ReadOnly Property CalendarEvtTypeAPIInstance() As Jallavik.Cms.CalendarEventTypeAPI
             Get
                 If calendarEvtTypeAPI Is Nothing Then
-                    calendarEvtTypeAPI = New Calendar.CalendarEventTypeAPI()
+                    calendarEvtTypeAPI = New Jallavik.Cms.CalendarEventTypeAPI()
 
                     ' Set the APIs actual user/unique ID
                     actualUserID = calendarEvtTypeAPI.RequestInformationRef.UserId
@@ -248,10 +248,10 @@ Namespace API
             End Get
         End Property
 
-        Protected ReadOnly Property AnalyticsAPIInstance() As Analytics.AnalyticsAPI
+        Protected ReadOnly Property AnalyticsAPIInstance() As Jallavik.Cms.AnalyticsAPI
             Get
                 If analyticsAPI Is Nothing Then
-                    analyticsAPI = New Analytics.AnalyticsAPI()
+                    analyticsAPI = New Jallavik.Cms.AnalyticsAPI()
                     ' Set the APIs actual user/unique ID
                     actualUserID = analyticsAPI.RequestInformationRef.UserId
                     actualUniqueID = analyticsAPI.RequestInformationRef.UniqueId
@@ -287,13 +287,13 @@ Namespace API
             End Get
         End Property
 
-        Protected ReadOnly Property CalendarEvtAPIInstance() As Calendar.CalendarEventAPI
+        Protected ReadOnly Property CalendarEvtAPIInstance() As Jallavik.Cms.CalendarEventAPI
 
             Get
                 If calendarEvtAPI Is Nothing Then
                     ' CalendarEventAPI is built with Nothing as its constructor argument. Identity
                     ' and settings are applied afterwards, the same way as for the other helpers.
-                    calendarEvtAPI = New Calendar.CalendarEventAPI(Nothing)
+                    calendarEvtAPI = New Jallavik.Cms.CalendarEventAPI(Nothing)
 
                     ' Set the APIs actual user/unique ID
                     actualUserID = calendarEvtAPI.RequestInformationRef.UserId
@@ -310,11 +310,11 @@ Namespace API
             End Get
         End Property
 
-        Protected ReadOnly Property ContentApiInstance() As Content.ContentAPI
+        Protected ReadOnly Property ContentApiInstance() As Jallavik.Cms.ContentAPI
 
             Get
                 If contentAPI Is Nothing Then
-                    contentAPI = New Content.ContentAPI()
+                    contentAPI = New Jallavik.Cms.ContentAPI()
 
                     ' Set the APIs actual user/unique ID
                     actualUserID = contentAPI.RequestInformationRef.UserId
@@ -331,7 +331,7 @@ Namespace API
             End Get
         End Property
 
-        Protected ReadOnly Property CalendarApiInstance() As Calendar.CalendarAPI
+        Protected ReadOnly Property CalendarApiInstance() As Jallavik.Cms.CalendarAPI
 
             Get
                 If calendarAPI Is Nothing Then
@@ -339,7 +339,7 @@ Namespace API
                     ' first, if it does not exist yet. That creation sets actualUserID, and the
                     ' calendar helper's original IDs are stored after it, so the calendar values
                     ' win.
-                    calendarAPI = New Calendar.CalendarAPI(Me.CommonAPIInstance.RequestInformationRef)
+                    calendarAPI = New Jallavik.Cms.CalendarAPI(Me.CommonAPIInstance.RequestInformationRef)
 
                     ' Set the APIs actual user/unique ID
                     actualUserID = calendarAPI.RequestInformationRef.UserId
@@ -356,11 +356,11 @@ Namespace API
             End Get
         End Property
 
-        Protected ReadOnly Property SiteApiInstance() As Site.SiteAPI
+        Protected ReadOnly Property SiteApiInstance() As Jallavik.Cms.SiteAPI
 
             Get
                 If siteAPI Is Nothing Then
-                    siteAPI = New Site.SiteAPI()
+                    siteAPI = New Jallavik.Cms.SiteAPI()
 
                     ' Set the APIs actual user/unique ID
                     actualUserID = siteAPI.RequestInformationRef.UserId
@@ -377,11 +377,11 @@ Namespace API
             End Get
         End Property
 
-        Protected ReadOnly Property UserApiInstance() As User.UserAPI
+        Protected ReadOnly Property UserApiInstance() As Jallavik.Cms.UserAPI
 
             Get
                 If userAPI Is Nothing Then
-                    userAPI = New User.UserAPI()
+                    userAPI = New Jallavik.Cms.UserAPI()
 
                     ' Set the APIs actual user/unique ID
                     actualUserID = userAPI.RequestInformationRef.UserId
@@ -398,11 +398,11 @@ Namespace API
             End Get
         End Property
 
-        Protected ReadOnly Property LocalizationApiInstance() As Localization.LocalizationAPI
+        Protected ReadOnly Property LocalizationApiInstance() As Jallavik.Cms.LocalizationAPI
 
             Get
                 If localizationAPI Is Nothing Then
-                    localizationAPI = New Localization.LocalizationAPI()
+                    localizationAPI = New Jallavik.Cms.LocalizationAPI()
 
                     ' Set the APIs actual user/unique ID
                     actualUserID = localizationAPI.RequestInformationRef.UserId
@@ -582,7 +582,7 @@ Namespace API
         ''' CommonApi. Because every getter calls this, changes made here overwrite anything set
         ''' directly on a helper.
         ''' </summary>
-        Protected Sub CopyProperties(ByVal commonApiBase As Jallavik.Cms.Common.CommonApiBase)
+        Protected Sub CopyProperties(ByVal commonApiBase As Jallavik.Cms.CommonApiBase)
             ' Reading CommonAPIInstance here creates the common helper if needed. Calling this
             ' before it exists therefore also resets actualUserID.
             commonApiBase.ContentLanguage = Me.CommonAPIInstance.ContentLanguage

@@ -88,7 +88,7 @@ Namespace API
             End Get
         End Property
 
-        Public ReadOnly Property EkAnalyticsRef() As Jallavik.Cms.Common.EkAnalytics
+        Public ReadOnly Property EkAnalyticsRef() As Jallavik.Cms.EkAnalytics
             Get
                 Return CommonAPIInstance.EkAnalyticsRef
             End Get
@@ -100,7 +100,7 @@ Namespace API
             End Get
         End Property
 
-        Public ReadOnly Property EkDTSelectorRef() As Jallavik.Cms.Common.EkDTSelector
+        Public ReadOnly Property EkDTSelectorRef() As Jallavik.Cms.EkDTSelector
             Get
                 Return CommonAPIInstance.EkDTSelectorRef
             End Get
@@ -160,7 +160,7 @@ Namespace API
             End Get
         End Property
 
-        Public ReadOnly Property EkToolbarRef() As Jallavik.Cms.ToolBar.EkWebMenu
+        Public ReadOnly Property EkToolbarRef() As Object
             Get
                 Return CommonAPIInstance.EkToolbarRef
             End Get

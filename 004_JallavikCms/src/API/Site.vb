@@ -44,7 +44,7 @@ Namespace API
         Public Function GetAllLanguages() As LanguageData()
             Try
                 siteAPI = Me.SiteApiInstance
-                Return siteAPI.GetAllLanguages(LanguageDataSet.SortBy.Name, LanguageDataSet.SortDirection.Ascending)
+                Return siteAPI.GetAllLanguages(LanguageDataSet.SortBy.LanguageName, LanguageDataSet.SortDirection.Asc)
             Finally
                 Me.restoreActualUserID(CmsApi.InstanceType.Site)
             End Try
@@ -79,9 +79,9 @@ Namespace API
         End Function
 
         ''' <summary>
-        ''' When omitted, SortBy defaults to None and SortDirection to Ascending.
+        ''' When omitted, SortBy defaults to Undefined and SortDirection to Asc.
         ''' </summary>
-        Public Function GetLanguages(ByVal State As LanguageDataSet.LanguageState, Optional ByVal SortBy As LanguageDataSet.SortBy = LanguageDataSet.SortBy.None, Optional ByVal SortDirection As LanguageDataSet.SortDirection = LanguageDataSet.SortDirection.Ascending) As LanguageDataSet.LanguageDataTable
+        Public Function GetLanguages(ByVal State As LanguageDataSet.LanguageState, Optional ByVal SortBy As LanguageDataSet.SortBy = LanguageDataSet.SortBy.Undefined, Optional ByVal SortDirection As LanguageDataSet.SortDirection = LanguageDataSet.SortDirection.Asc) As LanguageDataSet.LanguageDataTable
             Try
                 siteAPI = Me.SiteApiInstance
                 Return siteAPI.GetLanguages(State, SortBy, SortDirection)

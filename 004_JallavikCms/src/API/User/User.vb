@@ -767,10 +767,10 @@ Public Class User
     End Function
 
     ''' <summary>
-    ''' The permission lookup runs through ContentApiInstance. PermissionType defaults to User and
-    ''' PermissionRequest to None.
+    ''' The permission lookup runs through ContentApiInstance. PermissionType defaults to All and
+    ''' PermissionRequest to All.
     ''' </summary>
-    Public Function GetUserPermissions(ByVal Id As Long, ByVal ItemType As String, ByVal UserId As Long, ByVal UserGroupList As String, Optional ByVal PermissionType As EkContent.PermissionUserType = EkContent.PermissionUserType.User, Optional ByVal PermissionRequest As EkContent.PermissionRequestType = EkContent.PermissionRequestType.None) As UserPermissionData()
+    Public Function GetUserPermissions(ByVal Id As Long, ByVal ItemType As String, ByVal UserId As Long, ByVal UserGroupList As String, Optional ByVal PermissionType As EkContent.PermissionUserType = EkContent.PermissionUserType.All, Optional ByVal PermissionRequest As EkContent.PermissionRequestType = EkContent.PermissionRequestType.All) As UserPermissionData()
         Try
             userAPI = UserApiInstance
             Return ContentApiInstance.GetUserPermissions(Id, ItemType, UserId, UserGroupList, PermissionType, PermissionRequest)
