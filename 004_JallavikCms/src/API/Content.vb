@@ -1011,7 +1011,7 @@ Namespace API
 					' UserId is set to the rating user for this call only. The Finally block runs
 					' restoreActualUserID afterwards, even when recording the rating throws.
 					contentAPI.UserId = userid
-					contentAPI.ContentRatingAddRating(contentid, userid, userRating, userComments)
+					contentAPI.EkContentRef.ContentRatingAddRating(contentid, userid.ToString(), userRating, userComments)
 				Finally
 					restoreActualUserID(CmsApi.InstanceType.Content)
 				End Try
@@ -1035,7 +1035,7 @@ Namespace API
 			Public Function GetContentRatingResults(ByVal contentID As Long, ByVal startDate As DateTime, ByVal endDate As DateTime) As DataSet
 				Try
 					contentAPI = ContentApiInstance
-					Return contentAPI.GetContentRatingResults(contentID, startDate, endDate)
+					Return contentAPI.EkContentRef.GetContentRatingResults(contentID, startDate, endDate)
 				Finally
 					restoreActualUserID(CmsApi.InstanceType.Content)
 				End Try
@@ -1051,7 +1051,7 @@ Namespace API
 			Public Function GetContentRatingStatistics(ByVal contentID As Long, ByVal startDate As DateTime, ByVal endDate As DateTime) As Microsoft.VisualBasic.Collection
 				Try
 					contentAPI = ContentApiInstance
-					Return contentAPI.GetContentRatingStatistics(contentID, startDate, endDate)
+					Return contentAPI.EkContentRef.GetContentRatingStatistics(contentID, startDate, endDate)
 				Finally
 					restoreActualUserID(CmsApi.InstanceType.Content)
 				End Try
@@ -1065,7 +1065,7 @@ Namespace API
 			Public Function GetContentRatingStatistics(ByVal contentid As Long, ByVal user_id As Long, ByVal visitor_id As String) As Microsoft.VisualBasic.Collection
 				Try
 					contentAPI = ContentApiInstance
-					Return contentAPI.GetContentRatingStatistics(contentid, user_id, visitor_id)
+					Return contentAPI.EkContentRef.GetContentStatistics(contentid, user_id.ToString(), visitor_id)
 				Finally
 					restoreActualUserID(CmsApi.InstanceType.Content)
 				End Try
@@ -1080,7 +1080,7 @@ Namespace API
 			Public Sub PurgeContentRatings(ByVal contentid As Long, ByVal startDate As DateTime, ByVal endDate As DateTime)
 				Try
 					contentAPI = ContentApiInstance
-					contentAPI.PurgeContentRatings(contentid, startDate, endDate)
+					contentAPI.EkContentRef.PurgeContentRating(contentid, startDate, endDate)
 				Finally
 					restoreActualUserID(CmsApi.InstanceType.Content)
 				End Try

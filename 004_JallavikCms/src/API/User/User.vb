@@ -793,7 +793,7 @@ Public Class User
     Public Sub UpdateMapCoordinate(ByVal userId As Long, ByVal latitude As Double, ByVal longitude As Double)
         Try
             userAPI = UserApiInstance
-            userAPI.UpdateMapCoordinate(userId, latitude, longitude)
+            userAPI.EkUserRef.UpdateMapCoordinate(userId, latitude, longitude)
         Finally
             restoreActualUserID(CmsApi.InstanceType.User)
         End Try
@@ -802,7 +802,7 @@ Public Class User
     Public Function GetFolderIdForCommunityUser(ByVal userId As Long) As Long
         Try
             userAPI = UserApiInstance
-            Return userAPI.GetFolderIdForCommunityUser(userId)
+            Return userAPI.EkUserRef.GetFolderIdForCommunityUser(userId)
         Finally
             restoreActualUserID(CmsApi.InstanceType.User)
         End Try
@@ -815,7 +815,7 @@ Public Class User
     Public Function IsUserNameAvailable(ByVal userName As String) As Boolean
         Try
             userAPI = UserApiInstance
-            Return userAPI.IsUserNameAvailable(userName)
+            Return userAPI.EkUserRef.IsUserNameAvailable(userName)
         Finally
             restoreActualUserID(CmsApi.InstanceType.User)
         End Try
