@@ -244,6 +244,7 @@ namespace Jallavik.Cms.Search.Strategies
             Crawler.DeleteRegExAlias(id);
         }
 
+#if REGEX_ALIAS_BY_SITE_AND_EXPRESSION
         /// <summary>
         /// Informs the crawler to perform the Delete RegEx alias - by siteId and by Expression
         /// </summary>
@@ -256,6 +257,7 @@ namespace Jallavik.Cms.Search.Strategies
             // delete forms must be kept, because the base strategy may raise either one.
             Crawler.DeleteRegExAlias(siteId, expression);
         }
+#endif
 
         /// <summary>
         /// Informs the crawler to perform the Update RegEx Alias
