@@ -389,7 +389,7 @@ Partial Public Class JallavikPersonalizationProvider
                 ' GetBytes with a Nothing buffer returns the field length without copying any
                 ' data.
                 Dim dataSize As Integer = CInt(reader.GetBytes(0, 0, Nothing, 0, 0))
-                Dim data As Byte() = New Byte(dataSize) {}
+                Dim data As Byte() = New Byte(dataSize - 1) {}
                 reader.GetBytes(0, 0, data, 0, dataSize)
                 Return data
             End If
