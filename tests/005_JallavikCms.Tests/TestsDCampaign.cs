@@ -48,9 +48,11 @@ namespace Jallavik.Cms.BusinessObjects.Tests
 
                 Assert.Contains("href=\"http://127.0.0.1:8080/lp/spring?x=1&amp;calltoaction_id=42&amp;calltoaction_title=Spring+sale&amp;utm_source=mail&amp;utm_medium=news+letter&amp;utm_term=&amp;utm_content=&amp;utm_campaign=&amp;urlreferrer=http%3a%2f%2f127.0.0.1%2fa+b\"", html);
                 Assert.Contains("<button title=\"Buy now\">Buy now</button>", html);
-                // The names of the first version give the same html; no version set gives none.
+                // Every name of the first version, and no version set, give the same html; another
+                // version, or no call to action, gives none.
                 Assert.Equal(html, renderer.Render("Latest", true));
-                Assert.Equal(string.Empty, renderer.Render("NotSet", false));
+                Assert.Equal(html, renderer.Render("NotSet", true));
+                Assert.Equal(string.Empty, renderer.Render("2", true));
                 Assert.Equal(string.Empty, renderer.Render("none", false));
             }
             finally

@@ -8,9 +8,10 @@ namespace Jallavik.Cms.CampaignManagement
         Version1 = 1,
 
         /// <summary>
-        /// No version given by the caller (the framework manager's default).
+        /// No version given by the caller (the framework manager's default), which leaves the choice
+        /// to the service: the first version, the only one there is.
         /// </summary>
-        NotSet = 0,
+        NotSet = Version1,
 
         /// <summary>
         /// The first version, under the name the embed manager and its web API URL (version=1) use.
