@@ -12,6 +12,10 @@ using Jallavik.Cms.Contracts.Common;
 using Jallavik.Cms.Contracts.ContentWorkflow;
 using Jallavik.Cms.Organization;
 using Xunit;
+
+// The tests run one at a time: two of them create application domains, which Mono 6.8 does not
+// always survive beside other tests running.
+[assembly: CollectionBehavior(DisableTestParallelization = true)]
 using ContentManager = Jallavik.Cms.BusinessObjects.Content.Content;
 using MenuItemData = Jallavik.Cms.Organization.MenuItemData;
 
@@ -39,16 +43,10 @@ namespace Jallavik.Cms.BusinessObjects.Tests
         public void TargetingRulesAreEvaluatedAgainstTheRequestAndTheServersUtcClock()
         {
             var setup = new AppDomainSetup { ApplicationBase = AppDomain.CurrentDomain.BaseDirectory, ConfigurationFile = AppDomain.CurrentDomain.SetupInformation.ConfigurationFile };
+            // The domain stays until the process ends, like the site's in TestsARegistrations.
             AppDomain requestDomain = AppDomain.CreateDomain("request", null, setup);
-            try
-            {
-                var probe = (RequestRuleProbe)requestDomain.CreateInstanceAndUnwrap(typeof(RequestRuleProbe).Assembly.FullName, typeof(RequestRuleProbe).FullName);
-                Assert.Equal(new[] { true, false, true, true, false, true, false, true, false }, probe.Evaluate());
-            }
-            finally
-            {
-                AppDomain.Unload(requestDomain);
-            }
+            var probe = (RequestRuleProbe)requestDomain.CreateInstanceAndUnwrap(typeof(RequestRuleProbe).Assembly.FullName, typeof(RequestRuleProbe).FullName);
+            Assert.Equal(new[] { true, false, true, true, false, true, false, true, false }, probe.Evaluate());
         }
 
         [Fact]
