@@ -5,10 +5,6 @@ using System.Data.Common;
 using System.Data.SqlClient;
 using System.Web;
 using Jallavik.Cms.Common;
-using Jallavik.Cms.Compatibility;
-using Jallavik.Cms.Framework.Settings.Currency;
-using Jallavik.Cms.Settings.Shipping;
-using Jallavik.Cms.Settings.Tax;
 
 namespace Jallavik.Cms.Commerce.Data
 {
@@ -733,7 +729,7 @@ namespace Jallavik.Cms.Commerce.Data
 
             // When the request asks for any language, the default content language is used for
             // entry text.
-            int entryLanguage = (this.m_objRI.ContentLanguage == ContentAPI.AnyLanguage) ?
+            int entryLanguage = (this.m_objRI.ContentLanguage == EkConstants.ALL_CONTENT_LANGUAGES) ?
                 this.m_objRI.DefaultContentLanguage : this.m_objRI.ContentLanguage;
 
             try
