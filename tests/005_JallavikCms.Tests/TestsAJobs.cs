@@ -12,13 +12,8 @@ using Jallavik.Cms.Contracts.Common;
 using Jallavik.Cms.Contracts.ContentWorkflow;
 using Jallavik.Cms.Organization;
 using Xunit;
-
 using ContentManager = Jallavik.Cms.BusinessObjects.Content.Content;
 using MenuItemData = Jallavik.Cms.Organization.MenuItemData;
-
-// The tests run one at a time: some of them create application domains, which Mono 6.8 does not
-// always survive beside other tests running.
-[assembly: CollectionBehavior(DisableTestParallelization = true)]
 
 namespace Jallavik.Cms.BusinessObjects.Tests
 {
