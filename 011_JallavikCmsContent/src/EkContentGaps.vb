@@ -25,11 +25,12 @@ Partial Public Class EkContent
         Return New EkContentRW(m_RequestInfo).AddContentv2_0(ContObj)
     End Function
 
-    ''' <summary>Hands the content (in the request's language) to the subscription notification queue.</summary>
-    Private Sub NotifySubscriptionSubsystem(ByVal contentId As Long)
-        If m_RequestInfo.DisableWebAlerts Then Return
+    ''' <summary>Hands the content (in the request's language) to the subscription notification queue; False when web alerts are off.</summary>
+    Public Function NotifySubscriptionSubsystem(ByVal contentId As Long) As Boolean
+        If m_RequestInfo.DisableWebAlerts Then Return False
         Call New EkContentRW(m_RequestInfo).QueueSubscriptionNotification(contentId, m_RequestInfo.ContentLanguage)
-    End Sub
+        Return True
+    End Function
 
     ''' <summary>Stores the reply's file attachments (their names and paths) against the reply.</summary>
     Public Sub UpdateFileAttachments(ByVal reply As EkTask)
@@ -39,6 +40,16 @@ Partial Public Class EkContent
     Public Function GetFileAttachments(ByVal replyId As Long) As FileAttachment()
         Return New EkContentRW(m_RequestInfo).GetFileAttachments(replyId)
     End Function
+
+    ''' <summary>The user's (or, with groupId above 0, the group's) watch of the object.</summary>
+    Public Function GetWatch(ByVal targetId As Long, ByVal targetType As EkEnumeration.CMSObjectTypes, ByVal userId As Long, ByVal groupId As Long) As ObjectWatch
+        Return New EkContentRW(m_RequestInfo).GetWatch(targetId, targetType, userId, groupId)
+    End Function
+
+    ''' <summary>Sets the watch of the object to watchType; an unsubscribing type removes it.</summary>
+    Public Sub AddWatch(ByVal targetId As Long, ByVal targetType As EkEnumeration.CMSObjectTypes, ByVal userId As Long, ByVal groupId As Long, ByVal watchType As EkEnumeration.NotificationType)
+        Call New EkContentRW(m_RequestInfo).AddWatch(targetId, targetType, userId, groupId, watchType)
+    End Sub
 
     ''' <summary>Mails the users who watch the reply's topic (not its author) that a post was added.</summary>
     Public Sub NotifyWatchUsersforPost(ByVal reply As EkTask)
