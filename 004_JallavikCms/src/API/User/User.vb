@@ -767,10 +767,10 @@ Public Class User
     End Function
 
     ''' <summary>
-    ''' The permission lookup runs through ContentApiInstance. PermissionType defaults to User and
-    ''' PermissionRequest to None.
+    ''' The permission lookup runs through ContentApiInstance. PermissionType defaults to All and
+    ''' PermissionRequest to All.
     ''' </summary>
-    Public Function GetUserPermissions(ByVal Id As Long, ByVal ItemType As String, ByVal UserId As Long, ByVal UserGroupList As String, Optional ByVal PermissionType As EkContent.PermissionUserType = EkContent.PermissionUserType.User, Optional ByVal PermissionRequest As EkContent.PermissionRequestType = EkContent.PermissionRequestType.None) As UserPermissionData()
+    Public Function GetUserPermissions(ByVal Id As Long, ByVal ItemType As String, ByVal UserId As Long, ByVal UserGroupList As String, Optional ByVal PermissionType As EkContent.PermissionUserType = EkContent.PermissionUserType.All, Optional ByVal PermissionRequest As EkContent.PermissionRequestType = EkContent.PermissionRequestType.All) As UserPermissionData()
         Try
             userAPI = UserApiInstance
             Return ContentApiInstance.GetUserPermissions(Id, ItemType, UserId, UserGroupList, PermissionType, PermissionRequest)
@@ -793,7 +793,7 @@ Public Class User
     Public Sub UpdateMapCoordinate(ByVal userId As Long, ByVal latitude As Double, ByVal longitude As Double)
         Try
             userAPI = UserApiInstance
-            userAPI.UpdateMapCoordinate(userId, latitude, longitude)
+            userAPI.EkUserRef.UpdateMapCoordinate(userId, latitude, longitude)
         Finally
             restoreActualUserID(CmsApi.InstanceType.User)
         End Try
@@ -802,7 +802,7 @@ Public Class User
     Public Function GetFolderIdForCommunityUser(ByVal userId As Long) As Long
         Try
             userAPI = UserApiInstance
-            Return userAPI.GetFolderIdForCommunityUser(userId)
+            Return userAPI.EkUserRef.GetFolderIdForCommunityUser(userId)
         Finally
             restoreActualUserID(CmsApi.InstanceType.User)
         End Try
@@ -815,7 +815,7 @@ Public Class User
     Public Function IsUserNameAvailable(ByVal userName As String) As Boolean
         Try
             userAPI = UserApiInstance
-            Return userAPI.IsUserNameAvailable(userName)
+            Return userAPI.EkUserRef.IsUserNameAvailable(userName)
         Finally
             restoreActualUserID(CmsApi.InstanceType.User)
         End Try
