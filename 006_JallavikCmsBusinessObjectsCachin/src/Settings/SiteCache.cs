@@ -111,7 +111,8 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Settings
             return sortedVal;
         }
 
-        // The rest of the site service (EkSite): passed to the wrapped service, nothing cached.
+        // The rest of the site service (EkSite): passed to the wrapped service, nothing cached; an
+        // update of the site variables drops the cached dictionary of them.
         public LanguageData GetLanguageDataById(int Id) { return base.Service.GetLanguageDataById(Id); }
         public Hashtable GetSiteVariables() { return base.Service.GetSiteVariables(); }
         public Hashtable GetSiteVariables(bool FlushCache) { return base.Service.GetSiteVariables(FlushCache); }
@@ -119,7 +120,7 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Settings
         public SettingsData GetSiteSettings(long Id, bool flushcache) { return base.Service.GetSiteSettings(Id, flushcache); }
         public List<FolderData> GetSites() { return base.Service.GetSites(); }
         public List<FolderDomainData> GetMultiSiteList(bool RevertLinks) { return base.Service.GetMultiSiteList(RevertLinks); }
-        public void UpdateSiteVariables(long CallerId, Hashtable Items) { base.Service.UpdateSiteVariables(CallerId, Items); }
+        public void UpdateSiteVariables(long CallerId, Hashtable Items) { base.Service.UpdateSiteVariables(CallerId, Items); InvalidateCacheSegment(KeyPrefix); }
         public string CMSGetStatus() { return base.Service.CMSGetStatus(); }
         public string EncryptString(bool bEncrypt, string szText) { return base.Service.EncryptString(bEncrypt, szText); }
         public string GetEditorInternal() { return base.Service.GetEditorInternal(); }
