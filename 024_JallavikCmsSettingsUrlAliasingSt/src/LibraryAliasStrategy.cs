@@ -20,9 +20,8 @@ namespace Jallavik.Cms.Settings.UrlAliasing.Strategies
             if (true == aliasSettingsData.IsAliasingEnabled)
             {
                 IAliasGenerator generator = ObjectFactory.GetAliasGenerator(ObjectFactory.GetRequestInfoProvider().GetRequestInformation());
-                // The result is ignored, so the template update below runs whether or not the
-                // alias refresh succeeded.
-                bool formResult = generator.TargetModifed(libraryData.ContentId, libraryData.LanguageId, EkEnumeration.TargetType.Library);
+                // The template update below runs whether or not the alias refresh succeeded.
+                generator.TargetModifed(libraryData.ContentId, libraryData.LanguageId, EkEnumeration.TargetType.Library);
                 // Content aliases follow the library item's template, so it is refreshed for the
                 // same content id and language.
                 generator.UpdateContentTemplateForAliases(libraryData.ContentId, libraryData.LanguageId);

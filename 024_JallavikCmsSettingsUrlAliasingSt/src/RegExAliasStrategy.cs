@@ -30,11 +30,13 @@ namespace Jallavik.Cms.Settings.UrlAliasing.Strategies
             Context.Cache.Invalidate("regExAlias:" + id);
         }
 
+#if REGEX_ALIAS_BY_SITE_AND_EXPRESSION
         public override void OnAfterDeleteRegExAlias(long siteId, string expression, CmsEventArgs eventArgs)
         {
             base.OnAfterDeleteRegExAlias(siteId, expression, eventArgs);
             Context.Cache.Invalidate("regExAlias:" + siteId + "_" + expression);
         }
+#endif
     }
 
 }

@@ -34,7 +34,7 @@ namespace Jallavik.Cms.Settings.UrlAliasing.Strategies
                     {
                         // Each item is linked separately; a failed result does not stop the
                         // remaining items.
-                        bool formResult = generator.AssignedToSource(request.TaxonomyId, EkEnumeration.AliasRuleType.Taxonomy, taxonIDval, request.TaxonomyLanguage);
+                        generator.AssignedToSource(request.TaxonomyId, EkEnumeration.AliasRuleType.Taxonomy, taxonIDval, request.TaxonomyLanguage);
                     }
                 }
 
@@ -61,7 +61,7 @@ namespace Jallavik.Cms.Settings.UrlAliasing.Strategies
                     long taxonIDval = 0;
                     if (long.TryParse(taxonIDtoRemove, out taxonIDval))
                     {
-                        bool formResult = generator.RemovedFromSource(request.TaxonomyId, EkEnumeration.AliasRuleType.Taxonomy, taxonIDval, request.TaxonomyLanguage);
+                        generator.RemovedFromSource(request.TaxonomyId, EkEnumeration.AliasRuleType.Taxonomy, taxonIDval, request.TaxonomyLanguage);
                     }
                 }
 
@@ -78,7 +78,7 @@ namespace Jallavik.Cms.Settings.UrlAliasing.Strategies
                 IAliasGenerator generator = ObjectFactory.GetAliasGenerator(ObjectFactory.GetRequestInfoProvider().GetRequestInformation());
                 
                 // Only the updated language of the category is regenerated.
-                bool formResult = generator.SourceModified(taxonomyData.TaxonomyId, EkEnumeration.AliasRuleType.Taxonomy, taxonomyData.LanguageId);
+                generator.SourceModified(taxonomyData.TaxonomyId, EkEnumeration.AliasRuleType.Taxonomy, taxonomyData.LanguageId);
             }
         }
 
@@ -95,7 +95,7 @@ namespace Jallavik.Cms.Settings.UrlAliasing.Strategies
             {
                 IAliasGenerator generator = ObjectFactory.GetAliasGenerator(ObjectFactory.GetRequestInfoProvider().GetRequestInformation());
                 
-                bool formResult = generator.SourceDeleted(id, languageId, EkEnumeration.AliasRuleType.Taxonomy);
+                generator.SourceDeleted(id, languageId, EkEnumeration.AliasRuleType.Taxonomy);
 
             }
         }
@@ -113,10 +113,10 @@ namespace Jallavik.Cms.Settings.UrlAliasing.Strategies
                 IAliasGenerator generator = ObjectFactory.GetAliasGenerator(ObjectFactory.GetRequestInfoProvider().GetRequestInformation());
                 IAliasManager aliasManager = ObjectFactory.GetAliasManager(ObjectFactory.GetRequestInfoProvider().GetRequestInformation());
 
-                bool formResult = generator.TriggerFullRebuild(sourceId, EkEnumeration.AliasRuleType.Taxonomy, languageId);
+                generator.TriggerFullRebuild(sourceId, EkEnumeration.AliasRuleType.Taxonomy, languageId);
                 // A new id of 0 means no copy was produced, so only the source is rebuilt.
                 if (0 != newId)
-                    formResult = generator.TriggerFullRebuild(newId, EkEnumeration.AliasRuleType.Taxonomy, languageId);
+                    generator.TriggerFullRebuild(newId, EkEnumeration.AliasRuleType.Taxonomy, languageId);
             }
         }
     }

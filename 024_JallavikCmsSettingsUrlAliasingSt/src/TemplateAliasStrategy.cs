@@ -35,9 +35,8 @@ namespace Jallavik.Cms.Settings.UrlAliasing.Strategies
                 if (true == aliasSettingsData.IsAliasingEnabled
                     && true == aliasSettingsData.IsUserAliasingEnabled)
                 {
-                    // Only user-defined rules of the matching type are rebuilt; other rules stay
-                    // untouched.
-                    criteria.AddFilter(AliasRuleProperty.IsUserDefined, CriteriaFilterOperator.EqualTo, true);
+                    // Only rules of the matching type are rebuilt (rules hold no user-defined flag);
+                    // other rules stay untouched.
                     criteria.AddFilter( AliasRuleProperty.Type, CriteriaFilterOperator.EqualTo, EkEnumeration.AliasRuleType.User);
 
                     aliasRuleDataList = aliasRuleManager.GetList(criteria);
@@ -60,7 +59,6 @@ namespace Jallavik.Cms.Settings.UrlAliasing.Strategies
                 if (true == aliasSettingsData.IsAliasingEnabled
                     && true == aliasSettingsData.IsGroupAliasingEnabled)
                 {
-                    criteria.AddFilter(AliasRuleProperty.IsUserDefined, CriteriaFilterOperator.EqualTo, true);
                     criteria.AddFilter(AliasRuleProperty.Type, CriteriaFilterOperator.EqualTo, EkEnumeration.AliasRuleType.Group);
 
                     aliasRuleDataList = aliasRuleManager.GetList(criteria);

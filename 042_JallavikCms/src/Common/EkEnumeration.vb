@@ -988,8 +988,8 @@ Public Class EkEnumeration
         [Staging] = 9
         [Page] = 10
         [Templates] = 11
-        [UserProfile] = 12
-        [Community] = 13
+        [UserProfile] = User
+        [Community] = Group
     End Enum
     Public Enum WorkSpace
         User = 0
@@ -1532,7 +1532,7 @@ Public Class EkEnumeration
         [RefreshReport] = 6
         [MoveToArchiveDisplayOnly] = 7
         [ContentUnchanged] = 8
-        [Expire] = 9
+        [Expire] = Archive_Expire
         [Stop_Publish] = 10
         [UnpublishOnly] = 11
     End Enum
@@ -1997,7 +1997,7 @@ Public Class EkEnumeration
         [Automatic] = 15
         [DisplayCommunityGroup] = 16
         [DisplayCommunityMember] = 17
-        [Custom] = 18
+        [Custom] = Manual
     End Enum
     Public Enum UrlAliasingOrderBy
         None = 0
@@ -2116,8 +2116,8 @@ Public Class EkEnumeration
         [UserGroup] = 4
         [Users] = 5
         [CommunityGroup] = 6
-        [ContentItem] = 7
-        [EkItem] = 8
+        [ContentItem] = Content
+        [EkItem] = Content
         [Library] = 9
         [Community] = 10
     End Enum

@@ -24,7 +24,9 @@ namespace Jallavik.Cms.Settings.UrlAliasing.DataObjects
         Name,
         TargetTemplateSource,
         AliasPriority,
-        IsDeleted
+        IsDeleted,
+        // Another name of Type (the alias strategies filter rules by it).
+        RuleType = Type
 
     }
 }
