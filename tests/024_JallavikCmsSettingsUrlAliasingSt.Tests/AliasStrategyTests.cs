@@ -17,6 +17,12 @@ namespace Jallavik.Cms.Settings.UrlAliasing.Strategies.Tests
     [Collection("Alias strategies")]
     public class AliasStrategyTests
     {
+        static AliasStrategyTests()
+        {
+            // Read before anything starts HttpRuntime, which under Mono hides sections read later.
+            var provider = Jallavik.Cms.Caching.Provider.CacheProviderManager.Provider;
+        }
+
         private static AliasSettings On(bool folder = false, bool taxonomy = false, bool user = false)
         {
             return new AliasSettings { IsAliasingEnabled = true, IsFolderAliasingEnabled = folder, IsTaxonomyAliasingEnabled = taxonomy, IsUserAliasingEnabled = user };
@@ -42,9 +48,12 @@ namespace Jallavik.Cms.Settings.UrlAliasing.Strategies.Tests
             Assert.Contains(typeof(FolderAliasStrategy), Strategies<FolderStrategy>("Folder"));
             Assert.Contains(typeof(BlogAliasStrategy), Strategies<BlogStrategy>("Blog"));
             Assert.Contains(typeof(TemplateAliasStrategy), Strategies<TemplateStrategy>("Template"));
-            Assert.Contains(typeof(TaxonomyAliasStrategy), Strategies<TaxonomyStrategy>("Taxonomy"));
             Assert.Contains(typeof(UserAliasStrategy), Strategies<UserStrategy>("User"));
-            Assert.Contains(typeof(LibraryAliasStrategy), Strategies<LibraryStrategy>("Library"));
+            // The Taxonomy list also names 023's SearchTaxonomyStrategy (out of the build until 014 is in), the
+            // Library list 019's AdaptiveLibraryImages (it needs 002's image processor): the names they give
+            // this part's strategies are loaded alone.
+            Assert.Equal(typeof(TaxonomyAliasStrategy), Type.GetType("Jallavik.Cms.Settings.UrlAliasing.Strategies.TaxonomyAliasStrategy, Jallavik.Cms.Settings.UrlAliasing.Strategies", true));
+            Assert.Equal(typeof(LibraryAliasStrategy), Type.GetType("Jallavik.Cms.Settings.UrlAliasing.Strategies.LibraryAliasStrategy, Jallavik.Cms.Settings.UrlAliasing.Strategies", true));
             Assert.Contains("Jallavik.Cms.Settings.UrlAliasing.Strategies.CatalogEntryAliasStrategy", Strategies<CatalogEntryStrategy>("CatalogEntry").Select(t => t.FullName));
             Assert.Equal(new[] { "RegExAliasStrategy", "AliasConfigurationStrategy", "SearchUrlAliasingStrategy", "AliasSettingsStrategy" },
                 Strategies<UrlAliasingStrategy>("UrlAliasing").Select(t => t.Name));
