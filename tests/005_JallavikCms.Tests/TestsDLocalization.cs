@@ -90,5 +90,43 @@ namespace Jallavik.Cms.BusinessObjects.Tests
             Assert.Equal("<p>Short</p>", target.contentData.Teaser);
             Assert.Equal("A", target.contentData.Status);
         }
+
+        /// <summary>
+        /// Reads a localization job in an application domain of its own: the licence check reads
+        /// its settings through System.Web, which under Mono takes over the configuration of the
+        /// domain that the other tests read.
+        /// </summary>
+        public class JobReader : MarshalByRefObject
+        {
+            public string ReadAJob()
+            {
+                try
+                {
+                    new L10nManager(TestRequestInfo.Request()).GetJobByID(1);
+                    return "read";
+                }
+                catch (Exception ex)
+                {
+                    return ex.Message;
+                }
+            }
+        }
+
+        [Fact]
+        public void LocalizationJobsStayBehindTheTranslationLicence()
+        {
+            AppDomain domain = AppDomain.CreateDomain("TestsDLocalization", null, AppDomain.CurrentDomain.SetupInformation);
+            try
+            {
+                var reader = (JobReader)domain.CreateInstanceAndUnwrap(typeof(JobReader).Assembly.FullName, typeof(JobReader).FullName);
+
+                // No licence key is installed, so no job is read, started or cancelled.
+                Assert.EndsWith("- Translation", reader.ReadAJob());
+            }
+            finally
+            {
+                AppDomain.Unload(domain);
+            }
+        }
     }
 }
