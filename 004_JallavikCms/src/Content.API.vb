@@ -113,7 +113,7 @@ Partial Public Class ContentAPI
         ' This overload adds content with TryCheckIn as the add action and forwards CleanHtml.
         Return EkContentRef.AddContent("", "", "", "", ContentTitle, ContentComment, ContentHtml, SearchText, SummaryHTML, ContentLanguage, folderID, GoLive, EndDate, MetaInfoXML, 0, XmlID, TemplateID, CMSContentType.Content, CMSContentSubtype.Content, "", ContentAddAction.TryCheckIn, CleanHtml)
     End Function
-    Public Function AddContentWithMedia(ByVal ContentTitle As String, ByVal ContentComment As String, ByVal ContentHtml As String, ByVal SearchText As String, ByVal SummaryHtml As String, ByVal ContentLanguage As String, ByVal FolderId As Int64, ByVal GoLive As Object, ByVal EndDate As Object, ByVal assetdata() As Jallavik.Cms.Common.AssetUpdateData, ByVal MetaInfoXml As Object) As Long
+    Public Function AddContentWithMedia(ByVal ContentTitle As String, ByVal ContentComment As String, ByVal ContentHtml As String, ByVal SearchText As String, ByVal SummaryHtml As String, ByVal ContentLanguage As String, ByVal FolderId As Int64, ByVal GoLive As Object, ByVal EndDate As Object, ByVal assetdata() As Jallavik.Cms.AssetUpdateData, ByVal MetaInfoXml As Object) As Long
         Dim postedContent As HttpFileCollection = Nothing
 
         ' add all media files
@@ -256,7 +256,7 @@ Partial Public Class ContentAPI
             ' branch then work on the checked-in copy.
             EkContentRef().CheckIn(ContentId, "")
 
-            Dim sSiteVars As String = EkSiteRef().GetSiteVariables()
+            Dim sSiteVars As Hashtable = EkSiteRef().GetSiteVariables()
             Dim formVars As New Collection
             Dim FolderPreapprovalData As Collection = EkContentRef.GetFolderPreapprovalGroup(FolderId)
             ' A preapproval group of 0 or less skips task creation and submits the content for
@@ -650,7 +650,7 @@ Partial Public Class ContentAPI
             flags = EkLibraryRef.GetAllLBPaths("images")
             If (flags.Count <> 0) Then
                 ' loop thru collection of lb paths
-                For Each flag In flags
+                For Each flag As Object In flags
                     FileCount += 1
                 Next
             End If
@@ -660,7 +660,7 @@ Partial Public Class ContentAPI
             flags = EkLibraryRef.GetAllLBPaths("files")
             If (flags.Count <> 0) Then
                 ' loop thru collection of lb paths
-                For Each flag In flags
+                For Each flag As Object In flags
                     FileCount += 1
                 Next
             End If

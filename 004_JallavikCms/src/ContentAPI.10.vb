@@ -420,7 +420,7 @@ Partial Public Class ContentAPI
     ''' </summary>
     ''' <returns>BlogData Object</returns>
     ''' 
-    Public Function BlogObject(ByVal BlogID As Long, ByVal StartDate As Date) As Jallavik.Cms.Content.BlogData
+    Public Function BlogObject(ByVal BlogID As Long, ByVal StartDate As Date) As Jallavik.Cms.BlogData
         Return BlogObject(BlogID, StartDate, -1, Me.ContentLanguage)
     End Function
 
@@ -429,7 +429,7 @@ Partial Public Class ContentAPI
     ''' </summary>
     ''' <returns>BlogData Object</returns>
     ''' 
-    Public Function BlogObject(ByVal BlogID As Long) As Jallavik.Cms.Content.BlogData
+    Public Function BlogObject(ByVal BlogID As Long) As Jallavik.Cms.BlogData
         Return BlogObject(BlogID, Date.UtcNow, -1, Me.ContentLanguage)
     End Function
 
@@ -458,7 +458,7 @@ Partial Public Class ContentAPI
     ''' <param name="Postsvisible">Number of posts to be displayed.</param>
     ''' <returns>BlogData Object</returns>
     ''' 
-    Public Function BlogObject(ByVal BlogID As Long, ByVal StartDate As Date, ByVal Postsvisible As Integer, ByVal LanguageID As Integer) As Jallavik.Cms.Content.BlogData
+    Public Function BlogObject(ByVal BlogID As Long, ByVal StartDate As Date, ByVal Postsvisible As Integer, ByVal LanguageID As Integer) As Jallavik.Cms.BlogData
         Return BlogObject(BlogID, StartDate, Postsvisible, LanguageID, False)
     End Function
 
@@ -468,12 +468,12 @@ Partial Public Class ContentAPI
     ''' <param name="Postsvisible">Number of posts to be displayed.</param>
     ''' <param name="IncludeAnalytics">Whether to include number of views and comments per post.</param>
     ''' <returns>BlogData Object</returns>
-    Public Function BlogObject(ByVal BlogID As Long, ByVal StartDate As Date, ByVal Postsvisible As Integer, ByVal LanguageID As Integer, ByVal IncludeAnalytics As Boolean) As Jallavik.Cms.Content.BlogData
+    Public Function BlogObject(ByVal BlogID As Long, ByVal StartDate As Date, ByVal Postsvisible As Integer, ByVal LanguageID As Integer, ByVal IncludeAnalytics As Boolean) As Jallavik.Cms.BlogData
         Dim b As New BlogData
         Dim sDate As String = ""
         Try
             sDate = StartDate.Date.ToString
-            b = Me.EkContentRef.GetBlog(BlogID, sDate, Postsvisible, LanguageID, , , , IncludeAnalytics)
+            b = Me.EkContentRef.GetBlog(BlogID, sDate, Postsvisible, LanguageID, BlogStartDateRange.Day, 0, 0, IncludeAnalytics)
 
         Catch ex As Exception
             EkException.ThrowException(ex)
@@ -484,8 +484,8 @@ Partial Public Class ContentAPI
         Return (b)
     End Function
 
-    Public Function BlogObject(ByVal folder_data As Jallavik.Cms.FolderData) As Jallavik.Cms.Content.BlogData
-        Dim b As Content.BlogData = New Content.BlogData
+    Public Function BlogObject(ByVal folder_data As Jallavik.Cms.FolderData) As Jallavik.Cms.BlogData
+        Dim b As BlogData = New BlogData
         Dim info As Collection = New Collection
         Try
             info = Me.EkContentRef.GetBlogData(folder_data.Id)

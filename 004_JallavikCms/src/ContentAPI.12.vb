@@ -297,7 +297,7 @@ Partial Public Class ContentAPI
                     End If
                     ' write custom attributes to profile
                     If Not (userInfo.AttributeList Is Nothing) Then
-                        Dim ia As Jallavik.Cms.CustomAttributeData
+                        Dim ia As Jallavik.Cms.CustomAttribute
                         For Each ia In userInfo.AttributeList
                             Select Case ia.ValueType
                                 Case 5, 9

@@ -254,7 +254,7 @@ Partial Public Class ContentAPI
             ' True when the current user already watches this object. It drives the
             ' preselected option, the unsubscribe row and the submit button label below.
             result = watch.DoesExist
-            Dim EkSiteVariables As Collections.SortedList = EkSiteRef.GetSiteVariables()
+            Dim EkSiteVariables As Hashtable = EkSiteRef.GetSiteVariables()
             Dim l_sitepath As String = SitePath
             Dim ApplicationPath As String = AppPath
             ' Markup is produced only when the object was found and the user is signed in
@@ -266,7 +266,7 @@ Partial Public Class ContentAPI
                 If CDbl(CStr(EkSiteVariables("EnableMessaging"))) = 1 Then
                     emailEnabled = True
                 End If
-                Dim categories As CategoryData() = board.Categories
+                Dim categories As DiscussionCategory() = board.Categories
                 Dim forums As DiscussionForum() = board.Forums
 
                 If (addLinkTag) Then

@@ -18,7 +18,7 @@ Partial Public Class ContentAPI
         Dim db As DiscussionBoard
         Dim cref As Jallavik.Cms.Content.EkContent
         Dim ret As New StringBuilder()
-        Dim permdata As PermissionData = New Common.PermissionData
+        Dim permdata As PermissionData = New PermissionData
         Dim resultArray As New ArrayList
         Dim boolResult As Boolean = False
         Dim AddLinkTag As Boolean = True
@@ -61,10 +61,10 @@ Partial Public Class ContentAPI
                         resultArray = cref.GetModeratedTotals(boardID, False)
                     End If
                 End If
-                Dim cats As List(Of CategoryData)
+                Dim cats As DiscussionCategory()
                 cats = db.Categories
 
-                Dim forums As List(Of DiscussionBoardData)
+                Dim forums As DiscussionForum()
                 forums = db.Forums
                 If AddLinkTag Then
                     ret.Append("<link href=""" & sitePathValue & db.StyleSheet & """ rel=""stylesheet"" type=""text/css"" />")

@@ -105,7 +105,7 @@ Partial Public Class ContentAPI
                 htmOut.Append("</table>").Append(System.Environment.NewLine)
                 If UserId > 0 Then
                     Dim permCommon As ContentAPI.PermissionResultType = ContentAPI.PermissionResultType.Common
-                    Dim perm As ContentAPI.PermissionData = LoadPermissions(boardID, "folder", permCommon)
+                    Dim perm As PermissionData = LoadPermissions(boardID, "folder", permCommon)
 
                     If (perm.CanAddToImageLib = True) Then
                         bCanModerate = True

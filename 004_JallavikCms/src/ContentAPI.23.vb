@@ -14,8 +14,8 @@ Partial Public Class ContentAPI
     ''' month name, day, year, then time.
     ''' </summary>
     Private Function GetCultureSpecificDate(ByVal culturedate As Date) As String
-        Dim ArgCultureInfo As New Globalization.CultureInfo(Me.RequestInformationRef.UserCulture)
-        Dim ArgDateTimeFormatInfo As New Globalization.DateTimeFormatInfo
+        Dim ArgCultureInfo As New System.Globalization.CultureInfo(Me.RequestInformationRef.UserCulture)
+        Dim ArgDateTimeFormatInfo As New System.Globalization.DateTimeFormatInfo
         Dim day As String = ArgCultureInfo.DateTimeFormat.GetDayName(culturedate.DayOfWeek)
         ' MonthNames is zero-based, so January is index 0.
         Dim month As String = ArgCultureInfo.DateTimeFormat.MonthNames(culturedate.Month - 1)

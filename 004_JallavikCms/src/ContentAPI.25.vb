@@ -62,7 +62,7 @@ Partial Public Class ContentAPI
         ' The input comes back unchanged in preview mode, for anonymous users (UserId not above
         ' 0), and whenever building or rendering the toolbar throws, since the Catch is empty.
         Dim strValue As String = Html
-        Dim tb As EkWebMenu
+        Dim tb As Object
 
         Try
             If Not (RequestInformationRef.PreviewMode) Then

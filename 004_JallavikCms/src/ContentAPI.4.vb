@@ -229,10 +229,10 @@ Partial Public Class ContentAPI
     ''' </summary>
     ''' <param name="Id">Id of the Content item</param>
     ''' <param name="Preview">Whether or not you want the Preview (unPublished) version or the Approved (visible) version</param>
-    ''' <returns>Jallavik.Cms.Common.ContentData</returns>
+    ''' <returns>Jallavik.Cms.ContentData</returns>
     Public Function ShowContentById(ByVal Id As Long, ByVal Preview As Boolean, Optional ByVal Published As Boolean = False) As ContentData
         Dim SCB As Jallavik.Cms.Common.ShowContentBlock
-        Dim ctnt As Jallavik.Cms.Common.ContentData = Nothing
+        Dim ctnt As Jallavik.Cms.ContentData = Nothing
         Dim cms_content As Jallavik.Cms.Content.EkContent
         Dim xmlStruct As XmlConfigData = New XmlConfigData
 
@@ -242,7 +242,7 @@ Partial Public Class ContentAPI
             ' content is shown.
             SCB = cms_content.ShowContentv2_0(Id, Preview, Published)
             If IsNothing(SCB) = False Then
-                ctnt = New Jallavik.Cms.Common.ContentData()
+                ctnt = New Jallavik.Cms.ContentData()
                 'POPULATE Object PROPERTIES
                 ctnt.Id = SCB.ContentID
                 ctnt.LanguageId = SCB.ContentLanguage
@@ -273,7 +273,7 @@ Partial Public Class ContentAPI
             Else
                 ' When no block is found, an empty ContentData is returned rather than Nothing, so
                 ' callers get default property values instead of a null check.
-                ctnt = New Jallavik.Cms.Common.ContentData()
+                ctnt = New Jallavik.Cms.ContentData()
             End If
         Catch ex As Exception
             EkException.ThrowException(ex)

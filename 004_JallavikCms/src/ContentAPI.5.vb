@@ -329,7 +329,7 @@ Partial Public Class ContentAPI
 
         Dim contentcol As Jallavik.Cms.Common.EkContentCol
         Dim data() As ContentData = Nothing
-        Dim con As Jallavik.Cms.Content.ContentData = New ContentData
+        Dim con As Jallavik.Cms.ContentData = New ContentData
         Dim parms As Collection
         parms = New Collection
 

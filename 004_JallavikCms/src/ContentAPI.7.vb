@@ -76,7 +76,7 @@ Partial Public Class ContentAPI
             ' The new id is read back from the "LibraryID" entry only when this call returns
             ' False. If that entry is absent, the result stays 0 and libraryData.Id keeps its
             ' old value. A True result sets both to 0.
-            If EkLibraryRef.AddLibraryItemv2_0(pagedata, 0, CmsContentValidationEnum.Disabled) = False Then
+            If EkLibraryRef.AddLibraryItemv2_0(pagedata, 0) = False Then
                 If EkFunctions.DoesKeyExist(pagedata, "LibraryID") Then
 
                     libraryData.Id = pagedata("LibraryID")
@@ -115,7 +115,7 @@ Partial Public Class ContentAPI
     ''' <remarks>**OVERLOAD**</remarks>
     Public Overloads Sub UpdateLibraryItemByID(ByVal pagedata As Collection)
         Try
-            EkLibraryRef.UpdateLibraryItemByIDv2_0(pagedata, 0, CmsContentValidationEnum.Disabled)
+            EkLibraryRef.UpdateLibraryItemByIDv2_0(pagedata, 0)
         Catch ex As Exception
             EkException.ThrowException(ex)
         End Try
@@ -170,7 +170,7 @@ Partial Public Class ContentAPI
                     Next
 
                     pagedata.Add(LibraryMetadata_MetaCollection, "ContentMetadata")
-                    [lib].UpdateLibraryItemByIDv2_0(pagedata, 0, CmsContentValidationEnum.Disabled)
+                    [lib].UpdateLibraryItemByIDv2_0(pagedata, 0)
                 End If
             End If
         Catch ex As Exception
@@ -441,16 +441,16 @@ Partial Public Class ContentAPI
     End Function
 
     Private Function GetDatePattern(ByVal d As DateTime, Optional ByVal IsLongDatePattern As Boolean = False) As String
-        Dim nfo As Globalization.CultureInfo
+        Dim nfo As System.Globalization.CultureInfo
         Try
             ' ContentLanguage is read as a Windows culture id. If it is not numeric or not a
             ' known culture, the fallback is 1033, English (United States). Passing False
             ' ignores user overrides of the system culture settings.
-            nfo = New Globalization.CultureInfo(Convert.ToInt32(RequestInformationRef.ContentLanguage), False)
+            nfo = New System.Globalization.CultureInfo(Convert.ToInt32(RequestInformationRef.ContentLanguage), False)
         Catch
-            nfo = New Globalization.CultureInfo(1033, False)
+            nfo = New System.Globalization.CultureInfo(1033, False)
         End Try
-        Dim dtf As New Globalization.DateTimeFormatInfo
+        Dim dtf As New System.Globalization.DateTimeFormatInfo
         dtf = nfo.DateTimeFormat
         ' IIf evaluates both ToString calls, and only the chosen one is returned.
         Return CStr(IIf(IsLongDatePattern, d.ToString(dtf.LongDatePattern), d.ToString(dtf.ShortDatePattern)))

@@ -66,7 +66,7 @@ Partial Public Class ContentAPI
                     result(msgIndex - 1).Subject = CType(data.Item(msgIndex)("Subject"), String)
                     result(msgIndex - 1).LanguageId = CType(data.Item(msgIndex)("language"), Integer)
                     result(msgIndex - 1).Type = CType(data.Item(msgIndex)("Type"), Jallavik.Cms.Common.EkEnumeration.EmailMessageTypes)
-                    result(msgIndex - 1).DefaultMessage = CType(data.Item(msgIndex)("IsDefault"), Integer)
+                    result(msgIndex - 1).IsDefault = CType(data.Item(msgIndex)("IsDefault"), Integer)
                 Next
             Else
                 result = Nothing
@@ -239,7 +239,7 @@ Partial Public Class ContentAPI
                     updaterating.Rating = rating
                     updaterating = EkContentRef.UpdateContentReview(updaterating)
                 Else
-                    ratingid = CType(AddContentRating(contentID, visitorid, rating, review, Not (moderate)), Integer)
+                    ratingid = CType(EkContentRef.ContentRatingAddRating(contentID, visitorid, rating, review, Not (moderate)), Integer)
                 End If
 
                 Dim ConfirmMsgXML As String = Replace(GetContentRating_Rating(contentID, scUniqueID, ShowMode, urlpath, urlparams, CustomParams), "<ratingid>", "<userrated>1</userrated><ratingid>")

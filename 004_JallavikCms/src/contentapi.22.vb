@@ -315,7 +315,7 @@ Partial Public Class ContentAPI
                 End If
             End If
         Catch ex As Exception
-            Me.EkException.ThrowException(ex)
+            EkException.ThrowException(ex)
         End Try
         Return sb.ToString
     End Function

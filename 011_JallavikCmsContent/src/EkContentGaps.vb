@@ -26,7 +26,7 @@ Partial Public Class EkContent
     End Function
 
     ''' <summary>Hands the content (in the request's language) to the subscription notification queue.</summary>
-    Private Sub NotifySubscriptionSubsystem(ByVal contentId As Long)
+    Public Sub NotifySubscriptionSubsystem(ByVal contentId As Long)
         If m_RequestInfo.DisableWebAlerts Then Return
         Call New EkContentRW(m_RequestInfo).QueueSubscriptionNotification(contentId, m_RequestInfo.ContentLanguage)
     End Sub

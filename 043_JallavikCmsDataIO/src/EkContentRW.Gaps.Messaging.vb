@@ -262,8 +262,8 @@ Partial Public Class EkContentRW
         Return "ISNULL(folder_id, -1) = ISNULL(@folder, -1) AND ISNULL(content_id, -1) = ISNULL(@content, -1) AND ISNULL(user_id, -1) = ISNULL(@user, -1) AND ISNULL(usergroup_id, -1) = ISNULL(@group, -1)"
     End Function
 
-    ''' <summary>Adds a permission row from the Hashtable GetItemPermissions gives (its flags by name).</summary>
-    Public Function AddItemPermission(ByVal row As Hashtable) As Boolean
+    ''' <summary>Adds a permission row from a Hashtable (as GetItemPermissions gives) or a keyed Collection (its flags by name).</summary>
+    Public Function AddItemPermission(ByVal row As Object) As Boolean
         Dim parameters As New List(Of Object)
         PermissionRow(row, parameters)
         Dim columns As New List(Of String)
