@@ -99,23 +99,11 @@ Partial Public Class EkContent
 #Region "Subscription messages"
     ''' <summary>Every subscription email message, each a Collection: ID, Name, Subject, Text, language, Type, IsDefault.</summary>
     Public Function GetAllSubscriptionMessages() As Collection
-        Return MessageRows(SubscriptionMessages(Nothing, False))
+        Return MessageRows(SubscriptionMessages(Nothing))
     End Function
 
     Public Function GetSubscriptionMessagesByType(ByVal type As EkEnumeration.EmailMessageTypes) As Collection
-        Return MessageRows(SubscriptionMessages(type, False))
-    End Function
-
-    ''' <summary>The default messages of the type.</summary>
-    Public Function GetDefaultSubscriptionMessage(ByVal type As EkEnumeration.EmailMessageTypes) As EmailMessageData()
-        Return SubscriptionMessages(type, True).ToArray()
-    End Function
-
-    ''' <summary>The message of that id, or Nothing.</summary>
-    Public Function GetSubscriptionMessage(ByVal id As Long) As EmailMessageData
-        Dim criteria As New Criteria(Of EmailMessageProperty) With {.PagingInfo = New PagingInfo(0)}
-        criteria.AddFilter(EmailMessageProperty.Id, CriteriaFilterOperator.EqualTo, id)
-        Return New EmailMessages(m_RequestInfo).GetEmailMessageList(criteria).FirstOrDefault()
+        Return MessageRows(SubscriptionMessages(type))
     End Function
 
     ''' <summary>Adds the message a Collection with the keys GetAllSubscriptionMessages gives carries.</summary>
@@ -131,11 +119,10 @@ Partial Public Class EkContent
         Call New EmailMessages(m_RequestInfo).DeleteEmailMessage(CLng(data("ID")))
     End Sub
 
-    ''' <summary>The messages (of the type, when one is given; only defaults, when asked), by title.</summary>
-    Private Function SubscriptionMessages(ByVal type As EkEnumeration.EmailMessageTypes?, ByVal defaultsOnly As Boolean) As List(Of EmailMessageData)
+    ''' <summary>The messages (of the type, when one is given), by title.</summary>
+    Private Function SubscriptionMessages(ByVal type As EkEnumeration.EmailMessageTypes?) As List(Of EmailMessageData)
         Dim criteria As New Criteria(Of EmailMessageProperty)(EmailMessageProperty.Title) With {.PagingInfo = New PagingInfo(0)}
         If type.HasValue Then criteria.AddFilter(EmailMessageProperty.Type, CriteriaFilterOperator.EqualTo, CInt(type.Value))
-        If defaultsOnly Then criteria.AddFilter(EmailMessageProperty.IsDefault, CriteriaFilterOperator.EqualTo, True)
         Return New EmailMessages(m_RequestInfo).GetEmailMessageList(criteria)
     End Function
 
