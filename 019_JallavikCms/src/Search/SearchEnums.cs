@@ -44,13 +44,15 @@ namespace Jallavik.Cms.Search
 		ImplicitOr = 1,
 		/// <summary>
 		/// The names the providers use: every term must match (And, AllKeywords, MatchAllWords; a
-		/// plain keyword, Normal or Include, is one of them), or any term (Or).
+		/// plain keyword, Normal or Include, is one of them; FreeText, the words as a user typed
+		/// them, which the WebSearch converter sends), or any term (Or).
 		/// </summary>
 		And = ImplicitAnd,
 		AllKeywords = ImplicitAnd,
 		MatchAllWords = ImplicitAnd,
 		Normal = ImplicitAnd,
 		Include = ImplicitAnd,
+		FreeText = ImplicitAnd,
 		Or = ImplicitOr,
 	}
 

@@ -1016,7 +1016,7 @@ namespace Jallavik.Cms.WebSearch
             tempSearchReqData.MultipleFolders = requestData.MultipleFolders;
             tempSearchReqData.OrderBy = requestData.OrderBy;
 
-            if (requestData.OrderDirection == Common.EkEnumeration.FolderOrderByDirection.Ascending)
+            if (requestData.OrderDirection == SearchData.WebSearchOrderByDirection.Ascending)
             {
                 tempSearchReqData.OrderDirection = "[a]";
             }

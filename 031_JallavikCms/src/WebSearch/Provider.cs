@@ -6,9 +6,10 @@ using System.Text.RegularExpressions;
 using System.Web;
 using System.Diagnostics;
 using System.Collections.Generic;
+using System.Configuration.Provider;
 
 using Jallavik.Cms.Common;
-using Jallavik.Cms.ObjectFactory;
+using static Jallavik.Cms.ObjectFactory;
 using Microsoft.Practices.EnterpriseLibrary.Data;
 using Jallavik.Cms.Search;
 using Jallavik.Cms.Search.Compatibility;
@@ -529,10 +530,10 @@ namespace Jallavik.Cms.WebSearch
                 searchReqData.CustomOrderBy = requestData.CustomOrderBy;
             }
             searchReqData.MultipleFolders = requestData.MultipleFolders;
-            searchReqData.CustomDirs = (string[])requestData.CustomDirs;
+            searchReqData.CustomDirs = requestData.CustomDirs;
             searchReqData.TaxOperator = requestData.TaxOperator;
             searchReqData._plainSearchText = requestData._plainSearchText;
-            if (requestData.OrderDirection == SearchData.OrderDirectionType.Ascending)
+            if (requestData.OrderDirection == SearchData.WebSearchOrderByDirection.Ascending)
             {
                 searchReqData.OrderDirection = "ASC";
             }
@@ -601,7 +602,7 @@ namespace Jallavik.Cms.WebSearch
             {
                 searchReqData.CustomOrderBy = requestData.CustomOrderBy;
             }
-            if (requestData.OrderDirection == SearchData.OrderDirectionType.Ascending)
+            if (requestData.OrderDirection == SearchData.WebSearchOrderByDirection.Ascending)
             {
                 searchReqData.OrderDirection = "ASC";
             }

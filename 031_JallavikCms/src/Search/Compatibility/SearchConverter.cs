@@ -8,6 +8,7 @@ using Jallavik.Cms.WebSearch;
 
 namespace Jallavik.Cms.Search.Compatibility
 {
+    using SearchData = WebSearch.SearchData;
     /// <summary>
     /// This class converts the older SearchRequestData and SearchResponseData objects to newer
     /// Search Criteria and Search Result Data objects.
@@ -73,7 +74,7 @@ namespace Jallavik.Cms.Search.Compatibility
         public AdvancedSearchCriteria Convert(string searchText)
         {
             AdvancedSearchCriteria criteria = new AdvancedSearchCriteria();
-            criteria.ExpressionTree = new Expressions.KeywordExpression(searchText, Expressions.KeywordMode.FreeText);
+            criteria.ExpressionTree = new Expressions.KeywordExpression(searchText, KeywordMode.FreeText);
             criteria.IncludeSuggestedResults = true;
             criteria.Permission = Permission.CreateCurrentUserPermission();
             criteria.ReturnProperties = GetReturnProperties(SearchData.SearchForType.Content);
@@ -1043,7 +1044,7 @@ namespace Jallavik.Cms.Search.Compatibility
                 // Otherwise the tag is matched with contains.
                 if (phrase.Contains("*")) // Keywords
                 {
-                    tagExpression = new Expressions.KeywordExpression(SearchContentProperty.Tags, phrase, Expressions.KeywordMode.FreeText);
+                    tagExpression = new Expressions.KeywordExpression(SearchContentProperty.Tags, phrase, KeywordMode.FreeText);
                 }
                 else // Tag Property
                 {
@@ -1474,24 +1475,24 @@ namespace Jallavik.Cms.Search.Compatibility
                 else if (metadata.MetaDataValue.ToString().Contains("*"))
                 {
                     Expressions.StringPropertyExpression prop = property as Expressions.StringPropertyExpression;
-                    if (prop == null)
+                    if (prop is null)
                     {
                         prop = SearchMetadataProperty.GetStringProperty(metadata.MetaName);
                     }
                     if (expressionTree == null)
                     {
-                        expressionTree = new Expressions.KeywordExpression(prop, (string)metadata.MetaDataValue, Expressions.KeywordMode.FreeText);
+                        expressionTree = new Expressions.KeywordExpression(prop, (string)metadata.MetaDataValue, KeywordMode.FreeText);
                     }
                     else
                     {
-                        expressionTree |= new Expressions.KeywordExpression(prop, (string)metadata.MetaDataValue, Expressions.KeywordMode.FreeText);
+                        expressionTree |= new Expressions.KeywordExpression(prop, (string)metadata.MetaDataValue, KeywordMode.FreeText);
                     }
                 }
                 // Must put String checks moved to last to prevent from returning String even though it is really an int or double etc.  Only need to check Equals, the default comparer. Everything else will return a String type.
                 else
                 {
                     Expressions.StringPropertyExpression prop = property as Expressions.StringPropertyExpression;
-                    if (prop == null)
+                    if (prop is null)
                     {
                         prop = SearchMetadataProperty.GetStringProperty(metadata.MetaName);
                     }
@@ -1583,7 +1584,7 @@ namespace Jallavik.Cms.Search.Compatibility
                 else
                 {
                     Expressions.StringPropertyExpression prop = property as Expressions.StringPropertyExpression;
-                    if (prop == null)
+                    if (prop is null)
                     {
                         prop = SearchMetadataProperty.GetStringProperty(metadata.MetaName);
                     }
@@ -1672,7 +1673,7 @@ namespace Jallavik.Cms.Search.Compatibility
                 else
                 {
                     Expressions.StringPropertyExpression prop = property as Expressions.StringPropertyExpression;
-                    if (prop == null)
+                    if (prop is null)
                     {
                         prop = SearchMetadataProperty.GetStringProperty(metadata.MetaName);
                     }
@@ -1761,7 +1762,7 @@ namespace Jallavik.Cms.Search.Compatibility
                 else
                 {
                     Expressions.StringPropertyExpression prop = property as Expressions.StringPropertyExpression;
-                    if (prop == null)
+                    if (prop is null)
                     {
                         prop = SearchMetadataProperty.GetStringProperty(metadata.MetaName);
                     }
@@ -1850,7 +1851,7 @@ namespace Jallavik.Cms.Search.Compatibility
                 else
                 {
                     Expressions.StringPropertyExpression prop = property as Expressions.StringPropertyExpression;
-                    if (prop == null)
+                    if (prop is null)
                     {
                         prop = SearchMetadataProperty.GetStringProperty(metadata.MetaName);
                     }
@@ -1950,7 +1951,7 @@ namespace Jallavik.Cms.Search.Compatibility
                 else
                 {
                     Expressions.StringPropertyExpression prop = property as Expressions.StringPropertyExpression;
-                    if (prop == null)
+                    if (prop is null)
                     {
                         prop = SearchMetadataProperty.GetStringProperty(metadata.MetaName);
                     }
@@ -2457,7 +2458,7 @@ namespace Jallavik.Cms.Search.Compatibility
             // IndexSearchOperator decides whether separate fields are ORed (the default) or ANDed.
             // Parts inside a single field are combined separately.
             bool orOperator = true;
-            if (request.IndexSearchOperator == SearchData.IndexSearchOperator.And)
+            if (request.IndexSearchOperator == SearchData.IndexSearchType.and)
             {
                 orOperator = false;
             }
@@ -2655,7 +2656,7 @@ namespace Jallavik.Cms.Search.Compatibility
                                 {
                                     searchField.Value = searchField.Value.Trim() + "*";
                                 }
-                                propertyExpress = new Expressions.KeywordExpression(SearchSmartFormProperty.GetStringProperty(searchField.XPath), searchField.Value, Expressions.KeywordMode.FreeText);
+                                propertyExpress = new Expressions.KeywordExpression(SearchSmartFormProperty.GetStringProperty(searchField.XPath), searchField.Value, KeywordMode.FreeText);
                                 AddPropertyToExpressionTree(ref expressionTree, propertyExpress, orOperator);
                                 break;
                             case SearchData.XMLSearchRangeType.ExactPhrase:
@@ -3044,7 +3045,7 @@ namespace Jallavik.Cms.Search.Compatibility
             {
                 // The default order is descending. Only the direction string set below can make it
                 // ascending.
-                order = new OrderData(PropertyMappings.OrderMap[orderBy], Expressions.OrderDirection.Descending);
+                order = new OrderData(PropertyMappings.OrderMap[orderBy], OrderDirection.Descending);
             }
             else
             {
@@ -3055,49 +3056,49 @@ namespace Jallavik.Cms.Search.Compatibility
                         if (PropertyMappings.ProductSearchPropertyMap.ContainsKey(metaname.ToLower()))
                         {
                             Expressions.PropertyExpression prop = PropertyMappings.ProductSearchPropertyMap[metaname.ToLower()];
-                            order = new OrderData(prop, Expressions.OrderDirection.Descending);
+                            order = new OrderData(prop, OrderDirection.Descending);
                         }
                         else
                         {
                             Expressions.PropertyExpression prop = GetCustomPropertyExpression(metaname);
-                            order = new OrderData(prop, Expressions.OrderDirection.Descending);
+                            order = new OrderData(prop, OrderDirection.Descending);
                         }
                         break;
                     case SearchData.SearchForType.User:
                         // A user sort name found in no map falls back to a custom metadata
                         // property, which replaces this default.
-                        order = new OrderData(PropertyMappings.OrderMap[orderBy], Expressions.OrderDirection.Descending);
+                        order = new OrderData(PropertyMappings.OrderMap[orderBy], OrderDirection.Descending);
                         if (PropertyMappings.UserSearchPropertyMap.ContainsKey(metaname.ToLower()))
                         {
                             Expressions.PropertyExpression prop = PropertyMappings.UserSearchPropertyMap[metaname.ToLower()];
-                            order = new OrderData(prop, Expressions.OrderDirection.Descending);
+                            order = new OrderData(prop, OrderDirection.Descending);
                         }
                         else if (PropertyMappings.UserSearchPropertyMap.ContainsKey(metaname.ToLower()))
                         {
                             Expressions.PropertyExpression prop = PropertyMappings.UserSearchPropertyMap[metaname.ToLower()];
-                            order = new OrderData(prop, Expressions.OrderDirection.Descending);
+                            order = new OrderData(prop, OrderDirection.Descending);
                         }
                         else if (PropertyMappings.GroupSearchPropertyMap.ContainsKey(metaname.ToLower()))
                         {
                             Expressions.PropertyExpression prop = PropertyMappings.GroupSearchPropertyMap[metaname.ToLower()];
-                            order = new OrderData(prop, Expressions.OrderDirection.Descending);
+                            order = new OrderData(prop, OrderDirection.Descending);
                         }
                         else
                         {
                             Expressions.PropertyExpression prop = GetCustomPropertyExpression(metaname);
-                            order = new OrderData(prop, Expressions.OrderDirection.Descending);
+                            order = new OrderData(prop, OrderDirection.Descending);
                         }
                         break;
                     default:
                         if (PropertyMappings.ContentSearchPropertyMap.ContainsKey(metaname.ToLower()))
                         {
                             Expressions.PropertyExpression prop = PropertyMappings.ContentSearchPropertyMap[metaname.ToLower()];
-                            order = new OrderData(prop, Expressions.OrderDirection.Descending);
+                            order = new OrderData(prop, OrderDirection.Descending);
                         }
                         else
                         {
                             Expressions.PropertyExpression prop = GetCustomPropertyExpression(metaname);
-                            order = new OrderData(prop, Expressions.OrderDirection.Descending);
+                            order = new OrderData(prop, OrderDirection.Descending);
                         }
                         break;
                 }
@@ -3107,7 +3108,7 @@ namespace Jallavik.Cms.Search.Compatibility
                 // Only "ascending" or "asc", in any case, switches to ascending order.
                 if (orderDirection.ToLower() == "ascending" || orderDirection.ToLower() == "asc")
                 {
-                    order.Direction = Expressions.OrderDirection.Ascending;
+                    order.Direction = OrderDirection.Ascending;
                 }
             }
             return new List<OrderData>(new OrderData[] { order });

@@ -1,7 +1,6 @@
 namespace Jallavik.Cms.WebSearch.SearchData
 {
     using System;
-    using Jallavik.Cms.API.Search;
 
     /// <summary>
     /// One field criterion for an XML index search; the string members start empty rather than

@@ -1,7 +1,6 @@
 namespace Jallavik.Cms.WebSearch.SearchData
 {
     using System;
-    using Jallavik.Cms.API.Search;
 
     /// <summary>
     /// Index search request that adds an XML configuration, an operator joining the field criteria,

@@ -1,5 +1,3 @@
-using Jallavik.Cms.API.Search;
-
 namespace Jallavik.Cms.WebSearch.SearchData
 {
     /// <summary>

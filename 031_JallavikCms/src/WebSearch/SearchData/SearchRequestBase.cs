@@ -2,7 +2,6 @@ namespace Jallavik.Cms.WebSearch.SearchData
 {
     using System;
     using System.Collections.Generic;
-    using Jallavik.Cms.API.Search;
 
     /// <summary>
     /// Common request settings for site search, covering text, folder scope, ordering, paging,

@@ -12,6 +12,7 @@ namespace Jallavik.Cms.WebSearch.SearchData
 		andnot = 3,
 		near = 4,
 		weighted = 5,
+		exact = 6,
 	}
 	/// <summary>
 	/// Lexogrpahical search sort fields.

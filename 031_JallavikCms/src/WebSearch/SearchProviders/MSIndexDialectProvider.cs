@@ -108,7 +108,7 @@ namespace Jallavik.Cms.WebSearch.SearchProviders
             SearchConverter converter = new SearchConverter();
             KeywordSearchCriteria criteria = converter.Convert(searchReqData);
             ISearchManager sm = ObjectFactory.GetSearchManager();
-            SearchResponseData searchResult = sm.Search(criteria);
+            var searchResult = sm.Search(criteria);
             resultCount = searchResult.PagingInfo.TotalRecords;
 
             if (searchResult.SuggestedResults != null)
