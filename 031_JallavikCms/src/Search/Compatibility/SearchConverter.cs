@@ -1139,7 +1139,9 @@ namespace Jallavik.Cms.Search.Compatibility
                             termHierarchy.Peek().Terms.Add(new OrOperator());
                             break;
                         case SearchData.MetaOperator.andnot:
-                            termHierarchy.Peek().Terms.Add(new AndNotOperator());
+                            // "and" then "not": the NOT pass wraps the next term, as no term
+                            // visitor walks an AndNotOperator.
+                            termHierarchy.Peek().Terms.AddRange(new Term[] { new AndOperator(), new NotOperator() });
                             break;
                     }
                 }
