@@ -473,7 +473,7 @@ namespace Jallavik.Cms.UrlAliasing
         /// </summary>
         private UrlAliasAutoData ConvertNewAliasToOld(AliasData aliasData)
         {
-            ContentManager ContentManager = ObjectFactory.GetContent(_RequestInfo);
+            IContentManager ContentManager = ObjectFactory.GetContent(_RequestInfo);
             UrlAliasAutoData UrlAliasAutoData = new UrlAliasAutoData();
             UrlAliasAutoData.Id = aliasData.Id;
             UrlAliasAutoData.AliasName = aliasData.Alias;

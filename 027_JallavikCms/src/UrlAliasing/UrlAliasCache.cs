@@ -10,15 +10,11 @@ using System.Collections;
 using System.Collections.Generic;
 
 using Jallavik.Cms;
-using Jallavik.Cms.Framework.UrlAliasing;
-using Jallavik.Cms.BusinessObjects.Context;
 using Jallavik.Cms.Common;
-using Jallavik.Cms.Common.EkUrlAliasDataKeys;
 using Jallavik.Cms.ConcurrentCollections;
 using Jallavik.Cms.Instrumentation;
 using Jallavik.Cms.Settings;
 using System.Linq;
-using Jallavik.Cms.Framework.Settings.UrlAliasing;
 
 namespace Jallavik.Cms.UrlAliasing
 {

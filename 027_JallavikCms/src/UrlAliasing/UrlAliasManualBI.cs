@@ -7,7 +7,6 @@ namespace Jallavik.Cms.UrlAliasing
     using Jallavik.Cms.Library;
     using Jallavik.Cms.PageBuilder;
     using Jallavik.Cms.Settings;
-    using Jallavik.Cms.Settings.QueryString;
     using Jallavik.Cms.Settings.UrlAliasing;
     using Jallavik.Cms.Settings.UrlAliasing.DataObjects;
     using Jallavik.Cms.Site;

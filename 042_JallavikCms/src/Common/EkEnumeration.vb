@@ -2139,6 +2139,8 @@ Public Class EkEnumeration
         SourceName = 2
         ' Members other parts use (numbers follow the last one above unless a member names its like)
         [Source] = 3
+        [Name] = 4
+        [Id] = 5
     End Enum
 
     Public Enum AutoAliasOrderBy

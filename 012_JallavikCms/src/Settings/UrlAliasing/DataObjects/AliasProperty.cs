@@ -30,6 +30,13 @@ namespace Jallavik.Cms.Settings.UrlAliasing.DataObjects
         /// <summary>
         /// The name the form manager uses for the alias text.
         /// </summary>
-        AliasName = Alias
+        AliasName = Alias,
+        ContentId = TargetId,
+        OriginalTargetId = TargetId,
+        /// <summary>
+        /// The state of the alias's target (027's manual alias lists filter on it); the alias DAL's
+        /// column map has no column for it.
+        /// </summary>
+        TargetState = 13
     }
 }

@@ -24,7 +24,9 @@ namespace Jallavik.Cms.Settings.UrlAliasing.DataObjects
         Name,
         TargetTemplateSource,
         AliasPriority,
-        IsDeleted
+        IsDeleted,
+        // The name 027's automatic alias facade uses for the rule's priority.
+        SortOrder = AliasPriority
 
     }
 }
