@@ -40,7 +40,15 @@ Partial Public Class EkContent
 
     ''' <summary>Adds a discussion board under the folder and gives its id; its categories are named in order.</summary>
     Public Function AddBoard(ByVal parentId As Long, ByVal name As String, ByVal title As String, ByVal requiresAuthentication As Boolean, ByVal styleSheet As String, ByVal categories As String()) As Long
-        Dim board As Collection = BoardFolder(parentId, name, title, styleSheet)
+        Return AddBoard(parentId, name, title, requiresAuthentication, styleSheet, categories, "", True, "")
+    End Function
+
+    ''' <summary>
+    ''' Adds a discussion board with its own XML configurations (a comma-separated id list) unless it
+    ''' inherits them, and its template (the parent's when none is named).
+    ''' </summary>
+    Public Function AddBoard(ByVal parentId As Long, ByVal name As String, ByVal title As String, ByVal requiresAuthentication As Boolean, ByVal styleSheet As String, ByVal categories As String(), ByVal xmlConfiguration As String, ByVal xmlInherited As Boolean, ByVal templateFileName As String) As Long
+        Dim board As Collection = BoardFolder(parentId, name, title, styleSheet, xmlConfiguration, xmlInherited, templateFileName)
         board.Add(True, "IsDiscussionBoard")
         board.Add(False, "CommentModerate")
         board.Add(requiresAuthentication, "CommentRequire")
@@ -51,7 +59,12 @@ Partial Public Class EkContent
 
     ''' <summary>Adds a forum to the board, in the category and place given, and gives its id.</summary>
     Public Function AddForum(ByVal boardId As Long, ByVal name As String, ByVal description As String, ByVal moderatePosts As Boolean, ByVal lockForum As Boolean, ByVal sortOrder As Integer, ByVal categoryId As Long) As Long
-        Dim forum As Collection = BoardFolder(boardId, name, description, "")
+        Return AddForum(boardId, name, description, moderatePosts, lockForum, sortOrder, categoryId, True)
+    End Function
+
+    ''' <summary>Adds a forum; xmlInherited False leaves it without the board's XML configurations.</summary>
+    Public Function AddForum(ByVal boardId As Long, ByVal name As String, ByVal description As String, ByVal moderatePosts As Boolean, ByVal lockForum As Boolean, ByVal sortOrder As Integer, ByVal categoryId As Long, ByVal xmlInherited As Boolean) As Long
+        Dim forum As Collection = BoardFolder(boardId, name, description, "", "", xmlInherited, "")
         forum.Add(True, "IsDiscussionForum")
         forum.Add(moderatePosts, "CommentModerate")
         forum.Add(lockForum, "LockForum")
@@ -61,10 +74,13 @@ Partial Public Class EkContent
         Return CLng(forum("FolderID"))
     End Function
 
-    ''' <summary>The folder settings a board or forum is added with: inherited XML, metadata and template.</summary>
-    Private Shared Function BoardFolder(ByVal parentId As Long, ByVal name As String, ByVal description As String, ByVal styleSheet As String) As Collection
-        Return New Collection From {{parentId, "ParentID"}, {name, "FolderName"}, {If(description, ""), "FolderDescription"}, {If(styleSheet, ""), "StyleSheet"},
-            {True, "XmlInherited"}, {False, "PublishPdfActive"}, {"", "TemplateFileName"}, {True, "viaAPI"}}
+    ''' <summary>The folder settings a board or forum is added with (metadata inherited).</summary>
+    Private Shared Function BoardFolder(ByVal parentId As Long, ByVal name As String, ByVal description As String, ByVal styleSheet As String, ByVal xmlConfiguration As String, ByVal xmlInherited As Boolean, ByVal templateFileName As String) As Collection
+        Dim folder As New Collection From {{parentId, "ParentID"}, {name, "FolderName"}, {If(description, ""), "FolderDescription"}, {If(styleSheet, ""), "StyleSheet"},
+            {xmlInherited, "XmlInherited"}, {False, "PublishPdfActive"}, {True, "viaAPI"}}
+        If Not xmlInherited AndAlso Not String.IsNullOrEmpty(xmlConfiguration) Then folder.Add(xmlConfiguration, "XmlConfiguration")
+        If Not String.IsNullOrEmpty(templateFileName) Then folder.Add(templateFileName, "TemplateFileName")
+        Return folder
     End Function
 
     ''' <summary>Deletes the forum (a folder of the board) as DeleteBoard deletes a board.</summary>

@@ -67,6 +67,17 @@ namespace Jallavik.Cms
         EnableTodoList,
         FolderId,
 
+        // The names 009's group lists use: the first four name members above, the rest follow them.
+        IsOpenEnrollment = Enroll,
+        CreatedUserId = CreatedUser,
+        EnableDistributeToSite = EnableDistribute,
+        AllowMembersToManageFolders = EnableMembersManageFolders,
+        EmailAddress = FolderId + 1,
+        EmailAccountName,
+        EmailPassword,
+        MemberCount,
+        Hidden,
+
         #endregion
     }
 }

@@ -11,6 +11,7 @@ namespace Jallavik.Cms
         /// The names the tag list callers use.
         /// </summary>
         Usage = TaggedCount,
-        Tag = Text
+        Tag = Text,
+        Relevance = TaggedCount
     }
 }

@@ -69,7 +69,18 @@ namespace Jallavik.Cms
         EnableCalendar,
         EnableTodoList,
         UserId,
-        UserName
+        UserName,
+
+        // The names 009's group lists use: the first four name members above, the rest follow them.
+        IsOpenEnrollment = Enroll,
+        CreatedUserId = CreatedUser,
+        EnableDistributeToSite = EnableDistribute,
+        AllowMembersToManageFolders = EnableMembersManageFolders,
+        EmailAddress = UserName + 1,
+        EmailAccountName,
+        EmailPassword,
+        MemberCount,
+        Hidden
         #endregion
     }
     #endregion

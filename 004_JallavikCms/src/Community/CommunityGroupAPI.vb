@@ -1290,7 +1290,7 @@ Public Class CommunityGroupAPI
     ''' <param name="groupId">The Identifier of the group for which to invite users</param>
     ''' <returns>Invitation Response object</returns>
     ''' <remarks>If NULL is returned, and an error is not thrown, then the request failed. If a value is returned, the user is added to the group or a join request was sent; otherwise the information can be retrieved as a Collection(Of Invitation) object.</remarks>
-    Public Function InviteUsers(ByVal invitationData As Common.InvitationSendRequestData, ByVal groupId As Long) As Collection(Of Invitation)
+    Public Function InviteUsers(ByVal invitationData As Jallavik.Cms.Common.InvitationSendRequestData, ByVal groupId As Long) As Collection(Of Invitation)
         Dim returnCollection As Collection(Of Invitation) = Nothing
         Dim recipientCollection As New ActionRecipientCollection()
         Dim request As GroupInvitation = Nothing
@@ -1374,7 +1374,7 @@ Public Class CommunityGroupAPI
         Return returnCollection
     End Function
 
-    Private Function ReplaceInviteTokens(ByVal stringToReplace As String, ByVal sendData As Common.InvitationSendRequestData, ByVal senderName As String, ByVal groupName As String) As String
+    Private Function ReplaceInviteTokens(ByVal stringToReplace As String, ByVal sendData As Jallavik.Cms.Common.InvitationSendRequestData, ByVal senderName As String, ByVal groupName As String) As String
         stringToReplace = Replace(stringToReplace, "@appOptionalText@", sendData.OptionalText, , , CompareMethod.Text)
         stringToReplace = Replace(stringToReplace, "@appSenderName@", senderName, , , CompareMethod.Text)
         stringToReplace = Replace(stringToReplace, "@appGroupName@", groupName, , , CompareMethod.Text)

@@ -293,7 +293,7 @@ namespace Jallavik.Cms.Community
                     {
                         foreach (FolderData folder in folders)
                         {
-                            if (folder.FolderType == (int)Jallavik.Cms.Common.FolderType.DiscussionBoard)
+                            if (folder.FolderType == (int)Jallavik.Cms.Common.EkEnumeration.FolderType.DiscussionBoard)
                             {
                                 return folder.Id;
                             }
@@ -1265,7 +1265,7 @@ namespace Jallavik.Cms.Community
                 invitation = new GroupInvitation(this.RequestInformation);
                 invitation.SenderId = this.RequestInformation.UserId;
                 invitation.GroupId = communityGroupId;
-                senderData = (UserData)new Jallavik.Cms.BusinessObjects.User.User(this.RequestInformation).GetItem(invitation.SenderId);
+                senderData = (UserData)ObjectFactory.GetUser(this.RequestInformation).GetItem(invitation.SenderId);
                 
                 // Get the group; it might be a hidden group, in which case we'll get a permission error.
                 CommunityGroupData communityGroupData = null;

@@ -120,7 +120,7 @@ namespace Jallavik.Cms.Community
                 {
                     recipients.RemoveAt(index);
                     var errorRequestItem = ActionRequest.GetNewActionRequest(this.RequestType) as T;
-                    errorRequestItem.Errors.Add(Errors.Invitation_RecipientIsColleague);
+                    errorRequestItem.Errors.Add(Community.Errors.Invitation_RecipientIsColleague);
 
                     errorRequests.Add(errorRequestItem);
                 }
@@ -168,20 +168,20 @@ namespace Jallavik.Cms.Community
         {
             if (this.Id == -1)
             {
-                throw new InvalidOperationException(Errors.Invitation_IdRequired);
+                throw new InvalidOperationException(Community.Errors.Invitation_IdRequired);
             }
             if (this.Recipient == null)
             {
-                throw new InvalidOperationException(Errors.Invitation_RecipientRequired);
+                throw new InvalidOperationException(Community.Errors.Invitation_RecipientRequired);
             }
             if (this.SenderId == -1)
             {
-                throw new InvalidOperationException(Errors.Invitation_SenderIdRequired);
+                throw new InvalidOperationException(Community.Errors.Invitation_SenderIdRequired);
             }
 
             if (ActionRequest.CanApproveRequest(this.RequestInformation, this.Recipient.UserId) == false)
             {
-                EkException.ThrowException(new InvalidPermissionException(Errors.Invitation_PermissionCannotAcceptInvitation));
+                EkException.ThrowException(new InvalidPermissionException(Community.Errors.Invitation_PermissionCannotAcceptInvitation));
             }
 
             // add each person to the other's friend list and then delete all of the invitations between them
@@ -208,7 +208,7 @@ namespace Jallavik.Cms.Community
             // exception and never the invitation.
             if (ActionRequest.CanViewActionRequest(requestInformation, senderId, recipientUserId) == false)
             {
-                EkException.ThrowException(new InvalidPermissionException(Errors.Invitation_PermissionCannotViewInvitation));
+                EkException.ThrowException(new InvalidPermissionException(Community.Errors.Invitation_PermissionCannotViewInvitation));
             }
 
             return requestItem;
@@ -225,7 +225,7 @@ namespace Jallavik.Cms.Community
             // An email recipient has no user id, so -1 is passed and only the sender can qualify
             // for viewing.
             if (ActionRequest.CanViewActionRequest(requestInformation, senderId, -1) == false) {
-                EkException.ThrowException(new InvalidPermissionException(Errors.Invitation_PermissionCannotViewInvitation));
+                EkException.ThrowException(new InvalidPermissionException(Community.Errors.Invitation_PermissionCannotViewInvitation));
             }
 
             return requestItem;

@@ -1,7 +1,6 @@
 using System;
 using System.Collections.ObjectModel;
 using Jallavik.Cms;
-using Jallavik.Cms.BusinessObjects.Context;
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Community.Data;
 using Jallavik.Cms.DataIO;
@@ -39,15 +38,15 @@ namespace Jallavik.Cms.Community
             // request fails here with an InvalidOperationException rather than partway through.
             if (this.Id == -1)
             {
-                throw new InvalidOperationException(Errors.Invitation_IdRequired);
+                throw new InvalidOperationException(Community.Errors.Invitation_IdRequired);
             }
             if (this.Recipient == null)
             {
-                throw new InvalidOperationException(Errors.Invitation_RecipientRequired);
+                throw new InvalidOperationException(Community.Errors.Invitation_RecipientRequired);
             }
             if (this.SenderId == -1)
             {
-                throw new InvalidOperationException(Errors.Invitation_SenderIdRequired);
+                throw new InvalidOperationException(Community.Errors.Invitation_SenderIdRequired);
             }
             // Any negative Id is rejected, including values other than -1 that passed the earlier
             // check; the message mentions the group even though Id is what is tested.
@@ -60,7 +59,7 @@ namespace Jallavik.Cms.Community
             // this point is rolled back.
             if (CanApproveJoinGroupRequest(this.RequestInformation, this.Recipient.UserId, this.GroupId) == false)
             {
-                EkException.ThrowException(new InvalidPermissionException(Errors.Invitation_PermissionCannotAcceptInvitation));
+                EkException.ThrowException(new InvalidPermissionException(Community.Errors.Invitation_PermissionCannotAcceptInvitation));
             }
 
             EkUser user = new EkUser(this.RequestInformation);
@@ -180,7 +179,7 @@ namespace Jallavik.Cms.Community
                 else
                 {
                     // if this person is a Member Admin, then the request can be approved.
-                    return userRW.IsARoleMember((int)Common.EkEnumeration.CmsRoleIds.EditMembers, requestInformation.CallerId, false);
+                    return userRW.IsARoleMember((int)EkEnumeration.CmsRoleIds.EditMembers, requestInformation.CallerId, false);
                 }
             }
             else

@@ -6,7 +6,6 @@ using System.Net.Mail;
 using Jallavik.Cms.Content;
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Community.Data;
-using Jallavik.Cms.Content.EventData.Args;
 using Jallavik.Cms.Notifications;
 using Jallavik.Cms.Site;
 
@@ -158,13 +157,13 @@ namespace Jallavik.Cms.Community
 
             if (String.IsNullOrEmpty(this.NonuserMessage) && String.IsNullOrEmpty(this.UserMessage))
             {
-                errors.Add(Errors.Invitation_MessageRequired);
+                errors.Add(Community.Errors.Invitation_MessageRequired);
             }
             // The backing fields are read directly here; they hold the same values as the
             // properties.
             if (String.IsNullOrEmpty(this.nonUserSubject) && String.IsNullOrEmpty(this.userSubject))
             {
-                errors.Add(Errors.Invitation_SubjectRequired);
+                errors.Add(Community.Errors.Invitation_SubjectRequired);
             }
 
             return errors.Count == 0;
@@ -178,7 +177,7 @@ namespace Jallavik.Cms.Community
             try {
                 // verify that the send email settings are defined.
                 if (this.RequestInformation.InvitationFromEmail == String.Empty) {
-                    EkException.WriteToEventLog(Errors.Invitation_InvitationFromEmailNotSet, System.Diagnostics.EventLogEntryType.Error);
+                    EkException.WriteToEventLog(Community.Errors.Invitation_InvitationFromEmailNotSet, System.Diagnostics.EventLogEntryType.Error);
                     return;
                 }
 
@@ -216,7 +215,7 @@ namespace Jallavik.Cms.Community
                 }
             } catch (Exception exception) {
                 // an invitation was sent, but there was an issue sending the email invitation.
-                EkException.ThrowException(new Exception(Errors.Invitation_ErrorEmailingInvite, exception));
+                EkException.ThrowException(new Exception(Community.Errors.Invitation_ErrorEmailingInvite, exception));
             }
         }
 

@@ -11,6 +11,13 @@ namespace Jallavik.Cms.Community
         All,
         FriendInvitation,
         JoinGroup,
-        GroupInvitation
+        GroupInvitation,
+
+        /// <summary>
+        /// The names 009's join-request and invitation code uses.
+        /// </summary>
+        GroupJoinRequest = JoinGroup,
+        GroupJoin = JoinGroup,
+        CommunityGroupRequest = GroupInvitation
     }
 }

@@ -10,6 +10,17 @@ namespace Jallavik.Cms
     [DataContract]
     public class TagData : CmsData<TagData>
     {
+        public TagData()
+        {
+        }
+
+        /// <summary>A new tag of that text in that language.</summary>
+        public TagData(string text, int languageId)
+        {
+            this.Text = text;
+            this.LanguageId = languageId;
+        }
+
         [DataMember]
         public string Text { get; set; }
 
@@ -416,6 +427,12 @@ namespace Jallavik.Cms
         public string SearchText { get; set; }
 
         public EkEnumeration.CommunityGroupSortBy SortBy { get; set; }
+
+        /// <summary>The direction of the list: ascending unless set (the group list's reading of the base class's text).</summary>
+        public new EkEnumeration.SortOrder SortOrder { get; set; }
+
+        /// <summary>Whether each group comes with the list of its administrators.</summary>
+        public bool ReturnAdminList { get; set; }
     }
 }
 
@@ -500,6 +517,8 @@ namespace Jallavik.Cms.Community
     [Serializable, DataContract]
     public class CommunityGroupCriteria : Criteria<CommunityGroupProperty>
     {
+        /// <summary>Whether each group comes with the list of its administrators.</summary>
+        public bool ReturnAdminList { get; set; }
     }
 
     [Serializable, DataContract]
@@ -523,6 +542,23 @@ namespace Jallavik.Cms
         {
             this.Admin = new UserData();
             this.Admins = new List<UserData>();
+        }
+
+        /// <summary>The group serialized as XML (as the other data classes give theirs); an empty string when that fails.</summary>
+        public string ToXmlString()
+        {
+            try
+            {
+                using (var stream = new System.IO.MemoryStream())
+                {
+                    new System.Xml.Serialization.XmlSerializer(typeof(CommunityGroupData)).Serialize(stream, this);
+                    return System.Text.Encoding.UTF8.GetString(stream.ToArray()).TrimStart('\uFEFF');
+                }
+            }
+            catch
+            {
+                return string.Empty;
+            }
         }
 
         /// <summary>The same value as <see cref="CmsData{T}.Id"/>, under its older name.</summary>

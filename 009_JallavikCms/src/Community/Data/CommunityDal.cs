@@ -1,3 +1,4 @@
+using System;
 using System.Data.Common;
 using Jallavik.Cms.Common;
 using Jallavik.Cms.DataIO;
@@ -38,6 +39,20 @@ namespace Jallavik.Cms.Community.Data
         {
             // The transaction is bound to this caller's request information.
             return CmsTransactionManager.BeginTransaction(this.RequestInformation);
+        }
+
+        /// <summary>
+        /// Writes the command's text and parameters to the debug output (debug builds' DALs call it
+        /// before they run a command).
+        /// </summary>
+        [System.Diagnostics.Conditional("DEBUG")]
+        public static void ShowSqlCommand(DbCommand command)
+        {
+            System.Diagnostics.Debug.WriteLine(command.CommandText, "SQL");
+            foreach (DbParameter parameter in command.Parameters)
+            {
+                System.Diagnostics.Debug.WriteLine(parameter.ParameterName + " = " + Convert.ToString(parameter.Value), "SQL");
+            }
         }
 
     }//end class

@@ -10,7 +10,6 @@ namespace Jallavik.Cms.Community.Data
 
     using Jallavik.Cms;
     using Jallavik.Cms.Common;
-    using Jallavik.Cms.Common.EkMacros;
 
     public class TagDal : Jallavik.Cms.Community.Data.CommunityDal
     {
