@@ -82,7 +82,7 @@ namespace Jallavik.Cms.Framework.UI
         /// <summary>
         /// Configuration Service 
         /// </summary>
-        private static Interfaces.Context.IUiConfigurationService ConfigurationService
+        private static IUiConfigurationService ConfigurationService
         {
             get
             {
@@ -91,7 +91,7 @@ namespace Jallavik.Cms.Framework.UI
                 var simpleCache = ServiceFactory.CreateCacheService();
                 const string UiConfigurationCacheKey = "urn:Jallavik:Registration:Javascript:ConfigurationService";
 
-                var configurationService = simpleCache.Get<Interfaces.Context.IUiConfigurationService>(UiConfigurationCacheKey);
+                var configurationService = simpleCache.Get<IUiConfigurationService>(UiConfigurationCacheKey);
 
                 if (configurationService == null)
                 {

@@ -10,9 +10,6 @@ namespace Jallavik.Cms.Framework.UI
     using System.Web;
     using System.Web.UI;
 
-    using global::Jallavik.Cms.Framework.JavaScript;
-    using global::Jallavik.Cms.Framework.Services;
-    using global::Jallavik.Cms.Framework.Services.UiConfiguration;
 
     /// <summary>
     /// Defines known packages of JavaScript, CSS and other files and how to register 
@@ -1149,7 +1146,7 @@ namespace Jallavik.Cms.Framework.UI
                             // The existence check maps the virtual path to a physical file, so it
                             // needs a live HttpContext and runs once per candidate each time the
                             // component is registered.
-                            if (File.Exists(HttpContext.Current.Server.MapPath(string.Format(JS, item))))
+                            if (System.IO.File.Exists(HttpContext.Current.Server.MapPath(string.Format(JS, item))))
                             {
                                 path = string.Format(JS, item);
                                 break;

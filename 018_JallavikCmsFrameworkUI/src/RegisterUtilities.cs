@@ -274,8 +274,8 @@ namespace Jallavik.Cms.Framework.UI
             {
                 isRegistered = false;
                 // Removes any empty leftover before setting, so Set never meets an existing entry.
-                cacheService.Remove(cacheKey.AbsoluteUri, CacheLifetime.DateTimeContext);
-                cacheService.Set<String>(cacheKey.AbsoluteUri, "true", CacheLifetime.DateTimeContext);
+                cacheService.Remove(cacheKey.AbsoluteUri, CacheLifetime.Request);
+                cacheService.Set<String>(cacheKey.AbsoluteUri, "true", CacheLifetime.Request);
             }
 
 
@@ -570,7 +570,7 @@ namespace Jallavik.Cms.Framework.UI
                 case CacheScope.Request:
                     var cmsCntSvc = ServiceFactory.CreateCmsContextService();
                     var cacheService = ServiceFactory.CreateCacheService();
-                    cacheService.Set<string>(cacheKey.AbsoluteUri, cacheString, CacheLifetime.DateTimeContext);
+                    cacheService.Set<string>(cacheKey.AbsoluteUri, cacheString, CacheLifetime.Request);
                     break;
 
                 case CacheScope.Runtime:
