@@ -12,7 +12,7 @@ namespace Jallavik.Cms.BusinessObjects.Tests
         /// <summary>
         /// The site's ObjectFactory, configured from 029's Web.config (the application configuration
         /// of a domain of its own, as the site runs it), hands out a class of 005 from each getter
-        /// whose interface a class of 005 implements. The site fills a request's information from
+        /// whose interface a class of 005 implements, or the cache of 006 that holds one. The site fills a request's information from
         /// the HTTP request and SQL Server; neither is here, so the copy of Web.config the domain
         /// reads maps only the request information provider to the tests' one.
         /// </summary>
@@ -87,6 +87,12 @@ namespace Jallavik.Cms.BusinessObjects.Tests
                 try
                 {
                     object handedOut = getter.Invoke(null, null);
+                    // A cached object (006) hands the calls on to the business object it holds.
+                    PropertyInfo service = handedOut == null ? null : handedOut.GetType().GetProperty("Service", BindingFlags.Instance | BindingFlags.NonPublic);
+                    if (service != null && !classes.Contains(handedOut.GetType()))
+                    {
+                        handedOut = service.GetValue(handedOut, null);
+                    }
                     if (handedOut != null && classes.Contains(handedOut.GetType()))
                     {
                         found.Add(getter.ReturnType.FullName + " -> " + handedOut.GetType().FullName);
