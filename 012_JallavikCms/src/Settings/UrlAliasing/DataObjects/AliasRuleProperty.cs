@@ -25,6 +25,8 @@ namespace Jallavik.Cms.Settings.UrlAliasing.DataObjects
         TargetTemplateSource,
         AliasPriority,
         IsDeleted,
+        // Another name of Type (the alias strategies filter rules by it).
+        RuleType = Type,
         // The name 027's automatic alias facade uses for the rule's priority.
         SortOrder = AliasPriority
 
