@@ -1,4 +1,8 @@
+using System;
 using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using System.Reflection;
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Search.Contracts;
 
@@ -50,6 +54,65 @@ namespace Jallavik.Cms.Search.Strategies.Tests
             else
             {
                 base.StartIncrementalCrawl(isDelayed, crawlType, ignoreFlags);
+            }
+        }
+    }
+
+    /// <summary>
+    /// A domain configured by 029's Web.config, as the site is. The site fills a request's
+    /// information from the HTTP request and SQL Server; neither is here, so the copy of
+    /// Web.config the domain reads maps the request information provider to the tests' one.
+    /// </summary>
+    public sealed class SiteDomain : IDisposable
+    {
+        private const string SiteProvider = "Jallavik.Cms.BusinessObjects.RequestInformationManager, Jallavik.Cms.ObjectFactory";
+
+        private readonly string configFile = Path.Combine(Path.GetTempPath(), "023-site-" + Guid.NewGuid().ToString("N") + ".config");
+
+        public readonly SiteStrategyLists Lists;
+
+        public SiteDomain()
+        {
+            string baseDirectory = AppDomain.CurrentDomain.BaseDirectory;
+            string webConfig = File.ReadAllText(Path.Combine(baseDirectory, "../../../../../029_JallavikCmsUXSiteWeb/Web.config"));
+            File.WriteAllText(this.configFile, webConfig.Replace(SiteProvider, typeof(TestRequestInfoProvider).FullName + ", " + typeof(TestRequestInfoProvider).Assembly.GetName().Name));
+            // The domain stays until the process ends: Mono 6.8 may crash unloading a domain whose timers still run.
+            AppDomain site = AppDomain.CreateDomain("site", null, new AppDomainSetup { ApplicationBase = baseDirectory, ConfigurationFile = this.configFile });
+            this.Lists = (SiteStrategyLists)site.CreateInstanceAndUnwrap(typeof(SiteStrategyLists).Assembly.FullName, typeof(SiteStrategyLists).FullName);
+        }
+
+        public void Dispose()
+        {
+            File.Delete(this.configFile);
+        }
+    }
+
+    /// <summary>
+    /// Builds 019's strategy lists in the domain it runs in. The parts that the site's container
+    /// names load from their own build output, as the site's bin folder holds them all.
+    /// </summary>
+    public class SiteStrategyLists : MarshalByRefObject
+    {
+        public SiteStrategyLists()
+        {
+            string root = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../.."));
+            AppDomain.CurrentDomain.AssemblyResolve += (sender, args) =>
+            {
+                string file = new AssemblyName(args.Name).Name + ".dll";
+                return Directory.GetDirectories(root).Select(part => Path.Combine(part, "src", "bin", "Debug", "net48", file)).Where(File.Exists).Select(Assembly.LoadFrom).FirstOrDefault();
+            };
+        }
+
+        /// <summary>A failure comes back as its text: Unity's exceptions do not cross domains.</summary>
+        public string[] TypeNames(string objectName)
+        {
+            try
+            {
+                return ObjectFactory.GetStrategyList<object>(objectName).Select(s => s == null ? null : s.GetType().FullName).ToArray();
+            }
+            catch (Exception e)
+            {
+                throw new InvalidOperationException(objectName + ": " + e);
             }
         }
     }

@@ -19,22 +19,31 @@ namespace Jallavik.Cms.Search.Strategies.Tests
         {
             var lists = new[]
             {
-                Tuple.Create("Tag", "SearchTagStrategy"),
-                Tuple.Create("Forum", "SearchForumStrategy"),
-                Tuple.Create("WebEvent", "SearchWebEventStrategy"),
-                Tuple.Create("MetaData", "SearchMetaDataStrategy"),
-                Tuple.Create("XmlConfiguration", "SearchXmlConfigurationStrategy"),
-                Tuple.Create("CustomProperty", "SearchCustomPropertyStrategy"),
-                Tuple.Create("Permission", "SearchPermissionStrategy"),
-                Tuple.Create("UserCustomProperty", "SearchUserPropertyStrategy"),
+                Tuple.Create("Content", "Jallavik.Cms.Search.Strategies.SearchContentStrategy"),
+                Tuple.Create("Folder", "Jallavik.Cms.Search.Strategies.SearchFolderStrategy"),
+                Tuple.Create("Blog", "Jallavik.Cms.Search.Strategies.SearchBlogStrategy"),
+                Tuple.Create("Forum", "Jallavik.Cms.Search.Strategies.SearchForumStrategy"),
+                Tuple.Create("Template", "Jallavik.Cms.Search.Strategies.SearchTemplateStrategy"),
+                Tuple.Create("User", "Jallavik.Cms.Search.Strategies.SearchUserStrategy"),
+                Tuple.Create("CatalogEntry", "Jallavik.Cms.Search.Strategies.SearchCatalogEntryStrategy"),
+                Tuple.Create("UrlAliasing", "Jallavik.Cms.Search.Strategies.SearchUrlAliasingStrategy"),
+                Tuple.Create("CommunityGroup", "Jallavik.Cms.Search.Strategies.SearchGroupStrategy"),
+                Tuple.Create("Tag", "Jallavik.Cms.Search.Strategies.SearchTagStrategy"),
+                Tuple.Create("WebEvent", "Jallavik.Cms.Search.Strategies.SearchWebEventStrategy"),
+                Tuple.Create("MetaData", "Jallavik.Cms.Search.Strategies.SearchMetaDataStrategy"),
+                Tuple.Create("XmlConfiguration", "Jallavik.Cms.Search.Strategies.SearchXmlConfigurationStrategy"),
+                Tuple.Create("CustomProperty", "Jallavik.Cms.Search.Strategies.SearchCustomPropertyStrategy"),
+                Tuple.Create("Permission", "Jallavik.Cms.Search.Strategies.SearchPermissionStrategy"),
+                Tuple.Create("UserCustomProperty", "Jallavik.Cms.Search.Strategies.SearchUserPropertyStrategy"),
+                Tuple.Create("ESyncNotification", "Jallavik.Sync.Search.Strategies.ESyncSearchStrategy"),
             };
-            foreach (var list in lists)
+            using (var site = new SiteDomain())
             {
-                var names = ObjectFactory.GetStrategyList<object>(list.Item1).Select(s => s.GetType().FullName);
-                Assert.Contains("Jallavik.Cms.Search.Strategies." + list.Item2, names);
+                foreach (var list in lists)
+                {
+                    Assert.Contains(list.Item2, site.Lists.TypeNames(list.Item1));
+                }
             }
-
-            Assert.IsType<ESyncSearchStrategy>(ObjectFactory.GetStrategyList<ESyncNotificationStrategy>("ESyncNotification").Single());
         }
 
         [Fact]
