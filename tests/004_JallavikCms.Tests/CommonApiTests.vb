@@ -100,7 +100,7 @@ Public Class CommonApiTests
     End Sub
 
     <Fact>
-    Public Sub TheSiteNamesTheMembershipAndPersonalizationProviders()
+    Public Sub TheSiteNamesTheProvidersAndTheObjectsCommonApiResolves()
         Dim webConfig As String = IO.Path.GetFullPath(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../../029_JallavikCmsUXSiteWeb/Web.config"))
         Dim configuration As Configuration = ConfigurationManager.OpenMappedExeConfiguration(New ExeConfigurationFileMap With {.ExeConfigFilename = webConfig}, ConfigurationUserLevel.None)
 
@@ -116,6 +116,12 @@ Public Class CommonApiTests
         Dim parts As ProviderSettings = webParts.Personalization.Providers(webParts.Personalization.DefaultProvider)
         Assert.Equal("Jallavik.Cms.JallavikPersonalizationProvider, " & GetType(CommonApi).Assembly.GetName().Name, parts.Type)
         Assert.Equal("Jallavik.DbConnection", parts.Parameters("connectionStringName"))
+
+        ' The objects CommonApi takes from ObjectFactory's container: each registration maps its interface to a class of it.
+        Dim registrations = XDocument.Load(webConfig).Descendants().Where(Function(e) e.Name.LocalName = "register" AndAlso e.Attribute("name") Is Nothing).GroupBy(Function(e) CStr(e.Attribute("type")).Split(","c)(0)).ToDictionary(Function(g) g.Key, Function(g) CStr(g.First().Attribute("mapTo")))
+        For Each contract As Type In {GetType(Jallavik.Cms.Settings.ISite), GetType(Jallavik.Cms.Community.ITag), GetType(Jallavik.Cms.Community.ICommunityGroup)}
+            Assert.True(contract.IsAssignableFrom(Type.GetType(registrations(contract.FullName), True)), contract.FullName)
+        Next
     End Sub
 
 End Class
