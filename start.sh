@@ -13,6 +13,9 @@ PORT="${PORT:-8080}"
 FASTCGI_PORT="${FASTCGI_PORT:-$((PORT + 1000))}"
 CONFIGURATION="${CONFIGURATION:-Debug}"
 export MONO_IOMAP=all
+# Mono's EventLog keeps no entries unless pointed at a store: the site's event-log entries (051's eSync
+# plug-in, EkException.WriteToEventLog) go to .run/eventlog/<log name>/, one file an entry.
+export MONO_EVENTLOG_TYPE="${MONO_EVENTLOG_TYPE:-local:$RUN/eventlog}"
 
 # Each app: URL path, folder under .run/, its project's folder, the folder holding Global.asax and
 # Web.config, and what goes into its bin/: "all" built parts and stand-ins (the site, where the parts
