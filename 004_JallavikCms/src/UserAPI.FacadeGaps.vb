@@ -73,7 +73,7 @@ Partial Public Class UserAPI
     ''' </summary>
     Public Function ReadCustomProperties(ByVal form As NameValueCollection) As Collection
         Dim result As New Collection
-        For Each field As String In Convert.ToString(form("__ekListOfCustomProperties")).Split(New Char() {","c}, StringSplitOptions.RemoveEmptyEntries)
+        For Each field As String In If(form("__ekListOfCustomProperties"), "").Split(New Char() {","c}, StringSplitOptions.RemoveEmptyEntries)
             Dim id As Long = CLng(Val(If(form(field & "_id"), field.Substring(2))))
             Dim type As Integer = CInt(Val(form(field & "_type")))
             Dim values As String() = If(form.GetValues(field), New String() {""})

@@ -729,7 +729,7 @@ Namespace API
 				Dim data As ContentData
 				Try
 					contentAPI = ContentApiInstance
-					data = contentAPI.GetContentById(Id, ContentType)
+					data = contentAPI.GetContentById(Id, CType(ContentType, ContentAPI.ContentResultType))
 					' Same "P" filter as the ContentAPI.ContentResultType overload, applied to the
 					' EkContent enumeration.
 					If ContentType = Jallavik.Cms.Content.EkContent.ContentResultType.Published And Not data Is Nothing Then

@@ -14,7 +14,7 @@ Namespace API.Search
         ''' Runs a user search through the shared SearchAPIInstance, and the result comes straight
         ''' from the inner API.
         ''' </summary>
-        Public Overridable Function Execute(ByVal condition As Content.Search.UserSearchCondition) As Users.UserData()
+        Public Overridable Function Execute(ByVal condition As Jallavik.Cms.UserSearchCondition) As Jallavik.Cms.UserData()
 
             Try
                 searchAPI = Me.SearchAPIInstance
@@ -29,7 +29,7 @@ Namespace API.Search
         ''' <summary>
         ''' Content-search overload of Execute, with the same pattern as the user-search overload.
         ''' </summary>
-        Public Overridable Function Execute(ByVal condition As Search.ContentSearchCondition) As Cms.ContentData()
+        Public Overridable Function Execute(ByVal condition As Jallavik.Cms.ContentSearchCondition) As Cms.ContentData()
             Try
                 searchAPI = Me.SearchAPIInstance
                 Return searchAPI.Execute(condition)
