@@ -324,9 +324,9 @@ End Class
             Dim result As New CollectionItemsResult()
             If (PreviewMode) Then
                 ' Preview reads the History result type, and published reads Normal.
-                result.Item = EkContentRef.GetEcmCollectionItems(Id, RetrieveHtml, PreviewMode, Content.EkContent.ContentResultType.History)
+                result.Item = EkContentRef.GetEcmCollectionItems(Id, RetrieveHtml, PreviewMode, Content.EkContent.ContentResultType.Staged)
             Else
-                result.Item = EkContentRef.GetEcmCollectionItems(Id, RetrieveHtml, PreviewMode, Content.EkContent.ContentResultType.Normal)
+                result.Item = EkContentRef.GetEcmCollectionItems(Id, RetrieveHtml, PreviewMode, Content.EkContent.ContentResultType.Published)
             End If
 
             Return result

@@ -62,7 +62,7 @@ Partial Public Class ApplicationAPI
     ''' always empty.
     ''' </summary>
     Protected Function ecmMenuConfig(ByRef confObj As Microsoft.VisualBasic.Collection, ByVal CntID As Integer) As String
-        Dim webMenu As ToolBar.EkWebMenu = EkToolbarRef
+        Dim webMenu As Object = EkToolbarRef
         confObj = webMenu.LegacyMenuConfig(confObj, CntID)
         Return ""
     End Function
@@ -71,7 +71,7 @@ Partial Public Class ApplicationAPI
     ''' Always returns an empty string, whatever LegacyMenu produces.
     ''' </summary>
     Protected Function ecmMenu(ByVal id As Integer, ByVal path As String, ByVal mObj As Microsoft.VisualBasic.Collection) As String
-        Dim mnu As ToolBar.EkWebMenu = EkToolbarRef.LegacyMenu(mObj, id)
+        Dim mnu As Object = EkToolbarRef.LegacyMenu(mObj, id)
         Return ""
     End Function
 

@@ -106,7 +106,7 @@ Partial Public Class ApplicationAPI
 
             'Check if User is logged in.
             If ((MyBase.UserId > 0) And (MyBase.SitePreview = 0)) Then
-                Dim ToolBarMenu As Jallavik.Cms.ToolBar.EkWebMenu = CreateToolbarObj()
+                Dim ToolBarMenu As Object = CreateToolbarObj()
                 ToolBarMenu.MenuContent.Append("<!--Jallavik CMS Collection -->")
                 ToolBarMenu.MenuContent.Append(returnString & "<!--/Jallavik CMS Collection -->")
                 ToolBarMenu.DisplayType.DisplayType = ToolBarMenu.DisplayType.Collection
@@ -402,7 +402,7 @@ Partial Public Class ApplicationAPI
                             _languageId = data.LanguageId
                             _type = data.Type()
 
-                            Dim ToolBarMenu As Jallavik.Cms.ToolBar.EkWebMenu = CreateToolbarObj()
+                            Dim ToolBarMenu As Object = CreateToolbarObj()
 
                             ToolBarMenu.MenuContent.Append("<!--Jallavik CMS Content Block-->")
                             ToolBarMenu.MenuContent.Append(returnString)
@@ -456,7 +456,7 @@ Partial Public Class ApplicationAPI
         Dim AutoFillData As Boolean = False
         Dim html As String
         Dim htmlString As System.Text.StringBuilder
-        Dim ToolBarMenu As Jallavik.Cms.ToolBar.EkWebMenu
+        Dim ToolBarMenu As Object
         Try
 
             ekCM = MyBase.EkModuleRef

@@ -376,7 +376,7 @@ Partial Public Class ApplicationAPI
                     lngType = objTResult.Item(0).ContentType
                     intLanguageID = objTResult.Item(0).Language
                 End If
-                Dim webMenu As EkWebMenu = CreateToolbarObj()
+                Dim webMenu As Object = CreateToolbarObj()
                 webMenu.MenuContent.Append("<!--Jallavik CMS Content Block-->")
                 webMenu.MenuContent.Append(strReturn)
                 webMenu.MenuContent.Append("<!--/Jallavik CMS Content Block-->")

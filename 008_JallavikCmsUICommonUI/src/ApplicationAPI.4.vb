@@ -2,7 +2,7 @@ Imports Jallavik.Cms.Common
 Imports Jallavik.Cms.Modules
 
 Partial Public Class ApplicationAPI
-    Inherits Jallavik.Cms.ApiSupport
+    Inherits Jallavik.Cms.UI.CommonUI.ApiSupport
     'Funcs for displaying forms
 
     Private Function BuildValidationScriptForForm(ByVal cRules As Collection) As String
@@ -216,7 +216,7 @@ Partial Public Class ApplicationAPI
             sB_OutHtml.Append(BuildValidationScriptForForm(cRules))
 
             If (UserId > 0 And SitePreview = 0) Then
-                Dim toolbar As Jallavik.Cms.ToolBar.EkWebMenu = CreateToolbarObj()
+                Dim toolbar As Object = CreateToolbarObj()
 
                 toolbar.MenuContent.Append("<!--Jallavik CMS Content Block-->")
                 toolbar.MenuContent.Append(sB_OutHtml.ToString())

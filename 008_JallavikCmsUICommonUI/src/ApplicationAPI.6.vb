@@ -266,7 +266,7 @@ Partial Public Class ApplicationAPI
             output = output & "</td></tr></table>"
 
             If UserId > 0 And SitePreview = 0 Then
-                Dim toolbar As Jallavik.Cms.ToolBar.EkWebMenu = CreateToolbarObj()
+                Dim toolbar As Object = CreateToolbarObj()
                 toolbar.MenuContent.Append("<!--Jallavik CMS Collection -->")
                 toolbar.MenuContent.Append(output & "<!--/Jallavik CMS Collection -->")
                 toolbar.DisplayType.DisplayType = toolbar.DisplayType.Collection

@@ -196,7 +196,7 @@ Partial Public Class ApplicationAPI
                 FieldName = "__" & FieldName
             End If
             Dim Col As LanguageDataSet.LanguageDataTable
-            Col = EkSiteRef.GetLanguages(LanguageDataSet.LanguageState.Enabled, LanguageDataSet.SortBy.ID, LanguageDataSet.SortDirection.Ascending)
+            Col = EkSiteRef.GetLanguages(LanguageDataSet.LanguageState.EnabledOnSite, LanguageDataSet.SortBy.LanguageID, LanguageDataSet.SortDirection.Asc)
             ' The label and select are produced only when multilingual is on and at least one
             ' enabled language exists. Otherwise only the script block is returned.
             If EnableMultilingual = 1 AndAlso Col.Count > 0 Then

@@ -13,7 +13,7 @@ Partial Public Class ApplicationAPI
 #Region "Ecm Object"
 
 #Region "Web methods for search"
-    Private m_refMsg As Jallavik.Cms.Common.EkMessageHelper
+    Private m_refMsg As Jallavik.Cms.Common.EkMessageHelper = EkMsgRef
 
     Public Function ecmSearchV47(ByVal StartingFolder As String, ByVal Recursive As Boolean, ByVal TargetPage As String, ByVal TextBoxSize As Integer, ByVal MaxCharacters As Integer, ByVal ButtonImageSrc As String, ByVal ButtonText As String, ByVal FontFace As String, ByVal FontColor As String, ByVal FontSize As String, _
                             ByVal Horizontal As Boolean, ByVal ShowExtendedSearch As Object, ByVal AddFormTag As Boolean) As String
@@ -400,7 +400,7 @@ Partial Public Class ApplicationAPI
                 strHTML.Append("No Items")
             End If
             If (Me.UserId > 0 And Me.SitePreview = 0) Then
-                Dim webMenu As EkWebMenu
+                Dim webMenu As Object
                 webMenu = CreateToolbarObj()
                 webMenu.MenuContent.Append("<!--Jallavik CMS Summary Block-->")
                 webMenu.MenuContent.Append(strHTML.ToString())
