@@ -108,17 +108,17 @@ Partial Public Class ApplicationAPI
             Case "none"
                 mySearchType = WebSearchType.None
             Case "and"
-                mySearchType = WebSearchType.And_Search
+                mySearchType = WebSearchType.[And]
             Case "or"
-                mySearchType = WebSearchType.Or_Search
+                mySearchType = WebSearchType.[Or]
             Case "andnot"
-                mySearchType = WebSearchType.And_Not_Search
+                mySearchType = WebSearchType.AndNot
             Case "near"
-                mySearchType = WebSearchType.Near_Search
+                mySearchType = WebSearchType.Near
             Case "weighted"
-                mySearchType = WebSearchType.Weighted_Search
+                mySearchType = WebSearchType.Weighted
             Case Else
-                mySearchType = WebSearchType.And_Search
+                mySearchType = WebSearchType.[And]
         End Select
         Return mySearchType
     End Function
@@ -229,7 +229,7 @@ Partial Public Class ApplicationAPI
             oSearchRequest.EnablePaging = False
             oSearchRequest.OrderBy = SearchData.WebSearchOrder.Rank
             oSearchRequest.LanguageID = ContentLanguage
-            oSearchRequest.SearchFor = SearchDocumentType.Content
+            oSearchRequest.SearchFor = SearchDocumentType.html
 
             sb = New System.Text.StringBuilder
 
