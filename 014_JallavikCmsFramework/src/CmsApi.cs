@@ -36,6 +36,13 @@ namespace Jallavik.Cms.Framework
         }
 
         /// <summary>
+        /// Constructor for the callers that name the access mode of EkEnumeration
+        /// </summary>
+        public CmsApi(EkEnumeration.ApiAccessMode mode) : this((ApiAccessMode)mode)
+        {
+        }
+
+        /// <summary>
         /// Exposes the internal request info object
         /// </summary>
         public EkRequestInformation RequestInformation

@@ -48,7 +48,11 @@ namespace Jallavik.Cms.Activity
         ActivityScopeId = ScopeObjectType,
         CreatedBy = ActionUserId,
         LanguageID = LanguageId,
-        Guid = UniqueId
+        Guid = UniqueId,
+
+        // The names of part 014 (a community group's activities are those scoped to it).
+        Scope = ScopeObjectType,
+        CommunityGroupId = ScopeObjectId
     }    
 
     public enum ActivityTypeProperty : int

@@ -83,6 +83,13 @@ namespace Jallavik.Cms.Common
         [DataMember]
         public T AggregateField { get; set; }
 
+        /// <summary>The field the items are grouped by and the function of the group (014's alias managers carry them from one criteria to another).</summary>
+        [DataMember]
+        public T GroupByField { get; set; }
+
+        [DataMember]
+        public GroupByOperation GroupByOperation { get; set; }
+
         /// <summary>The fields a control asks for; the catalog data layer reads a list that names any as a control's request.</summary>
         [DataMember]
         public List<T> Columns

@@ -22,6 +22,15 @@ namespace Jallavik.Cms.UrlAliasing
         SourceParmName,
         SourceName,
         PageNameType,
-        ReplacementCharacter
+        ReplacementCharacter,
+        // The names 014's AutoAliasManager gives.
+        ID,
+        AliasName,
+        IsDefault,
+        ExcludedPathId = ExcludedPath,
+        FileExtensionId = FileExtension,
+        SourceParamName = SourceParmName,
+        Type = AutoAliasType,
+        IsEnable = IsEnabled
     }
 }

@@ -20,5 +20,9 @@ namespace Jallavik.Cms.UrlAliasing
         Example,
         ReplacementCharacter,
         SourceParmName,
+        // The names 014's CommunityAliasManager gives.
+        LastModified,
+        AliasName,
+        AliasType = CommunityAliasType
     }
 }

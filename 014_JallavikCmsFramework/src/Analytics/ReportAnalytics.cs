@@ -2,7 +2,6 @@ using System;
 
 using Jallavik.Cms.Interfaces.Analytics.Provider;
 using Jallavik.Cms.Interfaces.Context;
-using Jallavik.Cms.Framework.Context;
 using Jallavik.Cms.Framework;
 using Jallavik.Cms.Analytics.Reporting;
 

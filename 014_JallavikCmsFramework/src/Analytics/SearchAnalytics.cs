@@ -5,7 +5,6 @@ using System.Threading;
 using System.Data;
 using System.Data.SqlClient;
 
-using Jallavik.Cms.Framework.Context;
 using Jallavik.Cms.Framework;
 
 namespace Jallavik.Cms.Framework.Analytics

@@ -38,7 +38,7 @@ namespace Jallavik.Cms.Framework.Calendar
                 if (_calendarService == null)
                 {
                     // The service acts under this manager's request information.
-                    _calendarService = Jallavik.ObjectFactory.Core.ObjectFactory.GetWebCalendar(this.RequestInformation);
+                    _calendarService = ObjectFactory.GetWebCalendar(this.RequestInformation);
                 }
                 return _calendarService;
             }

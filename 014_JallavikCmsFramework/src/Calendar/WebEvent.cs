@@ -7,14 +7,12 @@ using Jallavik.Cms.Content;
 using Jallavik.Cms.Framework;
 using Jallavik.Cms.Framework.Calendar;
 using Jallavik.Cms.Instrumentation;
-using Jallavik.Cms.BusinessObjectsEnum;
 using System.ComponentModel;
 
 namespace Jallavik.Cms.Framework.Calendar
 {
     using System.Collections.Generic;
     using Jallavik.Cms.Interfaces.Context;
-    using BusinessObjectsEnum;
 
     /// <summary>
     /// Public entry point for calendar events. Every member forwards to the service from

@@ -41,7 +41,7 @@ namespace Jallavik.Cms.Framework.CampaignManagement
                 {
                     // The service is built from this manager's request information, so it acts for
                     // the user and site of that request.
-                    _callToActionService = Jallavik.ObjectFactory.Core.ObjectFactory.GetCTA(this.RequestInformation);
+                    _callToActionService = ObjectFactory.GetCTA(this.RequestInformation);
                 }
                 return _callToActionService;
             }

@@ -34,7 +34,7 @@ namespace Jallavik.Cms.Framework.CampaignManagement
                 // The ?? operator with an assignment creates the service only while the field is
                 // null. There is no lock, so threads sharing one instance may create more than
                 // one, and the last one written is kept.
-                return _exactTargetService ?? (_exactTargetService = ObjectFactory.Core.ObjectFactory.GetExactTarget(this.RequestInformation));
+                return _exactTargetService ?? (_exactTargetService = ObjectFactory.GetExactTarget(this.RequestInformation));
             }
         }
 

@@ -41,7 +41,7 @@ namespace Jallavik.Cms.Framework.CampaignManagement
                 if (_landingPageService == null)
                 {
                     // The service acts under this manager's request information.
-                    _landingPageService = Jallavik.ObjectFactory.Core.ObjectFactory.GetLandingPageManager(this.RequestInformation);
+                    _landingPageService = ObjectFactory.GetLandingPageManager(this.RequestInformation);
                 }
                 return _landingPageService;
             }

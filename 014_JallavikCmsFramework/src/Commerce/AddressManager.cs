@@ -1,6 +1,6 @@
 namespace Jallavik.Cms.Framework.Commerce
 {
-    using Jallavik.Cms.ObjectFactory;
+    using static Jallavik.Cms.ObjectFactory;
     using Jallavik.Cms.Commerce;
     using System.Collections.Generic;
 

@@ -1,9 +1,8 @@
 namespace Jallavik.Cms.Framework.Commerce
 {
-    using Jallavik.Cms.ObjectFactory;
+    using static Jallavik.Cms.ObjectFactory;
     using Jallavik.Cms.Commerce;
 
-    using Criteria = Jallavik.Cms.Common.Criteria<Jallavik.Cms.Commerce.BasketItemProperty>;
 
     /// <summary>
     /// Facade over the basket-item service. Unlike the address and catalog managers, it does not

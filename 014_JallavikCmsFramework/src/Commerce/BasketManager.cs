@@ -1,10 +1,9 @@
 namespace Jallavik.Cms.Framework.Commerce
 {
-    using Jallavik.Cms.ObjectFactory;
+    using static Jallavik.Cms.ObjectFactory;
     using Jallavik.Cms.Commerce;
     using System.Collections.Generic;
 
-    using Criteria = Jallavik.Cms.Common.Criteria<Jallavik.Cms.Commerce.BasketProperty>;
 
     /// <summary>
     /// Facade over the basket service. It does not check IsCommerceEnabled, and every call logs any

@@ -1,10 +1,9 @@
 namespace Jallavik.Cms.Framework.Commerce
 {
-    using Jallavik.Cms.ObjectFactory;
+    using static Jallavik.Cms.ObjectFactory;
     using Jallavik.Cms.Commerce;
     using System.Collections.Generic;
 
-    using Criteria = Jallavik.Cms.Common.Criteria<Jallavik.Cms.Commerce.CatalogEntryProperty>;
 
     /// <summary>
     /// Facade over the catalog-entry service. Every call is gated on IsCommerceEnabled, and any

@@ -41,7 +41,7 @@ namespace Jallavik.Cms.Framework.Commerce
                 {
                     // The service acts under this manager's request information, which also
                     // decides what the current currency is.
-                    _currencyService = Jallavik.ObjectFactory.Core.ObjectFactory.GetCurrency(this.RequestInformation);
+                    _currencyService = ObjectFactory.GetCurrency(this.RequestInformation);
                 }
                 return _currencyService;
             }

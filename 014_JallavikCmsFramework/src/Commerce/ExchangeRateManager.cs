@@ -44,7 +44,7 @@ namespace Jallavik.Cms.Framework.Commerce
                 {
                     // The service is built from this manager's request information, so it acts for
                     // whichever user, site and settings that request information holds.
-                    _exchangeRateService = Jallavik.ObjectFactory.Core.ObjectFactory.GetExchangeRate(this.RequestInformation);
+                    _exchangeRateService = ObjectFactory.GetExchangeRate(this.RequestInformation);
                 }
                 return _exchangeRateService;
             }

@@ -36,7 +36,7 @@ namespace Jallavik.Cms.Framework.Commerce
                 // service is never created.
                 if (_packageService == null)
                 {
-                    _packageService = Jallavik.ObjectFactory.Core.ObjectFactory.GetPackage(this.RequestInformation);
+                    _packageService = ObjectFactory.GetPackage(this.RequestInformation);
                 }
                 return _packageService;
             }

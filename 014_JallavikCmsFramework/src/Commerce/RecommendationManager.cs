@@ -42,7 +42,7 @@ namespace Jallavik.Cms.Framework.Commerce
                 {
                     // The service is tied to this manager's request information, so it works under
                     // that request's user and site.
-                    _recommendationservice = Jallavik.ObjectFactory.Core.ObjectFactory.GetRecommendationManager(this.RequestInformation);
+                    _recommendationservice = ObjectFactory.GetRecommendationManager(this.RequestInformation);
                 }
                 return _recommendationservice;
             }

@@ -40,7 +40,7 @@ namespace Jallavik.Cms.Framework.Commerce
                 if (_shippingMethodService == null)
                 {
                     // The service works under this manager's request information.
-                    _shippingMethodService = Jallavik.ObjectFactory.Core.ObjectFactory.GetShippingMethod(this.RequestInformation);
+                    _shippingMethodService = ObjectFactory.GetShippingMethod(this.RequestInformation);
                 }
                 return _shippingMethodService;
             }

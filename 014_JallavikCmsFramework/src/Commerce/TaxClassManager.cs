@@ -40,7 +40,7 @@ namespace Jallavik.Cms.Framework.Commerce
                 if (_taxclassservice == null)
                 {
                     // The service acts under this manager's request information.
-                    _taxclassservice = Jallavik.ObjectFactory.Core.ObjectFactory.GetTaxClass(this.RequestInformation);
+                    _taxclassservice = ObjectFactory.GetTaxClass(this.RequestInformation);
                 }
                 return _taxclassservice;
             }

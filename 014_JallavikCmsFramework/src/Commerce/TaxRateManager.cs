@@ -39,7 +39,7 @@ namespace Jallavik.Cms.Framework.Commerce
                 if (_taxrateservice == null)
                 {
                     // The service works under this manager's request information.
-                    _taxrateservice = Jallavik.ObjectFactory.Core.ObjectFactory.GetTaxRateManager(this.RequestInformation);
+                    _taxrateservice = ObjectFactory.GetTaxRateManager(this.RequestInformation);
                 }
                 return _taxrateservice;
             }

@@ -38,7 +38,7 @@ namespace Jallavik.Cms.Framework.Commerce
                 if (_taxtypeservice == null)
                 {
                     // The service acts under this manager's request information.
-                    _taxtypeservice = Jallavik.ObjectFactory.Core.ObjectFactory.GetTaxType(this.RequestInformation);
+                    _taxtypeservice = ObjectFactory.GetTaxType(this.RequestInformation);
                 }
                 return _taxtypeservice;
             }

@@ -40,7 +40,7 @@ namespace Jallavik.Cms.Framework.Commerce
                 if (_warehouseService == null)
                 {
                     // The service works under this manager's request information.
-                    _warehouseService = Jallavik.ObjectFactory.Core.ObjectFactory.GetWarehouseManager(this.RequestInformation);
+                    _warehouseService = ObjectFactory.GetWarehouseManager(this.RequestInformation);
                 }
                 return _warehouseService;
             }

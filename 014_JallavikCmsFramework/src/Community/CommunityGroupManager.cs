@@ -1,6 +1,6 @@
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Community;
-using Jallavik.Cms.ObjectFactory;
+using static Jallavik.Cms.ObjectFactory;
 using System;
 using System.Collections.Generic;
 

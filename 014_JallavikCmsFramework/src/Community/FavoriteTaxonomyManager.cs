@@ -1,5 +1,5 @@
 using Jallavik.Cms.Community;
-using Jallavik.Cms.ObjectFactory;
+using static Jallavik.Cms.ObjectFactory;
 using System;
 
 namespace Jallavik.Cms.Framework.Community

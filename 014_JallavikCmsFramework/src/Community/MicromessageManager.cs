@@ -3,7 +3,7 @@ namespace Jallavik.Cms.Framework.Community
     using System.Collections.Generic;
     using Jallavik.Cms.Common;
     using Jallavik.Cms.Community;
-    using Jallavik.Cms.ObjectFactory;
+    using static Jallavik.Cms.ObjectFactory;
 
     /// <summary>
     /// Facade over the short-message service. Unlike the other managers in this area, its calls

@@ -1,10 +1,9 @@
 namespace Jallavik.Cms.Framework.Community
 {
-    using Jallavik.Cms.ObjectFactory;
+    using static Jallavik.Cms.ObjectFactory;
     using Jallavik.Cms.Community;
     using System.Collections.Generic;
 
-    using Criteria = Jallavik.Cms.Common.Criteria<Jallavik.Cms.Community.TagProperty>;
     using Jallavik.Cms.Common;
 
     /// <summary>

@@ -1,6 +1,6 @@
 namespace Jallavik.Cms.Framework.Community
 {
-    using Jallavik.Cms.ObjectFactory;
+    using static Jallavik.Cms.ObjectFactory;
     using Jallavik.Cms.ToDo;
     using System.Collections.Generic;
 

@@ -1,5 +1,5 @@
 using Jallavik.Cms.Common;
-using Jallavik.Cms.ObjectFactory;
+using static Jallavik.Cms.ObjectFactory;
 using System;
 using System.Collections.Generic;
 

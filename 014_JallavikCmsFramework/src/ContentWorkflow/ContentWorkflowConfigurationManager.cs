@@ -1,6 +1,6 @@
 using Jallavik.Cms.Contracts.ContentWorkflow;
 using Jallavik.Cms.Framework;
-using Jallavik.Cms.ObjectFactory;
+using static Jallavik.Cms.ObjectFactory;
 using System.Collections.Generic;
 
 namespace Jallavik.Cms.Framework.ContentWorkflow

@@ -2,7 +2,7 @@ using System;
 using System.Collections.Generic;
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Device;
-using Jallavik.Cms.ObjectFactory;
+using static Jallavik.Cms.ObjectFactory;
 
 namespace Jallavik.Cms.Framework.Device
 {

@@ -1,7 +1,7 @@
 using System.Collections.Generic;
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Mobile;
-using Jallavik.Cms.ObjectFactory;
+using static Jallavik.Cms.ObjectFactory;
 
 namespace Jallavik.Cms.Framework.Device
 {

@@ -1,7 +1,6 @@
 using System;
 using System.Collections.Generic;
 
-using Jallavik.Cms.API;
 using Jallavik.Cms.BusinessObjects.Localization;
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Localization;
@@ -49,7 +48,7 @@ namespace Jallavik.Cms.Framework.Localization
             {
                 if (this.service == null)
                 {
-                    this.service = this.ObjectFactory.GetLocaleManager(this.RequestInformation);
+                    this.service = ObjectFactory.GetLocaleManager(this.RequestInformation);
                 }
 
                 return this.service;

@@ -1,7 +1,6 @@
 using System;
 using System.Collections.Generic;
 
-using Jallavik.Cms.API;
 using Jallavik.Cms.BusinessObjects.Localization;
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Localization;
@@ -48,7 +47,7 @@ namespace Jallavik.Cms.Framework.Localization
             {
                 if (this.service == null)
                 {
-                    this.service = this.ObjectFactory.GetLocalizationObject(this.RequestInformation);
+                    this.service = ObjectFactory.GetLocalizationObject(this.RequestInformation);
                 }
 
                 return this.service;

@@ -1,6 +1,6 @@
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Notifications;
-using Jallavik.Cms.ObjectFactory;
+using static Jallavik.Cms.ObjectFactory;
 
 namespace Jallavik.Cms.Framework.Notifications
 {

@@ -4,7 +4,7 @@ using System.ComponentModel;
 using Jallavik.Cms.Activity;
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Notifications;
-using Jallavik.Cms.ObjectFactory;
+using static Jallavik.Cms.ObjectFactory;
 
 namespace Jallavik.Cms.Framework.Notifications
 {

@@ -3,7 +3,7 @@ using System.Collections.Generic;
 using System.ComponentModel;
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Notifications;
-using Jallavik.Cms.ObjectFactory;
+using static Jallavik.Cms.ObjectFactory;
 
 namespace Jallavik.Cms.Framework.Notifications
 {

@@ -1,5 +1,5 @@
 using Jallavik.Cms.Common;
-using Jallavik.Cms.Common.EkEnumeration;
+using static Jallavik.Cms.Common.EkEnumeration;
 using Jallavik.Cms.Organization;
 using System;
 using System.Collections.Generic;

@@ -1,4 +1,4 @@
-using Jallavik.Cms.Common.EkEnumeration;
+using static Jallavik.Cms.Common.EkEnumeration;
 using Jallavik.Cms.Organization;
 using System.Collections.Generic;
 

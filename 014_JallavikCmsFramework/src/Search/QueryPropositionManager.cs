@@ -1,4 +1,4 @@
-using Jallavik.Cms.Common.EkEnumeration;
+using static Jallavik.Cms.Common.EkEnumeration;
 using Jallavik.Cms.Search;
 
 namespace Jallavik.Cms.Framework.Search

@@ -26,7 +26,7 @@ namespace Jallavik.Cms.Framework.Search
         /// <summary>
         /// Applies the result rules to this search result.
         /// </summary>
-        public void Process(SearchResultData result)
+        public void Process(Jallavik.Cms.Search.SearchResultData result)
         {
             try
             {

@@ -6,7 +6,6 @@ using Jallavik.Cms.Framework;
 using Jallavik.Cms.Instrumentation;
 using Jallavik.Cms.Settings;
 using Jallavik.Cms.UrlAliasing;
-using Jallavik.Cms.CustomProperty;
 
 namespace Jallavik.Cms.Framework.Settings
 {

@@ -2,7 +2,6 @@
 
 using System.Collections.Generic;
 using Jallavik.Cms.Common;
-using Jallavik.Cms.CustomProperty;
 
 #endregion
 

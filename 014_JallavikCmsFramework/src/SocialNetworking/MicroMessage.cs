@@ -1,6 +1,5 @@
 using System.Collections.Generic;
 
-using Jallavik.Cms.API;
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Community;
 using Jallavik.Cms.Framework;

@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 
 
-using Jallavik.Cms.API;
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Content;
 
@@ -52,7 +51,7 @@ namespace Jallavik.Cms.Framework.Core.Content
                 {
                     // Built once from the current request information, so a later change to that
                     // information does not reach an existing service.
-                    _contentService = this.ObjectFactory.GetContent(this.RequestInformation);
+                    _contentService = ObjectFactory.GetContent(this.RequestInformation);
                 }
                 return _contentService;
             }

@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 
 
-using Jallavik.Cms.API;
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Core.CustomProperty;
 

@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 
 
-using Jallavik.Cms.API;
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Organization;
 
@@ -51,7 +50,7 @@ namespace Jallavik.Cms.Framework.Core.Folder
             {
                 if (_folderService == null)
                 {
-                    _folderService = this.ObjectFactory.GetFolder(this.RequestInformation);
+                    _folderService = ObjectFactory.GetFolder(this.RequestInformation);
                 }
                 return _folderService;
             }

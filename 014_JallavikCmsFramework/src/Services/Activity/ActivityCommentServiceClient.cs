@@ -4,7 +4,6 @@ using Microsoft.Practices.Unity;
 using Jallavik.Cms;
 using Jallavik.Cms.Activity;
 using Jallavik.Cms.Common;
-using Jallavik.Cms.ServiceProvider;
 
 namespace Jallavik.Cms.Framework.Services.Activity
 {

@@ -7,7 +7,6 @@ using Jallavik.Cms.Activity;
 using Jallavik.Cms.Commerce;
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Messaging;
-using Jallavik.Cms.ServiceProvider;
 
 namespace Jallavik.Cms.Framework.Services.Activity
 {

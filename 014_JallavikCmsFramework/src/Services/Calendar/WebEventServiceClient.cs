@@ -3,10 +3,9 @@ using System.Collections.Generic;
 using System.ServiceModel;
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Common.Calendar;
-using Jallavik.Cms.ObjectFactory;
+using static Jallavik.Cms.ObjectFactory;
 using Jallavik.Cms.User;
 using Microsoft.Practices.Unity;
-using Jallavik.Cms.Calendar;
 namespace Jallavik.Cms.Framework.Services.Calendar
 {
     /// <summary>

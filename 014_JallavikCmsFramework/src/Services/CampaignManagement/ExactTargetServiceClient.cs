@@ -4,7 +4,7 @@ namespace Jallavik.Cms.Framework.Services.CampaignManagement
     using Jallavik.Cms;
     using Jallavik.Cms.CampaignManagement;
     using Jallavik.Cms.Common;
-    using ObjectFactory;
+    using static ObjectFactory;
 
     /// <summary>
     /// Provides management of ExactTarget credentials.

@@ -6,7 +6,7 @@ namespace Jallavik.Cms.Framework.Services.CampaignManagement
     using Jallavik.Cms.CampaignManagement;
     using Jallavik.Cms.Common;
     using Jallavik.Cms.Contracts.CampaignManagement;
-    using ObjectFactory;
+    using static ObjectFactory;
 
     /// <summary>
     /// Provides management of landing pages.

@@ -5,7 +5,7 @@ namespace Jallavik.Cms.Framework.Services.Commerce
     using Jallavik.Cms.Commerce;
     using Jallavik.Cms.Common;
     using Microsoft.Practices.EnterpriseLibrary.Validation;
-    using ObjectFactory;
+    using static ObjectFactory;
 
     /// <summary>
     /// Provides management of currencies.

@@ -4,7 +4,7 @@ namespace Jallavik.Cms.Framework.Services.Commerce
     using Jallavik.Cms;
     using Jallavik.Cms.Commerce;
     using Jallavik.Cms.Common;
-    using ObjectFactory;
+    using static ObjectFactory;
 
     /// <summary>
     /// Provides management of tax rates.

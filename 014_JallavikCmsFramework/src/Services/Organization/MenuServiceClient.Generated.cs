@@ -5,8 +5,8 @@ namespace Jallavik.Cms.Framework.Services.Organization
     using Jallavik.Cms;
     using Jallavik.Cms.Organization; 
     using Jallavik.Cms.Common; 
-    using Jallavik.Cms.Providers.Storage;
-    using Jallavik.Cms.Storage; 
+    using MenuData = Jallavik.Cms.Organization.MenuData;
+    using MenuItemData = Jallavik.Cms.Organization.MenuItemData;
     using Jallavik.Cms.Framework; 
     using System.Collections.Generic;
     using Microsoft.Practices.Unity;

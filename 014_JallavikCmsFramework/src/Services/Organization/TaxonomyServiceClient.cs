@@ -347,5 +347,28 @@ namespace Jallavik.Cms.Framework.Services.Organization
                 base.RequestInformation = value;
             }
         }
+        public void Delete(long contentId, int LanguageId)
+        {
+            try
+            {
+                ServiceInstance.Delete(contentId, LanguageId);
+            }
+            finally
+            {
+                CloseService();
+            }
+        }
+
+        public void Delete(string[] ids, int LanguageId)
+        {
+            try
+            {
+                ServiceInstance.Delete(ids, LanguageId);
+            }
+            finally
+            {
+                CloseService();
+            }
+        }
     }
 }

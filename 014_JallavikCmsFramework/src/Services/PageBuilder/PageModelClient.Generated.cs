@@ -3,7 +3,6 @@ using System.ComponentModel;
 using Jallavik.Cms;
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Exceptions;
-using Jallavik.Cms.Framework.Settings.OnDemand;
 using Jallavik.Cms.PageBuilder;
 using Microsoft.Practices.Unity;
 namespace Jallavik.Cms.Framework.Services.PageBuilder

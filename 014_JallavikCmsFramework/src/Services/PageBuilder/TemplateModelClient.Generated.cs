@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using System.ServiceModel;
 using System.ComponentModel;
 using Jallavik.Cms;
-using Jallavik.Cms.Framework.Extensions;
 using Jallavik.Cms.Common;
 using Microsoft.Practices.Unity;
 namespace Jallavik.Cms.Framework.Services.PageBuilder

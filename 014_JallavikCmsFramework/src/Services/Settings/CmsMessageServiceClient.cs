@@ -1,7 +1,6 @@
 using System.Collections.Generic;
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Messaging;
-using Jallavik.Cms.Framework.Service;
 
 namespace Jallavik.Cms.Framework.Services.Settings
 {

@@ -1,7 +1,7 @@
 using System.Collections.Generic;
 using System.ServiceModel;
 using Jallavik.Cms.Common;
-using Jallavik.Cms.ObjectFactory;
+using static Jallavik.Cms.ObjectFactory;
 using Jallavik.Cms.User;
 using Microsoft.Practices.EnterpriseLibrary.Validation;
 using Microsoft.Practices.Unity;
@@ -361,7 +361,7 @@ namespace Jallavik.Cms.Framework.Services.User
                 {
                     // The cookie also records the site's default currency and default content
                     // language together with the user.
-                    ObjectFactory.ObjectFactory.Get<IRequestInformationManager>().SetAuthenticationCookie(userData, RequestInformation, RequestInformation.CommerceSettings.DefaultCurrencyId, RequestInformation.DefaultContentLanguage);
+                    ObjectFactory.Get<IRequestInformationManager>().SetAuthenticationCookie(userData, RequestInformation, RequestInformation.CommerceSettings.DefaultCurrencyId, RequestInformation.DefaultContentLanguage);
                 }
 
                 return userData;
@@ -389,7 +389,7 @@ namespace Jallavik.Cms.Framework.Services.User
                 // Same rule as the other Login: only a positive Id gets the authentication cookie.
                 if (userData.Id > 0)
                 {
-                    ObjectFactory.ObjectFactory.Get<IRequestInformationManager>().SetAuthenticationCookie(userData, RequestInformation, RequestInformation.CommerceSettings.DefaultCurrencyId, RequestInformation.DefaultContentLanguage);
+                    ObjectFactory.Get<IRequestInformationManager>().SetAuthenticationCookie(userData, RequestInformation, RequestInformation.CommerceSettings.DefaultCurrencyId, RequestInformation.DefaultContentLanguage);
                 }
 
                 return userData;

@@ -1,6 +1,5 @@
 using Jallavik.Cms;
 using Jallavik.Cms.Common;
-using Jallavik.Cms.Framework.Factory;
 using Jallavik.Cms.Personalization;
 using System;
 using Jallavik.Cms.Widget;

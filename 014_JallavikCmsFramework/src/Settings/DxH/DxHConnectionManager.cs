@@ -4,7 +4,7 @@ using System.ComponentModel;
 
 using Jallavik.Cms.Settings.DxH;
 using Jallavik.Cms.Common;
-using Jallavik.Cms.ObjectFactory;
+using static Jallavik.Cms.ObjectFactory;
 using System.Web.Services;
 using System.Web;
 
@@ -37,7 +37,7 @@ namespace Jallavik.Cms.Framework.Settings.DxH
             get
             {
                 // Built lazily once per manager from RequestInformation.
-                return _dxhConnectionService ?? (_dxhConnectionService = ObjectFactory.ObjectFactory.GetDxHConnection(this.RequestInformation));
+                return _dxhConnectionService ?? (_dxhConnectionService = ObjectFactory.GetDxHConnection(this.RequestInformation));
             }
         }
 

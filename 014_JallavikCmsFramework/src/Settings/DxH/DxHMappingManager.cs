@@ -3,7 +3,7 @@ using System.Collections.Generic;
 
 using Jallavik.Cms.Settings.DxH;
 using Jallavik.Cms.Common;
-using Jallavik.Cms.ObjectFactory;
+using static Jallavik.Cms.ObjectFactory;
 using System.Web.Services;
 using System.Web;
 
@@ -41,7 +41,7 @@ namespace Jallavik.Cms.Framework.Settings.DxH
                     // ICmsObject right after creation. The cast throws InvalidCastException if the
                     // instance does not implement ICmsObject, and throws a null reference error if
                     // Get returns null.
-                    _mappingService = ObjectFactory.ObjectFactory.Get<IDxHMapping>() as IDxHMapping;
+                    _mappingService = ObjectFactory.Get<IDxHMapping>() as IDxHMapping;
                     ((ICmsObject)_mappingService).RequestInformation = this.RequestInformation;
                 }
 

@@ -3,7 +3,7 @@ using System.Collections.Generic;
 
 using Jallavik.Cms.Settings.DxH;
 using Jallavik.Cms.Common;
-using Jallavik.Cms.ObjectFactory;
+using static Jallavik.Cms.ObjectFactory;
 using System.Web.Services;
 using System.Web;
 
@@ -35,7 +35,7 @@ namespace Jallavik.Cms.Framework.Settings.DxH
             get
             {
                 // Lazily created once per manager from the current RequestInformation.
-                return _dxhUserConnectionService ?? (_dxhUserConnectionService = ObjectFactory.ObjectFactory.GetDxHUserConnection(this.RequestInformation));
+                return _dxhUserConnectionService ?? (_dxhUserConnectionService = ObjectFactory.GetDxHUserConnection(this.RequestInformation));
             }
         }
 

@@ -1,6 +1,6 @@
 using Jallavik.Cms.Settings.Mobile;
 using Jallavik.Cms;
-using Jallavik.Cms.ObjectFactory;
+using static Jallavik.Cms.ObjectFactory;
 using Jallavik.Cms.Common;
 
 namespace Jallavik.Cms.Framework.Settings.Mobile
@@ -20,7 +20,7 @@ namespace Jallavik.Cms.Framework.Settings.Mobile
                 {
                     // Fetched through the generic factory without RequestInformation, unlike the
                     // other managers. No logging is done here.
-                    _manager = ObjectFactory.ObjectFactory.Get<IAdaptiveImageSetting>();
+                    _manager = ObjectFactory.Get<IAdaptiveImageSetting>();
                 }
 
                 return _manager;

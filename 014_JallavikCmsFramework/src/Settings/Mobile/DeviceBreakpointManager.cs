@@ -2,7 +2,7 @@ using System;
 using System.Collections.Generic;
 using Jallavik.Cms.Settings.Mobile;
 using Jallavik.Cms.Common;
-using Jallavik.Cms.ObjectFactory;
+using static Jallavik.Cms.ObjectFactory;
 using System.Web.Services;
 using System.Web;
 
@@ -36,7 +36,7 @@ namespace Jallavik.Cms.Framework.Settings.Mobile
             {
                 // The conditional assigns _manager only when it is null, so the first
                 // RequestInformation seen fixes the instance.
-                return _manager == null ? _manager = ObjectFactory.ObjectFactory.GetDeviceBreakpointManager(RequestInformation) : _manager;
+                return _manager == null ? _manager = ObjectFactory.GetDeviceBreakpointManager(RequestInformation) : _manager;
             }
         }
         #endregion

@@ -34,7 +34,7 @@ namespace Jallavik.Cms.Framework.Settings.Notifications
             {
                 // Built on first access from RequestInformation and then reused. No logging is
                 // done here, so service exceptions propagate.
-                return _agentSettingService ?? (_agentSettingService = Jallavik.Cms.ObjectFactory.ObjectFactory.GetNotificationAgentSetting(this.RequestInformation));
+                return _agentSettingService ?? (_agentSettingService = Jallavik.Cms.ObjectFactory.GetNotificationAgentSetting(this.RequestInformation));
             }
         }
 

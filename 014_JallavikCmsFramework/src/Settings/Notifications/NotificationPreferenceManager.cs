@@ -33,7 +33,7 @@ namespace Jallavik.Cms.Framework.Settings.Notifications
             get
             {
                 // Lazy, single creation per manager from the current RequestInformation.
-                return _notificationPreferenceService ?? (_notificationPreferenceService = Jallavik.Cms.ObjectFactory.ObjectFactory.GetNotificationPreference(this.RequestInformation));
+                return _notificationPreferenceService ?? (_notificationPreferenceService = Jallavik.Cms.ObjectFactory.GetNotificationPreference(this.RequestInformation));
             }
         }
 

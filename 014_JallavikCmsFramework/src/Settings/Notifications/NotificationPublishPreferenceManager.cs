@@ -34,7 +34,7 @@ namespace Jallavik.Cms.Framework.Settings.Notifications
                 {
                     // Created on first access and reused. There is no lock, so concurrent first
                     // use may create two instances.
-                    _NotificationPublishPreference = Cms.ObjectFactory.ObjectFactory.GetNotificationPublishPreference( RequestInformation );
+                    _NotificationPublishPreference = Cms.ObjectFactory.GetNotificationPublishPreference( RequestInformation );
                 }
                 return _NotificationPublishPreference;
             }

@@ -32,7 +32,7 @@ namespace Jallavik.Cms.Framework.Settings.Notifications
             {
                 // Assigned once through ??, so every call uses the instance built from the
                 // RequestInformation that existed on first access.
-                return (_userSettingService ?? (_userSettingService = Jallavik.Cms.ObjectFactory.ObjectFactory.GetUserNotificationSetting(this.RequestInformation)));
+                return (_userSettingService ?? (_userSettingService = Jallavik.Cms.ObjectFactory.GetUserNotificationSetting(this.RequestInformation)));
             }
         }
 

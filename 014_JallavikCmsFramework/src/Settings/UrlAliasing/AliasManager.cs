@@ -3,7 +3,7 @@ using System.Collections.Generic;
 using Jallavik.Cms.Settings.UrlAliasing;
 using Jallavik.Cms.Settings.UrlAliasing.DataObjects;
 using Jallavik.Cms.Common;
-using Jallavik.Cms.ObjectFactory;
+using static Jallavik.Cms.ObjectFactory;
 using System.Web.Services;
 using System.Web;
 
@@ -52,7 +52,7 @@ namespace Jallavik.Cms.Framework.Settings.UrlAliasing
                 // may each build an instance.
                 if (serviceInstance == null)
                 {
-                    serviceInstance = ObjectFactory.ObjectFactory.GetAliasManager(this.RequestInformation);
+                    serviceInstance = ObjectFactory.GetAliasManager(this.RequestInformation);
                 }
 
                 return serviceInstance;

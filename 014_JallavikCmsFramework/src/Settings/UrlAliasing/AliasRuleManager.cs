@@ -3,7 +3,7 @@ using System.Collections.Generic;
 using Jallavik.Cms.Settings.UrlAliasing;
 using Jallavik.Cms.Settings.UrlAliasing.DataObjects;
 using Jallavik.Cms.Common;
-using Jallavik.Cms.ObjectFactory;
+using static Jallavik.Cms.ObjectFactory;
 using System.Web.Services;
 using System.Web;
 
@@ -48,7 +48,7 @@ namespace Jallavik.Cms.Framework.Settings.UrlAliasing
                 {
                     // The instance is created once per manager, on first use, from the current
                     // RequestInformation. Later changes are not seen.
-                    serviceInstance = ObjectFactory.ObjectFactory.GetAliasRuleManager(this.RequestInformation);
+                    serviceInstance = ObjectFactory.GetAliasRuleManager(this.RequestInformation);
                 }
 
                 return serviceInstance;

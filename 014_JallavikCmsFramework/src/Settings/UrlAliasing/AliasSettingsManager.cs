@@ -3,7 +3,7 @@ using System.Collections.Generic;
 using Jallavik.Cms.Settings.UrlAliasing;
 using Jallavik.Cms.Settings.UrlAliasing.DataObjects;
 using Jallavik.Cms.Common;
-using Jallavik.Cms.ObjectFactory;
+using static Jallavik.Cms.ObjectFactory;
 using System.Web.Services;
 using System.Web;
 
@@ -45,7 +45,7 @@ namespace Jallavik.Cms.Framework.Settings.UrlAliasing
                 if (serviceInstance == null)
                 {
                     // Built lazily and once per manager instance from RequestInformation.
-                    serviceInstance = ObjectFactory.ObjectFactory.GetAliasSettingsManager(this.RequestInformation);
+                    serviceInstance = ObjectFactory.GetAliasSettingsManager(this.RequestInformation);
                 }
 
                 return serviceInstance;

@@ -3,7 +3,7 @@ using System.Collections.Generic;
 using Jallavik.Cms.Settings.UrlAliasing;
 using Jallavik.Cms.Settings.UrlAliasing.DataObjects;
 using Jallavik.Cms.Common;
-using Jallavik.Cms.ObjectFactory;
+using static Jallavik.Cms.ObjectFactory;
 using System.Web.Services;
 using System.Web;
 
@@ -46,7 +46,7 @@ namespace Jallavik.Cms.Framework.Settings.UrlAliasing
                 {
                     // Created on first use from the current RequestInformation and then reused for
                     // the lifetime of this manager.
-                    serviceInstance = ObjectFactory.ObjectFactory.GetRedirectManager(this.RequestInformation);
+                    serviceInstance = ObjectFactory.GetRedirectManager(this.RequestInformation);
                 }
 
                 return serviceInstance;

@@ -32,7 +32,7 @@ namespace Jallavik.Cms.Framework.Settings.UrlAliasing
             {
                 // The ?? operator assigns the backing field only on the first access, so one
                 // service instance serves every call on this manager.
-                return _regExAliasManager ?? (_regExAliasManager = ObjectFactory.ObjectFactory.GetRegExAliasManager(this.RequestInformation));
+                return _regExAliasManager ?? (_regExAliasManager = ObjectFactory.GetRegExAliasManager(this.RequestInformation));
             }
         }
 

@@ -30,6 +30,7 @@ namespace Jallavik.Cms.Settings.UrlAliasing.DataObjects
         /// <summary>
         /// The name the form manager uses for the alias text.
         /// </summary>
-        AliasName = Alias
+        AliasName = Alias,
+        TargetID = TargetId
     }
 }

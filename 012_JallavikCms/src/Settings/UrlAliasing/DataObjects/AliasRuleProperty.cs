@@ -25,6 +25,10 @@ namespace Jallavik.Cms.Settings.UrlAliasing.DataObjects
         TargetTemplateSource,
         AliasPriority,
         IsDeleted,
+        // Named by 014's older alias managers; the rule table has no column for them.
+        DateModified,
+        AliasData,
+        IsDefault,
         // Another name of Type (the alias strategies filter rules by it).
         RuleType = Type
 

@@ -9,6 +9,11 @@ namespace Jallavik.Cms.Settings.UrlAliasing.Validation
         /// </summary>
         None,
         Forbidden,
-        Ignore
+        Ignore,
+
+        // The names 014's RequestValidator gives them: a work area path or an extension that
+        // aliasing does not serve is left to the site; a .sys or .config alias is refused.
+        RedirectOfSystemFile = Ignore,
+        ProhibitedExtension = Forbidden
     }
 }

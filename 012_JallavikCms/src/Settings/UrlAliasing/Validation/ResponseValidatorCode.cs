@@ -8,6 +8,10 @@ namespace Jallavik.Cms.Settings.UrlAliasing.Validation
         /// </summary>
         None,
         Forbidden,
-        NoTarget
+        NoTarget,
+
+        // The names 014's ResponseValidator gives them.
+        ProhibitedExtension = Forbidden,
+        MatchNotFound = NoTarget
     }
 }

@@ -60,5 +60,112 @@ namespace Jallavik.Cms.Framework.Services.Settings.UrlAliasing
         #endregion
 
         #endregion
+        public AliasRuleData Add(AliasRuleData data)
+        {
+            try
+            {
+                return ServiceInstance.Add(data);
+            }
+            finally
+            {
+                CloseService();
+            }
+        }
+
+        public AliasRuleData Update(AliasRuleData data)
+        {
+            try
+            {
+                return ServiceInstance.Update(data);
+            }
+            finally
+            {
+                CloseService();
+            }
+        }
+
+        public void Delete(long ConfigId)
+        {
+            try
+            {
+                ServiceInstance.Delete(ConfigId);
+            }
+            finally
+            {
+                CloseService();
+            }
+        }
+
+        public void DeleteAliases(long ConfigId)
+        {
+            try
+            {
+                ServiceInstance.DeleteAliases(ConfigId);
+            }
+            finally
+            {
+                CloseService();
+            }
+        }
+
+        public void DisableAliases(long ConfigId)
+        {
+            try
+            {
+                ServiceInstance.DisableAliases(ConfigId);
+            }
+            finally
+            {
+                CloseService();
+            }
+        }
+
+        public void EnableAliases(long ConfigId)
+        {
+            try
+            {
+                ServiceInstance.EnableAliases(ConfigId);
+            }
+            finally
+            {
+                CloseService();
+            }
+        }
+
+        public AliasRuleData GetItem(long ConfigId)
+        {
+            try
+            {
+                return ServiceInstance.GetItem(ConfigId);
+            }
+            finally
+            {
+                CloseService();
+            }
+        }
+
+        public List<AliasRuleData> GetList(long SourceId, Common.EkEnumeration.AliasRuleType type, long siteId, int languageId)
+        {
+            try
+            {
+                return ServiceInstance.GetList(SourceId, type, siteId, languageId);
+            }
+            finally
+            {
+                CloseService();
+            }
+        }
+
+        public void DisableAll()
+        {
+            try
+            {
+                ServiceInstance.DisableAll();
+            }
+            finally
+            {
+                CloseService();
+            }
+        }
     }
 }

@@ -1,7 +1,6 @@
 using System.Collections.Generic;
 using Jallavik.Cms.Common;
 using Jallavik.Cms;
-using Jallavik.Cms.Framework.Settings.Authoring;
 
 namespace Jallavik.Cms.Settings.Authoring
 {
