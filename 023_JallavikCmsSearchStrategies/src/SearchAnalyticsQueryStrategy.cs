@@ -2,6 +2,7 @@ using System;
 
 using Jallavik.Cms.Extensibility;
 using Jallavik.Cms.Analytics;
+using SearchAnalyticsApi = Jallavik.Cms.Framework.Analytics.SearchAnalytics;
 
 namespace Jallavik.Cms.Search.Strategies
 {

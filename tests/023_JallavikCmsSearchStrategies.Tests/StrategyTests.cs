@@ -36,6 +36,8 @@ namespace Jallavik.Cms.Search.Strategies.Tests
                 Tuple.Create("Permission", "Jallavik.Cms.Search.Strategies.SearchPermissionStrategy"),
                 Tuple.Create("UserCustomProperty", "Jallavik.Cms.Search.Strategies.SearchUserPropertyStrategy"),
                 Tuple.Create("ESyncNotification", "Jallavik.Sync.Search.Strategies.ESyncSearchStrategy"),
+                Tuple.Create("Taxonomy", "Jallavik.Cms.Search.Strategies.SearchTaxonomyStrategy"),
+                Tuple.Create("QueryStrategy", "Jallavik.Cms.Search.Strategies.SearchAnalyticsQueryStrategy"),
             };
             using (var site = new SiteDomain())
             {

@@ -49,7 +49,8 @@ namespace Jallavik.Cms.Settings.UrlAliasing.Strategies.Tests
             Assert.Contains(typeof(BlogAliasStrategy), Strategies<BlogStrategy>("Blog"));
             Assert.Contains(typeof(TemplateAliasStrategy), Strategies<TemplateStrategy>("Template"));
             Assert.Contains(typeof(UserAliasStrategy), Strategies<UserStrategy>("User"));
-            // The Taxonomy list also names 023's SearchTaxonomyStrategy (out of the build until 014 is in), the
+            // The Taxonomy list also names 023's SearchTaxonomyStrategy (it takes the content and folder managers, which
+            // these tests' configuration does not map; 023's tests build that list from the site's), the
             // Library list 019's AdaptiveLibraryImages (it needs 002's image processor): the names they give
             // this part's strategies are loaded alone.
             Assert.Equal(typeof(TaxonomyAliasStrategy), Type.GetType("Jallavik.Cms.Settings.UrlAliasing.Strategies.TaxonomyAliasStrategy, Jallavik.Cms.Settings.UrlAliasing.Strategies", true));

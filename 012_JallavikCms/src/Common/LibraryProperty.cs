@@ -36,6 +36,10 @@ namespace Jallavik.Cms.Common
         FolderName,
         IsPrivate,
         Teaser,
-        Html
+        Html,
+        /// <summary>
+        /// The name 023's taxonomy strategy gives a library item's id (an id assigned to a taxonomy that names no content).
+        /// </summary>
+        MediaId = Id
     }
 }
