@@ -59,7 +59,9 @@ for app in "${APPS[@]}"; do
       while read -r out; do cp -f "$out"/*.dll "$dir/bin/" 2>/dev/null || true; done
   fi
   cp -f "$project/bin/$CONFIGURATION/net48/"*.dll "$dir/bin/"
-  cp -f "$web/Global.asax" "$web/Web.config" "$dir/"
+  # The app's own files beside its bin/: Global.asax, Web.config, web services (.asmx): its folder but src/.
+  tar -C "$web" --exclude=./src -cf - . | tar -C "$dir" -xf -
+  sed -i "s|//127.0.0.1:8080/|//127.0.0.1:$PORT/|g" "$dir/Web.config"
   applications="${applications:+$applications,}$vpath:$dir"
 done
 
@@ -100,6 +102,7 @@ if ! kill -0 "$(cat "$RUN/fastcgi.pid")" 2>/dev/null; then
 fi
 
 echo "site:      http://127.0.0.1:$PORT/api/ux/site/DevicePreviews"
+echo "           http://127.0.0.1:$PORT/NotificationService.asmx"
 echo "dashboard: http://127.0.0.1:$PORT/dashboard/api/ux/dashboard/query"
 echo "           http://127.0.0.1:$PORT/dashboard/api/ux/dashboard/topics"
 echo "stop with: ./start.sh stop"

@@ -18,7 +18,7 @@ using Jallavik.Cms.Commerce.Reporting;
 
 namespace Jallavik.Cms.Commerce
 {
-	public class OrderManager : CommerceBaseObject, IOrderManager
+	public class OrderManager : CommerceBaseObject, IOrderManager, IOrder
 	{
 		#region Attributes
 

@@ -17,7 +17,7 @@ namespace Jallavik.Cms.Commerce
     /// Manages product types together with their default thumbnail sizes and attributes. The write
     /// methods require a commerce administrator, checked through CheckUserPermission.
     /// </summary>
-    public class ProductType: CommerceBaseObject, IProductType
+    public class ProductType: CommerceBaseObject, IProductType, IProductTypeManager
     {
         #region Constructors
 

@@ -12,7 +12,7 @@ namespace Jallavik.Cms.Commerce
 	/// Stores information about a single recommendation.
 	/// </summary>
     [Serializable]
-	public class Recommendation:CommerceBaseObject, IRecommendation
+	public class Recommendation:CommerceBaseObject, IRecommendation, IRecommendationManager
     {
 		#region Member
         /// <summary>

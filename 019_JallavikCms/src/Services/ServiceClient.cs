@@ -95,7 +95,7 @@ namespace Jallavik.Cms.Services
                 if (BaseUrl.Contains("https://"))
                 {
                     b = new WSHttpBinding(SecurityMode.Transport, false);
-                    b.Security.Transport = new HttpTransportSecurity();
+                    // The binding's own transport security is set in place (Mono's WSHttpSecurity has no Transport setter).
                     b.Security.Transport.ClientCredentialType = HttpClientCredentialType.None;
                     b.Security.Transport.ProxyCredentialType = HttpProxyCredentialType.None;
                     b.Security.Transport.Realm = "";

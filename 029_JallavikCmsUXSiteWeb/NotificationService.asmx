@@ -1,0 +1,1 @@
+<%@ WebService Language="C#" Class="Jallavik.Cms.WebServices.NotificationService, Jallavik.Cms.Framework" %>
