@@ -31,6 +31,13 @@ namespace Jallavik.Cms.Settings.UrlAliasing.DataObjects
         /// The name the form manager uses for the alias text.
         /// </summary>
         AliasName = Alias,
-        TargetID = TargetId
+        TargetID = TargetId,
+        ContentId = TargetId,
+        OriginalTargetId = TargetId,
+        /// <summary>
+        /// The state of the alias's target (027's manual alias lists filter on it); the alias DAL's
+        /// column map has no column for it.
+        /// </summary>
+        TargetState = 13
     }
 }

@@ -30,7 +30,9 @@ namespace Jallavik.Cms.Settings.UrlAliasing.DataObjects
         AliasData,
         IsDefault,
         // Another name of Type (the alias strategies filter rules by it).
-        RuleType = Type
+        RuleType = Type,
+        // The name 027's automatic alias facade uses for the rule's priority.
+        SortOrder = AliasPriority
 
     }
 }
