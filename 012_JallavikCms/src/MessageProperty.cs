@@ -60,8 +60,10 @@ namespace Jallavik.Cms
         Avatar,
         EmailAddress,
         ReplyCount,
-        SiteId
+        SiteId,
 
+        // The names part 009 (community) gives these properties.
+        Id = MessageId
     }
     
     #endregion

@@ -10,17 +10,17 @@ Namespace Community
         ''' kinds (its Type bits) and saves it. No tag of that text and language, or one that is no
         ''' default for the type, is left as it is. Failures are logged and rethrown.
         ''' </summary>
-        Public Sub RemoveTagAsDefault(ByVal tagText As String, ByVal languageId As Integer, ByVal objectType As Common.EkEnumeration.CMSObjectTypes)
+        Public Sub RemoveTagAsDefault(ByVal tagText As String, ByVal languageId As Integer, ByVal objectType As Cms.Common.EkEnumeration.CMSObjectTypes)
             Dim tagObj As New Tag(Me.RequestInformationRef)
             Dim tagType As TagTypes
             Select Case objectType
-                Case Common.EkEnumeration.CMSObjectTypes.User
+                Case Cms.Common.EkEnumeration.CMSObjectTypes.User
                     tagType = TagTypes.User
-                Case Common.EkEnumeration.CMSObjectTypes.CommunityGroup
+                Case Cms.Common.EkEnumeration.CMSObjectTypes.CommunityGroup
                     tagType = TagTypes.CommunityGroup
-                Case Common.EkEnumeration.CMSObjectTypes.Content
+                Case Cms.Common.EkEnumeration.CMSObjectTypes.Content
                     tagType = TagTypes.Content
-                Case Common.EkEnumeration.CMSObjectTypes.Calendar
+                Case Cms.Common.EkEnumeration.CMSObjectTypes.Calendar
                     tagType = TagTypes.Calendar
                 Case Else
                     Return

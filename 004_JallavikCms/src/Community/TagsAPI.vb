@@ -81,12 +81,12 @@ Public Class TagsAPI
         End Try
     End Sub
 
-    Public Function AddTagToObject(ByVal tagText As String, ByVal objectId As Long, ByVal objectType As Common.EkEnumeration.CMSObjectTypes) As TagData
+    Public Function AddTagToObject(ByVal tagText As String, ByVal objectId As Long, ByVal objectType As Cms.Common.EkEnumeration.CMSObjectTypes) As TagData
         ' Uses the request's user and content language.
         Return AddTagToObject(tagText, objectId, objectType, Me.RequestInformationRef.UserId, Me.RequestInformationRef.ContentLanguage)
     End Function
 
-    Public Function AddTagToObject(ByVal tagText As String, ByVal objectId As Long, ByVal objectType As Common.EkEnumeration.CMSObjectTypes, ByVal userId As Long, ByVal languageId As Integer) As TagData
+    Public Function AddTagToObject(ByVal tagText As String, ByVal objectId As Long, ByVal objectType As Cms.Common.EkEnumeration.CMSObjectTypes, ByVal userId As Long, ByVal languageId As Integer) As TagData
         Dim result As TagData = Nothing
 
         Dim tagObj As New Tag(Me.RequestInformationRef)
@@ -143,7 +143,7 @@ Public Class TagsAPI
         End Try
     End Sub
 
-    Public Function SaveTagAsDefault(ByVal tagText As String, ByVal languageId As Integer, ByVal objectType As Common.EkEnumeration.CMSObjectTypes) As TagData
+    Public Function SaveTagAsDefault(ByVal tagText As String, ByVal languageId As Integer, ByVal objectType As Cms.Common.EkEnumeration.CMSObjectTypes) As TagData
         Dim result As TagData = Nothing
         Dim tagObj As New Tag(Me.RequestInformationRef)
         Dim tagType As TagTypes
@@ -213,7 +213,7 @@ Public Class TagsAPI
         End Try
     End Function
 
-    Function DeleteTagOnObject(ByVal tagID As Long, ByVal ObjectID As Long, ByVal ObjectType As Common.EkEnumeration.CMSObjectTypes, ByVal userId As Long) As Boolean
+    Function DeleteTagOnObject(ByVal tagID As Long, ByVal ObjectID As Long, ByVal ObjectType As Cms.Common.EkEnumeration.CMSObjectTypes, ByVal userId As Long) As Boolean
         Dim result As Boolean = False
 
         Dim tagObj As New Tag(Me.RequestInformationRef)
@@ -241,7 +241,7 @@ Public Class TagsAPI
         Return DeleteTagsOnObject(groupId, Jallavik.Cms.Common.EkEnumeration.CMSObjectTypes.CommunityGroup)
     End Function
 
-    Public Function DeleteTagsOnObject(ByVal objectId As Long, ByVal objectType As Common.EkEnumeration.CMSObjectTypes) As Boolean
+    Public Function DeleteTagsOnObject(ByVal objectId As Long, ByVal objectType As Cms.Common.EkEnumeration.CMSObjectTypes) As Boolean
         Dim result As Boolean = False
 
         Dim tagObj As New Tag(Me.RequestInformationRef)
@@ -376,11 +376,11 @@ Public Class TagsAPI
         End Try
     End Function
 
-    Public Function GetDefaultTags(ByVal objectType As Common.EkEnumeration.CMSObjectTypes) As TagData()
+    Public Function GetDefaultTags(ByVal objectType As Cms.Common.EkEnumeration.CMSObjectTypes) As TagData()
         Return GetDefaultTags(objectType, Me.RequestInformationRef.ContentLanguage)
     End Function
 
-    Public Function GetDefaultTags(ByVal objectType As Common.EkEnumeration.CMSObjectTypes, ByVal languageId As Integer) As TagData()
+    Public Function GetDefaultTags(ByVal objectType As Cms.Common.EkEnumeration.CMSObjectTypes, ByVal languageId As Integer) As TagData()
         Dim result As TagData() = Nothing
         Dim tagObj As New Tag(Me.RequestInformationRef)
         Dim totalRows As Integer
@@ -408,7 +408,7 @@ Public Class TagsAPI
             requestData.LanguageId = languageId
             ' Defaults are ordered by relevance, ascending. No page size or index is set here, so
             ' paging is left to TagRequestData's own defaults.
-            requestData.OrderByDirection = Common.EkEnumeration.OrderByDirection.Ascending
+            requestData.OrderByDirection = Cms.Common.EkEnumeration.OrderByDirection.Ascending
             requestData.OrderBy = [Jallavik].Cms.TagOrderBy.Relevance
             ' The total row count is collected but not returned.
             tags = tagObj.GetTags(requestData, totalRows)
@@ -461,14 +461,14 @@ Public Class TagsAPI
     Public Function GetTagStatistics(ByVal tagId As Long) As System.Collections.Generic.Dictionary(Of [Jallavik].Cms.Common.EkEnumeration.CMSObjectTypes, Long)
         ' Pre-filled with an empty dictionary, so a failure before assignment still returns an
         ' empty map.
-        Dim result As New Dictionary(Of Common.EkEnumeration.CMSObjectTypes, Long)()
+        Dim result As New Dictionary(Of Cms.Common.EkEnumeration.CMSObjectTypes, Long)()
         Dim tagObj As New Tag(Me.RequestInformationRef)
         Try
             result = tagObj.GetTagStatistics(tagId)
         Catch ex As Exception
             EkException.LogException(ex)
             If IsNothing(result) Then
-                result = New Dictionary(Of Common.EkEnumeration.CMSObjectTypes, Long)()
+                result = New Dictionary(Of Cms.Common.EkEnumeration.CMSObjectTypes, Long)()
             End If
         Finally
             GetTagStatistics = result
@@ -494,12 +494,12 @@ Public Class TagsAPI
         Return GetTagsForObject(contentId, Jallavik.Cms.Common.EkEnumeration.CMSObjectTypes.Content)
     End Function
 
-    Public Function GetTagsForObject(ByVal objectId As Long, ByVal objectType As Common.EkEnumeration.CMSObjectTypes) As TagData()
+    Public Function GetTagsForObject(ByVal objectId As Long, ByVal objectType As Cms.Common.EkEnumeration.CMSObjectTypes) As TagData()
         ' Uses the request's content language.
         Return GetTagsForObject(objectId, objectType, Me.RequestInformationRef.ContentLanguage)
     End Function
 
-    Public Function GetTagsForObject(ByVal objectId As Long, ByVal objectType As Common.EkEnumeration.CMSObjectTypes, ByVal languageId As Integer) As TagData()
+    Public Function GetTagsForObject(ByVal objectId As Long, ByVal objectType As Cms.Common.EkEnumeration.CMSObjectTypes, ByVal languageId As Integer) As TagData()
         Dim result As TagData() = Nothing
 
         Dim tagObj As New Tag(Me.RequestInformationRef)

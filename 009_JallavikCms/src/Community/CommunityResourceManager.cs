@@ -1,6 +1,5 @@
 using Jallavik.Cms.Common;
 using System.Resources;
-using Jallavik.Cms.Managers;
 using Jallavik.Cms.Content;
 using Jallavik.Cms.Site;
 

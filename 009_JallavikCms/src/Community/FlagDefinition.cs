@@ -2,9 +2,8 @@ namespace Jallavik.Cms.Community
 {
     using System;
     using System.Collections.Generic;
-    using Common;
+    using Cms.Common;
     using Jallavik.Cms.Community.Data;
-    using List;
     using User;
 
     /// <summary>
@@ -63,7 +62,7 @@ namespace Jallavik.Cms.Community
         {
         }
 
-        public FlagDefinition(Common.EkRequestInformation requestInformation)
+        public FlagDefinition(Cms.Common.EkRequestInformation requestInformation)
             : base(requestInformation)
         {
         }
@@ -255,7 +254,7 @@ namespace Jallavik.Cms.Community
         /// </summary>
         private void IsAdminRole(bool isCommunity)
         {
-            if (isCommunity && !this.IsAdmin() && !this.IsARoleMember(Common.EkEnumeration.CmsRoleIds.CommunityCustom13) && !this.IsARoleMember(Common.EkEnumeration.CmsRoleIds.CommunityCustom12))
+            if (isCommunity && !this.IsAdmin() && !this.IsARoleMember(Cms.Common.EkEnumeration.CmsRoleIds.CommunityCustom13) && !this.IsARoleMember(Cms.Common.EkEnumeration.CmsRoleIds.CommunityCustom12))
             {
                 throw new CmsException(this.GetMessage("com: user does not have permission"));
             }

@@ -4,7 +4,6 @@ using System.Net;
 
 using Jallavik.Cms.BusinessObjects.Community;
 using Jallavik.Cms.Common;
-using Jallavik.Cms.CommonApi;
 using Jallavik.Cms.DataIO;
 using Jallavik.Cms.Instrumentation;
 

@@ -117,7 +117,7 @@ namespace Jallavik.Cms.Community
                 return new Collection<MessageBoardData>();
             }
 
-            String orderBy = BuildOrderBy(MessageBoardOrderBy.DateModified, OrderByDirection.Desc);
+            String orderBy = BuildOrderBy(MessageBoardOrderBy.DateModified, OrderByDirection.DESC);
             String where = " ObjectType = " + (int)objectType + " and Status = 'P'";
 
             return _MessageBoardRW.ReadMessageBoardData(where, orderBy, paging, false, callerUserId, true);
@@ -136,7 +136,7 @@ namespace Jallavik.Cms.Community
                 return new Collection<MessageBoardData>();
             }
 
-            String orderBy = BuildOrderBy(MessageBoardOrderBy.DateModified, OrderByDirection.Desc);
+            String orderBy = BuildOrderBy(MessageBoardOrderBy.DateModified, OrderByDirection.DESC);
             String where = " Status = 'P'";
 
             return _MessageBoardRW.ReadMessageBoardData(where, orderBy, paging, false, callerUserId, true);
@@ -158,7 +158,7 @@ namespace Jallavik.Cms.Community
             try
             {
                 String where, orderBy;
-                orderBy = BuildOrderBy(MessageBoardOrderBy.DateModified, OrderByDirection.Desc);
+                orderBy = BuildOrderBy(MessageBoardOrderBy.DateModified, OrderByDirection.DESC);
                 where = "ObjectId = " + messageId + " and  ObjectType = " + (int)MessageBoardObjectType.Reply;
 
                 dataCollection = ValidateAndFetchData(where, orderBy, messageId, MessageBoardObjectType.Reply, isModerated, callerUserId, paging);
@@ -1426,7 +1426,7 @@ namespace Jallavik.Cms.Community
 
             if (!String.IsNullOrEmpty(orderByClause))
             {
-                if (orderDirection == OrderByDirection.Desc)
+                if (orderDirection == OrderByDirection.DESC)
                 {
                     orderByClause += " desc";
                 }

@@ -9,8 +9,7 @@ namespace Jallavik.Cms.Community {
     using Jallavik.Cms.Content;
     using Jallavik.Cms.DataIO;
     using Jallavik.Cms.DataIO.LicenseManager;
-    using Jallavik.Cms.ObjectFactory;
-    using Jallavik.Cms.Settings.Email;
+    using static Jallavik.Cms.ObjectFactory;
     using Jallavik.Cms.User;
 
     public class MicroMessageBL : CmsBusinessObject, IMicroMessage {

@@ -4,7 +4,7 @@ namespace Jallavik.Cms.Community
     using System.Collections.Generic;
     using System.Data;
     using System.Data.SqlClient;
-    using Common;
+    using Cms.Common;
     using Jallavik.Cms.Community.Data;
     using User;
 

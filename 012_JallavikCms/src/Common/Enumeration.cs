@@ -10,7 +10,10 @@ namespace Jallavik.Cms.Common
     public enum FavoriteType
     {
         Content = 0,
-        Url = 5        
+        Url = 5,
+
+        // The name part 009 (community) gives a link favorite.
+        FavoriteLink = Url
     }
 
     public enum FavoriteItemProperty
@@ -25,7 +28,12 @@ namespace Jallavik.Cms.Common
         Title,
         Url,
         Description,
-        UserId
+        UserId,
+
+        // The names part 009 (community) gives these properties.
+        Id = id,
+        ObjectType = FavoriteType,
+        TaxonomyId = FavoriteTaxonomyId
     }
 
     #region GroupBy

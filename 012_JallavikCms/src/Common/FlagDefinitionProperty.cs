@@ -10,6 +10,13 @@ namespace Jallavik.Cms.Common
         FlagDefName,
         FlagDefDescription,
         IsCommunityFlag,
-        FlagLastEditDate
+        FlagLastEditDate,
+
+        // The names part 009 (community) gives these properties.
+        Language = FlagDefLanguage,
+        Name = FlagDefName,
+        Description = FlagDefDescription,
+        Hidden = IsCommunityFlag,
+        DateModified = FlagLastEditDate
     }
 }

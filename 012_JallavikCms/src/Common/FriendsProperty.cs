@@ -33,5 +33,14 @@ namespace Jallavik.Cms.Common
         /// TaxonomyPath
         /// </summary>
         TaxonomyPath,
+
+        // The names part 009 (community) gives these properties.
+        FriendId = FriendUserId,
+        Avatar = TaxonomyPath + 1,
+        DisplayName,
+        Email,
+        LastName,
+        Username,
+        FirstName
     }
 }

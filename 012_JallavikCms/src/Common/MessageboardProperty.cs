@@ -25,6 +25,15 @@ namespace Jallavik.Cms.Common
         UserName,
 
         // The names the business objects of part 005 give these properties.
-        CreatedDate = DateCreated
+        CreatedDate = DateCreated,
+
+        // The names part 009 (community) gives these properties.
+        PendingReplies = HasPendingReplies,
+        MessageText = UserName + 1,
+        UserFirstName,
+        UserLastname,
+        UserAvatar,
+        UserEmailAddress,
+        SiteId
     }
 }

@@ -18,6 +18,9 @@ namespace Jallavik.Cms.Common
         VisitorId,
         FlagOptionId,
         Date,
-        Comment
+        Comment,
+
+        // The names part 009 (community) gives these properties.
+        FlagEntryId = Id
     }
 }

@@ -150,7 +150,7 @@ Public MustInherit Class EkDataAccess
         End If
         Return (objDR)
     End Function
-    Public Sub ExecSQL(ByVal SQL As String, ByVal sqlParameters As List(Of SqlParameter))
+    Public Sub ExecSQL(ByVal SQL As String, Optional ByVal sqlParameters As List(Of SqlParameter) = Nothing)
         Dim cmd As DbCommand = Nothing
         Try
             ValidateSQL(SQL)
@@ -207,7 +207,7 @@ Public MustInherit Class EkDataAccess
         End Try
         Return rowsChanged
     End Function
-    Public Function ExecSQLReturnValue(ByVal SQL As String, ByVal sqlParameters As List(Of SqlParameter)) As Object
+    Public Function ExecSQLReturnValue(ByVal SQL As String, Optional ByVal sqlParameters As List(Of SqlParameter) = Nothing) As Object
         Dim cmd As DbCommand = Nothing
         Dim objResult As Object = Nothing
         Try

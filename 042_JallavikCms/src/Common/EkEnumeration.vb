@@ -1638,6 +1638,10 @@ Public Class EkEnumeration
         UserId = 2
         DateModified = 3
         DateCreated = 4
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
+        [Id] = MessageId
+        [DateEntered] = DateCreated
+        [UserIdid] = UserId
     End Enum
     Public Enum MessageBoardCommentBoxLocation
         Bottom = 0

@@ -263,7 +263,7 @@ namespace Jallavik.Cms.BusinessObjects.Community
                 }
                 if (emailMessage == null && invitationSendRequestData.UserIds.Count > 0)
                 {
-                    Jallavik.Cms.Common.EkException.ThrowException(new Exception("No message found for Site Invite. Have an administrator add one in Commmunity Messages."));
+                    Jallavik.Cms.EkException.ThrowException(new Exception("No message found for Site Invite. Have an administrator add one in Commmunity Messages."));
                 }
                 if (emailMessage != null)
                 {
@@ -293,7 +293,7 @@ namespace Jallavik.Cms.BusinessObjects.Community
                 }
 
                 UserData userData = new UserData();
-                var userApi = new User.EkUser(RequestInformation);
+                var userApi = new Cms.User.EkUser(RequestInformation);
                 string senderName = string.Empty;
                 userData = userApi.GetUserDataById(this.FriendsInvitation.SenderId, false, true);
                 if (userData.DisplayName == string.Empty)
@@ -326,7 +326,7 @@ namespace Jallavik.Cms.BusinessObjects.Community
                 }
                 if (emailMessage == null && invitationSendRequestData.EmailAddresses.Count > 0)
                 {
-                    Jallavik.Cms.Common.EkException.ThrowException(new Exception("No message found for Site Invite. Have an administrator add one in Commmunity Messages."));
+                    Jallavik.Cms.EkException.ThrowException(new Exception("No message found for Site Invite. Have an administrator add one in Commmunity Messages."));
                 }
                 if (emailMessage != null)
                 {

@@ -87,7 +87,7 @@ namespace Jallavik.Cms.Community.Data
                         // characters.
                         cmd.Parameters.Add(SqlDbParameter.SqlInParameter("siteAddress", Dns.GetHostName(), DbType.String, 1000));
                         cmd.Parameters.Add(SqlDbParameter.SqlInParameter("visible", true, DbType.Boolean));
-                        cmd.Parameters.Add(SqlDbParameter.SqlInOutParameter("dirid", taxonomyId, DbType.Int64));
+                        cmd.Parameters.Add(SqlDbParameter.SqlInOutParameter("dirid", taxonomyId, DbType.Int64, 8));
 
                         conn.Open();
                         cmd.ExecuteNonQuery();

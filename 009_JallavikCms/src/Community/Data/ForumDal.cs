@@ -1,8 +1,6 @@
 using System.Data.SqlClient;
-using Jallavik.Cms.Contracts.Community.Forum;
 using Jallavik.Cms.Instrumentation;
 using Jallavik.Cms.Common;
-using Jallavik.Cms.BusinessObjects.Community.Forum;
 
 namespace Jallavik.Cms.Community.Data
 {
