@@ -1638,6 +1638,10 @@ Public Class EkEnumeration
         UserId = 2
         DateModified = 3
         DateCreated = 4
+        ' Members other parts use (numbers follow the last one above unless a member names its like)
+        [Id] = MessageId
+        [DateEntered] = DateCreated
+        [UserIdid] = UserId
     End Enum
     Public Enum MessageBoardCommentBoxLocation
         Bottom = 0
@@ -2139,6 +2143,8 @@ Public Class EkEnumeration
         SourceName = 2
         ' Members other parts use (numbers follow the last one above unless a member names its like)
         [Source] = 3
+        [Name] = 4
+        [Id] = 5
     End Enum
 
     Public Enum AutoAliasOrderBy
