@@ -2343,7 +2343,7 @@ Public Class EkEnumeration
         [Calendar] = 40
         [CalendarComment] = 41
         [CalendarCommentReply] = 42
-        [MicroMessage] = 43
+        [MicroMessage] = UserActivityMicroMessage
         [DiscussionBoardMessage] = 44
         [DiscussionBoardMessageReply] = 45
         [Note] = 46
