@@ -13,7 +13,7 @@ Partial Public Class ApplicationAPI
 #Region "Ecm Object"
 
 #Region "Web methods for search"
-    Private m_refMsg As Jallavik.Cms.Common.EkMessageHelper
+    Private m_refMsg As Jallavik.Cms.Common.EkMessageHelper = EkMsgRef
 
     Public Function ecmSearchV47(ByVal StartingFolder As String, ByVal Recursive As Boolean, ByVal TargetPage As String, ByVal TextBoxSize As Integer, ByVal MaxCharacters As Integer, ByVal ButtonImageSrc As String, ByVal ButtonText As String, ByVal FontFace As String, ByVal FontColor As String, ByVal FontSize As String, _
                             ByVal Horizontal As Boolean, ByVal ShowExtendedSearch As Object, ByVal AddFormTag As Boolean) As String
@@ -108,17 +108,17 @@ Partial Public Class ApplicationAPI
             Case "none"
                 mySearchType = WebSearchType.None
             Case "and"
-                mySearchType = WebSearchType.And_Search
+                mySearchType = WebSearchType.[And]
             Case "or"
-                mySearchType = WebSearchType.Or_Search
+                mySearchType = WebSearchType.[Or]
             Case "andnot"
-                mySearchType = WebSearchType.And_Not_Search
+                mySearchType = WebSearchType.AndNot
             Case "near"
-                mySearchType = WebSearchType.Near_Search
+                mySearchType = WebSearchType.Near
             Case "weighted"
-                mySearchType = WebSearchType.Weighted_Search
+                mySearchType = WebSearchType.Weighted
             Case Else
-                mySearchType = WebSearchType.And_Search
+                mySearchType = WebSearchType.[And]
         End Select
         Return mySearchType
     End Function
@@ -229,7 +229,7 @@ Partial Public Class ApplicationAPI
             oSearchRequest.EnablePaging = False
             oSearchRequest.OrderBy = SearchData.WebSearchOrder.Rank
             oSearchRequest.LanguageID = ContentLanguage
-            oSearchRequest.SearchFor = SearchDocumentType.Content
+            oSearchRequest.SearchFor = SearchDocumentType.html
 
             sb = New System.Text.StringBuilder
 
@@ -400,7 +400,7 @@ Partial Public Class ApplicationAPI
                 strHTML.Append("No Items")
             End If
             If (Me.UserId > 0 And Me.SitePreview = 0) Then
-                Dim webMenu As EkWebMenu
+                Dim webMenu As Object
                 webMenu = CreateToolbarObj()
                 webMenu.MenuContent.Append("<!--Jallavik CMS Summary Block-->")
                 webMenu.MenuContent.Append(strHTML.ToString())
