@@ -278,6 +278,17 @@ Public Class EkFunctions
         If cCollection Is Nothing OrElse Key Is Nothing Then Return False
         Return cCollection.Contains(Key)
     End Function
+
+    ''' <summary>
+    ''' For an item of any kind (e.g. each entry of a menu collection, where a submenu's own
+    ''' fields sit beside its child entries): the lookup of a collection or dictionary; False for
+    ''' anything else.
+    ''' </summary>
+    Public Shared Function DoesKeyExist(ByVal cCollection As Object, ByVal Key As Object) As Boolean
+        If TypeOf cCollection Is Collection Then Return DoesKeyExist(DirectCast(cCollection, Collection), Convert.ToString(Key))
+        If TypeOf cCollection Is IDictionary Then Return DoesKeyExist(DirectCast(cCollection, IDictionary), Key)
+        Return False
+    End Function
 #End Region
 
 #Region "Culture"
