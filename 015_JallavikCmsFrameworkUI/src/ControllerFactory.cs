@@ -16,16 +16,16 @@ namespace Jallavik.Cms.Framework.UI
         /// Retrieves an instance of a controller.
         /// </summary>
         /// <typeparam name="TM">Controller's model.</typeparam>
-        public static IController<TM> Get<TM>() where TM : class
+        public static MVC.IController<TM> Get<TM>() where TM : class
         {
-            return ApiServiceFactory.Get<IController<TM>>();
+            return ApiServiceFactory.Get<MVC.IController<TM>>();
         }
 
         /// <summary>
         /// A null result from the first lookup is read as "not registered yet": the type name is
         /// registered, then resolved once more.
         /// </summary>
-        public static TC Get<TC, TM>(string fullTypeName) where TC : class, IController<TM> where TM : class
+        public static TC Get<TC, TM>(string fullTypeName) where TC : class, MVC.IController<TM> where TM : class
         {
             // Type.GetType returns null for a name that cannot be resolved, and that null is still
             // passed to the lookup.

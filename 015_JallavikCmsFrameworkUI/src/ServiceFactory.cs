@@ -2,12 +2,10 @@ using System;
 using System.Configuration;
 using System.IO;
 using System.Text;
-using Jallavik.Cms.Framework.UI.Search.Models.Services;
 using Jallavik.Cms.Interfaces.UI;
 using Jallavik.Cms.Interfaces.Context;
 using Jallavik.Cms.Framework.UI.Settings.Registration;
 using Jallavik.Cms.Interfaces;
-using Jallavik.Cms.Interfaces.Taxonomy;
 using Microsoft.Practices.Unity;
 using Microsoft.Practices.Unity.Configuration;
 

@@ -10,7 +10,7 @@ namespace Jallavik.Cms.Framework.UI.Controllers
     /// Actions return nothing; results reach views through the controller model rather than as
     /// return values.
     /// </summary>
-    public interface IContentController : IController<ContentModel>
+    public interface IContentController : MVC.IController<ContentModel>
     {
         void GetItem(long contentId);
         void Checkout(long contentId);
@@ -24,9 +24,9 @@ namespace Jallavik.Cms.Framework.UI.Controllers
         /// The LoadList overloads differ only in the type of the second filter list, so passing
         /// null for it needs a cast to choose an overload.
         /// </summary>
-        void LoadList(List<Content.Models.Fields.ICriteriaFilter<ContentProperty>> filters, PagingInfo paging, ContentProperty orderBy, EkEnumeration.OrderByDirection orderDirection, bool ReturnMetada);
-        void LoadList(List<Content.Models.Fields.ICriteriaFilter<ContentProperty>> filters, List<Content.Models.Fields.ICriteriaFilter<Content.ContentTaxonomyProperty>> taxonomyFilters, PagingInfo paging, ContentProperty orderBy, EkEnumeration.OrderByDirection orderDirection, bool ReturnMetada);
-        void LoadList(List<Content.Models.Fields.ICriteriaFilter<ContentProperty>> filters, List<Content.Models.Fields.ICriteriaFilter<Common.ContentCollectionProperty>> collectionFilters, PagingInfo paging, ContentProperty orderBy, EkEnumeration.OrderByDirection orderDirection, bool ReturnMetada);
-        void LoadList(List<Content.Models.Fields.ICriteriaFilter<ContentProperty>> filters, List<IContentMetadataFilter> metadataFilters, PagingInfo paging, ContentProperty orderBy, EkEnumeration.OrderByDirection orderDirection, bool ReturnMetada);
+        void LoadList(List<ICriteriaFilter<ContentProperty>> filters, PagingInfo paging, ContentProperty orderBy, EkEnumeration.OrderByDirection orderDirection, bool ReturnMetada);
+        void LoadList(List<ICriteriaFilter<ContentProperty>> filters, List<ICriteriaFilter<Content.ContentTaxonomyProperty>> taxonomyFilters, PagingInfo paging, ContentProperty orderBy, EkEnumeration.OrderByDirection orderDirection, bool ReturnMetada);
+        void LoadList(List<ICriteriaFilter<ContentProperty>> filters, List<ICriteriaFilter<Common.ContentCollectionProperty>> collectionFilters, PagingInfo paging, ContentProperty orderBy, EkEnumeration.OrderByDirection orderDirection, bool ReturnMetada);
+        void LoadList(List<ICriteriaFilter<ContentProperty>> filters, List<IContentMetadataFilter> metadataFilters, PagingInfo paging, ContentProperty orderBy, EkEnumeration.OrderByDirection orderDirection, bool ReturnMetada);
     }
 }

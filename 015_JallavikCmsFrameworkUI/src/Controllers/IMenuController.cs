@@ -10,7 +10,7 @@ namespace Jallavik.Cms.Framework.UI.Controllers
     /// <summary>
     /// Menu controller whose tree is loaded into the MenuModel.
     /// </summary>
-    public interface IMenuController : IController<MenuModel>
+    public interface IMenuController : MVC.IController<MenuModel>
     {
         /// <summary>
         /// A depth of 0 is the default; the optional action receives the model together with a data

@@ -38,7 +38,7 @@ namespace Jallavik.Cms.Framework.UI.Controllers
         /// <param name="menuId">The menu identifier.</param>
         public void LoadTree(long menuId, int depth = 0, System.Action<MenuModel, ICmsDataObject> action = null)
         {
-            MenuData tree = MenuService.GetTree(menuId);
+            Jallavik.Cms.Organization.MenuData tree = MenuService.GetTree(menuId);
             
             // MenuList always holds just the single root from GetTree. A root that is not a
             // MenuBaseData throws InvalidCastException here.

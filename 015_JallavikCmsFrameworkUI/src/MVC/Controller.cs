@@ -22,7 +22,7 @@ namespace Jallavik.Cms.Framework.UI.MVC
             
         }
 
-        public object ViewBag { get; private set; } 
+        public dynamic ViewBag { get; private set; } 
 
         /// <summary>
         /// Subscribers are raised before the views are updated, so handlers still see each view's
