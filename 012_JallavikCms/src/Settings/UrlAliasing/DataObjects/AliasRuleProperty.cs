@@ -26,7 +26,9 @@ namespace Jallavik.Cms.Settings.UrlAliasing.DataObjects
         AliasPriority,
         IsDeleted,
         // Another name of Type (the alias strategies filter rules by it).
-        RuleType = Type
+        RuleType = Type,
+        // The name 027's automatic alias facade uses for the rule's priority.
+        SortOrder = AliasPriority
 
     }
 }
