@@ -13,6 +13,9 @@ PORT="${PORT:-8080}"
 FASTCGI_PORT="${FASTCGI_PORT:-$((PORT + 1000))}"
 CONFIGURATION="${CONFIGURATION:-Debug}"
 export MONO_IOMAP=all
+# Mono's EventLog keeps no entries unless pointed at a store: the site's event-log entries (051's eSync
+# plug-in, EkException.WriteToEventLog) go to .run/eventlog/<log name>/, one file an entry.
+export MONO_EVENTLOG_TYPE="${MONO_EVENTLOG_TYPE:-local:$RUN/eventlog}"
 
 # Each app: URL path, folder under .run/, its project's folder, the folder holding Global.asax and
 # Web.config, and what goes into its bin/: "all" built parts and stand-ins (the site, where the parts
@@ -59,7 +62,9 @@ for app in "${APPS[@]}"; do
       while read -r out; do cp -f "$out"/*.dll "$dir/bin/" 2>/dev/null || true; done
   fi
   cp -f "$project/bin/$CONFIGURATION/net48/"*.dll "$dir/bin/"
-  cp -f "$web/Global.asax" "$web/Web.config" "$dir/"
+  # The app's own files beside its bin/: Global.asax, Web.config, web services (.asmx): its folder but src/.
+  tar -C "$web" --exclude=./src -cf - . | tar -C "$dir" -xf -
+  sed -i "s|//127.0.0.1:8080/|//127.0.0.1:$PORT/|g" "$dir/Web.config"
   applications="${applications:+$applications,}$vpath:$dir"
 done
 
@@ -100,6 +105,7 @@ if ! kill -0 "$(cat "$RUN/fastcgi.pid")" 2>/dev/null; then
 fi
 
 echo "site:      http://127.0.0.1:$PORT/api/ux/site/DevicePreviews"
+echo "           http://127.0.0.1:$PORT/NotificationService.asmx"
 echo "dashboard: http://127.0.0.1:$PORT/dashboard/api/ux/dashboard/query"
 echo "           http://127.0.0.1:$PORT/dashboard/api/ux/dashboard/topics"
 echo "stop with: ./start.sh stop"
