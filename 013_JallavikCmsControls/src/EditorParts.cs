@@ -5,6 +5,7 @@ using System.Web.UI.WebControls.WebParts;
 using System.Web.UI.WebControls;
 using System.ComponentModel;
 using System.Security.Permissions;
+using System.Web;
 using Jallavik.Cms.Controls.Personalization;
 
 namespace Jallavik.Cms.Controls

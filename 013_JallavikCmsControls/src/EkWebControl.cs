@@ -27,10 +27,8 @@ namespace Jallavik.Cms.Controls
     using ManagedStyleSheet = Jallavik.Cms.API.Css.ManagedStyleSheet;
     using BrowserTarget = Jallavik.Cms.API.Css.BrowserTarget;
     using Jallavik.Cms.Common;
-    using Jallavik.Cms.ContentDesignerWithValidator;
     using Jallavik.Cms.Controls.Explorer;
     using Jallavik.Cms.Instrumentation;
-    using Jallavik.Cms.Settings.ApplicationSpace;
     using Jallavik.Cms.UI.CommonUI;
     using Jallavik.Cms.User;
     using TelerikWeb = Jallavik.Telerik.WebControls;

@@ -1,5 +1,4 @@
 using Jallavik.Cms.Common;
-using Jallavik.Cms.Framework.UI.Controls.ZenteTo;
 using System.ComponentModel;
 using System.ComponentModel.Design;
 using System.Drawing.Design;
