@@ -1,4 +1,4 @@
-using Jallavik.Cms.Controls.Cart;
+using static Jallavik.Cms.Controls.Cart;
 using System;
 using System.Web;
 

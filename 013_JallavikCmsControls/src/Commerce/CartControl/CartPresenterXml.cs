@@ -1,6 +1,6 @@
 using Jallavik.Cms.Controls;
 using Jallavik.Cms.Controls.Commerce.CartControl;
-using Jallavik.Cms.Controls.Cart;
+using static Jallavik.Cms.Controls.Cart;
 
 namespace Jallavik.Cms.Controls.Commerce.CartControl
 {

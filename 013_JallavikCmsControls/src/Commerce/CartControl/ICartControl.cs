@@ -1,7 +1,7 @@
 #region Using Directives
 
 
-using Jallavik.Cms.Controls.Cart;
+using static Jallavik.Cms.Controls.Cart;
 using Jallavik.Cms;
 
 #endregion
