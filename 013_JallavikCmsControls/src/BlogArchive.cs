@@ -6,7 +6,6 @@ namespace Jallavik.Cms.Controls
 	using System.Web.UI;
 	using System.Web.UI.WebControls;
 	using System.ComponentModel;
-	using PresentationSupport;
 	
     using Jallavik.Cms;
     using Jallavik.Cms.Common;

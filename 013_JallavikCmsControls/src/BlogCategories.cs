@@ -5,7 +5,6 @@ namespace Jallavik.Cms.Controls
 	using System.Web.UI;
 	using System.ComponentModel;
 	using System.Web.UI.WebControls;
-	using PresentationSupport;
 	using System.Drawing.Design;
 	
     using Jallavik.Cms;

@@ -10,7 +10,6 @@ using System.Web.UI;
 using System.Web.UI.WebControls;
 using System.Web.UI.WebControls.WebParts;
 using Jallavik.Cms.Common.Cache;
-using Jallavik.Cms.Settings.UrlAliasing.Framework;
 using Jallavik.Cms.DataIO.LicenseManager;
 
 namespace Jallavik.Cms.Controls

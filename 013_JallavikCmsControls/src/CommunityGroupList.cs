@@ -13,7 +13,6 @@ using System.Web.UI.WebControls;
 using System.Web.UI.WebControls.WebParts;
 using Jallavik.Cms;
 using Jallavik.Cms.Controls;
-using Jallavik.Cms.CommonUI;
 using Jallavik.Cms.Common;
 using Jallavik.Cms.ToolBar;
 using Jallavik.Cms.API;

@@ -3,15 +3,12 @@ using Jallavik.Cms;
 using Jallavik.Cms.Commerce;
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Content;
-using Jallavik.Cms.CommonUI;
-using Jallavik.Cms.Devices;
 using Jallavik.Cms.Framework.UI.Controls.ZenteTo;
 using Jallavik.Cms.Framework.UI.Controls.ZenteTo.Base;
 using Jallavik.Cms.Interfaces.Context;
-using Jallavik.Cms.Managers;
 using Jallavik.Cms.Site;
 using Jallavik.Cms.User;
-using Jallavik.Newtonsoft.Json;
+using Newtonsoft.Json;
 using System;
 using Telerik.Web.UI;
 

@@ -12,7 +12,7 @@ namespace Jallavik.Cms.Controls {
     using System.Web.UI.WebControls;
     using System.Xml.Xsl;
     using System.Net.Http;
-    using Jallavik.Newtonsoft.Json;
+    using Newtonsoft.Json;
     using Microsoft.VisualBasic;
     using System.ComponentModel;
     using System.Web.UI.Design;
@@ -22,8 +22,6 @@ namespace Jallavik.Cms.Controls {
     using Jallavik.Cms;
     using Jallavik.Cms.Common;
     using Jallavik.ContentDesigner;
-	using Jallavik.Cms.CommonUI;
-	using Jallavik.Cms.BusinessApi;
 
     public partial class Forum : EkWebPart, System.Web.UI.ICallbackEventHandler {
         protected bool Static {

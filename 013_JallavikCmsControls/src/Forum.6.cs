@@ -10,7 +10,6 @@ using Jallavik.Cms.User;
 using Jallavik.Cms.Framework.Settings.UrlAliasing;
 using Jallavik.Cms.Framework.UI.Controls.ZenteTo;
 using Jallavik.Cms.Common;
-using Jallavik.Cms.Controls.Context;
 using Jallavik.Cms.Settings.UrlAliasing.DataObjects;
 
 namespace Jallavik.Cms.Controls

@@ -13,7 +13,6 @@ namespace Jallavik.Cms.Controls
 	using Jallavik.Cms.Content;
 	using Jallavik.Cms.Controls;
 	using Jallavik.Cms.Framework.UI;
-	using BizObject = Jallavik.Cms.BizObject;
 	using Jallavik.Cms.Community;
     using System.Text.RegularExpressions;
     using System.Runtime.CompilerServices;

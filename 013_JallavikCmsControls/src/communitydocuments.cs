@@ -6,17 +6,15 @@ using System.Web.UI.HtmlControls;
 using System.Web.UI.WebControls;
 
 using System.ComponentModel;
-using Jallavik.Cms.Xml;
 using System.IO;
 using System.Text.RegularExpressions;
-using AssetManagement.Items;
 using Jallavik.Cms;
 using Jallavik.Cms.API;
 using Jallavik.Cms.Framework.UI.Controls.ZenteTo.Converters;
 using Jallavik.Cms.Framework.UI.Controls.ZenteTo.Converters.Datasource;
 using Jallavik.Cms.Framework.UI.Controls.ZenteTo.Converters.Template;
 using Jallavik.Cms.Common;
-using Jallavik.Newtonsoft.Json;
+using Newtonsoft.Json;
 
 namespace Jallavik.Cms.Controls
 {

@@ -12,7 +12,6 @@ namespace Jallavik.Cms.Controls
     using System.Text;
 	using System.Xml.XPath;
     using Jallavik.Cms;
-    using Jallavik.Cms.BusinessObject;
     using Jallavik.Cms.Commerce;
     using Jallavik.Cms.Content;
     using Jallavik.Cms.Controls;
