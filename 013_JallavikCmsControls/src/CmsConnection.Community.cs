@@ -45,7 +45,7 @@ namespace Jallavik.Cms.Controls
 
         public BlogData GetBlog(long blogId, string startDate, int postsVisible, int languageId)
         {
-            return contentapi.GetBlog(blogId, startDate, postsVisible, languageId);
+            return api.LoadBlog(blogId, startDate, postsVisible, languageId);
         }
 
         public BlogData GetBlogDataForPost(long postId, int languageId)
@@ -395,13 +395,14 @@ namespace Jallavik.Cms.Controls
         {
             DirectoryUserData[] members = GetCommunityGroupUsers(groupId, pageIndex, pageSize, ref totalPages, ref totalUsers, ref totalPending);
             groupAdmins = new List<UserData>();
+            UserAPI users = new UserAPI();
             if (members != null)
             {
                 foreach (DirectoryUserData member in members)
                 {
                     if (communityGroupApi.IsCommunityGroupAdmin(member.Id, groupId))
                     {
-                        groupAdmins.Add(member);
+                        groupAdmins.Add(users.GetUserById(member.Id));
                     }
                 }
             }
@@ -538,7 +539,7 @@ namespace Jallavik.Cms.Controls
 
         public long GetTaxonomyIdByPath(string path, int type)
         {
-            return contentapi.GetTaxonomyIdByPath(path, type);
+            return contentapi.GetTaxonomyIdByPath(path, (EkEnumeration.TaxonomyItemType)type);
         }
 
         #endregion
