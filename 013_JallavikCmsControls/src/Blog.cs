@@ -74,7 +74,7 @@ namespace Jallavik.Cms.Controls
 	    protected NameValueCollection _queryStringParms = null;
         private Literal litScriptBeforeContentDesigner;
         private Literal litScriptAfterContentDesigner;
-        private ContentDesigner cdEditor;
+        private Jallavik.ContentDesigner.ContentDesigner cdEditor;
         private HtmlEditor ctlEditor;
         private jsEditor ftbEditor;
 		private long _SelTaxonomyID = 0;
@@ -1027,7 +1027,7 @@ namespace Jallavik.Cms.Controls
                             default:
                             case "contentdesigner":
                                 this._seditor = "contentdesigner";
-                                this.cdEditor = new ContentDesigner();
+                                this.cdEditor = new Jallavik.ContentDesigner.ContentDesigner();
                                 this.cdEditor.ID = "content_html" + this.ClientID;
                                 this.cdEditor.AllowScripts = false;
                                 this.cdEditor.StripAbsoluteAnchorPaths = false;

@@ -760,7 +760,7 @@ namespace Jallavik.Cms.Controls
 			}
 			catch (Exception ex)
 			{
-				writer.Write (this.ErrorNotice);
+				writer.Write (ErrorNotice);
 				writer.Write (ex.ToString ());
 			}
 		}

@@ -1200,10 +1200,10 @@ namespace Jallavik.Cms.Controls
                                     {
                                         case "email":
                                             objSearchItem = new Jallavik.Cms.WebSearch.SearchData.MetaData();
-                                            objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.EqualTo;
+                                            objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.equalTo;
                                             objSearchItem.MetaDataValue = steText;
                                             objSearchItem.MetaName = "docappname"; // Email
-                                            objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.And;
+                                            objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.and;
                                             objSearchItem.Precedence = 1;
                                             metadataSearchItems.Add(objSearchItem);
                                             if (0 == orderByMetadata.Length)
@@ -1213,10 +1213,10 @@ namespace Jallavik.Cms.Controls
                                             break;
                                         case "display_name":
                                             objSearchItem = new Jallavik.Cms.WebSearch.SearchData.MetaData();
-                                            objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.EqualTo;
+                                            objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.equalTo;
                                             objSearchItem.MetaDataValue = EscapeSpecialCharsForSearch(steText.Replace("@", "_"));
                                             objSearchItem.MetaName = "docsubject"; // Display name
-                                            objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.And;
+                                            objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.and;
                                             objSearchItem.Precedence = 1;
                                             metadataSearchItems.Add(objSearchItem);
                                             if (0 == orderByMetadata.Length)
@@ -1226,10 +1226,10 @@ namespace Jallavik.Cms.Controls
                                             break;
                                         case "first_name":
                                             objSearchItem = new Jallavik.Cms.WebSearch.SearchData.MetaData();
-                                            objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.EqualTo;
+                                            objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.equalTo;
                                             objSearchItem.MetaDataValue = EscapeSpecialCharsForSearch(steText.Replace("@", "_"));
                                             objSearchItem.MetaName = "docauthor"; // First name
-                                            objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.And;
+                                            objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.and;
                                             objSearchItem.Precedence = 1;
                                             metadataSearchItems.Add(objSearchItem);
                                             if (0 == orderByMetadata.Length)
@@ -1239,10 +1239,10 @@ namespace Jallavik.Cms.Controls
                                             break;
                                         case "last_name":
                                             objSearchItem = new Jallavik.Cms.WebSearch.SearchData.MetaData();
-                                            objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.EqualTo;
+                                            objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.equalTo;
                                             objSearchItem.MetaDataValue = EscapeSpecialCharsForSearch(steText.Replace("@", "_"));
                                             objSearchItem.MetaName = "doclastauthor"; // Last name
-                                            objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.And;
+                                            objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.and;
                                             objSearchItem.Precedence = 1;
                                             metadataSearchItems.Add(objSearchItem);
                                             if (0 == orderByMetadata.Length)
@@ -1252,10 +1252,10 @@ namespace Jallavik.Cms.Controls
                                             break;
                                         case "personal_tags":
                                             objSearchItem = new Jallavik.Cms.WebSearch.SearchData.MetaData();
-                                            objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.EqualTo;
+                                            objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.equalTo;
                                             objSearchItem.MetaDataValue = steText;
                                             objSearchItem.MetaName = "dockeywords"; // Personal tags
-                                            objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.And;
+                                            objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.and;
                                             objSearchItem.Precedence = 1;
                                             metadataSearchItems.Add(objSearchItem);
                                             if (0 == orderByMetadata.Length)
@@ -1285,10 +1285,10 @@ namespace Jallavik.Cms.Controls
                                             break;
                                         default:
                                             objSearchItem = new Jallavik.Cms.WebSearch.SearchData.MetaData();
-                                            objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.EqualTo;
+                                            objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.equalTo;
                                             objSearchItem.MetaDataValue = steText;
                                             objSearchItem.MetaName = "dockeywords"; // Personal tags
-                                            objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.And;
+                                            objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.and;
                                             objSearchItem.Precedence = 1;
                                             metadataSearchItems.Add(objSearchItem);
                                             if (0 == orderByMetadata.Length)
@@ -1305,10 +1305,10 @@ namespace Jallavik.Cms.Controls
                                     foreach (string s in arCats)
                                     {
                                         objSearchItem = new Jallavik.Cms.WebSearch.SearchData.MetaData();
-                                        objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.EqualTo;
+                                        objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.equalTo;
                                         objSearchItem.MetaDataValue = s.Replace("@", "_");
                                         objSearchItem.MetaName = "taxcategory";
-                                        objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.And;
+                                        objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.and;
                                         objSearchItem.Precedence = 1;
                                         metadataSearchItems.Add(objSearchItem);
                                     }
@@ -1317,10 +1317,10 @@ namespace Jallavik.Cms.Controls
                                 if (false == SearchPrivate)
                                 {
                                     objSearchItem = new Jallavik.Cms.WebSearch.SearchData.MetaData();
-                                    objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.NotEqualTo;
+                                    objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.notEqualTo;
                                     objSearchItem.MetaDataValue = 1;
                                     objSearchItem.MetaName = "folderid64";
-                                    objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.And;
+                                    objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.and;
                                     objSearchItem.Precedence = 1;
                                     metadataSearchItems.Add(objSearchItem);
                                 }
@@ -1328,20 +1328,20 @@ namespace Jallavik.Cms.Controls
                                 if (MembersOnly)
                                 {
                                     objSearchItem = new Jallavik.Cms.WebSearch.SearchData.MetaData();
-                                    objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.EqualTo;
+                                    objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.equalTo;
                                     objSearchItem.MetaDataValue = 1;
                                     objSearchItem.MetaName = "contenttype";
-                                    objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.And;
+                                    objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.and;
                                     objSearchItem.Precedence = 1;
                                     metadataSearchItems.Add(objSearchItem);
                                 }
                                 if ((_getAll && !EnableGroupResults) || !_getAll)
                                 {
                                     objSearchItem = new Jallavik.Cms.WebSearch.SearchData.MetaData();
-                                    objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.EqualTo;
+                                    objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.equalTo;
                                     objSearchItem.MetaDataValue = 1;
                                     objSearchItem.MetaName = "expirytype"; // required for infobase search
-                                    objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.And;
+                                    objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.and;
                                     objSearchItem.Precedence = 0;
                                     metadataSearchItems.Add(objSearchItem);
                                 }
@@ -1353,18 +1353,18 @@ namespace Jallavik.Cms.Controls
                                 foreach (string s in arCats)
                                 {
                                     objSearchItem = new Jallavik.Cms.WebSearch.SearchData.MetaData();
-                                    objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.EqualTo;
+                                    objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.equalTo;
                                     objSearchItem.MetaDataValue = s.Replace("@", "_");
                                     objSearchItem.MetaName = "taxcategory";
-                                    objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.And;
+                                    objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.and;
                                     objSearchItem.Precedence = 1;
                                     metadataSearchItems.Add(objSearchItem);
                                 }
                                 objSearchItem = new Jallavik.Cms.WebSearch.SearchData.MetaData();
-                                objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.EqualTo;
+                                objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.equalTo;
                                 objSearchItem.MetaDataValue = 1;
                                 objSearchItem.MetaName = "expirytype"; // required for infobase search
-                                objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.And;
+                                objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.and;
                                 objSearchItem.Precedence = 0;
                                 metadataSearchItems.Add(objSearchItem);
                                 precedingItemSeen = true;
@@ -1385,17 +1385,17 @@ namespace Jallavik.Cms.Controls
                                     {
                                         case "group_name":
                                             objSearchItem = new Jallavik.Cms.WebSearch.SearchData.MetaData();
-                                            objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.EqualTo;
+                                            objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.equalTo;
                                             objSearchItem.MetaDataValue = EscapeSpecialCharsForSearch(steText.Replace("@", "_"));
                                             objSearchItem.MetaName = "doctitle"; // Group name
                                             if (precedingItemSeen)
                                             {
                                                 precedingItemSeen = false;
-                                                objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.Or;
+                                                objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.or;
                                             }
                                             else
                                             {
-                                                objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.And;
+                                                objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.and;
                                             }
                                             objSearchItem.Precedence = 1;
                                             metadataSearchItems.Add(objSearchItem);
@@ -1406,17 +1406,17 @@ namespace Jallavik.Cms.Controls
                                             break;
                                         case "description":
                                             objSearchItem = new Jallavik.Cms.WebSearch.SearchData.MetaData();
-                                            objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.EqualTo;
+                                            objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.equalTo;
                                             objSearchItem.MetaDataValue = EscapeSpecialCharsForSearch(steText.Replace("@", "_"));
                                             objSearchItem.MetaName = "doclastauthor"; // Group description
                                             if (precedingItemSeen)
                                             {
                                                 precedingItemSeen = false;
-                                                objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.Or;
+                                                objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.or;
                                             }
                                             else
                                             {
-                                                objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.And;
+                                                objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.and;
                                             }
                                             objSearchItem.Precedence = 1;
                                             metadataSearchItems.Add(objSearchItem);
@@ -1429,17 +1429,17 @@ namespace Jallavik.Cms.Controls
                                             break;
                                         case "group_tags":
                                             objSearchItem = new Jallavik.Cms.WebSearch.SearchData.MetaData();
-                                            objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.EqualTo;
+                                            objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.equalTo;
                                             objSearchItem.MetaDataValue = steText;
                                             objSearchItem.MetaName = "dockeywords"; // Group tags
                                             if (precedingItemSeen)
                                             {
                                                 precedingItemSeen = false;
-                                                objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.Or;
+                                                objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.or;
                                             }
                                             else
                                             {
-                                                objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.And;
+                                                objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.and;
                                             }
                                             objSearchItem.Precedence = 1;
                                             metadataSearchItems.Add(objSearchItem);
@@ -1450,17 +1450,17 @@ namespace Jallavik.Cms.Controls
                                             break;
                                         default:
                                             objSearchItem = new Jallavik.Cms.WebSearch.SearchData.MetaData();
-                                            objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.EqualTo;
+                                            objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.equalTo;
                                             objSearchItem.MetaDataValue = steText;
                                             objSearchItem.MetaName = "dockeywords"; // Group tags
                                             if (precedingItemSeen)
                                             {
                                                 precedingItemSeen = false;
-                                                objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.Or;
+                                                objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.or;
                                             }
                                             else
                                             {
-                                                objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.And;
+                                                objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.and;
                                             }
                                             objSearchItem.Precedence = 1;
                                             metadataSearchItems.Add(objSearchItem);
@@ -1477,27 +1477,27 @@ namespace Jallavik.Cms.Controls
                                     foreach (string s in arCats)
                                     {
                                         objSearchItem = new Jallavik.Cms.WebSearch.SearchData.MetaData();
-                                        objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.EqualTo;
+                                        objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.equalTo;
                                         objSearchItem.MetaDataValue = s.Replace("@", "_");
                                         objSearchItem.MetaName = "taxcategory";
                                         if (precedingItemSeen)
                                         {
                                             precedingItemSeen = false;
-                                            objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.Or;
+                                            objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.or;
                                         }
                                         else
                                         {
-                                            objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.And;
+                                            objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.and;
                                         }
                                         objSearchItem.Precedence = 1;
                                         metadataSearchItems.Add(objSearchItem);
                                     }
                                 }
                                 objSearchItem = new Jallavik.Cms.WebSearch.SearchData.MetaData();
-                                objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.EqualTo;
+                                objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.equalTo;
                                 objSearchItem.MetaDataValue = 0;
                                 objSearchItem.MetaName = "expirytype"; // required for infobase search
-                                objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.And;
+                                objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.and;
                                 objSearchItem.Precedence = 1;
                                 metadataSearchItems.Add(objSearchItem);
                             }
@@ -1507,36 +1507,36 @@ namespace Jallavik.Cms.Controls
                                 foreach (string s in arCats)
                                 {
                                     objSearchItem = new Jallavik.Cms.WebSearch.SearchData.MetaData();
-                                    objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.EqualTo;
+                                    objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.equalTo;
                                     objSearchItem.MetaDataValue = s.Replace("@", "_");
                                     objSearchItem.MetaName = "taxcategory";
                                     if (precedingItemSeen)
                                     {
                                         precedingItemSeen = false;
-                                        objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.Or;
+                                        objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.or;
                                     }
                                     else
                                     {
-                                        objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.And;
+                                        objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.and;
                                     }
                                     objSearchItem.Precedence = 1;
                                     metadataSearchItems.Add(objSearchItem);
                                 }
                                 objSearchItem = new Jallavik.Cms.WebSearch.SearchData.MetaData();
-                                objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.EqualTo;
+                                objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.equalTo;
                                 objSearchItem.MetaDataValue = 0;
                                 objSearchItem.MetaName = "expirytype"; // required for infobase search
-                                objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.And;
+                                objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.and;
                                 objSearchItem.Precedence = 1;
                                 metadataSearchItems.Add(objSearchItem);
                             }
                             else if (_getAll && !EnableUserResults)
                             {
                                 objSearchItem = new Jallavik.Cms.WebSearch.SearchData.MetaData();
-                                objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.EqualTo;
+                                objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.equalTo;
                                 objSearchItem.MetaDataValue = 0;
                                 objSearchItem.MetaName = "expirytype"; // required for infobase search
-                                objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.And;
+                                objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.and;
                                 objSearchItem.Precedence = 1;
                                 metadataSearchItems.Add(objSearchItem);
                             }
@@ -1549,10 +1549,10 @@ namespace Jallavik.Cms.Controls
                                 foreach (string s in resultFilterCategories)
                                 {
                                     objSearchItem = new Jallavik.Cms.WebSearch.SearchData.MetaData();
-                                    objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.EqualTo;
+                                    objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.equalTo;
                                     objSearchItem.MetaDataValue = s.Replace("@", "_");
                                     objSearchItem.MetaName = "taxcategory";
-                                    objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.And;
+                                    objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.and;
                                     objSearchItem.Precedence = 1;
                                     metadataSearchItems.Add(objSearchItem);
                                 }
@@ -1567,65 +1567,65 @@ namespace Jallavik.Cms.Controls
                         if (0 == _usr.SearchText.Length)
                         {
                             objSearchItem = new Jallavik.Cms.WebSearch.SearchData.MetaData();
-                            objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.EqualTo;
+                            objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.equalTo;
                             objSearchItem.MetaDataValue = _usr.SearchText;
                             objSearchItem.MetaName = "docappname"; // Email
-                            objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.Or;
+                            objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.or;
                             objSearchItem.Precedence = 1;
                             metadataSearchItems.Add(objSearchItem);
 
                             objSearchItem = new Jallavik.Cms.WebSearch.SearchData.MetaData();
-                            objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.EqualTo;
+                            objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.equalTo;
                             objSearchItem.MetaDataValue = EscapeSpecialCharsForSearch(_usr.SearchText.Replace("@", "_"));
                             objSearchItem.MetaName = "doccomments"; // Display name
-                            objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.Or;
+                            objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.or;
                             objSearchItem.Precedence = 1;
                             metadataSearchItems.Add(objSearchItem);
 
                             objSearchItem = new Jallavik.Cms.WebSearch.SearchData.MetaData();
-                            objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.EqualTo;
+                            objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.equalTo;
                             objSearchItem.MetaDataValue = EscapeSpecialCharsForSearch(_usr.SearchText.Replace("@", "_"));
                             objSearchItem.MetaName = "docsubject"; // Display name
-                            objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.Or;
+                            objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.or;
                             objSearchItem.Precedence = 1;
                             metadataSearchItems.Add(objSearchItem);
 
                             objSearchItem = new Jallavik.Cms.WebSearch.SearchData.MetaData();
-                            objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.EqualTo;
+                            objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.equalTo;
                             objSearchItem.MetaDataValue = EscapeSpecialCharsForSearch(_usr.SearchText.Replace("@", "_"));
                             objSearchItem.MetaName = "docauthor"; // First name
-                            objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.Or;
+                            objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.or;
                             objSearchItem.Precedence = 1;
                             metadataSearchItems.Add(objSearchItem);
 
                             objSearchItem = new Jallavik.Cms.WebSearch.SearchData.MetaData();
-                            objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.EqualTo;
+                            objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.equalTo;
                             objSearchItem.MetaDataValue = EscapeSpecialCharsForSearch(_usr.SearchText.Replace("@", "_"));
                             objSearchItem.MetaName = "doclastauthor"; // Last name
-                            objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.Or;
+                            objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.or;
                             objSearchItem.Precedence = 1;
                             metadataSearchItems.Add(objSearchItem);
 
                             objSearchItem = new Jallavik.Cms.WebSearch.SearchData.MetaData();
-                            objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.EqualTo;
+                            objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.equalTo;
                             objSearchItem.MetaDataValue = _usr.SearchText;
                             objSearchItem.MetaName = "dockeywords"; // Personal tags
-                            objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.Or;
+                            objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.or;
                             objSearchItem.Precedence = 1;
                             metadataSearchItems.Add(objSearchItem);
 
                             objSearchItem = new Jallavik.Cms.WebSearch.SearchData.MetaData();
-                            objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.EqualTo;
+                            objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.equalTo;
                             objSearchItem.MetaDataValue = EscapeSpecialCharsForSearch(_usr.SearchText.Replace("@", "_"));
                             objSearchItem.MetaName = "doctitle"; // Group name
-                            objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.Or;
+                            objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.or;
                             objSearchItem.Precedence = 1;
                             metadataSearchItems.Add(objSearchItem);
                         }
                         if (false == SearchPrivate)
                         {
                             objSearchItem = new Jallavik.Cms.WebSearch.SearchData.MetaData();
-                            objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.EqualTo;
+                            objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.equalTo;
                             objSearchItem.MetaDataValue = 0;
                             objSearchItem.MetaName = "folderid64";
                             objSearchItem.Precedence = 0;
@@ -1635,7 +1635,7 @@ namespace Jallavik.Cms.Controls
                         if (MembersOnly)
                         {
                             objSearchItem = new Jallavik.Cms.WebSearch.SearchData.MetaData();
-                            objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.EqualTo;
+                            objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.equalTo;
                             objSearchItem.MetaDataValue = 1;
                             objSearchItem.MetaName = "contenttype";
                             objSearchItem.Precedence = 0;
@@ -1648,10 +1648,10 @@ namespace Jallavik.Cms.Controls
                         if (EnableUserResults && !EnableGroupResults)
                         {
                             objSearchItem = new Jallavik.Cms.WebSearch.SearchData.MetaData();
-                            objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.EqualTo;
+                            objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.equalTo;
                             objSearchItem.MetaDataValue = 1;
                             objSearchItem.MetaName = "expirytype"; // required for infobase search
-                            objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.And;
+                            objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.and;
                             objSearchItem.Precedence = 0;
                             metadataSearchItems.Add(objSearchItem);
                             orderByMetadata = "docsubject";
@@ -1659,10 +1659,10 @@ namespace Jallavik.Cms.Controls
                         else if (!EnableUserResults && EnableGroupResults)
                         {
                             objSearchItem = new Jallavik.Cms.WebSearch.SearchData.MetaData();
-                            objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.EqualTo;
+                            objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.equalTo;
                             objSearchItem.MetaDataValue = 0;
                             objSearchItem.MetaName = "expirytype"; // required for infobase search
-                            objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.And;
+                            objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.and;
                             objSearchItem.Precedence = 0;
                             metadataSearchItems.Add(objSearchItem);
                             orderByMetadata = "doctitle";
@@ -1679,10 +1679,10 @@ namespace Jallavik.Cms.Controls
                                 foreach (string s in resultFilterCategories)
                                 {
                                     objSearchItem = new Jallavik.Cms.WebSearch.SearchData.MetaData();
-                                    objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.EqualTo;
+                                    objSearchItem.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.equalTo;
                                     objSearchItem.MetaDataValue = s.Replace("@", "_");
                                     objSearchItem.MetaName = "taxcategory";
-                                    objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.And;
+                                    objSearchItem.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.and;
                                     objSearchItem.Precedence = 0;
                                     metadataSearchItems.Add(objSearchItem);
                                 }
@@ -1690,15 +1690,15 @@ namespace Jallavik.Cms.Controls
                         }
                     }
                     _usr.MetaDataNameList = (Jallavik.Cms.WebSearch.SearchData.MetaData[])metadataSearchItems.ToArray(typeof(Jallavik.Cms.WebSearch.SearchData.MetaData));
-                    _usr.OrderDirection = Jallavik.Cms.WebSearch.SearchData.WebSearchOrderByDirection.ASC;
+                    _usr.OrderDirection = Jallavik.Cms.WebSearch.SearchData.WebSearchOrderByDirection.Ascending;
                     if (orderByMetadata.Length > 0)
                     {
                         _usr.CustomOrderBy = orderByMetadata;
                     }
                     else
                     {
-                        _usr.OrderBy = Jallavik.Cms.WebSearch.SearchData.WebSearchOrder.KeyWords;
-                        _usr.OrderDirection = Jallavik.Cms.WebSearch.SearchData.WebSearchOrderByDirection.DESC;
+                        _usr.OrderBy = Jallavik.Cms.WebSearch.SearchData.WebSearchOrder.Rank;
+                        _usr.OrderDirection = Jallavik.Cms.WebSearch.SearchData.WebSearchOrderByDirection.Descending;
                     }
                     _usr.UserId = UserId;
                     _usr.PageSize = _pageSize;
@@ -3862,7 +3862,7 @@ namespace Jallavik.Cms.Controls
                             CommunitySearchData[] groupSearchItems = null;
                             if (null != qs["__usersearchItemsJSON"])
                             {
-                                userSearchItems = (CommunitySearchData[])Jallavik.Newtonsoft.Json.JsonConvert.DeserializeObject(qs["__usersearchItemsJSON"], typeof(CommunitySearchData[]));
+                                userSearchItems = (CommunitySearchData[])Newtonsoft.Json.JsonConvert.DeserializeObject(qs["__usersearchItemsJSON"], typeof(CommunitySearchData[]));
                                 if (null != userSearchItems && 0 != userSearchItems.Length)
                                 {
                                     _userSearchTextItems = new string[userSearchItems.Length];
@@ -3904,7 +3904,7 @@ namespace Jallavik.Cms.Controls
                             }
                             if (null != qs["__groupsearchItemsJSON"])
                             {
-                                groupSearchItems = (CommunitySearchData[])Jallavik.Newtonsoft.Json.JsonConvert.DeserializeObject(qs["__groupsearchItemsJSON"], typeof(CommunitySearchData[]));
+                                groupSearchItems = (CommunitySearchData[])Newtonsoft.Json.JsonConvert.DeserializeObject(qs["__groupsearchItemsJSON"], typeof(CommunitySearchData[]));
                                 if (null != groupSearchItems && 0 != groupSearchItems.Length)
                                 {
                                     _groupSearchTextItems = new string[groupSearchItems.Length];

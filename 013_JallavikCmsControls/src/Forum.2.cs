@@ -4,7 +4,6 @@ using Jallavik.Cms.Commerce;
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Content;
 using Jallavik.Cms.Framework.UI.Controls.ZenteTo;
-using Jallavik.Cms.Framework.UI.Controls.ZenteTo.Base;
 using Jallavik.Cms.Interfaces.Context;
 using Jallavik.Cms.Site;
 using Jallavik.Cms.User;
@@ -315,13 +314,13 @@ namespace Jallavik.Cms.Controls
 					}
 					break;
 				case "notification":
-					EkEnumeration.NotificationType n_type = EkEnumeration.NotificationType.NONE; 
+					EkEnumeration.NotificationType n_type = EkEnumeration.NotificationType.None; 
 					CustomAttributeData.Add(iAttNdx++, "LanguageID", LanguageID);
 					if (Page.IsPostBack)
 					{
 						if (Page.Request.Form["ekunsub"] != null)
 						{
-							n_type = EkEnumeration.NotificationType.UNSUBSCRIBE;
+							n_type = EkEnumeration.NotificationType.Unsubscribe;
 						}
 						else if (Page.Request.Form["eknotificationtypes"] != null)
 						{
@@ -773,7 +772,7 @@ namespace Jallavik.Cms.Controls
 						Connection.api.RequestInformationRef.ContentLanguage = iContentlanguage;
 
 						// code added to take care of content permission
-						security_data = Connection.contentapi.LoadPermissions(emsg.ContentID, "content", iContentlanguage, ContentAPI.PermissionResultType.IsReadOnlyLib);
+						security_data = Connection.contentapi.LoadPermissions(emsg.ContentID, "content", iContentlanguage, ContentAPI.PermissionResultType.Common);
 						if (Connection.api.IsAdmin() || (((!ForumLocked && security_data.CanAddToImageLib)) || emsg.CreatedByUserID == loggedInUserID))
 						{
 							Connection.api.RequestInformationRef.ContentLanguage = iContentlanguage;

@@ -2,7 +2,6 @@ using System;
 using System.Collections;
 using Jallavik.Cms;
 using Jallavik.Cms.Common;
-using Jallavik.Cms.Framework.UI.Controls.EditorControl;
 using Telerik.Web.UI;
 using Jallavik.Cms.Localization;
 using DC = Jallavik.Cms.Common.EkConstants;

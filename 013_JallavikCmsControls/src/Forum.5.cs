@@ -441,7 +441,7 @@ namespace Jallavik.Cms.Controls {
                     } //switch
                 } //if
             }
-            this.Page.ClientScript.RegisterClientScriptBlock(this.GetType(), "__EkCategorySelectJS", this.GetCategorySelectJS(), true);
+            this.Page.ClientScript.RegisterClientScriptBlock(this.GetType(), "__EkCategorySelectJS", GetCategorySelectJS(), true);
             this.GetToolbarCss();
             if (RunTime) {
                 long previousCallerId = Connection.contentapi.RequestInformationRef.CallerId;

@@ -66,11 +66,11 @@ namespace Jallavik.Cms.Controls
 
         // Search vars
         private string SearchText = "";
-        private Jallavik.Cms.WebSearch.SearchData.WebSearchOrder _orderBy = Jallavik.Cms.WebSearch.SearchData.WebSearchOrder.Date;
+        private Jallavik.Cms.WebSearch.SearchData.WebSearchOrder _orderBy = Jallavik.Cms.WebSearch.SearchData.WebSearchOrder.DateCreated;
         private string _CustomOrderBy = "";
         private string _orderDirection = "Descending";
         private int ResultsPageSize = 10;
-        private Jallavik.Cms.WebSearch.SearchDocumentType _desSearchFor = Jallavik.Cms.WebSearch.SearchDocumentType.Message;
+        private Jallavik.Cms.WebSearch.SearchDocumentType _desSearchFor = Jallavik.Cms.WebSearch.SearchDocumentType.discussionForum;
         private string _markupLanguage = "";
         private int _taxonomycols = 1;
         private string _profilelink = "Use Default";
@@ -179,9 +179,9 @@ namespace Jallavik.Cms.Controls
                     else
                         providerSearchData.CustomOrderBy = CustomOrderBy;
 
-                    // Only the exact name of the Asc enum value gives ascending order. Any other
-                    // text, including "Descending" or a lowercase "asc", sorts descending.
-                    if (OrderDirection == Jallavik.Cms.WebSearch.SearchData.WebSearchOrderByDirection.Asc.ToString())
+                    // Only the exact name of the Ascending enum value gives ascending order. Any other
+                    // text, including "Descending" or a lowercase "ascending", sorts descending.
+                    if (OrderDirection == Jallavik.Cms.WebSearch.SearchData.WebSearchOrderByDirection.Ascending.ToString())
                     {
                         providerSearchData.OrderDirection = "ASC";
                     }
@@ -203,7 +203,7 @@ namespace Jallavik.Cms.Controls
                     // MaxResults follows the page size, so it limits one page, not the whole
                     // result set.
                     MaxResults = providerSearchData.PageSize;
-                    _desSearchFor = Jallavik.Cms.WebSearch.SearchDocumentType.Message;
+                    _desSearchFor = Jallavik.Cms.WebSearch.SearchDocumentType.discussionForum;
                     providerSearchData.SearchFor = _desSearchFor;
 
                     if (ShowCategories)
@@ -228,7 +228,7 @@ namespace Jallavik.Cms.Controls
                     else
                         providerSearchData.CustomOrderBy = CustomOrderBy;
 
-                    if (OrderDirection == Jallavik.Cms.WebSearch.SearchData.WebSearchOrderByDirection.Asc.ToString())
+                    if (OrderDirection == Jallavik.Cms.WebSearch.SearchData.WebSearchOrderByDirection.Ascending.ToString())
                     {
                         providerSearchData.OrderDirection = "ASC";
                     }
@@ -241,7 +241,7 @@ namespace Jallavik.Cms.Controls
 
                     Jallavik.Cms.Search.SearchResponseData searchResults = ObjectFactory.GetSearchManager().Search(searchCriteria);
 
-                    _table = convertedSearch.ConvertDataTable(searchResults, Jallavik.Cms.WebSearch.SearchData.SearchForType.Result);
+                    _table = convertedSearch.ConvertDataTable(searchResults, Jallavik.Cms.WebSearch.SearchData.SearchForType.Content);
 
                     _resultCount = searchResults.PagingInfo.TotalRecords;
 

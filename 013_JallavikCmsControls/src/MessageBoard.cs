@@ -1060,7 +1060,7 @@ namespace Jallavik.Cms.Controls
             }
             catch (Exception ex)
             {
-                writer.Write(this.ErrorNotice);
+                writer.Write(ErrorNotice);
                 writer.Write(ex.ToString());
             }
         }
@@ -1127,8 +1127,8 @@ namespace Jallavik.Cms.Controls
                                             _item.UserAvatar = "<a href=\"" + Connection.api.SitePath + this.TemplateUserProfile + GetProfileParamName(this.TemplateUserProfile) + "=" + _item.UserId + "\" title=\"Avatar\">" + _item.UserAvatar + "</a>";
                                         }
                                         _item.MessageText = ConvertURLs(HttpUtility.HtmlEncode(_item.MessageText));
-                                        string _dateCreated = Jallavik.Cms.Common.EkFunctions.FormatDisplayDate(_item.DateCreated, Jallavik.Cms.Common.CommonApi.Current.RequestInformationRef);
-                                        string _dateModified = Jallavik.Cms.Common.EkFunctions.FormatDisplayDate(_item.DateModified, Jallavik.Cms.Common.CommonApi.Current.RequestInformationRef);
+                                        string _dateCreated = Jallavik.Cms.Common.EkFunctions.FormatDisplayDate(_item.DateCreated, Jallavik.Cms.CommonApi.Current.RequestInformationRef);
+                                        string _dateModified = Jallavik.Cms.Common.EkFunctions.FormatDisplayDate(_item.DateModified, Jallavik.Cms.CommonApi.Current.RequestInformationRef);
                                         if ((_item.UserId != Connection.api.UserId) && (!_item.AllowDelete))
                                         {
                                             if (_item.MessageText.Length > ShowMaxCharacter && ShowMaxCharacter > 0)
@@ -1276,8 +1276,8 @@ namespace Jallavik.Cms.Controls
 
                                     sb.Append("<allowdelete>" + _item.AllowDelete.ToString() + "</allowdelete>");
                                     sb.Append("<allowapprove>" + _item.AllowApproval.ToString() + "</allowapprove>");
-                                    sb.Append("<datecreated>" + Jallavik.Cms.Common.EkFunctions.ConvertDateTimeUtcToClient(_item.DateCreated, Jallavik.Cms.Common.CommonApi.Current.RequestInformationRef.UserTimeZone) + "</datecreated>");
-                                    sb.Append("<datemodified>" + Jallavik.Cms.Common.EkFunctions.ConvertDateTimeUtcToClient(_item.DateModified, Jallavik.Cms.Common.CommonApi.Current.RequestInformationRef.UserTimeZone) + "</datemodified>");
+                                    sb.Append("<datecreated>" + Jallavik.Cms.Common.EkFunctions.ConvertDateTimeUtcToClient(_item.DateCreated, Jallavik.Cms.CommonApi.Current.RequestInformationRef.UserTimeZone) + "</datecreated>");
+                                    sb.Append("<datemodified>" + Jallavik.Cms.Common.EkFunctions.ConvertDateTimeUtcToClient(_item.DateModified, Jallavik.Cms.CommonApi.Current.RequestInformationRef.UserTimeZone) + "</datemodified>");
                                     sb.Append("<displayname>" + _item.DisplayName + "</displayname>");
                                     sb.Append("<displayusername>" + _item.DisplayUserName + "</displayusername>");
                                     sb.Append("<Id>" + _item.MessageId + "</Id>");
@@ -1307,7 +1307,7 @@ namespace Jallavik.Cms.Controls
                                                 sb.Append("<Reply>");
                                                 sb.Append("<UserAvatar>" + _reply.UserAvatar + "</UserAvatar>");
                                                 sb.Append("<UserDisplayName>" + _reply.DisplayName + "</UserDisplayName>");
-                                                sb.Append("<DateCreated>" + Jallavik.Cms.Common.EkFunctions.ConvertDateTimeUtcToClient(_reply.DateCreated, Jallavik.Cms.Common.CommonApi.Current.RequestInformationRef.UserTimeZone) + "</DateCreated>");
+                                                sb.Append("<DateCreated>" + Jallavik.Cms.Common.EkFunctions.ConvertDateTimeUtcToClient(_reply.DateCreated, Jallavik.Cms.CommonApi.Current.RequestInformationRef.UserTimeZone) + "</DateCreated>");
                                                 sb.Append("<Message>" + HttpUtility.HtmlEncode(_reply.MessageText) + "</Message>");
                                                 sb.Append("<Deletelink>onclick=\"_DeleteMessageEntry" + this.ClientID + "(IAjax.getArguements(),'control=" + this.ClientID + "&amp;__ecmmsgaction" + this.ClientID + "=deletemessage&amp;__ecmid=" + _reply.MessageId + "' );return false;</Deletelink>");
                                                 sb.Append("<Approvelink>onclick=\"_ApproveMessageEntry" + this.ClientID + "(IAjax.getArguements(),'control=" + this.ClientID + "&amp;__ecmmsgaction" + this.ClientID + "=approvemessage&amp;__ecmid=" + _reply.MessageId + "&amp;__ecmcurrentpage=" + this.pageindex + "' );return false;</Approvelink>");
@@ -1674,7 +1674,7 @@ namespace Jallavik.Cms.Controls
             _buffer.AppendLine("</span>");
             _buffer.AppendLine();
             _buffer.AppendLine("<span class=\"time\">");
-            _buffer.Append(Jallavik.Cms.Common.EkFunctions.ConvertDateTimeUtcToClient(item.DateCreated, Jallavik.Cms.Common.CommonApi.Current.RequestInformationRef.UserTimeZone));
+            _buffer.Append(Jallavik.Cms.Common.EkFunctions.ConvertDateTimeUtcToClient(item.DateCreated, Jallavik.Cms.CommonApi.Current.RequestInformationRef.UserTimeZone));
             _buffer.AppendLine("</span>");
             _buffer.AppendLine();
             _buffer.AppendLine("</div>");

@@ -10,9 +10,6 @@ using System.IO;
 using System.Text.RegularExpressions;
 using Jallavik.Cms;
 using Jallavik.Cms.API;
-using Jallavik.Cms.Framework.UI.Controls.ZenteTo.Converters;
-using Jallavik.Cms.Framework.UI.Controls.ZenteTo.Converters.Datasource;
-using Jallavik.Cms.Framework.UI.Controls.ZenteTo.Converters.Template;
 using Jallavik.Cms.Common;
 using Newtonsoft.Json;
 
