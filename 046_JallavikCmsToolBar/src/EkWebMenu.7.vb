@@ -1,4 +1,4 @@
-Imports Jallavik.Newtonsoft.Json
+Imports Newtonsoft.Json
 Imports Jallavik.Cms
 Imports Jallavik.Cms.Common
 Imports Microsoft.VisualBasic

@@ -2,7 +2,7 @@ Imports System.Web
 Imports Jallavik.Cms
 Imports Jallavik.Cms.Common
 Imports Jallavik.Cms.BusinessObjects
-Imports Jallavik.Newtonsoft.Json
+Imports Newtonsoft.Json
 
 #Region "Class"
 ''' <summary>

@@ -292,5 +292,13 @@ Public Class EkWebMenuTypes
             Return (m_UXMenu)
         End Get
     End Property
+    ''' <summary>
+    ''' True for the UX menu, whose buttons carry links and scripts in place of popup commands.
+    ''' </summary>
+    Public ReadOnly Property Awesomizer() As Boolean
+        Get
+            Return m_menuType = m_UXMenu
+        End Get
+    End Property
 End Class
 #End Region
