@@ -99,7 +99,7 @@ namespace Jallavik.Cms.PageBuilder
         /// <summary>
         /// The parameterless constructor gives ID 0, width 0 and pixel units.
         /// </summary>
-        public ColumnData() : this(0, 0, Units.px, string.Empty)
+        public ColumnData() : this(0, 0, Units.pixels, string.Empty)
         {
         }
 

@@ -1,4 +1,3 @@
-using Jallavik.Cms.API;
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Content;
 using Jallavik.Cms.Widget;
@@ -443,10 +442,10 @@ namespace Jallavik.Cms.PageBuilder
                             c.unit = Units.pixels;
                             break;
                         case "em":
-                            c.unit = Units.ems;
+                            c.unit = Units.em;
                             break;
                         case "custom":
-                            c.unit = Units.Custom;
+                            c.unit = Units.custom;
                             break;
                         default:
                             try
@@ -470,12 +469,12 @@ namespace Jallavik.Cms.PageBuilder
                 switch (c.unit)
                 {
                     case Units.pixels:
-                    case Units.ems:
+                    case Units.em:
                     case Units.percent:
                         c.CssClass = "";
                         c.CssFramework = "";
                         break;
-                    case Units.Custom:
+                    case Units.custom:
                         c.width = 0;
                         break;
                 }

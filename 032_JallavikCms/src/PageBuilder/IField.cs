@@ -2,11 +2,6 @@ using System;
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Community;
 using Jallavik.Cms.Content;
-using Jallavik.Cms.Controls;
-using Jallavik.Cms.Framework.Community;
-using Jallavik.Cms.Framework.Content;
-using Jallavik.Cms.Framework.Organization;
-using Jallavik.Cms.Framework.UI.Controls.ZenteTo;
 using Jallavik.Cms.Framework.UI;
 using Jallavik.Cms.Organization;
 

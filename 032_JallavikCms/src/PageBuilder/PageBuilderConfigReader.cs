@@ -21,7 +21,7 @@ namespace Jallavik.Cms.PageBuilder
                                                     {
                                                         Name = "Pixels",
                                                         Label = "New Width:",
-                                                        UnitType = Units.px,
+                                                        UnitType = Units.pixels,
                                                         Enabled = true,
                                                         DropZoneClass = ""
                                                     },

@@ -267,7 +267,7 @@ namespace Jallavik.Cms.PageBuilder
                 columnID = -1,
                 Display = false,
                 Guid = guid,
-                unit = Units.Percent,
+                unit = Units.percent,
                 width = 100
             };
         }

@@ -1,5 +1,4 @@
 using Jallavik.Cms.Common;
-using Jallavik.Cms.Controls.WidgetHost;
 using Jallavik.Cms.PageBuilder;
 
 namespace Jallavik.Cms.Widget

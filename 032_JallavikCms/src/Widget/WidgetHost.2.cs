@@ -17,7 +17,7 @@ namespace Jallavik.Cms.Widget
     /// </summary>
     public interface IWidgetHost
     {
-        WidgetData WidgetInfo{get;}
+        Jallavik.Cms.PageBuilder.WidgetData WidgetInfo{get;}
 
         string Title {get;set;}
 

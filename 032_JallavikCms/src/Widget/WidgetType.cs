@@ -1,4 +1,3 @@
-using Jallavik.Cms.Controls.WidgetHost;
 
 namespace Jallavik.Cms.Widget
 {

@@ -1,6 +1,5 @@
 using System.Web.UI;
 using Jallavik.Cms.Common;
-using Jallavik.Cms.Controls.WidgetHost;
 using Jallavik.Cms.PageBuilder;
 
 namespace Jallavik.Cms.Widget

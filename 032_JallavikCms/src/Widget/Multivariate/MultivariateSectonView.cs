@@ -12,7 +12,7 @@ namespace Jallavik.Cms.Widget.Multivariate
     public struct DisplayColumnData
     {
         public ColumnData Column;
-        public List<WidgetData> Widgets;
+        public List<PageBuilder.WidgetData> Widgets;
         public string DropZoneID;
     }
 
