@@ -37,7 +37,7 @@ namespace Jallavik.Cms.Controls
             get { return HttpContext.Current != null; }
         }
 
-        /// <summary>The design-time web service at the site path; null at run time or with no site path.</summary>
+        /// <summary>The design-time web service at the site path (WsDneException with no site path); null at run time.</summary>
         public CmsWebService.ServerControlWS ws
         {
             get
@@ -47,6 +47,10 @@ namespace Jallavik.Cms.Controls
                     _ws = new CmsWebService.ServerControlWS();
                     _ws.Url = _sitePath;
                     _wsExists = true;
+                }
+                if (_ws == null && !RunTime)
+                {
+                    throw new WsDneException();
                 }
                 return _ws;
             }

@@ -102,7 +102,7 @@ namespace Jallavik.Cms.Controls
             }
         }
 
-        [Bindable(true), Category("Jallavik"), DefaultValue(0), Editor(typeof(Design.CollectionUITypeEditor), typeof(System.Drawing.Design.UITypeEditor)), Description("Gets or Sets the Default CollectionID for this Control."),
+        [Bindable(true), Category("Jallavik"), DefaultValue(0), Editor(typeof(CollectionUITypeEditor), typeof(System.Drawing.Design.UITypeEditor)), Description("Gets or Sets the Default CollectionID for this Control."),
         Personalizable(), WebBrowsable()]
         public long DefaultCollectionID
         {
@@ -962,7 +962,7 @@ namespace Jallavik.Cms.Controls
             {
                 if ((EnablePaging) || (MarkupLanguage != ""))
                 {
-                    if (LinkTarget != Controls.EkWebControl.ItemLinkTargets._blank)
+                    if (LinkTarget != EkWebControl.ItemLinkTargets._blank)
                     {
                         writer.Write("<input type=\"hidden\" class=\"storeuserData\" id=\"__EkAjaxHidden" + this.ClientID + "\" name=\"__EkAjaxHidden" + this.ClientID + "\" value=\"\"/>");
                     }

@@ -1081,7 +1081,7 @@ namespace Jallavik.Cms.Controls
                                         // in staging convert specialized eweb links to their local site url's before editing.
                                         htmlContent = content.Html;
                                         htmlTeaser = content.Teaser;
-                                        Jallavik.Cms.Common.EkFunctions.RevertLinks(ref htmlContent, ref htmlTeaser, siteApi.GetMultiSiteList());
+                                        Jallavik.Cms.Common.EkFunctions.RevertLinks(ref htmlContent, ref htmlTeaser, siteApi.GetMultiSiteList(true));
                                         content.Html = htmlContent;
                                         content.Teaser = htmlTeaser;
                                     }
@@ -1178,7 +1178,7 @@ namespace Jallavik.Cms.Controls
                                         // in staging convert specialized eweb links to their local site url's before editing.
                                         htmlContent = content.Html;
                                         htmlTeaser = content.Teaser;
-                                        Jallavik.Cms.Common.EkFunctions.RevertLinks(ref htmlContent, ref htmlTeaser, siteApi.GetMultiSiteList());
+                                        Jallavik.Cms.Common.EkFunctions.RevertLinks(ref htmlContent, ref htmlTeaser, siteApi.GetMultiSiteList(true));
                                         content.Html = htmlContent;
                                         content.Teaser = htmlTeaser;
                                     }
@@ -1226,7 +1226,7 @@ namespace Jallavik.Cms.Controls
                         resultContent = jsonData["content"];
 
                         // Fill the content values into a collection
-                        Collection content2 =  CommonApi.EkContentRef.GetContentByIDv2_0(this.ContentID);
+                        Microsoft.VisualBasic.Collection content2 =  CommonApi.EkContentRef.GetContentByIDv2_0(this.ContentID);
 
                         // Remove the old html value
                         content2.Remove("ContentHtml");

@@ -19,7 +19,6 @@ using Jallavik.Cms.Common;
 using Jallavik.Cms.Controls.CmsWebService;
 using Jallavik.Cms.API;
 using Jallavik.Cms.Commerce;
-using Jallavik.Cms.CommonUI;
 using Jallavik.Cms.API.Content;
 using Jallavik.Cms.Framework.Content;
 using Jallavik.Cms.Framework.UI;
@@ -548,7 +547,7 @@ namespace Jallavik.Cms.Controls
 				_request.PreviewMode = Connection.api.CmsPreview;
 			_request.DynamicId = _itemDefaultContentID;
 			_request.RetrieveSummary=true;
-			_request.OrderBy = OrderBy;
+			_request.OrderBy = (Jallavik.Cms.Common.EkEnumeration.ContentListOrderBy)OrderBy;
                 // Ascending is used if either the current or the obsolete direction property asks
                 // for it. Descending needs both to say descending.
                 if(this.OrderByDirection == Jallavik.Cms.Common.EkEnumeration.OrderByDirection.Ascending || this.Direction == Cms.Controls.CmsWebService.OrderByDirection.Ascending){

@@ -27,7 +27,6 @@ namespace Jallavik.Cms.Controls
     using ManagedStyleSheet = Jallavik.Cms.API.Css.ManagedStyleSheet;
     using BrowserTarget = Jallavik.Cms.API.Css.BrowserTarget;
     using Jallavik.Cms.Common;
-    using Jallavik.Cms.Controls.Explorer;
     using Jallavik.Cms.Instrumentation;
     using Jallavik.Cms.UI.CommonUI;
     using Jallavik.Cms.User;
@@ -40,7 +39,7 @@ namespace Jallavik.Cms.Controls
 
     [ToolboxData("<{0}:EkWebControl runat=server></{0}:EkWebControl>")]
     #endregion
-    public abstract class EkWebControl : WebPart
+    public abstract partial class EkWebControl : WebPart
     {
         #region WebPart members to be added to all WebPart.
 
@@ -148,7 +147,7 @@ namespace Jallavik.Cms.Controls
         private int _RenderCount = 0;
         protected int _FillCount = 0;
         protected bool Preview = false;
-        protected const string ErrorNotice = "An error has occurred. Please verify that your web.config is correct and that you have granted sufficient database permissions. Below is the captured exception: <br />";
+        protected readonly string ErrorNotice = "An error has occurred. Please verify that your web.config is correct and that you have granted sufficient database permissions. Below is the captured exception: <br />";
         protected string _Error = string.Empty;
         private string _Text = string.Empty;
         protected bool Dirty = true;

@@ -6,6 +6,7 @@ namespace Jallavik.Cms.Controls
     using System.Text;
     using System.Web.UI.WebControls.WebParts;
     using System.Xml;
+    using Jallavik.Cms.Common;
     using Jallavik.Cms.UI.CommonUI;
 
     /// <summary>
@@ -26,11 +27,12 @@ namespace Jallavik.Cms.Controls
         protected bool callbackwrap = true;
         protected string _appPath;
         protected string _sitePath;
-        protected double _CacheInterval;
         protected double _cacheinterval;
         protected double cacheinterval;
         protected double ah;
         protected double m_CacheInterval;
+        protected double _IntervalSeconds;
+        protected bool _IncludeIcons;
         protected EkDataSourceView _dsv;
 
         /// <summary>The connection's ApplicationAPI (Connection.api).</summary>
@@ -47,7 +49,7 @@ namespace Jallavik.Cms.Controls
 
         /// <summary>The data the XSLT transforms.</summary>
         [Browsable(false)]
-        public XmlDocument XmlDoc
+        public virtual XmlDocument XmlDoc
         {
             get { return _Doc; }
             set { _Doc = value; }
@@ -55,10 +57,41 @@ namespace Jallavik.Cms.Controls
 
         /// <summary>An XSLT given as a document; used before DisplayXslt when it holds one.</summary>
         [Browsable(false)]
-        public XmlDocument XsltDoc
+        public virtual XmlDocument XsltDoc
         {
-            get { return _XsltDoc; }
+            get
+            {
+                if (_XsltDoc.DocumentElement == null && IsXsltFile(DisplayXslt))
+                {
+                    string path = ValidateXsltPath(DisplayXslt);
+                    if (System.IO.File.Exists(path))
+                    {
+                        _XsltDoc.XmlResolver = null;
+                        _XsltDoc.Load(path);
+                    }
+                }
+                return _XsltDoc;
+            }
             set { _XsltDoc = value; SetDirty(); }
+        }
+
+        /// <summary>True when a DisplayXslt value names an XSLT file (rather than a built-in style).</summary>
+        protected static bool IsXsltFile(string displayXslt)
+        {
+            string name = (displayXslt ?? string.Empty).Trim().ToLowerInvariant();
+            return name.EndsWith(".xsl") || name.EndsWith(".xslt");
+        }
+
+        /// <summary>The scheme and host of the request, which the controls' markup templates put before their links.</summary>
+        protected string ServerName
+        {
+            get { return DesignTime || Page == null ? string.Empty : Page.Request.Url.Scheme + "://" + Page.Request.Url.Authority; }
+        }
+
+        /// <summary>The connection's ContentAPI (Connection.contentapi).</summary>
+        protected ContentAPI contentapi
+        {
+            get { return Connection.contentapi; }
         }
 
         [Bindable(true)]
@@ -80,29 +113,16 @@ namespace Jallavik.Cms.Controls
             }
         }
 
-        [Bindable(true)]
-        [Category("Jallavik")]
-        [Personalizable]
-        [DefaultValue(0)]
-        [Description("The time, in seconds, that the control's data is cached (0: not cached).")]
-        public virtual double CacheInterval
-        {
-            get { return _CacheInterval; }
-            set
-            {
-                if (_CacheInterval != value)
-                {
-                    _CacheInterval = value;
-                    SetDirty();
-                    DesignTimeFill();
-                }
-            }
-        }
-
         /// <summary>Builds the control's data in XmlDoc; a control that renders through XSLT overrides it.</summary>
         protected virtual void CreateXml()
         {
             HasCalledCreateXml = true;
+        }
+
+        /// <summary>The markup template a control renders its items with, where it has one (none here).</summary>
+        protected virtual string LoadTemplate()
+        {
+            return string.Empty;
         }
 
         /// <summary>True when an XSLT (XsltDoc, or a DisplayXslt that is not "None") renders the control.</summary>
@@ -110,6 +130,86 @@ namespace Jallavik.Cms.Controls
         {
             string xslt = (DisplayXslt ?? string.Empty).Trim();
             return _XsltDoc.DocumentElement != null || (xslt.Length > 0 && !xslt.StartsWith("None", StringComparison.OrdinalIgnoreCase));
+        }
+
+        /// <summary>The control's output: XmlDoc transformed by its XSLT (XsltDoc, or the file DisplayXslt names); empty without one.</summary>
+        protected virtual string GetDisplayString()
+        {
+            XmlDocument xslt = XsltDoc;
+            return xslt.DocumentElement == null ? string.Empty : Connection.TransformXslt(XmlDoc.OuterXml, xslt.OuterXml);
+        }
+
+        /// <summary>What a control shows when it has no XSLT: its data as XML at design time, nothing at run time.</summary>
+        protected virtual string GetDefaultDisplayString()
+        {
+            return DesignTime ? System.Web.HttpUtility.HtmlEncode(XmlDoc.OuterXml) : string.Empty;
+        }
+
+        /// <summary>
+        /// A content item by id in a language, from the cache when the control's cache interval
+        /// allows, else from the CMS (put in the cache for that interval).
+        /// </summary>
+        protected ContentBase GetContentToShow(long id, int languageId, double cacheInterval)
+        {
+            string key = "EkXsltBase_content_" + id + "_" + languageId + "_" + Connection.UserID();
+            ContentBase content = cacheInterval > 0 && Cache.Cacheable() ? Cache.GetCache(key) as ContentBase : null;
+            if (content == null)
+            {
+                int language = Connection.contentapi.ContentLanguage;
+                Connection.contentapi.ContentLanguage = languageId;
+                try
+                {
+                    content = Connection.contentapi.EkContentRef.LoadContent(id, Preview);
+                }
+                finally
+                {
+                    Connection.contentapi.ContentLanguage = language;
+                }
+                if (content != null && cacheInterval > 0 && Cache.Cacheable())
+                {
+                    Cache.PutCache(key, content, cacheInterval);
+                }
+            }
+            return content;
+        }
+
+        /// <summary>The icon of a content item's type as an image tag, when the control includes icons (_IncludeIcons).</summary>
+        protected string GetContentImage(ContentBase content)
+        {
+            return GetContentImage(GetContentImageUrl(content));
+        }
+
+        protected string GetContentImage(string imageUrl)
+        {
+            return _IncludeIcons && !string.IsNullOrEmpty(imageUrl) ? "<img alt=\"Icon\" class=\"" + ImageIconCss + "\" src=\"" + imageUrl + "\" /> " : string.Empty;
+        }
+
+        /// <summary>Wraps an item's markup in the CMS toolbar (edit menu) for a logged-in author, through ContentAPI.</summary>
+        protected string WrapAjaxToolBar(string html, ContentBase content, string clientParam)
+        {
+            return Connection.contentapi.WrapAjaxToolBar(html, content, clientParam);
+        }
+
+        /// <summary>The path of the bubble (pop-up) images, for the controls' bubble script.</summary>
+        protected void RegisterBubbleImgPath()
+        {
+            Jallavik.Cms.API.JS.RegisterJSBlock(this, "var ekBubbleImgPath = '" + Jallavik.Cms.API.JS.Escape(Connection.GetApplicationPath() + "images/ui/bubble/") + "';", "JallavikBubbleImgPath");
+        }
+
+        protected void RegisterBubbleStyleTag()
+        {
+            RegisterStylesheet(Connection.GetApplicationPath() + "csslib/bubble.css", "JallavikBubbleCss");
+        }
+
+        protected void RegisterUserDataStyleTag()
+        {
+            RegisterStylesheet(Connection.GetApplicationPath() + "csslib/userdata.css", "JallavikUserDataCss");
+        }
+
+        /// <summary>The work area's menu script, which the menus' markup calls.</summary>
+        protected void RegisterMenuJs()
+        {
+            Jallavik.Cms.API.JS.RegisterJSInclude(this, Connection.GetApplicationPath() + "java/cmsmenuapi.js", "JallavikMenuJs");
         }
 
         protected string GetBoolString(bool value)

@@ -12,11 +12,6 @@ namespace Jallavik.Cms.Controls
     using System.Collections.Generic;
     using Jallavik.Cms.Common;
     using Jallavik.Cms.Controls;
-    using Jallavik.Cms.Framework.Api;
-    using Jallavik.Cms.Framework.Context;
-    using Jallavik.AssetManagement.AssetConfiguration.Interface;
-    using Jallavik.AssetManagement.AssetConfiguration.Data;
-    using Jallavik.Cms.Client;
 
     [DefaultProperty("FolderID"), ToolboxData("<{0}:ListSummary runat=server></{0}:ListSummary>")]
     public class ListSummary : EkXsltWebPart, IEnumerator, IEnumerable, IListSource, IDataSource, ICallbackEventHandler
@@ -28,6 +23,7 @@ namespace Jallavik.Cms.Controls
         private CmsWebService.OrderByDirection _Direction = CmsWebService.OrderByDirection.Ascending;
         private bool _Recursive = false;
         private bool _Random = false;
+        private long UserId = -1;
         private bool _GetHtml = false;
         private int _MaxNumber = 0;
         private CmsWebService.CMSContentType _ContentType = CmsWebService.CMSContentType.Content;
@@ -590,7 +586,7 @@ namespace Jallavik.Cms.Controls
             }
             TeasersRequestRef.RetrieveSummary = true;
             TeasersRequestRef.ObjectType = Common.EkEnumeration.TeasersObjects.Folder;
-            TeasersRequestRef.OrderBy = OrderBy;
+            TeasersRequestRef.OrderBy = (EkEnumeration.TeasersOrderBy)OrderBy;
 
             TeasersRequestRef.OrderByDirection = OrderByDirection;
 

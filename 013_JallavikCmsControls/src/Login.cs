@@ -6,7 +6,6 @@ using System.Web.UI;
 using System.Web.UI.WebControls;
 
 using Jallavik.Cms.API;
-using Jallavik.Cms.API.Stats;
 using Jallavik.Cms.Content;
 using Jallavik.Cms.Common;
 using Jallavik.Cms;

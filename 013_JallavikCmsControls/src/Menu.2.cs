@@ -4,7 +4,6 @@ using System.Web;
 using System.Web.UI;
 using Jallavik.Cms;
 using Jallavik.Cms.Common;
-using Jallavik.Cms.DynamicParameters;
 using Jallavik.Cms.Framework.UI;
 using Jallavik.Cms.Instrumentation;
 

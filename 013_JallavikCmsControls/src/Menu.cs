@@ -8,11 +8,9 @@ using System.Web.UI;
 using System.Web.UI.Design;
 using System.Web.UI.WebControls;
 using Jallavik.Cms.Common;
+using static Jallavik.Cms.UI.CommonUI.ApiSupport;
 using Jallavik.Cms.Controls;
-using Jallavik.Cms.Framework.Base;
-using Jallavik.Cms.UI.CommonUI.ApiSupport;
 using ExtFunc = Jallavik.Cms.Common.EkFunctions;
-using TellaraWebCalendar=Jallavik.Cms.WebCalendar;
 using Jallavik.Cms.Content;
 using Jallavik.Cms.ToolBar;
 

@@ -4,10 +4,6 @@ namespace Jallavik.Cms.Controls
 
     using Common;
     using Cms;
-    using Cms.Managers;
-    using CmsProviders;
-    using ContentDesigner;
-    using News;
     using Telerik.Web.UI;
     using ToolBar;
     using System;
@@ -24,10 +20,7 @@ namespace Jallavik.Cms.Controls
     using System.Xml;
     using System.Text;
     using System.Security.Cryptography;
-    using Jallavik.Cms.Framework.Cache;
-    using Jallavik.Cms.CommonDeviceInfo;
     using Jallavik.Cms.UI.CommonUI;
-    using Jallavik.Cms.Advanced;
     using Jallavik.Cms.Content;
 
     #endregion

@@ -33,6 +33,18 @@ namespace Jallavik.Cms.Controls.CmsWebService
         {
             return (string)Invoke("ShowLogin", new object[] { languageId, showHelp, hideLoginButton, designTime, autoAddType })[0];
         }
+
+        [SoapDocumentMethod(Ns + "ShowContentBlockEx", RequestNamespace = Ns, ResponseNamespace = Ns, Use = System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle = SoapParameterStyle.Wrapped)]
+        public string ShowContentBlockEx(long contentId, string xslt, int overrideNumber, int languageId)
+        {
+            return (string)Invoke("ShowContentBlockEx", new object[] { contentId, xslt, overrideNumber, languageId })[0];
+        }
+
+        [SoapDocumentMethod(Ns + "GetLanguageList", RequestNamespace = Ns, ResponseNamespace = Ns, Use = System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle = SoapParameterStyle.Wrapped)]
+        public System.Xml.XmlNode GetLanguageList()
+        {
+            return (System.Xml.XmlNode)Invoke("GetLanguageList", new object[0])[0];
+        }
     }
 
     [XmlType(Namespace = "http://www.jallavik.com/CMS/")]
