@@ -36,6 +36,24 @@ namespace Jallavik.Cms.Controls
             get { return _messageBoardApi ?? (_messageBoardApi = new MessageBoardAPI()); }
         }
 
+        /// <summary>A resource string in the user's language.</summary>
+        public string GetMessage(string resourceName)
+        {
+            return api.EkMsgRef.GetMessage(resourceName);
+        }
+
+        /// <summary>Whether the site's licence carries the feature (043's licence manager decides).</summary>
+        public bool IsFeatureEnable(Jallavik.Cms.DataIO.LicenseManager.Feature feature, bool runTime)
+        {
+            return Jallavik.Cms.DataIO.LicenseManager.LicenseManager.IsFeatureEnable(api.RequestInformationRef, feature, runTime);
+        }
+
+        /// <summary>The content API, under the name the forum uses for its content layer.</summary>
+        public ContentAPI _api
+        {
+            get { return contentapi; }
+        }
+
         #region Blogs
 
         public string GetBlogString(long blogId, string uniqueId, int maxNumber, DateTime showDate, bool showRss, string showMode, EkEnumeration.BlogArchiveMode archiveMode, string urlPath, NameValueCollection urlParams, ref Hashtable customParams, int languageId, HtmlHead header, EkEnumeration.BlogStartDateRange dateRange)
