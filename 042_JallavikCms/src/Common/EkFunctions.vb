@@ -768,6 +768,11 @@ Public Class EkFunctions
         Return FormatDisplayDate(Value, CultureInfo.CurrentCulture.LCID, TimeZone)
     End Function
 
+    ''' <summary>A date for display in the time zone of the request's user, written in the current culture; empty for no date.</summary>
+    Public Shared Function FormatDisplayDate(ByVal Value As Object, ByVal RequestInfo As EkRequestInformation) As String
+        Return FormatDisplayDate(Value, RequestInfo.UserTimeZone)
+    End Function
+
     ''' <summary>A date for display in the user's time zone, in the given format (the current culture's when empty); empty for no date.</summary>
     Public Shared Function FormatDisplayDate(ByVal Value As Object, ByVal TimeZone As String, ByVal Format As String) As String
         If String.IsNullOrEmpty(Format) Then Return FormatDisplayDate(Value, TimeZone)
