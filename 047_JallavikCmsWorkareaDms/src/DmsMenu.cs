@@ -399,10 +399,10 @@ namespace Jallavik.Cms.Workarea.Dms
                             // Admin rights are tested as a bit flag. Each status then has a
                             // separate branch for non-admins, who are further gated by the write
                             // and delete flags.
-                            if ((UserPermissions & ContentAPI.userPermissions.admin) != ContentAPI.userPermissions.admin)
+                            if ((UserPermissions & ContentAPI.userPermissions.Admin) != ContentAPI.userPermissions.Admin)
                             {
                                 myDmsMenuItems.AddRange(GetMenuItemsView(myDmsContentItem.contentType));
-                                if ((UserPermissions & ContentAPI.userPermissions.write) == ContentAPI.userPermissions.write)
+                                if ((UserPermissions & ContentAPI.userPermissions.Edit) == ContentAPI.userPermissions.Edit)
                                 {
                                     myDmsMenuItems.AddRange(GetMenuItemsEdit(myDmsContentItem.contentType, myDmsContentItem.status));
                                     // Copy and Distribute are offered only from a community menu
@@ -425,7 +425,7 @@ namespace Jallavik.Cms.Workarea.Dms
                                     }
                                     // Rotation entries appear only for ContentType 106 in a photo
                                     // gallery. In this branch they also require the write flag.
-                                    if (((UserPermissions & ContentAPI.userPermissions.write) == ContentAPI.userPermissions.write) && Convert.ToInt32(ContentType) == 106 && IsPhotoGallery)
+                                    if (((UserPermissions & ContentAPI.userPermissions.Edit) == ContentAPI.userPermissions.Edit) && Convert.ToInt32(ContentType) == 106 && IsPhotoGallery)
                                     {
                                         myDmsMenuItems.Add(GetMenuItemRotateCW());
                                         myDmsMenuItems.Add(GetMenuItemRotateCCW());
@@ -459,7 +459,7 @@ namespace Jallavik.Cms.Workarea.Dms
                                         }
                                     }
                                 }
-                                if ((UserPermissions & ContentAPI.userPermissions.delete) == ContentAPI.userPermissions.delete)
+                                if ((UserPermissions & ContentAPI.userPermissions.Delete) == ContentAPI.userPermissions.Delete)
                                 {
                                     // A catalog entry that has orders cannot be deleted from the
                                     // menu. IsOrdered is only queried for catalog entries, because
@@ -476,7 +476,7 @@ namespace Jallavik.Cms.Workarea.Dms
                                     myDmsMenuItems.Add(GetMenuItemUpdateFromDxH());
                                 }
                             }
-                            else if ((UserPermissions & ContentAPI.userPermissions.admin) == ContentAPI.userPermissions.admin)
+                            else if ((UserPermissions & ContentAPI.userPermissions.Admin) == ContentAPI.userPermissions.Admin)
                             {
                                 myDmsMenuItems.AddRange(GetMenuItemsView(myDmsContentItem.contentType));
                                 myDmsMenuItems.AddRange(GetMenuItemsEdit(myDmsContentItem.contentType, myDmsContentItem.status));
@@ -533,22 +533,22 @@ namespace Jallavik.Cms.Workarea.Dms
                             }
                             break;
                         case Jallavik.Cms.Workarea.Dms.dmsContentItemStatus.checkedIn:
-                            if ((UserPermissions & ContentAPI.userPermissions.admin) != ContentAPI.userPermissions.admin)
+                            if ((UserPermissions & ContentAPI.userPermissions.Admin) != ContentAPI.userPermissions.Admin)
                             {
                                 myDmsMenuItems.AddRange(GetMenuItemsView(myDmsContentItem.contentType));
-                                if ((UserPermissions & ContentAPI.userPermissions.write) == ContentAPI.userPermissions.write)
+                                if ((UserPermissions & ContentAPI.userPermissions.Edit) == ContentAPI.userPermissions.Edit)
                                 {
                                     myDmsMenuItems.AddRange(GetMenuItemsEdit(myDmsContentItem.contentType, myDmsContentItem.status));
                                     // A checked-in item offers Submit or Publish, depending on the
                                     // publish right, to anyone holding the write flag.
                                     myDmsMenuItems.Add(GetMenuItemSubmitPublish());
                                 }
-                                if (((UserPermissions & ContentAPI.userPermissions.delete) == ContentAPI.userPermissions.delete) && !(ContentType == (int)EkEnumeration.CMSContentType.CatalogEntry && m_ContentApi.EkContentRef.IsOrdered(ContentId)))
+                                if (((UserPermissions & ContentAPI.userPermissions.Delete) == ContentAPI.userPermissions.Delete) && !(ContentType == (int)EkEnumeration.CMSContentType.CatalogEntry && m_ContentApi.EkContentRef.IsOrdered(ContentId)))
                                 {
                                     myDmsMenuItems.Add(GetMenuItemDelete());
                                 }
                             }
-                            else if ((UserPermissions & ContentAPI.userPermissions.admin) == ContentAPI.userPermissions.admin)
+                            else if ((UserPermissions & ContentAPI.userPermissions.Admin) == ContentAPI.userPermissions.Admin)
                             {
                                 myDmsMenuItems.AddRange(GetMenuItemsView(myDmsContentItem.contentType));
                                 myDmsMenuItems.AddRange(GetMenuItemsEdit(myDmsContentItem.contentType, myDmsContentItem.status));
@@ -560,7 +560,7 @@ namespace Jallavik.Cms.Workarea.Dms
                             }
                             break;
                         case Jallavik.Cms.Workarea.Dms.dmsContentItemStatus.checkedOut:
-                            if ((UserPermissions & ContentAPI.userPermissions.admin) != ContentAPI.userPermissions.admin)
+                            if ((UserPermissions & ContentAPI.userPermissions.Admin) != ContentAPI.userPermissions.Admin)
                             {
                                 myDmsMenuItems.AddRange(GetMenuItemsView(myDmsContentItem.contentType));
                                 // IsUserContentSubmitter also records the checked-out user's id.
@@ -592,7 +592,7 @@ namespace Jallavik.Cms.Workarea.Dms
                                     }
                                 }
                             }
-                            else if ((UserPermissions & ContentAPI.userPermissions.admin) == ContentAPI.userPermissions.admin)
+                            else if ((UserPermissions & ContentAPI.userPermissions.Admin) == ContentAPI.userPermissions.Admin)
                             {
                                 myDmsMenuItems.AddRange(GetMenuItemsView(myDmsContentItem.contentType));
                                 ContentAPI contentAPI = new ContentAPI();
@@ -630,7 +630,7 @@ namespace Jallavik.Cms.Workarea.Dms
                             // Approver level is computed once and reused by the edit, approve and
                             // decline entries below.
                             myUserApprovalStatus = IsUserApprover();
-                            if ((UserPermissions & ContentAPI.userPermissions.admin) != ContentAPI.userPermissions.admin)
+                            if ((UserPermissions & ContentAPI.userPermissions.Admin) != ContentAPI.userPermissions.Admin)
                             {
                                 myDmsMenuItems.AddRange(GetMenuItemsView(myDmsContentItem.contentType));
                                 if (myUserApprovalStatus != approvers.notApprover)
@@ -640,7 +640,7 @@ namespace Jallavik.Cms.Workarea.Dms
                                     // pullapproval parameter. It therefore has to run before them.
                                     CanUserEditSumbit();
                                 }
-                                if ((UserPermissions & ContentAPI.userPermissions.write) == ContentAPI.userPermissions.write)
+                                if ((UserPermissions & ContentAPI.userPermissions.Edit) == ContentAPI.userPermissions.Edit)
                                 {
                                     if (IsUserContentSubmitter() || myUserApprovalStatus != approvers.notApprover)
                                     {
@@ -655,7 +655,7 @@ namespace Jallavik.Cms.Workarea.Dms
                                     myDmsMenuItems.AddRange(GetMenuItemsApproveDecline(myDmsContentItem.contentType, myUserApprovalStatus,myDmsContentItem.status));
                                 }
                             }
-                            else if ((UserPermissions & ContentAPI.userPermissions.admin) == ContentAPI.userPermissions.admin)
+                            else if ((UserPermissions & ContentAPI.userPermissions.Admin) == ContentAPI.userPermissions.Admin)
                             {
                                 myDmsMenuItems.AddRange(GetMenuItemsView(myDmsContentItem.contentType));
                                 if (myUserApprovalStatus != approvers.notApprover)
@@ -673,15 +673,15 @@ namespace Jallavik.Cms.Workarea.Dms
                             }
                             break;
                         case Jallavik.Cms.Workarea.Dms.dmsContentItemStatus.pendingGoLiveDate:
-                            if ((UserPermissions & ContentAPI.userPermissions.admin) != ContentAPI.userPermissions.admin)
+                            if ((UserPermissions & ContentAPI.userPermissions.Admin) != ContentAPI.userPermissions.Admin)
                             {
                                 myDmsMenuItems.AddRange(GetMenuItemsView(myDmsContentItem.contentType));
-                                if ((UserPermissions & ContentAPI.userPermissions.write) == ContentAPI.userPermissions.write)
+                                if ((UserPermissions & ContentAPI.userPermissions.Edit) == ContentAPI.userPermissions.Edit)
                                 {
                                     myDmsMenuItems.AddRange(GetMenuItemsEdit(myDmsContentItem.contentType, myDmsContentItem.status));
                                 }
                             }
-                            else if ((UserPermissions & ContentAPI.userPermissions.admin) == ContentAPI.userPermissions.admin)
+                            else if ((UserPermissions & ContentAPI.userPermissions.Admin) == ContentAPI.userPermissions.Admin)
                             {
                                 myDmsMenuItems.AddRange(GetMenuItemsView(myDmsContentItem.contentType));
                                 myDmsMenuItems.AddRange(GetMenuItemsEdit(myDmsContentItem.contentType, myDmsContentItem.status));
@@ -691,7 +691,7 @@ namespace Jallavik.Cms.Workarea.Dms
                             // For items marked for deletion, non-admin approvers get
                             // Approve/Decline and nothing else beyond view.
                             myUserApprovalStatus = IsUserApprover();
-                            if ((UserPermissions & ContentAPI.userPermissions.admin) != ContentAPI.userPermissions.admin)
+                            if ((UserPermissions & ContentAPI.userPermissions.Admin) != ContentAPI.userPermissions.Admin)
                             {
                                 myDmsMenuItems.AddRange(GetMenuItemsView(myDmsContentItem.contentType));
                                 if (myUserApprovalStatus != approvers.notApprover)
@@ -715,14 +715,14 @@ namespace Jallavik.Cms.Workarea.Dms
                             }
                             break;
                         case Jallavik.Cms.Workarea.Dms.dmsContentItemStatus.awaitingCompletionOfAssociatedTasks:
-                            if ((UserPermissions & ContentAPI.userPermissions.admin) != ContentAPI.userPermissions.admin)
+                            if ((UserPermissions & ContentAPI.userPermissions.Admin) != ContentAPI.userPermissions.Admin)
                             {
                                 myDmsMenuItems.AddRange(GetMenuItemsView(myDmsContentItem.contentType));
-                                if ((UserPermissions & ContentAPI.userPermissions.write) == ContentAPI.userPermissions.write)
+                                if ((UserPermissions & ContentAPI.userPermissions.Edit) == ContentAPI.userPermissions.Edit)
                                 {
                                     myDmsMenuItems.AddRange(GetMenuItemsEdit(myDmsContentItem.contentType, myDmsContentItem.status));
                                 }
-                                if ((UserPermissions & ContentAPI.userPermissions.delete) == ContentAPI.userPermissions.delete)
+                                if ((UserPermissions & ContentAPI.userPermissions.Delete) == ContentAPI.userPermissions.Delete)
                                 {
                                     if (!(ContentType == (int)EkEnumeration.CMSContentType.CatalogEntry && m_ContentApi.EkContentRef.IsOrdered(ContentId)))
                                     {
@@ -730,7 +730,7 @@ namespace Jallavik.Cms.Workarea.Dms
                                     }
                                 }
                             }
-                            else if ((UserPermissions & ContentAPI.userPermissions.admin) == ContentAPI.userPermissions.admin)
+                            else if ((UserPermissions & ContentAPI.userPermissions.Admin) == ContentAPI.userPermissions.Admin)
                             {
                                 myDmsMenuItems.AddRange(GetMenuItemsView(myDmsContentItem.contentType));
                                 myDmsMenuItems.AddRange(GetMenuItemsEdit(myDmsContentItem.contentType, myDmsContentItem.status));
@@ -1997,7 +1997,7 @@ namespace Jallavik.Cms.Workarea.Dms
             }
             // This is an equality test, not a flag test, so only a permission value of exactly
             // admin or exactly write shows analytics.
-            if (UserPermissions == ContentAPI.userPermissions.admin || UserPermissions == ContentAPI.userPermissions.write)
+            if (UserPermissions == ContentAPI.userPermissions.Admin || UserPermissions == ContentAPI.userPermissions.Edit)
             {
                 if (contentType == "3333" && MenuType == jallavikDmsMenuMenuType.Workarea)
                 {
@@ -2096,7 +2096,7 @@ namespace Jallavik.Cms.Workarea.Dms
 
             if (isAdminContent.IsAdmin())
             {
-                UserPermissions = ContentAPI.userPermissions.admin;
+                UserPermissions = ContentAPI.userPermissions.Admin;
             }
             else
             {
@@ -2304,7 +2304,7 @@ namespace Jallavik.Cms.Workarea.Dms
 
                 if (communityGroupData.EnableDistributeToSite)
                 {
-                    if (communityGroupData.GroupAdmin.Id == UserId || (UserPermissions & ContentAPI.userPermissions.admin) == ContentAPI.userPermissions.admin)
+                    if (communityGroupData.GroupAdmin.Id == UserId || (UserPermissions & ContentAPI.userPermissions.Admin) == ContentAPI.userPermissions.Admin)
                     {
                         Jallavik.Cms.API.User.User userApi = new Jallavik.Cms.API.User.User();
                         UserData userData = userApi.GetUser(UserId, false, false);

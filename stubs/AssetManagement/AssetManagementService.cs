@@ -95,6 +95,8 @@ namespace AssetManagement
 
         public AssetData GetInfo(string assetId) => Find(assetId)?.Data ?? new AssetData { ID = assetId ?? "" };
 
+        public AssetData GetAssetData(string assetId) => GetInfo(assetId);
+
         /// <summary>File name, extension and MIME type of a stored version (the version name carries the extension).</summary>
         public AssetFileInformation GetFileInformation(string version)
         {
