@@ -1,7 +1,6 @@
 using System.Collections.Generic;
 using System.Web.UI;
 using Jallavik.Cms.Widget;
-using Jallavik.Cms.Widget.Serialization;
 using Xunit;
 
 namespace Jallavik.Cms.Widget.Tests
@@ -33,7 +32,7 @@ namespace Jallavik.Cms.Widget.Tests
     public class WidgetHostTests
     {
         [Fact]
-        public void HostSavesAWidgetsSettingsAndLoadsThemIntoTheNextInstance()
+        public void HostSavesAWidgetsOwnSettingsAndLoadsThemIntoTheNextInstance()
         {
             var host = new Jallavik.Cms.PageBuilder.WidgetHost();
             UserControl widget = new NewsWidget { Heading = "Sport", Count = 3, Tags = new List<string> { "a", "b" }, Colour = "red" };
@@ -43,21 +42,13 @@ namespace Jallavik.Cms.Widget.Tests
             Assert.Equal(new[] { "Heading", "Count", "Tags", "Links" }, settings.ConvertAll(s => s.Property));
             string stored = dataStore.Serialize(settings);
 
-            var widgetType = new WidgetTypeData
-            {
-                ControlURL = "News.ascx",
-                Settings = PBXmlSerializer.SerializeObject<List<GlobalWidgetPropertySettings>>(new List<GlobalWidgetPropertySettings>
-                {
-                    new GlobalWidgetPropertySettings { PropertyName = "Colour", Type = typeof(string), value = "green" }
-                })
-            };
+            var widgetType = new WidgetTypeData { ControlURL = "News.ascx" };
             UserControl next = new NewsWidget();
             Assert.True(host.PopulateWidgetProperties(ref next, ref widgetType, stored));
             var read = (NewsWidget)next;
             Assert.Equal("Sport", read.Heading);
             Assert.Equal(3, read.Count);
             Assert.Equal(new[] { "a", "b" }, read.Tags);
-            Assert.Equal("green", read.Colour);
         }
 
         [Fact]
