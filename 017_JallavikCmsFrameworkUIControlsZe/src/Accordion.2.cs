@@ -8,7 +8,8 @@ using System.Text;
 using System.Web.UI;
 using System.Web.UI.WebControls;
 using Jallavik.Cms.Framework.UI.Controls.ZenteTo.Core;
-using Jallavik.Newtonsoft.Json;
+using Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets;
+using Newtonsoft.Json;
 
 namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo
 {

@@ -6,7 +6,7 @@ using System.Web.UI;
 using System.Web.UI.WebControls;
 using Jallavik.Cms.Framework.UI.Controls.ZenteTo.Core;
 
-namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo
+namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
 {
     /// <summary>
     /// BlueprintColumn - container for Blueprint Column

@@ -2,9 +2,9 @@
 using System;
 using System.ComponentModel;
 using Jallavik.Cms.Framework.UI.Controls.ZenteTo.Core;
-using Jallavik.Newtonsoft.Json;
+using Newtonsoft.Json;
 
-namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo
+namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
 {
 	#region Button Events
 

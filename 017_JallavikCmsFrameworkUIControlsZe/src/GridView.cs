@@ -11,7 +11,7 @@ using Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets;
 using Jallavik.Cms.PackagingSystem;
 using Jallavik.Cms.Utilities;
 using Jallavik.Cms.Extensions;
-using Jallavik.Newtonsoft.Json;
+using Newtonsoft.Json;
 using System.Reflection;
 using Jallavik.Cms.Exceptions;
 
