@@ -6,7 +6,6 @@ using System.ComponentModel;
 using System.Drawing;
 using Jallavik.Cms.Instrumentation;
 using Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets;
-using Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets.Interfaces;
 using Jallavik.Cms.Interfaces.Context;
 
 namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo

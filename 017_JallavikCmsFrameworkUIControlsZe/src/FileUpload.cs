@@ -1,4 +1,5 @@
 using System.Drawing;
+using System.Web.UI;
 using System.Web.UI.WebControls;
 using Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets;
 

@@ -4,7 +4,6 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo
 {
     using System;
     using System.Linq;
-    using ContentAPI = Jallavik.Cms.ContentAPI;
     using Jallavik.Cms;
 
     /// <summary>

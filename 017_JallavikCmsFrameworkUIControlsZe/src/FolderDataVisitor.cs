@@ -2,7 +2,6 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo
 {
     #region Namespaces
 
-    using Jallavik.Cms.Framework.UI.Controls.ZenteTo.Adapter;
     using Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets;
     using Jallavik.Cms.Framework.UI.Tree;
 

@@ -3,6 +3,8 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo
     using System;
     using Jallavik.Cms.Common;
     using Jallavik.Cms.Organization;
+    using MenuData = Jallavik.Cms.Organization.MenuData;
+    using MenuItemData = Jallavik.Cms.Organization.MenuItemData;
     using Jallavik.Cms.Framework.UI.Tree;
     using Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets;
     using Jallavik.Cms.Content;

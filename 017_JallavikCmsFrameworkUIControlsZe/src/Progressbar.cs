@@ -2,6 +2,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo
 {
     using System.Drawing;
     using System.Web.UI;
+    using Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets;
     /// <summary>
     /// Toolbox entry for the progress bar; all behaviour comes from ProgressbarBase.
     /// </summary>

@@ -5,7 +5,7 @@ using Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets;
 using Jallavik.Cms.Framework.UI.Tree;
 
 using TaxonomyData = Jallavik.Cms.TaxonomyData;
-using TaxonomyDataPageNode = Jallavik.Cms.TaxonomyDataPageNode;
+using TaxonomyDataPageNode = Jallavik.Cms.Framework.UI.Controls.ZenteTo.TaxonomyDataPageNode;
 using TaxonomyItemData = Jallavik.Cms.TaxonomyItemData;
 using TaxonomyTreeNode = Jallavik.Cms.Framework.UI.Controls.ZenteTo.TaxonomyTreeNode;
 

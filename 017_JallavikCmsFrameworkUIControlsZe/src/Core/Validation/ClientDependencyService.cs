@@ -4,6 +4,7 @@ using System.Web.UI;
 
 namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Core.Validation
 {
+    using Packaging = Jallavik.Cms.Framework.UI;
     /// <summary>
     /// The service that registers resources based on control types
     /// </summary>

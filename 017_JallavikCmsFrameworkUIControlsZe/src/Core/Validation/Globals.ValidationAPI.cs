@@ -7,7 +7,6 @@ using System.Web.UI.HtmlControls;
 using System.Web.UI.WebControls;
 using Jallavik.Cms;
 using Jallavik.Cms.Common;
-using Jallavik.Cms.Framework.Context;
 using Jallavik.Cms.Content;
 using System.Text.RegularExpressions;
 using System.Data;

@@ -9,7 +9,6 @@ using Jallavik.Cms;
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Framework;
 using Jallavik.Cms.Framework.UI.Controls.ZenteTo.Core.Validation;
-using Jallavik.Cms.Framework.Context;
 using Jallavik.Cms.Content;
 using System.Text.RegularExpressions;
 using System.Globalization;

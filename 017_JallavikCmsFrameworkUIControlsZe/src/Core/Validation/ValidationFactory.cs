@@ -1,6 +1,3 @@
-using Jallavik.Cms.Framework.UI.Controls.ZenteTo.Common.Service;
-using Jallavik.Cms.Framework.UI.Controls.ZenteTo.Core.Client;
-using Jallavik.Cms.Framework.UI.Controls.ZenteTo.Core.Service;
 using System;
 
 namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Core.Validation

@@ -11,7 +11,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Core.Validation
     /// validation-package based mechanism, which is currently one of the main-thread's key services to user-created controls of this framework.
     /// </summary>
     [ToolboxItem(false)]
-    public class ValidationPackage : CustomValidator, IValidationPackage, IValidator
+    public class ValidationPackage : System.Web.UI.WebControls.CustomValidator, IValidationPackage, IValidator
     {
         private List<IValidator> _validators;
         private List<ValidationErrorHandler> _errorHandlers;
