@@ -91,7 +91,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo
             }
         }
 
-        private string DirtyFieldsFieldName
+        internal string DirtyFieldsFieldName
         {
             get
             {

@@ -2,7 +2,6 @@ using System;
 using System.Web.UI.WebControls;
 using System.ComponentModel;
 using System.Web.UI;
-using Jallavik.Cms.Framework.UI.Controls.Shared;
 using Widgets =Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets;
 
 namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo

@@ -2,7 +2,6 @@ using System;
 using System.Web.UI.WebControls;
 using System.ComponentModel;
 using System.Web.UI;
-using Jallavik.Cms.Framework.UI.Controls.Shared;
 
 namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo
 {
