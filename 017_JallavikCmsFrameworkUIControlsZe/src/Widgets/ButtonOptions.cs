@@ -2,7 +2,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
 {
     using System.ComponentModel;
 
-    using Jallavik.Newtonsoft.Json;
+    using Newtonsoft.Json;
 
     /// <summary>
     /// Button Options

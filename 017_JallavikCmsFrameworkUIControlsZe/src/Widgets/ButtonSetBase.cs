@@ -1,7 +1,6 @@
 using Jallavik.Cms.Framework.UI.Controls.ZenteTo.Core;
 using Jallavik.Cms.Interfaces.Context;
-using Jallavik.Newtonsoft.Json;
-using Packages.jQuery.jQueryUI;
+using Newtonsoft.Json;
 using System;
 using System.ComponentModel;
 using System.Diagnostics.CodeAnalysis;

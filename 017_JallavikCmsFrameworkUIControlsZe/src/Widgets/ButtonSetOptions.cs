@@ -1,7 +1,6 @@
 using System.Diagnostics.CodeAnalysis;
 using Jallavik.Cms.Framework.UI.Controls.ZenteTo.Core;
-using Jallavik.Newtonsoft.Json;
-using Packages.jQuery.jQueryUI;
+using Newtonsoft.Json;
 
 namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
 {

@@ -16,7 +16,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
     /// Captcha to help verify human participation.
     /// </summary>
     [ParseChildren(ChildrenAsProperties = true)]
-    public abstract class CaptchaBase : InputBase<CaptchaBase, Interfaces.AllValidationRules, String>, INamingContainer
+    public abstract class CaptchaBase : InputBase<CaptchaBase, AllValidationRules, String>, INamingContainer
     {
         private Jallavik.Cms.Interfaces.Context.ICmsContextService CmsContextService;
 
@@ -306,7 +306,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
 
         private void DefaultCaptchaRule()
         {
-            var rule = new Interfaces.CustomRule
+            var rule = new CustomRule
             {
                 ErrorMessage = ((null != this.ErrorMessage && this.ErrorMessage.Length > 0)
                                         ? this.ErrorMessage 

@@ -8,7 +8,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
     {
         public long Id { get; set; }
 
-        public Tree.TreeNodeCollection Items { get; set; }
+        public UI.Tree.TreeNodeCollection Items { get; set; }
 
         /// <summary>
         /// A null argument leaves Items unchanged, so it keeps whatever an earlier visit produced.

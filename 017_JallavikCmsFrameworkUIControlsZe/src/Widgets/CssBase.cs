@@ -1,9 +1,7 @@
 namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
 {
     using System;
-    using Jallavik.Cms.Framework.UI.JavaScriptResolver;
-    using Jallavik.Cms.Framework.UI.ServerControlWrapper;
-    using Jallavik.Cms.ObjectFactory;
+    using static Jallavik.Cms.ObjectFactory;
     using Jallavik.Cms.Interfaces.Context;
     using System.Web.UI;
     using System.Web.UI.HtmlControls;

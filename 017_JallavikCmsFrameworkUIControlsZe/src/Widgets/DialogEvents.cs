@@ -2,7 +2,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
 {
     using System.ComponentModel;
     using Jallavik.Cms.Framework.UI.Controls.ZenteTo.Core;
-    using Jallavik.Newtonsoft.Json;
+    using Newtonsoft.Json;
 
     /// <summary>
     /// Client callbacks for the jQuery UI dialog; each value is raw JavaScript written to the

@@ -2,7 +2,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
 {
     using System.ComponentModel;
     using Jallavik.Cms.Framework.UI.Controls.ZenteTo.Core;
-    using Jallavik.Newtonsoft.Json;
+    using Newtonsoft.Json;
 
     /// <summary>
     /// jQuery UI dialog options serialized into the init script; property names map to the widget's

@@ -7,17 +7,15 @@ using System.Web.Script.Serialization;
 using System.Web.UI;
 using System.Web.UI.HtmlControls;
 using System.Xml;
-using Jallavik.Newtonsoft.Json;
+using Newtonsoft.Json;
 using System.Collections.Generic;
 using HtmlAgilityPack;
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Instrumentation;
 using Jallavik.Cms.Localization;
 using Jallavik.Cms.Framework.UI.Configuration;
-using Jallavik.Cms.Framework.UI.Navigation;
 using Jallavik.Cms.Settings;
 using Jallavik.Cms.Interfaces.Context;
-using Jallavik.Cms.Interfaces.Packaging;
 using System.Text.RegularExpressions;
 #endregion
 

@@ -3,12 +3,10 @@ using System.Linq;
 using System.Text;
 using System.IO;
 using Jallavik.Cms.Framework.UI.Controls.ZenteTo.Core;
-using Jallavik.Cms.Framework.UI.Controls.ZenteTo.Service;
 using System.Web;
 using System.Web.UI;
 using System.Web.Caching;
 using Jallavik.Cms.Framework.UI;
-using Jallavik.Cms.API.JavaScript;
 using System.Web.UI.WebControls;
 
 namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets

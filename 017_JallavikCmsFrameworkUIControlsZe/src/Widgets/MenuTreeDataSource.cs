@@ -5,6 +5,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
     using System.Diagnostics.CodeAnalysis;
     using Jallavik.Cms.Common;
     using Jallavik.Cms.Organization;
+    using MenuData = Jallavik.Cms.Organization.MenuData;
 
     /// <summary>
     /// A Menu implementation of ITreeDataSOurce

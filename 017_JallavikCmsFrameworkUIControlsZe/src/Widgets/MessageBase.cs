@@ -4,7 +4,7 @@ using System.Diagnostics.CodeAnalysis;
 using System.Web.UI;
 using Jallavik.Cms.Framework.UI.Controls.ZenteTo.Core;
 using Jallavik.Cms.Interfaces.Context;
-using Jallavik.Newtonsoft.Json;
+using Newtonsoft.Json;
 using HtmlAgilityPack;
 
 namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets

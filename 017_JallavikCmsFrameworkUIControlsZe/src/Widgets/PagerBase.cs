@@ -1,7 +1,6 @@
 using System;
 using System.Web.UI;
 using Jallavik.Cms.Framework.UI.Controls.ZenteTo.Core;
-using Jallavik.Cms.Framework.UI.Controls.ZenteTo.Service;
 using System.ComponentModel;
 using System.Web;
 

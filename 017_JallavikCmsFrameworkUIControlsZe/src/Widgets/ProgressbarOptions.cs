@@ -1,7 +1,7 @@
 using System.ComponentModel;
 using System.Diagnostics.CodeAnalysis;
 using Jallavik.Cms.Framework.UI.Controls.ZenteTo.Core;
-using Jallavik.Newtonsoft.Json;
+using Newtonsoft.Json;
 
 namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
 {

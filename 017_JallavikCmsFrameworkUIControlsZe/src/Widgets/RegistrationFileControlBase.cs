@@ -1,5 +1,4 @@
 using Jallavik.Cms.Interfaces.Context;
-using Jallavik.Cms.Framework.UI.UiData;
 
 namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
 {

@@ -1,5 +1,5 @@
 using System.Linq;
-using Jallavik.Newtonsoft.Json;
+using Newtonsoft.Json;
 using System.ComponentModel;
 using Jallavik.Cms.Framework.UI.Controls.ZenteTo.Core;
 

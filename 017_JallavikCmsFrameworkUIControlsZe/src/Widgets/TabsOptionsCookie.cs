@@ -1,5 +1,5 @@
 using System;
-using Jallavik.Newtonsoft.Json;
+using Newtonsoft.Json;
 using System.ComponentModel;
 
 namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets

@@ -1,7 +1,6 @@
 using System;
 using System.ComponentModel;
 using System.Web.UI;
-using Jallavik.Cms.Framework.UI.Packages.jQuery;
 
 namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
 {

@@ -1,7 +1,7 @@
 namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
 {
     using System.ComponentModel;
-    using Jallavik.Newtonsoft.Json;
+    using Newtonsoft.Json;
 
     /// <summary>
     /// Tooltip class to model the properties to build a Tooltip

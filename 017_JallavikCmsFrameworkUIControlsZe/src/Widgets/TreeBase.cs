@@ -11,7 +11,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
     using System.Linq;
     using Common;
     using Interfaces.Context;
-    using Tree;
+    using UI.Tree;
     using TreeNodeCollection = Jallavik.Cms.Framework.UI.Tree.TreeNodeCollection;
 
     public abstract class TreeBase<T> : WebControl, IGenericTreeControl<T>

@@ -8,12 +8,12 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
 {
     [Serializable]
     [ToolboxItem(false)]
-    public class TreeItemDataBoundEventArgs<T> : EventArgs where T : class, Tree.ITreeNode, new()
+    public class TreeItemDataBoundEventArgs<T> : EventArgs where T : class, UI.Tree.ITreeNode, new()
     {
-        public TreeItemDataBoundEventArgs(Tree.ITreeNode treeNode = null)
+        public TreeItemDataBoundEventArgs(UI.Tree.ITreeNode treeNode = null)
         {
             TreeNode = treeNode;
         }
-        public Tree.ITreeNode TreeNode { get; set; }
+        public UI.Tree.ITreeNode TreeNode { get; set; }
     }
 }

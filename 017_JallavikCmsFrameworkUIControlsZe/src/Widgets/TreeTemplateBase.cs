@@ -15,6 +15,7 @@ using System.Web.UI;
 using System.Web.UI.WebControls;
 using System.Web.UI.HtmlControls;
 using Jallavik.Cms.Framework.UI.Tree;
+using TreeNodeCollection = Jallavik.Cms.Framework.UI.Tree.TreeNodeCollection;
 using Jallavik.Cms.Framework.UI.Controls.ZenteTo.Utilities;
 
 namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets

@@ -1,6 +1,6 @@
 using Jallavik.Cms.Framework.UI.Controls.ZenteTo.Core;
 using Jallavik.Cms.Framework.UI.Controls.ZenteTo.Core.Validation;
-using Jallavik.Newtonsoft.Json;
+using Newtonsoft.Json;
 
 namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
 {

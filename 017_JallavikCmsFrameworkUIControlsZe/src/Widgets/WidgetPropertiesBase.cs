@@ -1,4 +1,4 @@
-using Jallavik.Newtonsoft.Json;
+using Newtonsoft.Json;
 
 namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
 {

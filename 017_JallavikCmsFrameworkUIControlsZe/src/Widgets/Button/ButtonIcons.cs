@@ -1,5 +1,5 @@
 using System.ComponentModel;
-using Jallavik.Newtonsoft.Json;
+using Newtonsoft.Json;
 
 namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets.Button
 {
