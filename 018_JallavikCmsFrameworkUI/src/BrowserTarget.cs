@@ -19,6 +19,7 @@ namespace Jallavik.Cms.Framework.UI
         IE7,
         LessThanEqualToIE7,
         IE6,
-        LessThanEqualToIE6
+        LessThanEqualToIE6,
+        Generic = All
     }
 }

@@ -68,6 +68,7 @@ namespace Jallavik.Cms.Common
         DisplaySettings,
         DispalySettingsFrom,
         DisplaySettingsInherited,
-        FolderIdWithPathProperty
+        FolderIdWithPathProperty,
+        IsStartPage
     }
 }

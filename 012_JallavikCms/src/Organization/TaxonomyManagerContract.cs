@@ -192,6 +192,7 @@ namespace Jallavik.Cms.Organization
         /// Filters the asset manager sets on an item's content.
         /// </summary>
         ContentId = ContentSubtype + 1,
-        Status
+        Status,
+        AssignmentLanguageId
     }
 }

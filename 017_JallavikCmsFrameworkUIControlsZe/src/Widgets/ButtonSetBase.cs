@@ -221,7 +221,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
         /// <param name="button"></param>
         public override void Add(Control button)
         {
-            if (!(button is Button))
+            if (!(button is ZenteTo.Button))
             {
                 throw new ArgumentException(ButtonSetBase.InvalidTypeMessage);
             }
@@ -235,7 +235,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
         /// <param name="button"></param>
         public override void AddAt(int index, Control button)
         {
-            if (!(button is Button))
+            if (!(button is ZenteTo.Button))
             {
                 throw new ArgumentException(ButtonSetBase.InvalidTypeMessage);
             }
@@ -245,9 +245,9 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
         /// <summary>
         /// Typesafe implementation of item member
         /// </summary>
-        public new Button this[int i]
+        public new ZenteTo.Button this[int i]
         {
-            get { return ((Button)base[i]); }
+            get { return ((ZenteTo.Button)base[i]); }
         }
 
     }

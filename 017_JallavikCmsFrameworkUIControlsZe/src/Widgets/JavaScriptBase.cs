@@ -43,7 +43,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
             {
                 Packages.JallavikCoreJS.Register(this);
 
-                ICmsContextService contextService = Jallavik.Cms.Framework.UI.Controls.ZenteTo.Service.ServiceFactory.CreateCmsContextService();
+                ICmsContextService contextService = ServiceFactory.CreateCmsContextService();
                 // Path is resolved to a virtual path before registration, and the Aggregate flag
                 // is passed through unchanged.
                 JavaScriptResolver.Register(this, contextService.VirtualPath(Path), Aggregate);

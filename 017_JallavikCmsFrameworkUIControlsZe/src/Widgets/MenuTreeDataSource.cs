@@ -67,7 +67,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
                         MenuData menu = this.MenuManager.GetTree(item.Id);
                         // Only top-level menus of Submenu type are copied under the root; they are
                         // re-parented to 0 to hang under the synthetic node.
-                        if (menu != null && menu.Type == EkEnumeration.MenuItemType.Submenu)
+                        if (menu != null && menu.Type == EkEnumeration.MenuItemType.SubMenu)
                         {
                             var sub = new SubMenuData
                                 {

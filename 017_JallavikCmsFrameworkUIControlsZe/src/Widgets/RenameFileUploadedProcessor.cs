@@ -5,6 +5,8 @@ using System.Web;
 
 namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
 {
+    using File = System.IO.File;
+
     /// <summary>
     /// Renames the file stored under fileGuid to fileName in the same directory, replacing any file
     /// already named fileName.

@@ -11,7 +11,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
     /// </summary>
     [DefaultProperty("Text")]
     [ParseChildren(true, "Text")]
-    public abstract class TooltipBase : ZenteTo.InitializingWidgetBase, INamingContainer
+    public abstract class TooltipBase : InitializingWidgetBase, INamingContainer
     {
         /// <summary>
         /// Gets or sets the tooltip builder utility.
