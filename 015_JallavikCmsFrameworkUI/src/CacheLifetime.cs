@@ -6,6 +6,7 @@ namespace Jallavik.Cms.Framework.UI
     public enum CacheLifetime
     {
         Request = 0,
-        Application = 1
+        Application = 1,
+        AppLevel = Application
     }
 }

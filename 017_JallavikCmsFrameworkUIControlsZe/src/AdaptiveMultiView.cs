@@ -105,7 +105,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo
                     {
                         // A breakpoint view must match both the type and the id. A device-group
                         // view with the same id is ignored here.
-                        if (adaptiveView.GroupType == AdaptiveViewGroupType.DeviceBreakpoints && adaptiveView.GroupId == breakpoint.Id)
+                        if (adaptiveView.GroupType == AdaptiveViewGroupType.Breakpoint && adaptiveView.GroupId == breakpoint.Id)
                         {
                             ActiveViewIndex = Views.IndexOf(adaptiveView);
                             return;

@@ -18,7 +18,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo
         /// <summary>
         /// Each instance creates its own context service when it is constructed.
         /// </summary>
-        protected Jallavik.Cms.Interfaces.Context.ICmsContextService cmsContextService = Jallavik.Cms.ObjectFactory.ServiceFactory.CreateCmsContextService();
+        protected Jallavik.Cms.Interfaces.Context.ICmsContextService cmsContextService = ServiceFactory.CreateCmsContextService();
 
         /// <summary>
         /// Gets or sets the relative path to the default template used in this <see cref="JavaScriptModuleBase"/>. <example>"Templates/ZenteTo/JavaScriptModules/FooJsm.ascx"</example>

@@ -113,7 +113,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo
                 this.SelectListFieldColumnStyle.DataBind();
 
                 // The column width is copied to both header and item styles so the two line up.
-                int columnWidth = this.SelectListFieldColumnStyle.Width;
+                Unit columnWidth = this.SelectListFieldColumnStyle.Width;
                 this.HeaderStyle.Width = columnWidth;
                 this.ItemStyle.Width = columnWidth;
                 base.Visible = this.SelectListFieldColumnStyle.Visible;

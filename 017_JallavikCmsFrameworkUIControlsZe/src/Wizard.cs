@@ -207,7 +207,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo
             {
                 // The markup comes from a user control under the CMS template path and is added
                 // before base.OnInit; in design mode neither the template nor base.OnInit runs.
-                var service = ServerControlWeb.ServiceFactory.CreateCmsContextService();
+                var service = ServiceFactory.CreateCmsContextService();
                 var control = this.Page.LoadControl(service.ServerControlTemplatePath + "/ZenteTo/Wizard.ascx");
                 this.Controls.Add(control);
                 base.OnInit(e);

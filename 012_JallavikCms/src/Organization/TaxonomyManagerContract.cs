@@ -155,7 +155,8 @@ namespace Jallavik.Cms.Organization
         FolderId,
         Image,
         CategoryUrl,
-        Visible
+        Visible,
+        Title = Name
     }
 
     /// <summary>

@@ -21,7 +21,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Utilities
             // own script.
             if (!cultureInfo.Equals(Thread.CurrentThread.CurrentCulture))
             {
-                string pathFormat = ServerControlWeb.ServiceFactory.CreateCmsContextService().UIPath + "/js/jQuery/Plugins/globinfo/jallavik.glob.{0}.js";
+                string pathFormat = ServiceFactory.CreateCmsContextService().UIPath + "/js/jQuery/Plugins/globinfo/jallavik.glob.{0}.js";
 
                 List<string> cultureNames = new List<string>();
                 cultureNames.Add(cultureInfo.Name);
@@ -33,7 +33,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Utilities
                 string scriptPath = String.Empty;
                 foreach (string cultureName in cultureNames)
                 {
-                    if (File.Exists(HttpContext.Current.Server.MapPath(String.Format(pathFormat, cultureName))))
+                    if (System.IO.File.Exists(HttpContext.Current.Server.MapPath(String.Format(pathFormat, cultureName))))
                     {
                         scriptPath = String.Format(pathFormat, cultureName);
                         break;

@@ -282,7 +282,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
                 Packages.jQuery.jQueryUI.ThemeRoller.Register(this, true);
                 // Styles and script are registered only when visible, so hidden captchas add
                 // nothing to the page.
-                Css.Register(this, CmsContextService.UIPath + "/css/Jallavik/Controls/zenteto-captcha.css", BrowserTarget.Current, true);
+                UI.Css.Register(this, CmsContextService.UIPath + "/css/Jallavik/Controls/zenteto-captcha.css", BrowserTarget.Current, true);
 
                 SetInitializationScript();
             }
