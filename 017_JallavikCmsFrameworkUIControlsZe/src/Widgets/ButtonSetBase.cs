@@ -1,7 +1,6 @@
 using Jallavik.Cms.Framework.UI.Controls.ZenteTo.Core;
 using Jallavik.Cms.Interfaces.Context;
-using Jallavik.Newtonsoft.Json;
-using Packages.jQuery.jQueryUI;
+using Newtonsoft.Json;
 using System;
 using System.ComponentModel;
 using System.Diagnostics.CodeAnalysis;
@@ -222,7 +221,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
         /// <param name="button"></param>
         public override void Add(Control button)
         {
-            if (!(button is Button))
+            if (!(button is ZenteTo.Button))
             {
                 throw new ArgumentException(ButtonSetBase.InvalidTypeMessage);
             }
@@ -236,7 +235,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
         /// <param name="button"></param>
         public override void AddAt(int index, Control button)
         {
-            if (!(button is Button))
+            if (!(button is ZenteTo.Button))
             {
                 throw new ArgumentException(ButtonSetBase.InvalidTypeMessage);
             }
@@ -246,9 +245,9 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
         /// <summary>
         /// Typesafe implementation of item member
         /// </summary>
-        public new Button this[int i]
+        public new ZenteTo.Button this[int i]
         {
-            get { return ((Button)base[i]); }
+            get { return ((ZenteTo.Button)base[i]); }
         }
 
     }
