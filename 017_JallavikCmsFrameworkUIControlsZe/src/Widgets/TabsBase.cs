@@ -196,7 +196,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
                 string serverControlTemplatePath = ViewState[ServerControlTemplatePath_ViewStateId] as string;
                 if (String.IsNullOrEmpty(serverControlTemplatePath))
                 {
-                    serverControlTemplatePath = Service.ServiceFactory.CreateCmsContextService().ServerControlTemplatePath;
+                    serverControlTemplatePath = ServiceFactory.CreateCmsContextService().ServerControlTemplatePath;
                 }
 
                 /* load the template */
