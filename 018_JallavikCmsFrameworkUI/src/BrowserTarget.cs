@@ -20,6 +20,7 @@ namespace Jallavik.Cms.Framework.UI
         LessThanEqualToIE7,
         IE6,
         LessThanEqualToIE6,
-        Generic = All
+        Generic = All,
+        Current = All
     }
 }

@@ -7,6 +7,7 @@ using System.Web.Script.Serialization;
 using System.Web.UI;
 using Jallavik.Cms.Interfaces.Context;
 using Newtonsoft.Json;
+using static Jallavik.Cms.Framework.UI.Packages.jQuery.jQueryUI;
 using Jallavik.Cms.Framework.UI.Controls.ZenteTo.Core.Validation;
 using Jallavik.Cms.Framework.UI.Controls.ZenteTo.Core;
 using System.ComponentModel;

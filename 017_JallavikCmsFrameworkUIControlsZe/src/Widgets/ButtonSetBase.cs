@@ -1,6 +1,7 @@
 using Jallavik.Cms.Framework.UI.Controls.ZenteTo.Core;
 using Jallavik.Cms.Interfaces.Context;
 using Newtonsoft.Json;
+using static Jallavik.Cms.Framework.UI.Packages.jQuery.jQueryUI;
 using System;
 using System.ComponentModel;
 using System.Diagnostics.CodeAnalysis;
@@ -134,11 +135,11 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
         {
             // Only checkbox or radio Buttons are accepted. Whitespace and markup literals are
             // silently dropped, and anything else throws.
-            if (obj is Button)
+            if (obj is ZenteTo.Button)
             {
-                Button button = (Button)obj;
-                if ((button.DisplayMode != Button.MarkupMode.Checkbox) &&
-                    (button.DisplayMode != Button.MarkupMode.RadioButton))
+                ZenteTo.Button button = (ZenteTo.Button)obj;
+                if ((button.DisplayMode != ZenteTo.Button.MarkupMode.Checkbox) &&
+                    (button.DisplayMode != ZenteTo.Button.MarkupMode.RadioButton))
                 {
                     throw new ArgumentException(InvalidButtonTypeMessage);
                 }

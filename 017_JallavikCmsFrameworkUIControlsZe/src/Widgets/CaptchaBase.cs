@@ -40,7 +40,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
                 // Failures are swallowed and the service stays null. HandlerPath and resource
                 // reading check for that, but OnPreRender and GetLocalizedText dereference it
                 // without a check.
-                this.CmsContextService = ServerControlWeb.ServiceFactory.CreateCmsContextService();
+                this.CmsContextService = ServiceFactory.CreateCmsContextService();
             }
             catch (Exception)
             {
@@ -282,7 +282,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
                 Packages.jQuery.jQueryUI.ThemeRoller.Register(this, true);
                 // Styles and script are registered only when visible, so hidden captchas add
                 // nothing to the page.
-                Css.Register(this, CmsContextService.UIPath + "/css/Jallavik/Controls/zenteto-captcha.css", BrowserTarget.Current, true);
+                UI.Css.Register(this, CmsContextService.UIPath + "/css/Jallavik/Controls/zenteto-captcha.css", BrowserTarget.Current, true);
 
                 SetInitializationScript();
             }

@@ -258,7 +258,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
 
                 if (!string.IsNullOrEmpty(this.HelpLink))
                 {
-                    Css.Register(this, CssResolver.UIPath + "/css/Jallavik/Controls/zenteto-dialog.css");
+                    UI.Css.Register(this, CssResolver.UIPath + "/css/Jallavik/Controls/zenteto-dialog.css");
                     var helpString = "<a href=\"" + this.HelpLink + "\" class=\"ui-dialog-titlebar-help ui-corner-all\" onclick=\"window.open(this.href);return false;\"><span>help</span></a>";
                     var cssHelper = "function(){$jallavik(this).addClass('ui-state-hover');},function(){$jallavik(this).removeClass('ui-state-hover')}";
                     // Inserts the help anchor before the existing titlebar anchor, and the next

@@ -77,8 +77,8 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
             {
                 Packages.JallavikCoreJS.Register(this);
                 Packages.Jallavik.Namespace.Register(this);
-                JavaScript.Register(this, CmsContextService.UIPath + "/js/Jallavik/Controls/ZenteTo/Jallavik.Controls.ZenteTo.FileUpload.js");
-                Css.Register(this, CmsContextService.UIPath + "/css/Jallavik/Controls/zenteto-fileUpload.css");
+                UI.JavaScript.Register(this, CmsContextService.UIPath + "/js/Jallavik/Controls/ZenteTo/Jallavik.Controls.ZenteTo.FileUpload.js");
+                UI.Css.Register(this, CmsContextService.UIPath + "/css/Jallavik/Controls/zenteto-fileUpload.css");
                 Packages.Microsoft.Silverlight.Register(this);
                 this.DataBind();
             }
