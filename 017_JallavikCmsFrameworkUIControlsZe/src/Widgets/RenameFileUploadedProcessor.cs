@@ -42,7 +42,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
         private static string GetPathInDirectory(string directoryPath, string name)
         {
             string basePath = Path.GetFullPath(directoryPath).TrimEnd(Path.DirectorySeparatorChar, Path.AltDirectorySeparatorChar) + Path.DirectorySeparatorChar;
-            string fullPath = Path.GetFullPath(directoryPath + "\\" + name);
+            string fullPath = Path.GetFullPath(directoryPath + Path.DirectorySeparatorChar + name);
             if (!fullPath.StartsWith(basePath, StringComparison.OrdinalIgnoreCase))
             {
                 throw new ArgumentException("Invalid file name");
