@@ -40,7 +40,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
                 // Failures are swallowed and the service stays null. HandlerPath and resource
                 // reading check for that, but OnPreRender and GetLocalizedText dereference it
                 // without a check.
-                this.CmsContextService = ServerControlWeb.ServiceFactory.CreateCmsContextService();
+                this.CmsContextService = ServiceFactory.CreateCmsContextService();
             }
             catch (Exception)
             {
