@@ -1,3 +1,5 @@
+using System;
+using System.Globalization;
 using System.Web.UI;
 using System.Web.UI.WebControls;
 using Jallavik.Cms.Framework.UI.Controls.ZenteTo.Core.Validation;
@@ -38,6 +40,55 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Tests
             field.Text = "someone@example.com";
             Assert.True(Passes(required, field));
             Assert.True(Passes(email, field));
+        }
+            /// <summary>
+        /// A URL schema rule allows only the schemas of its list (spaces after its commas
+        /// notwithstanding) and an empty value.
+        /// </summary>
+        [Fact]
+        public void AUrlSchemaRuleRefusesASchemaOutsideItsList()
+        {
+            var page = new Page();
+            var field = new TextBox { ID = "link" };
+            page.Controls.Add(field);
+            Rule schemas = new Core.Validation.UrlSchemaRule("http, https", "Not a web address");
+
+            field.Text = "ftp://example.com/file";
+            Assert.False(Passes(schemas, field));
+            field.Text = "https://example.com/";
+            Assert.True(Passes(schemas, field));
+            field.Text = string.Empty;
+            Assert.True(Passes(schemas, field));
+        }
+
+        /// <summary>
+        /// A date field reads its text in its own culture, not the thread's, and hands that culture
+        /// to its date rule, which refuses a date written in another culture's order.
+        /// </summary>
+        [Fact]
+        public void ADateFieldReadsAndValidatesInItsCulture()
+        {
+            var page = new Page();
+            var field = new CultureDateField { ID = "date", OverrideDefaultCulture = new CultureInfo("fr-FR") };
+            page.Controls.Add(field);
+            var box = new TextBox { ID = "text" };
+            page.Controls.Add(box);
+
+            field.Text = "31/12/2020";
+            Assert.Equal(new DateTime(2020, 12, 31), field.Value);
+
+            box.Text = "12/31/2020";
+            Assert.False(Passes(field.DateRule, box));
+            box.Text = "31/12/2020";
+            Assert.True(Passes(field.DateRule, box));
+        }
+
+        private class CultureDateField : DateField
+        {
+            public Rule DateRule
+            {
+                get { return this.DefaultValidationRule; }
+            }
         }
     }
 }
