@@ -6,7 +6,6 @@ namespace Jallavik.Cms.Controls
 	using System.Web.UI;
 	using System.ComponentModel;
 	using System.Web.UI.WebControls;
-	using PresentationSupport;
 	
     using Jallavik.Cms;
     using Jallavik.Cms.PageBuilder;
@@ -156,7 +155,7 @@ namespace Jallavik.Cms.Controls
 			{
 				if(this.DesignTime)
 				{
-					writer.Write(this.ErrorNotice);
+					writer.Write(ErrorNotice);
 				}
 				// The exception text is written to the output at run time as well as at design
 				// time.

@@ -4,10 +4,7 @@ using System.Linq;
 using System.Text;
 using System.Web.UI;
 using Jallavik.Cms.Framework.UI.Controls.ZenteTo.Core;
-using Jallavik.Cms.Framework.UI.Controls.ZenteTo.Service;
 using System.ComponentModel;
-using Jallavik.Cms.API.JavaScript;
-using Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets.Base;
 using Jallavik.Cms.Interfaces.Context;
 using System.Web.UI.HtmlControls;
 using System.Collections;
@@ -199,7 +196,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
                 string serverControlTemplatePath = ViewState[ServerControlTemplatePath_ViewStateId] as string;
                 if (String.IsNullOrEmpty(serverControlTemplatePath))
                 {
-                    serverControlTemplatePath = Service.ServiceFactory.CreateCmsContextService().ServerControlTemplatePath;
+                    serverControlTemplatePath = ServiceFactory.CreateCmsContextService().ServerControlTemplatePath;
                 }
 
                 /* load the template */
