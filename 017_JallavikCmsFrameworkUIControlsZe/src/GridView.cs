@@ -8,10 +8,7 @@ using System.Web.UI;
 using System.Web.UI.WebControls;
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets;
-using Jallavik.Cms.PackagingSystem;
-using Jallavik.Cms.Utilities;
-using Jallavik.Cms.Extensions;
-using Jallavik.Newtonsoft.Json;
+using Newtonsoft.Json;
 using System.Reflection;
 using Jallavik.Cms.Exceptions;
 
@@ -94,7 +91,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo
             }
         }
 
-        private string DirtyFieldsFieldName
+        internal string DirtyFieldsFieldName
         {
             get
             {

@@ -1,7 +1,7 @@
 using Jallavik.Cms.Framework.UI.Controls.ZenteTo.Core;
 using Jallavik.Cms.Interfaces.Context;
-using Jallavik.Newtonsoft.Json;
-using Packages.jQuery.jQueryUI;
+using Newtonsoft.Json;
+using static Jallavik.Cms.Framework.UI.Packages.jQuery.jQueryUI;
 using System;
 using System.ComponentModel;
 using System.Diagnostics.CodeAnalysis;
@@ -135,11 +135,11 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
         {
             // Only checkbox or radio Buttons are accepted. Whitespace and markup literals are
             // silently dropped, and anything else throws.
-            if (obj is Button)
+            if (obj is ZenteTo.Button)
             {
-                Button button = (Button)obj;
-                if ((button.DisplayMode != Button.MarkupMode.Checkbox) &&
-                    (button.DisplayMode != Button.MarkupMode.RadioButton))
+                ZenteTo.Button button = (ZenteTo.Button)obj;
+                if ((button.DisplayMode != ZenteTo.Button.MarkupMode.Checkbox) &&
+                    (button.DisplayMode != ZenteTo.Button.MarkupMode.RadioButton))
                 {
                     throw new ArgumentException(InvalidButtonTypeMessage);
                 }
@@ -222,7 +222,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
         /// <param name="button"></param>
         public override void Add(Control button)
         {
-            if (!(button is Button))
+            if (!(button is ZenteTo.Button))
             {
                 throw new ArgumentException(ButtonSetBase.InvalidTypeMessage);
             }
@@ -236,7 +236,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
         /// <param name="button"></param>
         public override void AddAt(int index, Control button)
         {
-            if (!(button is Button))
+            if (!(button is ZenteTo.Button))
             {
                 throw new ArgumentException(ButtonSetBase.InvalidTypeMessage);
             }
@@ -246,9 +246,9 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
         /// <summary>
         /// Typesafe implementation of item member
         /// </summary>
-        public new Button this[int i]
+        public new ZenteTo.Button this[int i]
         {
-            get { return ((Button)base[i]); }
+            get { return ((ZenteTo.Button)base[i]); }
         }
 
     }
