@@ -894,7 +894,7 @@ namespace Jallavik.Cms.Controls
                     string strScript;
                     try
                     {
-                        menu = Connection.api.CreateToolbarObj();
+                        menu = (Jallavik.Cms.ToolBar.EkWebMenu)Connection.api.CreateToolbarObj();
                         menu.SetMenuGuid = "CollectionCustomGuid" + (this.ClientID).Replace("_","");
                         menu.AddText = this.AddText;
                         menu.CacheIdentifier = this.GetIdentifier();

@@ -626,7 +626,7 @@ namespace Jallavik.Cms.Controls
                     if (api.CmsPreview == false && this.EnableWrap() == true)
                     {
                         // Call base wrapper so we can wrap it up into a smart control
-                        Jallavik.Cms.ToolBar.EkWebMenu wm = api.CreateToolbarObj();
+                        Jallavik.Cms.ToolBar.EkWebMenu wm = (Jallavik.Cms.ToolBar.EkWebMenu)api.CreateToolbarObj();
                         Jallavik.Cms.ToolBar.EkWebMenuObjInfo WebMenuObjInfo = wm.ObjectInformation;
 
                         WebMenuObjInfo.ControlId = base.ClientID;

@@ -335,7 +335,7 @@ namespace Jallavik.Cms.Controls
 				if (Connection.contentapi.CmsPreview == false){
 					try{
                         Jallavik.Cms.ToolBar.EkWebMenu ToolBar;
-                        ToolBar = Connection.contentapi.CreateToolbarObj();
+                        ToolBar = (Jallavik.Cms.ToolBar.EkWebMenu)Connection.contentapi.CreateToolbarObj();
 				        ToolBar.MenuContent.Append(Html); 
                         ToolBar.ObjectInformation.ObjectLanguage = Connection.contentapi.RequestInformationRef.ContentLanguage;
                         ToolBar.DisplayType.DisplayType = ToolBar.DisplayType.ContentList;

@@ -1116,7 +1116,7 @@ namespace Jallavik.Cms.Controls
                 {
                     try
                     {
-                        ToolBar.EkWebMenu toolbar = Connection.api.CreateToolbarObj();
+                        ToolBar.EkWebMenu toolbar = (Jallavik.Cms.ToolBar.EkWebMenu)Connection.api.CreateToolbarObj();
                         // Underscores are removed from the ClientID so each control instance gets
                         // a distinct menu id.
                         toolbar.SetMenuGuid = ("ListSummaryCustomGuid" + this.ClientID.Replace("_", ""));

@@ -980,7 +980,7 @@ namespace Jallavik.Cms.Controls
 			{
 				if (!Preview)
 				{
-					EkWebMenu toolbarObj = ((CommonApi)Connection.api).CreateToolbarObj();
+					EkWebMenu toolbarObj = (Jallavik.Cms.ToolBar.EkWebMenu)((CommonApi)Connection.api).CreateToolbarObj();
 					// At run time outside preview, the legacy popup header is appended after the
 					// menu HTML to support the editing toolbar.
 					Html += toolbarObj.LegacyPopUpHeader().ToString();

@@ -4,7 +4,6 @@ namespace Jallavik.Cms.Controls
 
     using Common;
     using Cms;
-    using Telerik.Web.UI;
     using ToolBar;
     using System;
     using System.Collections;
@@ -1078,7 +1077,7 @@ namespace Jallavik.Cms.Controls
                     // In CMS preview no toolbar is added and the HTML is returned unchanged.
                     if (toolbarEnabled)
                     {
-                        EkWebMenu MenuInformation = ((Jallavik.Cms.CommonApi)Connection.api).EkToolbarRef;
+                        EkWebMenu MenuInformation = (Jallavik.Cms.ToolBar.EkWebMenu)((Jallavik.Cms.CommonApi)Connection.api).EkToolbarRef;
                         // Underscores are removed from the client ID so the menu guid is one
                         // continuous token per control instance.
                         MenuInformation.SetMenuGuid = "MetaDataListCustomGuid" + this.ClientID.Replace("_", "");

@@ -320,7 +320,7 @@ Partial Public Class EkWebMenu
         End Set
     End Property
 
-    Public ReadOnly Property DisplayType() As Object
+    Public ReadOnly Property DisplayType() As EkWebMenuDisplays
         Get
             Dim result As Object = m_displayType
             Return result
@@ -417,14 +417,14 @@ Partial Public Class EkWebMenu
         End Set
     End Property
 
-    Public ReadOnly Property ObjectInformation() As Object
+    Public ReadOnly Property ObjectInformation() As EkWebMenuObjInfo
         Get
             Dim result As Object = m_menuInformation
             Return result
         End Get
     End Property
 
-    Public ReadOnly Property MenuContent() As Object
+    Public ReadOnly Property MenuContent() As StringBuilder
         Get
             Dim result As Object = m_menuContent
             Return result
