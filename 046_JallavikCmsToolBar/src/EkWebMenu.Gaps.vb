@@ -43,6 +43,11 @@ Partial Public Class EkWebMenu
     ''' Fills the menu with the buttons of the current display type.
     ''' </summary>
     Private Sub EkTbMenuConfig()
+        ' The menus read the folder's path and the item's rights through the content object, which
+        ' the permission check creates for some display types only.
+        If m_objContRef Is Nothing Then
+            m_objContRef = New Content.EkContent(m_RequestInfo)
+        End If
         Select Case DisplayType.DisplayType
             Case DisplayType.Content
                 EkTbContentMenuConfig(ContentMenuType.Content)
