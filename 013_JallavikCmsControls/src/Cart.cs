@@ -8,11 +8,9 @@ namespace Jallavik.Cms.Controls
     using System.Runtime.CompilerServices;
     using System.Web;
     using Jallavik.Cms;
-    using Jallavik.Cms.API.Css;
-    using Jallavik.Cms.API.JS;
+    using static Jallavik.Cms.API.Css;
+    using static Jallavik.Cms.API.JS;
     using Jallavik.Cms.Controls.Commerce.CartControl;
-    using Jallavik.Cms.Framework.Components.Commerce;
-    using Jallavik.Cms.Framework.Components.WebServices;
     using Jallavik.Cms.Framework.Content;
     using Jallavik.Cms.Framework.UI;
     using Jallavik.Cms.Localization;

@@ -19,7 +19,6 @@ using System.Text;
 using System.Collections.Generic;
 using Jallavik.Cms.Commerce.PaymentMethods;
 using Microsoft.Practices.EnterpriseLibrary.Validation;
-using Jallavik.Cms.Controls.ECommerce.Support.Enums;
 
 namespace Jallavik.Cms.Controls
 {

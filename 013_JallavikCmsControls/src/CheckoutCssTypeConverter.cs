@@ -1,7 +1,6 @@
 namespace Jallavik.Cms.Controls
 {
     using Jallavik.Cms.Widget;
-    using Jallavik.Cms.Widget.UI;
     using System.ComponentModel;
     using System.Web.UI.Design;
 

@@ -1,6 +1,5 @@
 namespace Jallavik.Cms.Controls
 {
-    using Jallavik.Cms.API.Settings.HtmlEditor;
     using Jallavik.Cms.Commerce;
     using Jallavik.Cms.Common;
     using System;

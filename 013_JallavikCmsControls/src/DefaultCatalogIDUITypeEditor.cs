@@ -5,7 +5,6 @@ namespace Jallavik.Cms.Controls
     using System.ComponentModel;
     using Jallavik.Cms;
     using Jallavik.Cms.Framework.UI;
-    using Jallavik.Cms.Framework.Widget;
 
     /// <summary>
     /// About: DefaultCatalogIDUITypeEditor
