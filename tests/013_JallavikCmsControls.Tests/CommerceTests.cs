@@ -17,6 +17,8 @@ namespace Jallavik.Cms.Controls.Tests
         [Fact]
         public void CartSubtotalIsTheBasketTotalAfterItsCoupons()
         {
+            // The site's container names 041's EkSite as the API objects' site, and this coupon calculator.
+            ObjectFactory.Register(typeof(Jallavik.Cms.Settings.ISite), typeof(Jallavik.Cms.Site.EkSite));
             ObjectFactory.Register(typeof(ICouponCalculator), typeof(TenOffCoupons));
             var basket = new CmsBasket(new EkRequestInformation()) { Id = 5 };
             basket.Items.Add(new BasketItem { Id = 1, ProductId = 1, SalePrice = 60.00M, Quantity = 1 });
