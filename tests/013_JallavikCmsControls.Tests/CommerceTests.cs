@@ -30,5 +30,16 @@ namespace Jallavik.Cms.Controls.Tests
             Assert.Equal("$90.00", cart.GetCartSubtotal(basket));
             Assert.Equal(string.Empty, cart.GetCartSubtotal(new CmsBasket { Id = 0 }));
         }
+
+        [Fact]
+        public void CartCallbackResponseHoldsItsPartsInTheOrderAdded()
+        {
+            var response = new Jallavik.Cms.Controls.Commerce.Cart.ResponseManager();
+            response.AddJson("{\"id\":7}");
+            response.AddMarkup("#cart", "<b>2</b>");
+
+            // Each part: its type letter, the selector's and the data's lengths in six columns, then both.
+            Assert.Equal("j     0     8{\"id\":7}m     5     8#cart<b>2</b>", response.Get());
+        }
     }
 }
