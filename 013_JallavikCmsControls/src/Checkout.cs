@@ -3068,7 +3068,7 @@ namespace Jallavik.Cms.Controls
                         long adrsId = 0;
                         UserData existingUd = null;
                         Jallavik.Cms.User.UserCriteria uc = new Jallavik.Cms.User.UserCriteria();
-                        uc.AddFilter(Jallavik.Cms.User.UserProperty.EmailAddress, CriteriaFilterOperator.EqualTo, _customerData.UserName);
+                        uc.AddFilter(Jallavik.Cms.User.UserProperty.Email, CriteriaFilterOperator.EqualTo, _customerData.UserName);
                         existingUd = UserManager.GetList(uc).FirstOrDefault();
 
                         if (existingUd != null && existingUd.Id > 0)

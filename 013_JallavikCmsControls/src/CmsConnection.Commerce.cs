@@ -38,7 +38,7 @@ namespace Jallavik.Cms.Controls
 
         public RecommendationItemData[] GetRecommendations(long entryId, int languageId, EkEnumeration.RecommendationType type, ref PagingInfo paging)
         {
-            return new Recommendation(CommerceRequest).GetList(entryId, languageId, type, ref paging).ToArray();
+            return new Jallavik.Cms.Commerce.Recommendation(CommerceRequest).GetList(entryId, languageId, type, ref paging).ToArray();
         }
 
         /// <summary>

@@ -923,19 +923,19 @@ namespace Jallavik.Cms.Controls
                     {
                         switch (_Entry.Pricing.Recurrence.RecurrenceType)
                         {
-                            case RecurrenceType.Day:
+                            case RecurrenceType.Daily:
                                 recurrenceInfo = "per day, for " + _Entry.Pricing.Recurrence.Intervals + " day(s)";
                                 break;
-                            case RecurrenceType.Week:
+                            case RecurrenceType.Weekly:
                                 recurrenceInfo = "per week, for " + _Entry.Pricing.Recurrence.Intervals + " week(s)";
                                 break;
-                            case RecurrenceType.Month:
+                            case RecurrenceType.MonthlyByDate:
                                 recurrenceInfo = "per month, for " + _Entry.Pricing.Recurrence.Intervals + " month(s)";
                                 break;
-                            case RecurrenceType.Monthday:
+                            case RecurrenceType.MonthlyByDay:
                                 recurrenceInfo = "per month, for " + _Entry.Pricing.Recurrence.Intervals + " month(s)";
                                 break;
-                            case RecurrenceType.Year:
+                            case RecurrenceType.Yearly:
                                 recurrenceInfo = "per year, for " + _Entry.Pricing.Recurrence.Intervals + " year(s)";
                                 break;
                             default:

@@ -807,7 +807,7 @@ namespace Jallavik.Cms.Controls
                     }
 
 
-                    _searchData.SearchFor = SearchDocumentType.Catalog;
+                    _searchData.SearchFor = SearchDocumentType.products;
                     if (ShowCategories && ShowSearchBoxAlways)
                     {
                         _searchData.Category = _searchCategories;
@@ -822,13 +822,13 @@ namespace Jallavik.Cms.Controls
                     _searchData.GroupBy = "";
                     _searchData.SearchText = searchText;
 
-                    if (TaxonomyOperator == Jallavik.Cms.WebSearch.SearchData.TaxCategoryOperator.AND)
+                    if (TaxonomyOperator == Jallavik.Cms.WebSearch.SearchData.TaxCategoryOperator.and)
                     {
-                        _searchData.TaxOperator = Jallavik.Cms.WebSearch.SearchData.TaxonomyOperator.AND;
+                        _searchData.TaxOperator = Jallavik.Cms.WebSearch.SearchData.TaxonomyOperator.and;
                     }
                     else
                     {
-                        _searchData.TaxOperator = Jallavik.Cms.WebSearch.SearchData.TaxonomyOperator.OR;
+                        _searchData.TaxOperator = Jallavik.Cms.WebSearch.SearchData.TaxonomyOperator.or;
                     }
 
                     if (this.OrderDirection == WebSearchOrderByDirection.Ascending.ToString())
@@ -849,13 +849,13 @@ namespace Jallavik.Cms.Controls
                         _searchData.CustomOrderBy = this.CustomOrderBy;
                     }
 
-                    _searchData.SearchObjectType = SearchForType.Product;
+                    _searchData.SearchObjectType = SearchForType.ECom;
 
                     Search.Compatibility.SearchConverter _c = new Search.Compatibility.SearchConverter();
                     Search.KeywordSearchCriteria _criteria = _c.Convert(_searchData, advancedUIQueries);
                     Jallavik.Cms.Search.SearchResponseData _sr = ObjectFactory.GetSearchManager().Search(_criteria);
 
-                    this._table = _c.ConvertDataTable(_sr, SearchForType.Product);
+                    this._table = _c.ConvertDataTable(_sr, SearchForType.ECom);
                     m_suggestedResultTable = _c.ConvertSuggestResultsDataTable(_sr.SuggestedResults);
                     _resultCount = (int)_sr.PagingInfo.TotalRecords;
                     TimeTaken = System.DateTime.UtcNow.Subtract(_startTime).TotalSeconds;
@@ -1232,37 +1232,37 @@ namespace Jallavik.Cms.Controls
                         builder = new StringBuilder();
                         builder.Append("<recurrence>");
                         builder.Append("<recurrenceInfo>");
-                        if (recurrenceData.RecurrenceType != Jallavik.Cms.Common.RecurrenceType.NoRecurrence)
+                        if (recurrenceData.RecurrenceType != Jallavik.Cms.Common.RecurrenceType.None)
                         {
                             string type = string.Empty;
                             string key = string.Empty;
                             switch (recurrenceData.RecurrenceType)
                             {
-                                case RecurrenceType.Day:
+                                case RecurrenceType.Daily:
                                     key = Connection.api.EkMsgRef.GetMessage("lbl per day for x days");
                                     if (key.EndsWith(" -HC"))
                                         key = "per day, for {0} day(s)";
                                     type = string.Format(key, recurrenceData.Intervals.ToString());
                                     break;
-                                case RecurrenceType.Week:
+                                case RecurrenceType.Weekly:
                                     key = Connection.api.EkMsgRef.GetMessage("lbl per week for x weeks");
                                     if (key.EndsWith(" -HC"))
                                         key = "per week, for {0} week(s)";
                                     type = string.Format(key, recurrenceData.Intervals.ToString());
                                     break;
-                                case RecurrenceType.CalendarMonth:
+                                case RecurrenceType.MonthlyByDay:
                                     key = Connection.api.EkMsgRef.GetMessage("lbl per month for x months");
                                     if (key.EndsWith(" -HC"))
                                         key = "per month, for {0} month(s)";
                                     type = string.Format(key, recurrenceData.Intervals.ToString());
                                     break;
-                                case RecurrenceType.Month:
+                                case RecurrenceType.MonthlyByDate:
                                     key = Connection.api.EkMsgRef.GetMessage("lbl per month for x months");
                                     if (key.EndsWith(" -HC"))
                                         key = "per month, for {0} month(s)";
                                     type = string.Format(key, recurrenceData.Intervals.ToString());
                                     break;
-                                case RecurrenceType.Year:
+                                case RecurrenceType.Yearly:
                                     key = Connection.api.EkMsgRef.GetMessage("lbl per year for x years");
                                     if (key.EndsWith(" -HC"))
                                         key = "per year, for {0} year(s)";

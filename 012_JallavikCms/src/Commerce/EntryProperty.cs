@@ -181,6 +181,9 @@ namespace Jallavik.Cms.Commerce
 		, [EnumMember] MainEntryId
 		, [EnumMember] TypeId
 		, [EnumMember] XmlConfig
+		, [EnumMember] Comment
+		, Archived = IsArchived
+		, RatingsCount = NumberRated
 		, Buyable = IsBuyable
 		, CategoryId = CatalogId
 		, ContentLanguage = LanguageId
