@@ -2923,7 +2923,7 @@ namespace Jallavik.Cms.Controls
                 {
                     try
                     {
-                        Jallavik.Cms.ToolBar.EkWebMenu wm = Connection.api.CreateToolbarObj();
+                        Jallavik.Cms.ToolBar.EkWebMenu wm = (Jallavik.Cms.ToolBar.EkWebMenu)Connection.api.CreateToolbarObj();
                         wm.SetMenuGuid = "TaxonomyCustomGuid" + TaxonomyId;
                         wm.MenuContent.Append(Html);
                         wm.ObjectInformation.ObjectPath = _taxonomydata.Path;

@@ -483,7 +483,7 @@ namespace Jallavik.Cms.Controls
                 {
                     if ((Connection.UserID() > 0) && (!Connection.api.CmsPreview))
                     {
-                        ToolBar.EkWebMenu objToolBar = Connection.api.CreateToolbarObj();
+                        ToolBar.EkWebMenu objToolBar = (ToolBar.EkWebMenu)Connection.api.CreateToolbarObj();
                         /// placing toolbar class in front of the text
                         objToolBar.MenuContent.Append(Html);
                         /// configuring toolbar properties

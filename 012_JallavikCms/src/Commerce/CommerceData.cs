@@ -133,6 +133,13 @@ namespace Jallavik.Cms.Commerce
         [DataMember]
         public Guid WorkflowId { get; set; }
 
+        /// <summary>The order workflow's stage the order is in (the order list and checkout show it).</summary>
+        [DataMember]
+        public long StageId { get; set; }
+
+        [DataMember]
+        public string StageName { get; set; }
+
         [DataMember]
         public string ClientIP { get; set; }
 
