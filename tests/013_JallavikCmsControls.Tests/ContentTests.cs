@@ -48,5 +48,15 @@ namespace Jallavik.Cms.Controls.Tests
             Assert.Equal(30L, only["ID"]);
             Assert.Equal("About us", only["Title"]);
         }
+
+        [Fact]
+        public void WithoutTheSitesWebServiceTheDesignTimeConnectionThrowsWsDne()
+        {
+            // The controls catch WsDneException and show their placeholder (no site path: WSPath unset).
+            CmsConnection.SetSitePath(string.Empty);
+
+            Assert.Throws<WsDneException>(() => new CmsConnection().ws);
+            Assert.False(CmsConnection.WSExists);
+        }
     }
 }
