@@ -1,9 +1,12 @@
 using System;
+using System.Collections.Generic;
 using System.IO;
 using System.Web;
 using System.Web.Hosting;
 using System.Web.UI;
 using System.Web.UI.WebControls;
+using Jallavik.Cms.BusinessObjects.Settings.Registration;
+using Jallavik.Cms.Common;
 using Jallavik.Cms.Framework.UI.Controls.ZenteTo;
 using Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets;
 using Xunit;
@@ -11,6 +14,25 @@ using TreeNodeCollection = Jallavik.Cms.Framework.UI.Tree.TreeNodeCollection;
 
 namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Tests
 {
+    /// <summary>The site at the root of the application.</summary>
+    public class TestRequestInfo : IRequestInfoProvider
+    {
+        public EkRequestInformation GetRequestInformation()
+        {
+            return new EkRequestInformation { SitePath = "/", ApplicationPath = "/WorkArea/", PhysicalSitePath = Path.GetTempPath() };
+        }
+    }
+
+    /// <summary>The registered files, kept in memory in place of the site database.</summary>
+    public class TestRegistrationStore : IRegistrationServiceDal
+    {
+        private static readonly Dictionary<string, string> Paths = new Dictionary<string, string>();
+
+        public void Add(RegistrationData data) { Paths[data.FileId] = data.FilePath; }
+        public RegistrationData GetItem(string fileId) { string path; return Paths.TryGetValue(fileId, out path) ? new RegistrationData(fileId, path) : null; }
+        public EkRequestInformation RequestInformation { get; set; }
+    }
+
     /// <summary>A page that places the given controls and runs one request through them.</summary>
     public class WidgetPage : Page
     {
@@ -25,10 +47,90 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Tests
         public string Run()
         {
             var output = new StringWriter();
-            var context = new HttpContext(new SimpleWorkerRequest("/", Path.GetTempPath(), "default.aspx", "", output)) { Handler = this };
-            ProcessRequest(context);
-            context.Response.Flush();
+            var context = HttpRuntime.AppDomainAppVirtualPath == null
+                ? new HttpContext(new SimpleWorkerRequest("/", Path.GetTempPath(), "default.aspx", "", output)) { Handler = this }
+                : new HttpContext(new SimpleWorkerRequest("default.aspx", "", output)) { Handler = this };
+            // In the site's domain the request is the current one while the page runs, as the
+            // host makes it.
+            HttpContext.Current = HttpRuntime.AppDomainAppVirtualPath == null ? null : context;
+            try
+            {
+                ProcessRequest(context);
+                context.Response.Flush();
+            }
+            finally
+            {
+                HttpContext.Current = null;
+            }
             return output.ToString();
+        }
+    }
+
+    /// <summary>
+    /// Runs pages in a domain of its own that is the site's application (at "/" in a copy of the
+    /// site's template folder, configured by a copy of the tests' configuration), as a host would.
+    /// </summary>
+    public class Site : MarshalByRefObject
+    {
+        public static Site Start(string root)
+        {
+            string templates = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../../029_JallavikCmsUXSiteWeb/WorkArea/FrameworkUI/Templates/ZenteTo");
+            string copy = Path.Combine(root, "WorkArea/FrameworkUI/Templates/ZenteTo");
+            Directory.CreateDirectory(copy);
+            foreach (string file in Directory.GetFiles(templates))
+            {
+                System.IO.File.Copy(file, Path.Combine(copy, Path.GetFileName(file)));
+            }
+            string webConfig = Path.Combine(root, "Web.config");
+            System.IO.File.Copy(AppDomain.CurrentDomain.SetupInformation.ConfigurationFile, webConfig, true);
+            AppDomain domain = AppDomain.CreateDomain("site", null, new AppDomainSetup { ApplicationBase = AppDomain.CurrentDomain.BaseDirectory, ConfigurationFile = webConfig });
+            domain.SetData(".appPath", root + Path.DirectorySeparatorChar);
+            domain.SetData(".appVPath", "/");
+            domain.SetData(".appId", "017");
+            domain.SetData(".hostingVirtualPath", "/");
+            domain.SetData(".hostingInstallDir", Path.GetDirectoryName(typeof(object).Assembly.Location));
+            return (Site)domain.CreateInstanceAndUnwrap(typeof(Site).Assembly.FullName, typeof(Site).FullName);
+        }
+
+        /// <summary>
+        /// Under Mono the first request hands ConfigurationManager over to the web configuration
+        /// system, which finds no section whose type is outside the site's bin: the UI's and the
+        /// ObjectFactory's sections are read before, as the site reads its own.
+        /// </summary>
+        public Site()
+        {
+            ServiceFactory.CreateUiConfigurationService();
+            foreach (string section in new[] { "jallavik.framework.services/framework", "jallavik.framework.services/unity", "jallavik.cacheProvider" })
+            {
+                System.Configuration.ConfigurationManager.GetSection(section);
+            }
+            ObjectFactory.GetCacheManager().Get("017");
+        }
+
+        /// <summary>A grid of one column bound to the given names.</summary>
+        public string Grid(string[] names)
+        {
+            try
+            {
+                var grid = new GridView { ID = "grid", AutoGenerateColumns = false };
+                grid.Columns.Add(new BoundField { DataField = "Name", HeaderText = "Name" });
+                return new WidgetPage
+                {
+                    Build = page =>
+                    {
+                        page.Controls.Add(grid);
+                        // One page, no pager row (its template is compiled only in a web host).
+                        grid.AllowPaging = false;
+                        grid.DataSource = Array.ConvertAll(names, name => new { Name = name });
+                        grid.DataBind();
+                    }
+                }.Run();
+            }
+            catch (Exception ex)
+            {
+                // The page's exceptions don't cross to the tests' domain: their text does.
+                return ex.ToString();
+            }
         }
     }
 
@@ -84,6 +186,28 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Tests
             Assert.Contains("postbackJson", html);
             Assert.Matches("\"Id\":\"1\",\"Items\":\\[\\{[^{}]*\"Id\":\"2\"[^{}]*\"Text\":\"Child\"[^{}]*\\}\\][^{}]*\"Text\":\"Parent\"", template.JSON);
             Assert.Equal("Child", tree.GetNode("2").Text);
+        }
+
+        /// <summary>
+        /// The grid bound to two rows renders them, inside its ZenteTo wrapper.
+        /// </summary>
+        [Fact]
+        public void GridRendersTwoRows()
+        {
+            string root = Path.Combine(Path.GetTempPath(), "017-site-" + Guid.NewGuid().ToString("N"));
+            try
+            {
+                string html = Site.Start(root).Grid(new[] { "first", "second" });
+
+                Assert.Contains("zenteto-gridview", html);
+                Assert.Matches("<tr[^>]*>\\s*<td>first</td>\\s*</tr>\\s*<tr[^>]*>\\s*<td>second</td>", html);
+            }
+            finally
+            {
+                // The site's domain stays until the process ends (Mono 6.8 may crash unloading a
+                // domain whose timers still run); its folder goes.
+                Directory.Delete(root, true);
+            }
         }
 
         /// <summary>
