@@ -1,2 +1,6 @@
 <%@ Control Language="C#" %>
-<%-- The ZenteTo grid's pager row: the client grid plug-in draws the pages from the grid's paging information. --%>
+<%-- The ZenteTo GridView's pager (017's GridView loads it as its PagerTemplate): the grid's own page commands. --%>
+<asp:LinkButton runat="server" CommandName="Page" CommandArgument="First" Text="&laquo;" />
+<asp:LinkButton runat="server" CommandName="Page" CommandArgument="Prev" Text="&lsaquo;" />
+<asp:LinkButton runat="server" CommandName="Page" CommandArgument="Next" Text="&rsaquo;" />
+<asp:LinkButton runat="server" CommandName="Page" CommandArgument="Last" Text="&raquo;" />
