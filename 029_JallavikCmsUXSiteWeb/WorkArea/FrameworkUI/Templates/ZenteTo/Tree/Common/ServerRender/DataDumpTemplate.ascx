@@ -4,7 +4,7 @@
     // The trees' default template: the tree's data as it is serialized.
     protected override PlaceHolder ControlPlaceHolder { get { return fields; } }
 
-    public override string SerializeData(TreeNodeCollection data, bool ajaxCallback)
+    public override string SerializeData(Jallavik.Cms.Framework.UI.Tree.TreeNodeCollection data, bool ajaxCallback)
     {
         JSON = base.SerializeData(data, ajaxCallback);
         return JSON;

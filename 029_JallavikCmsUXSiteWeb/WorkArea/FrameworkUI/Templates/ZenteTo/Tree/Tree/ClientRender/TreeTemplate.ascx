@@ -5,7 +5,7 @@
     // the script that starts the client tree plug-in on this element.
     protected override PlaceHolder ControlPlaceHolder { get { return fields; } }
 
-    public override string SerializeData(TreeNodeCollection data, bool ajaxCallback)
+    public override string SerializeData(Jallavik.Cms.Framework.UI.Tree.TreeNodeCollection data, bool ajaxCallback)
     {
         JSON = base.SerializeData(data, ajaxCallback);
         if (!ajaxCallback)

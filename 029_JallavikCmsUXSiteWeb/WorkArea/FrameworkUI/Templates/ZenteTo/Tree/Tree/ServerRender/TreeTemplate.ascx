@@ -2,18 +2,18 @@
 <%@ Import Namespace="Jallavik.Cms.Framework.UI.Tree" %>
 <script runat="server">
     // The ZenteTo tree's server-rendered template: the tree's items as nested lists.
-    private TreeNodeCollection items;
+    private Jallavik.Cms.Framework.UI.Tree.TreeNodeCollection items;
 
     protected override PlaceHolder ControlPlaceHolder { get { return fields; } }
 
-    public override string SerializeData(TreeNodeCollection data, bool ajaxCallback)
+    public override string SerializeData(Jallavik.Cms.Framework.UI.Tree.TreeNodeCollection data, bool ajaxCallback)
     {
         items = data;
         JSON = base.SerializeData(data, ajaxCallback);
         return JSON;
     }
 
-    private void RenderItems(HtmlTextWriter writer, TreeNodeCollection nodes)
+    private void RenderItems(HtmlTextWriter writer, Jallavik.Cms.Framework.UI.Tree.TreeNodeCollection nodes)
     {
         if (nodes == null || nodes.Count == 0)
         {

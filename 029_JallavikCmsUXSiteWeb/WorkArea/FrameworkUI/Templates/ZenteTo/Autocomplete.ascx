@@ -1,0 +1,25 @@
+<%@ Control Language="C#" Inherits="Jallavik.Cms.Framework.UI.Controls.ZenteTo.Core.ValidatingTemplateBase`1[[Jallavik.Cms.Framework.UI.Controls.ZenteTo.Autocomplete, Jallavik.Cms.Framework.UI.Controls.ZenteTo]]" %>
+<script runat="server">
+    // The ZenteTo autocomplete's text box, which its script selects and its rules validate.
+    public override string Text { get { return input.Text; } set { input.Text = value; } }
+
+    public override Control ControlToValidate { get { return input; } }
+
+    public override string ValidationGroup { get; set; }
+
+    public override string LabelableControlID { get { return input.ClientID; } }
+
+    protected override void OnInitialize(object sender, EventArgs e)
+    {
+        var widget = (Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets.AutocompleteBase)Parent;
+        if (string.IsNullOrEmpty(widget.Selector))
+        {
+            widget.Selector = "#" + input.ClientID;
+        }
+    }
+
+    protected override void OnRegisterResources(object sender, EventArgs e) { }
+
+    protected override void OnReady(object sender, EventArgs e) { }
+</script>
+<asp:TextBox ID="input" runat="server" CssClass="zenteto-autocomplete" />
