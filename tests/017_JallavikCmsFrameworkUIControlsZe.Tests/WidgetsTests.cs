@@ -9,6 +9,7 @@ using Jallavik.Cms.BusinessObjects.Settings.Registration;
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Framework.UI.Controls.ZenteTo;
 using Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets;
+using Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets.Wizard;
 using Xunit;
 using TreeNodeCollection = Jallavik.Cms.Framework.UI.Tree.TreeNodeCollection;
 
@@ -208,6 +209,57 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Tests
                 // domain whose timers still run); its folder goes.
                 Directory.Delete(root, true);
             }
+        }
+
+        /// <summary>
+        /// A wizard moves past a disabled step, stays on a step whose Finish handler refuses, and
+        /// once the last step completes is finished on its summary.
+        /// </summary>
+        [Fact]
+        public void WizardSkipsDisabledStepsAndFinishesOnItsSummary()
+        {
+            var page = new Page();
+            var first = new Step { ID = "first" };
+            var skipped = new Step { ID = "skipped", Disabled = true };
+            var last = new Step { ID = "last" };
+            var summary = new Summary { ID = "summary" };
+            foreach (Control step in new Control[] { first, skipped, last, summary })
+            {
+                page.Controls.Add(step);
+            }
+            var wizard = new WizardStepManager(new IWizardStep[] { first, skipped, last }, summary);
+            bool refuse = true;
+            first.Finish += (sender, e) => e.Cancel = refuse;
+
+            wizard.Advance();
+            Assert.Same(first, wizard.CurrentStep);
+
+            refuse = false;
+            wizard.Advance();
+            Assert.Same(last, wizard.CurrentStep);
+            Assert.True(wizard.CurrentStepIsFinish);
+
+            wizard.Complete();
+            Assert.True(wizard.IsFinished);
+            Assert.Same(summary, wizard.CurrentStep);
+        }
+
+        /// <summary>
+        /// The pager hands the page it is set to, with its own results per page, to the pageable
+        /// control that listens.
+        /// </summary>
+        [Fact]
+        public void PagerHandsTheChosenPageOn()
+        {
+            var pager = new Pager { ResultsPerPage = 25 };
+            PageInfo changed = null;
+            pager.PageChanged += info => changed = info;
+            pager.SetPageInfo(new PageInfo { ResultCount = 100, PageCount = 10, ResultsPerPage = 10 });
+
+            pager.SetPage(3);
+
+            Assert.Equal(3, changed.CurrentPageIndex);
+            Assert.Equal(25, changed.ResultsPerPage);
         }
 
         /// <summary>
