@@ -8,11 +8,9 @@ using System.Web.UI;
 using System.Web.UI.Design;
 using System.Web.UI.WebControls;
 using Jallavik.Cms.Common;
+using static Jallavik.Cms.UI.CommonUI.ApiSupport;
 using Jallavik.Cms.Controls;
-using Jallavik.Cms.Framework.Base;
-using Jallavik.Cms.UI.CommonUI.ApiSupport;
 using ExtFunc = Jallavik.Cms.Common.EkFunctions;
-using TellaraWebCalendar=Jallavik.Cms.WebCalendar;
 using Jallavik.Cms.Content;
 using Jallavik.Cms.ToolBar;
 
@@ -982,7 +980,7 @@ namespace Jallavik.Cms.Controls
 			{
 				if (!Preview)
 				{
-					EkWebMenu toolbarObj = ((CommonApi)Connection.api).CreateToolbarObj();
+					EkWebMenu toolbarObj = (Jallavik.Cms.ToolBar.EkWebMenu)((CommonApi)Connection.api).CreateToolbarObj();
 					// At run time outside preview, the legacy popup header is appended after the
 					// menu HTML to support the editing toolbar.
 					Html += toolbarObj.LegacyPopUpHeader().ToString();
