@@ -28,7 +28,8 @@ namespace Jallavik.Cms.Controls.Tests
             string html = new CmsConnection().TransformXslt("<a/>", "<xsl:stylesheet version=\"1.0\" xmlns:xsl=\"http://www.w3.org/1999/XSL/Transform\"><xsl:template match=\"/\"><xsl:value-of select=\"((\"/></xsl:template></xsl:stylesheet>");
 
             Assert.False(string.IsNullOrEmpty(html));
-            Assert.DoesNotContain("<a", html);
+            // An a element, not the "<a..." of an assembly id in the error's stack trace.
+            Assert.DoesNotMatch("<a[\\s/>]", html);
         }
 
         [Fact]
