@@ -763,7 +763,7 @@ namespace Jallavik.Cms.Controls
                     _items[i].Id = _itemdata[i].ItemId;
                     _items[i].Language = _itemdata[i].ItemLanguageId;
                     _items[i].Title = _itemdata[i].Title;
-                    _items[i].ContentStatus = Jallavik.Cms.Common.EkFunctions.GetItemStatusEnum(_itemdata[i].TaxonomyItemStatus);
+                    _items[i].ContentStatus = _itemdata[i].TaxonomyItemStatus.ToString();
                     _items[i].Html = _itemdata[i].Html;
                     _items[i].Image = _itemdata[i].Image;
                     _items[i].ImageThumbnail = _itemdata[i].Thumbnail;
@@ -773,7 +773,7 @@ namespace Jallavik.Cms.Controls
                     _items[i].LastEditorLname = _itemdata[i].EditorLastName;
                     _items[i].DisplayDateModified = _itemdata[i].TaxonomyItemDisplayDateModified;
                     _items[i].DisplayDateCreated = _itemdata[i].TaxonomyItemDisplayDateCreated;
-                    _items[i].ContentType = _itemdata[i].ItemType;
+                    _items[i].ContentType = (Jallavik.Cms.Common.EkEnumeration.CMSContentType)_itemdata[i].ItemType;
                     _items[i].ContentSubType = _itemdata[i].ContentSubType;
                     _items[i].FolderId = _itemdata[i].FolderId;
                     _items[i].GoLiveDate = _itemdata[i].GoLiveDate;
@@ -3779,7 +3779,7 @@ namespace Jallavik.Cms.Controls
                                 {
                                         if (this.GetContentToShow(Convert.ToInt64(arrid[i]), Connection.api.ContentLanguage, CacheInterval).FolderId != txSaveId)
                                         {
-                                            Connection.contentapi.EkContentRef.MoveContentCommunityDocument(arrid[i], Connection.api.ContentLanguage.ToString(), txSaveId, true, true);
+                                            Connection.contentapi.EkContentRef.MoveContentCommunityDocument(Convert.ToInt64(arrid[i]), Connection.api.ContentLanguage, txSaveId, true, true);
                                             TaxonomyBaseData[] baseData = Connection.contentapi.ReadAllAssignedCategory(Convert.ToInt64(arrid[i]));
                                             for (int y = 0; y < baseData.Length; y++)
                                             {

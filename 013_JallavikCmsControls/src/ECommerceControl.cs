@@ -289,6 +289,29 @@ namespace Jallavik.Cms.Controls
                 base.CustomXml = value;
             }
         }
+
+        /// <summary>
+        /// The custom XML that the controls append to their generated XML (empty when none is set).
+        /// </summary>
+        protected string LoadCustomXml()
+        {
+            return CustomXml ?? string.Empty;
+        }
+
+        /// <summary>
+        /// Keeps the error for the control's output and logs it with where it happened.
+        /// </summary>
+        protected void LogError(Exception ex, string message)
+        {
+            LogError(new Exception(message + ": " + ex.Message, ex));
+        }
+
+        // Backing fields of the DisplayXslt and CacheInterval properties the commerce controls override
+        // (OrderList, Product, ProductSearch).
+        protected string DisplayXsltBaseValue = string.Empty;
+        protected double CacheIntervalBaseValue;
+        protected double _Cache_Length;
+        protected string m_displayXSLT = string.Empty;
         /// <summary>
         /// This property specifies the markup file to use when displaying this server control.
         /// </summary>
