@@ -31,12 +31,6 @@ namespace Jallavik.Cms.Widget.Tests
 
     public class WidgetHostTests
     {
-        public WidgetHostTests()
-        {
-            // SiteTests leave a request of theirs (and their registrations) behind; these tests run outside one.
-            System.Web.HttpContext.Current = null;
-        }
-
         [Fact]
         public void HostSavesAWidgetsOwnSettingsAndLoadsThemIntoTheNextInstance()
         {
