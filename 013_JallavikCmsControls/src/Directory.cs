@@ -4,7 +4,6 @@ using Jallavik.Cms;
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Community;
 using Jallavik.Cms.Framework.UI;
-using Jallavik.Cms.Framework.UI.Controls.ZenteTo;
 using System;
 using System.Collections;
 using System.Collections.Generic;

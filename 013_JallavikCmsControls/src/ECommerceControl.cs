@@ -13,8 +13,6 @@ using Jallavik.Cms.API.Content;
 using Jallavik.Cms.Commerce;
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Controls.Support;
-using Jallavik.Cms.Framework.UI.Controls;
-using Jallavik.Cms.Framework.UI.Controls.ZenteTo;
 
 namespace Jallavik.Cms.Controls
 {
