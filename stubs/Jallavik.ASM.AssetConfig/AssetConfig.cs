@@ -236,6 +236,15 @@ namespace Jallavik.ASM.AssetConfig
 
 namespace Jallavik.ASM.AssetConfig.Utilities
 {
+    /// <summary>The asset server's event log; here the warnings go to the trace listeners.</summary>
+    public static class LogUtils
+    {
+        public static void logWarningEvent(string message)
+        {
+            System.Diagnostics.Trace.TraceWarning(message);
+        }
+    }
+
     /// <summary>Paths of the running application.</summary>
     public static class UrlHelper
     {

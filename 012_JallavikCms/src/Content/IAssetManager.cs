@@ -34,7 +34,9 @@ namespace Jallavik.Cms.Content
         /// <summary>
         /// Add new members at the end so that existing numeric values stay the same.
         /// </summary>
-        IsArchived
+        IsArchived,
+        /// <summary>The name the asset's file is stored under (its handle).</summary>
+        FileName
     }
 
     #endregion

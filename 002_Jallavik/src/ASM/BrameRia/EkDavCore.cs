@@ -7,10 +7,8 @@ using System.Security.Principal;
 using System.Web;
 
 using Jallavik.Cms;
-using Jallavik.Cms.BusinessApi;
 using Jallavik.Cms.Common;
 using Jallavik.Cms.DataIO.LicenseManager;
-using Jallavik.Cms.Framework.Content;
 using Jallavik.Cms.Settings;
 using Jallavik.ASM.EkDavProtocol;
 using Jallavik.ASM.EkDavProtocol.Server;

@@ -9,7 +9,6 @@ namespace Jallavik.ASM.BrameRia
     using System.Xml;
 
     using Jallavik.Cms;
-    using Jallavik.Cms.BusinessApi;
     using Jallavik.Cms.Common;
     using Jallavik.Cms.CookieEncryption;
     using Jallavik.Cms.Instrumentation;

@@ -9,7 +9,6 @@ namespace Jallavik.ASM.BrameRia
   using System.Web.Security;
   using Jallavik.ASM.AssetConfig;
   using Jallavik.ASM.FileHandler;
-  using Jallavik.Cms.WebSearch;
 
   /// <summary>
   /// Finds the stored file location for a requested asset. Private requests need the session cookie

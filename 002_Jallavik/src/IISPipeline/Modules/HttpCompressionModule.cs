@@ -43,7 +43,7 @@ namespace Jallavik.IISPipeline.Modules
 
             IHttpHandler handler = context.Handler;
             // Static and default handlers are left uncompressed.
-            if ( (handler is NewStaticFileHandler) || (handler is System.Web.DefaultHttpHandler) )
+            if ( (handler is StaticFileHandler) || (handler is System.Web.DefaultHttpHandler) )
             {
                 return;
             }

@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.Configuration;
 using Jallavik.Cms;
-using Jallavik.Cms.Contracts.Enum;
 using Jallavik.Cms.Instrumentation;
 using Jallavik.Cms.Settings.Mobile;
 

@@ -52,6 +52,7 @@ namespace Jallavik.Cms.BusinessObjects.Content.DAL
                        {AssetProperty.IsPublished, "published"},
                        {AssetProperty.AssetId, "asset_id"},
                        {AssetProperty.IsArchived, "IsArchived"},
+                       {AssetProperty.FileName, "handle"},
                    };
         }
     }
