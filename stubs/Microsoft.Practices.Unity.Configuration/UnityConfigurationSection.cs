@@ -61,6 +61,22 @@ namespace Microsoft.Practices.Unity.Configuration
             return container;
         }
 
+        /// <summary>
+        /// A section is equal to itself only: ConfigurationElement compares the declared
+        /// configuration properties, which this section has none of, so any two Unity sections
+        /// would be equal, and a cache of sections (Mono's web configuration keeps one) would
+        /// hand out one for the other.
+        /// </summary>
+        public override bool Equals(object compareTo)
+        {
+            return ReferenceEquals(this, compareTo);
+        }
+
+        public override int GetHashCode()
+        {
+            return System.Runtime.CompilerServices.RuntimeHelpers.GetHashCode(this);
+        }
+
         protected override void DeserializeSection(XmlReader reader)
         {
             reader.MoveToContent();

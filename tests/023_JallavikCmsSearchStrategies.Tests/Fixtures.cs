@@ -58,14 +58,29 @@ namespace Jallavik.Cms.Search.Strategies.Tests
         }
     }
 
+    /// <summary>The site's adaptive image settings (the site keeps them in SQL Server): the defaults, no folders.</summary>
+    public class TestAdaptiveImageSettings : Jallavik.Cms.Settings.Mobile.IAdaptiveImageSetting
+    {
+        public EkRequestInformation RequestInformation { get; set; }
+
+        public Jallavik.Cms.Settings.Mobile.AdaptiveImageSettingData GetSettings()
+        {
+            return new Jallavik.Cms.Settings.Mobile.AdaptiveImageSettingData { Id = 1, Level1CacheSize = 100, IncludePathList = new List<string>() };
+        }
+
+        public void SaveSettings(Jallavik.Cms.Settings.Mobile.AdaptiveImageSettingData setting) { throw new NotSupportedException(); }
+    }
+
     /// <summary>
     /// A domain configured by 029's Web.config, as the site is. The site fills a request's
-    /// information from the HTTP request and SQL Server; neither is here, so the copy of
-    /// Web.config the domain reads maps the request information provider to the tests' one.
+    /// information from the HTTP request and SQL Server, and reads its adaptive image settings
+    /// from SQL Server; neither is here, so the copy of Web.config the domain reads maps the
+    /// request information provider and the adaptive image settings to the tests' ones.
     /// </summary>
     public sealed class SiteDomain : IDisposable
     {
         private const string SiteProvider = "Jallavik.Cms.BusinessObjects.RequestInformationManager, Jallavik.Cms.ObjectFactory";
+        private const string SiteImageSettings = "Jallavik.Cms.BusinessObjects.Settings.Mobile.AdaptiveImageSetting, Jallavik.Cms.BusinessObjects";
 
         private readonly string configFile = Path.Combine(Path.GetTempPath(), "023-site-" + Guid.NewGuid().ToString("N") + ".config");
 
@@ -75,7 +90,8 @@ namespace Jallavik.Cms.Search.Strategies.Tests
         {
             string baseDirectory = AppDomain.CurrentDomain.BaseDirectory;
             string webConfig = File.ReadAllText(Path.Combine(baseDirectory, "../../../../../029_JallavikCmsUXSiteWeb/Web.config"));
-            File.WriteAllText(this.configFile, webConfig.Replace(SiteProvider, typeof(TestRequestInfoProvider).FullName + ", " + typeof(TestRequestInfoProvider).Assembly.GetName().Name));
+            string tests = ", " + typeof(TestRequestInfoProvider).Assembly.GetName().Name;
+            File.WriteAllText(this.configFile, webConfig.Replace(SiteProvider, typeof(TestRequestInfoProvider).FullName + tests).Replace(SiteImageSettings, typeof(TestAdaptiveImageSettings).FullName + tests));
             // The domain stays until the process ends: Mono 6.8 may crash unloading a domain whose timers still run.
             AppDomain site = AppDomain.CreateDomain("site", null, new AppDomainSetup { ApplicationBase = baseDirectory, ConfigurationFile = this.configFile });
             this.Lists = (SiteStrategyLists)site.CreateInstanceAndUnwrap(typeof(SiteStrategyLists).Assembly.FullName, typeof(SiteStrategyLists).FullName);

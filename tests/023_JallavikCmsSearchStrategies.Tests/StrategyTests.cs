@@ -31,6 +31,7 @@ namespace Jallavik.Cms.Search.Strategies.Tests
                 Tuple.Create("Tag", "Jallavik.Cms.Search.Strategies.SearchTagStrategy"),
                 Tuple.Create("WebEvent", "Jallavik.Cms.Search.Strategies.SearchWebEventStrategy"),
                 Tuple.Create("MetaData", "Jallavik.Cms.Search.Strategies.SearchMetaDataStrategy"),
+                Tuple.Create("Library", "Jallavik.Cms.Search.Strategies.SearchLibraryStrategy"),
                 Tuple.Create("XmlConfiguration", "Jallavik.Cms.Search.Strategies.SearchXmlConfigurationStrategy"),
                 Tuple.Create("CustomProperty", "Jallavik.Cms.Search.Strategies.SearchCustomPropertyStrategy"),
                 Tuple.Create("Permission", "Jallavik.Cms.Search.Strategies.SearchPermissionStrategy"),

@@ -14,6 +14,19 @@ namespace Jallavik.Cms.Settings.UrlAliasing.Strategies.Tests
         }
     }
 
+    /// <summary>The site's adaptive image settings (App.config registers this class): the defaults, no folders.</summary>
+    public class TestAdaptiveImageSettings : Jallavik.Cms.Settings.Mobile.IAdaptiveImageSetting
+    {
+        public EkRequestInformation RequestInformation { get; set; }
+
+        public Jallavik.Cms.Settings.Mobile.AdaptiveImageSettingData GetSettings()
+        {
+            return new Jallavik.Cms.Settings.Mobile.AdaptiveImageSettingData { Id = 1, Level1CacheSize = 100, IncludePathList = new List<string>() };
+        }
+
+        public void SaveSettings(Jallavik.Cms.Settings.Mobile.AdaptiveImageSettingData setting) { throw new NotSupportedException(); }
+    }
+
     /// <summary>
     /// In place of the URL aliasing managers, whose store is SQL Server (App.config registers this class
     /// for IAliasSettingsManager, IAliasGenerator, IAliasRuleManager and IAliasManager): the settings and

@@ -49,11 +49,10 @@ namespace Jallavik.Cms.Settings.UrlAliasing.Strategies.Tests
             Assert.Contains(typeof(BlogAliasStrategy), Strategies<BlogStrategy>("Blog"));
             Assert.Contains(typeof(TemplateAliasStrategy), Strategies<TemplateStrategy>("Template"));
             Assert.Contains(typeof(UserAliasStrategy), Strategies<UserStrategy>("User"));
-            // The Taxonomy list also names 023's SearchTaxonomyStrategy (out of the build until 014 is in), the
-            // Library list 019's AdaptiveLibraryImages (it needs 002's image processor): the names they give
-            // this part's strategies are loaded alone.
+            Assert.Contains(typeof(LibraryAliasStrategy), Strategies<LibraryStrategy>("Library"));
+            // The Taxonomy list also names 023's SearchTaxonomyStrategy (out of the build until 014 is in): the
+            // name it gives this part's strategy is loaded alone.
             Assert.Equal(typeof(TaxonomyAliasStrategy), Type.GetType("Jallavik.Cms.Settings.UrlAliasing.Strategies.TaxonomyAliasStrategy, Jallavik.Cms.Settings.UrlAliasing.Strategies", true));
-            Assert.Equal(typeof(LibraryAliasStrategy), Type.GetType("Jallavik.Cms.Settings.UrlAliasing.Strategies.LibraryAliasStrategy, Jallavik.Cms.Settings.UrlAliasing.Strategies", true));
             Assert.Contains("Jallavik.Cms.Settings.UrlAliasing.Strategies.CatalogEntryAliasStrategy", Strategies<CatalogEntryStrategy>("CatalogEntry").Select(t => t.FullName));
             Assert.Equal(new[] { "RegExAliasStrategy", "AliasConfigurationStrategy", "SearchUrlAliasingStrategy", "AliasSettingsStrategy" },
                 Strategies<UrlAliasingStrategy>("UrlAliasing").Select(t => t.Name));

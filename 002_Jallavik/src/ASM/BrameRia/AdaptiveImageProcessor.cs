@@ -30,7 +30,7 @@ namespace Jallavik.ASM.BrameRia
 		private static Lazy<List<string>> mappedIncludePathList;
 		private static Func<List<string>> mappedIncludePathListLoader = () =>
 			AdaptiveImageSettings.IncludePathList
-				.Select(path => HostingEnvironment.MapPath(path).ToLower().TrimEnd('\\') + '\\')
+				.Select(path => HostingEnvironment.MapPath(path).ToLower().TrimEnd(Path.DirectorySeparatorChar) + Path.DirectorySeparatorChar)
 				.ToList();
 		private static AdaptiveImageProcessor instance = new AdaptiveImageProcessor();
 

@@ -308,7 +308,7 @@ namespace Jallavik.IISPipeline.Handlers {
                 // If minMax[0] is null and minMax[1] is not, return the rightmost bytes
                 // requested and adjust the min bytes requested
                 if (string.IsNullOrEmpty(minMax[0])) {
-                    StartRangeBytes[i] = InternalRequestedFileInfo.Length - 1 - EndRangeBytes[i];
+                    StartRangeBytes[i] = InternalRequestedFileInfo.Length - EndRangeBytes[i];
                     EndRangeBytes[i] = InternalRequestedFileInfo.Length - 1;
                 } else {
                     StartRangeBytes[i] = long.Parse(minMax[0]);

@@ -1,0 +1,220 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using System.Reflection;
+using System.Text;
+using System.Threading;
+using System.Web;
+using System.Web.Hosting;
+using Xunit;
+
+namespace Jallavik.ASM.BrameRia.Tests
+{
+    [CollectionDefinition("Site")]
+    public class SiteCollection : ICollectionFixture<SiteDomain> { }
+
+    /// <summary>
+    /// The site as ASP.NET hosts it, in an application domain of its own: a folder holding 029's
+    /// Web.config (and a bin/ that is this test's output), requests through HttpRuntime, so the
+    /// modules and handlers the Web.config names serve them. What the site reads from SQL Server
+    /// is not here: the copy of Web.config maps the request information, the adaptive image settings and the device
+    /// breakpoints to in-memory ones, and points the data blocks' default database at TestDb.
+    /// </summary>
+    public sealed class SiteDomain : IDisposable
+    {
+        public SiteDomain()
+        {
+            string bin = AppDomain.CurrentDomain.BaseDirectory;
+            string root = Path.GetFullPath(Path.Combine(bin, "../../../../.."));
+            Folder = Path.Combine(Path.GetTempPath(), "002-site-" + Guid.NewGuid().ToString("N"));
+            Directory.CreateDirectory(Folder);
+            WebConfig = File.ReadAllText(Path.Combine(root, "029_JallavikCmsUXSiteWeb/Web.config"));
+            string webConfig = WebConfig;
+            string tests = ", " + typeof(SiteDomain).Assembly.GetName().Name + "\"";
+            foreach (var inner in new[]
+            {
+                new[] { "mapTo=\"Jallavik.Cms.BusinessObjects.RequestInformationManager, Jallavik.Cms.ObjectFactory\"", "mapTo=\"" + typeof(TestRequestInfoProvider).FullName + tests },
+                new[] { "mapTo=\"Jallavik.Cms.BusinessObjects.Settings.Mobile.AdaptiveImageSetting, Jallavik.Cms.BusinessObjects\"", "mapTo=\"" + typeof(InMemoryAdaptiveImageSettings).FullName + tests },
+                new[] { "mapTo=\"Jallavik.Cms.BusinessObjects.Settings.Mobile.EkDeviceBreakpointManager, Jallavik.Cms.BusinessObjects\"", "mapTo=\"" + typeof(InMemoryBreakpoints).FullName + tests },
+                new[] { "<dataConfiguration defaultDatabase=\"Jallavik.DbConnection\" />", "<dataConfiguration defaultDatabase=\"TestDb\" />" },
+                new[] { "</connectionStrings>", "<add name=\"TestDb\" connectionString=\"memory\" providerName=\"" + TestDb.Invariant + "\" /></connectionStrings>"
+                    + "<system.data><DbProviderFactories><add name=\"TestDb\" invariant=\"" + TestDb.Invariant + "\" description=\"in memory\" type=\"" + typeof(TestDb).FullName + tests + " /></DbProviderFactories></system.data>" },
+            })
+            {
+                if (!webConfig.Contains(inner[0]))
+                {
+                    throw new InvalidOperationException("Web.config holds no " + inner[0]);
+                }
+                webConfig = webConfig.Replace(inner[0], inner[1]);
+            }
+            File.WriteAllText(Path.Combine(Folder, "Web.config"), webConfig);
+            // ASP.NET loads the host from the application's bin/: this test's output.
+            using (var link = System.Diagnostics.Process.Start("ln", "-s \"" + bin.TrimEnd('/') + "\" \"" + Path.Combine(Folder, "bin") + "\""))
+            {
+                link.WaitForExit();
+            }
+            Site = (Site)ApplicationHost.CreateApplicationHost(typeof(Site), "/", Folder);
+            Site.Start(root, Path.GetFileName(Path.GetDirectoryName(bin.TrimEnd('/', '\\'))));
+        }
+
+        /// <summary>The site's folder.</summary>
+        public string Folder { get; private set; }
+
+        /// <summary>029's Web.config as it is.</summary>
+        public string WebConfig { get; private set; }
+
+        public Site Site { get; private set; }
+
+        public void Dispose()
+        {
+            Directory.Delete(Folder, true);
+        }
+    }
+
+    [Serializable]
+    public class Response
+    {
+        public int Status;
+        public Dictionary<string, string> Headers = new Dictionary<string, string>(StringComparer.OrdinalIgnoreCase);
+        public byte[] Body = new byte[0];
+
+        public string Text { get { return Encoding.UTF8.GetString(Body); } }
+
+        public string Header(string name)
+        {
+            string value;
+            return Headers.TryGetValue(name, out value) ? value : null;
+        }
+    }
+
+    /// <summary>The site's application domain.</summary>
+    public class Site : MarshalByRefObject
+    {
+        /// <summary>
+        /// Finds the parts the Web.config names where the build put them (as the start lays out
+        /// the site's bin), and starts what Global.asax starts (the Web API's dependency resolver;
+        /// RegistrationModule registers the routes).
+        /// </summary>
+        public void Start(string root, string configuration)
+        {
+            string[] builtFolders = Directory.GetDirectories(root)
+                .Select(part => Path.Combine(part, "src", "bin", configuration, "net48"))
+                .Concat(Directory.GetDirectories(Path.Combine(root, "stubs")).Select(stub => Path.Combine(stub, "bin", configuration, "net48")))
+                .Where(Directory.Exists).ToArray();
+            AppDomain.CurrentDomain.AssemblyResolve += (sender, args) =>
+            {
+                string file = new AssemblyName(args.Name).Name + ".dll";
+                string found = builtFolders.Select(folder => Path.Combine(folder, file)).FirstOrDefault(File.Exists);
+                return found == null ? null : Assembly.LoadFrom(found);
+            };
+            Jallavik.Cms.UX.Site.Web.Bootstrapper.Initialize();
+        }
+
+        /// <summary>Sends a request ("Name: value" headers) through the site and returns its response.</summary>
+        public Response Request(string verb, string pathAndQuery, params string[] headers)
+        {
+            string[] parts = pathAndQuery.Split(new[] { '?' }, 2);
+            var worker = new Worker(verb, parts[0], parts.Length > 1 ? parts[1] : "", headers);
+            HttpRuntime.ProcessRequest(worker);
+            if (!worker.Done.WaitOne(60000))
+            {
+                throw new TimeoutException(verb + " " + pathAndQuery);
+            }
+            return worker.Response;
+        }
+
+        /// <summary>What the site traced (the asset server's warnings go there).</summary>
+        public string Trace
+        {
+            get { return TraceLog.Text.ToString(); }
+        }
+
+        private static class TraceLog
+        {
+            public static readonly StringBuilder Text = new StringBuilder();
+
+            static TraceLog()
+            {
+                System.Diagnostics.Trace.Listeners.Add(new System.Diagnostics.TextWriterTraceListener(new StringWriter(Text)));
+                System.Diagnostics.Trace.AutoFlush = true;
+            }
+        }
+
+        public override object InitializeLifetimeService()
+        {
+            return null;
+        }
+    }
+
+    /// <summary>A request of the site at "/": the headers it is given, the response it gets.</summary>
+    public class Worker : SimpleWorkerRequest
+    {
+        private readonly string verb, path, query;
+        private readonly Dictionary<string, string> headers = new Dictionary<string, string>(StringComparer.OrdinalIgnoreCase);
+        private readonly MemoryStream body = new MemoryStream();
+        public readonly ManualResetEvent Done = new ManualResetEvent(false);
+        public readonly Response Response = new Response();
+
+        public Worker(string verb, string path, string query, string[] headers)
+            : base(path.TrimStart('/'), query, TextWriter.Null)
+        {
+            this.verb = verb;
+            this.path = path;
+            this.query = query;
+            foreach (string header in headers)
+            {
+                string[] nameValue = header.Split(new[] { ':' }, 2);
+                this.headers[nameValue[0].Trim()] = nameValue[1].Trim();
+            }
+        }
+
+        public override string GetHttpVerbName() { return verb; }
+        public override string GetUriPath() { return path; }
+        public override string GetFilePath() { return path; }
+        public override string GetPathInfo() { return ""; }
+        public override string GetRawUrl() { return path + (query.Length > 0 ? "?" + query : ""); }
+
+        public override string GetKnownRequestHeader(int index)
+        {
+            string value;
+            return headers.TryGetValue(GetKnownRequestHeaderName(index), out value) ? value : null;
+        }
+
+        public override string GetUnknownRequestHeader(string name)
+        {
+            string value;
+            return headers.TryGetValue(name, out value) ? value : null;
+        }
+
+        public override string[][] GetUnknownRequestHeaders()
+        {
+            return headers.Where(h => GetKnownRequestHeaderIndex(h.Key) < 0).Select(h => new[] { h.Key, h.Value }).ToArray();
+        }
+
+        public override void SendStatus(int statusCode, string statusDescription) { Response.Status = statusCode; }
+        public override void SendKnownResponseHeader(int index, string value) { Response.Headers[GetKnownResponseHeaderName(index)] = value; }
+        public override void SendUnknownResponseHeader(string name, string value) { Response.Headers[name] = value; }
+        public override void SendResponseFromMemory(byte[] data, int length) { body.Write(data, 0, length); }
+
+        public override void SendResponseFromFile(string filename, long offset, long length)
+        {
+            byte[] file = File.ReadAllBytes(filename);
+            body.Write(file, (int)offset, (int)(length < 0 ? file.Length - offset : length));
+        }
+
+        public override void FlushResponse(bool finalFlush)
+        {
+            if (finalFlush)
+            {
+                EndOfRequest();
+            }
+        }
+
+        public override void EndOfRequest()
+        {
+            Response.Body = body.ToArray();
+            Done.Set();
+        }
+    }
+}

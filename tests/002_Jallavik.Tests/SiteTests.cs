@@ -1,0 +1,127 @@
+using System;
+using System.Drawing;
+using System.Drawing.Imaging;
+using System.IO;
+using System.IO.Compression;
+using System.Text;
+using Xunit;
+
+namespace Jallavik.ASM.BrameRia.Tests
+{
+    /// <summary>Requests of the site, served by the modules and handlers 029's Web.config names (see Site.cs).</summary>
+    [Collection("Site")]
+    public class SiteTests
+    {
+        private readonly SiteDomain site;
+
+        public SiteTests(SiteDomain site)
+        {
+            this.site = site;
+        }
+
+        private string SiteFile(string path, byte[] content)
+        {
+            string file = Path.Combine(site.Folder, path);
+            Directory.CreateDirectory(Path.GetDirectoryName(file));
+            File.WriteAllBytes(file, content);
+            return file;
+        }
+
+        private static string Basic(string credentials)
+        {
+            return "Authorization: Basic " + Convert.ToBase64String(Encoding.UTF8.GetBytes(credentials));
+        }
+
+        [Fact]
+        public void ADocumentLinkWithoutCredentialsIsChallengedForBasicOnes()
+        {
+            Response response = site.Site.Request("GET", "/ekdavroot_5_7_1033/Docs/report.docx");
+            Assert.Equal(401, response.Status);
+            Assert.Equal("Basic Realm=\"CMS 400 Server\"", response.Header("WWW-Authenticate"));
+
+            // A password that is not the user's is refused the same way; the site's other pages ask for none.
+            Assert.Equal(401, site.Site.Request("GET", "/ekdavroot_5_7_1033/Docs/report.docx", Basic("editor:wrong")).Status);
+            Assert.Null(site.Site.Request("GET", "/api/ux/site/DevicePreviews").Header("WWW-Authenticate"));
+        }
+
+        [Fact]
+        public void BasicCredentialsAreReadAndCheckedAgainstTheUsersPassword()
+        {
+            foreach (string credentials in new[] { "editor:s3cret", "INTRANET\\editor:s3cret", "editor_ekdav:7" })
+            {
+                Response response = site.Site.Request("GET", "/ekdavroot_5_7_1033/Docs/report.docx", Basic(credentials));
+                Assert.NotEqual(401, response.Status);
+                Assert.Null(response.Header("WWW-Authenticate"));
+            }
+            // The login token stands for the password only with the publishing suffix.
+            Assert.Equal(401, site.Site.Request("GET", "/ekdavroot_5_7_1033/Docs/report.docx", Basic("editor:7")).Status);
+        }
+
+        [Fact]
+        public void TheSitesOwnAnswersAreCompressedForClientsThatTakeGzip()
+        {
+            Response plain = site.Site.Request("GET", "/api/ux/site/DevicePreviews");
+            Assert.Equal(200, plain.Status);
+            Assert.Null(plain.Header("Content-Encoding"));
+            Assert.StartsWith("[{\"BrandName\"", plain.Text);
+
+            Response gzipped = site.Site.Request("GET", "/api/ux/site/DevicePreviews", "Accept-Encoding: gzip, deflate");
+            Assert.Equal("gzip", gzipped.Header("Content-Encoding"));
+            using (var gzip = new GZipStream(new MemoryStream(gzipped.Body), CompressionMode.Decompress))
+            using (var reader = new StreamReader(gzip))
+            {
+                Assert.Equal(plain.Text, reader.ReadToEnd());
+            }
+
+            Assert.Equal("deflate", site.Site.Request("GET", "/api/ux/site/DevicePreviews", "Accept-Encoding: deflate").Header("Content-Encoding"));
+        }
+
+        [Fact]
+        public void TheStaticFileHandlerAnswersAByteRange()
+        {
+            SiteFile("uploadedfiles/Docs/notes.txt", Encoding.ASCII.GetBytes("0123456789"));
+
+            Response range = site.Site.Request("GET", "/uploadedfiles/Docs/notes.txt", "Range: bytes=2-5");
+            Assert.Equal(206, range.Status);
+            Assert.Equal("bytes 2-5/10", range.Header("Content-Range"));
+            Assert.Equal("2345", range.Text);
+
+            // The last three bytes; a range past the end from the start is the whole file; no range, all of it.
+            Response last = site.Site.Request("GET", "/uploadedfiles/Docs/notes.txt", "Range: bytes=-3");
+            Assert.Equal("bytes 7-9/10", last.Header("Content-Range"));
+            Assert.Equal("789", last.Text);
+            Response all = site.Site.Request("GET", "/uploadedfiles/Docs/notes.txt", "Range: bytes=0-99");
+            Assert.Equal(200, all.Status);
+            Assert.Equal("0123456789", all.Text);
+            Response whole = site.Site.Request("GET", "/uploadedfiles/Docs/notes.txt");
+            Assert.Equal("bytes", whole.Header("Accept-Ranges"));
+            Assert.Equal("0123456789", whole.Text);
+            Assert.Equal(404, site.Site.Request("GET", "/uploadedfiles/Docs/missing.txt").Status);
+        }
+
+        [Fact]
+        public void AnImageOfTheLibraryIsResizedToTheBreakpointTheRequestNames()
+        {
+            byte[] png;
+            using (var image = new Bitmap(200, 100))
+            using (var stream = new MemoryStream())
+            {
+                image.Save(stream, ImageFormat.Png);
+                png = stream.ToArray();
+            }
+            SiteFile("uploadedimages/gallery/photo.png", png);
+            SiteFile("uploadedfiles/photo.png", png);
+
+            Response resized = site.Site.Request("GET", "/uploadedimages/gallery/photo.png?TargetTypeID=phone");
+            Assert.Equal(200, resized.Status);
+            using (var image = Image.FromStream(new MemoryStream(resized.Body)))
+            {
+                Assert.Equal(new Size(40, 20), image.Size);
+                Assert.Equal(ImageFormat.Png, image.RawFormat);
+            }
+
+            // Outside the folders the settings name, the image is served as it is.
+            Assert.Equal(png, site.Site.Request("GET", "/uploadedfiles/photo.png?TargetTypeID=phone").Body);
+        }
+    }
+}
