@@ -50,8 +50,9 @@ namespace Jallavik.Cms.Settings.UrlAliasing.Strategies.Tests
             Assert.Contains(typeof(TemplateAliasStrategy), Strategies<TemplateStrategy>("Template"));
             Assert.Contains(typeof(UserAliasStrategy), Strategies<UserStrategy>("User"));
             Assert.Contains(typeof(LibraryAliasStrategy), Strategies<LibraryStrategy>("Library"));
-            // The Taxonomy list also names 023's SearchTaxonomyStrategy (out of the build until 014 is in): the
-            // name it gives this part's strategy is loaded alone.
+            // The Taxonomy list also names 023's SearchTaxonomyStrategy (it takes the content and folder managers, which
+            // these tests' configuration does not map; 023's tests build that list from the site's): the name it gives
+            // this part's strategy is loaded alone.
             Assert.Equal(typeof(TaxonomyAliasStrategy), Type.GetType("Jallavik.Cms.Settings.UrlAliasing.Strategies.TaxonomyAliasStrategy, Jallavik.Cms.Settings.UrlAliasing.Strategies", true));
             Assert.Contains("Jallavik.Cms.Settings.UrlAliasing.Strategies.CatalogEntryAliasStrategy", Strategies<CatalogEntryStrategy>("CatalogEntry").Select(t => t.FullName));
             Assert.Equal(new[] { "RegExAliasStrategy", "AliasConfigurationStrategy", "SearchUrlAliasingStrategy", "AliasSettingsStrategy" },

@@ -31,6 +31,7 @@ namespace Jallavik.Cms.Settings.UrlAliasing.DataObjects
         /// The name the form manager uses for the alias text.
         /// </summary>
         AliasName = Alias,
+        TargetID = TargetId,
         ContentId = TargetId,
         OriginalTargetId = TargetId,
         /// <summary>
