@@ -16,7 +16,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
     /// Captcha to help verify human participation.
     /// </summary>
     [ParseChildren(ChildrenAsProperties = true)]
-    public abstract class CaptchaBase : InputBase<CaptchaBase, Interfaces.AllValidationRules, String>, INamingContainer
+    public abstract class CaptchaBase : InputBase<CaptchaBase, AllValidationRules, String>, INamingContainer
     {
         private Jallavik.Cms.Interfaces.Context.ICmsContextService CmsContextService;
 
@@ -40,7 +40,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
                 // Failures are swallowed and the service stays null. HandlerPath and resource
                 // reading check for that, but OnPreRender and GetLocalizedText dereference it
                 // without a check.
-                this.CmsContextService = ServerControlWeb.ServiceFactory.CreateCmsContextService();
+                this.CmsContextService = ServiceFactory.CreateCmsContextService();
             }
             catch (Exception)
             {
@@ -282,7 +282,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
                 Packages.jQuery.jQueryUI.ThemeRoller.Register(this, true);
                 // Styles and script are registered only when visible, so hidden captchas add
                 // nothing to the page.
-                Css.Register(this, CmsContextService.UIPath + "/css/Jallavik/Controls/zenteto-captcha.css", BrowserTarget.Current, true);
+                UI.Css.Register(this, CmsContextService.UIPath + "/css/Jallavik/Controls/zenteto-captcha.css", BrowserTarget.Current, true);
 
                 SetInitializationScript();
             }
@@ -306,7 +306,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
 
         private void DefaultCaptchaRule()
         {
-            var rule = new Interfaces.CustomRule
+            var rule = new CustomRule
             {
                 ErrorMessage = ((null != this.ErrorMessage && this.ErrorMessage.Length > 0)
                                         ? this.ErrorMessage 
