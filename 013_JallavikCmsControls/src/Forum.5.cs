@@ -12,7 +12,7 @@ namespace Jallavik.Cms.Controls {
     using System.Web.UI.WebControls;
     using System.Xml.Xsl;
     using System.Net.Http;
-    using Jallavik.Newtonsoft.Json;
+    using Newtonsoft.Json;
     using Microsoft.VisualBasic;
     using System.ComponentModel;
     using System.Web.UI.Design;
@@ -22,8 +22,6 @@ namespace Jallavik.Cms.Controls {
     using Jallavik.Cms;
     using Jallavik.Cms.Common;
     using Jallavik.ContentDesigner;
-	using Jallavik.Cms.CommonUI;
-	using Jallavik.Cms.BusinessApi;
 
     public partial class Forum : EkWebPart, System.Web.UI.ICallbackEventHandler {
         protected bool Static {
@@ -443,7 +441,7 @@ namespace Jallavik.Cms.Controls {
                     } //switch
                 } //if
             }
-            this.Page.ClientScript.RegisterClientScriptBlock(this.GetType(), "__EkCategorySelectJS", this.GetCategorySelectJS(), true);
+            this.Page.ClientScript.RegisterClientScriptBlock(this.GetType(), "__EkCategorySelectJS", GetCategorySelectJS(), true);
             this.GetToolbarCss();
             if (RunTime) {
                 long previousCallerId = Connection.contentapi.RequestInformationRef.CallerId;
