@@ -8,7 +8,7 @@ namespace Jallavik.Cms.Controls
 
     using Jallavik.Cms;
     using Jallavik.Cms.API;
-    using Jallavik.Cms.ContentAPI;
+    using static Jallavik.Cms.ContentAPI;
     using Jallavik.Cms.Controls.Explorer;
     using Jallavik.Cms.API.Content;
     using Jallavik.Cms.Common;

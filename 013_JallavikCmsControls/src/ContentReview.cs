@@ -11,7 +11,7 @@ namespace Jallavik.Cms.Controls
     using System.Windows.Forms;
     using System.Web.UI.WebControls.WebParts;
     using Jallavik.Cms.Framework.Settings.UrlAliasing;
-    using Jallavik.Newtonsoft.Json;
+    using Newtonsoft.Json;
     using Jallavik.Cms.Framework.UI;
 
     /// <summary>

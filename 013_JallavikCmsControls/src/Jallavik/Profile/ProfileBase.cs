@@ -2,7 +2,7 @@ using Jallavik.Cms;
 using Jallavik.Cms.API;
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Instrumentation;
-using Jallavik.Newtonsoft.Json;
+using Newtonsoft.Json;
 using System;
 using System.Collections.Generic;
 using System.Collections.Specialized;
