@@ -16,7 +16,6 @@ using Jallavik.Cms;
 using Jallavik.Cms.API;
 using Jallavik.Cms.Controls;
 using Jallavik.Cms.Common;
-using Jallavik.Cms.BusinessApi;
 using Jallavik.Cms.DataIO.LicenseManager;
 using Jallavik.Cms.Settings.UrlAliasing.DataObjects;
 using Jallavik.Cms.Framework.Settings;
@@ -39,6 +38,7 @@ namespace Jallavik.Cms.Controls
     ]
     public class ActivityStream : Jallavik.Cms.Controls.EkXsltWebPart, ICallbackEventHandler
     {
+        private double CacheInterval_Renamed;
 
         private string m_Css = "Use Default";
         private bool _ExecuteFillOnCallBack = false;

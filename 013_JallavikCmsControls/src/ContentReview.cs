@@ -490,7 +490,7 @@ namespace Jallavik.Cms.Controls
             }
             catch (Exception Exc)
             {
-                writer.Write(this.ErrorNotice);
+                writer.Write(ErrorNotice);
                 writer.Write(Exc.ToString());
             }
         }

@@ -22,6 +22,7 @@ namespace Jallavik.Cms.Controls
     ]
     public class FacebookLogin : EkWebControl, INamingContainer, ICallbackEventHandler
     {
+        private CmsConnection ae;
         #region Constants
         private const string FacebookReceiverPage = "xd_receiver.htm";
         private const string FacebookReceiverPageSsl = "xd_receiver_ssl.htm";
@@ -396,7 +397,7 @@ namespace Jallavik.Cms.Controls
                 Jallavik.Cms.API.Css.RegisterCss(this, Jallavik.Cms.API.Css.ManagedStyleSheet.JallavikMastercontentCss);
                 if (IncludeCss)
                 {
-                    Jallavik.Cms.Framework.UI.Css.Register(this, ae.GetApplicationPath() + "csslib/jallavik.FacebookLogin.css", Jallavik.Cms.Framework.UI.BrowserTarget.Undefined, true, "");
+                    Jallavik.Cms.Framework.UI.Css.Register(this, ae.GetApplicationPath() + "csslib/jallavik.FacebookLogin.css", Jallavik.Cms.Framework.UI.BrowserTarget.All, true, "");
                 }
             }
         }
@@ -446,7 +447,7 @@ namespace Jallavik.Cms.Controls
         {
             ITemplate enteredTemplate = LoginTemplate;
             if (Connection.UserID() > 0 &&
-                Connection.contentapi.LoadPermissions(0, "users", Jallavik.Cms.ContentAPI.PermissionResultType.Admin).IsLoggedIn)
+                Connection.contentapi.LoadPermissions(0, "users", Jallavik.Cms.ContentAPI.PermissionResultType.Common).IsLoggedIn)
             {
                 if (null != LogoutTemplate)
                 {

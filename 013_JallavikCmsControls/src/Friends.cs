@@ -15,12 +15,9 @@ using System.Collections.Specialized;
 using Jallavik.Cms;
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Controls;
-using Jallavik.Cms.Controls.ToolsMenu;
-using Jallavik.Cms.BusinessObjects.Web.Controls;
-using Jallavik.Cms.Common.EkConstants;
+using static Jallavik.Cms.Common.EkConstants;
 using Jallavik.Cms.API;
 using Jallavik.Cms.DataIO;
-using Jallavik.Cms.Product;
 using Jallavik.Cms.Interfaces.Context;
 using Jallavik.Cms.ToolBar;
 using System.Drawing;
@@ -34,6 +31,8 @@ namespace Jallavik.Cms.Controls
     [ToolboxData("<{0}:Friends runat=server></{0}:Friends>")]
     public class Friends : EkXsltWebPart, ICallbackEventHandler
     {
+        private string _displayxslt = string.Empty;
+        private double cacheIntervalValue;
 
         #region enums
         public enum eDisplayMode

@@ -10,7 +10,6 @@ using System.Web.UI.HtmlControls;
 using System.Web.UI.WebControls;
 using System.Xml.Xsl;
 using Microsoft.VisualBasic;
-using Jallavik.Cms.CommonUI;
 using Jallavik.Cms;
 using Jallavik.Cms.DataIO;
 using C = Jallavik.Cms.Community;
@@ -19,6 +18,7 @@ namespace Jallavik.Cms.Controls
 {
     public class Invite : EkXsltWebPart
     {
+        private string XslFileName = string.Empty;
         protected string _controlname = "InviteControl";
         private bool _WrapMe;
         private CustomAttributeList _calCustom;
@@ -417,7 +417,7 @@ namespace Jallavik.Cms.Controls
             // When the collaboration feature is not licensed, the control shows a message (design
             // time) or records an error (run time). It clears Dirty so later Fill calls do
             // nothing.
-            if (!Connection.IsFeatureEnable(LicenseManager.Feature.Collaboration, RunTime))
+            if (!Connection.IsFeatureEnable(DataIO.LicenseManager.Feature.Collaboration, RunTime))
             {
                 if (DesignTime)
                 {

@@ -696,7 +696,7 @@ namespace Jallavik.Cms.Controls
                 if (PostBackData == null && RunTime)
                     PostBackData = System.Web.HttpContext.Current.Request.Params;
 
-                Markup markup = Markup.ReadMarkup(filename, "Map", this.Page, PostBackData);
+                MarkupData markup = Markup.ReadMarkup(filename, "Map", this.Page, PostBackData);
                 return markup.View[0].OuterHtml;
             }
             catch { }
@@ -843,15 +843,15 @@ namespace Jallavik.Cms.Controls
             // top edge to the bottom edge, so Between gets the larger value first.
             lat.MetaDataValue = msr.TopLeftLatLon.Latitude;
             lat.MetaDataValue2 = msr.BottomRightLatLon.Latitude;
-            lat.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.And;
-            lat.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.Between;
+            lat.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.and;
+            lat.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.range;
             lat.MetaName = "maplatitude";
 
             WebSearch.SearchData.MetaData lon = new Jallavik.Cms.WebSearch.SearchData.MetaData();
             lon.MetaDataValue = msr.TopLeftLatLon.Longitude;
             lon.MetaDataValue2 = msr.BottomRightLatLon.Longitude;
-            lon.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.And;
-            lon.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.Between;
+            lon.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.and;
+            lon.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.range;
             lon.MetaName = "maplongitude";
 
             // TimeOption 1 means a single day: start and end are both StartDate with Between.
@@ -861,8 +861,8 @@ namespace Jallavik.Cms.Controls
                 WebSearch.SearchData.MetaData time = new Jallavik.Cms.WebSearch.SearchData.MetaData();
                 time.MetaDataValue = msr.Time.StartDate;
                 time.MetaDataValue2 = msr.Time.StartDate;
-                time.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.And;
-                time.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.Between;
+                time.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.and;
+                time.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.range;
                 time.MetaName = "mapdate";
                 mrtd.MetaDataNameList = new Jallavik.Cms.WebSearch.SearchData.MetaData[] { lat, lon, time };
             }
@@ -876,8 +876,8 @@ namespace Jallavik.Cms.Controls
                     // One day is added to the end date so the whole last day is included; an end
                     // of 10 March becomes a bound of 11 March.
                     time.MetaDataValue2 = msr.Time.EndDate.AddDays(1);
-                    time.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.And;
-                    time.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.Between;
+                    time.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.and;
+                    time.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.range;
                     time.MetaName = "mapdate";
                     mrtd.MetaDataNameList = new Jallavik.Cms.WebSearch.SearchData.MetaData[] { lat, lon, time };
                 }
@@ -885,8 +885,8 @@ namespace Jallavik.Cms.Controls
                 {
                     time.MetaDataValue = msr.Time.StartDate;
                     time.MetaDataValue2 = msr.Time.StartDate;
-                    time.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.And;
-                    time.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.GreaterThan;
+                    time.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.and;
+                    time.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.greaterThan;
                     time.MetaName = "mapdate";
                     mrtd.MetaDataNameList = new Jallavik.Cms.WebSearch.SearchData.MetaData[] { lat, lon, time };
                 }
@@ -894,8 +894,8 @@ namespace Jallavik.Cms.Controls
                 {
                     time.MetaDataValue = msr.Time.EndDate;
                     time.MetaDataValue2 = msr.Time.EndDate.AddDays(1);
-                    time.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.And;
-                    time.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.LessThan;
+                    time.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.and;
+                    time.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.lessThan;
                     time.MetaName = "mapdate";
                     mrtd.MetaDataNameList = new Jallavik.Cms.WebSearch.SearchData.MetaData[] { lat, lon, time };
                 }
@@ -920,13 +920,13 @@ namespace Jallavik.Cms.Controls
             switch (SelectedCategoryLogicalType)
             {
                 case LogicalType.And:
-                    mrtd.TaxOperator = Jallavik.Cms.WebSearch.SearchData.TaxonomyOperator.And;
+                    mrtd.TaxOperator = Jallavik.Cms.WebSearch.SearchData.TaxonomyOperator.and;
                     break;
                 case LogicalType.Not:
-                    mrtd.TaxOperator = Jallavik.Cms.WebSearch.SearchData.TaxonomyOperator.Not;
+                    mrtd.TaxOperator = Jallavik.Cms.WebSearch.SearchData.TaxonomyOperator.not;
                     break;
                 default:
-                    mrtd.TaxOperator = Jallavik.Cms.WebSearch.SearchData.TaxonomyOperator.Or;
+                    mrtd.TaxOperator = Jallavik.Cms.WebSearch.SearchData.TaxonomyOperator.or;
                     break;
             }
             // A client that sends pageindex 0 or omits it gets the first page; without this the
@@ -1000,15 +1000,15 @@ namespace Jallavik.Cms.Controls
             WebSearch.SearchData.MetaData lat = new Jallavik.Cms.WebSearch.SearchData.MetaData();
             lat.MetaDataValue = msr.TopLeftLatLon.Latitude;
             lat.MetaDataValue2 = msr.BottomRightLatLon.Latitude;
-            lat.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.And;
-            lat.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.Between;
+            lat.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.and;
+            lat.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.range;
             lat.MetaName = "maplatitude";
 
             WebSearch.SearchData.MetaData lon = new Jallavik.Cms.WebSearch.SearchData.MetaData();
             lon.MetaDataValue = msr.TopLeftLatLon.Longitude;
             lon.MetaDataValue2 = msr.BottomRightLatLon.Longitude;
-            lon.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.And;
-            lon.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.Between;
+            lon.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.and;
+            lon.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.range;
             lon.MetaName = "maplongitude";
 
             WebSearch.SearchData.MetaData membersonly = null;
@@ -1016,10 +1016,10 @@ namespace Jallavik.Cms.Controls
             if (MembersOnly)
             {
                 membersonly = new Jallavik.Cms.WebSearch.SearchData.MetaData();
-                membersonly.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.Equals;
+                membersonly.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.equalTo;
                 membersonly.MetaDataValue = 1;
                 membersonly.MetaName = "contenttype";
-                membersonly.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.And;
+                membersonly.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.and;
             }
 
             if (membersonly != null)
@@ -1039,13 +1039,13 @@ namespace Jallavik.Cms.Controls
             switch (SelectedCategoryLogicalType)
             {
                 case LogicalType.And:
-                    mrtd.TaxOperator = Jallavik.Cms.WebSearch.SearchData.TaxonomyOperator.And;
+                    mrtd.TaxOperator = Jallavik.Cms.WebSearch.SearchData.TaxonomyOperator.and;
                     break;
                 case LogicalType.Not:
-                    mrtd.TaxOperator = Jallavik.Cms.WebSearch.SearchData.TaxonomyOperator.Not;
+                    mrtd.TaxOperator = Jallavik.Cms.WebSearch.SearchData.TaxonomyOperator.not;
                     break;
                 default:
-                    mrtd.TaxOperator = Jallavik.Cms.WebSearch.SearchData.TaxonomyOperator.Or;
+                    mrtd.TaxOperator = Jallavik.Cms.WebSearch.SearchData.TaxonomyOperator.or;
                     break;
             }
 
@@ -1113,35 +1113,35 @@ namespace Jallavik.Cms.Controls
             if (fur.FindName.Length > 0)
             {
                 mq = new Jallavik.Cms.WebSearch.SearchData.MetaData();
-                mq.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.Equals;
+                mq.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.equalTo;
                 // Any @ in the name is replaced with _ before matching.
                 mq.MetaDataValue = fur.FindName.Replace("@", "_");
                 mq.MetaName = "docsubject";
-                mq.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.Or;
+                mq.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.or;
                 mq.Precedence = 1;
                 mqmd.Add(mq);
 
                 mq = new Jallavik.Cms.WebSearch.SearchData.MetaData();
-                mq.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.Equals;
+                mq.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.equalTo;
                 mq.MetaDataValue = fur.FindName.Replace("@", "_");
                 mq.MetaName = "docauthor";
-                mq.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.Or;
+                mq.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.or;
                 mq.Precedence = 1;
                 mqmd.Add(mq);
 
                 mq = new Jallavik.Cms.WebSearch.SearchData.MetaData();
-                mq.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.Equals;
+                mq.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.equalTo;
                 mq.MetaDataValue = fur.FindName.Replace("@", "_");
                 mq.MetaName = "doclastauthor";
-                mq.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.Or;
+                mq.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.or;
                 mq.Precedence = 1;
                 mqmd.Add(mq);
 
                 mq = new Jallavik.Cms.WebSearch.SearchData.MetaData();
-                mq.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.Equals;
+                mq.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.equalTo;
                 mq.MetaDataValue = fur.FindName.Replace("@", "_");
                 mq.MetaName = "doctitle";
-                mq.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.Or;
+                mq.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.or;
                 mq.Precedence = 1;
                 mqmd.Add(mq);
             }
@@ -1150,10 +1150,10 @@ namespace Jallavik.Cms.Controls
             if (fur.FindLocation.Length > 0)
             {
                 mq = new Jallavik.Cms.WebSearch.SearchData.MetaData();
-                mq.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.Equals;
+                mq.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.equalTo;
                 mq.MetaDataValue = fur.FindLocation.Replace("@", "_");
                 mq.MetaName = "mapaddress";
-                mq.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.And;
+                mq.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.and;
                 mq.Precedence = 1;
                 mqmd.Add(mq);
             }
@@ -1162,8 +1162,8 @@ namespace Jallavik.Cms.Controls
             mq = new Jallavik.Cms.WebSearch.SearchData.MetaData();
             mq.MetaDataValue = fur.TopLeftLatLon.Latitude;
             mq.MetaDataValue2 = fur.BottomRightLatLon.Latitude;
-            mq.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.And;
-            mq.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.Between;
+            mq.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.and;
+            mq.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.range;
             mq.MetaName = "maplatitude";
             mq.Precedence = 0;
             mqmd.Add(mq);
@@ -1171,8 +1171,8 @@ namespace Jallavik.Cms.Controls
             mq = new Jallavik.Cms.WebSearch.SearchData.MetaData();
             mq.MetaDataValue = fur.TopLeftLatLon.Longitude;
             mq.MetaDataValue2 = fur.BottomRightLatLon.Longitude;
-            mq.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.And;
-            mq.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.Between;
+            mq.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.and;
+            mq.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.range;
             mq.MetaName = "maplongitude";
             mq.Precedence = 0;
             mqmd.Add(mq);
@@ -1181,10 +1181,10 @@ namespace Jallavik.Cms.Controls
             if (MembersOnly)
             {
                 mq = new Jallavik.Cms.WebSearch.SearchData.MetaData();
-                mq.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.Equals;
+                mq.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.equalTo;
                 mq.MetaDataValue = 1;
                 mq.MetaName = "contenttype";
-                mq.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.And;
+                mq.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.and;
                 mq.Precedence = 0;
                 mqmd.Add(mq);
             }
@@ -1201,13 +1201,13 @@ namespace Jallavik.Cms.Controls
             switch (SelectedCategoryLogicalType)
             {
                 case LogicalType.And:
-                    mrtd.TaxOperator = Jallavik.Cms.WebSearch.SearchData.TaxonomyOperator.And;
+                    mrtd.TaxOperator = Jallavik.Cms.WebSearch.SearchData.TaxonomyOperator.and;
                     break;
                 case LogicalType.Not:
-                    mrtd.TaxOperator = Jallavik.Cms.WebSearch.SearchData.TaxonomyOperator.Not;
+                    mrtd.TaxOperator = Jallavik.Cms.WebSearch.SearchData.TaxonomyOperator.not;
                     break;
                 default:
-                    mrtd.TaxOperator = Jallavik.Cms.WebSearch.SearchData.TaxonomyOperator.Or;
+                    mrtd.TaxOperator = Jallavik.Cms.WebSearch.SearchData.TaxonomyOperator.or;
                     break;
             }
 

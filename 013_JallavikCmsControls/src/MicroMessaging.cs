@@ -27,6 +27,7 @@ namespace Jallavik.Cms.Controls
 	[DefaultProperty ("DefaultObjectID"), ToolboxData ("<{0}:MicroMessaging runat=server></{0}:MicroMessaging>") ]
 	public class MicroMessaging : EkXsltWebPart, ICallbackEventHandler
 	{
+		private string _DisplayXslt = string.Empty;
 		#region Interfaces
 		public delegate bool CustomSpamControlHandler(MicroMessageData data);
 		#endregion
@@ -823,7 +824,7 @@ namespace Jallavik.Cms.Controls
 						sb.Append("<Id>" + data.UserId + "</Id>");
 						sb.Append("<UserName>" + data.UserName + "</UserName>");
 						sb.Append("<DisplayName>" + data.DisplayName + "</DisplayName>");
-						sb.Append("<DisplayUserName>" + data.DisplayUserName + "</DisplayUserName>");
+						sb.Append("<DisplayUserName>" + data.DisplayName + "</DisplayUserName>");
 						sb.Append("</User>");
 						sb.Append("<DeleteEntryJS>\"_DeleteMicroMessageEntry" + ClientID + "(IAjax.getArguements(),'control=" + ClientID + "&amp;__ecmmsgaction" + ClientID + "=deletemessage&amp;__ecmid=" + data.Id + "' )</DeleteEntryJS>");
 						sb.Append("<ExpandRepliesJS>\"_GetReplyMessages" + ClientID + "(IAjax.getArguements(),'control=" + ClientID + "&amp;__ecmmsgaction" + ClientID + "=getreplymessage&amp;__ecmid=" + data.Id + "' )</ExpandRepliesJS>");

@@ -517,7 +517,7 @@ namespace Jallavik.Cms.Controls
                                     xtw.WriteElementString("required", attributes[i].IsRequired.ToString().ToLower());
                                     switch (attributes[i].ValueType)
                                     {
-                                        case EkEnumeration.CustomAttributeValueTypes.Text:
+                                        case EkEnumeration.CustomAttributeValueTypes.String:
                                             xtw.WriteElementString("value", attributes[i].Value.ToString());
                                             break;
                                         case EkEnumeration.CustomAttributeValueTypes.List:                                        

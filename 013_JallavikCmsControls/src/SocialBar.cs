@@ -25,6 +25,8 @@ namespace Jallavik.Cms.Controls
     [DefaultProperty("DefaultObjectID"), ToolboxData("<{0}:SocialBar runat=server></{0}:SocialBar>")]
     public class SocialBar : Jallavik.Cms.Controls.EkXsltWebPart, ICallbackEventHandler
     {
+        private string displayxslt = string.Empty;
+        private double cacheInterval;
         #region Enumerations
 
         private enum MessagingItemType
@@ -344,7 +346,7 @@ namespace Jallavik.Cms.Controls
                             _acceptreqText = GetMsg("lbl approve friend req", "Accept Friend Request");
                             _acceptreqToolTip = _acceptreqText;
                             break;
-                        case CMSSocialBarTypes.Group:
+                        case CMSSocialBarTypes.CommunityGroup:
                             _addText = GetMsg("lbl join group", "Join Group");
                             _addToolTip = _addText;
                             _removeText = GetMsg("lbl leave group", "Leave Group");
@@ -588,7 +590,7 @@ namespace Jallavik.Cms.Controls
                             itemsFound = true;
                         }
                         break;
-                    case CMSSocialBarTypes.Group:
+                    case CMSSocialBarTypes.CommunityGroup:
                         Jallavik.Cms.CommunityGroupData groupData = new Jallavik.Cms.CommunityGroupData();
                         Jallavik.Cms.Common.EkEnumeration.GroupMemberStatus status = EkEnumeration.GroupMemberStatus.None;
 
@@ -717,7 +719,7 @@ namespace Jallavik.Cms.Controls
                         case "privatemessageadmin":
                             // Messaging the admin needs only a logged-in user and a known admin.
                             // Membership is not required, unlike the user and invite cases.
-                            if ((_messagingURL != "") && (_ObjectType == CMSSocialBarTypes.Group) && (adminID > 0) && (Connection.UserID() > 0))
+                            if ((_messagingURL != "") && (_ObjectType == CMSSocialBarTypes.CommunityGroup) && (adminID > 0) && (Connection.UserID() > 0))
                             {
                                 item = new Jallavik.Cms.Common.SocialBarItems.PMLink(_currentURL, _Title, this.GetMessagingUrl(MessagingItemType.Admin, adminID), "", _appimgpath + "bookmarks/", ObjectID, ObjectType, _strings);
                             }
@@ -729,7 +731,7 @@ namespace Jallavik.Cms.Controls
                             }
                             break;
                         case "groupinvite":
-                            if ((_ObjectType == CMSSocialBarTypes.Group) && (isGroupAdmin))
+                            if ((_ObjectType == CMSSocialBarTypes.CommunityGroup) && (isGroupAdmin))
                             {
                                 // The querystring ampersands are already written as "&amp;"
                                 // because NavURL is later inserted into HTML. The HtmlEncode pass

@@ -24,6 +24,7 @@ namespace Jallavik.Cms.Controls
     [DefaultProperty(""), ToolboxData("<{0}:TagCloud runat=server></{0}:TagCloud>")]
     public class TagCloud : Jallavik.Cms.Controls.EkXsltWebPart, ICallbackEventHandler
     {
+        private string _XsltPath = string.Empty;
         #region Member Variables - Properties
 
         private string _cssfile = "";

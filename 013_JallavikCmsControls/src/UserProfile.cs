@@ -3,12 +3,13 @@ using System.ComponentModel;
 using System.Text;
 using System.Web;
 using System.Web.UI;
+using System.Web.UI.WebControls.WebParts;
 using System.Xml;
 using System.Drawing;
 using System.Windows.Forms;
 using Jallavik.Cms;
 using Jallavik.Cms.Widget;
-using Jallavik.Cms.ObjectFactory;
+using static Jallavik.Cms.ObjectFactory;
 using AliasData = Jallavik.Cms.Settings.UrlAliasing.DataObjects.AliasData;
 using Jallavik.Cms.Common;
 
@@ -20,6 +21,7 @@ namespace Jallavik.Cms.Controls
     [DefaultProperty("DefaultUserID"), ToolboxData("<{0}:UserProfile runat=server></{0}:UserProfile>")]
     public class UserProfile : EkXsltWebPart
     {
+        private string xsltFilePath = string.Empty;
 
         #region variables
         string _DynamicParameter = "";
@@ -469,7 +471,7 @@ namespace Jallavik.Cms.Controls
         public override void Fill()
         {
 
-            if (!Connection.IsFeatureEnable(Connection.Feature.community, RunTime))
+            if (!Connection.IsFeatureEnable(Jallavik.Cms.DataIO.LicenseManager.Feature.Community, RunTime))
             {
                 if (DesignTime)
                 {

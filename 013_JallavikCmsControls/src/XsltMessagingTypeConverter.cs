@@ -19,7 +19,6 @@ using System.Web.Configuration;
 using Jallavik.Cms.Controls;
 using Jallavik.Cms.Content;
 using Jallavik.Cms.Framework.UI;
-using Jallavik.Cms.Personalization.JallavikPersonalization;
 
 namespace Jallavik.Cms.Controls
 {

@@ -12,6 +12,7 @@ namespace Jallavik.Cms.Controls
     using System.ComponentModel.Design;
     using System.Collections.Generic;
     using System.Collections.Specialized;
+    using System.Web.UI.WebControls.WebParts;
 
 	using Jallavik.Cms;
 	using Jallavik.Cms.Common;
@@ -30,6 +31,8 @@ namespace Jallavik.Cms.Controls
     ]
     public class Favorites : EkXsltWebPart, ICallbackEventHandler
     {
+        private double _cachetime;
+        private string _xsltstring = string.Empty;
         #region Declarations
 
         #region Enumerators
@@ -458,7 +461,7 @@ namespace Jallavik.Cms.Controls
             {
                 try
                 {
-                    Dictionary<string, object> sourceData = Cache.ApplicationCache.Get<Dictionary<string, object>>(GetIdentifier());
+                    Dictionary<string, object> sourceData = Jallavik.Cms.Common.Cache.ApplicationCache.Get<Dictionary<string, object>>(GetIdentifier());
 
                     if (sourceData != null)
                     {
@@ -1361,7 +1364,7 @@ namespace Jallavik.Cms.Controls
                         }
                         else if (fav.AssetData != null && fav.AssetData.FileName != "")
                         {
-                            string wrappedhtml = WrapDmsMenu((ContentBaseData)fav, fav.Title, false, false, UserID);
+                            string wrappedhtml = WrapDmsMenu(fav, fav.Title, false, false, UserID);
                             
                             tempbuilder.Append(wrappedhtml);
                         }

@@ -52,7 +52,10 @@ namespace Jallavik.Cms.Activity
 
         // The names of part 014 (a community group's activities are those scoped to it).
         Scope = ScopeObjectType,
-        CommunityGroupId = ScopeObjectId
+        CommunityGroupId = ScopeObjectId,
+
+        // The name of part 013 (a locally scoped activity's scope object).
+        LocalUserId = ScopeObjectId
     }    
 
     public enum ActivityTypeProperty : int
