@@ -6,7 +6,6 @@ namespace Jallavik.Cms.Controls
 	using System.Web.UI;
 	using System.Web.UI.WebControls;
 	using System.ComponentModel;
-	using PresentationSupport;
 	
     using Jallavik.Cms;
     using Jallavik.Cms.Common;
@@ -185,7 +184,7 @@ namespace Jallavik.Cms.Controls
 			{
 				if(this.DesignTime)
 				{
-					writer.Write(this.ErrorNotice);
+					writer.Write(ErrorNotice);
 				}
 				writer.Write(ex.ToString());
 			}
