@@ -474,6 +474,10 @@ namespace Jallavik.Cms.Controls
         /// </summary>
         public void RemovePersonalFolderItems(long userId, long objectId, string clientId, string itemList, string action)
         {
+            if (RemoveFriendsAndFavoritesItems(userId, clientId, itemList, action))
+            {
+                return;
+            }
             foreach (long id in ParseIds(itemList))
             {
                 switch (action)

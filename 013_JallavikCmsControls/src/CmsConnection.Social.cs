@@ -53,27 +53,6 @@ namespace Jallavik.Cms.Controls
             new ActivityCommentManager().Delete(id);
         }
 
-        /// <summary>
-        /// The file name of the site's community page template for a "user" (its user home page),
-        /// else for a group (its workspace); empty when the site has none.
-        /// </summary>
-        public string GetWorkareaProfileTemplate(string type)
-        {
-            EkEnumeration.TemplateSubType subType = type == "user" ? EkEnumeration.TemplateSubType.CommunityUserHomePage : EkEnumeration.TemplateSubType.Workspace;
-            TemplateData[] templates = contentapi.GetCommunityTemplate(EkEnumeration.TemplateType.Page);
-            if (templates != null)
-            {
-                foreach (TemplateData template in templates)
-                {
-                    if (template.SubType == subType)
-                    {
-                        return template.FileName;
-                    }
-                }
-            }
-            return string.Empty;
-        }
-
         #endregion
 
         #region Micro-messages
@@ -182,12 +161,6 @@ namespace Jallavik.Cms.Controls
             return new FriendsAPI().GetPendingFriendsForUser(userId, pageIndex, pageSize, ref totalPages, ref totalUsers);
         }
 
-        /// <summary>The users whom userId invited and who have not answered yet.</summary>
-        public DirectoryUserData[] GetSentInvitesForUser(long userId, int pageIndex, int pageSize, ref int totalPages, ref int totalUsers, ref int totalPending)
-        {
-            return new FriendsAPI().GetInvitedUsers(userId, pageIndex, pageSize, ref totalPages, ref totalUsers, ref totalPending);
-        }
-
         /// <summary>Accepts the friend requests that the checked users sent to userId.</summary>
         public void ApproveFriends(long userId, string clientId, string itemList)
         {
@@ -285,6 +258,68 @@ namespace Jallavik.Cms.Controls
             request.TaxonomyLanguage = api.ContentLanguage;
             request.Depth = 1;
             return contentapi.ReadTaxonomy(ref request);
+        }
+
+        /// <summary>
+        /// RemovePersonalFolderItems for the friends and favorites lists (their item lists name
+        /// checked boxes): "friends" drops the checked friends and folders, "favorites" the checked
+        /// content, links and folders, "pending" declines the checked requests, "sent" withdraws the
+        /// checked invitations and "updatefriends" makes the checked friends the selected ones.
+        /// False for any other action.
+        /// </summary>
+        private bool RemoveFriendsAndFavoritesItems(long userId, string clientId, string itemList, string action)
+        {
+            if (action != "friends" && action != "favorites" && action != "pending" && action != "sent" && action != "updatefriends")
+            {
+                return false;
+            }
+            FriendsAPI friends = new FriendsAPI();
+            FavoritesAPI favorites = new FavoritesAPI();
+            List<KeyValuePair<char, long>> items = ParseFolderItems(clientId, itemList);
+            if (action == "updatefriends")
+            {
+                List<long> chosen = items.FindAll(i => i.Key == 'i').ConvertAll(i => i.Value);
+                foreach (DirectoryUserData selected in friends.GetSelectedFriendsForUser(userId) ?? new DirectoryUserData[0])
+                {
+                    if (!chosen.Remove(selected.Id))
+                    {
+                        friends.DeleteSelectedFriendForUser(selected.Id, userId);
+                    }
+                }
+                chosen.ForEach(id => friends.AddSelectedFriendForUser(id, userId));
+                return true;
+            }
+            foreach (KeyValuePair<char, long> item in items)
+            {
+                if (item.Key == 'f')
+                {
+                    TaxonomyRequest folder = new TaxonomyRequest();
+                    folder.TaxonomyId = item.Value;
+                    folder.TaxonomyLanguage = api.ContentLanguage;
+                    contentapi.DeleteTaxonomy(folder);
+                }
+                else if (item.Key == 'l')
+                {
+                    favorites.DeleteFavoriteLink(item.Value);
+                }
+                else if (action == "favorites")
+                {
+                    favorites.DeleteContentFavoriteForUser(item.Value, userId);
+                }
+                else if (action == "pending")
+                {
+                    friends.DeletePendingFriendRequest(item.Value, userId);
+                }
+                else if (action == "sent")
+                {
+                    friends.DeleteSentFriendRequest(item.Value, userId);
+                }
+                else
+                {
+                    friends.DeleteFriendForUser(item.Value, userId);
+                }
+            }
+            return true;
         }
 
         /// <summary>The kind ('f', 'i' or 'l') and id of each checked box in a personal folder item list.</summary>
