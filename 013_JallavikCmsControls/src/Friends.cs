@@ -856,7 +856,7 @@ namespace Jallavik.Cms.Controls
                         Text = Text.Replace("[[authreq]]", _authreq.ToString());
                     }
                 }
-                catch (Jallavik.Cms.Xml.WsDneException)
+                catch (WsDneException)
                 {
                     Text = DesignTimeParse(_ControlName + "[UserID=" + UserID + "]");
                 }
