@@ -9,7 +9,6 @@ namespace Jallavik.Cms.Controls
     using Jallavik.Cms;
     using Jallavik.Cms.API;
     using static Jallavik.Cms.ContentAPI;
-    using Jallavik.Cms.Controls.Explorer;
     using Jallavik.Cms.API.Content;
     using Jallavik.Cms.Common;
     using Jallavik.Cms.ToolBar;
