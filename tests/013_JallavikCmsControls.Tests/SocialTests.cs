@@ -1,7 +1,5 @@
 using System;
 using System.IO;
-using System.Xml;
-using System.Xml.Xsl;
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Common.SocialBarItems;
 using Xunit;
@@ -39,14 +37,11 @@ namespace Jallavik.Cms.Controls.Tests
             Assert.Equal("mailto:?subject=News&body=See%20http%3A%2F%2F127.0.0.1%2Fa.aspx", email.NavURL);
         }
 
+        /// <summary>The control's XML through a stylesheet of the site's work area, as the controls transform it (042's EkXml).</summary>
         private static string Transform(string stylesheet, string xml)
         {
             string path = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../../029_JallavikCmsUXSiteWeb/WorkArea/xslt/", stylesheet));
-            XslCompiledTransform xslt = new XslCompiledTransform();
-            xslt.Load(path);
-            StringWriter output = new StringWriter();
-            xslt.Transform(XmlReader.Create(new StringReader(xml)), null, output);
-            return output.ToString();
+            return EkXml.XSLTransform(xml, path, true, false, null, false, null);
         }
 
         [Fact]
