@@ -155,7 +155,8 @@ namespace Jallavik.Cms.Organization
         FolderId,
         Image,
         CategoryUrl,
-        Visible
+        Visible,
+        Title = Name
     }
 
     /// <summary>
@@ -192,6 +193,7 @@ namespace Jallavik.Cms.Organization
         /// Filters the asset manager sets on an item's content.
         /// </summary>
         ContentId = ContentSubtype + 1,
-        Status
+        Status,
+        AssignmentLanguageId
     }
 }

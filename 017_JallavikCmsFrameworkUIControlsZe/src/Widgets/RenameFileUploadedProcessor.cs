@@ -5,6 +5,8 @@ using System.Web;
 
 namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
 {
+    using File = System.IO.File;
+
     /// <summary>
     /// Renames the file stored under fileGuid to fileName in the same directory, replacing any file
     /// already named fileName.
@@ -40,7 +42,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
         private static string GetPathInDirectory(string directoryPath, string name)
         {
             string basePath = Path.GetFullPath(directoryPath).TrimEnd(Path.DirectorySeparatorChar, Path.AltDirectorySeparatorChar) + Path.DirectorySeparatorChar;
-            string fullPath = Path.GetFullPath(directoryPath + "\\" + name);
+            string fullPath = Path.GetFullPath(directoryPath + Path.DirectorySeparatorChar + name);
             if (!fullPath.StartsWith(basePath, StringComparison.OrdinalIgnoreCase))
             {
                 throw new ArgumentException("Invalid file name");
