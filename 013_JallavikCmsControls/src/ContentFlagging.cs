@@ -330,7 +330,7 @@ namespace Jallavik.Cms.Controls
             {
                 try
                 {
-                    Jallavik.Cms.ToolBar.EkWebMenu ews = Connection.api.CreateToolbarObj();
+                    Jallavik.Cms.ToolBar.EkWebMenu ews = (Jallavik.Cms.ToolBar.EkWebMenu)Connection.api.CreateToolbarObj();
                     ews.MenuContent.Append(Html);
                     // The object title joins host, URL, ClientID and ID, so each instance on each
                     // page gets its own toolbar identity.

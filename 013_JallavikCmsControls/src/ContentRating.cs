@@ -510,7 +510,7 @@ namespace Jallavik.Cms.Controls
             {
                 try
                 {
-                    EkWebMenu _webMenu = Connection.api.CreateToolbarObj();
+                    EkWebMenu _webMenu = (EkWebMenu)Connection.api.CreateToolbarObj();
 
                     _webMenu.MenuContent.Append(Html);
                     // The title joins host, URL path, ClientID and ID with no separator, so it

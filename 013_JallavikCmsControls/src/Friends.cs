@@ -628,7 +628,7 @@ namespace Jallavik.Cms.Controls
                 {
                     EkWebMenu Mn;
                     string retrunStr;
-                    Mn = Connection.api.CreateToolbarObj();
+                    Mn = (EkWebMenu)Connection.api.CreateToolbarObj();
                     Mn.MenuContent.Append(Html);
                     Mn.ObjectInformation.ObjectTitle = Context.Request.ServerVariables["HTTP_HOST"] + Context.Request.ServerVariables["URL"] + this.ClientID + this.ID;
                     Mn.ObjectInformation.ObjectLanguage = Connection.api.RequestInformationRef.ContentLanguage;

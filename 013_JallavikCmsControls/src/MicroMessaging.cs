@@ -606,7 +606,7 @@ namespace Jallavik.Cms.Controls
 			{
 				try
 				{
-					EkWebMenu mnuView = Connection.api.CreateToolbarObj();
+					EkWebMenu mnuView = (EkWebMenu)Connection.api.CreateToolbarObj();
 
 					mnuView.MenuContent.Append(Html);
 					mnuView.ObjectInformation.ObjectTitle = Context.Request.ServerVariables["HTTP_HOST"] + Context.Request.ServerVariables["URL"] + this.ClientID + this.ID;

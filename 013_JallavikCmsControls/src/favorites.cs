@@ -769,7 +769,7 @@ namespace Jallavik.Cms.Controls
 			{
 				try
 				{
-					_contentMenu = Connection.api.CreateToolbarObj();
+					_contentMenu = (Jallavik.Cms.ToolBar.EkWebMenu)Connection.api.CreateToolbarObj();
 					_contentMenu.MenuContent.Append(Html);
 					_contentMenu.ObjectInformation.ObjectTitle = (Context.Request.ServerVariables["HTTP_HOST"] + Context.Request.ServerVariables["URL"] + ClientID + ID);
 					_contentMenu.ObjectInformation.ObjectLanguage = Connection.api.RequestInformationRef.ContentLanguage;
