@@ -1005,7 +1005,7 @@ namespace Jallavik.Cms.Controls
             return true;
         }
 
-        protected void SetDirty()
+        protected internal void SetDirty()
         {
             Text = string.Empty;
             Dirty = true;
