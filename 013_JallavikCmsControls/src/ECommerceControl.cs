@@ -13,8 +13,6 @@ using Jallavik.Cms.API.Content;
 using Jallavik.Cms.Commerce;
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Controls.Support;
-using Jallavik.Cms.Framework.UI.Controls;
-using Jallavik.Cms.Framework.UI.Controls.ZenteTo;
 
 namespace Jallavik.Cms.Controls
 {
@@ -289,6 +287,29 @@ namespace Jallavik.Cms.Controls
                 base.CustomXml = value;
             }
         }
+
+        /// <summary>
+        /// The custom XML that the controls append to their generated XML (empty when none is set).
+        /// </summary>
+        protected string LoadCustomXml()
+        {
+            return CustomXml ?? string.Empty;
+        }
+
+        /// <summary>
+        /// Keeps the error for the control's output and logs it with where it happened.
+        /// </summary>
+        protected void LogError(Exception ex, string message)
+        {
+            LogError(new Exception(message + ": " + ex.Message, ex));
+        }
+
+        // Backing fields of the DisplayXslt and CacheInterval properties the commerce controls override
+        // (OrderList, Product, ProductSearch).
+        protected string DisplayXsltBaseValue = string.Empty;
+        protected double CacheIntervalBaseValue;
+        protected double _Cache_Length;
+        protected string m_displayXSLT = string.Empty;
         /// <summary>
         /// This property specifies the markup file to use when displaying this server control.
         /// </summary>
