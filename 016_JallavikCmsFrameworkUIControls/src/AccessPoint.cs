@@ -7,7 +7,6 @@ namespace Jallavik.Cms.Framework.UI.Controls
     using System.Web.UI.WebControls;
 
     using Jallavik.Cms;
-    using Jallavik.Cms.Context;
     using Jallavik.Cms.Interfaces.Context;
     using Jallavik.Cms.Core;
     using Jallavik.Cms.Common;
@@ -19,7 +18,7 @@ namespace Jallavik.Cms.Framework.UI.Controls
     public class AccessPoint : WebControl
     {
         Jallavik.Cms.ToolBar.IToolBarManager _toolbarManager;
-        Jallavik.Cms.Interfaces.Context.ICmsContextService cmsContextService = Framework.ServiceFactory.CreateCmsContextService();
+        Jallavik.Cms.Interfaces.Context.ICmsContextService cmsContextService = Framework.UI.ServiceFactory.CreateCmsContextService();
 
         #region Constructor
         /// <summary>
@@ -75,7 +74,7 @@ namespace Jallavik.Cms.Framework.UI.Controls
         {
             get
             {
-                return Framework.ServiceFactory.CreateCmsContextService().IsPresentationServer;
+                return Framework.UI.ServiceFactory.CreateCmsContextService().IsPresentationServer;
             }
         }
 
@@ -85,7 +84,7 @@ namespace Jallavik.Cms.Framework.UI.Controls
             {
                 if (null == _toolbarManager)
                 {
-                    _toolbarManager = Jallavik.Cms.Framework.ApiServiceFactory.Get<Jallavik.Cms.ToolBar.IToolBarManager>();
+                    _toolbarManager = Jallavik.Cms.Framework.UI.ApiServiceFactory.Get<Jallavik.Cms.ToolBar.IToolBarManager>();
                 }
 
                 return _toolbarManager;

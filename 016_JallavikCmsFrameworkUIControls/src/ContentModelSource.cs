@@ -7,6 +7,7 @@ namespace Jallavik.Cms.Framework.UI.Controls
     using System;
     using System.Collections.Generic;
     using System.ComponentModel;
+    using System.Web.UI;
 
     /// <summary>
     /// Provides the source for ContentModel.

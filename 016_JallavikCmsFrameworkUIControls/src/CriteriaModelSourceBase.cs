@@ -8,7 +8,6 @@ using Jallavik.Cms.Common;
 using Jallavik.Cms.Framework.UI.MVC;
 namespace Jallavik.Cms.Framework.UI.Controls
 {
-    using ContentType = Jallavik.Cms.Content.EkMessageHelper.EcmContentType;
     using HttpContextFactory = Jallavik.Cms.Framework.UI.Controls.Core.HttpContextFactory;
 
     /// <summary>
@@ -20,7 +19,7 @@ namespace Jallavik.Cms.Framework.UI.Controls
     /// <remarks>THIS MODEL SOURCE IS WIP, PLEASE DO NOT IMPLEMENT IT FOR USE OUTSIDE OF CONTENT LIBRARY</remarks>
     [ParseChildren(true)]
     public abstract class CriteriaModelSourceBase<TController, TModel, TProperty, TFilterControl> : ModelSourceBase<TController, TModel>
-        where TController : class, IController<TModel>
+        where TController : class, UI.MVC.IController<TModel>
         where TModel : class, new()
         where TFilterControl : Jallavik.Cms.Framework.UI.Controls.CriteriaFilter<TProperty>
     {

@@ -8,7 +8,6 @@ namespace Jallavik.Cms.Framework.UI.Controls
     using System.Web.UI.WebControls;
     using Jallavik.Cms;
     using Jallavik.Cms.Common;
-    using Jallavik.Cms.Context;
     using Jallavik.Cms.Interfaces.Context;
     using Jallavik.Cms.ToolBar;
     using Framework.UI;
@@ -26,7 +25,7 @@ namespace Jallavik.Cms.Framework.UI.Controls
 
         public EditorsMenu()
         {
-            cmsContextService = Framework.ServiceFactory.CreateCmsContextService();
+            cmsContextService = Framework.UI.ServiceFactory.CreateCmsContextService();
             userService = Jallavik.Cms.ObjectFactory.GetUser();
             Title = "Title";
         }
@@ -109,7 +108,7 @@ namespace Jallavik.Cms.Framework.UI.Controls
         {
             get
             {
-                return Framework.ServiceFactory.CreateCmsContextService().IsPresentationServer;
+                return Framework.UI.ServiceFactory.CreateCmsContextService().IsPresentationServer;
             }
         }
 
@@ -119,7 +118,7 @@ namespace Jallavik.Cms.Framework.UI.Controls
             {
                 if (null == this._toolbarManager)
                 {
-                    this._toolbarManager = Jallavik.Cms.Framework.ApiServiceFactory.Get<Jallavik.Cms.ToolBar.IToolBarManager>();
+                    this._toolbarManager = Jallavik.Cms.Framework.UI.ApiServiceFactory.Get<Jallavik.Cms.ToolBar.IToolBarManager>();
                 }
 
                 return this._toolbarManager;

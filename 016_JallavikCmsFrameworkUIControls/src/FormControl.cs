@@ -26,12 +26,12 @@ namespace Jallavik.Cms.Framework.UI.Controls
     /// </summary>
     public class FormControl : WebControl
     {
-        private static Jallavik.Cms.Interfaces.Context.ICmsContextService cmsContextService = Framework.ServiceFactory.CreateCmsContextService();
+        private static Jallavik.Cms.Interfaces.Context.ICmsContextService cmsContextService = Framework.UI.ServiceFactory.CreateCmsContextService();
 
-        private Jallavik.Cms.Content.IFormManager formManager = Jallavik.Cms.Framework.ApiServiceFactory.Get<Jallavik.Cms.Content.IFormManager>();
+        private Jallavik.Cms.Content.IFormManager formManager = Jallavik.Cms.Framework.UI.ApiServiceFactory.Get<Jallavik.Cms.Content.IFormManager>();
         
 
-        private static ILogService log = Framework.ServiceFactory.Get<ILogService>();
+        private static ILogService log = Framework.UI.ServiceFactory.Get<ILogService>();
         
         private Int32? numberOfSubmissions = null;
 
@@ -48,7 +48,7 @@ namespace Jallavik.Cms.Framework.UI.Controls
 
         private Package FormPackage = new Package
         {
-            Components = new List<Component>
+            Components = new List<UI.Component>
             {
                 //Required component for some methods.
                 Packages.JallavikCoreJS,

@@ -15,7 +15,7 @@ namespace Jallavik.Cms.Framework.UI.Controls
   /// Model data is loaded at Page.InitComplete. All pagers share one PageInfo, and a page change on
   /// any pager syncs all of them and reloads.
   /// </summary>
-  public abstract class ModelSourceBase<TController, TModel> : BaseController<TController, TModel>, IListSource, IPageable where TController : class, IController<TModel> where TModel : class, new()
+  public abstract class ModelSourceBase<TController, TModel> : BaseController<TController, TModel>, IListSource, IPageable where TController : class, UI.MVC.IController<TModel> where TModel : class, new()
   {
     /// <summary>
     /// Loads the Data

@@ -23,7 +23,7 @@ namespace Jallavik.Cms.Framework.UI.Controls
 
         private void Page_PreRenderComplete(object sender, EventArgs e)
         {
-            Jallavik.Cms.Interfaces.Context.ICmsContextService cmsContextService = Framework.ServiceFactory.CreateCmsContextService();
+            Jallavik.Cms.Interfaces.Context.ICmsContextService cmsContextService = Framework.UI.ServiceFactory.CreateCmsContextService();
 
             Jallavik.Cms.User.IUser userService = Jallavik.Cms.ObjectFactory.GetUser();
 

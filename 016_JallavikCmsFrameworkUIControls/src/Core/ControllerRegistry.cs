@@ -27,11 +27,11 @@ namespace Jallavik.Cms.Framework.UI.Controls.Core
         /// <typeparam name="TM">Model type</typeparam>
         /// <param name="id">Id of the controller</param>
         /// <returns>Icontroller</returns>
-        public static IController<TM> Get<TM>(string id) where TM : class 
+        public static UI.MVC.IController<TM> Get<TM>(string id) where TM : class 
         {
             // Entries live only in the current request's Items, so an unknown id returns null, and
             // an entry of another model type throws InvalidCastException.
-            return (IController<TM>)HttpContextFactory.GetHttpContext().Items[Key(id)];
+            return (UI.MVC.IController<TM>)HttpContextFactory.GetHttpContext().Items[Key(id)];
         }
 
         /// <summary>
@@ -40,7 +40,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.Core
         /// <typeparam name="TM">Type of the model</typeparam>
         /// <param name="id">Id of the control</param>
         /// <param name="controller">Icontroller to add to collection</param>
-        public static void Set<TM>(string id, IController<TM> controller) where TM : class 
+        public static void Set<TM>(string id, UI.MVC.IController<TM> controller) where TM : class 
         {
             // Setting the same id again replaces the earlier controller for the rest of the
             // request.

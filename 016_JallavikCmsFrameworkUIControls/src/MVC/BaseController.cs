@@ -10,7 +10,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.MVC
   using Jallavik.Cms.Framework.UI.MVC;
 
   [ParseChildren(ChildrenAsProperties = true)]
-  public abstract class BaseController<TC, TM> : Control where TC : class, IController<TM> where TM : class, new()
+  public abstract class BaseController<TC, TM> : Control where TC : class, UI.MVC.IController<TM> where TM : class, new()
   {
     public TC Controller
     {
@@ -29,16 +29,16 @@ namespace Jallavik.Cms.Framework.UI.Controls.MVC
     {
       // If ControllerType is empty, the factory is keyed by TC's full name. Otherwise the
       // configured type name picks the implementation.
-      ControllerRegistry.Set<TM>(this.ID, (IController<TM>)(String.IsNullOrEmpty(ControllerType)
-                                                          ? Jallavik.Cms.Framework.UI.Controls.ControllerFactory.Get<TC, TM>(typeof(TC).FullName)
-                                                          : Jallavik.Cms.Framework.UI.Controls.ControllerFactory.Get<TC, TM>(this.ControllerType)));
+      ControllerRegistry.Set<TM>(this.ID, (UI.MVC.IController<TM>)(String.IsNullOrEmpty(ControllerType)
+                                                          ? Jallavik.Cms.Framework.UI.ControllerFactory.Get<TC, TM>(typeof(TC).FullName)
+                                                          : Jallavik.Cms.Framework.UI.ControllerFactory.Get<TC, TM>(this.ControllerType)));
 
       // Throws if another controller on the same request already used this ID. IDs must therefore
       // be unique across the whole page, not just the naming container.
       AddController(this);
 
       // The model-changed event is forwarded only when the controller derives from Controller<TM>.
-      // Other IController<TM> implementations never raise ModelChangedEvent here.
+      // Other UI.MVC.IController<TM> implementations never raise ModelChangedEvent here.
       var controller = this.Controller as Jallavik.Cms.Framework.UI.MVC.Controller<TM>;
       if (controller != null)
       {
@@ -68,7 +68,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.MVC
 
     public event Jallavik.Cms.Framework.UI.MVC.Controller<TM>.ControllerModelChangedHandler ModelChangedEvent;
 
-    internal static void AddController<T0, T1>(BaseController<T0, T1> controller) where T0 : class, IController<T1> where T1 : class, new()
+    internal static void AddController<T0, T1>(BaseController<T0, T1> controller) where T0 : class, UI.MVC.IController<T1> where T1 : class, new()
     {
       // HttpContext.Items lives for one request, so this registry is reset on each page request.
       if (HttpContext.Current.Items[GetControllerKey(controller.ID)] == null)

@@ -6,7 +6,7 @@ using Jallavik.Cms.Framework.UI.MVC;
 
 namespace Jallavik.Cms.Framework.UI.Controls.MVC
 {
-    public class BaseTemplate<TC, TM> : UserControl, IBindableTemplate where TC : class, IController<TM>  where TM : class
+    public class BaseTemplate<TC, TM> : UserControl, IBindableTemplate where TC : class, UI.MVC.IController<TM>  where TM : class
     {
         private object _viewBag;
 

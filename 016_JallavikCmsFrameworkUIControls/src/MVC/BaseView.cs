@@ -16,7 +16,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.MVC
     /// <typeparam name="TC">Type of Controller</typeparam>
     /// <typeparam name="TM">Type of Model</typeparam>
     public abstract class BaseView<TC, TM> : CompositeView, IView<TM>
-        where TC : class, IController<TM>
+        where TC : class, UI.MVC.IController<TM>
         where TM : class
     {
         /// <summary>
@@ -45,7 +45,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.MVC
                 // is cached or set programmatically, ModelSourceID is no longer read.
                 if (_controller == null) {
                     if (!string.IsNullOrEmpty(ModelSourceID)) {
-                        // The registry returns IController<TM>, and this cast throws
+                        // The registry returns UI.MVC.IController<TM>, and this cast throws
                         // InvalidCastException if the registered controller is not a TC; a missing
                         // entry comes back as null and is reported below instead.
                         _controller = (TC)ControllerRegistry.Get<TM>(ModelSourceID);

@@ -3,7 +3,6 @@ using System.ComponentModel;
 using System.Web.UI;
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Framework.UI;
-using Jallavik.Cms.Framework.UI.Controller;
 using Jallavik.Cms.Framework.UI.Controls.MVC;
 using Jallavik.Cms.Framework.UI.Controllers;
 using Jallavik.Cms.Framework.UI.Models;

@@ -4,7 +4,6 @@ using System.Configuration;
 using System.Reflection;
 using System.Web.UI;
 using Jallavik.Cms.Framework.UI.Configuration;
-using Jallavik.Cms.Framework.UI.Workarea.Editors.HTMLEditor;
 using Jallavik.Cms.Interfaces.Context;
 
 namespace Jallavik.Cms.Framework.UI.Controls.Views

@@ -1,7 +1,6 @@
 using System;
 using System.ComponentModel;
 using System.Web.UI;
-using Jallavik.Cms.Framework.Context;
 using Jallavik.Cms.Framework.UI.Controllers;
 using Jallavik.Cms.Framework.UI.Models;
 

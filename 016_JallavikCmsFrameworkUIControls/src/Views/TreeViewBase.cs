@@ -5,11 +5,9 @@ using System.ComponentModel;
 using System.Linq;
 using System.Web.Compilation;
 using System.Web.UI;
-using Jallavik.Cms.Framework.Context;
 using Jallavik.Cms.Framework.UI.Controls.ZenteTo;
 using Jallavik.Cms.Framework.UI.Controls.ZenteTo.Utilities;
 using Jallavik.Cms.Framework.UI.Tree;
-using Jallavik.Cms.Organization.Web;
 using Control = System.Web.UI.Control;
 using WebControls = System.Web.UI.WebControls;
 
