@@ -6,8 +6,8 @@
     {
         grid.DataSource = new[] { new { Name = "One" }, new { Name = "Two" } };
         grid.DataBind();
-        var child = new Jallavik.Cms.Framework.UI.Tree.TreeNode { Id = "2", Text = "Child" };
-        tree.DataSource = new Jallavik.Cms.Framework.UI.Tree.TreeNodeCollection { new Jallavik.Cms.Framework.UI.Tree.TreeNode { Id = "1", Text = "Parent", Items = new Jallavik.Cms.Framework.UI.Tree.TreeNodeCollection { child } } };
+        var child = new Jallavik.Cms.Framework.UI.Controls.ZenteTo.TreeNode { Id = "2", Text = "Child" };
+        tree.DataSource = new Jallavik.Cms.Framework.UI.Tree.TreeNodeCollection { new Jallavik.Cms.Framework.UI.Controls.ZenteTo.TreeNode { Id = "1", Text = "Parent", Items = new Jallavik.Cms.Framework.UI.Tree.TreeNodeCollection { child } } };
         tree.DataBind();
     }
 </script>
