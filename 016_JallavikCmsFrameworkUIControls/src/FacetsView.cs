@@ -17,7 +17,7 @@ namespace Jallavik.Cms.Framework.UI.Controls
         /// <returns>The default IBindableTemplate for the FacetsView.</returns>
         protected override IBindableTemplate LoadTemplate()
         {
-            ITemplateService templateService = this.ViewFactory.CreateTemplateService();
+            ITemplateService templateService = ViewFactory.CreateTemplateService();
             return templateService.LoadDefaultTemplate(this, "FacetsView");
         }
 

@@ -2,11 +2,9 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Web.UI;
-using Jallavik.Cms.Framework.Controls;
 using Jallavik.Cms.Framework.Search;
 using Action = System.Action;
-using ISearchController = Jallavik.Cms.Framework.Search.ISearchController;
-using SortDirection = Jallavik.Cms.Framework.UI.Controls.ZenteTo.SortDirection;
+using ISearchController = Jallavik.Cms.Framework.UI.ISearchController;
 
 namespace Jallavik.Cms.Framework.UI.Controls
 {
@@ -121,7 +119,7 @@ namespace Jallavik.Cms.Framework.UI.Controls
         public void Search(string queryText)
         {
             Controller.Search(queryText, AdvancedQueryText, GetSortableProperty(OrderBy),
-                              Refiners.Select(r => new Framework.Search.Refinement
+                              Refiners.Select(r => new Framework.UI.Refinement
                               {
                                   Name = r.Name,
                                   Type = GetRefinementType(r.Type)
@@ -140,7 +138,7 @@ namespace Jallavik.Cms.Framework.UI.Controls
         {
             Controller.Search(withAllWords, withoutWords, withAnyWord, exactPhrase, AdvancedQueryText,
                               GetSortableProperty(OrderBy),
-                              Refiners.Select(r => new Framework.Search.Refinement
+                              Refiners.Select(r => new Framework.UI.Refinement
                               {
                                   Name = r.Name,
                                   Type = GetRefinementType(r.Type)
@@ -253,7 +251,7 @@ namespace Jallavik.Cms.Framework.UI.Controls
 
             sortProperty.Name = property.Name;
             // Only ASC maps to ascending, and any other direction value sorts descending.
-            sortProperty.Direction = property.Direction == ZenteTo.SortDirection.ASC ? SortDirection.Ascending : SortDirection.Descending;
+            sortProperty.Direction = property.Direction == SortablePropertyDirection.Ascending ? SortDirection.Ascending : SortDirection.Descending;
             return sortProperty;
         }
         #endregion

@@ -1,7 +1,5 @@
 using System;
-using Jallavik.Cms.Framework.Controls;
 using Jallavik.Cms.Interfaces.Context;
-using SortDirection = Jallavik.Cms.Framework.UI.Controls.ZenteTo.SortDirection;
 using System.Web.UI;
 using Jallavik.Cms.Framework.Search;
 

@@ -1,4 +1,4 @@
-using Jallavik.Cms.Framework.Controls;
+using System.Web.UI;
 using Jallavik.Cms.Framework.Search;
 using Jallavik.Cms.Interfaces.Context;
 

@@ -249,7 +249,7 @@ namespace Jallavik.Cms.Framework.UI.Controls
             Controller.Search(queryText,
                               AdvancedQueryText,
                               categories,
-                              TaxonomySearchType.ContentIsAssignedToAll,
+                              TaxonomySearchType.And,
                               GetSortableProperty(OrderBy));
 
             Model = Model;
@@ -368,7 +368,7 @@ namespace Jallavik.Cms.Framework.UI.Controls
                               exactPhrase,
                               AdvancedQueryText,
                               categories,
-                              TaxonomySearchType.ContentIsAssignedToAll,
+                              TaxonomySearchType.And,
                               GetSortableProperty(OrderBy));
 
             Model = Model;
@@ -458,7 +458,7 @@ namespace Jallavik.Cms.Framework.UI.Controls
         /// <param name="view">The view to add to the controller.</param>
         public void AddView(IView view)
         {
-            Controller.AddView(view);
+            ((UI.IController<ISearchView>)Controller).AddView(view);
             Model = Model;
         }
         

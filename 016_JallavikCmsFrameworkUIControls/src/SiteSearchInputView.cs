@@ -1,9 +1,6 @@
 using System.Web.UI;
-using Jallavik.Cms.Framework.Controls;
 using Jallavik.Cms.Framework.Search;
-using Jallavik.Cms.Framework.UI.Controller;
 using Jallavik.Cms.Interfaces.Context;
-using SortDirection = Jallavik.Cms.Framework.UI.Controls.ZenteTo.SortDirection;
 
 namespace Jallavik.Cms.Framework.UI.Controls
 {

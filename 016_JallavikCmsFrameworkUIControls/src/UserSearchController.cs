@@ -2,10 +2,8 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Web.UI;
-using Jallavik.Cms.Framework.Controls;
-using Jallavik.Cms.Framework.UI.Model;
+using Jallavik.Cms.Framework.Search.Base;
 using Action = System.Action;
-using SortDirection = Jallavik.Cms.Framework.UI.Controls.ZenteTo.SortDirection;
 
 namespace Jallavik.Cms.Framework.UI.Controls
 {
@@ -123,7 +121,7 @@ namespace Jallavik.Cms.Framework.UI.Controls
         public void DirectorySearch(DirectorySearchType type)
         {
             Controller.DirectorySearch(type, AdvancedQueryText, GetSortableProperty(OrderBy),
-                                       Refiners.Select(r => new Framework.Search.Refinement
+                                       Refiners.Select(r => new Framework.UI.Refinement
                                                           {
                                                               Name = r.Name,
                                                               Type = GetRefinementType(r.Type)
@@ -136,7 +134,7 @@ namespace Jallavik.Cms.Framework.UI.Controls
         public void DirectorySearch(DirectorySearchType type, char firstLetter)
         {
             Controller.DirectorySearch(type, firstLetter, AdvancedQueryText, GetSortableProperty(OrderBy),
-                                       Refiners.Select(r => new Framework.Search.Refinement
+                                       Refiners.Select(r => new Framework.UI.Refinement
                                                           {
                                                               Name = r.Name,
                                                               Type = GetRefinementType(r.Type)
@@ -146,7 +144,7 @@ namespace Jallavik.Cms.Framework.UI.Controls
         public void BasicSearch(string queryText)
         {
             Controller.BasicSearch(queryText, AdvancedQueryText, GetSortableProperty(OrderBy),
-                                   Refiners.Select(r => new Framework.Search.Refinement
+                                   Refiners.Select(r => new Framework.UI.Refinement
                                                       {
                                                           Name = r.Name,
                                                           Type = GetRefinementType(r.Type)
@@ -156,10 +154,10 @@ namespace Jallavik.Cms.Framework.UI.Controls
         /// <summary>
         /// Advanced search takes no AdvancedQueryText, and the filters carry the criteria.
         /// </summary>
-        public void AdvancedSearch(List<Framework.Search.UserPropertyFilter> filters)
+        public void AdvancedSearch(List<Framework.UI.UserPropertyFilter> filters)
         {
             Controller.AdvancedSearch(filters, GetSortableProperty(OrderBy),
-                                      Refiners.Select(r => new Framework.Search.Refinement
+                                      Refiners.Select(r => new Framework.UI.Refinement
                                                          {
                                                              Name = r.Name,
                                                              Type = GetRefinementType(r.Type)
@@ -187,10 +185,10 @@ namespace Jallavik.Cms.Framework.UI.Controls
         /// <summary>
         /// Reapplies the given filters with the current sort and refiners.
         /// </summary>
-        public void UpdateFilters(List<Jallavik.Cms.Framework.Search.UserPropertyFilter> filters)
+        public void UpdateFilters(List<Jallavik.Cms.Framework.UI.UserPropertyFilter> filters)
         {
             Controller.UpdateFilters(filters, GetSortableProperty(OrderBy),
-                                     Refiners.Select(r => new Framework.Search.Refinement
+                                     Refiners.Select(r => new Framework.UI.Refinement
                                                         {
                                                             Name = r.Name,
                                                             Type = GetRefinementType(r.Type)
@@ -240,25 +238,25 @@ namespace Jallavik.Cms.Framework.UI.Controls
 
             sortProperty.Name = property.Name;
             // Any direction other than ASC is treated as descending.
-            sortProperty.Direction = property.Direction == ZenteTo.SortDirection.ASC ? SortDirection.Ascending : SortDirection.Descending;
+            sortProperty.Direction = property.Direction == SortablePropertyDirection.Ascending ? SortDirection.Ascending : SortDirection.Descending;
             return sortProperty;
         }
 
-        private Framework.Search.RefinementType GetRefinementType(RefinerType type)
+        private Framework.UI.RefinementType GetRefinementType(RefinerType type)
         {
             switch (type)
             {
                 case RefinerType.Date:
-                    return Framework.Search.RefinementType.Date;
+                    return Framework.UI.RefinementType.Date;
 
                 case RefinerType.Decimal:
-                    return Framework.Search.RefinementType.Decimal;
+                    return Framework.UI.RefinementType.Decimal;
 
                 case RefinerType.Integer:
-                    return Framework.Search.RefinementType.Integer;
+                    return Framework.UI.RefinementType.Integer;
 
                 case RefinerType.String:
-                    return Framework.Search.RefinementType.String;
+                    return Framework.UI.RefinementType.String;
 
                 default:
                     // An unmapped refiner type throws, so the whole search call fails.

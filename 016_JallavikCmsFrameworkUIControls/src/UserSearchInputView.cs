@@ -1,9 +1,5 @@
 using System.Web.UI;
-using Jallavik.Cms.Framework.Controls;
-using Jallavik.Cms.Framework.Core.Workarea.Navigation;
-using Jallavik.Cms.Framework.UI.Workarea.Editors.HTMLEditor;
 using Jallavik.Cms.Interfaces.Context;
-using SortDirection = Jallavik.Cms.Framework.UI.Controls.ZenteTo.SortDirection;
 
 namespace Jallavik.Cms.Framework.UI.Controls
 {

@@ -1,6 +1,4 @@
-using Jallavik.Cms.Framework.Controls;
-using Jallavik.Cms.Framework.Core.Workarea.Navigation;
-using Jallavik.Cms.Framework.UI.Workarea.Editors.HTMLEditor;
+using System.Web.UI;
 using Jallavik.Cms.Interfaces.Context;
 
 namespace Jallavik.Cms.Framework.UI.Controls

@@ -2,9 +2,7 @@ using System;
 using System.ComponentModel;
 using System.Web.UI;
 using System.Xml.XPath;
-using Jallavik.Cms.Framework.Controls;
 using Jallavik.Cms.Interfaces.Context;
-using SortDirection = Jallavik.Cms.Framework.UI.Controls.ZenteTo.SortDirection;
 
 namespace Jallavik.Cms.Framework.UI.Controls
 {

@@ -1,10 +1,7 @@
 using System.ComponentModel;
 using System.Web.UI;
-using Jallavik.Cms.Framework.Controls;
 using Jallavik.Cms.Framework.UI;
-using Jallavik.Cms.Framework.UI.Controller;
 using Jallavik.Cms.Interfaces.Context;
-using SortDirection = Jallavik.Cms.Framework.UI.Controls.ZenteTo.SortDirection;
 
 namespace Jallavik.Cms.Framework.UI.Controls
 {

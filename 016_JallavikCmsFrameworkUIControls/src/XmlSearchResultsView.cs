@@ -1,6 +1,5 @@
-using Jallavik.Cms.Framework.Controls;
+using System.Web.UI;
 using Jallavik.Cms.Framework.UI;
-using Jallavik.Cms.Framework.UI.Controller;
 using Jallavik.Cms.Interfaces.Context;
 
 namespace Jallavik.Cms.Framework.UI.Controls

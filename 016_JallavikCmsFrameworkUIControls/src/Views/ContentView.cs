@@ -14,7 +14,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.Views
     /// <summary>
     /// Content view whose designer template list comes from ViewSelect_ContentView.
     /// </summary>
-    public class ContentView : BaseView<IContentController, ContentModel>
+    public class ContentView : MVC.BaseView<IContentController, ContentModel>
     {
         [Bindable(false)]
         [Category("Jallavik")]
