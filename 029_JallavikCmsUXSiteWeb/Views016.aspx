@@ -1,6 +1,6 @@
 <%@ Page Language="C#" %>
 <%@ Import Namespace="Jallavik.Cms.Framework.UI.Tree" %>
-<%-- An example of 016's views (content, menu, form) with their model sources, and 017's ZenteTo grid and tree. --%>
+<%-- An example of 016's views (content, menu, form, site search) with their model sources, and 017's ZenteTo grid and tree. --%>
 <script runat="server">
     protected void Page_Load(object sender, EventArgs e)
     {
@@ -19,6 +19,8 @@
     <ui:MenuModelSource ID="menuSource" runat="server" />
     <ui:MenuView ID="menu" runat="server" ModelSourceID="menuSource" />
     <ui:FormControl ID="formView" runat="server" />
+    <ui:SiteSearchInputView ID="searchInput" runat="server" />
+    <ui:SiteSearchResultsView ID="searchResults" runat="server" />
     <zt:GridView ID="grid" runat="server" AutoGenerateColumns="false" AllowPaging="false">
         <Columns><asp:BoundField DataField="Name" HeaderText="Name" /></Columns>
     </zt:GridView>
