@@ -19,6 +19,19 @@ namespace Jallavik.Cms.BusinessObjects.Tests
         [Fact]
         public void TheSiteFactoryHandsOutTheBusinessObjectsForEveryInterfaceTheyImplement()
         {
+            var probe = InSite<SiteFactoryProbe>();
+            string[] handedOut = probe.HandOut(out string[] problems);
+            Assert.True(problems.Length == 0, string.Join(Environment.NewLine, problems));
+            Assert.Contains("Jallavik.Cms.Content.IContentManager -> Jallavik.Cms.BusinessObjects.Content.Content", handedOut);
+            Assert.Contains("Jallavik.Cms.Organization.IFolderManager -> Jallavik.Cms.BusinessObjects.Organization.FolderManager", handedOut);
+        }
+
+        /// <summary>
+        /// A probe made in a domain of its own whose configuration is 029's Web.config, with the
+        /// tests' request information provider in place of the site's.
+        /// </summary>
+        internal static T InSite<T>() where T : MarshalByRefObject
+        {
             string baseDirectory = AppDomain.CurrentDomain.BaseDirectory;
             string webConfig = File.ReadAllText(Path.Combine(baseDirectory, "../../../../../029_JallavikCmsUXSiteWeb/Web.config"));
             const string siteProvider = "mapTo=\"Jallavik.Cms.BusinessObjects.RequestInformationManager, Jallavik.Cms.ObjectFactory\"";
@@ -26,21 +39,12 @@ namespace Jallavik.Cms.BusinessObjects.Tests
             string configFile = Path.Combine(Path.GetTempPath(), "005-site-" + Guid.NewGuid().ToString("N") + ".config");
             File.WriteAllText(configFile, webConfig.Replace(siteProvider, "mapTo=\"" + typeof(TestRequestInfo).FullName + ", " + typeof(TestRequestInfo).Assembly.GetName().Name + "\""));
             var setup = new AppDomainSetup { ApplicationBase = baseDirectory, ConfigurationFile = configFile };
+            // The domain stays until the process ends (objects the factory handed out run timers,
+            // and Mono 6.8 may crash unloading a domain whose timers still run), and reads its
+            // configuration file while it runs.
+            AppDomain.CurrentDomain.ProcessExit += (sender, args) => File.Delete(configFile);
             AppDomain site = AppDomain.CreateDomain("site", null, setup);
-            try
-            {
-                var probe = (SiteFactoryProbe)site.CreateInstanceAndUnwrap(typeof(SiteFactoryProbe).Assembly.FullName, typeof(SiteFactoryProbe).FullName);
-                string[] handedOut = probe.HandOut(out string[] problems);
-                Assert.True(problems.Length == 0, string.Join(Environment.NewLine, problems));
-                Assert.Contains("Jallavik.Cms.Content.IContentManager -> Jallavik.Cms.BusinessObjects.Content.Content", handedOut);
-                Assert.Contains("Jallavik.Cms.Organization.IFolderManager -> Jallavik.Cms.BusinessObjects.Organization.FolderManager", handedOut);
-            }
-            finally
-            {
-                // The domain stays until the process ends: objects the factory handed out run
-                // timers, and Mono 6.8 may crash unloading a domain whose timers still run.
-                File.Delete(configFile);
-            }
+            return (T)site.CreateInstanceAndUnwrap(typeof(T).Assembly.FullName, typeof(T).FullName);
         }
     }
 
