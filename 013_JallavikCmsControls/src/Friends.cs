@@ -15,12 +15,9 @@ using System.Collections.Specialized;
 using Jallavik.Cms;
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Controls;
-using Jallavik.Cms.Controls.ToolsMenu;
-using Jallavik.Cms.BusinessObjects.Web.Controls;
-using Jallavik.Cms.Common.EkConstants;
+using static Jallavik.Cms.Common.EkConstants;
 using Jallavik.Cms.API;
 using Jallavik.Cms.DataIO;
-using Jallavik.Cms.Product;
 using Jallavik.Cms.Interfaces.Context;
 using Jallavik.Cms.ToolBar;
 using System.Drawing;
@@ -34,6 +31,8 @@ namespace Jallavik.Cms.Controls
     [ToolboxData("<{0}:Friends runat=server></{0}:Friends>")]
     public class Friends : EkXsltWebPart, ICallbackEventHandler
     {
+        private string _displayxslt = string.Empty;
+        private double cacheIntervalValue;
 
         #region enums
         public enum eDisplayMode
@@ -629,7 +628,7 @@ namespace Jallavik.Cms.Controls
                 {
                     EkWebMenu Mn;
                     string retrunStr;
-                    Mn = Connection.api.CreateToolbarObj();
+                    Mn = (EkWebMenu)Connection.api.CreateToolbarObj();
                     Mn.MenuContent.Append(Html);
                     Mn.ObjectInformation.ObjectTitle = Context.Request.ServerVariables["HTTP_HOST"] + Context.Request.ServerVariables["URL"] + this.ClientID + this.ID;
                     Mn.ObjectInformation.ObjectLanguage = Connection.api.RequestInformationRef.ContentLanguage;
@@ -857,7 +856,7 @@ namespace Jallavik.Cms.Controls
                         Text = Text.Replace("[[authreq]]", _authreq.ToString());
                     }
                 }
-                catch (Jallavik.Cms.Xml.WsDneException)
+                catch (WsDneException)
                 {
                     Text = DesignTimeParse(_ControlName + "[UserID=" + UserID + "]");
                 }

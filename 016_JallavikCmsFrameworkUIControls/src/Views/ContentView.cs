@@ -3,7 +3,6 @@ using System.ComponentModel;
 using System.Web.UI;
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Framework.UI;
-using Jallavik.Cms.Framework.UI.Controller;
 using Jallavik.Cms.Framework.UI.Controls.MVC;
 using Jallavik.Cms.Framework.UI.Controllers;
 using Jallavik.Cms.Framework.UI.Models;
@@ -15,7 +14,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.Views
     /// <summary>
     /// Content view whose designer template list comes from ViewSelect_ContentView.
     /// </summary>
-    public class ContentView : BaseView<IContentController, ContentModel>
+    public class ContentView : MVC.BaseView<IContentController, ContentModel>
     {
         [Bindable(false)]
         [Category("Jallavik")]
