@@ -309,9 +309,9 @@ namespace Jallavik.Cms.Controls
                 // next render.
                 if (!String.IsNullOrEmpty(this.Text))
                 {
-                    if (Cache.Cacheable())
+                    if (this.Cache.Cacheable())
                     {
-                        Cache.PutCache(_identifier, this.Text, this.CacheInterval);
+                        this.Cache.PutCache(_identifier, this.Text, this.CacheInterval);
                     }
                 }
             }
@@ -349,14 +349,14 @@ namespace Jallavik.Cms.Controls
             // MaxNumber and all three query parameter names. Changing any of them selects a
             // different cache entry instead of serving stale markup.
             _identifier = GetIdentifier(this.BoardID.ToString(), this.DisplayMode.ToString(), this.Language.ToString());
-            if (this.RunTime && Cache.Cacheable())
+            if (this.RunTime && this.Cache.Cacheable())
 			{
 				try
 				{
                     // Anything the cache returns that is not a string, or any failure reading it,
                     // leaves Text empty, so ReadAll goes on to query the board again instead of
                     // rendering nothing.
-                    this.Text = (string)Cache.GetCache(_identifier);
+                    this.Text = (string)this.Cache.GetCache(_identifier);
 				}
                 catch
 				{

@@ -678,7 +678,7 @@ namespace Jallavik.Cms.Controls
                         }
                     }
                 }
-                catch(Jallavik.Cms.Common.WsDneException)
+                catch(WsDneException)
                 {
                     this.Text = this.DesignTimeParse("ContentBlock[ID=" + this.DefaultContentID + "]");
                 }

@@ -4,7 +4,6 @@ using System.Drawing.Design;
 using System.ComponentModel;
 using Jallavik.Cms;
 using Jallavik.Cms.Content;
-using Jallavik.Cms.Controls.Explorer;
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Controls;
 using Jallavik.ContentDesigner;

@@ -246,7 +246,7 @@ namespace Jallavik.Cms.Controls
 						Text = DesignTimeParse ("No Items");
 					}
 				}
-				catch (Jallavik.Cms.Exceptions.WsDneException)
+				catch (WsDneException)
 				{
 					Text = DesignTimeParse("Blog Recent Posts - WebService Not Found");
 				}

@@ -167,7 +167,7 @@ namespace Jallavik.Cms.Controls
 						Text = DesignTimeParse ("No Items");
 					}
 				}
-				catch (Jallavik.Cms.Exceptions.WsDneException)
+				catch (WsDneException)
 				{
                     Text = DesignTimeParse("Blog Roll - WebService Not Found");
 				}

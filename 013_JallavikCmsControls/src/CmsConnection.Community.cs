@@ -555,6 +555,16 @@ namespace Jallavik.Cms.Controls
             return contentapi.LoadTaxonomy(ref request);
         }
 
+        public TaxonomyData LoadTaxonomy(ref WorkSpaceGroupRequest request)
+        {
+            return contentapi.LoadTaxonomy(ref request);
+        }
+
+        public TaxonomyData LoadTaxonomy(ref WorkSpaceUserRequest request)
+        {
+            return contentapi.LoadTaxonomy(ref request);
+        }
+
         public long GetTaxonomyIdByPath(string path, int type)
         {
             return contentapi.GetTaxonomyIdByPath(path, (EkEnumeration.TaxonomyItemType)type);

@@ -488,7 +488,7 @@ namespace Jallavik.Cms.Controls
                     // Caching mirrors the read rule in ReadCacheItem: only run time, non-preview,
                     // first page, with a non-null result, a cacheable request and a positive
                     // interval. The interval is in seconds, so 300 keeps the data five minutes.
-                    if ((this.RunTime && !(this.Preview) && _currentPage == 1 && (this._CommunityGroupsDirectory != null) && Cache.Cacheable(false) && (this.CacheInterval > 0)))
+                    if ((this.RunTime && !(this.Preview) && _currentPage == 1 && (this._CommunityGroupsDirectory != null) && this.Cache.Cacheable(false) && (this.CacheInterval > 0)))
                     {
                         System.Collections.Generic.Dictionary<string, object> cacheobj = new System.Collections.Generic.Dictionary<string, object>();
                         cacheobj.Add("this._CommunityGroupsDirectory", this._CommunityGroupsDirectory);

@@ -559,7 +559,7 @@ namespace Jallavik.Cms.Controls
                     base.Text = base.Text.Replace("[[ekapppath]]", _applpath);
                     base.Text = base.Text.Replace("[[ekimgpath]]", _imgpath);
                 }
-                catch (Jallavik.Cms.Controls.WsDneException)
+                catch (WsDneException)
                 {
                     base.Text = DesignTimeParse(_controlname + "[CommunityGroupID=" + DefaultGroupID + "]");
                 }
@@ -688,7 +688,7 @@ namespace Jallavik.Cms.Controls
                     base.Text = base.Text.Replace("[[ekapppath]]", _applpath);
                     base.Text = base.Text.Replace("[[ekimgpath]]", _imgpath);
                 }
-                catch (Jallavik.Cms.Controls.WsDneException)
+                catch (WsDneException)
                 {
                     base.Text = DesignTimeParse(_controlname + "[CommunityGroupID=" + DefaultGroupID + "]");
                 }

@@ -8,7 +8,7 @@ namespace Jallavik.Cms.Controls
     {
         None, Default, Content, HTML, Form, SmartForm, File, Image, Collection, Menu, Metadata, Folder, Folders,
         ListSummary, ListSummaryRecursive, BlogEntries, UseBlogUI, UseAnalyticsUI, Calendar, Poll, Product, Group,
-        Taxonomy, ContentRating, HTML_Editor, Asset, dtAssetConfig, dtTaxonomy, dtFolder
+        Taxonomy, ContentRating, HTML_Editor, Asset, dtAssetConfig, dtTaxonomy, dtFolder, Blog
     }
 
     /// <summary>

@@ -664,7 +664,7 @@ namespace Jallavik.Cms.Controls
                     //Cache data if enabled
                     if ((this.RunTime) && (this.EnablePaging == false) && (this._MessageBoard != null))
                     {
-                        if (Cache.Cacheable(false))
+                        if (this.Cache.Cacheable(false))
                         {
                             Jallavik.Cms.Common.Cache.ApplicationCache.Insert(this._identifier, this._MessageBoard, this.CacheInterval);
                         }
