@@ -1306,7 +1306,7 @@ namespace Jallavik.Cms.Controls
 				{
 					try
 					{
-						ToolBar.EkWebMenu tellaraMenu = Connection.api.CreateToolbarObj();
+						ToolBar.EkWebMenu tellaraMenu = (Jallavik.Cms.ToolBar.EkWebMenu)Connection.api.CreateToolbarObj();
 						tellaraMenu.MenuContent.Append(Html);
 						if (this.SelTaxonomyID != 0)
 						{

@@ -259,7 +259,7 @@ namespace Jallavik.Cms.Controls
 
                     try
                     {
-                        menu = Connection.api.CreateToolbarObj();
+                        menu = (Jallavik.Cms.ToolBar.EkWebMenu)Connection.api.CreateToolbarObj();
                         menu.MenuContent.Append(Html);
                         menu.ObjectInformation.ObjectPath = _BlogID.ToString();
                         // The blog ID is passed as the toolbar's folder ID and object path.

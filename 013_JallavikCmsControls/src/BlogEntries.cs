@@ -1021,7 +1021,7 @@ namespace Jallavik.Cms.Controls
 					try
 					{
 						//  tool bar
-						ToolBar.EkWebMenu e = Connection.api.CreateToolbarObj();
+						ToolBar.EkWebMenu e = (Jallavik.Cms.ToolBar.EkWebMenu)Connection.api.CreateToolbarObj();
 						e.MenuContent.Append(Html);
 
 						e.ObjectInformation.ObjectPath = _displaymode;

@@ -934,7 +934,7 @@ namespace Jallavik.Cms.Controls
                 {
                     if (!(((CommonApiBase)Connection.api).CmsPreview))
                     {
-                        ToolBar.EkWebMenu toolBar = ((CommonApi)Connection.api).CreateToolbarObj();
+                        ToolBar.EkWebMenu toolBar = (Jallavik.Cms.ToolBar.EkWebMenu)((CommonApi)Connection.api).CreateToolbarObj();
                         toolBar.MenuContent.Append(Html);
                         toolBar.ObjectInformation.ObjectTitle = EkItem.Title;
                         try

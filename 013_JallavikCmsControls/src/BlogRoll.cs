@@ -212,7 +212,7 @@ namespace Jallavik.Cms.Controls
 					string outputhtml;
 					try
 					{
-						toolbar = Connection.api.CreateToolbarObj();
+						toolbar = (Jallavik.Cms.ToolBar.EkWebMenu)Connection.api.CreateToolbarObj();
 						toolbar.MenuContent.Append(Html);
 						toolbar.ObjectInformation.ObjectPath = _BlogID.ToString();
 						toolbar.ObjectInformation.FolderId = _BlogID;

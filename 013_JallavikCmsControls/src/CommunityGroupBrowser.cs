@@ -591,7 +591,7 @@ namespace Jallavik.Cms.Controls
                     // The rendered list is placed inside the editing toolbar, titled by host, URL
                     // and control ids so each instance is told apart; if building the toolbar
                     // throws, the plain HTML is used.
-                    EkWebMenu m = Connection.api.CreateToolbarObj();
+                    EkWebMenu m = (Jallavik.Cms.ToolBar.EkWebMenu)Connection.api.CreateToolbarObj();
                     m.MenuContent.Append(Html);
                     m.ObjectInformation.ObjectTitle = Context.Request.ServerVariables["HTTP_HOST"] + Context.Request.ServerVariables["URL"] + ClientID + this.ID;
                     m.ObjectInformation.ObjectLanguage = this.Connection.api.RequestInformationRef.ContentLanguage;

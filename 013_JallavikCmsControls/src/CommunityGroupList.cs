@@ -676,7 +676,7 @@ namespace Jallavik.Cms.Controls
 			{
 				try
 				{
-					webMenu = this.Connection.api.CreateToolbarObj ();
+					webMenu = (Jallavik.Cms.ToolBar.EkWebMenu)this.Connection.api.CreateToolbarObj ();
 					webMenu.MenuContent.Append (Html);
 					webMenu.ObjectInformation.ObjectTitle = Context.Request.ServerVariables["HTTP_HOST"] + Context.Request.ServerVariables["URL"] + this.ClientID + this.ID;
 					webMenu.ObjectInformation.ObjectLanguage = this.Connection.api.RequestInformationRef.ContentLanguage;

@@ -507,7 +507,7 @@ namespace Jallavik.Cms.Controls
 
 			if (RunTime) {
 				try {
-					webmenu = Connection.api.CreateToolbarObj();
+					webmenu = (Jallavik.Cms.ToolBar.EkWebMenu)Connection.api.CreateToolbarObj();
 					webmenu.MenuContent.Append(Html);
 					webmenu.ObjectInformation.ObjectTitle = this.Context.Request.ServerVariables["HTTP_HOST"] + this.Context.Request.ServerVariables["URL"]  + this.ClientID + this.ID;
 					webmenu.ObjectInformation.ObjectLanguage = Connection.api.RequestInformationRef.ContentLanguage;

@@ -878,7 +878,7 @@ namespace Jallavik.Cms.Controls
                 try
                 {
 
-                    Jallavik.Cms.ToolBar.EkWebMenu _menuobj = Connection.api.CreateToolbarObj();
+                    Jallavik.Cms.ToolBar.EkWebMenu _menuobj = (Jallavik.Cms.ToolBar.EkWebMenu)Connection.api.CreateToolbarObj();
                     _menuobj.MenuContent.Append(Html);
                     _menuobj.ObjectInformation.ObjectTitle = (this.Context.Request.ServerVariables["HTTP_HOST"] + this.Context.Request.ServerVariables["URL"] + this.ClientID + this.ID);
                     _menuobj.ObjectInformation.ObjectLanguage = Connection.api.RequestInformationRef.ContentLanguage;
