@@ -414,7 +414,7 @@ namespace Jallavik.Cms.Controls
 			}
 			catch (System.Exception e)
 			{
-				writer.Write(ErrorNotice);
+				writer.Write(this.ErrorNotice);
 				writer.Write(e.ToString());
 			}
 		}

@@ -184,7 +184,7 @@ namespace Jallavik.Cms.Controls
 			{
 				if(this.DesignTime)
 				{
-					writer.Write(ErrorNotice);
+					writer.Write(this.ErrorNotice);
 				}
 				writer.Write(ex.ToString());
 			}

@@ -155,7 +155,7 @@ namespace Jallavik.Cms.Controls
 			{
 				if(this.DesignTime)
 				{
-					writer.Write(ErrorNotice);
+					writer.Write(this.ErrorNotice);
 				}
 				// The exception text is written to the output at run time as well as at design
 				// time.

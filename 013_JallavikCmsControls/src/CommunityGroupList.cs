@@ -760,7 +760,7 @@ namespace Jallavik.Cms.Controls
 			}
 			catch (Exception ex)
 			{
-				writer.Write (ErrorNotice);
+				writer.Write (this.ErrorNotice);
 				writer.Write (ex.ToString ());
 			}
 		}
