@@ -29,7 +29,8 @@ namespace Jallavik.Cms.Controls
         protected string _sitePath;
         protected double _cacheinterval;
         protected double cacheinterval;
-        protected double ah;
+        protected string _DisplayXslt = string.Empty;
+        protected double m_nCacheInterval;
         protected double m_CacheInterval;
         protected double _IntervalSeconds;
         protected bool _IncludeIcons;
