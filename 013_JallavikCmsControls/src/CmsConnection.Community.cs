@@ -54,6 +54,12 @@ namespace Jallavik.Cms.Controls
             get { return contentapi; }
         }
 
+        /// <summary>The current request's information (the forum reads its login redirect).</summary>
+        public Jallavik.Cms.Common.EkRequestInformation RequestInformationRef
+        {
+            get { return api.RequestInformationRef; }
+        }
+
         #region Blogs
 
         public string GetBlogString(long blogId, string uniqueId, int maxNumber, DateTime showDate, bool showRss, string showMode, EkEnumeration.BlogArchiveMode archiveMode, string urlPath, NameValueCollection urlParams, ref Hashtable customParams, int languageId, HtmlHead header, EkEnumeration.BlogStartDateRange dateRange)
