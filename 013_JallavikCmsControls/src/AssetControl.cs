@@ -12,7 +12,6 @@ using Microsoft.Practices.EnterpriseLibrary.Validation;
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Content;
 using Jallavik.Cms.API;
-using Jallavik.Cms.API.Folder;
 
 #endregion
 

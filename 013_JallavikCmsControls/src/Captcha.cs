@@ -18,7 +18,7 @@ namespace Jallavik.Cms.Controls
     DefaultProperty("Text"),
     ToolboxData("<{0}:Captcha runat=server></{0}:Captcha>")
     ]
-    public class Captcha : Jallavik.Cms.Controls.Base.EkWebControl, ICallbackEventHandler
+    public class Captcha : EkWebControl, ICallbackEventHandler
     {
         /// <summary>
         ///  Captcha Text

@@ -16,13 +16,9 @@ namespace Jallavik.Cms.Controls
     using Jallavik.Cms.Common;
     using Jallavik.Cms.Content;
     using Jallavik.Cms.PageBuilder;
-    using Jallavik.Cms.SearchHelper;
     using Jallavik.Cms.Commerce;
-    using Jallavik.Newtonsoft.Json;
-    using Jallavik.Cms.API.Settings;
-    using Settings = Jallavik.Cms.API.Settings;
+    using Newtonsoft.Json;
     using Jallavik.Cms.Organization;
-    using Jallavik.Cms.Framework.Settings.Taxonomy;
     using CType = Jallavik.Cms.Common.EkFunctions;
 
     #region Editor

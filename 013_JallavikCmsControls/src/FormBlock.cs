@@ -15,8 +15,6 @@ using Jallavik.Cms.Content;
 using Jallavik.Cms.Commerce;
 using Jallavik.Cms.Framework.UI;
 using Jallavik.Cms.ToolBar;
-using Jallavik.Cms.Newsletter;
-using Jallavik.Cms.UI.CommonUI.ApiSupport;
 using Microsoft.VisualBasic;
 
 namespace Jallavik.Cms.Controls
@@ -58,10 +56,10 @@ namespace Jallavik.Cms.Controls
         Bindable(true),
         Category("Jallavik"),
         ParenthesizePropertyName(true),
-        Editor(typeof(FormUITypeEditor), typeof(UITypeEditor)),
+        Editor(typeof(PollUITypeEditor), typeof(UITypeEditor)),
         DefaultValue(0),
         Description("The default ID of the Form Block to display."),
-        Web.UI.WebControls.WebParts.Personalizable
+        System.Web.UI.WebControls.WebParts.Personalizable
         ]
         public long DefaultFormID
         {
@@ -86,9 +84,9 @@ namespace Jallavik.Cms.Controls
         Bindable(true),
         Category("Jallavik"),
         DefaultValue("None - Use Default"),
-        TypeConverter(typeof(DynamicFormIDTypeConverter)),
+        TypeConverter(typeof(DynamicContentIDTypeConverter)),
         Description("Gets or sets the QueryString parameter to read a Form ID dynamically - Set to String.Empty if you wish to always display the default FormID (static.)"),
-        Web.UI.WebControls.WebParts.Personalizable
+        System.Web.UI.WebControls.WebParts.Personalizable
         ]
         public string DynamicParameter
         {
@@ -107,7 +105,7 @@ namespace Jallavik.Cms.Controls
         Category("Jallavik"),
         DefaultValue(false),
         Description("Set to true to have this Jallavik Form element to wrap its own Form tags around itself."),
-        Web.UI.WebControls.WebParts.Personalizable
+        System.Web.UI.WebControls.WebParts.Personalizable
         ]
         public bool IncludeTags
         {
@@ -120,7 +118,7 @@ namespace Jallavik.Cms.Controls
         Category("Jallavik"),
         DefaultValue(true),
         Description("Ignored"),
-        Web.UI.WebControls.WebParts.Personalizable,
+        System.Web.UI.WebControls.WebParts.Personalizable,
         Obsolete("To remove form validation, use the editor.")
         ]
         public bool AddValidation
@@ -134,7 +132,7 @@ namespace Jallavik.Cms.Controls
         Browsable(false),
         Category("Jallavik"),
         Description("Set this value to the name of your main runat=server form."),
-        Web.UI.WebControls.WebParts.Personalizable
+        System.Web.UI.WebControls.WebParts.Personalizable
         ]
         public string FormName
         {
@@ -158,7 +156,7 @@ namespace Jallavik.Cms.Controls
             "a control’s data is cached. For example, if you want to cache the " +
             "data for five minutes, you set the CacheInterval property to 300 (three hundred)."),
         DefaultValue(0),
-        Web.UI.WebControls.WebParts.Personalizable
+        System.Web.UI.WebControls.WebParts.Personalizable
         ]
         public virtual double CacheInterval
         {
@@ -228,7 +226,7 @@ namespace Jallavik.Cms.Controls
         Description("WEB PARTS ONLY: Allows a developer to set the starting folder for the personalization/collaboration selection dialog."),
         DefaultValue(0),
         Editor(typeof(DefaultFolderIDUITypeEditor), typeof(UITypeEditor)),
-        Web.UI.WebControls.WebParts.Personalizable
+        System.Web.UI.WebControls.WebParts.Personalizable
         ]
         public long StartingFolderID
         {
@@ -303,7 +301,7 @@ namespace Jallavik.Cms.Controls
         {
             get
             {
-                DynamicFormIDTypeConverter x = new DynamicFormIDTypeConverter();
+                DynamicContentIDTypeConverter x = new DynamicContentIDTypeConverter();
                 System.ComponentModel.TypeConverter.StandardValuesCollection svc = new System.ComponentModel.TypeConverter.StandardValuesCollection(x.GetStandardValues());
                 if (svc[1].ToString() == DynamicParameter.Trim() || DynamicParameter.Trim() == string.Empty)
                 {

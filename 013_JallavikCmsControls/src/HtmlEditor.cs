@@ -13,7 +13,6 @@ namespace Jallavik.Cms.Controls
   using System.ComponentModel;
   using System.ComponentModel.Design;
 
-  using Jallavik.Cms.Controls.Explorer;
   using Jallavik.WebEditorNet2;
 
     /// <summary>Jallavik's proprietary Web editor implemented using an ASP.Net control.</summary>

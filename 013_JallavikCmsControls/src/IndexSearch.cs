@@ -17,10 +17,9 @@ namespace Jallavik.Cms.Controls
     using Jallavik.Cms.Common;
     using Jallavik.Cms.Content;
     using Jallavik.Cms.Search;
-    using Jallavik.Cms.WebSearch.Manager;
     using Jallavik.Cms.WebSearch.SearchData;
     using Jallavik.Cms.WebSearch;
-    using Search.Compatibility;
+    using Jallavik.Cms.Search.Compatibility;
 
     /// <summary>
     ///     Displays a search form and interface for a Smart Form Index Search.

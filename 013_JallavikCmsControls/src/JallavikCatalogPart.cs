@@ -207,7 +207,7 @@ namespace Jallavik.Cms.Controls
             set { _BlogID = value; }
         }
 
-        [TypeConverter(typeof(DynamicFormIDTypeConverter))]
+        [TypeConverter(typeof(DynamicContentIDTypeConverter))]
         [Browsable(true)]
         [DefaultValue("")]
         [Category("Jallavik FormBlock Control")]
@@ -228,7 +228,7 @@ namespace Jallavik.Cms.Controls
             set { m_FormBlockControl = value; }
         }
 
-        [Editor(typeof(FormUITypeEditor), typeof(UITypeEditor))]
+        [Editor(typeof(PollUITypeEditor), typeof(UITypeEditor))]
         [Browsable(true)]
         [DefaultValue(0)]
         [Category("Jallavik FormBlock Control")]

@@ -24,7 +24,7 @@ using Jallavik.Cms.Common;
 using Jallavik.Cms.Controls;
 using Jallavik.Cms.Instrumentation;
 using Jallavik.Cms.WebSearch;
-using Jallavik.Cms.WebSearch.Manager;
+using SearchData = Jallavik.Cms.WebSearch.SearchData;
 using Jallavik.Cms.WebSearch.SearchData;
 using Jallavik.Cms.Search.Compatibility;
 using Jallavik.Cms.Search;
@@ -129,7 +129,7 @@ namespace Jallavik.Cms.Controls
         #region Public members
         private System.Data.DataTable _table;
         private System.Data.DataTable m_suggestedResultTable;
-        private SearchDocumentType _desSearchFor = SearchDocumentType.AllType;
+        private SearchDocumentType _desSearchFor = SearchDocumentType.all;
         private string _resultSummary = "";
         private string _searchCategories = "";
         private string _categoryXml = "";
@@ -741,7 +741,7 @@ namespace Jallavik.Cms.Controls
         /// <summary>
         /// Choose the type of content to search. All - HTML - Documents - Images - Multimedia - Discussion Forums - Tags
         /// </summary>
-        [Bindable(true), Browsable(true), Category("Jallavik"), DefaultValue(SearchDocumentType.AllType), Description("Choose the type of content to search. All - HTML - Documents - Images - Multimedia - Discussion Forums - Tags"),
+        [Bindable(true), Browsable(true), Category("Jallavik"), DefaultValue(SearchDocumentType.all), Description("Choose the type of content to search. All - HTML - Documents - Images - Multimedia - Discussion Forums - Tags"),
         Personalizable(),
         WebBrowsable()
         ]
@@ -762,7 +762,7 @@ namespace Jallavik.Cms.Controls
         /// <summary>
         /// Taxonomy operator used in filtering search results by taxonomy category.
         /// </summary>
-        [Bindable(true), Browsable(true), Category("Jallavik"), DefaultValue(SearchData.TaxCategoryOperator.And), Description("Taxonomy operator used in filtering search results by taxonomy category."),
+        [Bindable(true), Browsable(true), Category("Jallavik"), DefaultValue(SearchData.TaxCategoryOperator.and), Description("Taxonomy operator used in filtering search results by taxonomy category."),
         Personalizable(),
         WebBrowsable()
         ]
@@ -1472,7 +1472,7 @@ namespace Jallavik.Cms.Controls
             {
                 strHTML.Append("<input class=\"basicSearchTerms\" type=\"text\" onkeypress=\"return EkSearch.validateKey(event);\" maxlength=\"" + nMax + "\" size=\"" + nLen + "\" name=\"ecmBasicKeywords\" id=\"ecmBasicKeywords\" value=\"" + ((_autoSearch == true) ? Jallavik.Cms.Common.EkFunctions.HtmlEncode(_tagName).ToString() : string.Empty) + "\" />");
             }
-            if (ShowSearchOptions == true && SearchFor == SearchDocumentType.AllType)
+            if (ShowSearchOptions == true && SearchFor == SearchDocumentType.all)
             {
                 strHTML.Append(GetBasicSearch());
             }
@@ -2254,7 +2254,7 @@ namespace Jallavik.Cms.Controls
                         requestData.PageSize = ResultsPageSize;
                     }
 
-                    if (_desSearchFor != SearchDocumentType.AllType)
+                    if (_desSearchFor != SearchDocumentType.all)
                     {
                         requestData.SearchFor = _desSearchFor;
                     }
@@ -2324,7 +2324,7 @@ namespace Jallavik.Cms.Controls
                     requestData.EnablePaging = true;
                     requestData.GroupBy = "";
                     requestData.SearchText = searchText;
-                    if (TaxonomyOperator == SearchData.TaxCategoryOperator.Or)
+                    if (TaxonomyOperator == SearchData.TaxCategoryOperator.or)
                     {
                         requestData.TaxOperator = SearchData.TaxonomyOperator.OrOperator;
                     }
@@ -2395,7 +2395,7 @@ namespace Jallavik.Cms.Controls
                         request.FolderID = FolderID;
                     if (request.Recursive != Recursive && !Recursive)
                         request.Recursive = Recursive;
-                    if (_desSearchFor != SearchDocumentType.AllType)
+                    if (_desSearchFor != SearchDocumentType.all)
                     {
                         request.SearchFor = _desSearchFor;
                     } 
@@ -2438,7 +2438,7 @@ namespace Jallavik.Cms.Controls
                     request.EnablePaging = true;
                     request.GroupBy = "";
                     request.SearchText = SearchText;
-                    if (TaxonomyOperator == SearchData.TaxCategoryOperator.Or)
+                    if (TaxonomyOperator == SearchData.TaxCategoryOperator.or)
                     {
                         request.TaxOperator = SearchData.TaxonomyOperator.OrOperator;
                     }
@@ -4469,7 +4469,7 @@ namespace Jallavik.Cms.Controls
             SearchFor = (SearchDocumentType)Utils.StringToEnum(typeof(SearchDocumentType), PostBackData["ecmSearchForTypes"].Trim());
             switch (SearchFor)
             {
-                case SearchDocumentType.AllType:
+                case SearchDocumentType.all:
                     BasicSearchType = BasicSearchTypes.Site;
                     break;
                 case SearchDocumentType.HtmlType:

@@ -7,7 +7,7 @@ using System.Web.UI;
 using EPiServer.Profiles.Core;
 using Jallavik.Cms.Controls.ProfileStore;
 using Jallavik.Cms.Instrumentation;
-using Jallavik.Newtonsoft.Json;
+using Newtonsoft.Json;
 using Jallavik.Cms;
 
 namespace Jallavik.Cms.Controls.ProfileStore

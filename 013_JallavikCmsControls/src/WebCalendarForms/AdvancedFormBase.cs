@@ -2,7 +2,7 @@ namespace Jallavik.Cms.Controls.WebCalendarForms
 {
     using System;
 
-    using Telerik.Web.UI;
+    using global::Telerik.Web.UI;
 
     /// <summary>
     /// Base type for the advanced event form user control. AdvancedTemplate casts the loaded

@@ -2,7 +2,7 @@ namespace Jallavik.Cms.Controls.WebCalendarForms
 {
     using System.Web.UI;
 
-    using Telerik.Web.UI;
+    using global::Telerik.Web.UI;
 
     /// <summary>
     /// Same form behaviour as AdvancedTemplate, used when inserting an event.

@@ -4,7 +4,7 @@ namespace Jallavik.Cms.Controls.WebCalendarForms
     using System.Web.UI;
     using System.Collections.Specialized;
 
-    using Telerik.Web.UI;
+    using global::Telerik.Web.UI;
 
     /// <summary>
     /// Loads the advanced form control into a scheduler form container and turns its fields into

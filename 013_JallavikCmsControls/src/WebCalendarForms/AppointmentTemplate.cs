@@ -3,7 +3,7 @@ namespace Jallavik.Cms.Controls.WebCalendarForms
     using System;
     using System.Web.UI;
 
-    using Telerik.Web.UI;
+    using global::Telerik.Web.UI;
 
     using Controls.CalendarProvider;
 
@@ -81,7 +81,7 @@ namespace Jallavik.Cms.Controls.WebCalendarForms
             EventRadScheduleProvider.EventInfo matchingEvent = null;
             // The display's parent must be a SchedulerAppointmentContainer, otherwise this cast
             // throws.
-            Telerik.Web.UI.Appointment appointment = ((SchedulerAppointmentContainer)display.Parent).Appointment;
+            global::Telerik.Web.UI.Appointment appointment = ((SchedulerAppointmentContainer)display.Parent).Appointment;
             
             if (appointment != null && appointment.ID != null && appointment.ID.ToString() != "" )
             {

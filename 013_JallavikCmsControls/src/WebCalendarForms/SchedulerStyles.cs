@@ -1,6 +1,6 @@
 namespace Jallavik.Cms.Controls.WebCalendarForms
 {
-    using Telerik.Web.UI;
+    using global::Telerik.Web.UI;
 
     /// <summary>
     /// CSS class names for the scheduler. The values are matched by stylesheets and client script,
