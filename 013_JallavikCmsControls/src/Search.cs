@@ -16,6 +16,7 @@ namespace Jallavik.Cms.Controls
     using Jallavik.Cms.Common;
     using Jallavik.Cms.WebSearch;
     using CustomSearchItem = Jallavik.Cms.WebSearch.SearchData.MetaData;
+    using SearchData = Jallavik.Cms.WebSearch.SearchData;
 
     /// <summary>
     /// This control is used to Search for Content in the Jallavik Content Management
@@ -1232,30 +1233,39 @@ namespace Jallavik.Cms.Controls
                 ((Jallavik.Cms.CommonApiBase)Connection.api).ContentLanguage = this.m_LangIDBak;
             }
         }
+        /// <summary>The icon of a search hit, by its content type (and asset file).</summary>
+        private string GetContentImage(Jallavik.Cms.Common.SearchContentItem item)
+        {
+            ContentBase content = new ContentBase();
+            content.ContentType = item.ContentType;
+            content.AssetInfo = item.AssetInfo;
+            return GetContentImage(content);
+        }
+
         private Jallavik.Cms.Common.EkEnumeration.SearchOrderBy ConvtSearchOrderBy (SearchOrder orderby)
         {
             switch (orderby)
             {
                 case SearchOrder.DateCreated:
-                    return Jallavik.Cms.Common.EkEnumeration.SearchOrderBy.datecreated;
+                    return Jallavik.Cms.Common.EkEnumeration.SearchOrderBy.DateCreated;
                     
                 case SearchOrder.DateModifed:
-                    return Jallavik.Cms.Common.EkEnumeration.SearchOrderBy.datemodified;
+                    return Jallavik.Cms.Common.EkEnumeration.SearchOrderBy.DateModified;
                     
                 case SearchOrder.Id:
-                    return Jallavik.Cms.Common.EkEnumeration.SearchOrderBy.id;
+                    return Jallavik.Cms.Common.EkEnumeration.SearchOrderBy.Id;
                     
                 case SearchOrder.LastEditorFname:
-                    return Jallavik.Cms.Common.EkEnumeration.SearchOrderBy.lastediterfname;
+                    return Jallavik.Cms.Common.EkEnumeration.SearchOrderBy.LastEditorFname;
 
                 case SearchOrder.LastEditorLname:
-                    return Jallavik.Cms.Common.EkEnumeration.SearchOrderBy.lasteditorlname;
+                    return Jallavik.Cms.Common.EkEnumeration.SearchOrderBy.LastEditorLname;
 
                 case SearchOrder.UserID:
-                    return Jallavik.Cms.Common.EkEnumeration.SearchOrderBy.userid;
+                    return Jallavik.Cms.Common.EkEnumeration.SearchOrderBy.UserId;
 
                 default:
-                    return Jallavik.Cms.Common.EkEnumeration.SearchOrderBy.title;
+                    return Jallavik.Cms.Common.EkEnumeration.SearchOrderBy.Title;
             }
         }          
 
@@ -1386,8 +1396,8 @@ namespace Jallavik.Cms.Controls
             }
             
             searchRequest.MaxNumber = SearchReq.MaxResults;
-            searchRequest.OrderBy = SearchReq.OrderBy;
-            searchRequest.OrderByDirection = SearchReq.OrderDirection;
+            searchRequest.OrderBy = this.ConvtSearchOrderBy(SearchReq.OrderBy);
+            searchRequest.OrderByDirection = (EkEnumeration.OrderByDirection)SearchReq.OrderDirection;
             searchRequest.Recursive = SearchReq.Recursive;
             searchRequest.SearchText = SearchReq.SearchText;
             searchRequest.ItemLanguageID = this.LanguageID;
@@ -1875,19 +1885,19 @@ namespace Jallavik.Cms.Controls
             switch (searchTypes)
             {
                 case Jallavik.Cms.Common.EkEnumeration.SearchTypes.AndWords:
-                    return Jallavik.Cms.WebSearch.SearchData.WebSearchType.And;                    
+                    return Jallavik.Cms.WebSearch.SearchData.WebSearchType.and;                    
                 case Jallavik.Cms.Common.EkEnumeration.SearchTypes.OrWords:
-                    return Jallavik.Cms.WebSearch.SearchData.WebSearchType.Or;                    
+                    return Jallavik.Cms.WebSearch.SearchData.WebSearchType.or;                    
                 case Jallavik.Cms.Common.EkEnumeration.SearchTypes.ExactPhrase:
-                    return Jallavik.Cms.WebSearch.SearchData.WebSearchType.Exact;                    
+                    return Jallavik.Cms.WebSearch.SearchData.WebSearchType.exact;                    
                 case Jallavik.Cms.Common.EkEnumeration.SearchTypes.None:
-                    return Jallavik.Cms.WebSearch.SearchData.WebSearchType.Or;                    
+                    return Jallavik.Cms.WebSearch.SearchData.WebSearchType.or;                    
                 case Jallavik.Cms.Common.EkEnumeration.SearchTypes.BeginsWith:
-                    return Jallavik.Cms.WebSearch.SearchData.WebSearchType.Or;                    
+                    return Jallavik.Cms.WebSearch.SearchData.WebSearchType.or;                    
                 case Jallavik.Cms.Common.EkEnumeration.SearchTypes.EndsWith:
-                    return Jallavik.Cms.WebSearch.SearchData.WebSearchType.And;                    
+                    return Jallavik.Cms.WebSearch.SearchData.WebSearchType.and;                    
                 default:
-                    return Jallavik.Cms.WebSearch.SearchData.WebSearchType.Or;                    
+                    return Jallavik.Cms.WebSearch.SearchData.WebSearchType.or;                    
             }
         }
 

@@ -266,7 +266,6 @@ Public Class EkEnumeration
         [AuthorID] = 12
         [FirstName] = 13
         [LastName] = 14
-        [lastediterfname] = 15
     End Enum
     <Obsolete("New WebSearch API uses Jallavik.Cms.WebSearch.SearchData.WebSearchOrder.")>
     Public Enum WebSearchOrderBy

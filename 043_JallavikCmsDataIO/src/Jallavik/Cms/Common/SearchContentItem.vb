@@ -18,7 +18,7 @@ Namespace Global.Jallavik.Cms.Common
         <XmlElement()> Public DisplayDateCreated As String
         <XmlElement()> Public LastEditorLname As String
         <XmlElement()> Public LastEditorFname As String
-        <XmlElement()> Public DateModified As DateTime
+        <XmlElement()> Public DateModified As Nullable(Of DateTime)
         <XmlElement()> Public DisplayDateModified As String
         <XmlElement()> Public TemplateFileName As String
         <XmlElement()> Public QuickLink As String
