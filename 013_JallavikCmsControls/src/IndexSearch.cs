@@ -89,7 +89,7 @@ namespace Jallavik.Cms.Controls
         private string _categoryXml = "";
 
         private string _taxonomySrchHandler = "EkTaxonomySearch.DoTaxonomySearch();";
-        private Jallavik.Cms.WebSearch.SearchData.TaxonomyOperator _taxonomyOperator = Jallavik.Cms.WebSearch.SearchData.TaxonomyOperator.AND;
+        private Jallavik.Cms.WebSearch.SearchData.TaxonomyOperator _taxonomyOperator = Jallavik.Cms.WebSearch.SearchData.TaxonomyOperator.and;
         private EkAdvanceSearchCol SearchParmCol = new EkAdvanceSearchCol();
         private Hashtable _htResult;
         private EkWebControl.ItemLinkTargets _itemLinkTarget;
@@ -1592,21 +1592,21 @@ namespace Jallavik.Cms.Controls
 
             if (Weighted)
             {
-                sData.IndexSearchOperator = IndexSearchType.OR;
+                sData.IndexSearchOperator = IndexSearchType.or;
             }
             else
             {
-                sData.IndexSearchOperator = IndexSearchType.AND;
+                sData.IndexSearchOperator = IndexSearchType.and;
             }
             sData.XmlConfigID = XmlConfigId;
             sData.IndexSearchFieldList = ConvertSrchColToIndexSearch();
             if (OrderByDirection.ToLower() == "descending")
             {
-                sData.OrderDirection = WebSearchOrderByDirection.DESC;
+                sData.OrderDirection = WebSearchOrderByDirection.Descending;
             }
             else
             {
-                sData.OrderDirection = WebSearchOrderByDirection.ASC;
+                sData.OrderDirection = WebSearchOrderByDirection.Ascending;
             }
 
             if (CustomOrderBy == "")
@@ -1617,7 +1617,7 @@ namespace Jallavik.Cms.Controls
                         sData.OrderBy = WebSearchOrder.Title;
                         break;
                     case "id":
-                        sData.OrderBy = WebSearchOrder.ID;
+                        sData.OrderBy = WebSearchOrder.Id;
                         break;
                     case "date created":
                         sData.OrderBy = WebSearchOrder.DateCreated;
@@ -1626,7 +1626,7 @@ namespace Jallavik.Cms.Controls
                         sData.OrderBy = WebSearchOrder.DateModified;
                         break;
                     default:
-                        sData.OrderBy = WebSearchOrder.Score;
+                        sData.OrderBy = WebSearchOrder.Rank;
                         break;
                 }
             }
@@ -1657,10 +1657,10 @@ namespace Jallavik.Cms.Controls
                         fieldData.DataType = XMLDataType.Boolean;
                         break;
                     case EkEnumeration.XMLDataType.DateTime:
-                        fieldData.DataType = XMLDataType.DateTime;
+                        fieldData.DataType = XMLDataType.Date;
                         break;
                     case EkEnumeration.XMLDataType.List:
-                        fieldData.DataType = XMLDataType.List;
+                        fieldData.DataType = XMLDataType.Selection;
                         break;
                     case EkEnumeration.XMLDataType.Number:
                         fieldData.DataType = XMLDataType.Number;
@@ -1669,7 +1669,7 @@ namespace Jallavik.Cms.Controls
                         fieldData.DataType = XMLDataType.String;
                         break;
                     default:
-                        fieldData.DataType = XMLDataType.ListOfNumber;
+                        fieldData.DataType = XMLDataType.Multiselection;
                         break;
                 }
 
@@ -1682,7 +1682,7 @@ namespace Jallavik.Cms.Controls
                         fieldData.SearchType = XMLSearchRangeType.Contains;
                         break;
                     case EkEnumeration.XMLSearchRangeType.Equal:
-                        fieldData.SearchType = XMLSearchRangeType.Equal;
+                        fieldData.SearchType = XMLSearchRangeType.EqualTo;
                         break;
                     case EkEnumeration.XMLSearchRangeType.False:
                         fieldData.SearchType = XMLSearchRangeType.False;

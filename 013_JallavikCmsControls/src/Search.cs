@@ -1749,13 +1749,13 @@ namespace Jallavik.Cms.Controls
                             switch (customDataItem.SearchType_Compare)
                             {
                                 case EkEnumeration.SearchTypesCompare.AND:
-                                    metaData.DataComparer = SearchData.MetaComparer.And;
+                                    metaData.Operator = SearchData.MetaOperator.and;
                                     break;
                                 case EkEnumeration.SearchTypesCompare.OR:
-                                    metaData.DataComparer = SearchData.MetaComparer.And;
+                                    metaData.Operator = SearchData.MetaOperator.and;
                                     break;
                                 case EkEnumeration.SearchTypesCompare.None:
-                                    metaData.DataComparer = SearchData.MetaComparer.Or;
+                                    metaData.Operator = SearchData.MetaOperator.or;
                                     break;
                                 default:
                                     break;
@@ -1765,22 +1765,22 @@ namespace Jallavik.Cms.Controls
                             switch (customDataItem.SearchType_Text)
                             {
                                 case EkEnumeration.SearchTypes.AndWords:
-                                    metaData.Operator = SearchData.MetaOperator.Equal;
+                                    metaData.DataComparer = SearchData.MetaComparer.equalTo;
                                     break;
                                 case EkEnumeration.SearchTypes.OrWords:
-                                    metaData.Operator = SearchData.MetaOperator.Like;
+                                    metaData.DataComparer = SearchData.MetaComparer.equalTo;
                                     break;
                                 case EkEnumeration.SearchTypes.ExactPhrase:
-                                    metaData.Operator = SearchData.MetaOperator.Like;
+                                    metaData.DataComparer = SearchData.MetaComparer.equalTo;
                                     break;
                                 case EkEnumeration.SearchTypes.BeginsWith:
-                                    metaData.Operator = SearchData.MetaOperator.Like;
+                                    metaData.DataComparer = SearchData.MetaComparer.equalTo;
                                     break;
                                 case EkEnumeration.SearchTypes.None:
-                                    metaData.Operator = SearchData.MetaOperator.Like;
+                                    metaData.DataComparer = SearchData.MetaComparer.equalTo;
                                     break;
                                 case EkEnumeration.SearchTypes.EndsWith:
-                                    metaData.Operator = SearchData.MetaOperator.Like;
+                                    metaData.DataComparer = SearchData.MetaComparer.equalTo;
                                     break;
                             }
 

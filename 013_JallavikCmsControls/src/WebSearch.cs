@@ -121,7 +121,7 @@ namespace Jallavik.Cms.Controls
         private string _markupLanguage = "";
         private string _libnonimgitemsTemplate = "<tr class=\"search_result_{0}row\"><td align=\"left\" valign=\"top\" class=\"search_result_{0}row\">{5}{1}{2}{3}</td> <td align=\"left\" valign=\"top\" class=\"search_result_{0}row\"></td> <td align=\"left\" valign=\"top\" class=\"search_result_{0}row\">{4}</td></tr><tr><td colspan=\"3\" align=\"left\" valign=\"top\" class=\"search_result_{0}row\">  <br />   </td>  </tr>";
 
-        private WebSearchOrder _orderBy = WebSearchOrder.LastEditDate;
+        private WebSearchOrder _orderBy = WebSearchOrder.DateModified;
         private string _CustomOrderBy = "";
 
         #endregion
@@ -2326,11 +2326,11 @@ namespace Jallavik.Cms.Controls
                     requestData.SearchText = searchText;
                     if (TaxonomyOperator == SearchData.TaxCategoryOperator.or)
                     {
-                        requestData.TaxOperator = SearchData.TaxonomyOperator.OrOperator;
+                        requestData.TaxOperator = SearchData.TaxonomyOperator.or;
                     }
                     else
                     {
-                        requestData.TaxOperator = SearchData.TaxonomyOperator.AndOperator;
+                        requestData.TaxOperator = SearchData.TaxonomyOperator.and;
                     }
                     if (OrderDirection.ToLower() == ((WebSearchOrderByDirection)WebSearchOrderByDirection.Ascending).ToString().ToLower() ||
                         OrderDirection.ToLower() == "asc")
@@ -2349,7 +2349,7 @@ namespace Jallavik.Cms.Controls
                     SearchConverter sc = new SearchConverter();
                     KeywordSearchCriteria searchCriteria = sc.Convert(requestData, advancedUIQueries);
                     Jallavik.Cms.Search.SearchResponseData searchResponseData = Jallavik.Cms.ObjectFactory.GetSearchManager().Search(searchCriteria);
-                    _table = sc.ConvertDataTable(searchResponseData, SearchData.SearchForType.Default);
+                    _table = sc.ConvertDataTable(searchResponseData, SearchData.SearchForType.Content);
                     m_suggestedResultTable = sc.ConvertSuggestResultsDataTable(searchResponseData.SuggestedResults);
                     
                     _resultCount = searchResponseData.PagingInfo.TotalRecords;
@@ -2440,16 +2440,16 @@ namespace Jallavik.Cms.Controls
                     request.SearchText = SearchText;
                     if (TaxonomyOperator == SearchData.TaxCategoryOperator.or)
                     {
-                        request.TaxOperator = SearchData.TaxonomyOperator.OrOperator;
+                        request.TaxOperator = SearchData.TaxonomyOperator.or;
                     }
                     else
                     {
-                        request.TaxOperator = SearchData.TaxonomyOperator.AndOperator;
+                        request.TaxOperator = SearchData.TaxonomyOperator.and;
                     }
                     SearchConverter sc = new SearchConverter();
                     KeywordSearchCriteria searchCriteria = sc.Convert(request);
                     Jallavik.Cms.Search.SearchResponseData searchResponseData = Jallavik.Cms.ObjectFactory.GetSearchManager().Search(searchCriteria);
-                    _table = sc.ConvertDataTable(searchResponseData, SearchData.SearchForType.Default);
+                    _table = sc.ConvertDataTable(searchResponseData, SearchData.SearchForType.Content);
                     m_suggestedResultTable = sc.ConvertSuggestResultsDataTable(searchResponseData.SuggestedResults);
                     _resultCount = searchResponseData.PagingInfo.TotalRecords;
                     TimeTaken = (DateTime.UtcNow - dt).TotalSeconds;
@@ -3360,7 +3360,7 @@ namespace Jallavik.Cms.Controls
                                 encLink = _table.Rows[rowIndex]["Path"].ToString().ToLower().Replace(this.Page.Server.MapPath("/").ToLower(), "/").Replace("\\", "/").Replace(".txt", "");
                             }
                             
-                            if (_searchFor == WebSearchFor.Images.ToString())
+                            if (_searchFor == WebSearchFor.images.ToString())
                             {                              
                                 string [] authArr = _table.Rows[rowIndex]["DocLastAuthor"].ToString().Split(' ');
                                 string fname = authArr[0];
@@ -3474,7 +3474,7 @@ namespace Jallavik.Cms.Controls
                         }
                         else
                         {
-                            if (_searchFor == WebSearchFor.Images.ToString())
+                            if (_searchFor == WebSearchFor.images.ToString())
                             {
                                 outputText = MakeImageTemplateForResults(rowIndex);
                                 strData += string.Format(outputText,
@@ -3553,7 +3553,7 @@ namespace Jallavik.Cms.Controls
             if (MarkupLanguage.Length > 0)
             {                
                 string strTemp = "";
-                if (_searchFor == WebSearchFor.Images.ToString())
+                if (_searchFor == WebSearchFor.images.ToString())
                 {
                     strTemp = string.Format(_markupdata.View[1].OuterHtml, new object[] {StartCount.ToString(), 
                                                         EndCount.ToString(), 
@@ -3868,8 +3868,8 @@ namespace Jallavik.Cms.Controls
                             if (_tagName.Length > 0)
                             {
                                 _autoSearch = true;
-                                _desSearchFor = SearchDocumentType.Tags;
-                                defaultSearchFor = SearchDocumentType.Tags.ToString();
+                                _desSearchFor = SearchDocumentType.tags;
+                                defaultSearchFor = SearchDocumentType.tags.ToString();
                             }
                         }
                         else if (HttpContext.Current.Request.QueryString["searchtext"] != null)
@@ -4472,22 +4472,22 @@ namespace Jallavik.Cms.Controls
                 case SearchDocumentType.all:
                     BasicSearchType = BasicSearchTypes.Site;
                     break;
-                case SearchDocumentType.HtmlType:
+                case SearchDocumentType.html:
                     BasicSearchType = BasicSearchTypes.HTML;
                     break;
-                case SearchDocumentType.DocumentsType:
+                case SearchDocumentType.documents:
                     BasicSearchType = BasicSearchTypes.Documents;
                     break;
-                case SearchDocumentType.ImagesType:
+                case SearchDocumentType.images:
                     BasicSearchType = BasicSearchTypes.Images;
                     break;
-                case SearchDocumentType.MultimediaType:
+                case SearchDocumentType.multiMedia:
                     BasicSearchType = BasicSearchTypes.Multimedia;
                     break;
-                case SearchDocumentType.Tags:
+                case SearchDocumentType.tags:
                     BasicSearchType = BasicSearchTypes.Tags;
                     break;
-                case SearchDocumentType.PageBuilder:
+                case SearchDocumentType.pageBuilder:
                     BasicSearchType = BasicSearchTypes.PageBuilder;
                     break;
                 default:

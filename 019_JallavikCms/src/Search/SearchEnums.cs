@@ -54,6 +54,11 @@ namespace Jallavik.Cms.Search
 		Include = ImplicitAnd,
 		FreeText = ImplicitAnd,
 		Or = ImplicitOr,
+		/// <summary>
+		/// A keyword with a trailing wildcard (WebSearch's author search): the terms as given, the
+		/// wildcard kept in them.
+		/// </summary>
+		SearchStartsWith = ImplicitAnd,
 	}
 
 	/// <summary>
