@@ -20,7 +20,7 @@ namespace Jallavik.Cms.Controls
 	public class AnalyticsTracker : EkWebControl
 	{
         #region Member
-        private ConfigOrBool _EnableAnalytics = null;
+        private ConfigOrBool _EnableAnalytics = ConfigOrBool.ConfigSpecified;
         private long _DefaultContentID = 0;
         private string _DynamicParameter = "id";
         private bool _HasAnalyticsFeatures = false;
@@ -404,7 +404,7 @@ namespace Jallavik.Cms.Controls
             {
                 try
                 {
-                    ToolBar.EkWebMenu menu = Connection.api.CreateToolbarObj();
+                    ToolBar.EkWebMenu menu = (ToolBar.EkWebMenu)Connection.api.CreateToolbarObj();
                     menu.MenuContent.Append(Html);
                     menu.ObjectInformation.ObjectTitle = this.Page.Request.Path;
                     menu.ObjectInformation.ObjectLanguage = Connection.api.RequestInformationRef.ContentLanguage;

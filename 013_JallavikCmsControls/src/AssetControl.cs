@@ -373,9 +373,9 @@ namespace Jallavik.Cms.Controls
         // Assets can't be added to blog or forum folders.
         bool IsBlogOrForum()
         {
-            return folder_data.FolderType == (int)FolderType.Blog ||
-                folder_data.FolderType == (int)FolderType.ForumGroup ||
-                folder_data.FolderType == (int)FolderType.ForumThread;
+            return folder_data.FolderType == (int)EkEnumeration.FolderType.Blog ||
+                folder_data.FolderType == (int)EkEnumeration.FolderType.ForumGroup ||
+                folder_data.FolderType == (int)EkEnumeration.FolderType.ForumThread;
         }
 
         #endregion

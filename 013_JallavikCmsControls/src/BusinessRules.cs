@@ -336,7 +336,7 @@ namespace Jallavik.Cms.Controls
 				{
 					try
 					{
-						EkWebMenu oTool = this.Connection.api.CreateToolbarObj();
+						EkWebMenu oTool = (EkWebMenu)this.Connection.api.CreateToolbarObj();
 						origLength = Html.Length;
 
 						oTool.MenuContent.Append(Html);

@@ -112,5 +112,11 @@ namespace Jallavik.Cms.Controls
             ruleSet.LoadRuleSetbyString(identifier);
             return ruleSet;
         }
+
+        /// <summary>The library entry of a content item (a search hit that is a library item).</summary>
+        public LibraryData GetLibraryDataByContentID(long contentId)
+        {
+            return contentapi.GetLibraryItemByContentID(contentId);
+        }
     }
 }

@@ -7,6 +7,7 @@ namespace Jallavik.Cms.Controls
     public enum DisplayType
     {
         None, Default, Content, HTML, Form, SmartForm, File, Image, Collection, Menu, Metadata, Folder, Folders,
+        BusinessRules,
         ListSummary, ListSummaryRecursive, BlogEntries, UseBlogUI, UseAnalyticsUI, Calendar, Poll, Product, Group,
         Taxonomy, ContentRating, HTML_Editor, Asset, dtAssetConfig, dtTaxonomy, dtFolder
     }

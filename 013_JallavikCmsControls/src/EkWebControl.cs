@@ -60,7 +60,8 @@ namespace Jallavik.Cms.Controls
             _self,
             _top,
             _blank,
-            _parent
+            _parent,
+            none
         }
 
         public enum Level

@@ -746,7 +746,7 @@ namespace Jallavik.Cms.Controls
                     {
                         if (!Connection.api.CmsPreview)
                         {
-                            Jallavik.Cms.ToolBar.EkWebMenu menu = Connection.api.CreateToolbarObj();
+                            Jallavik.Cms.ToolBar.EkWebMenu menu = (Jallavik.Cms.ToolBar.EkWebMenu)Connection.api.CreateToolbarObj();
                             menu.MenuContent.Append( Html );
                             Jallavik.Cms.ToolBar.EkWebMenuObjInfo menuObjInfo = menu.ObjectInformation;
                             menuObjInfo.ObjectTitle = EkItem.Title;
@@ -1122,7 +1122,7 @@ namespace Jallavik.Cms.Controls
 
             // CSS
             Jallavik.Cms.Framework.UI.CssResolver
-                .Create(Connection.api.AppPath + "csslib/contentdesigner/jallavik.smartform.css", BrowserTarget.Standards, "")
+                .Create(Connection.api.AppPath + "csslib/contentdesigner/jallavik.smartform.css", BrowserTarget.All, "")
                 .Register(this, true);
             Jallavik.Cms.Framework.UI.CssResolver
                 .Create(Connection.api.AppPath + "csslib/contentdesigner/jallavik.smartform.ie7.css", BrowserTarget.IE7, "")

@@ -411,7 +411,7 @@ namespace Jallavik.Cms.Controls
                 {
                     try
                     {
-                        Jallavik.Cms.ToolBar.EkWebMenu MyJallavikMenu = Connection.api.CreateToolbarObj();
+                        Jallavik.Cms.ToolBar.EkWebMenu MyJallavikMenu = (Jallavik.Cms.ToolBar.EkWebMenu)Connection.api.CreateToolbarObj();
                         MyJallavikMenu.MenuContent.Append(Html);
                         MyJallavikMenu.ObjectInformation.ObjectTitle = _EkItem.Title;
                         MyJallavikMenu.ObjectInformation.ObjectLanguage = Connection.api.RequestInformationRef.ContentLanguage;

@@ -954,7 +954,7 @@ namespace Jallavik.Cms.Controls
                 ISearchManager searchManager = ObjectFactory.GetSearchManager();
                 Jallavik.Cms.WebSearch.SearchData.SearchForType indexResultType = Jallavik.Cms.WebSearch.SearchData.SearchForType.Content;
 
-                SearchResponseData searchResponse;
+                Jallavik.Cms.Search.SearchResponseData searchResponse;
                 DataTable dataTable = null;
                 int records = 0;
                 if (this.ShowCategories)

@@ -110,7 +110,7 @@ namespace Jallavik.Cms.Controls
                 // Test to see if it is a valid family name
                 if (familyName != null)
                 {
-                    Font font = new Font(this.familyName, 12);
+                    System.Drawing.Font font = new System.Drawing.Font(this.familyName, 12);
                     this.familyName = familyName;
                     font.Dispose();
                 }
@@ -149,12 +149,12 @@ namespace Jallavik.Cms.Controls
             // Starts one above the image height and steps down by one. For example, height 50
             // tries 50, 49 and so on until the measured text width fits.
             float fontSize = rect.Height + 1;
-            Font font;
+            System.Drawing.Font font;
             // adjust the font size until the text fits within the image
             do
             {
                 fontSize--;
-                font = new Font(
+                font = new System.Drawing.Font(
                     familyName, fontSize, FontStyle.Bold);
                 size = g.MeasureString(text, font);
             } while (size.Width > rect.Width);

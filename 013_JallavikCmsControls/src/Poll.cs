@@ -203,7 +203,7 @@ namespace Jallavik.Cms.Controls
       {
         if (!Connection.api.CmsPreview)
         {
-          EkWebMenu menuObj = Connection.api.CreateToolbarObj();
+          EkWebMenu menuObj = (EkWebMenu)Connection.api.CreateToolbarObj();
           menuObj.MenuContent.Append(Html);
           EkWebMenuObjInfo menuObjInfo = menuObj.ObjectInformation;
           menuObjInfo.ObjectTitle = formData.Title;

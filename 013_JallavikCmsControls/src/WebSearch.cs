@@ -1570,7 +1570,7 @@ namespace Jallavik.Cms.Controls
             string Link = "";
             if (isLibraryItem)
             {
-                LibraryData DC = ae.GetLibraryDataByContentID(contentId);
+                LibraryData DC = Connection.GetLibraryDataByContentID(contentId);
                 if (DC != null)
                     Link = _appPath + "library.aspx?action=ViewLibraryItem&id=" + DC.Id + "&parent_id=" + DC.ParentId + "&folder=" + DC.ParentId + "&backpage=history";
                 else
@@ -2160,13 +2160,13 @@ namespace Jallavik.Cms.Controls
             int val = 0;
             bool isValueCheck = false;
             string FinalVal;
-            for (int i = 0; i < Query.operators.Length; i++)
+            for (int i = 0; i < CiQuery.operators.Length; i++)
             {
-                int index = propVal.IndexOf(Query.operators[i]);
+                int index = propVal.IndexOf(CiQuery.operators[i]);
                 if (index >= 0)
                 {
                     propVal = propVal.Replace("\"", "");
-                    FinalVal = propVal.Substring(index + Query.operators[i].Length);
+                    FinalVal = propVal.Substring(index + CiQuery.operators[i].Length);
                     if (FinalVal.IndexOf("K", 0, StringComparison.InvariantCultureIgnoreCase) >= 0)
                     {
                         FinalVal = FinalVal.Replace("K", "");
@@ -2178,7 +2178,7 @@ namespace Jallavik.Cms.Controls
                         }
                     }
                     isValueCheck = true;
-                    propVal = propVal.Substring(0, index + Query.operators[i].Length) + " " + FinalVal;
+                    propVal = propVal.Substring(0, index + CiQuery.operators[i].Length) + " " + FinalVal;
                     return true;
                 }
             }

@@ -43,7 +43,7 @@ namespace Jallavik.Cms.WebSearch
         /// <summary>
         /// Supported operators for CI
         /// </summary>
-        private static string[] operators = { ">", ">=", ">=", "=", "<", "<=", "!=" };
+        public static string[] operators = { ">", ">=", ">=", "=", "<", "<=", "!=" };
 
         /// <summary>
         /// The database colums we need.
