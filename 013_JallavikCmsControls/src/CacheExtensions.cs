@@ -9,14 +9,14 @@ namespace Jallavik.Cms.Controls
     /// </summary>
     internal static class CacheExtensions
     {
-        public static object Add(this Cache cache, string key, object value)
+        public static object Add(this System.Web.Caching.Cache cache, string key, object value)
         {
-            return cache.Add(key, value, null, Cache.NoAbsoluteExpiration, Cache.NoSlidingExpiration, CacheItemPriority.Normal, null);
+            return cache.Add(key, value, null, System.Web.Caching.Cache.NoAbsoluteExpiration, System.Web.Caching.Cache.NoSlidingExpiration, CacheItemPriority.Normal, null);
         }
 
-        public static object Add(this Cache cache, string key, object value, TimeSpan lifetime)
+        public static object Add(this System.Web.Caching.Cache cache, string key, object value, TimeSpan lifetime)
         {
-            return cache.Add(key, value, null, DateTime.UtcNow.Add(lifetime), Cache.NoSlidingExpiration, CacheItemPriority.Normal, null);
+            return cache.Add(key, value, null, DateTime.UtcNow.Add(lifetime), System.Web.Caching.Cache.NoSlidingExpiration, CacheItemPriority.Normal, null);
         }
     }
 }
