@@ -374,8 +374,8 @@ namespace Jallavik.Cms.Controls
         bool IsBlogOrForum()
         {
             return folder_data.FolderType == (int)EkEnumeration.FolderType.Blog ||
-                folder_data.FolderType == (int)EkEnumeration.FolderType.ForumGroup ||
-                folder_data.FolderType == (int)EkEnumeration.FolderType.ForumThread;
+                folder_data.FolderType == (int)EkEnumeration.FolderType.DiscussionBoard ||
+                folder_data.FolderType == (int)EkEnumeration.FolderType.DiscussionForum;
         }
 
         #endregion

@@ -15,6 +15,7 @@ using Jallavik.Cms.Content;
 using Jallavik.Cms.Commerce;
 using Jallavik.Cms.Framework.UI;
 using Jallavik.Cms.ToolBar;
+using ContentResult = Jallavik.Cms.UI.CommonUI.ApiSupport.ContentResult;
 using Microsoft.VisualBasic;
 
 namespace Jallavik.Cms.Controls
