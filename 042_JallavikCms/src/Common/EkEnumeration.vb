@@ -1652,8 +1652,8 @@ Public Class EkEnumeration
         AlphaNumeric = 3
         ' Members other parts use (numbers follow the last one above unless a member names its like)
         [Hybrid] = 4
-        [NumbersOnly] = 5
-        [AlphaOnly] = 6
+        [NumbersOnly] = Numeric
+        [AlphaOnly] = Alphabet
     End Enum
 #End Region
 
