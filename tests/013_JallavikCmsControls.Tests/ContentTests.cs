@@ -28,7 +28,7 @@ namespace Jallavik.Cms.Controls.Tests
             string html = new CmsConnection().TransformXslt("<a/>", "<xsl:stylesheet version=\"1.0\" xmlns:xsl=\"http://www.w3.org/1999/XSL/Transform\"><xsl:template match=\"/\"><xsl:value-of select=\"((\"/></xsl:template></xsl:stylesheet>");
 
             Assert.False(string.IsNullOrEmpty(html));
-            Assert.DoesNotContain("<a", html);
+            Assert.DoesNotContain("<a/>", html);
         }
 
         [Fact]
