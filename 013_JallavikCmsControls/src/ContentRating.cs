@@ -8,8 +8,7 @@ namespace Jallavik.Cms.Controls
 
     using Jallavik.Cms;
     using Jallavik.Cms.API;
-    using Jallavik.Cms.ContentAPI;
-    using Jallavik.Cms.Controls.Explorer;
+    using static Jallavik.Cms.ContentAPI;
     using Jallavik.Cms.API.Content;
     using Jallavik.Cms.Common;
     using Jallavik.Cms.ToolBar;
@@ -511,7 +510,7 @@ namespace Jallavik.Cms.Controls
             {
                 try
                 {
-                    EkWebMenu _webMenu = Connection.api.CreateToolbarObj();
+                    EkWebMenu _webMenu = (EkWebMenu)Connection.api.CreateToolbarObj();
 
                     _webMenu.MenuContent.Append(Html);
                     // The title joins host, URL path, ClientID and ID with no separator, so it

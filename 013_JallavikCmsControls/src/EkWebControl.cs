@@ -1006,7 +1006,7 @@ namespace Jallavik.Cms.Controls
             return true;
         }
 
-        protected void SetDirty()
+        protected internal void SetDirty()
         {
             Text = string.Empty;
             Dirty = true;
