@@ -12,7 +12,6 @@ using Microsoft.Practices.EnterpriseLibrary.Validation;
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Content;
 using Jallavik.Cms.API;
-using Jallavik.Cms.API.Folder;
 
 #endregion
 
@@ -374,9 +373,9 @@ namespace Jallavik.Cms.Controls
         // Assets can't be added to blog or forum folders.
         bool IsBlogOrForum()
         {
-            return folder_data.FolderType == (int)FolderType.Blog ||
-                folder_data.FolderType == (int)FolderType.ForumGroup ||
-                folder_data.FolderType == (int)FolderType.ForumThread;
+            return folder_data.FolderType == (int)EkEnumeration.FolderType.Blog ||
+                folder_data.FolderType == (int)EkEnumeration.FolderType.DiscussionBoard ||
+                folder_data.FolderType == (int)EkEnumeration.FolderType.DiscussionForum;
         }
 
         #endregion

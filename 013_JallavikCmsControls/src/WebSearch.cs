@@ -24,7 +24,7 @@ using Jallavik.Cms.Common;
 using Jallavik.Cms.Controls;
 using Jallavik.Cms.Instrumentation;
 using Jallavik.Cms.WebSearch;
-using Jallavik.Cms.WebSearch.Manager;
+using SearchData = Jallavik.Cms.WebSearch.SearchData;
 using Jallavik.Cms.WebSearch.SearchData;
 using Jallavik.Cms.Search.Compatibility;
 using Jallavik.Cms.Search;
@@ -121,7 +121,7 @@ namespace Jallavik.Cms.Controls
         private string _markupLanguage = "";
         private string _libnonimgitemsTemplate = "<tr class=\"search_result_{0}row\"><td align=\"left\" valign=\"top\" class=\"search_result_{0}row\">{5}{1}{2}{3}</td> <td align=\"left\" valign=\"top\" class=\"search_result_{0}row\"></td> <td align=\"left\" valign=\"top\" class=\"search_result_{0}row\">{4}</td></tr><tr><td colspan=\"3\" align=\"left\" valign=\"top\" class=\"search_result_{0}row\">  <br />   </td>  </tr>";
 
-        private WebSearchOrder _orderBy = WebSearchOrder.LastEditDate;
+        private WebSearchOrder _orderBy = WebSearchOrder.DateModified;
         private string _CustomOrderBy = "";
 
         #endregion
@@ -129,7 +129,7 @@ namespace Jallavik.Cms.Controls
         #region Public members
         private System.Data.DataTable _table;
         private System.Data.DataTable m_suggestedResultTable;
-        private SearchDocumentType _desSearchFor = SearchDocumentType.AllType;
+        private SearchDocumentType _desSearchFor = SearchDocumentType.all;
         private string _resultSummary = "";
         private string _searchCategories = "";
         private string _categoryXml = "";
@@ -741,7 +741,7 @@ namespace Jallavik.Cms.Controls
         /// <summary>
         /// Choose the type of content to search. All - HTML - Documents - Images - Multimedia - Discussion Forums - Tags
         /// </summary>
-        [Bindable(true), Browsable(true), Category("Jallavik"), DefaultValue(SearchDocumentType.AllType), Description("Choose the type of content to search. All - HTML - Documents - Images - Multimedia - Discussion Forums - Tags"),
+        [Bindable(true), Browsable(true), Category("Jallavik"), DefaultValue(SearchDocumentType.all), Description("Choose the type of content to search. All - HTML - Documents - Images - Multimedia - Discussion Forums - Tags"),
         Personalizable(),
         WebBrowsable()
         ]
@@ -762,7 +762,7 @@ namespace Jallavik.Cms.Controls
         /// <summary>
         /// Taxonomy operator used in filtering search results by taxonomy category.
         /// </summary>
-        [Bindable(true), Browsable(true), Category("Jallavik"), DefaultValue(SearchData.TaxCategoryOperator.And), Description("Taxonomy operator used in filtering search results by taxonomy category."),
+        [Bindable(true), Browsable(true), Category("Jallavik"), DefaultValue(SearchData.TaxCategoryOperator.and), Description("Taxonomy operator used in filtering search results by taxonomy category."),
         Personalizable(),
         WebBrowsable()
         ]
@@ -1472,7 +1472,7 @@ namespace Jallavik.Cms.Controls
             {
                 strHTML.Append("<input class=\"basicSearchTerms\" type=\"text\" onkeypress=\"return EkSearch.validateKey(event);\" maxlength=\"" + nMax + "\" size=\"" + nLen + "\" name=\"ecmBasicKeywords\" id=\"ecmBasicKeywords\" value=\"" + ((_autoSearch == true) ? Jallavik.Cms.Common.EkFunctions.HtmlEncode(_tagName).ToString() : string.Empty) + "\" />");
             }
-            if (ShowSearchOptions == true && SearchFor == SearchDocumentType.AllType)
+            if (ShowSearchOptions == true && SearchFor == SearchDocumentType.all)
             {
                 strHTML.Append(GetBasicSearch());
             }
@@ -1570,7 +1570,7 @@ namespace Jallavik.Cms.Controls
             string Link = "";
             if (isLibraryItem)
             {
-                LibraryData DC = ae.GetLibraryDataByContentID(contentId);
+                LibraryData DC = Connection.GetLibraryDataByContentID(contentId);
                 if (DC != null)
                     Link = _appPath + "library.aspx?action=ViewLibraryItem&id=" + DC.Id + "&parent_id=" + DC.ParentId + "&folder=" + DC.ParentId + "&backpage=history";
                 else
@@ -2160,13 +2160,13 @@ namespace Jallavik.Cms.Controls
             int val = 0;
             bool isValueCheck = false;
             string FinalVal;
-            for (int i = 0; i < Query.operators.Length; i++)
+            for (int i = 0; i < CiQuery.operators.Length; i++)
             {
-                int index = propVal.IndexOf(Query.operators[i]);
+                int index = propVal.IndexOf(CiQuery.operators[i]);
                 if (index >= 0)
                 {
                     propVal = propVal.Replace("\"", "");
-                    FinalVal = propVal.Substring(index + Query.operators[i].Length);
+                    FinalVal = propVal.Substring(index + CiQuery.operators[i].Length);
                     if (FinalVal.IndexOf("K", 0, StringComparison.InvariantCultureIgnoreCase) >= 0)
                     {
                         FinalVal = FinalVal.Replace("K", "");
@@ -2178,7 +2178,7 @@ namespace Jallavik.Cms.Controls
                         }
                     }
                     isValueCheck = true;
-                    propVal = propVal.Substring(0, index + Query.operators[i].Length) + " " + FinalVal;
+                    propVal = propVal.Substring(0, index + CiQuery.operators[i].Length) + " " + FinalVal;
                     return true;
                 }
             }
@@ -2254,7 +2254,7 @@ namespace Jallavik.Cms.Controls
                         requestData.PageSize = ResultsPageSize;
                     }
 
-                    if (_desSearchFor != SearchDocumentType.AllType)
+                    if (_desSearchFor != SearchDocumentType.all)
                     {
                         requestData.SearchFor = _desSearchFor;
                     }
@@ -2324,13 +2324,13 @@ namespace Jallavik.Cms.Controls
                     requestData.EnablePaging = true;
                     requestData.GroupBy = "";
                     requestData.SearchText = searchText;
-                    if (TaxonomyOperator == SearchData.TaxCategoryOperator.Or)
+                    if (TaxonomyOperator == SearchData.TaxCategoryOperator.or)
                     {
-                        requestData.TaxOperator = SearchData.TaxonomyOperator.OrOperator;
+                        requestData.TaxOperator = SearchData.TaxonomyOperator.or;
                     }
                     else
                     {
-                        requestData.TaxOperator = SearchData.TaxonomyOperator.AndOperator;
+                        requestData.TaxOperator = SearchData.TaxonomyOperator.and;
                     }
                     if (OrderDirection.ToLower() == ((WebSearchOrderByDirection)WebSearchOrderByDirection.Ascending).ToString().ToLower() ||
                         OrderDirection.ToLower() == "asc")
@@ -2349,7 +2349,7 @@ namespace Jallavik.Cms.Controls
                     SearchConverter sc = new SearchConverter();
                     KeywordSearchCriteria searchCriteria = sc.Convert(requestData, advancedUIQueries);
                     Jallavik.Cms.Search.SearchResponseData searchResponseData = Jallavik.Cms.ObjectFactory.GetSearchManager().Search(searchCriteria);
-                    _table = sc.ConvertDataTable(searchResponseData, SearchData.SearchForType.Default);
+                    _table = sc.ConvertDataTable(searchResponseData, SearchData.SearchForType.Content);
                     m_suggestedResultTable = sc.ConvertSuggestResultsDataTable(searchResponseData.SuggestedResults);
                     
                     _resultCount = searchResponseData.PagingInfo.TotalRecords;
@@ -2395,7 +2395,7 @@ namespace Jallavik.Cms.Controls
                         request.FolderID = FolderID;
                     if (request.Recursive != Recursive && !Recursive)
                         request.Recursive = Recursive;
-                    if (_desSearchFor != SearchDocumentType.AllType)
+                    if (_desSearchFor != SearchDocumentType.all)
                     {
                         request.SearchFor = _desSearchFor;
                     } 
@@ -2438,18 +2438,18 @@ namespace Jallavik.Cms.Controls
                     request.EnablePaging = true;
                     request.GroupBy = "";
                     request.SearchText = SearchText;
-                    if (TaxonomyOperator == SearchData.TaxCategoryOperator.Or)
+                    if (TaxonomyOperator == SearchData.TaxCategoryOperator.or)
                     {
-                        request.TaxOperator = SearchData.TaxonomyOperator.OrOperator;
+                        request.TaxOperator = SearchData.TaxonomyOperator.or;
                     }
                     else
                     {
-                        request.TaxOperator = SearchData.TaxonomyOperator.AndOperator;
+                        request.TaxOperator = SearchData.TaxonomyOperator.and;
                     }
                     SearchConverter sc = new SearchConverter();
                     KeywordSearchCriteria searchCriteria = sc.Convert(request);
                     Jallavik.Cms.Search.SearchResponseData searchResponseData = Jallavik.Cms.ObjectFactory.GetSearchManager().Search(searchCriteria);
-                    _table = sc.ConvertDataTable(searchResponseData, SearchData.SearchForType.Default);
+                    _table = sc.ConvertDataTable(searchResponseData, SearchData.SearchForType.Content);
                     m_suggestedResultTable = sc.ConvertSuggestResultsDataTable(searchResponseData.SuggestedResults);
                     _resultCount = searchResponseData.PagingInfo.TotalRecords;
                     TimeTaken = (DateTime.UtcNow - dt).TotalSeconds;
@@ -3360,7 +3360,7 @@ namespace Jallavik.Cms.Controls
                                 encLink = _table.Rows[rowIndex]["Path"].ToString().ToLower().Replace(this.Page.Server.MapPath("/").ToLower(), "/").Replace("\\", "/").Replace(".txt", "");
                             }
                             
-                            if (_searchFor == WebSearchFor.Images.ToString())
+                            if (_searchFor == WebSearchFor.images.ToString())
                             {                              
                                 string [] authArr = _table.Rows[rowIndex]["DocLastAuthor"].ToString().Split(' ');
                                 string fname = authArr[0];
@@ -3474,7 +3474,7 @@ namespace Jallavik.Cms.Controls
                         }
                         else
                         {
-                            if (_searchFor == WebSearchFor.Images.ToString())
+                            if (_searchFor == WebSearchFor.images.ToString())
                             {
                                 outputText = MakeImageTemplateForResults(rowIndex);
                                 strData += string.Format(outputText,
@@ -3553,7 +3553,7 @@ namespace Jallavik.Cms.Controls
             if (MarkupLanguage.Length > 0)
             {                
                 string strTemp = "";
-                if (_searchFor == WebSearchFor.Images.ToString())
+                if (_searchFor == WebSearchFor.images.ToString())
                 {
                     strTemp = string.Format(_markupdata.View[1].OuterHtml, new object[] {StartCount.ToString(), 
                                                         EndCount.ToString(), 
@@ -3868,8 +3868,8 @@ namespace Jallavik.Cms.Controls
                             if (_tagName.Length > 0)
                             {
                                 _autoSearch = true;
-                                _desSearchFor = SearchDocumentType.Tags;
-                                defaultSearchFor = SearchDocumentType.Tags.ToString();
+                                _desSearchFor = SearchDocumentType.tags;
+                                defaultSearchFor = SearchDocumentType.tags.ToString();
                             }
                         }
                         else if (HttpContext.Current.Request.QueryString["searchtext"] != null)
@@ -4469,25 +4469,25 @@ namespace Jallavik.Cms.Controls
             SearchFor = (SearchDocumentType)Utils.StringToEnum(typeof(SearchDocumentType), PostBackData["ecmSearchForTypes"].Trim());
             switch (SearchFor)
             {
-                case SearchDocumentType.AllType:
+                case SearchDocumentType.all:
                     BasicSearchType = BasicSearchTypes.Site;
                     break;
-                case SearchDocumentType.HtmlType:
+                case SearchDocumentType.html:
                     BasicSearchType = BasicSearchTypes.HTML;
                     break;
-                case SearchDocumentType.DocumentsType:
+                case SearchDocumentType.documents:
                     BasicSearchType = BasicSearchTypes.Documents;
                     break;
-                case SearchDocumentType.ImagesType:
+                case SearchDocumentType.images:
                     BasicSearchType = BasicSearchTypes.Images;
                     break;
-                case SearchDocumentType.MultimediaType:
+                case SearchDocumentType.multiMedia:
                     BasicSearchType = BasicSearchTypes.Multimedia;
                     break;
-                case SearchDocumentType.Tags:
+                case SearchDocumentType.tags:
                     BasicSearchType = BasicSearchTypes.Tags;
                     break;
-                case SearchDocumentType.PageBuilder:
+                case SearchDocumentType.pageBuilder:
                     BasicSearchType = BasicSearchTypes.PageBuilder;
                     break;
                 default:

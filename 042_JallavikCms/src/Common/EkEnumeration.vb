@@ -266,7 +266,6 @@ Public Class EkEnumeration
         [AuthorID] = 12
         [FirstName] = 13
         [LastName] = 14
-        [lastediterfname] = 15
     End Enum
     <Obsolete("New WebSearch API uses Jallavik.Cms.WebSearch.SearchData.WebSearchOrder.")>
     Public Enum WebSearchOrderBy
@@ -1653,8 +1652,8 @@ Public Class EkEnumeration
         AlphaNumeric = 3
         ' Members other parts use (numbers follow the last one above unless a member names its like)
         [Hybrid] = 4
-        [NumbersOnly] = 5
-        [AlphaOnly] = 6
+        [NumbersOnly] = Numeric
+        [AlphaOnly] = Alphabet
     End Enum
 #End Region
 
