@@ -48,6 +48,9 @@ namespace Jallavik.Cms.Controls
             get { return Connection.apiSupport; }
         }
 
+        /// <summary>XML that the controls add to the XML they build, before the XSLT transforms it.</summary>
+        public string CustomXml { get; set; }
+
         /// <summary>The data the XSLT transforms.</summary>
         [Browsable(false)]
         public virtual XmlDocument XmlDoc

@@ -47,7 +47,7 @@ namespace Jallavik.Cms.Controls
                 }
                 else
                 {
-                    RegisterStylesheet(Css.ManagedStyleSheet.Community);
+                    RegisterStylesheet(API.Css.ManagedStyleSheet.Community);
                 }
             }
             base.OnInit(e);

@@ -833,12 +833,12 @@ namespace Jallavik.Cms.Controls
             //SearchManager is used to search the Map content not SearchingManager
             //because SearchingManager uses a different SearchRequest class 
             Jallavik.Cms.SearchManager sm = new Jallavik.Cms.SearchManager();
-            WebSearch.SearchData.MapRequestData mrtd = new Jallavik.Cms.WebSearch.SearchData.MapRequestData();
+            Cms.WebSearch.SearchData.MapRequestData mrtd = new Jallavik.Cms.WebSearch.SearchData.MapRequestData();
 
             mrtd.SearchText = msr.SearchAddress;
             mrtd.CurrentPage = msr.PageIndex;
 
-            WebSearch.SearchData.MetaData lat = new Jallavik.Cms.WebSearch.SearchData.MetaData();
+            Cms.WebSearch.SearchData.MetaData lat = new Jallavik.Cms.WebSearch.SearchData.MetaData();
             // The box is taken from the top-left and bottom-right corners; latitude runs from the
             // top edge to the bottom edge, so Between gets the larger value first.
             lat.MetaDataValue = msr.TopLeftLatLon.Latitude;
@@ -847,7 +847,7 @@ namespace Jallavik.Cms.Controls
             lat.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.range;
             lat.MetaName = "maplatitude";
 
-            WebSearch.SearchData.MetaData lon = new Jallavik.Cms.WebSearch.SearchData.MetaData();
+            Cms.WebSearch.SearchData.MetaData lon = new Jallavik.Cms.WebSearch.SearchData.MetaData();
             lon.MetaDataValue = msr.TopLeftLatLon.Longitude;
             lon.MetaDataValue2 = msr.BottomRightLatLon.Longitude;
             lon.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.and;
@@ -858,7 +858,7 @@ namespace Jallavik.Cms.Controls
             // Dates equal to MinValue or MaxValue count as unset and add no date filter.
             if (msr.Time.TimeOption == 1 && msr.Time.StartDate > DateTime.MinValue && msr.Time.StartDate < DateTime.MaxValue)
             {
-                WebSearch.SearchData.MetaData time = new Jallavik.Cms.WebSearch.SearchData.MetaData();
+                Cms.WebSearch.SearchData.MetaData time = new Jallavik.Cms.WebSearch.SearchData.MetaData();
                 time.MetaDataValue = msr.Time.StartDate;
                 time.MetaDataValue2 = msr.Time.StartDate;
                 time.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.and;
@@ -868,7 +868,7 @@ namespace Jallavik.Cms.Controls
             }
             else if (msr.Time.TimeOption == -1)
             {
-                WebSearch.SearchData.MetaData time = new Jallavik.Cms.WebSearch.SearchData.MetaData();
+                Cms.WebSearch.SearchData.MetaData time = new Jallavik.Cms.WebSearch.SearchData.MetaData();
                 if (msr.Time.StartDate > DateTime.MinValue && msr.Time.StartDate < DateTime.MaxValue &&
                     msr.Time.EndDate > DateTime.MinValue && msr.Time.EndDate < DateTime.MaxValue)
                 {
@@ -992,26 +992,26 @@ namespace Jallavik.Cms.Controls
             if (_api == null) { _api = new ContentAPI(); }
 
             Jallavik.Cms.UserSearchAPI sm = new Jallavik.Cms.UserSearchAPI();
-            WebSearch.SearchData.MapRequestData mrtd = new Jallavik.Cms.WebSearch.SearchData.MapRequestData();
+            Cms.WebSearch.SearchData.MapRequestData mrtd = new Jallavik.Cms.WebSearch.SearchData.MapRequestData();
 
             mrtd.SearchText = msr.SearchAddress;
             mrtd.CurrentPage = msr.PageIndex;
 
-            WebSearch.SearchData.MetaData lat = new Jallavik.Cms.WebSearch.SearchData.MetaData();
+            Cms.WebSearch.SearchData.MetaData lat = new Jallavik.Cms.WebSearch.SearchData.MetaData();
             lat.MetaDataValue = msr.TopLeftLatLon.Latitude;
             lat.MetaDataValue2 = msr.BottomRightLatLon.Latitude;
             lat.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.and;
             lat.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.range;
             lat.MetaName = "maplatitude";
 
-            WebSearch.SearchData.MetaData lon = new Jallavik.Cms.WebSearch.SearchData.MetaData();
+            Cms.WebSearch.SearchData.MetaData lon = new Jallavik.Cms.WebSearch.SearchData.MetaData();
             lon.MetaDataValue = msr.TopLeftLatLon.Longitude;
             lon.MetaDataValue2 = msr.BottomRightLatLon.Longitude;
             lon.Operator = Jallavik.Cms.WebSearch.SearchData.MetaOperator.and;
             lon.DataComparer = Jallavik.Cms.WebSearch.SearchData.MetaComparer.range;
             lon.MetaName = "maplongitude";
 
-            WebSearch.SearchData.MetaData membersonly = null;
+            Cms.WebSearch.SearchData.MetaData membersonly = null;
             // With MembersOnly, only entries whose contenttype is 1 are returned.
             if (MembersOnly)
             {
@@ -1101,12 +1101,12 @@ namespace Jallavik.Cms.Controls
             if (_api == null) { _api = new ContentAPI(); }
 
             Jallavik.Cms.UserSearchAPI sm = new Jallavik.Cms.UserSearchAPI();
-            WebSearch.SearchData.MapRequestData mrtd = new Jallavik.Cms.WebSearch.SearchData.MapRequestData();
+            Cms.WebSearch.SearchData.MapRequestData mrtd = new Jallavik.Cms.WebSearch.SearchData.MapRequestData();
 
             mrtd.SearchText = string.Empty;
             mrtd.CurrentPage = fur.PageIndex;
 
-            WebSearch.SearchData.MetaData mq;
+            Cms.WebSearch.SearchData.MetaData mq;
 
             System.Collections.ArrayList mqmd = new System.Collections.ArrayList();
             //Search Friend Nickname
@@ -1191,7 +1191,7 @@ namespace Jallavik.Cms.Controls
 
             // The filters are copied to a typed array in the order they were added; the area
             // filters are always present.
-            mrtd.MetaDataNameList = (WebSearch.SearchData.MetaData[])mqmd.ToArray(typeof(WebSearch.SearchData.MetaData));
+            mrtd.MetaDataNameList = (Cms.WebSearch.SearchData.MetaData[])mqmd.ToArray(typeof(Cms.WebSearch.SearchData.MetaData));
 
             mrtd.CurrentLatitude = fur.CenterLatLon.Latitude;
             mrtd.CurrentLongitude = fur.CenterLatLon.Longitude;

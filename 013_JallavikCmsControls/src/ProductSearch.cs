@@ -851,8 +851,8 @@ namespace Jallavik.Cms.Controls
 
                     _searchData.SearchObjectType = SearchForType.ECom;
 
-                    Search.Compatibility.SearchConverter _c = new Search.Compatibility.SearchConverter();
-                    Search.KeywordSearchCriteria _criteria = _c.Convert(_searchData, advancedUIQueries);
+                    Cms.Search.Compatibility.SearchConverter _c = new Cms.Search.Compatibility.SearchConverter();
+                    Cms.Search.KeywordSearchCriteria _criteria = _c.Convert(_searchData, advancedUIQueries);
                     Jallavik.Cms.Search.SearchResponseData _sr = ObjectFactory.GetSearchManager().Search(_criteria);
 
                     this._table = _c.ConvertDataTable(_sr, SearchForType.ECom);
@@ -2269,7 +2269,7 @@ namespace Jallavik.Cms.Controls
                 {
                     negationquery = qs["ecm_eq"].Trim();
                 }
-                Search.Compatibility.SearchConverter sc = new Search.Compatibility.SearchConverter();
+                Cms.Search.Compatibility.SearchConverter sc = new Cms.Search.Compatibility.SearchConverter();
                 opStr = sc.GetAdvancedQuery(query, negationquery, Atleastonequery, Toexatclyquery);
                 MakePropertyValSearch(qs, ref opStr);
                 baseJavascript = "<script type=\"text/javascript\" defer=\"true\">if (document.getElementById('ecmBasicKeywords') != null) " +

@@ -93,6 +93,9 @@ namespace Jallavik.Cms.Commerce
         public void ChangeBillingAddress(long customerId, long addressId) { Manager.ChangeBillingAddress(customerId, addressId); }
         public void ChangeShippingAddress(long customerId, long addressId) { Manager.ChangeShippingAddress(customerId, addressId); }
 
+        public CustomerData Add(CustomerData customerData, AddressData billingAddress) { return Manager.Add(customerData, billingAddress); }
+        public CustomerData Add(CustomerData customerData, AddressData billingAddress, AddressData shippingAddress) { return Manager.Add(customerData, billingAddress, shippingAddress); }
+
         public CustomerData Add(CustomerData customerData, AddressData billingAddress, AddressData shippingAddress, bool isGuestCheckout)
         {
             return Manager.Add(customerData, billingAddress, shippingAddress, isGuestCheckout);

@@ -174,6 +174,9 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
         [System.ComponentModel.Category("ZenteTo")]
         public string Stylesheet { get; set; }
 
+        /// <summary>Whether the editor leaves images at their size (the site's setting); handed to the editor with its data.</summary>
+        public bool DisableImageResize { get; set; }
+
         [Browsable(false)]
         [Bindable(false)]
         [EditorBrowsable(EditorBrowsableState.Never)]
@@ -292,6 +295,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
             dataString.AppendLine("   contentId: " + this.ContentID + ",");
             dataString.AppendLine("   contentLanguage: " + this.ContentLanguage + ",");
             dataString.AppendLine("   defaultContentLanguage: " + this.DefaultContentLanguage + ",");
+            dataString.AppendLine("   disableImageResize: " + (this.DisableImageResize ? "true" : "false") + ",");
             dataString.AppendLine("   previouslyLoaded: true");
             dataString.AppendLine("});");
             if (isCallback)
