@@ -61,20 +61,6 @@ namespace Microsoft.Practices.Unity.Configuration
             return container;
         }
 
-        /// <summary>
-        /// Each section is itself alone (its content is no configuration property): under Mono's web
-        /// configuration, which keeps sections by equality, two sections must not be equal.
-        /// </summary>
-        public override bool Equals(object compareTo)
-        {
-            return ReferenceEquals(this, compareTo);
-        }
-
-        public override int GetHashCode()
-        {
-            return System.Runtime.CompilerServices.RuntimeHelpers.GetHashCode(this);
-        }
-
         protected override void DeserializeSection(XmlReader reader)
         {
             reader.MoveToContent();
