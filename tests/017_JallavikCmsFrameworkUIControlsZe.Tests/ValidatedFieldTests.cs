@@ -27,7 +27,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Tests
             var field = new TextBox { ID = "email" };
             page.Controls.Add(field);
             Rule required = new RequiredRule("Required");
-            // The e-mail rule as markup declares it (<zenteTo:EmailRule />).
+            // The e-mail rule as markup declares it (<zt:EmailRule />).
             Rule email = new EmailRule("Not an e-mail address").ValidationRule;
 
             field.Text = string.Empty;
