@@ -40,7 +40,7 @@ namespace Jallavik.Cms.Controls
         private string m_LabelExit = "Done";                                        // exit content button text
         private string m_LabelAddContentExit = "Done Add Content";                  // exit add content button text
 
-        private WebPartManager m_manager;                                               // web part manager
+        private dynamic m_manager;                                               // web part manager (late-bound: Mono's System.Web has no WebPartManager, and a field of that type stops the site's scan of its assemblies' types)
 
         private bool m_permPersonalize = false;
         private bool m_permPersonalizeAdmin = false;
