@@ -446,8 +446,9 @@ namespace Jallavik.ASM.EkDavProtocol
           }
           else if(DepthHeader() == "1")
           {
-             // Depth 1 lists only the direct children, not the item itself; a non-folder or null
-             // Children yields an empty multistatus.
+             // Depth 1 lists the item itself, then its direct children (a folder's Children
+             // holds no entry for the folder).
+             WriteDavResponse(hierItem);
              IEkDavFolder childrenOfHier = hierItem as IEkDavFolder;
              if(childrenOfHier != null && childrenOfHier.Children != null)
              {

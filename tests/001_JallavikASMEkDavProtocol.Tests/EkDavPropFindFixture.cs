@@ -45,7 +45,8 @@ namespace Jallavik.ASM.EkDavProtocol.Tests
             Assert.Equal(207, answer.StatusCode);
             XmlDocument xml = answer.Xml;
             XmlNamespaceManager ns = answer.Ns(xml);
-            Assert.Equal(2, xml.SelectNodes("/d:multistatus/d:response", ns).Count);
+            Assert.Equal(3, xml.SelectNodes("/d:multistatus/d:response", ns).Count);
+            Assert.NotNull(xml.SelectSingleNode("/d:multistatus/d:response[1][d:href='http://dav.test/site/docs/']", ns));
 
             XmlNode file = xml.SelectSingleNode("//d:response[d:href='http://dav.test/site/docs/a.txt']", ns);
             Assert.Equal("a.txt", file.SelectSingleNode("d:propstat[1]/d:prop/d:displayname", ns).InnerText);

@@ -23,13 +23,14 @@ namespace Jallavik.ASM.BrameRia
     using Jallavik.Cms.Instrumentation;
     using Jallavik.Cms.Settings;
     using Jallavik.ASM.AssetConfig;
+    using AssetData = Jallavik.Cms.Common.AssetData;
     using Microsoft.Practices.EnterpriseLibrary.Data;
     using System.Text.RegularExpressions;
     using Jallavik.Storage;
     using ASM.FileHandler;
     using Collection = Microsoft.VisualBasic.Collection;
 
-    public class EkDavFolder : EkFolderPathItem, IEkDavFolder
+    public class EkDavFolder : EkFolderPathItem, IEkDavFolder, IEkFolderLock
     {
         private static int thumbnailWidth = 125;
         public static string[] AssetInfoKeys = new string[] { "AssetID","AssetVersion","AssetFileName","MimeType","FileExtension","MimeName","ImageUrl","MediaAsset" }; 
@@ -51,9 +52,6 @@ namespace Jallavik.ASM.BrameRia
 				List<FolderItem> childList = new List<FolderItem>();
                 List<IEkFolderPathItem> items = new List<IEkFolderPathItem>();
 
-                // The listing starts with the folder itself, with its name appended to the path,
-                // ahead of its children.
-                items.Add(new EkDavFolder(this.ID, this.Name, this.Path + this.Name + "/", this.Created, this.Modified, this.UserId, this.LoginToken, this.ContentLanguage, this.TaxonomyId, this.ContentId, this.IsInWorkArea));
                 Jallavik.ASM.EkDavProtocol.AuthenicateUserData userData = null; 
                     
                     // A UserId of -1 means the caller is identified from the authenticated HTTP
@@ -71,8 +69,8 @@ namespace Jallavik.ASM.BrameRia
                 DatabaseProviderFactory factory = new DatabaseProviderFactory();
                 Database m_DB = factory.CreateDefault();
                 long folderID=0;
-                // Child queries run only for numeric folder ids. Any other id yields a listing
-                // that holds just this folder.
+                // Child queries run only for numeric folder ids. Any other id yields an empty
+                // listing.
                 if (long.TryParse(this.ID, out folderID))
                 {
                     DbCommand cmd = m_DB.GetStoredProcCommand(Utilities.SPGetFolders);                      

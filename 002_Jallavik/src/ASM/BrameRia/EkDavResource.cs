@@ -13,6 +13,7 @@ using Jallavik.ASM.EkDavProtocol;
 using Jallavik.ASM.EkDavProtocol.Server;
 using Jallavik.ASM.EkDavProtocol.Response;
 using Jallavik.ASM.AssetConfig;
+using AssetData = Jallavik.ASM.AssetConfig.AssetData;
 using Jallavik.Storage;
 
 namespace Jallavik.ASM.BrameRia
