@@ -165,3 +165,15 @@ namespace Jallavik.ASM.BrameRia.Tests
         }
     }
 }
+
+namespace Jallavik.ASM.BrameRia.Tests
+{
+    /// <summary>The site's settings without SQL Server: its variables are the defaults of a new site.</summary>
+    public class InMemorySite : Jallavik.Cms.Site.EkSite, Jallavik.Cms.Settings.ISite
+    {
+        IDictionary Jallavik.Cms.Settings.ISite.GetSiteVariableDictionary()
+        {
+            return new Hashtable { { "AsynchStaging", "0" }, { "ADAuthentication", "0" }, { "ADIntegration", "0" }, { "ADAutoUserAdd", "0" }, { "ADAutoUserAddType", Jallavik.Cms.Common.EkEnumeration.AutoAddUserTypes.Author }, { "ADAutoUserToGroup", "0" } };
+        }
+    }
+}

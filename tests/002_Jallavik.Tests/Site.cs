@@ -37,6 +37,7 @@ namespace Jallavik.ASM.BrameRia.Tests
                 new[] { "mapTo=\"Jallavik.Cms.BusinessObjects.RequestInformationManager, Jallavik.Cms.ObjectFactory\"", "mapTo=\"" + typeof(TestRequestInfoProvider).FullName + tests },
                 new[] { "mapTo=\"Jallavik.Cms.BusinessObjects.Settings.Mobile.AdaptiveImageSetting, Jallavik.Cms.BusinessObjects\"", "mapTo=\"" + typeof(InMemoryAdaptiveImageSettings).FullName + tests },
                 new[] { "mapTo=\"Jallavik.Cms.BusinessObjects.Settings.Mobile.EkDeviceBreakpointManager, Jallavik.Cms.BusinessObjects\"", "mapTo=\"" + typeof(InMemoryBreakpoints).FullName + tests },
+                new[] { "mapTo=\"Jallavik.Cms.Site.EkSite, Jallavik.Cms.Site\"", "mapTo=\"" + typeof(InMemorySite).FullName + tests },
                 new[] { "<dataConfiguration defaultDatabase=\"Jallavik.DbConnection\" />", "<dataConfiguration defaultDatabase=\"TestDb\" />" },
                 new[] { "</connectionStrings>", "<add name=\"TestDb\" connectionString=\"memory\" providerName=\"" + TestDb.Invariant + "\" /></connectionStrings>"
                     + "<system.data><DbProviderFactories><add name=\"TestDb\" invariant=\"" + TestDb.Invariant + "\" description=\"in memory\" type=\"" + typeof(TestDb).FullName + tests + " /></DbProviderFactories></system.data>" },
