@@ -488,7 +488,7 @@ namespace Jallavik.Cms.Controls
                     // Caching mirrors the read rule in ReadCacheItem: only run time, non-preview,
                     // first page, with a non-null result, a cacheable request and a positive
                     // interval. The interval is in seconds, so 300 keeps the data five minutes.
-                    if ((this.RunTime && !(this.Preview) && _currentPage == 1 && (this._CommunityGroupsDirectory != null) && Cache.Cacheable(false) && (this.CacheInterval > 0)))
+                    if ((this.RunTime && !(this.Preview) && _currentPage == 1 && (this._CommunityGroupsDirectory != null) && this.Cache.Cacheable(false) && (this.CacheInterval > 0)))
                     {
                         System.Collections.Generic.Dictionary<string, object> cacheobj = new System.Collections.Generic.Dictionary<string, object>();
                         cacheobj.Add("this._CommunityGroupsDirectory", this._CommunityGroupsDirectory);
@@ -591,7 +591,7 @@ namespace Jallavik.Cms.Controls
                     // The rendered list is placed inside the editing toolbar, titled by host, URL
                     // and control ids so each instance is told apart; if building the toolbar
                     // throws, the plain HTML is used.
-                    EkWebMenu m = Connection.api.CreateToolbarObj();
+                    EkWebMenu m = (Jallavik.Cms.ToolBar.EkWebMenu)Connection.api.CreateToolbarObj();
                     m.MenuContent.Append(Html);
                     m.ObjectInformation.ObjectTitle = Context.Request.ServerVariables["HTTP_HOST"] + Context.Request.ServerVariables["URL"] + ClientID + this.ID;
                     m.ObjectInformation.ObjectLanguage = this.Connection.api.RequestInformationRef.ContentLanguage;

@@ -664,7 +664,7 @@ namespace Jallavik.Cms.Controls
                     //Cache data if enabled
                     if ((this.RunTime) && (this.EnablePaging == false) && (this._MessageBoard != null))
                     {
-                        if (Cache.Cacheable(false))
+                        if (this.Cache.Cacheable(false))
                         {
                             Jallavik.Cms.Common.Cache.ApplicationCache.Insert(this._identifier, this._MessageBoard, this.CacheInterval);
                         }
@@ -878,7 +878,7 @@ namespace Jallavik.Cms.Controls
                 try
                 {
 
-                    Jallavik.Cms.ToolBar.EkWebMenu _menuobj = Connection.api.CreateToolbarObj();
+                    Jallavik.Cms.ToolBar.EkWebMenu _menuobj = (Jallavik.Cms.ToolBar.EkWebMenu)Connection.api.CreateToolbarObj();
                     _menuobj.MenuContent.Append(Html);
                     _menuobj.ObjectInformation.ObjectTitle = (this.Context.Request.ServerVariables["HTTP_HOST"] + this.Context.Request.ServerVariables["URL"] + this.ClientID + this.ID);
                     _menuobj.ObjectInformation.ObjectLanguage = Connection.api.RequestInformationRef.ContentLanguage;
@@ -1060,7 +1060,7 @@ namespace Jallavik.Cms.Controls
             }
             catch (Exception ex)
             {
-                writer.Write(ErrorNotice);
+                writer.Write(this.ErrorNotice);
                 writer.Write(ex.ToString());
             }
         }
