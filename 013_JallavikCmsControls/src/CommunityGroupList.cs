@@ -676,7 +676,7 @@ namespace Jallavik.Cms.Controls
 			{
 				try
 				{
-					webMenu = this.Connection.api.CreateToolbarObj ();
+					webMenu = (Jallavik.Cms.ToolBar.EkWebMenu)this.Connection.api.CreateToolbarObj ();
 					webMenu.MenuContent.Append (Html);
 					webMenu.ObjectInformation.ObjectTitle = Context.Request.ServerVariables["HTTP_HOST"] + Context.Request.ServerVariables["URL"] + this.ClientID + this.ID;
 					webMenu.ObjectInformation.ObjectLanguage = this.Connection.api.RequestInformationRef.ContentLanguage;
@@ -760,7 +760,7 @@ namespace Jallavik.Cms.Controls
 			}
 			catch (Exception ex)
 			{
-				writer.Write (ErrorNotice);
+				writer.Write (this.ErrorNotice);
 				writer.Write (ex.ToString ());
 			}
 		}
