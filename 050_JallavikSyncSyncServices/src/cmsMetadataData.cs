@@ -4,6 +4,8 @@ using System.Runtime.InteropServices;
 
 namespace Jallavik.Sync.SyncServices
 {
+    using VarEnum = System.Runtime.InteropServices.VarEnum;
+
     /// <summary>
     /// Database record for a single metadata definition. The defaults are language 1033, an integer
     /// data type, a flag that marks it as the product's own metadata, and restart of the index

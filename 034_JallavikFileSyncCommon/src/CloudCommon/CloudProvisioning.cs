@@ -7,6 +7,14 @@ namespace Jallavik.Cloud.Common
     {
         /// <summary>The public DNS name of an Amazon stack's site (of its load balancer when it has several instances).</summary>
         string GetAmazonPublicDns(string StackName, string AccessKey, string SecretKey, int InstanceCount, string Location);
+
+        /// <summary>Runs an Azure command for the request's first site; its progress comes through ProgressChanged.</summary>
+        void RunAzureServiceCommand(CloudServiceRequest serviceArgs, CloudCommandType command);
+
+        /// <summary>Runs an Amazon command for the request's stack; its progress comes through ProgressChanged.</summary>
+        void RunAmazonServiceCommand(CloudServiceRequest serviceArgs, CloudCommandType CommandType);
+
+        event EventHandler<CloudCommandProgressEventArgs> ProgressChanged;
     }
 
     /// <summary>

@@ -72,8 +72,9 @@ Namespace Global.Jallavik.Cms.License
     End Class
 
     ''' <summary>
-    ''' Reads the terms of a licence key (its expiration date). Terms are known only for a
-    ''' verified key; for any other the date is Date.MinValue, which callers take as "none".
+    ''' Reads the terms of a licence key (its expiration date, its eSync terms). Terms are known
+    ''' only for a verified key; for any other the date is Date.MinValue, which callers take as
+    ''' "none", and no term is granted.
     ''' </summary>
     Public Class EkLicAnalyzer
 
@@ -82,6 +83,13 @@ Namespace Global.Jallavik.Cms.License
         Public ReadOnly Property ExpirationDate() As Date
             Get
                 Return Date.MinValue
+            End Get
+        End Property
+
+        ''' <summary>Whether the key's eSync terms let every server of a sync sync with every other (all-to-all).</summary>
+        Public ReadOnly Property ESyncAllToAll() As Boolean
+            Get
+                Return False
             End Get
         End Property
 
