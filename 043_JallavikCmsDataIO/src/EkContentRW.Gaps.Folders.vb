@@ -168,10 +168,17 @@ Partial Public Class EkContentRW
 
     Private Const TemplateSelect As String = "SELECT template_id, template_filename, type, subtype, description, template_name FROM templates_tbl "
 
-    ''' <summary>Adds the template (TemplateFileName, TemplateType, TemplateSubType) and gives its id.</summary>
+    ''' <summary>
+    ''' Adds the template (TemplateFileName, type, SubType, Description, TemplateName, Thumbnail,
+    ''' layout_id, as EkContent names them) and gives its id; without a name it is named by its file.
+    ''' </summary>
     Public Function AddTemplatev2_0(ByVal template As Collection) As Long
         Dim id As Long = GetTableMaxID("templates_tbl", 1)
-        ExecLibrarySql("INSERT INTO templates_tbl (template_id, template_filename, type, subtype, description, template_name) VALUES (@id, @file, @type, @subtype, '', @file)", "@id", id, "@file", Convert.ToString(Value(template, "TemplateFileName", "")), "@type", CInt(Value(template, "TemplateType", 0)), "@subtype", CInt(Value(template, "TemplateSubType", 0)))
+        Dim file As String = Convert.ToString(Value(template, "TemplateFileName", ""))
+        Dim name As String = Convert.ToString(Value(template, "TemplateName", ""))
+        ExecLibrarySql("INSERT INTO templates_tbl (template_id, template_filename, type, subtype, description, template_name, thumbnail, layout_id) VALUES (@id, @file, @type, @subtype, @description, @name, @thumbnail, @layout)",
+            "@id", id, "@file", file, "@type", CInt(Value(template, "type", 0)), "@subtype", CInt(Value(template, "SubType", 0)), "@description", Convert.ToString(Value(template, "Description", "")),
+            "@name", If(name = "", file, name), "@thumbnail", Convert.ToString(Value(template, "Thumbnail", "")), "@layout", CLng(Value(template, "layout_id", 0)))
         Return id
     End Function
 

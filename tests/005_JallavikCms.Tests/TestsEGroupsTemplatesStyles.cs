@@ -1,0 +1,116 @@
+using System;
+using System.Reflection;
+using Jallavik.Cms.Common;
+using Jallavik.Cms.Content;
+using Jallavik.Cms.Settings.Authoring;
+using Jallavik.Cms.User;
+using Xunit;
+
+namespace Jallavik.Cms.BusinessObjects.Tests
+{
+    /// <summary>
+    /// The user groups, templates, metadata types and styles that the site's ObjectFactory (029's
+    /// Web.config, in a domain of its own) hands out, and a rule of each that runs before its
+    /// store, SQL Server, which is not here (the tests' request points at a closed port).
+    /// </summary>
+    public class TestsEGroupsTemplatesStyles
+    {
+        private static readonly Lazy<GroupsTemplatesStylesProbe> Site = new Lazy<GroupsTemplatesStylesProbe>(TestsARegistrations.InSite<GroupsTemplatesStylesProbe>);
+
+        [Fact]
+        public void TheSiteAsksForTheGroupsOfAUserWithThatUsersFilter()
+        {
+            string filter;
+            Assert.Equal("Jallavik.Cms.BusinessObjects.Caching.User.UserGroupCache over Jallavik.Cms.BusinessObjects.User.UserGroupManager", Site.Value.UserGroups(42, out filter));
+            Assert.Equal("UserId EqualTo 42, then SqlException", filter);
+        }
+
+        [Fact]
+        public void TheSiteKeepsATemplatesFileRelativeToTheSitePath()
+        {
+            string fileName;
+            Assert.Equal("Jallavik.Cms.BusinessObjects.Content.TemplateManager", Site.Value.Templates("/Site/templates/landing.aspx", out fileName));
+            Assert.Equal("templates/landing.aspx, then SqlException", fileName);
+        }
+
+        [Fact]
+        public void TheSiteRefusesAMetadataTypeWithoutANameBeforeItIsStored()
+        {
+            string refusal;
+            Assert.Equal("Jallavik.Cms.BusinessObjects.Caching.Content.MetadataTypeCache over Jallavik.Cms.BusinessObjects.Content.MetadataTypeManager", Site.Value.MetadataTypes(out refusal));
+            Assert.Equal("com: meta name required", refusal);
+        }
+
+        [Fact]
+        public void TheSiteRefusesAStyleWithoutANameBeforeItIsStored()
+        {
+            string refusal;
+            Assert.Equal("Jallavik.Cms.BusinessObjects.Caching.Settings.Authoring.StyleCache over Jallavik.Cms.BusinessObjects.Settings.Authoring.StyleManager", Site.Value.Styles(out refusal));
+            Assert.Equal("CmsException: Style Name Required and Max Length", refusal);
+        }
+    }
+
+    public class GroupsTemplatesStylesProbe : SiteFactoryProbe
+    {
+        /// <summary>The groups of the user, asked through the site's user group object.</summary>
+        public string UserGroups(long userId, out string filter)
+        {
+            IUserGroup groups = ObjectFactory.GetUserGroup(TestRequestInfo.Request());
+            var criteria = new UserGroupCriteria();
+            Exception stop = Stop(() => groups.GetListForUser(userId, criteria));
+            CriteriaFilter<UserGroupProperty> userFilter = criteria.Filters.Find(f => f.Field == UserGroupProperty.UserId);
+            filter = (userFilter == null ? "no user filter" : userFilter.Field + " " + userFilter.Operator + " " + userFilter.Value) + ", then " + stop.GetType().Name;
+            return HandedOut(groups);
+        }
+
+        /// <summary>A template of the site "/site/" updated with the file name given.</summary>
+        public string Templates(string fileName, out string stored)
+        {
+            EkRequestInformation request = TestRequestInfo.Request();
+            request.SitePath = "/site/";
+            ITemplateManager templates = ObjectFactory.GetTemplateManager(request);
+            var template = new TemplateData { Id = 5, FileName = fileName };
+            Exception stop = Stop(() => templates.Update(template));
+            stored = template.FileName + ", then " + stop.GetType().Name;
+            return HandedOut(templates);
+        }
+
+        /// <summary>The site's administrator renames a metadata type to blanks.</summary>
+        public string MetadataTypes(out string refusal)
+        {
+            EkRequestInformation request = TestRequestInfo.Request();
+            request.CallerId = 18611864;
+            IMetadataTypeManager types = ObjectFactory.GetMetadataTypeManager(request);
+            refusal = Stop(() => types.Update(new ContentMetaData { Id = 7, Name = "  ", Title = "name=" })).Message;
+            return HandedOut(types);
+        }
+
+        public string Styles(out string refusal)
+        {
+            IStyleManager styles = ObjectFactory.GetStyleManager(TestRequestInfo.Request());
+            Exception stop = Stop(() => styles.Add(new StyleData { Name = string.Empty, Value = "color: red" }));
+            refusal = stop.GetType().Name + ": " + stop.Message;
+            return HandedOut(styles);
+        }
+
+        private static Exception Stop(Action call)
+        {
+            try
+            {
+                call();
+                return new Exception("no stop");
+            }
+            catch (Exception ex)
+            {
+                return ex;
+            }
+        }
+
+        /// <summary>The class handed out, and the business object a cache reads through.</summary>
+        private static string HandedOut(object handedOut)
+        {
+            PropertyInfo service = handedOut.GetType().GetProperty("Service", BindingFlags.Instance | BindingFlags.NonPublic);
+            return handedOut.GetType().FullName + (service == null ? string.Empty : " over " + service.GetValue(handedOut, null).GetType().FullName);
+        }
+    }
+}
