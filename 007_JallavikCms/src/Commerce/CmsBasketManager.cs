@@ -6,10 +6,12 @@ using Jallavik.Cms.Common;
 namespace Jallavik.Cms.Commerce
 {
     /// <summary>
-    /// The stored baskets (IBasketManager, which OrderManager asks ObjectFactory for): each call hands on
-    /// to BasketDal for the request's site, as CmsBasket does for one basket.
+    /// The stored baskets (IBasketManager, which OrderManager asks ObjectFactory for, and
+    /// IBasketManagerBase, the framework's BasketManager's): each call hands on to BasketDal for the
+    /// request's site, as CmsBasket does for one basket (the basket data of IBasketManagerBase to
+    /// BasketBaseDal); a basket's coupons are the site's ICoupon's.
     /// </summary>
-    public class CmsBasketManager : IBasketManager
+    public class CmsBasketManager : IBasketManager, IBasketManagerBase
     {
         private EkRequestInformation _requestInformation;
 
@@ -72,5 +74,33 @@ namespace Jallavik.Cms.Commerce
         }
 
         public void MakeDefaultBasket(long userId, long basketId) { Dal.MakeDefaultBasket(userId, basketId); }
+
+        private BasketBaseDal BaseDal
+        {
+            get { return new BasketBaseDal(RequestInformation); }
+        }
+
+        /// <summary>
+        /// Stores the basket's own fields (owner, name, default flag, shipping): a basket of id 0 is
+        /// created, and takes its new id; another one is saved.
+        /// </summary>
+        public BasketData Add(BasketData basketData)
+        {
+            BaseDal.SaveBasket(basketData);
+            return basketData;
+        }
+
+        public BasketData Update(BasketData basketData) { return Add(basketData); }
+        public void Delete(long basketId) { BaseDal.DeleteBasket(basketId); }
+        public void Empty(long basketId) { BaseDal.EmptyBasket(basketId, null); }
+        public BasketData GetItem(long basketId) { return BaseDal.GetBasket(basketId, true); }
+        public BasketData GetDefault() { return GetDefault(RequestInformation.UserId); }
+        public BasketData GetDefault(long userId) { return BaseDal.GetDefaultBasket(userId); }
+        public BasketData GetDefault(string shopperId) { return BaseDal.GetDefaultBasket(shopperId); }
+        List<BasketData> IBasketManagerBase.GetList(long userId) { return BaseDal.GetBaskets(userId); }
+        public void SetDefault(long basketId, long userId) { BaseDal.MakeDefaultBasket(userId, basketId); }
+        public List<CouponData> GetAppliedCoupons(long basketId) { return ObjectFactory.GetCoupon(RequestInformation).GetCouponsAppliedToBasket(basketId); }
+        public void ApplyCoupon(long basketId, long couponId) { ObjectFactory.GetCoupon(RequestInformation).ApplyCouponToBasket(couponId, basketId); }
+        public void RemoveCoupon(long basketId, long couponId) { ObjectFactory.GetCoupon(RequestInformation).RemoveCouponFromBasket(couponId, basketId, null); }
     }
 }

@@ -197,7 +197,14 @@ namespace Jallavik.Cms.Search.Solr
                 // It affects every request to that base address in the AppDomain, not just this
                 // client.
                 String baseAddress = uri.Scheme + Uri.SchemeDelimiter + uri.Host + ":" + uri.Port + "/";
-                System.Net.AuthenticationManager.CustomTargetNameDictionary[baseAddress] = string.Format("HTTP\\{0}", provider.AdminCredentials.Domain);
+                try
+                {
+                    System.Net.AuthenticationManager.CustomTargetNameDictionary[baseAddress] = string.Format("HTTP\\{0}", provider.AdminCredentials.Domain);
+                }
+                catch (NotImplementedException)
+                {
+                    // Mono has no target-name dictionary; Negotiate then uses its default target.
+                }
 
                 queryCompletionResponse = SolrJsonSpellCheckResponeParser.ParseSolrJsonSpellCheckReponse(req.DownloadString(requestToService.ToString()));
                 

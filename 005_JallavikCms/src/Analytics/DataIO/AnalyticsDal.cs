@@ -1,6 +1,7 @@
 namespace Jallavik.Cms.Analytics.DataIO
 {
     using Jallavik.Cms;
+    using Jallavik.Cms.Analytics.Reporting;
     using Jallavik.Cms.Common;
     using Jallavik.Cms.Content;
     using Jallavik.Cms.DataIO;
@@ -8,6 +9,7 @@ namespace Jallavik.Cms.Analytics.DataIO
     using Jallavik.Cms.Settings.UrlAliasing;
     using Jallavik.Cms.Settings.UrlAliasing.DataObjects;
     using System;
+    using System.Collections.Generic;
     using System.Data;
     using System.Data.Common;
     using System.Data.SqlClient;
@@ -20,6 +22,7 @@ namespace Jallavik.Cms.Analytics.DataIO
 
         #region SQL Data Procedures
         private const string Proc_GetVersionDates = "analytics_GetVersionDates";
+        private const string Sql_GetSearchTerms = "SELECT keywords, COUNT(*) AS searches FROM KeyWords_tbl WHERE datecreated >= @startDate AND datecreated < @endDate GROUP BY keywords ORDER BY COUNT(*) DESC, keywords";
         #endregion
 
         #region Public Methods
@@ -122,6 +125,31 @@ namespace Jallavik.Cms.Analytics.DataIO
                 }
             }
             return urls;
+        }
+
+        /// <summary>
+        /// The phrases of the search log (KeyWords_tbl, which the search analytics fill) searched
+        /// from the start date to the end date, both days whole, most searched first.
+        /// </summary>
+        public List<AnalyticsReportItem> GetSearchTerms(DateTime startDate, DateTime endDate)
+        {
+            List<AnalyticsReportItem> terms = new List<AnalyticsReportItem>();
+            using (SqlConnection conn = new SqlConnection(this.RequestInformation.ConnectionString))
+            using (SqlCommand cmd = conn.CreateCommand())
+            {
+                cmd.CommandText = Sql_GetSearchTerms;
+                cmd.Parameters.Add(SqlDbParameter.SqlInParameter("@startDate", startDate.Date, DbType.DateTime));
+                cmd.Parameters.Add(SqlDbParameter.SqlInParameter("@endDate", endDate.Date.AddDays(1), DbType.DateTime));
+                conn.Open();
+                using (DbDataReader reader = cmd.ExecuteReader())
+                {
+                    while (reader.Read())
+                    {
+                        terms.Add(new AnalyticsReportItem { Name = EkFunctions.ReadDbString(reader["keywords"]), Value = EkFunctions.ReadIntegerValue(reader["searches"], 0) });
+                    }
+                }
+            }
+            return terms;
         }
         #endregion
     }
