@@ -1,0 +1,60 @@
+using System;
+using System.Security.Cryptography;
+using System.Security.Cryptography.X509Certificates;
+using Jallavik.Cms.ThirdParty.Google.OAuth2;
+using Xunit;
+
+namespace Jallavik.Cms.BusinessObjects.Tests
+{
+    public class TestsBGoogleRequest
+    {
+        /// <summary>
+        /// A Google Analytics v3 report's request, as the site's container hands it out, signs its
+        /// service account in at Google, which cannot be reached from here: the report stops there.
+        /// </summary>
+        [Fact]
+        public void AReportRequestStopsAtGooglesUnreachableEndpoint()
+        {
+            string stop = TestsARegistrations.InSite<GaRequestProbe>().Fetch();
+
+            // The service account's sign-in (Google.Apis.Auth's token request) finds no host.
+            Assert.StartsWith(typeof(System.Net.Http.HttpRequestException).FullName + ": ", stop);
+            Assert.Contains("ServiceAccountCredential.RequestAccessTokenAsync", stop);
+        }
+    }
+
+    /// <summary>A report's request through the site's factory, with a service account's key made here.</summary>
+    public class GaRequestProbe : SiteFactoryProbe
+    {
+        public string Fetch()
+        {
+            using (RSA key = RSA.Create())
+            {
+                // A service account's key (a PKCS#12 file, as Google hands it out), made with Mono's
+                // certificate builder (Mono has no CertificateRequest).
+                var builder = new Mono.Security.X509.X509CertificateBuilder(3)
+                {
+                    SerialNumber = new byte[] { 1 }, IssuerName = "CN=reports", SubjectName = "CN=reports", SubjectPublicKey = key,
+                    NotBefore = DateTime.UtcNow.AddDays(-1), NotAfter = DateTime.UtcNow.AddDays(1), Hash = "SHA256"
+                };
+                var pkcs12 = new Mono.Security.X509.PKCS12 { Password = "notasecret" };
+                pkcs12.AddCertificate(new Mono.Security.X509.X509Certificate(builder.Sign(key)));
+                pkcs12.AddPkcs8ShroudedKeyBag(key);
+                var certificate = new X509Certificate2(pkcs12.GetBytes(), "notasecret", X509KeyStorageFlags.Exportable);
+                try
+                {
+                    ObjectFactory.Get<IGaRequest>().FetchGaData(new GaDataRequest
+                    {
+                        EmailAddress = "reports@example.iam.gserviceaccount.com", Scope = "https://www.googleapis.com/auth/analytics", Certificate = certificate,
+                        ProfileId = "12345", Metrics = "ga:visits", StartDate = new DateTime(2024, 3, 1), EndDate = new DateTime(2024, 3, 31)
+                    });
+                    return "answered";
+                }
+                catch (Exception ex)
+                {
+                    return ex.ToString();
+                }
+            }
+        }
+    }
+}
