@@ -110,7 +110,7 @@ namespace Jallavik.Cms.Controls
                 // Test to see if it is a valid family name
                 if (familyName != null)
                 {
-                    System.Drawing.Font font = new System.Drawing.Font(this.familyName, 12);
+                    System.Drawing.Font font = new System.Drawing.Font(familyName, 12);
                     this.familyName = familyName;
                     font.Dispose();
                 }
@@ -184,7 +184,12 @@ namespace Jallavik.Cms.Controls
             // Translating by zero leaves the matrix as identity, so only the corner points distort
             // the text.
             matrix.Translate(0F, 0F);
-            path.Warp( points, rect, matrix, WarpMode.Perspective, 0F);
+            GraphicsPath warped = (GraphicsPath)path.Clone();
+            warped.Warp( points, rect, matrix, WarpMode.Perspective, 0F);
+            // Mono's GDI+ (libgdiplus) has no warp and leaves the path without extent: the text is
+            // then drawn unwarped.
+            if (warped.GetBounds().Width > 0)
+                path = warped;
 
             // draw the text
             Color color3 = ForeColor;

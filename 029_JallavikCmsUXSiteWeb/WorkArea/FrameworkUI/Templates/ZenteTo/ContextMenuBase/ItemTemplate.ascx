@@ -1,0 +1,1 @@
+../ContextMenu/ItemTemplate.ascx

@@ -1,0 +1,3 @@
+<%@ Control Language="C#" Inherits="Jallavik.Cms.Framework.UI.Controls.ZenteTo.HideModule" %>
+<%-- A script group's module: its triggers' events hide its targets. --%>
+<script type="text/javascript">$jallavik(function () { $jallavik("<%= HttpUtility.JavaScriptStringEncode(MetaData.AllTriggers) %>").on("<%= HttpUtility.JavaScriptStringEncode(MetaData.AllEvents) %>", function () { $jallavik("<%= HttpUtility.JavaScriptStringEncode(MetaData.AllTargets) %>").hide(); }); });</script>

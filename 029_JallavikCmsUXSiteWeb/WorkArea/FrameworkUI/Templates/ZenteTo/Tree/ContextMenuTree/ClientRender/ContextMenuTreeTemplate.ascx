@@ -1,0 +1,1 @@
+../../Tree/ClientRender/TreeTemplate.ascx

@@ -1,0 +1,235 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using System.Text;
+using System.Threading;
+using System.Web;
+using System.Web.Hosting;
+using Jallavik.Cms.BusinessObjects.Settings.Registration;
+using Jallavik.Cms.Common;
+
+namespace Jallavik.Cms.Tests.Site
+{
+    /// <summary>
+    /// The site as ./start.sh lays it out, in a folder of the test's: 029's files (Global.asax, the
+    /// work area's templates) and the test's pages, a bin/ of links to every built part and stand-in
+    /// (the test's own output first), and 029's Web.config with the request information and the
+    /// registration store (SQL Server in the site) mapped to the in-memory ones below. ASP.NET serves
+    /// it in an application domain of its own; requests go through HttpRuntime. (One source, built
+    /// into the test projects of 018, 013 and 017.)
+    /// </summary>
+    public class HostedSite : MarshalByRefObject
+    {
+        /// <summary>The site's folder.</summary>
+        public string Folder { get; private set; }
+
+        /// <summary>Starts the site, with the given pages (site path, content) besides 029's files.</summary>
+        public static HostedSite Start(params string[] pages)
+        {
+            string bin = AppDomain.CurrentDomain.BaseDirectory.TrimEnd('/');
+            string configuration = Path.GetFileName(Path.GetDirectoryName(bin));
+            string root = Path.GetFullPath(Path.Combine(bin, "../../../../.."));
+            string site = Path.Combine(root, "029_JallavikCmsUXSiteWeb");
+            string dir = Path.Combine(Path.GetTempPath(), "i27-site-" + Guid.NewGuid().ToString("N"));
+            foreach (string file in Directory.GetFiles(site, "*", SearchOption.AllDirectories).Where(f => !f.StartsWith(Path.Combine(site, "src") + "/")))
+            {
+                string copy = Path.Combine(dir, file.Substring(site.Length + 1));
+                Directory.CreateDirectory(Path.GetDirectoryName(copy));
+                File.Copy(file, copy);
+            }
+            for (int i = 0; i + 1 < pages.Length; i += 2)
+            {
+                string page = Path.Combine(dir, pages[i].TrimStart('/'));
+                Directory.CreateDirectory(Path.GetDirectoryName(page));
+                File.WriteAllText(page, pages[i + 1]);
+            }
+
+            string tests = ", " + typeof(HostedSite).Assembly.GetName().Name + "\"";
+            string webConfig = File.ReadAllText(Path.Combine(site, "Web.config"))
+                .Replace("mapTo=\"Jallavik.Cms.BusinessObjects.RequestInformationManager, Jallavik.Cms.ObjectFactory\"", "mapTo=\"" + typeof(SiteRequestInfo).FullName + tests)
+                .Replace("mapTo=\"Jallavik.Cms.BusinessObjects.Settings.Registration.SqlRegistrationServiceDal, Jallavik.Cms.BusinessObjects\"", "mapTo=\"" + typeof(SiteRegistrationStore).FullName + tests)
+                .Replace("mapTo=\"Jallavik.Cms.BusinessObjects.Caching.Settings.RegistrationServiceCache, Jallavik.Cms.BusinessObjects.Caching\"", "mapTo=\"" + typeof(SiteRegistrationStore).FullName + tests);
+            File.WriteAllText(Path.Combine(dir, "Web.config"), webConfig);
+
+            // The site's bin: the test's output, then every built part and stand-in it lacks.
+            string siteBin = Directory.CreateDirectory(Path.Combine(dir, "bin")).FullName;
+            IEnumerable<string> built = Directory.GetDirectories(root, "net48", SearchOption.AllDirectories)
+                .Where(d => Path.GetFileName(Path.GetDirectoryName(d)) == configuration && !d.StartsWith(Path.Combine(root, "tests")) && !d.Contains("/.run/"));
+            foreach (string dll in new[] { bin }.Concat(built).SelectMany(d => Directory.GetFiles(d, "*.dll")))
+            {
+                string link = Path.Combine(siteBin, Path.GetFileName(dll));
+                if (!File.Exists(link))
+                {
+                    using (var ln = System.Diagnostics.Process.Start("ln", "-s \"" + dll + "\" \"" + link + "\""))
+                    {
+                        ln.WaitForExit();
+                    }
+                }
+            }
+
+            var host = (HostedSite)ApplicationHost.CreateApplicationHost(typeof(HostedSite), "/", dir);
+            host.Folder = dir;
+            return host;
+        }
+
+        /// <summary>
+        /// Sends a request through the site: "Name: value" headers, then, after an empty string, the
+        /// body (a form's fields, or a multipart body).
+        /// </summary>
+        public SiteResponse Request(string verb, string pathAndQuery, params string[] headersAndBody)
+        {
+            string[] parts = pathAndQuery.Split(new[] { '?' }, 2);
+            int blank = Array.IndexOf(headersAndBody, string.Empty);
+            var worker = new Worker(verb, parts[0], parts.Length > 1 ? parts[1] : string.Empty,
+                blank < 0 ? headersAndBody : headersAndBody.Take(blank).ToArray(),
+                blank < 0 ? new byte[0] : Encoding.UTF8.GetBytes(string.Join("\r\n", headersAndBody.Skip(blank + 1))));
+            HttpRuntime.ProcessRequest(worker);
+            if (!worker.Done.WaitOne(120000))
+            {
+                throw new TimeoutException(verb + " " + pathAndQuery);
+            }
+            return worker.Response;
+        }
+
+        public override object InitializeLifetimeService()
+        {
+            return null;
+        }
+
+        /// <summary>A request of the site at "/".</summary>
+        private class Worker : SimpleWorkerRequest
+        {
+            private readonly string verb, path, query;
+            private readonly byte[] body;
+            private readonly Dictionary<string, string> headers = new Dictionary<string, string>(StringComparer.OrdinalIgnoreCase);
+            private readonly MemoryStream output = new MemoryStream();
+            public readonly ManualResetEvent Done = new ManualResetEvent(false);
+            public readonly SiteResponse Response = new SiteResponse();
+
+            public Worker(string verb, string path, string query, string[] headers, byte[] body)
+                : base(path.TrimStart('/'), query, TextWriter.Null)
+            {
+                this.verb = verb;
+                this.path = path;
+                this.query = query;
+                this.body = body;
+                foreach (string header in headers)
+                {
+                    string[] nameValue = header.Split(new[] { ':' }, 2);
+                    this.headers[nameValue[0].Trim()] = nameValue[1].Trim();
+                }
+                this.headers["Content-Length"] = body.Length.ToString();
+            }
+
+            public override string GetHttpVerbName() { return verb; }
+            public override string GetUriPath() { return path; }
+            public override string GetFilePath() { return path; }
+            public override string GetPathInfo() { return string.Empty; }
+            public override string GetRawUrl() { return path + (query.Length > 0 ? "?" + query : string.Empty); }
+            public override byte[] GetPreloadedEntityBody() { return body; }
+            public override bool IsEntireEntityBodyIsPreloaded() { return true; }
+
+            public override string GetKnownRequestHeader(int index)
+            {
+                string value;
+                return headers.TryGetValue(GetKnownRequestHeaderName(index), out value) ? value : null;
+            }
+
+            public override string GetUnknownRequestHeader(string name)
+            {
+                string value;
+                return headers.TryGetValue(name, out value) ? value : null;
+            }
+
+            public override string[][] GetUnknownRequestHeaders()
+            {
+                return headers.Where(h => GetKnownRequestHeaderIndex(h.Key) < 0).Select(h => new[] { h.Key, h.Value }).ToArray();
+            }
+
+            public override void SendStatus(int statusCode, string statusDescription) { Response.Status = statusCode; }
+            public override void SendKnownResponseHeader(int index, string value) { Response.Headers.Add(GetKnownResponseHeaderName(index) + ": " + value); }
+            public override void SendUnknownResponseHeader(string name, string value) { Response.Headers.Add(name + ": " + value); }
+            public override void SendResponseFromMemory(byte[] data, int length) { output.Write(data, 0, length); }
+
+            public override void SendResponseFromFile(string filename, long offset, long length)
+            {
+                byte[] file = File.ReadAllBytes(filename);
+                output.Write(file, (int)offset, (int)(length < 0 ? file.Length - offset : length));
+            }
+
+            public override void FlushResponse(bool finalFlush)
+            {
+                if (finalFlush)
+                {
+                    EndOfRequest();
+                }
+            }
+
+            public override void EndOfRequest()
+            {
+                Response.Body = output.ToArray();
+                Done.Set();
+            }
+        }
+    }
+
+    [Serializable]
+    public class SiteResponse
+    {
+        public int Status;
+        public List<string> Headers = new List<string>();
+        public byte[] Body = new byte[0];
+
+        public string Text { get { return Encoding.UTF8.GetString(Body); } }
+
+        public string Header(string name)
+        {
+            return Headers.Where(h => h.StartsWith(name + ": ", StringComparison.OrdinalIgnoreCase)).Select(h => h.Substring(name.Length + 2)).FirstOrDefault();
+        }
+
+        /// <summary>The cookies the response sets, as a Cookie header sends them back.</summary>
+        public string Cookies
+        {
+            get { return "Cookie: " + string.Join("; ", Headers.Where(h => h.StartsWith("Set-Cookie: ")).Select(h => h.Substring(12).Split(';')[0])); }
+        }
+    }
+
+    /// <summary>The site's request information: the site at "/", its work area at /WorkArea/, English content.</summary>
+    public class SiteRequestInfo : IRequestInfoProvider
+    {
+        public EkRequestInformation GetRequestInformation()
+        {
+            return new EkRequestInformation
+            {
+                SitePath = "/", ApplicationPath = "/WorkArea/", ContentLanguage = 1033, DefaultContentLanguage = 1033,
+                PhysicalSitePath = HttpRuntime.AppDomainAppPath, PhysicalAppPath = Path.Combine(HttpRuntime.AppDomainAppPath, "WorkArea") + "/",
+            };
+        }
+    }
+
+    /// <summary>The registered script and style files (id and path), kept in memory in place of the site database.</summary>
+    public class SiteRegistrationStore : IRegistrationServiceDal
+    {
+        private static readonly Dictionary<string, string> Paths = new Dictionary<string, string>();
+
+        public EkRequestInformation RequestInformation { get; set; }
+
+        public void Add(RegistrationData data)
+        {
+            lock (Paths)
+            {
+                Paths[data.FileId] = data.FilePath;
+            }
+        }
+
+        public RegistrationData GetItem(string fileId)
+        {
+            lock (Paths)
+            {
+                string path;
+                return Paths.TryGetValue(fileId, out path) ? new RegistrationData(fileId, path) : null;
+            }
+        }
+    }
+}
