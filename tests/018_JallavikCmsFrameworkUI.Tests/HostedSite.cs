@@ -24,8 +24,11 @@ namespace Jallavik.Cms.Tests.Site
         /// <summary>The site's folder.</summary>
         public string Folder { get; private set; }
 
-        /// <summary>Starts the site, with the given pages (site path, content) besides 029's files.</summary>
-        public static HostedSite Start(params string[] pages)
+        /// <summary>
+        /// Starts the site, with the given pages (site path, content) besides 029's files, and the
+        /// given changes (text, replacement) to its Web.config.
+        /// </summary>
+        public static HostedSite Start(string[] webConfigChanges, params string[] pages)
         {
             string bin = AppDomain.CurrentDomain.BaseDirectory.TrimEnd('/');
             string configuration = Path.GetFileName(Path.GetDirectoryName(bin));
@@ -50,6 +53,10 @@ namespace Jallavik.Cms.Tests.Site
                 .Replace("mapTo=\"Jallavik.Cms.BusinessObjects.RequestInformationManager, Jallavik.Cms.ObjectFactory\"", "mapTo=\"" + typeof(SiteRequestInfo).FullName + tests)
                 .Replace("mapTo=\"Jallavik.Cms.BusinessObjects.Settings.Registration.SqlRegistrationServiceDal, Jallavik.Cms.BusinessObjects\"", "mapTo=\"" + typeof(SiteRegistrationStore).FullName + tests)
                 .Replace("mapTo=\"Jallavik.Cms.BusinessObjects.Caching.Settings.RegistrationServiceCache, Jallavik.Cms.BusinessObjects.Caching\"", "mapTo=\"" + typeof(SiteRegistrationStore).FullName + tests);
+            for (int i = 0; i + 1 < webConfigChanges.Length; i += 2)
+            {
+                webConfig = webConfig.Replace(webConfigChanges[i], webConfigChanges[i + 1]);
+            }
             File.WriteAllText(Path.Combine(dir, "Web.config"), webConfig);
 
             // The site's bin: the test's output, then every built part and stand-in it lacks.

@@ -26,7 +26,7 @@ namespace Jallavik.Cms.Framework.UI.Tests
         [Fact]
         public void AggregatedScriptsAreServedByTheirIds()
         {
-            HostedSite site = HostedSite.Start("scripts/first.js", "var first = 1;", "scripts/second.js", "var second = 2;", "aggregated.aspx", Page);
+            HostedSite site = HostedSite.Start(new string[0], "scripts/first.js", "var first = 1;", "scripts/second.js", "var second = 2;", "aggregated.aspx", Page);
 
             SiteResponse page = site.Request("GET", "/aggregated.aspx");
             Match script = Regex.Match(page.Text, "<script[^>]*src=\"(/WorkArea/FrameworkUI/js/jallavik\\.javascript\\.ashx\\?id=[^\"]+)\"");

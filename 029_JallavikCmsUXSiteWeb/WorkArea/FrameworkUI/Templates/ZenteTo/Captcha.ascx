@@ -1,5 +1,4 @@
 <%@ Control Language="C#" Inherits="Jallavik.Cms.Framework.UI.Controls.ZenteTo.Core.ValidatingTemplateBase`1[[Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets.CaptchaBase, Jallavik.Cms.Framework.UI.Controls.ZenteTo]]" %>
-<%@ Import Namespace="System.Linq" %>
 <%@ Import Namespace="Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets" %>
 <script runat="server">
     // The ZenteTo captcha: the image of a code that the captcha handler draws in the widget's
@@ -31,11 +30,14 @@
         {
             Widget.Selector = Widget.ClientID;
         }
-        var rule = Widget.ValidationRules.OfType<Jallavik.Cms.Framework.UI.Controls.ZenteTo.CustomRule>().FirstOrDefault();
-        if (rule != null)
+        foreach (var rule in Widget.ValidationRules)
         {
-            rule.Validating += (source, args) => args.IsValid = input.Text.Length > 0 && input.Text == Session["ZenteToCaptcha_" + Widget.ClientID] as string;
-            rule.ServerValidationEnabled = true;
+            var check = rule as Jallavik.Cms.Framework.UI.Controls.ZenteTo.CustomRule;
+            if (check != null)
+            {
+                check.Validating += (source, args) => args.IsValid = input.Text.Length > 0 && input.Text == Session["ZenteToCaptcha_" + Widget.ClientID] as string;
+                check.ServerValidationEnabled = true;
+            }
         }
     }
 

@@ -1,9 +1,8 @@
 <%@ Control Language="C#" %>
-<%@ Import Namespace="Jallavik.Cms.Framework.UI.Controls.ZenteTo" %>
 <script runat="server">
     // The ZenteTo wizard's step listing (each step's name and status) and its buttons, each shown
     // as the wizard's state allows; they move the wizard on, back, to its finish or out.
-    protected Wizard Widget { get { return (Wizard)Parent; } }
+    protected Jallavik.Cms.Framework.UI.Controls.ZenteTo.Wizard Widget { get { return (Jallavik.Cms.Framework.UI.Controls.ZenteTo.Wizard)Parent; } }
 
     protected void OnStart(object sender, EventArgs e) { Widget.Next(); }
 
