@@ -33,8 +33,8 @@ namespace Jallavik.Cms.Framework.UI
                 string contents = Contents(id.ToLowerInvariant());
                 if (contents == null)
                 {
-                    ids = new string[0];
-                    break;
+                    context.Response.StatusCode = 404;
+                    return;
                 }
                 content.AppendLine(contents);
             }

@@ -34,7 +34,24 @@ namespace Jallavik.Cms.Tests.Site
             string configuration = Path.GetFileName(Path.GetDirectoryName(bin));
             string root = Path.GetFullPath(Path.Combine(bin, "../../../../.."));
             string site = Path.Combine(root, "029_JallavikCmsUXSiteWeb");
-            string dir = Path.Combine(Path.GetTempPath(), "i27-site-" + Guid.NewGuid().ToString("N"));
+            // A site's domain stays until the process ends (Mono 6.8 may crash unloading a domain
+            // whose timers still run, or whose folder goes): the folders of ended test runs go here.
+            foreach (string old in Directory.GetDirectories(Path.GetTempPath(), "hosted-site-*"))
+            {
+                string[] owner = Path.GetFileName(old).Split('-');
+                try
+                {
+                    if (!Directory.Exists("/proc/" + owner[2]))
+                    {
+                        Directory.Delete(old, true);
+                    }
+                }
+                catch (IOException)
+                {
+                    // Another run took it away first.
+                }
+            }
+            string dir = Path.Combine(Path.GetTempPath(), "hosted-site-" + System.Diagnostics.Process.GetCurrentProcess().Id + "-" + Guid.NewGuid().ToString("N"));
             foreach (string file in Directory.GetFiles(site, "*", SearchOption.AllDirectories).Where(f => !f.StartsWith(Path.Combine(site, "src") + "/")))
             {
                 string copy = Path.Combine(dir, file.Substring(site.Length + 1));
