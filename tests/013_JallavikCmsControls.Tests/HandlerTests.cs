@@ -35,14 +35,6 @@ namespace Jallavik.Cms.Controls.Tests
         private const string CaptchaPage = @"<%@ Page Language=""C#"" %>
 <html><head runat=""server""></head><body><form runat=""server""><CMS:Captcha ID=""captcha"" runat=""server"" /></form></body></html>";
 
-        /// <summary>A value of the session (the captcha's code), as a page of the test reads it.</summary>
-        private const string SessionPage = @"<%@ Page Language=""C#"" %><%= Session[Request.QueryString[""key""]] %>";
-
-        private static string Field(string html, string name)
-        {
-            return HttpUtility.UrlEncode(HttpUtility.HtmlDecode(Regex.Match(html, "name=\"" + name + "\" id=\"" + name + "\" value=\"([^\"]*)\"").Groups[1].Value));
-        }
-
         /// <summary>
         /// The Captcha control keeps its code in the session, its image is drawn for that session
         /// only, and its callback checks an answer against that code.
@@ -50,7 +42,7 @@ namespace Jallavik.Cms.Controls.Tests
         [Fact]
         public void CaptchaImageDrawsTheSessionsCodeWhichTheControlChecks()
         {
-            HostedSite site = HostedSite.Start(SiteInMemory, "captcha.aspx", CaptchaPage, "session.aspx", SessionPage);
+            HostedSite site = HostedSite.Start(SiteInMemory, "captcha.aspx", CaptchaPage, "session.aspx", HostedSite.SessionPage);
             SiteResponse page = site.Request("GET", "/captcha.aspx");
             Assert.True(page.Status == 200, page.Text);
             string cookies = page.Cookies;
@@ -65,7 +57,7 @@ namespace Jallavik.Cms.Controls.Tests
             }
             Assert.Equal(404, site.Request("GET", "/WorkArea/captchaImage.aspx").Status);
 
-            string form = "__VIEWSTATE=" + Field(page.Text, "__VIEWSTATE") + "&__EVENTVALIDATION=" + Field(page.Text, "__EVENTVALIDATION") + "&__CALLBACKID=captcha&__CALLBACKPARAM=";
+            string form = "__VIEWSTATE=" + page.Field("__VIEWSTATE") + "&__EVENTVALIDATION=" + page.Field("__EVENTVALIDATION") + "&__CALLBACKID=captcha&__CALLBACKPARAM=";
             Assert.EndsWith("true", site.Request("POST", "/captcha.aspx", cookies, "Content-Type: application/x-www-form-urlencoded", "", form + HttpUtility.UrlEncode("__ekActivateCaptcha=" + code)).Text);
             Assert.EndsWith("false", site.Request("POST", "/captcha.aspx", cookies, "Content-Type: application/x-www-form-urlencoded", "", form + HttpUtility.UrlEncode("__ekActivateCaptcha=" + code + "x")).Text);
         }
@@ -77,7 +69,7 @@ namespace Jallavik.Cms.Controls.Tests
         [Fact]
         public void ZenteToCaptchaImageKeepsItsCodeUnderTheWidgetsKey()
         {
-            HostedSite site = HostedSite.Start(SiteInMemory, "session.aspx", SessionPage);
+            HostedSite site = HostedSite.Start(SiteInMemory, "session.aspx", HostedSite.SessionPage);
 
             SiteResponse image = site.Request("GET", "/WorkArea/FrameworkUI/handlers/Jallavik/Controls/ZenteTo/CaptchaImage.ashx?key=signup&length=4&type=Numeric&fore=%23000080");
             Assert.Equal("image/png", image.Header("Content-Type"));

@@ -120,13 +120,6 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Tests
 <html><head runat=""server""></head><body><form runat=""server""><zt:Captcha ID=""captcha"" runat=""server"" CodeLength=""4"" CodeType=""Numeric"" />
 <asp:Button ID=""check"" runat=""server"" OnClick=""Check"" /><asp:Label ID=""result"" runat=""server"" /></form></body></html>";
 
-        private const string SessionPage = @"<%@ Page Language=""C#"" %><%= Session[Request.QueryString[""key""]] %>";
-
-        private static string Field(string html, string name)
-        {
-            return HttpUtility.UrlEncode(HttpUtility.HtmlDecode(Regex.Match(html, "name=\"" + name + "\" id=\"" + name + "\" value=\"([^\"]*)\"").Groups[1].Value));
-        }
-
         /// <summary>
         /// The captcha's template checks the posted answer against the code its image was drawn
         /// with (kept in the session under the widget's key).
@@ -134,14 +127,14 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Tests
         [Fact]
         public void CaptchaChecksTheAnswerAgainstItsImagesCode()
         {
-            HostedSite site = HostedSite.Start(WithoutRegistration, "captcha.aspx", CaptchaPage, "session.aspx", SessionPage);
+            HostedSite site = HostedSite.Start(WithoutRegistration, "captcha.aspx", CaptchaPage, "session.aspx", HostedSite.SessionPage);
             SiteResponse page = site.Request("GET", "/captcha.aspx");
             string image = HttpUtility.HtmlDecode(Regex.Match(page.Text, "<img src=\"([^\"]+)\"").Groups[1].Value);
             string cookies = page.Cookies + "; " + site.Request("GET", image, page.Cookies).Cookies.Substring("Cookie: ".Length);
             string code = site.Request("GET", "/session.aspx?key=ZenteToCaptcha_captcha", cookies).Text.Trim();
             Assert.Matches("^[0-9]{4}$", code);
 
-            string form = "__VIEWSTATE=" + Field(page.Text, "__VIEWSTATE") + "&__EVENTVALIDATION=" + Field(page.Text, "__EVENTVALIDATION") + "&check=Check&captcha%24ctl00%24input=";
+            string form = "__VIEWSTATE=" + page.Field("__VIEWSTATE") + "&__EVENTVALIDATION=" + page.Field("__EVENTVALIDATION") + "&check=Check&captcha%24ctl00%24input=";
             Assert.Contains("valid=True", site.Request("POST", "/captcha.aspx", cookies, "Content-Type: application/x-www-form-urlencoded", "", form + code).Text);
             Assert.Contains("valid=False", site.Request("POST", "/captcha.aspx", cookies, "Content-Type: application/x-www-form-urlencoded", "", form + "9" + code).Text);
         }

@@ -21,6 +21,9 @@ namespace Jallavik.Cms.Tests.Site
     /// </summary>
     public class HostedSite : MarshalByRefObject
     {
+        /// <summary>A page that shows a value of the session (?key=), for a test to read.</summary>
+        public const string SessionPage = @"<%@ Page Language=""C#"" %><%= Session[Request.QueryString[""key""]] %>";
+
         /// <summary>The site's folder.</summary>
         public string Folder { get; private set; }
 
@@ -210,6 +213,12 @@ namespace Jallavik.Cms.Tests.Site
         public string Header(string name)
         {
             return Headers.Where(h => h.StartsWith(name + ": ", StringComparison.OrdinalIgnoreCase)).Select(h => h.Substring(name.Length + 2)).FirstOrDefault();
+        }
+
+        /// <summary>A hidden field of the page (its view state, its event validation), URL-encoded to be posted back.</summary>
+        public string Field(string name)
+        {
+            return HttpUtility.UrlEncode(HttpUtility.HtmlDecode(System.Text.RegularExpressions.Regex.Match(Text, "name=\"" + name + "\" id=\"" + name + "\" value=\"([^\"]*)\"").Groups[1].Value));
         }
 
         /// <summary>The cookies the response sets, as a Cookie header sends them back.</summary>
