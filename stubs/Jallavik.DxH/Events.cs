@@ -15,9 +15,12 @@ namespace Jallavik.DxH.Common.Events
         public ObjectDefinition Payload { get; set; }
     }
 
-    /// <summary>One occurrence of an event.</summary>
+    /// <summary>One occurrence of an event: the event's id and the object it happened to.</summary>
     public class EventInstance
     {
+        public string Id { get; set; }
+
+        public ObjectInstance Payload { get; set; }
     }
 }
 

@@ -1,6 +1,6 @@
 // Stand-in for the DxH connector's client library, which no registry serves: the object
 // definitions that a connector describes (an object type and its fields), as 005's form mapping
-// reads and writes them.
+// reads and writes them, and the object instances (field values) that 005's DxH strategies send.
 using System.Collections.Generic;
 
 namespace Jallavik.DxH.Common.Objects
@@ -17,6 +17,20 @@ namespace Jallavik.DxH.Common.Objects
         public string Id { get; set; }
 
         public List<FieldDefinition> Fields { get; set; }
+    }
+
+    /// <summary>An object of a definition, with the values of its fields by field id.</summary>
+    public class ObjectInstance
+    {
+        public ObjectInstance()
+        {
+            Values = new Dictionary<string, string>();
+        }
+
+        /// <summary>The id of the object's definition, e.g. "Form|42|1033".</summary>
+        public string DefinitionId { get; set; }
+
+        public Dictionary<string, string> Values { get; set; }
     }
 
     /// <summary>One field of an object definition.</summary>

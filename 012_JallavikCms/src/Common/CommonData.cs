@@ -102,10 +102,14 @@ namespace Jallavik.Cms.Content.Targeting
     [DataContract]
     public class FacebookCategoryData : CmsData<FacebookCategoryData>
     {
+        /// <summary>The label the likes rule offers.</summary>
         [DataMember]
+        [Microsoft.Practices.EnterpriseLibrary.Validation.Validators.StringLengthValidator(1, 255, MessageTemplate = "Name is required and has a maximum length of 255.")]
         public string Name { get; set; }
 
+        /// <summary>The value the likes rule matches a like's category against.</summary>
         [DataMember]
+        [Microsoft.Practices.EnterpriseLibrary.Validation.Validators.StringLengthValidator(1, 255, MessageTemplate = "Code is required and has a maximum length of 255.")]
         public string Code { get; set; }
 
         [DataMember]
