@@ -94,9 +94,10 @@ namespace Jallavik.Cms.Framework.Tests
                 File.Copy(file, Path.Combine(dir, Path.GetFileName(file)));
             }
             File.WriteAllText(Path.Combine(dir, "Web.config"), WebConfig());
-            foreach (string file in Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory, "*.dll"))
+            foreach (string file in Directory.GetDirectories(Root).Select(part => Path.Combine(part, "src", "bin", Configuration, "net48")).Where(Directory.Exists)
+                .Concat(new[] { AppDomain.CurrentDomain.BaseDirectory }).SelectMany(folder => Directory.GetFiles(folder, "*.dll")))
             {
-                File.Copy(file, Path.Combine(dir, "bin", Path.GetFileName(file)));
+                File.Copy(file, Path.Combine(dir, "bin", Path.GetFileName(file)), true);
             }
             var host = (WebHost)ApplicationHost.CreateApplicationHost(typeof(WebHost), "/", dir);
             host.Start(Root, Configuration);
