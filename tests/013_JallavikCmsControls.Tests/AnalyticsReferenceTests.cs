@@ -2,7 +2,6 @@ using System;
 using System.Configuration;
 using System.IO;
 using System.Linq;
-using System.Reflection;
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Interfaces.Analytics.Provider;
 using Xunit;
@@ -68,7 +67,7 @@ namespace Jallavik.Cms.Controls.Tests
         }
 
         /// <summary>The site's domain: finds the parts Web.config names where the build put them.</summary>
-        public class SiteDomain : MarshalByRefObject
+        public class SiteDomain : Jallavik.Cms.Tests.SiteProbe
         {
             public static SiteDomain Start()
             {
@@ -85,6 +84,7 @@ namespace Jallavik.Cms.Controls.Tests
                 {
                     var started = (SiteDomain)domain.CreateInstanceAndUnwrap(typeof(SiteDomain).Assembly.FullName, typeof(SiteDomain).FullName);
                     started.FindBuiltParts(root, Path.GetFileName(Path.GetDirectoryName(bin.TrimEnd('/', '\\'))));
+                    started.ReadSections();
                     return started;
                 }
                 finally
@@ -93,28 +93,9 @@ namespace Jallavik.Cms.Controls.Tests
                 }
             }
 
-            public void FindBuiltParts(string root, string configuration)
+            /// <summary>The sections the reports read.</summary>
+            public void ReadSections()
             {
-                string[] built = System.IO.Directory.GetDirectories(root).Select(part => Path.Combine(part, "src", "bin", configuration, "net48"))
-                    .Concat(System.IO.Directory.GetDirectories(Path.Combine(root, "stubs")).Select(stub => Path.Combine(stub, "bin", configuration, "net48")))
-                    .Where(System.IO.Directory.Exists).ToArray();
-                // Each part is loaded from a copy of its own: under Mono a part file that another domain
-                // of the process loaded keeps the references it resolved there.
-                string copies = Path.Combine(Path.GetTempPath(), "013-analytics-" + Guid.NewGuid().ToString("N"));
-                System.IO.Directory.CreateDirectory(copies);
-                AppDomain.CurrentDomain.AssemblyResolve += (sender, args) =>
-                {
-                    string file = new AssemblyName(args.Name).Name + ".dll";
-                    string found = built.Select(folder => Path.Combine(folder, file)).FirstOrDefault(File.Exists);
-                    if (found == null)
-                    {
-                        return null;
-                    }
-                    File.Copy(found, Path.Combine(copies, file), true);
-                    Assembly part = Assembly.LoadFrom(Path.Combine(copies, file));
-                    File.Delete(Path.Combine(copies, file));
-                    return part;
-                };
                 // ObjectFactory reads its sections before HttpRuntime is first used (under Mono that
                 // use hands ConfigurationManager over to the web configuration system).
                 foreach (string section in new[] { "jallavik.framework.services/unity", "jallavik.framework.services/framework", "objectFactory", "jallavik.cacheProvider", "AnalyticsDataProvider" })
@@ -137,11 +118,6 @@ namespace Jallavik.Cms.Controls.Tests
                 {
                     return new[] { string.Join(",", criteria.Dimensions.Select(d => d.Name)), ex.GetType().Name + ": " + ex.Message + "\n" + ex.StackTrace };
                 }
-            }
-
-            public override object InitializeLifetimeService()
-            {
-                return null;
             }
         }
     }

@@ -5,7 +5,6 @@ using System.IO;
 using System.Linq;
 using System.Net;
 using System.Net.Sockets;
-using System.Reflection;
 using System.Runtime.CompilerServices;
 using System.Text;
 using System.Threading;
@@ -147,26 +146,7 @@ namespace Jallavik.Cms.Framework.Tests
             /// </summary>
             public void FindBuiltParts(string root, string configuration)
             {
-                // Each part is loaded from a copy of its own: under Mono a part file that another domain
-                // of the process loaded (the hosted site's) keeps the references it resolved there.
-                string[] built = System.IO.Directory.GetDirectories(root).Select(part => Path.Combine(part, "src", "bin", configuration, "net48"))
-                    .Concat(System.IO.Directory.GetDirectories(Path.Combine(root, "stubs")).Select(stub => Path.Combine(stub, "bin", configuration, "net48")))
-                    .Where(System.IO.Directory.Exists).ToArray();
-                string copies = Path.Combine(Path.GetTempPath(), "014-basket-" + Guid.NewGuid().ToString("N"));
-                System.IO.Directory.CreateDirectory(copies);
-                AppDomain.CurrentDomain.AssemblyResolve += (sender, args) =>
-                {
-                    string file = new AssemblyName(args.Name).Name + ".dll";
-                    string found = built.Select(folder => Path.Combine(folder, file)).FirstOrDefault(File.Exists);
-                    if (found == null)
-                    {
-                        return null;
-                    }
-                    File.Copy(found, Path.Combine(copies, file), true);
-                    Assembly part = Assembly.LoadFrom(Path.Combine(copies, file));
-                    File.Delete(Path.Combine(copies, file));
-                    return part;
-                };
+                SiteConfig.FindBuiltParts(root, configuration);
                 foreach (string section in new[] { "jallavik.framework.services/unity", "jallavik.framework.services/framework", "jallavik.cacheProvider" })
                 {
                     ConfigurationManager.GetSection(section);

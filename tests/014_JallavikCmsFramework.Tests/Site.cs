@@ -51,11 +51,22 @@ namespace Jallavik.Cms.Framework.Tests
             string[] built = Directory.GetDirectories(root).Select(part => Path.Combine(part, "src", "bin", configuration, "net48"))
                 .Concat(Directory.GetDirectories(Path.Combine(root, "stubs")).Select(stub => Path.Combine(stub, "bin", configuration, "net48")))
                 .Where(Directory.Exists).ToArray();
+            // Each is loaded from a copy of its own: under Mono a file that another domain of the
+            // process loaded keeps the references it resolved there.
+            string copies = Path.Combine(Path.GetTempPath(), "014-parts-" + Guid.NewGuid().ToString("N"));
+            Directory.CreateDirectory(copies);
             AppDomain.CurrentDomain.AssemblyResolve += (sender, args) =>
             {
                 string file = new AssemblyName(args.Name).Name + ".dll";
                 string found = built.Select(folder => Path.Combine(folder, file)).FirstOrDefault(File.Exists);
-                return found == null ? null : Assembly.LoadFrom(found);
+                if (found == null)
+                {
+                    return null;
+                }
+                File.Copy(found, Path.Combine(copies, file), true);
+                Assembly part = Assembly.LoadFrom(Path.Combine(copies, file));
+                File.Delete(Path.Combine(copies, file));
+                return part;
             };
         }
 

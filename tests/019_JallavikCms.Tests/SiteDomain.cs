@@ -45,7 +45,7 @@ namespace Jallavik.Cms.Tests
         }
     }
 
-    /// <summary>The tests' calls in the site's application domain.</summary>
+    /// <summary>The tests' calls in the site's application domain (a hosted site's, or a plain domain's on the site's configuration).</summary>
     public abstract class SiteProbe : MarshalByRefObject
     {
         /// <summary>The parts and stand-ins that Web.config names load from where the build put them, as the site's bin holds them all.</summary>
@@ -56,7 +56,7 @@ namespace Jallavik.Cms.Tests
                 .Where(Directory.Exists).ToArray();
             // Each is loaded from a copy of its own: under Mono a file that another domain of the
             // process loaded keeps the references it resolved there.
-            string copies = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "parts");
+            string copies = Path.Combine(Path.GetTempPath(), "parts-" + Guid.NewGuid().ToString("N"));
             Directory.CreateDirectory(copies);
             AppDomain.CurrentDomain.AssemblyResolve += (sender, args) =>
             {
@@ -67,7 +67,9 @@ namespace Jallavik.Cms.Tests
                     return null;
                 }
                 File.Copy(found, Path.Combine(copies, file), true);
-                return Assembly.LoadFrom(Path.Combine(copies, file));
+                Assembly part = Assembly.LoadFrom(Path.Combine(copies, file));
+                File.Delete(Path.Combine(copies, file));
+                return part;
             };
         }
 
