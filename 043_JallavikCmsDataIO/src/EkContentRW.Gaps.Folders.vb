@@ -279,9 +279,14 @@ Partial Public Class EkContentRW
 End Class
 
 Partial Public Class EkContentRW
-    ''' <summary>Saves the template's file name, kind, sub kind and description.</summary>
+    ''' <summary>
+    ''' Saves the template's file name, kind, sub kind, description, name, thumbnail and master
+    ''' layout; without a name it is named by its file, as AddTemplatev2_0 names it.
+    ''' </summary>
     Public Sub UpdateTemplate(ByVal template As TemplateData)
-        ExecLibrarySql("UPDATE templates_tbl SET template_filename = @file, type = @type, subtype = @subtype, description = @description WHERE template_id = @id",
-            "@id", template.Id, "@file", If(template.FileName, ""), "@type", CInt(template.Type), "@subtype", CInt(template.SubType), "@description", If(template.Description, ""))
+        Dim file As String = If(template.FileName, "")
+        ExecLibrarySql("UPDATE templates_tbl SET template_filename = @file, type = @type, subtype = @subtype, description = @description, template_name = @name, thumbnail = @thumbnail, layout_id = @layout WHERE template_id = @id",
+            "@id", template.Id, "@file", file, "@type", CInt(template.Type), "@subtype", CInt(template.SubType), "@description", If(template.Description, ""),
+            "@name", If(String.IsNullOrEmpty(template.TemplateName), file, template.TemplateName), "@thumbnail", If(template.Thumbnail, ""), "@layout", template.MasterLayoutID)
     End Sub
 End Class

@@ -1,4 +1,5 @@
 using System;
+using System.Collections.Generic;
 using System.Reflection;
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Content;
@@ -11,7 +12,8 @@ namespace Jallavik.Cms.BusinessObjects.Tests
     /// <summary>
     /// The user groups, templates, metadata types and styles that the site's ObjectFactory (029's
     /// Web.config, in a domain of its own) hands out, and a rule of each that runs before its
-    /// store, SQL Server, which is not here (the tests' request points at a closed port).
+    /// store, SQL Server, which is not here (the tests' request points at a closed port); a
+    /// template is stored in the tests' own LoopbackSqlServer.
     /// </summary>
     public class TestsEGroupsTemplatesStyles
     {
@@ -25,12 +27,17 @@ namespace Jallavik.Cms.BusinessObjects.Tests
             Assert.Equal("UserId EqualTo 42, then SqlException", filter);
         }
 
+        /// <summary>
+        /// A template updated through the site's template manager, read back as 011's EkContent
+        /// reads it: its file relative to the site path, and the name, thumbnail and master layout
+        /// the caller set.
+        /// </summary>
         [Fact]
-        public void TheSiteKeepsATemplatesFileRelativeToTheSitePath()
+        public void TheSiteKeepsATemplatesFileRelativeToTheSitePathWithItsNameThumbnailAndLayout()
         {
-            string fileName;
-            Assert.Equal("Jallavik.Cms.BusinessObjects.Content.TemplateManager", Site.Value.Templates("/Site/templates/landing.aspx", out fileName));
-            Assert.Equal("templates/landing.aspx, then SqlException", fileName);
+            string stored;
+            Assert.Equal("Jallavik.Cms.BusinessObjects.Content.TemplateManager", Site.Value.Templates("/Site/templates/landing.aspx", out stored));
+            Assert.Equal("templates/landing.aspx|Landing|landing.png|12|Wide", stored);
         }
 
         [Fact]
@@ -63,15 +70,26 @@ namespace Jallavik.Cms.BusinessObjects.Tests
             return HandedOut(groups);
         }
 
-        /// <summary>A template of the site "/site/" updated with the file name given.</summary>
+        /// <summary>
+        /// A stored template of the site "/site/" updated with the file name given, a name, a
+        /// thumbnail and a master layout, and read back.
+        /// </summary>
         public string Templates(string fileName, out string stored)
         {
+            var database = new LoopbackSqlServer();
+            Dictionary<string, object> row = database.Row("templates_tbl", "template_id", 5L);
+            row["template_filename"] = "old.aspx";
+            row["template_name"] = "Old";
+            row["thumbnail"] = "old.png";
+            row["layout_id"] = 3L;
+            row["description"] = "Wide";
             EkRequestInformation request = TestRequestInfo.Request();
             request.SitePath = "/site/";
+            request.ConnectionString = database.ConnectionString;
             ITemplateManager templates = ObjectFactory.GetTemplateManager(request);
-            var template = new TemplateData { Id = 5, FileName = fileName };
-            Exception stop = Stop(() => templates.Update(template));
-            stored = template.FileName + ", then " + stop.GetType().Name;
+            templates.Update(new TemplateData { Id = 5, FileName = fileName, TemplateName = "Landing", Thumbnail = "landing.png", MasterLayoutID = 12, Description = "Wide" });
+            TemplateData read = new EkContent(request).GetTemplateInfoByID(5);
+            stored = string.Join("|", read.FileName, read.TemplateName, read.Thumbnail, read.MasterLayoutID, read.Description);
             return HandedOut(templates);
         }
 

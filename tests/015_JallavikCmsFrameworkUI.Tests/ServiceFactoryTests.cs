@@ -66,7 +66,7 @@ namespace Jallavik.Cms.Framework.UI.Tests
                     { "ICssCompressor", Services + "CssCompressor" },
                     { "IContentController", "Jallavik.Cms.Framework.UI.Controllers.ContentController" },
                     { "IMenuController", "Jallavik.Cms.Framework.UI.Controllers.MenuController" },
-                    { "AllowJavaScriptRegistration", "True" },
+                    { "AllowJavaScriptRegistration", "False" },
                     { "AllowJavaScriptAggregation", "False" }
                 };
                 foreach (var service in expected)

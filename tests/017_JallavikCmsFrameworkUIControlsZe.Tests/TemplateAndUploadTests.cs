@@ -39,16 +39,6 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Tests
 </form></body></html>";
 
         /// <summary>
-        /// The site without script and style registration: the script libraries and style sheets
-        /// the widgets register (jQuery, jQuery UI, the UI framework's) are not in the site.
-        /// </summary>
-        private static readonly string[] WithoutRegistration =
-        {
-            "<add name=\"AllowJavaScriptRegistration\" value=\"true\" />", "<add name=\"AllowJavaScriptRegistration\" value=\"false\" />",
-            "<add name=\"AllowCssRegistration\" value=\"true\" />", "<add name=\"AllowCssRegistration\" value=\"false\" />",
-        };
-
-        /// <summary>
         /// A page with one widget of each template: each renders its element (the button, the
         /// fields' text boxes, the captcha's image, the infotip's icon, the wizard's step listing
         /// and button, the upload's form, the accordion's panel, the context menu's nested items,
@@ -57,7 +47,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Tests
         [Fact]
         public void EachWidgetRendersThroughItsTemplate()
         {
-            SiteResponse page = HostedSite.Start(WithoutRegistration, "widgets.aspx", Widgets).Request("GET", "/widgets.aspx");
+            SiteResponse page = HostedSite.Start(new string[0], "widgets.aspx", Widgets).Request("GET", "/widgets.aspx");
 
             Assert.True(page.Status == 200, page.Text);
             string html = page.Text;
@@ -127,7 +117,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Tests
         [Fact]
         public void CaptchaChecksTheAnswerAgainstItsImagesCode()
         {
-            HostedSite site = HostedSite.Start(WithoutRegistration, "captcha.aspx", CaptchaPage, "session.aspx", HostedSite.SessionPage);
+            HostedSite site = HostedSite.Start(new string[0], "captcha.aspx", CaptchaPage, "session.aspx", HostedSite.SessionPage);
             SiteResponse page = site.Request("GET", "/captcha.aspx");
             string image = HttpUtility.HtmlDecode(Regex.Match(page.Text, "<img src=\"([^\"]+)\"").Groups[1].Value);
             string cookies = page.Cookies + "; " + site.Request("GET", image, page.Cookies).Cookies.Substring("Cookie: ".Length);

@@ -26,7 +26,10 @@ namespace Jallavik.Cms.Framework.UI.Tests
         [Fact]
         public void AggregatedScriptsAreServedByTheirIds()
         {
-            HostedSite site = HostedSite.Start(new string[0], "scripts/first.js", "var first = 1;", "scripts/second.js", "var second = 2;", "aggregated.aspx", Page);
+            // The site ships with registration off (the framework's client scripts are not in it);
+            // this page's scripts are.
+            string[] withRegistration = { "<add name=\"AllowJavaScriptRegistration\" value=\"false\" />", "<add name=\"AllowJavaScriptRegistration\" value=\"true\" />" };
+            HostedSite site = HostedSite.Start(withRegistration, "scripts/first.js", "var first = 1;", "scripts/second.js", "var second = 2;", "aggregated.aspx", Page);
 
             SiteResponse page = site.Request("GET", "/aggregated.aspx");
             Match script = Regex.Match(page.Text, "<script[^>]*src=\"(/WorkArea/FrameworkUI/js/jallavik\\.javascript\\.ashx\\?id=[^\"]+)\"");
