@@ -203,9 +203,9 @@ namespace Jallavik.Cms.BusinessObjects.Tests
             {
                 Dictionary<string, object> row;
                 bool found = rows.TryGetValue(update.Groups[1].Value + "|" + Convert.ToString(values[update.Groups[4].Value]), out row);
-                foreach (Match set in Regex.Matches(update.Groups[2].Value, @"(\w+)\s*=\s*(@\w+)"))
+                if (found)
                 {
-                    if (found)
+                    foreach (Match set in Regex.Matches(update.Groups[2].Value, @"(\w+)\s*=\s*(@\w+)"))
                     {
                         row[set.Groups[1].Value] = values[set.Groups[2].Value];
                     }
@@ -218,10 +218,11 @@ namespace Jallavik.Cms.BusinessObjects.Tests
                 string[] columns = select.Groups[1].Value.Split(',').Select(c => c.Trim()).ToArray();
                 Dictionary<string, object> row;
                 bool found = rows.TryGetValue(select.Groups[2].Value + "|" + Convert.ToString(values[select.Groups[4].Value]), out row);
-                tokens.Columns(columns, found ? columns.Select(c => row.ContainsKey(c) ? row[c] : null).ToArray() : new object[columns.Length]);
+                object[] read = columns.Select(c => found && row.ContainsKey(c) ? row[c] : null).ToArray();
+                tokens.Columns(columns, read);
                 if (found)
                 {
-                    tokens.Row(columns.Select(c => row.ContainsKey(c) ? row[c] : null).ToArray());
+                    tokens.Row(read);
                 }
                 tokens.Done(0xC1, found ? 1 : 0);
                 return tokens.ToArray();
