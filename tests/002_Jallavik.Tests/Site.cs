@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.IO;
 using System.Linq;
-using System.Reflection;
 using System.Text;
 using System.Threading;
 using System.Web;
@@ -99,16 +98,7 @@ namespace Jallavik.ASM.BrameRia.Tests
         /// </summary>
         public void Start(string root, string configuration)
         {
-            string[] builtFolders = Directory.GetDirectories(root)
-                .Select(part => Path.Combine(part, "src", "bin", configuration, "net48"))
-                .Concat(Directory.GetDirectories(Path.Combine(root, "stubs")).Select(stub => Path.Combine(stub, "bin", configuration, "net48")))
-                .Where(Directory.Exists).ToArray();
-            AppDomain.CurrentDomain.AssemblyResolve += (sender, args) =>
-            {
-                string file = new AssemblyName(args.Name).Name + ".dll";
-                string found = builtFolders.Select(folder => Path.Combine(folder, file)).FirstOrDefault(File.Exists);
-                return found == null ? null : Assembly.LoadFrom(found);
-            };
+            Jallavik.Cms.Tests.BuiltParts.Find(root, configuration);
             Jallavik.Cms.UX.Site.Web.Bootstrapper.Initialize();
         }
 

@@ -58,19 +58,7 @@ namespace Jallavik.Cms.BusinessObjects.Tests
         public SiteFactoryProbe()
         {
             string root = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../.."));
-            AppDomain.CurrentDomain.AssemblyResolve += (sender, args) =>
-            {
-                string file = new AssemblyName(args.Name).Name + ".dll";
-                foreach (string part in Directory.GetDirectories(root))
-                {
-                    string candidate = Path.Combine(part, "src", "bin", "Debug", "net48", file);
-                    if (File.Exists(candidate))
-                    {
-                        return Assembly.LoadFrom(candidate);
-                    }
-                }
-                return null;
-            };
+            Jallavik.Cms.Tests.BuiltParts.Find(root, "Debug");
         }
 
         public string[] HandOut(out string[] problems)

@@ -61,7 +61,6 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Tests
     /// <summary>The calls the tests make in the site's domain.</summary>
     public class Site : MarshalByRefObject
     {
-        private string[] builtFolders = new string[0];
         private UnityConfigurationSection unity;
         private DependencyContainer inner;
 
@@ -73,16 +72,7 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Tests
         /// </summary>
         public void Start(string root, string configuration)
         {
-            builtFolders = Directory.GetDirectories(root).Concat(Directory.GetDirectories(Path.Combine(root, "stubs")))
-                .Select(part => Path.Combine(part, "src", "bin", configuration, "net48"))
-                .Concat(Directory.GetDirectories(Path.Combine(root, "stubs")).Select(stub => Path.Combine(stub, "bin", configuration, "net48")))
-                .Where(Directory.Exists).ToArray();
-            AppDomain.CurrentDomain.AssemblyResolve += (sender, args) =>
-            {
-                string file = new AssemblyName(args.Name).Name + ".dll";
-                string found = builtFolders.Select(folder => Path.Combine(folder, file)).FirstOrDefault(File.Exists);
-                return found == null ? null : Assembly.LoadFrom(found);
-            };
+            Jallavik.Cms.Tests.BuiltParts.Find(root, configuration);
             foreach (string section in new[] { "jallavik.framework.services/framework", "objectFactory", "jallavik.cacheProvider" })
             {
                 ConfigurationManager.GetSection(section);

@@ -146,7 +146,7 @@ namespace Jallavik.Cms.Framework.Tests
             /// </summary>
             public void FindBuiltParts(string root, string configuration)
             {
-                SiteConfig.FindBuiltParts(root, configuration);
+                Jallavik.Cms.Tests.BuiltParts.Find(root, configuration);
                 foreach (string section in new[] { "jallavik.framework.services/unity", "jallavik.framework.services/framework", "jallavik.cacheProvider" })
                 {
                     ConfigurationManager.GetSection(section);

@@ -161,7 +161,7 @@ namespace Jallavik.Cms.Framework.Tests
         /// </summary>
         public Site(string root, string configuration)
         {
-            SiteConfig.FindBuiltParts(root, configuration);
+            Jallavik.Cms.Tests.BuiltParts.Find(root, configuration);
             foreach (string section in new[] { "jallavik.framework.services/unity", "jallavik.framework.services/framework", "objectFactory", "jallavik.cacheProvider" })
             {
                 ConfigurationManager.GetSection(section);

@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.IO;
 using System.Linq;
-using System.Reflection;
 using System.Web;
 using System.Web.Hosting;
 using Jallavik.Cms.Activity;
@@ -40,34 +39,6 @@ namespace Jallavik.Cms.Framework.Tests
                 webConfig = webConfig.Replace(mapTo, "mapTo=\"" + inner[1] + ", " + typeof(SiteConfig).Assembly.GetName().Name + "\"");
             }
             return webConfig;
-        }
-
-        /// <summary>
-        /// Loads the parts that Web.config names from where the build put them, as the start lays out
-        /// the site's bin with every built part.
-        /// </summary>
-        public static void FindBuiltParts(string root, string configuration)
-        {
-            string[] built = Directory.GetDirectories(root).Select(part => Path.Combine(part, "src", "bin", configuration, "net48"))
-                .Concat(Directory.GetDirectories(Path.Combine(root, "stubs")).Select(stub => Path.Combine(stub, "bin", configuration, "net48")))
-                .Where(Directory.Exists).ToArray();
-            // Each is loaded from a copy of its own: under Mono a file that another domain of the
-            // process loaded keeps the references it resolved there.
-            string copies = Path.Combine(Path.GetTempPath(), "014-parts-" + Guid.NewGuid().ToString("N"));
-            Directory.CreateDirectory(copies);
-            AppDomain.CurrentDomain.AssemblyResolve += (sender, args) =>
-            {
-                string file = new AssemblyName(args.Name).Name + ".dll";
-                string found = built.Select(folder => Path.Combine(folder, file)).FirstOrDefault(File.Exists);
-                if (found == null)
-                {
-                    return null;
-                }
-                File.Copy(found, Path.Combine(copies, file), true);
-                Assembly part = Assembly.LoadFrom(Path.Combine(copies, file));
-                File.Delete(Path.Combine(copies, file));
-                return part;
-            };
         }
 
         /// <summary>
@@ -172,7 +143,7 @@ namespace Jallavik.Cms.Framework.Tests
     {
         public void Start(string root, string configuration)
         {
-            SiteConfig.FindBuiltParts(root, configuration);
+            Jallavik.Cms.Tests.BuiltParts.Find(root, configuration);
         }
 
         public string Get(string page, string query)

@@ -1,7 +1,6 @@
 using System;
 using System.Collections.Generic;
 using System.IO;
-using System.Reflection;
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Framework.UI.Controllers;
 using Jallavik.Cms.Framework.UI.Models;
@@ -92,19 +91,7 @@ namespace Jallavik.Cms.Framework.UI.Tests
         public SiteProbe()
         {
             string root = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../.."));
-            AppDomain.CurrentDomain.AssemblyResolve += (sender, args) =>
-            {
-                string file = new AssemblyName(args.Name).Name + ".dll";
-                foreach (string part in Directory.GetDirectories(root))
-                {
-                    string candidate = Path.Combine(part, "src", "bin", "Debug", "net48", file);
-                    if (System.IO.File.Exists(candidate))
-                    {
-                        return Assembly.LoadFrom(candidate);
-                    }
-                }
-                return null;
-            };
+            Jallavik.Cms.Tests.BuiltParts.Find(root, "Debug");
         }
 
         public Dictionary<string, string> HandOut()

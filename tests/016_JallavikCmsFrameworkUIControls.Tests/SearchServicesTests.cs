@@ -225,20 +225,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.Tests
         public SearchSiteProbe()
         {
             string root = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../.."));
-            AppDomain.CurrentDomain.AssemblyResolve += (sender, args) =>
-            {
-                string file = new AssemblyName(args.Name).Name + ".dll";
-                foreach (string part in Directory.GetDirectories(root))
-                {
-                    string candidate = Path.Combine(part, "src", "bin", "Debug", "net48", file);
-                    if (System.IO.File.Exists(candidate))
-                    {
-                        return Assembly.LoadFrom(candidate);
-                    }
-                }
-
-                return null;
-            };
+            Jallavik.Cms.Tests.BuiltParts.Find(root, "Debug");
             ServiceFactory.CreateSearchService();
             // The settings under the site's cache (its Service, as 005's search settings test reads it).
             var settings = ObjectFactory.GetSearchSettings();

@@ -1,7 +1,6 @@
 using System;
 using System.IO;
 using System.Linq;
-using System.Reflection;
 using System.Web;
 using System.Web.Hosting;
 using Xunit;
@@ -41,15 +40,7 @@ namespace Jallavik.Cms.Tests
         /// </summary>
         public void Start(string root, string configuration)
         {
-            string[] built = Directory.GetDirectories(root).Select(part => Path.Combine(part, "src", "bin", configuration, "net48"))
-                .Concat(Directory.GetDirectories(Path.Combine(root, "stubs")).Select(stub => Path.Combine(stub, "bin", configuration, "net48")))
-                .Where(Directory.Exists).ToArray();
-            AppDomain.CurrentDomain.AssemblyResolve += (sender, args) =>
-            {
-                string file = new AssemblyName(args.Name).Name + ".dll";
-                string found = built.Select(folder => Path.Combine(folder, file)).FirstOrDefault(File.Exists);
-                return found == null ? null : Assembly.LoadFrom(found);
-            };
+            BuiltParts.Find(root, configuration);
             var container = ObjectFactory.Container;
             AppDomain.CurrentDomain.SetData(".appPath", Path.GetTempPath());
             AppDomain.CurrentDomain.SetData(".appVPath", "/");

@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.IO;
 using System.Linq;
-using System.Reflection;
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Search.Contracts;
 
@@ -112,11 +111,7 @@ namespace Jallavik.Cms.Search.Strategies.Tests
         public SiteStrategyLists()
         {
             string root = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../.."));
-            AppDomain.CurrentDomain.AssemblyResolve += (sender, args) =>
-            {
-                string file = new AssemblyName(args.Name).Name + ".dll";
-                return Directory.GetDirectories(root).Select(part => Path.Combine(part, "src", "bin", "Debug", "net48", file)).Where(File.Exists).Select(Assembly.LoadFrom).FirstOrDefault();
-            };
+            Jallavik.Cms.Tests.BuiltParts.Find(root, "Debug");
         }
 
         /// <summary>A failure comes back as its text: Unity's exceptions do not cross domains.</summary>

@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using System.Configuration;
 using System.IO;
 using System.Linq;
-using System.Reflection;
 using System.Runtime.CompilerServices;
 using System.Web;
 using System.Web.Hosting;
@@ -68,7 +67,6 @@ namespace Jallavik.Cms.UrlAliasing.Tests
     /// <summary>The calls the tests make in the site's domain.</summary>
     public class Site : MarshalByRefObject
     {
-        private string[] builtFolders = new string[0];
 
         /// <summary>
         /// Finds the parts that Web.config names where the build put them (as the start lays out
@@ -78,16 +76,7 @@ namespace Jallavik.Cms.UrlAliasing.Tests
         /// </summary>
         public void Start(string root, string configuration)
         {
-            builtFolders = Directory.GetDirectories(root).Concat(Directory.GetDirectories(Path.Combine(root, "stubs")))
-                .Select(part => Path.Combine(part, "src", "bin", configuration, "net48"))
-                .Concat(Directory.GetDirectories(Path.Combine(root, "stubs")).Select(stub => Path.Combine(stub, "bin", configuration, "net48")))
-                .Where(Directory.Exists).ToArray();
-            AppDomain.CurrentDomain.AssemblyResolve += (sender, args) =>
-            {
-                string file = new AssemblyName(args.Name).Name + ".dll";
-                string found = builtFolders.Select(folder => Path.Combine(folder, file)).FirstOrDefault(File.Exists);
-                return found == null ? null : Assembly.LoadFrom(found);
-            };
+            Jallavik.Cms.Tests.BuiltParts.Find(root, configuration);
             foreach (string section in new[] { "jallavik.framework.services/framework", "objectFactory", "jallavik.cacheProvider", "jallavik.framework.services/unity" })
             {
                 ConfigurationManager.GetSection(section);

@@ -2,7 +2,6 @@ using System;
 using System.Diagnostics;
 using System.IO;
 using System.Linq;
-using System.Reflection;
 using Jallavik.Cms;
 using Jallavik.Cms.CoreService;
 using Jallavik.Cms.Extensibility;
@@ -58,11 +57,7 @@ namespace JallavikEsync.Tests
         public SiteESyncStrategies()
         {
             string root = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../.."));
-            AppDomain.CurrentDomain.AssemblyResolve += (sender, args) =>
-            {
-                string file = new AssemblyName(args.Name).Name + ".dll";
-                return Directory.GetDirectories(root).Select(part => Path.Combine(part, "src", "bin", "Debug", "net48", file)).Where(File.Exists).Select(Assembly.LoadFrom).FirstOrDefault();
-            };
+            Jallavik.Cms.Tests.BuiltParts.Find(root, "Debug");
         }
 
         /// <summary>
