@@ -19,7 +19,8 @@ namespace Jallavik.Cms.Tests
                 .Concat(Directory.GetDirectories(Path.Combine(root, "stubs")).Select(stub => Path.Combine(stub, "bin", configuration, "net48")))
                 .Where(Directory.Exists).ToArray();
             // Each is loaded from a copy of its own: under Mono a file that another domain of the
-            // process loaded keeps the references it resolved there.
+            // process loaded keeps the references it resolved there. One resolve at a time: two
+            // threads resolving the same part would write and delete the same copy.
             string copies = Path.Combine(Path.GetTempPath(), "parts-" + Guid.NewGuid().ToString("N"));
             Directory.CreateDirectory(copies);
             AppDomain.CurrentDomain.AssemblyResolve += (sender, args) =>
@@ -30,10 +31,13 @@ namespace Jallavik.Cms.Tests
                 {
                     return null;
                 }
-                File.Copy(found, Path.Combine(copies, file), true);
-                Assembly part = Assembly.LoadFrom(Path.Combine(copies, file));
-                File.Delete(Path.Combine(copies, file));
-                return part;
+                lock (built)
+                {
+                    File.Copy(found, Path.Combine(copies, file), true);
+                    Assembly part = Assembly.LoadFrom(Path.Combine(copies, file));
+                    File.Delete(Path.Combine(copies, file));
+                    return part;
+                }
             };
         }
     }
