@@ -192,7 +192,7 @@ namespace Jallavik.ASM.EkDavProtocol.Server
             {
                 HttpCookie cookie = HttpContext.Current.Request.Cookies.Get(cookieName);
 
-                if (cookie["user_id"] == null)
+                if (cookie["user_id"] == null || Jallavik.Cms.Common.EkFunctions.GetConfigBoolean("ek_EnableCookieEncryption", false))
                 {
                     cookie = SecureCookie.Decode(cookie);
                 }
