@@ -70,7 +70,10 @@ namespace Jallavik.ASM.EkDavProtocol.Server
                     { continue; }
 
                     tokens.Add(token);
-                    pos = ifStr.IndexOf(')', idx + 1) + 1;
+                    pos = ifStr.IndexOf(')', idx + 1);
+                    if (pos == -1)
+                        return tokens;
+                    pos++;
                 } while (true);
             }
         }
