@@ -111,9 +111,9 @@ namespace Jallavik.ASM.BrameRia.AdaptiveImages
             foreach (DeviceBreakpointData breakpoint in this.Breakpoints)
             {
                 string cachedImagePath = this.GetCachedImagePath(imageFilePath, breakpoint);
-                // Level 1 is keyed by file name in InsertImageInfo, so a cached path only matches
-                // when the two strings are equal.
-                this.Level1Cache.TryRemove(cachedImagePath, out imageInfoCacheItem);
+                // Level 1 is keyed by file name in InsertImageInfo, so the image file path is its
+                // key.
+                this.Level1Cache.TryRemove(imageFilePath, out imageInfoCacheItem);
                 if (this.Level2Cache != null)
                 {
                     this.Level2Cache.TryRemove(cachedImagePath, out imageCacheItem);
@@ -153,8 +153,8 @@ namespace Jallavik.ASM.BrameRia.AdaptiveImages
                     image.ImageContent = ms.ToArray();
                 }
 
-                // TryAddLevel2Cache throws when level 2 is disabled, so a storage hit with L2
-                // caching off raises ArgumentNullException instead of returning the image.
+                // TryAddLevel2Cache does nothing when level 2 is disabled, so a storage hit with L2
+                // caching off is still returned.
                 this.TryAddLevel2Cache(image);
             }
 
@@ -248,7 +248,12 @@ namespace Jallavik.ASM.BrameRia.AdaptiveImages
         {
             // Produces 16 bytes, written as 32 lowercase hex characters. MD5 is used here only to
             // make file names unique.
-            byte[] hash = this.md5Hash.ComputeHash(Encoding.UTF8.GetBytes(input));
+            byte[] hash;
+            lock (this.md5Hash)
+            {
+                hash = this.md5Hash.ComputeHash(Encoding.UTF8.GetBytes(input));
+            }
+
             StringBuilder sb = new StringBuilder();
             for (int i = 0; i < hash.Length; i++)
             {
@@ -274,7 +279,7 @@ namespace Jallavik.ASM.BrameRia.AdaptiveImages
         {
             if (this.Level2Cache == null)
             {
-                throw new ArgumentNullException("Level2Cache");
+                return;
             }
 
             if (image == null)
