@@ -207,14 +207,14 @@ namespace Jallavik.ASM.BrameRia
                     }
                     // The uploaded file is named web share path + name + asset ID, matching the
                     // path that WriteContent uploads to.
-                    string dstFile = webSharePath + Name + ID;
+                    string dstFile = webSharePath + Name + assetId;
 
                     if (parentFolder != null)
                     {
                         data = parentFolder.FillImageGalleryMetadata();
                     }
 
-                    string fName = webSharePath + Name + ID;
+                    string fName = webSharePath + Name + assetId;
                     // Example: for ID "42" and name "a.jpg" the copy is "orig_42.jpg" in the web
                     // share folder.
                     string newFile = webSharePath + "orig_" + ID + System.IO.Path.GetExtension(Name);
@@ -238,7 +238,7 @@ namespace Jallavik.ASM.BrameRia
                     {
                         try
                         {
-                            parentFolder.DoImageProcessing(dstFile, data, ID);
+                            parentFolder.DoImageProcessing(dstFile, data, assetId);
                         }
                         catch (Exception ex)
                         {
