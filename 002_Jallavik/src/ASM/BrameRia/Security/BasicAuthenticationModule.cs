@@ -86,7 +86,8 @@ namespace Jallavik.ASM.BrameRia.Security {
                 out passwordUsedForPublish);
 
             return Crypto.Encryption.VerifyHash(hashedPassword, password) ||
-            ( password == passwordUsedForPublish.ToString() &&
+            ( passwordUsedForPublish != -1 &&
+              password == passwordUsedForPublish.ToString() &&
               userName.EndsWith("_ekdav"));
         }
 
