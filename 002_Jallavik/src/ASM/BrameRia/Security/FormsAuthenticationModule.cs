@@ -32,6 +32,7 @@ namespace Jallavik.ASM.BrameRia.Security
             response.StatusCode = 401;
             response.StatusDescription = "Unauthorized";
             response.Write("401 Unauthorized");
+            HttpContext.Current.ApplicationInstance.CompleteRequest();
         }
 
         private void app_OnEndRequest(Object source, EventArgs eventArgs)
