@@ -119,9 +119,9 @@ namespace Jallavik.Cloud.Amazon.BlobSync
             GetObjectRequest request = new GetObjectRequest();
             request.BucketName = _targetContainer;
             request.Key = name;
-            // ModifiedSinceDate makes S3 return the object only if it changed after the expected
-            // update, so an unchanged object makes the call fail instead of returning data.
-            request.ModifiedSinceDate = expectedLastUpdate;
+            // UnmodifiedSinceDate makes S3 return the object only if it has not changed after the
+            // expected update, so a changed object makes the call fail instead of returning data.
+            request.UnmodifiedSinceDate = expectedLastUpdate;
             GetObjectResponse response = _awsClient.GetObject(request);
 
             try
@@ -280,7 +280,7 @@ namespace Jallavik.Cloud.Amazon.BlobSync
 
         /// <summary>
         /// Re-uploads the object with its existing metadata overwritten by fresh file details. The
-        /// metadata fetch fails if the object has not changed since expectedLastModified.
+        /// metadata fetch fails if the object has changed since expectedLastModified.
         /// </summary>
         internal SyncedBlobAttributes UpdateFile(String oldName, FileData fileData, String relativePath, Stream dataStream, DateTime expectedLastModified)
         {
@@ -289,7 +289,7 @@ namespace Jallavik.Cloud.Amazon.BlobSync
             GetObjectMetadataRequest getObjectMetadataRequest = new GetObjectMetadataRequest();
             getObjectMetadataRequest.BucketName = _targetContainer;
             getObjectMetadataRequest.Key = utf8Key;
-            getObjectMetadataRequest.ModifiedSinceDate = expectedLastModified;
+            getObjectMetadataRequest.UnmodifiedSinceDate = expectedLastModified;
 
             GetObjectMetadataResponse getObjectMetadataResponse = null;
 
@@ -305,13 +305,19 @@ namespace Jallavik.Cloud.Amazon.BlobSync
                 getObjectMetadataResponse.ContentType = MimeType.LookupMimeType(Path.GetExtension(fileData.Name));
 
                 S3FileTransfer.TransferFile(_awsClient, dataStream, SetupMetadata(getObjectMetadataResponse.Metadata, fileData, relativePath), _targetContainer, utf8Key);
+
+                DisposeResponse(getObjectMetadataResponse);
+                GetObjectMetadataRequest updatedMetadataRequest = new GetObjectMetadataRequest();
+                updatedMetadataRequest.BucketName = _targetContainer;
+                updatedMetadataRequest.Key = utf8Key;
+                getObjectMetadataResponse = _awsClient.GetObjectMetadata(updatedMetadataRequest);
             }
             catch (AmazonS3Exception s3Exception)
             {
                 S3Exception.Throw(s3Exception);
                 throw new ApplicationException(s3Exception.Message);
             }
-            // The LastModified returned is the one read before the upload, not the time of the new
+            // The LastModified returned is read back after the upload, so it is the time of the new
             // write.
             SyncedBlobAttributes result = new SyncedBlobAttributes(utf8Key, getObjectMetadataResponse.LastModified);
             DisposeResponse(getObjectMetadataResponse);
