@@ -273,14 +273,14 @@ namespace Jallavik.Cloud.Azure.Sync
         /// </summary>
         protected static readonly object EventProgressChanged = new object();
 
-        protected System.ComponentModel.EventHandlerList Events;
+        protected System.ComponentModel.EventHandlerList Events = new System.ComponentModel.EventHandlerList();
 
         public event EventHandler<BlobProgressEventArgs> ProgressChanged
         {
             add
             {
-                // Events is never set in this class; an instance that leaves it null throws here
-                // when a handler is added.
+                // Events is created along with the instance, so a handler can be added here at
+                // any time.
                 this.Events.AddHandler(EventProgressChanged, value);
             }
             remove
