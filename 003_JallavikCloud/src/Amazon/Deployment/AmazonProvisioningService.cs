@@ -725,12 +725,13 @@ namespace Jallavik.Cloud.Amazon.Deployment
                                         using (StreamWriter sw = new StreamWriter(ms))
                                         {
                                             sw.Write(Dns.GetHostName(), "Completed");
+                                            sw.Flush();
 
                                             // The stream is rewound so the upload reads the text
                                             // just written from the start.
                                             ms.Position = 0;
 
-                                            string name = Dns.GetHostName() + ".txt";
+                                            string name = Dns.GetHostName() + "_" + Guid.NewGuid().ToString("N") + ".txt";
 
                                             storage.PutObject(addPath, name, ms, true);
                                         }
@@ -751,13 +752,13 @@ namespace Jallavik.Cloud.Amazon.Deployment
                             if(manuallyOverrideCompletedInstances)
                             {
                                 // Deletes the first listed marker and lists again, repeating until
-                                // exactly outterCheck remain.
-                                do
+                                // no more than outterCheck remain.
+                                response = storage.ListObjects(Arguments.StorageArguments.BucketName, listPath);
+                                while (response.S3Objects.Count > outterCheck)
                                 {
                                     storage.DeleteObject(response.S3Objects[0].BucketName, response.S3Objects[0].Key);
                                     response = storage.ListObjects(Arguments.StorageArguments.BucketName, listPath);
                                 }
-                                while (response.S3Objects.Count != outterCheck);
                             }
                         }
                         else
@@ -777,10 +778,11 @@ namespace Jallavik.Cloud.Amazon.Deployment
                                     using (StreamWriter sw = new StreamWriter(ms))
                                     {
                                         sw.Write(Dns.GetHostName(), "Completed");
+                                        sw.Flush();
 
                                         ms.Position = 0;
 
-                                        storage.PutObject(addPath, Dns.GetHostName() + ".txt", ms, true);
+                                        storage.PutObject(addPath, Dns.GetHostName() + "_" + Guid.NewGuid().ToString("N") + ".txt", ms, true);
                                     }
                                 }
                             }
