@@ -312,9 +312,8 @@ namespace Jallavik.Cloud.Amazon.Deployment.EC2
             try
             {
                 List<string> InstanceIds = GetInstanceIdsFromStackName(StackName);
-                // Stop errors are swallowed inside StopInstances, so the polling below still runs
-                // even if the stop request failed.
-                StopInstances(InstanceIds);
+                // A failed stop request throws here and ends the method before the polling below.
+                this.EC2Client.StopInstances(new StopInstancesRequest() { InstanceId = InstanceIds, Force = true });
                 foreach (string InstanceId in InstanceIds)
                 {
                     // Each instance is polled once a minute until it reports Stopped. There is no
@@ -335,12 +334,12 @@ namespace Jallavik.Cloud.Amazon.Deployment.EC2
             try
             {
                 List<string> InstanceIds = GetInstanceIdsFromStackName(StackName);
-                StartInstances(InstanceIds);
+                this.EC2Client.StartInstances(new StartInstancesRequest() { InstanceId = InstanceIds });
                 foreach (string InstanceId in InstanceIds)
                 {
                     // Waits for every instance to reach Running before the address is
-                    // reassociated. The wait has no timeout, so a failed start blocks the caller
-                    // indefinitely.
+                    // reassociated. The wait has no timeout; a failed start request throws above
+                    // and ends the method before the wait.
                     InstanceStatus instanceStatus = InstanceStatus.Stopped;
                     do
                     {
@@ -690,7 +689,7 @@ namespace Jallavik.Cloud.Amazon.Deployment.EC2
                 UpdateStackRequest request = new UpdateStackRequest()
                 {
                     StackName = Arguments.ComputeArguments.Name,
-                    TemplateBody = Arguments.ComputeArguments.InstanceCount == 1 ? SingleInstanceTemplateBody(Arguments, cloudServiceRequest.CMSVersion) : LoadBalancedTemplateBody(Arguments, cloudServiceRequest.CMSVersion),
+                    TemplateBody = Arguments.ComputeArguments.AutoScalingInstanceMaxCount != 0 ? LoadBalancedWithAutoScalingTemplateBody(Arguments, cloudServiceRequest.CMSVersion) : (Arguments.ComputeArguments.InstanceCount == 1 ? SingleInstanceTemplateBody(Arguments, cloudServiceRequest.CMSVersion) : LoadBalancedTemplateBody(Arguments, cloudServiceRequest.CMSVersion)),
                     Capabilities = new List<string>() { "CAPABILITY_IAM" },
                     Parameters = ParameterList
                 };
