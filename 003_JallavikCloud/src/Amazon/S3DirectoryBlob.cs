@@ -3,6 +3,7 @@ using Amazon.S3.Model;
 using System;
 using System.Collections.Generic;
 using System.IO;
+using System.Text.RegularExpressions;
 
 namespace Jallavik.Cloud.Amazon
 {
@@ -59,6 +60,7 @@ namespace Jallavik.Cloud.Amazon
         public static void Delete(string path, Boolean recursive = true)
         {
             S3Helper.TryConvertS3Path(path, out path);
+            path = S3Helper.ValidateDirectoryKey(path);
             DeleteRecursively(path, recursive);
             DeleteObjectByKey(path);
         }
@@ -80,13 +82,19 @@ namespace Jallavik.Cloud.Amazon
             var request = new global::Amazon.S3.Model.ListObjectsRequest();
             request.BucketName = S3Helper.BucketName;
             request.Prefix = directory;
-            using (var response = S3Helper.BlobClient.ListObjects(request))
+            bool truncated;
+            do
             {
-                foreach (global::Amazon.S3.Model.S3Object entry in response.S3Objects)
+                using (var response = S3Helper.BlobClient.ListObjects(request))
                 {
-                    DeleteObjectByKey(entry.Key);
+                    foreach (global::Amazon.S3.Model.S3Object entry in response.S3Objects)
+                    {
+                        DeleteObjectByKey(entry.Key);
+                        request.Marker = entry.Key;
+                    }
+                    truncated = response.IsTruncated;
                 }
-            }
+            } while (truncated);
         }
         /// <summary>
         /// Gets the array of files in the specified directory.
@@ -101,15 +109,28 @@ namespace Jallavik.Cloud.Amazon
             S3Helper.TryConvertS3Path(path, out path);
             var request = new global::Amazon.S3.Model.ListObjectsRequest();
             request.BucketName = S3Helper.BucketName;
-            request.Prefix = path;
+            request.Prefix = S3Helper.ValidateDirectoryKey(path);
+            if (searchOption == SearchOption.TopDirectoryOnly)
+                request.Delimiter = "/";
             using (var response = S3Helper.BlobClient.ListObjects(request))
             {
                 foreach (global::Amazon.S3.Model.S3Object entry in response.S3Objects)
                 {
+                    if (entry.Key.EndsWith("/"))
+                        continue;
+                    if (!MatchesPattern(entry.Key.Substring(entry.Key.LastIndexOf('/') + 1), searchPattern))
+                        continue;
                     names.Add(entry.Key);
                 }
             }
             return names.ToArray();
+        }
+        private static bool MatchesPattern(string name, string searchPattern)
+        {
+            if (String.IsNullOrEmpty(searchPattern) || searchPattern == "*" || searchPattern == "*.*")
+                return true;
+            var regex = "^" + Regex.Escape(searchPattern).Replace("\\*", ".*").Replace("\\?", ".") + "$";
+            return Regex.IsMatch(name, regex, RegexOptions.IgnoreCase);
         }
     }
 }
