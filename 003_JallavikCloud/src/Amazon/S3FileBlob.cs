@@ -78,6 +78,10 @@ namespace Jallavik.Cloud.Amazon
         /// <param name="overwrite">Overwrite the existing file</param>
         public static void Copy(String sourceFileName, String destFileName, Boolean overwrite)
         {
+            if (!overwrite && Exists(destFileName))
+            {
+                throw new IOException("Destination file already exists:" + destFileName);
+            }
             if (S3Helper.TryConvertS3Path(destFileName, out destFileName))
             {
                 S3Helper.TryConvertS3Path(sourceFileName, out sourceFileName);
@@ -179,7 +183,7 @@ namespace Jallavik.Cloud.Amazon
                 request.Prefix = path;
                 using (var response = S3Helper.BlobClient.ListObjects(request))
                 {
-                    result = (response.S3Objects.Count > 0);
+                    result = response.S3Objects.Exists(o => o.Key == path);
                 }
             }
             else
@@ -204,17 +208,19 @@ namespace Jallavik.Cloud.Amazon
                 var request = new global::Amazon.S3.Model.GetObjectRequest();
                 request.BucketName = S3Helper.BucketName;
                 request.Key = path;
-                var response = S3Helper.BlobClient.GetObject(request);
-                MemoryStream memstream = new MemoryStream();
-                var buffer = new byte[4096];
-                int bytesRead;
-                while ((bytesRead = response.ResponseStream.Read(buffer, 0, buffer.Length)) > 0)
+                using (var response = S3Helper.BlobClient.GetObject(request))
                 {
-                    memstream.Write(buffer, 0, bytesRead);
+                    MemoryStream memstream = new MemoryStream();
+                    var buffer = new byte[4096];
+                    int bytesRead;
+                    while ((bytesRead = response.ResponseStream.Read(buffer, 0, buffer.Length)) > 0)
+                    {
+                        memstream.Write(buffer, 0, bytesRead);
+                    }
+                    // Rewinding lets callers read from the start without seeking themselves.
+                    memstream.Position = 0;
+                    return memstream;
                 }
-                // Rewinding lets callers read from the start without seeking themselves.
-                memstream.Position = 0;
-                return memstream;
             }
             else
             {
