@@ -173,7 +173,7 @@ namespace Jallavik.Cloud.Amazon
                     fileTransferUtilityRequest.Key = key;
                     fileTransferUtilityRequest.InputStream = stream;
                     fileTransferUtilityRequest.PartSize = 5242880;
-                    fileTransferUtilityRequest.AutoCloseStream = true;
+                    fileTransferUtilityRequest.AutoCloseStream = false;
                     fileTransferUtilityRequest.Timeout = -1; //no time out
                     using (TransferUtility fileTransferUtility = new TransferUtility(client))
                     {
