@@ -228,9 +228,9 @@ namespace Jallavik.Cloud.Amazon
                 ListObjectsResponse getObjectsResponse = null;
                 do
                 {
-                    // Listing and per-object deletes go through the cached client, while the final
-                    // bucket delete uses the client passed in.
-                    getObjectsResponse = _awsClient.ListObjects(getObjectsRequest);
+                    // Listing, per-object deletes and the final bucket delete all use the client
+                    // passed in.
+                    getObjectsResponse = client.ListObjects(getObjectsRequest);
 
                     foreach (S3Object s3Object in getObjectsResponse.S3Objects)
                     {
@@ -238,7 +238,7 @@ namespace Jallavik.Cloud.Amazon
                         deleteObjectRequest.BucketName = bucketName;
                         deleteObjectRequest.Key = s3Object.Key;
 
-                        _awsClient.DeleteObject(deleteObjectRequest);
+                        client.DeleteObject(deleteObjectRequest);
                     }
 
                     getObjectsRequest.Marker = getObjectsResponse.NextMarker;
