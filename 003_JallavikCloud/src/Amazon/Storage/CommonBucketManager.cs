@@ -129,6 +129,7 @@ namespace Jallavik.Cloud.Amazon.Storage
 						// Flush pushes buffered text into the MemoryStream before the upload reads
 						// it; without it the object could be empty or truncated.
 						tw.Flush();
+						ms.Position = 0;
 
 						// The upload happens inside the writer's using block because disposing the
 						// writer also disposes the MemoryStream.
@@ -236,9 +237,8 @@ namespace Jallavik.Cloud.Amazon.Storage
 					{
 						fileName = s3object.Key.Substring(s3object.Key.LastIndexOf("/") + 1);
 					}
-					// OpenWrite does not truncate an existing file, so bytes beyond the new length
-					// of a longer old file remain.
-					using (Stream output = System.IO.File.OpenWrite(targetFolderPath + "\\" + fileName))
+					// Create truncates an existing file, so no bytes of a longer old file remain.
+					using (Stream output = System.IO.File.Create(targetFolderPath + "\\" + fileName))
 					{
 						byte[] buffer = new byte[8192];
 
