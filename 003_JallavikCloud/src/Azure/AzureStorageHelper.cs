@@ -48,8 +48,8 @@ namespace Jallavik.Cloud.Azure
             {
                 _accountName = accountName;
                 _accountKey = accountKey;                
-                // The false argument selects http endpoints rather than https.
-                _storageAccount = new CloudStorageAccount(new StorageCredentialsAccountAndKey(_accountName, _accountKey), false);
+                // The true argument selects https endpoints rather than http.
+                _storageAccount = new CloudStorageAccount(new StorageCredentialsAccountAndKey(_accountName, _accountKey), true);
             }
             catch (Exception exception)
             {
@@ -143,15 +143,14 @@ namespace Jallavik.Cloud.Azure
         }
 
         /// <summary>
-        /// Creates a cloud storage account object from the account name and key.
+        /// Returns the cloud storage account object this instance uses.
         /// </summary>
         public CloudStorageAccount StorageAccount
         {
             get
             {
-                // Built fresh on every read from the stored name and key, with http endpoints; it
-                // is not the _storageAccount object.
-                return new CloudStorageAccount(new StorageCredentialsAccountAndKey(_accountName, _accountKey), false);
+                // Returns the _storageAccount object, so its key and endpoints are kept.
+                return _storageAccount;
             }
         }
 
@@ -281,6 +280,7 @@ namespace Jallavik.Cloud.Azure
             // One ThreadStart is built on the first pass and shared by all threads; the lambda
             // closes over the same queue, file and blob.
             ThreadStart ts = null;
+            Exception uploadError = null;
             for (int i = 0; i < parallelism; i++)
             {
                 if(ts == null)
@@ -288,6 +288,8 @@ namespace Jallavik.Cloud.Azure
                 {
                     // Each thread opens its own read-only stream, so its Seek calls do not move
                     // another thread's position.
+                    try
+                    {
                     using (FileStream fs = new FileStream(file.FullName, FileMode.Open, FileAccess.Read))
                     {
                         while (true)
@@ -316,6 +318,14 @@ namespace Jallavik.Cloud.Azure
                             }
                         }
                     }
+                    }
+                    catch (Exception ex)
+                    {
+                        lock (q)
+                        {
+                            if (uploadError == null) uploadError = ex;
+                        }
+                    }
                 });
                 Thread t = new Thread(ts);
                 t.Start();
@@ -325,6 +335,10 @@ namespace Jallavik.Cloud.Azure
             foreach (var t1 in tlist)
             {
                 t1.Join();
+            }
+            if (uploadError != null)
+            {
+                throw new Exception(String.Format("Uploading package file[{0}] failed", fileName), uploadError);
             }
 
             // commit blocks
