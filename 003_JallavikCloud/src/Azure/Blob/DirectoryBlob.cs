@@ -46,7 +46,7 @@ namespace Jallavik.Cloud.Azure.Blob
 			string containerAddress;
 			AzureStorageHelper.TryConvertPath(path, out path, out containerAddress);
 			//delete every thing inside this folder
-			DeleteRecursively(path, recursive);
+			DeleteRecursively(CmsContainers.StorageAccount.BlobEndpoint.ToString() + containerAddress + "/" + path, recursive);
 			CloudBlob blob = AzureStorageHelper.CmsContainer(containerAddress).GetBlobReference(path);
 			blob.DeleteIfExists();
 		}
