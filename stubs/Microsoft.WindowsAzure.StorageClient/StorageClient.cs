@@ -201,12 +201,36 @@ namespace Microsoft.WindowsAzure.StorageClient
         All = 7,
     }
 
+    /// <summary>A condition the blob a request writes must meet, or the service refuses the request.</summary>
+    public struct AccessCondition
+    {
+        private readonly V9.AccessCondition _condition;
+
+        private AccessCondition(V9.AccessCondition condition)
+        {
+            _condition = condition;
+        }
+
+        /// <summary>The blob's ETag must differ from the one given; "*" means the blob must not exist.</summary>
+        public static AccessCondition IfNoneMatch(string etag)
+        {
+            return new AccessCondition(V9.AccessCondition.GenerateIfNoneMatchCondition(etag));
+        }
+
+        internal V9.AccessCondition Condition
+        {
+            get { return _condition; }
+        }
+    }
+
     public class BlobRequestOptions
     {
         public RetryPolicy RetryPolicy { get; set; }
         public TimeSpan Timeout { get; set; }
         public bool UseFlatBlobListing { get; set; }
         public BlobListingDetails BlobListingDetails { get; set; }
+        /// <summary>The condition on the blob written (for CopyFromBlob, the destination).</summary>
+        public AccessCondition AccessCondition { get; set; }
 
         internal static V9Blob.BlobRequestOptions ToV9(BlobRequestOptions options)
         {
@@ -606,7 +630,14 @@ namespace Microsoft.WindowsAzure.StorageClient
         /// <summary>Copies the source blob's content into this blob, and waits for the copy to end.</summary>
         public void CopyFromBlob(CloudBlob source)
         {
-            Storage.Call(() => _blob.StartCopy(source.Blob));
+            CopyFromBlob(source, null);
+        }
+
+        /// <summary>As CopyFromBlob(source), with the options' access condition on this blob, the destination.</summary>
+        public void CopyFromBlob(CloudBlob source, BlobRequestOptions options)
+        {
+            var destAccessCondition = options == null ? null : options.AccessCondition.Condition;
+            Storage.Call(() => _blob.StartCopy(source.Blob, destAccessCondition: destAccessCondition, options: BlobRequestOptions.ToV9(options)));
             while (true)
             {
                 Storage.Call(() => _blob.FetchAttributes());

@@ -55,7 +55,11 @@ namespace Jallavik.Cloud.Azure.Blob {
 				AzureStorageHelper.TryConvertPath(sourceFileName, out sourceFileName, out sourceContainerAddress);
 				CloudBlob sourceBlob = AzureStorageHelper.CmsContainer(sourceContainerAddress).GetBlobReference(sourceFileName);
 				CloudBlob destBlob = AzureStorageHelper.CmsContainer(destContainerAddress).GetBlobReference(destFileName);
-				destBlob.CopyFromBlob(sourceBlob);
+				BlobRequestOptions options = new BlobRequestOptions();
+				if (!overwrite) {
+					options.AccessCondition = AccessCondition.IfNoneMatch("*");
+				}
+				destBlob.CopyFromBlob(sourceBlob, options);
 				return;
 			}
 			throw new Exception("Unknown path reference detected:" + destFileName);
