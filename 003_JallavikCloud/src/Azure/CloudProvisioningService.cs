@@ -256,7 +256,7 @@ namespace Jallavik.Cloud.Azure {
             if (String.IsNullOrEmpty(deploymentPath)) {
                 // Falls back to an "azuredeploy/" folder under the first site's local path when no
                 // application path is known.
-                deploymentPath = (_csRequest.WebSites[0].LocalSitePath.TrimEnd("/".ToCharArray()) + "azuredeploy/");
+                deploymentPath = (_csRequest.WebSites[0].LocalSitePath.TrimEnd("/".ToCharArray()) + "/azuredeploy/");
             }
             if (!_csRequest.CreatePackage) {
                 // A prebuilt package under SubscriptionID\CloudServiceName is moved into the local
