@@ -10,9 +10,9 @@ namespace Jallavik.Cloud.Azure.Package
         /// <param name="workingDir">The working directory.</param>
         public static void Execute(string command, bool waitForExit = true, string workingDir = null)
         {
-            // No arguments are split off, so the whole string is used as the file name to start.
+            // The command name is split off from its arguments before the process is started.
             Process cmd = new Process();
-            var startInfo = new ProcessStartInfo(command);
+            var startInfo = CreateStartInfo(command);
             startInfo.WorkingDirectory = workingDir;
 
             cmd.StartInfo = startInfo;
@@ -22,6 +22,24 @@ namespace Jallavik.Cloud.Azure.Package
                 // Waiting blocks with no timeout until the process exits.
                 cmd.WaitForExit();
             }
+        }
+
+        private static ProcessStartInfo CreateStartInfo(string command)
+        {
+            string text = command.Trim();
+            if (text.StartsWith("\""))
+            {
+                int close = text.IndexOf('"', 1);
+                if (close > 0)
+                {
+                    return new ProcessStartInfo(text.Substring(1, close - 1), text.Substring(close + 1).Trim());
+                }
+                return new ProcessStartInfo(text.Trim('"'));
+            }
+            int split = text.IndexOf(' ');
+            return split < 0
+                ? new ProcessStartInfo(text)
+                : new ProcessStartInfo(text.Substring(0, split), text.Substring(split + 1).Trim());
         }
     }
 }
