@@ -212,10 +212,18 @@ namespace Jallavik.Cloud.Azure.Package
             }
             
             _section = doc.ImportNode(_dataCacheClients, true);
-            doc.SelectSingleNode("//configuration").AppendChild(_section);
+            XmlNode _existingClients = doc.SelectSingleNode("//configuration/dataCacheClients");
+            if (_existingClients != null)
+                _existingClients.ParentNode.ReplaceChild(_section, _existingClients);
+            else
+                doc.SelectSingleNode("//configuration").AppendChild(_section);
 
             _section = doc.ImportNode(_sessionState, true);
-            doc.SelectSingleNode("//system.web").ReplaceChild(_section, doc.SelectSingleNode("//system.web/sessionState"));
+            XmlNode _existingSession = doc.SelectSingleNode("//system.web/sessionState");
+            if (_existingSession != null)
+                doc.SelectSingleNode("//system.web").ReplaceChild(_section, _existingSession);
+            else
+                doc.SelectSingleNode("//system.web").AppendChild(_section);
             
             sourceXmlDoc = null;
         }
@@ -240,7 +248,7 @@ namespace Jallavik.Cloud.Azure.Package
         {
             string path = PathInfo.ApplicationPhysicalPath;
             if (string.IsNullOrEmpty(path))
-                path = localSitePath.TrimEnd(char.Parse(@"/")) + @"azuredeploy/";
+                path = localSitePath.TrimEnd(char.Parse(@"/")) + @"/azuredeploy/";
 
             return path;
         }
