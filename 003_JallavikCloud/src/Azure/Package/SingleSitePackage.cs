@@ -155,9 +155,10 @@ namespace Jallavik.Cloud.Azure.Package
 
             xmlDoc = new XmlDocument();
             xmlDoc.Load(csdefFilePath);
-            // The certificate template is cloned before any edits. It is appended next to whatever
-            // entries the template already lists.
+            // The certificate template is cloned before any edits. The template entries are then
+            // cleared, so only the entry appended below remains.
             certEndpoint = xmlDoc.GetElementsByTagName("Certificate")[0].CloneNode(true);
+            xmlDoc.GetElementsByTagName("Certificates")[0].RemoveAll();
 
             xmlDoc.GetElementsByTagName("ServiceConfiguration")[0].Attributes["serviceName"].Value = _serviceRequest.CloudServiceName;
             xmlDoc.GetElementsByTagName("Role")[0].Attributes["name"].Value = _serviceRequest.CloudServiceName + "_web";
