@@ -493,6 +493,7 @@ namespace Jallavik.Cloud.Azure.ServiceManagement
             }
             catch (TimeoutException)
             {
+                throw;
             }
             catch (Exception ex)
             {
