@@ -203,9 +203,11 @@ namespace Jallavik.Cloud.Azure.Sync
                 SyncOrchestrator orchestrator = new SyncOrchestrator();
                 orchestrator.LocalProvider = clientSync;
                 orchestrator.RemoteProvider = azureProvider;
-                // Parsed by member name, so each BlobSyncDirection value used here must share its
-                // name with a SyncDirectionOrder member, or Enum.Parse throws ArgumentException.
-                orchestrator.Direction = (SyncDirectionOrder)Enum.Parse(typeof(SyncDirectionOrder), direction.ToString());
+                // Up, Down and Sync (the two-way value's name) are no SyncDirectionOrder members,
+                // so each direction is mapped: Up uploads, Down downloads, two-way does both.
+                orchestrator.Direction = direction == BlobSyncDirection.Up ? SyncDirectionOrder.Upload
+                    : direction == BlobSyncDirection.Down ? SyncDirectionOrder.Download
+                    : SyncDirectionOrder.UploadAndDownload;
                 orchestrator.Synchronize();
             }
 
