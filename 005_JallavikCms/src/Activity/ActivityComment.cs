@@ -55,6 +55,7 @@ namespace Jallavik.Cms.Activity
         /// <returns>The new Activity Comment</returns>
         public ActivityCommentData Update(ActivityCommentData commentData)
         {
+            Validatepermission(GetItem(commentData.Id) ?? commentData);
             Validatepermission(commentData);
             this.ValidateDataObject(commentData);
             ActivityCommentDal.Update(commentData);
