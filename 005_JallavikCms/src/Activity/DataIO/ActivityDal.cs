@@ -510,9 +510,9 @@ namespace Jallavik.Cms.Activity.DataIO
                 {
                     command.CommandText = "cms_PublishActivityMessage";
                     command.CommandType = CommandType.StoredProcedure;
-                    // The serialized activity parameter is declared with a size of 4000
-                    // characters.
-                    command.Parameters.Add(SqlDbParameter.SqlInParameter("message", serializedActivity, DbType.String, 4000));
+                    // The serialized activity parameter is declared with a size of at least 4000
+                    // characters, growing to the length of the serialized activity.
+                    command.Parameters.Add(SqlDbParameter.SqlInParameter("message", serializedActivity, DbType.String, Math.Max(4000, serializedActivity.Length)));
                     connection.Open();
                     command.ExecuteNonQuery();
                 }
