@@ -94,11 +94,11 @@ namespace Jallavik.Cms.Analytics.Providers.Google.OAuth2
                 report.TotalResults = int.Parse(data.TotalResults.Value.ToString());
 
                 // Totals are keyed by column name with the "ga:" prefix removed, so callers match
-                // them against plain metric names; Double.Parse uses the current culture, so a
-                // decimal point may fail under a culture that uses a comma.
+                // them against plain metric names; Double.Parse uses the invariant culture, so the
+                // server's decimal point is read the same under every culture.
                 report.Aggregates =
                     (from KeyValuePair<string, string> entry in data.TotalsForAllResults
-                     select new Aggregate(entry.Key.Replace("ga:", ""), Double.Parse(entry.Value))).ToList();
+                     select new Aggregate(entry.Key.Replace("ga:", ""), Double.Parse(entry.Value, CultureInfo.InvariantCulture))).ToList();
 
                 if (data.Rows != null)
                 {
@@ -142,9 +142,9 @@ namespace Jallavik.Cms.Analytics.Providers.Google.OAuth2
         {
             SegmentData segment = null;
             SegmentItem segmentItem = new SegmentItem();
-            // The key is built from the last report request, not from segmentFilter, so two
-            // different filters share one cached segment until that request changes.
-            Uri uri = GetResponseIdCacheKey(string.Format("segmentFilter: {0}", GetCacheKey(GaDataRequest)));
+            // The key is built from segmentFilter and the last report request, so different
+            // filters keep separate cached segments.
+            Uri uri = GetResponseIdCacheKey(string.Format("segmentFilter: {0} {1} {2}", segmentFilter.Field, segmentFilter.Value, GetCacheKey(GaDataRequest)));
             // A CacheInterval of zero or less turns caching off entirely; values above one day are
             // clamped to 86400 seconds and the property keeps the clamped value.
             if (CacheInterval > 0)
@@ -435,9 +435,9 @@ namespace Jallavik.Cms.Analytics.Providers.Google.OAuth2
                     default:
                         throw new ArgumentOutOfRangeException("Operator", String.Format("Unknown MetricFilter Operator: {0}", filter.Operator.ToString()));
                 }
-                // Format "#.###" rounds to three decimals and prints zero as an empty string, so
-                // the filter "ga:visits>0" is sent as "ga:visits>".
-                sb.Append(filter.Value.ToString("#.###", CultureInfo.InvariantCulture));
+                // Format "0.###" rounds to three decimals and prints zero as "0", so the filter
+                // "ga:visits>0" is sent as "ga:visits>0".
+                sb.Append(filter.Value.ToString("0.###", CultureInfo.InvariantCulture));
             }
             return sb.ToString();
         }
