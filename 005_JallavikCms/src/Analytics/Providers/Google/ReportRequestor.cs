@@ -470,8 +470,8 @@ namespace Jallavik.Cms.Analytics.Providers.Google
                 }
                 // The invariant culture always gives a dot as the decimal separator, whatever the
                 // server culture. At most three decimals are kept, so 1.23456 becomes 1.235 and
-                // 2.5 stays 2.5. A value of zero produces no digits.
-                filterCode.Append(filter.Value.ToString("#.###", CultureInfo.InvariantCulture));
+                // 2.5 stays 2.5. A value of zero is written as 0.
+                filterCode.Append(filter.Value.ToString("0.###", CultureInfo.InvariantCulture));
             }
 
             return filterCode.ToString();
