@@ -478,7 +478,7 @@ namespace Jallavik.Cms.Analytics.Providers.Google
 
                 // At most three decimals are kept, with rounding, and "." is the separator
                 // whatever the server culture. Example: 1.23456 becomes 1.235.
-                filterCode.Append(filter.Value.ToString("#.###", CultureInfo.InvariantCulture));
+                filterCode.Append(filter.Value.ToString("0.###", CultureInfo.InvariantCulture));
             }
             return filterCode.ToString();
         }
