@@ -588,9 +588,9 @@ namespace Jallavik.Cms.Analytics.Providers
             {
                 int bounces = Convert.ToInt32(result.Metrics.First(m => m.Key == this._metrics.bounces).Value);
                 int entrances = Convert.ToInt32(result.Metrics.First(m => m.Key == this._metrics.entrances).Value);
-                // Each day's value is bounces over entrances from GetRatio, while the range total
-                // below uses GetPercent, so the two may differ in scale.
-                double value = EkFunctions.GetRatio(bounces, entrances);
+                // Each day's value is bounces over entrances from GetPercent, the same scale as
+                // the range total below.
+                double value = EkFunctions.GetPercent(bounces, entrances);
                 ReportItem trendReportItem = this.GetTrendReportItem(result);
                 trendReportItem.Value = value;
                 trendReport.Add(trendReportItem);
