@@ -1220,7 +1220,7 @@ namespace Jallavik.Cms.Analytics.Providers
                 int pv = EkFunctions.ReadIntegerValue(entry.Metrics.First(m => (string.Equals((string)m.Key, (string)_metrics.pageviews))).Value, 0);
                 int visits = EkFunctions.ReadIntegerValue(entry.Metrics.First(m => (string.Equals((string)m.Key, (string)_metrics.visits))).Value, 0);
 
-                AnalyticsReportItem item = new AnalyticsReportItem(resultUrl, 0, 0, 0, 0, 0, pv, 0, visits, 0);
+                AnalyticsReportItem item = new AnalyticsReportItem(resultUrl, 0, pv, 0, 0, 0, 0, 0, visits, 0);
                 analyticsReport.Add(item);
             }
 
