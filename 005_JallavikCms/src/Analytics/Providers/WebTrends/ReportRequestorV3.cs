@@ -152,7 +152,7 @@ namespace Jallavik.Cms.Analytics.Providers.WebTrends
                         // level deeper. The names are read from whichever level holds the
                         // properties, and the same Object test is repeated wherever an item is
                         // looked up.
-                        var rowArray = (row.Type.ToString() == "Object" ? row.Children().Select(subRow => ((JProperty)subRow).Name).ToArray() : row.Children().Children().Select(subRow => ((JProperty)subRow).Name).ToArray());
+                        var rowArray = (row == null ? new string[0] : row.Type.ToString() == "Object" ? row.Children().Select(subRow => ((JProperty)subRow).Name).ToArray() : row.Children().Children().Select(subRow => ((JProperty)subRow).Name).ToArray());
 
                         if (row != null && totals.Count() > 0) // should only be one total row
                         { 
@@ -273,7 +273,7 @@ namespace Jallavik.Cms.Analytics.Providers.WebTrends
                                             // metric column is summed later and divided by the
                                             // first column's total, so the Total row holds a
                                             // weighted average and not a plain sum.
-                                            dataTable.Rows[i]["TotalBounceRate"] = Convert.ToDecimal(dataTable.Rows[i].ItemArray[1]) * Convert.ToDecimal(dataTable.Rows[i]["BounceRate"]);
+                                            dataTable.Rows[i]["TotalBounceRate"] = Convert.ToDecimal(dataTable.Rows[i].ItemArray[1]) * Convert.ToDecimal(dataTable.Rows[i][columnHeaderArray[j]]);
                                         }
                                     }
                                 }
