@@ -585,10 +585,9 @@ namespace Jallavik.Cms.Analytics.Providers
                     int bounces = Convert.ToInt32(result.Metrics.First(m => m.Key == _metrics.bounces).Value);
 
                     Jallavik.Cms.Analytics.Reporting.ReportItem reportItem = GetTrendReportItem(result);
-                    // Each daily bounce count is passed to GetRatio with 100. The period total
-                    // below uses GetPercent instead, so the daily points and the total go through
-                    // different helpers.
-                    reportItem.Value = Common.EkFunctions.GetRatio(bounces, 100);
+                    // Each daily bounce count is passed to GetPercent with 100, the same helper
+                    // the period total below uses, so the daily points and the total share a scale.
+                    reportItem.Value = Common.EkFunctions.GetPercent(bounces, 100);
                     analyticsReport.Add(reportItem);
                 }
             }
