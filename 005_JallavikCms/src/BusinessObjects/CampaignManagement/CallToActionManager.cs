@@ -238,6 +238,7 @@ namespace Jallavik.Cms.BusinessObjects.CampaignManagement
             this.CheckCmsPermissions();
             this.ValidateDataObject(ctaData);
             this.SetDefaultValues(ref ctaData);
+            bool checkedOut = false;
 
             try
             {
@@ -248,6 +249,7 @@ namespace Jallavik.Cms.BusinessObjects.CampaignManagement
                     // checked out. It stays on for the rest of this manager's use.
                     this.ContentManager.RequestInformation.PreviewMode = true;
                     this.ContentManager.Checkout(ctaData.Id);
+                    checkedOut = true;
                 }
                 if (ctaData.ActionTypeData.CallToActionType == CallToActionType.Image)
                 {
@@ -265,11 +267,16 @@ namespace Jallavik.Cms.BusinessObjects.CampaignManagement
                 }
                 // Checks in using ctaData.Id as it is after the Save and screenshot calls.
                 this.ContentManager.CheckIn(ctaData.Id);
+                checkedOut = false;
                 return newCTA as CallToActionData;
             }
             catch (System.Exception exc)
             {
                 Log.WriteError(exc);
+                if (checkedOut)
+                {
+                    this.ContentManager.CheckIn(ctaData.Id);
+                }
                 throw;
             }
             finally
