@@ -81,7 +81,7 @@ namespace Jallavik.Cms.BusinessObjects.CampaignManagement
                 int sourceFormLangId = transferFormMappingData.SourceFormLanguageId > 0 ? transferFormMappingData.SourceFormLanguageId : this.GetLanguageId(transferFormMappingData.SourceFormLanguageId);
                 DxHMappingData sourceMappingData = this.GetDxhMappingData(transferFormMappingData.SourceFormId, sourceFormLangId);
 
-                if (sourceMappingData != null)
+                if (sourceMappingData != null && sourceMappingData.Id > 0)
                 {
                     string adapterName = sourceMappingData.Adapter;
                     string connectionName = sourceMappingData.Connection;
