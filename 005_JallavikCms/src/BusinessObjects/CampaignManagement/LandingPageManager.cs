@@ -323,6 +323,7 @@ namespace Jallavik.Cms.BusinessObjects.CampaignManagement
         public LandingPageData Add(LandingPageData landingPageData)
         {
             this.Logger.WriteStartMethod();
+            this.ResultPageData = null;
             this.CheckPermissions();
             ValidateDataObject(landingPageData);
             SetDefaultValues(ref landingPageData);
@@ -391,6 +392,7 @@ namespace Jallavik.Cms.BusinessObjects.CampaignManagement
         private LandingPageData Update(LandingPageData landingPageData, bool triggerBusinessLogicUpdates = true)
         {
             this.Logger.WriteStartMethod();
+            this.ResultPageData = null;
             this.CheckPermissions();
             ValidateDataObject(landingPageData);
             SetDefaultValues(ref landingPageData);
@@ -458,6 +460,7 @@ namespace Jallavik.Cms.BusinessObjects.CampaignManagement
         public LandingPageData Save(LandingPageData landingPageData)
         {
             this.Logger.WriteStartMethod();
+            this.ResultPageData = null;
             this.CheckPermissions();
             this.ValidateDataObject(landingPageData);
             SetDefaultValues(ref landingPageData);
@@ -1038,6 +1041,7 @@ namespace Jallavik.Cms.BusinessObjects.CampaignManagement
         private void ProcessLandingPageData(ref LandingPageData landingPageData, WorkflowType workflowType = WorkflowType.Add, long folderId = 0, bool isManifestChanged = false, bool isResultPage = false)
         {
             this.IsManifestChanged = isManifestChanged;
+            this.IsMetadataUpdated = false;
             if (folderId == 0)
             {
                 folderId = this.CreateNewCmsFolder(landingPageData);
@@ -1191,9 +1195,8 @@ namespace Jallavik.Cms.BusinessObjects.CampaignManagement
             {
                 var resultPageUrl = string.Empty;
                 // The result page created in this call takes priority over any URL sent by the
-                // caller. ResultPageData is an instance property that the finally blocks do not
-                // clear, so on a reused manager it may still hold a result page from an earlier
-                // call.
+                // caller. ResultPageData is cleared at the start of Add, Update and Save, and
+                // Clone always sets it, so it holds only a result page from this call.
                 if (this.ResultPageData != null && this.ResultPageData.Id > 0 && !String.IsNullOrEmpty(this.ResultPageData.Quicklink))
                 {
                     resultPageUrl = this.ResultPageData.Quicklink;
@@ -1249,9 +1252,8 @@ namespace Jallavik.Cms.BusinessObjects.CampaignManagement
                 // later steps use the created page.
                 landingPageData.Id = pageData.pageID = newPageData.pageID;
                 // This flag makes FinalStepToProcessLandingPageData skip the metadata rewrite,
-                // since the metadata was already passed to Create. It is an instance property and
-                // is not reset in the finally blocks, so it stays true on this manager for any
-                // later call.
+                // since the metadata was already passed to Create. It is cleared at the start of
+                // each ProcessLandingPageData call.
                 this.IsMetadataUpdated = true;
             }
         }
@@ -1479,10 +1481,10 @@ namespace Jallavik.Cms.BusinessObjects.CampaignManagement
         {
             var sb = new System.Text.StringBuilder();
             sb.Append("<metadata>");
-            // The values are inserted into the metadata XML as they are, without XML escaping.
-            sb.AppendFormat("<meta id=\"{0}\">{1}</meta>", titleMetadataId, titleMetadata);
-            sb.AppendFormat("<meta id=\"{0}\">{1}</meta>", descriptionMetadataId, descriptionMetadata);
-            sb.AppendFormat("<meta id=\"{0}\">{1}</meta>", keywordsMetadataId, keywordsMetadata);
+            // The values are XML-escaped before they are inserted into the metadata XML.
+            sb.AppendFormat("<meta id=\"{0}\">{1}</meta>", titleMetadataId, System.Security.SecurityElement.Escape(titleMetadata));
+            sb.AppendFormat("<meta id=\"{0}\">{1}</meta>", descriptionMetadataId, System.Security.SecurityElement.Escape(descriptionMetadata));
+            sb.AppendFormat("<meta id=\"{0}\">{1}</meta>", keywordsMetadataId, System.Security.SecurityElement.Escape(keywordsMetadata));
             sb.Append("</metadata>");
 
             return sb.ToString();
