@@ -223,9 +223,10 @@ namespace Jallavik.Cms.BusinessObjects.CampaignManagement.LandingPages.CMS.Resol
                         // a content block with same name
                         // first check if there is one
                         var criteria = new ContentCriteria();
-                        // Shared blocks are matched by title only, and the first result wins when
-                        // several content items share that title.
+                        // Shared blocks are matched by title within the shared folder, and the first
+                        // result wins when several content items share that title.
                         criteria.AddFilter(ContentProperty.Title, CriteriaFilterOperator.EqualTo, contentBaseSummary.Title);
+                        criteria.AddFilter(ContentProperty.FolderId, CriteriaFilterOperator.EqualTo, 2147483645L);
                         var results = ContentManager.GetList(criteria);
                         if (results.Count > 0)
                         {
