@@ -164,10 +164,8 @@ namespace Jallavik.Cms.BusinessObjects.Content
                     EkContentInstance.EnableItemPrivateSettingv2_0(parameters);
                 }
 
-                // The language passed is the request's ContentLanguage, not asset.LanguageId. Both
-                // match after SetOptionalProperties unless LanguageId was 0 and the request
-                // language differs from the default.
-                long workflowDefinitionId = this.GetAdvancedWorkflowDefinitionId(asset.Id, asset.FolderId, this.EkContentInstance.RequestInformation.ContentLanguage, this.EkContentInstance.RequestInformation);
+                // The language passed is asset.LanguageId, as set by SetOptionalProperties.
+                long workflowDefinitionId = this.GetAdvancedWorkflowDefinitionId(asset.Id, asset.FolderId, asset.LanguageId, this.EkContentInstance.RequestInformation);
                 // A result of 0 or less means no workflow applies, and nothing is submitted.
                 if (workflowDefinitionId > 0)
                 {
@@ -178,7 +176,7 @@ namespace Jallavik.Cms.BusinessObjects.Content
                         { "ContentId", asset.Id },
                         { "FolderId", asset.FolderId },
                         { "Comment", "Submit" },
-                        { "LanguageId", this.EkContentInstance.RequestInformation.ContentLanguage },
+                        { "LanguageId", asset.LanguageId },
                         { "RequestInformation", this.EkContentInstance.RequestInformation },
                         { "ApproverId", this.EkContentInstance.RequestInformation.UserId },
                         { "TransitionName", "Approved" },
