@@ -182,6 +182,8 @@ namespace Jallavik.Cms.BusinessObjects.Content
         {
             Log.WriteStartMethod();
 
+            this.ValidateDataObject(contentRating);
+
             try
             {
                 ContentRatingDal.Update(contentRating);
