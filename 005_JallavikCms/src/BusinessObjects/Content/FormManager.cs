@@ -1563,10 +1563,10 @@ namespace Jallavik.Cms.BusinessObjects.Content
                     {
                         if (!(String.IsNullOrEmpty(minVal.Trim()) && String.IsNullOrEmpty(maxVal.Trim())))
                         {
-                            // Values are put into single-quoted JS strings without escaping, so a
-                            // quote in min, max, call or message ends the string early.
-                            sctipStr.Append("var ekv_min" + id + "='" + minVal + "';");
-                            sctipStr.Append("var ekv_max" + id + "='" + maxVal + "';");
+                            // Values are put into single-quoted JS strings, with backslashes,
+                            // quotes and line breaks escaped.
+                            sctipStr.Append("var ekv_min" + id + "='" + EscapeJsString(minVal) + "';");
+                            sctipStr.Append("var ekv_max" + id + "='" + EscapeJsString(maxVal) + "';");
                             sctipStr.Append("var ekv_js" + id + "='" + jsStr + "(e.value,ekv_min" + id + ",ekv_max" + id + ")';\r\n");
                         }
                         else
@@ -1578,7 +1578,7 @@ namespace Jallavik.Cms.BusinessObjects.Content
                     {
                         sctipStr.Append("var ekv_js" + id + "='" + jsCall + "';\r\n");
                     }
-                    sctipStr.Append("var ekv_err" + id + "='" + errMsg + "';\r\n");
+                    sctipStr.Append("var ekv_err" + id + "='" + EscapeJsString(Convert.ToString(errMsg)) + "';\r\n");
                 }
             }
             sctipStr.AppendLine("function EkFmValidate(formObj) {");
@@ -1630,6 +1630,13 @@ namespace Jallavik.Cms.BusinessObjects.Content
             Log.WriteMessage("Finish BuildValidationScriptForForm.", LogLevel.Trace);
             return sctipStr.ToString();
 
+        }
+
+        private static string EscapeJsString(string value)
+        {
+            if (value == null)
+                return string.Empty;
+            return value.Replace("\\", "\\\\").Replace("'", "\\'").Replace("\r", "\\r").Replace("\n", "\\n");
         }
 
         /// <summary>
