@@ -84,8 +84,7 @@ namespace Jallavik.Cms.BusinessObjects.Content
             {
                 ValidateDataObject(smartFormConfigurationData);
                 new EkContent(RequestInformation).UpdateXmlConfiguration(CopySmartFormConfigurationDataToCollection(smartFormConfigurationData));
-                // The index is only written when at least one field is marked indexed, so entries
-                // from earlier saves are not cleared when none are marked.
+                // The index is rewritten from the marked fields, and cleared when none are marked.
                 UpdateXmlIndex(smartFormConfigurationData);
                 return smartFormConfigurationData;
             }
@@ -276,7 +275,7 @@ namespace Jallavik.Cms.BusinessObjects.Content
         /// <param name="data"></param>
         private void UpdateXmlIndex(SmartFormConfigurationData data)
         {
-            // An empty or null field list leaves the index untouched.
+            // An empty or null field list clears the index configuration.
             if (!string.IsNullOrEmpty(data.FieldList))
             {
                 XmlDocument doc = new XmlDocument();
@@ -413,7 +412,15 @@ namespace Jallavik.Cms.BusinessObjects.Content
                     {
                         new EkXmlIndexing(RequestInformation).SetXmlIndexConfig(data.Id, collection);
                     }
+                    else
+                    {
+                        new EkXmlIndexing(RequestInformation).DeleteXmlIndexConfig(data.Id);
+                    }
                 }
+            }
+            else
+            {
+                new EkXmlIndexing(RequestInformation).DeleteXmlIndexConfig(data.Id);
             }
         }
     }
