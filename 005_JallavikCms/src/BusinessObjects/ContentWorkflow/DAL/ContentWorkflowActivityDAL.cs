@@ -170,9 +170,9 @@ namespace Jallavik.Cms.BusinessObjects.ContentWorkflow.DAL
         {
             try
             {
-                // Update also draws new ids for every activity before saving, so ids held before
-                // the call are replaced.
-                lstActivityData = AssignIds(lstActivityData);
+                // Update draws new ids only for activities that have none yet, so ids held before
+                // the call are kept.
+                AssignIds(lstActivityData.FindAll(x => x.Id <= 0));
                 DataTable tblWfActivities = CreateDataTable(lstActivityData);
                 using (SqlConnection cn = new SqlConnection(RequestInformation.ConnectionString))
                 {
