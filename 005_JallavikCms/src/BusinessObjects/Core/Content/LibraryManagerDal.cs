@@ -135,7 +135,7 @@ namespace Jallavik.Cms.BusinessObjects.Core.Content
             returnMe.LastEditDate = EkFunctions.ReadDbString(reader["last_edit_date"]);
             returnMe.DisplayLastEditDate = EkFunctions.FormatDisplayDate(returnMe.LastEditDate.ToString(), returnMe.LanguageId, this.RequestInformation.UserTimeZone);
             returnMe.MetaData = null;
-            returnMe.OriginalLibraryId = EkFunctions.ReadDbLong(reader["parent_id"]);
+            returnMe.OriginalLibraryId = EkFunctions.ReadDbLong(reader["parent_lib_id"]);
             returnMe.ParentId = EkFunctions.ReadDbLong(reader["parent_id"]);
             returnMe.Relative = EkFunctions.ReadDbWholeNumber(reader["make_relative"]);
             returnMe.StagingFileName = "";
