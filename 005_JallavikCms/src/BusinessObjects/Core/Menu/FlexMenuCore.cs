@@ -1274,7 +1274,7 @@ namespace Jallavik.Cms.BusinessObjects.Core.Menu
                     retXml.Append("<Title>" + item.Item[i].Menu.Title + "</Title>");
                     retXml.Append("<Template>" + item.Item[i].Menu.Template + "</Template>");
                     retXml.Append("<Type>" + this.GetMenuItemType(item.Item[i].Menu.Type) + "</Type>");
-                    retXml.Append("<Link>" + item.Item[i].Menu.Link.Replace(@"""", "'") + "</Link>");
+                    retXml.Append("<Link>" + SingleEncode(item.Item[i].Menu.Link.Replace(@"""", "'")) + "</Link>");
                     retXml.Append("<ParentId>" + item.Item[i].Menu.ParentID.ToString() + "</ParentId>");
                     retXml.Append("<AncestorId>" + item.Item[i].Menu.AncestorID.ToString() + "</AncestorId>");
                     retXml.Append("<FolderId>" + item.Item[i].Menu.FolderID.ToString() + "</FolderId>");
