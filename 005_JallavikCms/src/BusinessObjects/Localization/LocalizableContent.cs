@@ -311,15 +311,14 @@ namespace Jallavik.Cms.BusinessObjects.Localization
 
                 foreach (LocalizationObjectData localizationObject in localizationInfo)
                 {
+                    // A copy still out, or translated from a source older than this one, is
+                    // obsolete.
                     if (localizationObject.SourceLanguage == this.Data.LanguageId &&
-                        !localizationObject.DoNotTranslate)
+                        (!localizationObject.DoNotTranslate || localizationObject.SourceDateModified < this.Data.DateModified))
                     {
                         obsolete = true;
                         break;
                     }
-
-                    obsolete = true;
-                    break;
                 }
 
                 return obsolete;
@@ -666,7 +665,7 @@ namespace Jallavik.Cms.BusinessObjects.Localization
                     this.contentData.LanguageId = this.LanguageId;
                     this.contentData.FolderId = skeleton.GetValueAsLong(skeleton.XliffPropGroup, "xlf:prop[@prop-type='FolderId']");
                     this.contentData.DisplayLastEditDate = skeleton.GetValueAsString(skeleton.XliffPropGroup, "xlf:prop[@prop-type='DisplayLastEditDate']");
-                    string dateModifiedString = skeleton.GetValueAsString(skeleton.XliffTool, "xlf:prop[@prop-type='DateModified']");
+                    string dateModifiedString = skeleton.GetValueAsString(skeleton.XliffPropGroup, "xlf:prop[@prop-type='DateModified']");
                     DateTime dateModified;
                     if (!string.IsNullOrEmpty(dateModifiedString))
                     {
@@ -675,7 +674,7 @@ namespace Jallavik.Cms.BusinessObjects.Localization
                             this.contentData.DateModified = dateModified;
                         }
                     }
-                    string goLiveDate = skeleton.GetValueAsString(skeleton.XliffTool, "tellara:value[@name='GoLiveDate']");
+                    string goLiveDate = skeleton.GetValueAsString(skeleton.XliffPropGroup, "xlf:prop[@prop-type='GoLiveDate']");
                     DateTime goLive;
                     if (!string.IsNullOrEmpty(goLiveDate))
                     {
@@ -684,7 +683,7 @@ namespace Jallavik.Cms.BusinessObjects.Localization
                             this.contentData.GoLiveDate = goLive;
                         }
                     }
-                    string expireDateString = skeleton.GetValueAsString(skeleton.XliffTool, "tellara:value[@name='ExpireDate']");
+                    string expireDateString = skeleton.GetValueAsString(skeleton.XliffPropGroup, "xlf:prop[@prop-type='ExpireDate']");
                     DateTime expireDate;
                     if (!string.IsNullOrEmpty(expireDateString))
                     {
