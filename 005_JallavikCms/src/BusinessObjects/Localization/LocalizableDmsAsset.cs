@@ -366,11 +366,19 @@ namespace Jallavik.Cms.BusinessObjects.Localization
                     }
                     catch (System.Exception ex)
                     {
-                        // If the check-in fails, the file copied into the share is deleted on a
-                        // best-effort basis, and the original error is thrown again.
+                        // If the check-in fails, the file copied into the share is deleted, or a
+                        // moved file is moved back, on a best-effort basis, and the original error
+                        // is thrown again.
                         try
                         {
-                            System.IO.File.Delete(checkinAssetFile);
+                            if (CopyFileInsteadOfMove)
+                            {
+                                System.IO.File.Delete(checkinAssetFile);
+                            }
+                            else
+                            {
+                                System.IO.File.Move(checkinAssetFile, translatedAssetPath);
+                            }
                         }
                         catch { }
 
