@@ -335,8 +335,12 @@ namespace Jallavik.Cms.BusinessObjects.Localization
                 catch (System.IO.IOException)
                 {
                     // The destination path is an existent file.
-                    File.Delete(absoluteFilePath);
-                    File.Move(sourceFilePath, absoluteFilePath);
+                    if (!File.Exists(absoluteFilePath))
+                    {
+                        throw;
+                    }
+                    File.Copy(sourceFilePath, absoluteFilePath, true);
+                    File.Delete(sourceFilePath);
                 }
             }
             catch (Exception ex)
@@ -374,12 +378,20 @@ namespace Jallavik.Cms.BusinessObjects.Localization
                     {
                         // No completion flag is set here, so the next pass retries the copy into
                         // the new folder.
+                        if (Directory.Exists(path))
+                        {
+                            throw;
+                        }
                         Directory.CreateDirectory(path);
                         // New directory, so don't need to worry about overwrite or unique name.
                     }
                     catch (System.IO.IOException)
                     {
                         // The destination path is an existent file.
+                        if (!File.Exists(sourceFilePath) || !File.Exists(absoluteFilePath))
+                        {
+                            throw;
+                        }
                         if (CopyExistingFileBehavior.CreateUniqueName == behavior && uniqueNameIndex < 100)
                         {
                             // The base name and extension are taken once from the original name.
