@@ -80,16 +80,15 @@ namespace Jallavik.Cms.BusinessObjects.Localization
                 // message, and nothing is written.
                 if (this.OnBeforeMarkState(LocalizationState.ReadyForTranslation, objectType, objectId, sourceLanguage, out cancellationMessage))
                 {
-                    return this.Dal.MarkReadyForTranslation(objectType, objectId, sourceLanguage);
+                    long result = this.Dal.MarkReadyForTranslation(objectType, objectId, sourceLanguage);
+                    this.OnAfterMarkState(LocalizationState.ReadyForTranslation, objectType, objectId, sourceLanguage);
+                    return result;
                 }
 
                 throw new Exception(cancellationMessage);
             }
             finally
             {
-                // This sits in finally, so the after-rules run even when a rule vetoed the change
-                // or the write threw.
-                this.OnAfterMarkState(LocalizationState.ReadyForTranslation, objectType, objectId, sourceLanguage);
                 Instrumentation.Log.WriteEndMethod();
             }
         }
@@ -103,14 +102,15 @@ namespace Jallavik.Cms.BusinessObjects.Localization
                 string cancellationMessage;
                 if (this.OnBeforeMarkState(LocalizationState.NotReadyForTranslation, objectType, objectId, objectLanguage, out cancellationMessage))
                 {
-                    return Dal.MarkNotReadyForTranslation(objectType, objectId, objectLanguage);
+                    long result = Dal.MarkNotReadyForTranslation(objectType, objectId, objectLanguage);
+                    this.OnAfterMarkState(LocalizationState.NotReadyForTranslation, objectType, objectId, objectLanguage);
+                    return result;
                 }
 
                 throw new Exception(cancellationMessage);
             }
             finally
             {
-                this.OnAfterMarkState(LocalizationState.NotReadyForTranslation, objectType, objectId, objectLanguage);
                 Instrumentation.Log.WriteEndMethod();
             }
         }
@@ -124,14 +124,15 @@ namespace Jallavik.Cms.BusinessObjects.Localization
                 string cancellationMessage;
                 if (this.OnBeforeMarkState(LocalizationState.DoNotTranslate, objectType, objectId, objectLanguage, out cancellationMessage))
                 {
-                    return Dal.MarkDoNotTranslate(objectType, objectId, objectLanguage);
+                    long result = Dal.MarkDoNotTranslate(objectType, objectId, objectLanguage);
+                    this.OnAfterMarkState(LocalizationState.DoNotTranslate, objectType, objectId, objectLanguage);
+                    return result;
                 }
 
                 throw new Exception(cancellationMessage);
             }
             finally
             {
-                this.OnAfterMarkState(LocalizationState.DoNotTranslate, objectType, objectId, objectLanguage);
                 Instrumentation.Log.WriteEndMethod();
             }
         }
