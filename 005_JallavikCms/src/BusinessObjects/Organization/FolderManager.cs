@@ -674,11 +674,14 @@ namespace Jallavik.Cms.BusinessObjects.Organization
 
         private void UpdateFolderProperties(FolderData fnewdatadata)
         {
-            FolderData fDBData = GetItem(fnewdatadata.Id);
+            FolderCriteria dbCriteria = new FolderCriteria();
+            dbCriteria.AddFilter(FolderProperty.Id, CriteriaFilterOperator.EqualTo, fnewdatadata.Id);
+            List<FolderData> dbList = folderDal.GetList(dbCriteria);
+            FolderData fDBData = (dbList != null && dbList.Count > 0) ? dbList[0] : null;
             if (!fnewdatadata.IsPermissionsInherited)
             {   //Folder permission handling
                 Collection collReq = new Collection();
-                if (fDBData.IsPermissionsInherited == true)
+                if (fDBData != null && fDBData.IsPermissionsInherited == true)
                 {
                     collReq.Add(fnewdatadata.Id, "ItemID");
                     collReq.Add("folder", "RequestType");
