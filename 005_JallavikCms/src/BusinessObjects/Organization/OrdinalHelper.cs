@@ -191,6 +191,10 @@ namespace Jallavik.Cms.BusinessObjects.Organization
                 }
                 ids.Add(idOrdinal.Id);
             }
+            if (!addedMenuItem)
+            {
+                ids.Add(menuItem.Id);
+            }
             return ids;
         }
 
@@ -218,6 +222,10 @@ namespace Jallavik.Cms.BusinessObjects.Organization
                     addedMenuItem = true;
                 }
                 ids.Add(idOrdinal.Id);
+            }
+            if (!addedMenuItem)
+            {
+                ids.Add(menuItem.Id);
             }
             ids.Reverse();
             return ids;
