@@ -148,7 +148,14 @@ namespace Jallavik.Cms.BusinessObjects.Organization
                 ValidateDataObject(taxonomyItemData);
 
                 // delete the existing taxononomy data.
-                Delete(taxonomyItemData.TaxonomyId, taxonomyItemData.ItemId, taxonomyItemData.ItemType);
+                EkContent m_refContent = new EkContent(this.RequestInformation);
+                m_refContent.RemoveTaxonomyItem(new TaxonomyRequest
+                    {
+                        TaxonomyId = taxonomyItemData.TaxonomyId, TaxonomyIdList = taxonomyItemData.ItemId.ToString(),
+                        TaxonomyItemType = taxonomyItemData.ItemType,
+                        TaxonomyLanguage = taxonomyItemData.TaxonomyLanguageId > 0 ? taxonomyItemData.TaxonomyLanguageId : RequestInformation.ContentLanguage
+                    });
+                OnAfterDeleteTaxonomyItem(taxonomyItemData.ItemId);
                 // create new items and assign it to the taxonomy.
                 Add(taxonomyItemData);
                 
