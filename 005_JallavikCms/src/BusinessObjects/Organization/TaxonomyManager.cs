@@ -122,6 +122,7 @@ using System.ServiceModel;
                 this.ValidateUser(taxonomyData);
                 this.ValidateTaxonomyTypes(taxonomyData);
                 this.ValidateConfigurations(taxonomyData);
+                OnBeforeUpdateTaxonomy(taxonomyData);
                 TaxonomyManagerDal.Update(taxonomyData);
                 if (taxonomyData.TaxonomyConfigurations.Count > 0)
                 {
@@ -203,7 +204,6 @@ using System.ServiceModel;
                     long.TryParse(item, out temp);
                     if (temp > 0)
                     {
-                        Delete(temp, LanguageId);
                         OnBeforeDeleteTaxonomy(temp, LanguageId);
                         TaxonomyManagerDal.Delete(temp, LanguageId);
                         OnAfterDeleteTaxonomy(temp, LanguageId);
