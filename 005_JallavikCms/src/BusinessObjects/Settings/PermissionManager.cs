@@ -152,10 +152,13 @@ namespace Jallavik.Cms.BusinessObjects.Settings
                     permissionCriteria.AddFilter(PermissionProperty.FolderId, CriteriaFilterOperator.EqualTo, objectId);
                 }
 
-                // The list is expected to hold at least one match. An empty list makes [0] throw
-                // ArgumentOutOfRangeException before anything is deleted. Only the first match is
+                // An empty list returns without deleting anything. Only the first match is
                 // removed, even if the filters match more than one row.
                 var permissionList = GetList(permissionCriteria);
+                if (permissionList == null || permissionList.Count == 0)
+                {
+                    return;
+                }
                 UserPermissionData permissionData = permissionList[0];
                 PermissionManagerDal.Delete(permissionData.Id);
                 OnAfterDeletePermission(permissionData.Id);
@@ -185,8 +188,12 @@ namespace Jallavik.Cms.BusinessObjects.Settings
                 }
 
                 // As with users, only the first matching permission is deleted, and an empty
-                // result throws before any delete.
+                // result returns without any delete.
                 var permissionList = GetList(permissionCriteria);
+                if (permissionList == null || permissionList.Count == 0)
+                {
+                    return;
+                }
                 UserPermissionData permissionData = permissionList[0];
                 PermissionManagerDal.Delete(permissionData.Id);
                 OnAfterDeletePermission(permissionData.Id);
