@@ -101,9 +101,13 @@ namespace Jallavik.Cms.BusinessObjects.Settings.Registration
             }
             if (!string.IsNullOrEmpty(cacheName))
             {
-                // Caches the caller's own instance, so later changes to data show up in the cache.
-                // GetItem hands out copies for that reason.
-                CacheService.Put(cacheName, data);
+                // Caches a copy of the caller's instance, so later changes to data do not show up in the cache.
+                // GetItem hands out copies for the same reason.
+                CacheService.Put(cacheName, new RegistrationData
+                {
+                    FileId = data.FileId,
+                    FilePath = data.FilePath
+                });
             }
 
         }
