@@ -49,6 +49,7 @@ namespace Jallavik.Cms.BusinessObjects.Settings
                 {
                     throw new CmsException("Invalid UserId supplied for TaskCommentData.UserId");
                 }
+                throw;
             }
             finally
             {
@@ -77,6 +78,7 @@ namespace Jallavik.Cms.BusinessObjects.Settings
                 {
                     throw new CmsException("Invalid UserId supplied for TaskCommentData.UserId");
                 }
+                throw;
             }
             finally
             {
