@@ -204,10 +204,11 @@ namespace Jallavik.Cms.BusinessObjects.User.DataIO
                             {
                                 list.Add(GetUserDataFromReader(reader));
                             }
-                            // The total is the number of rows on this page, not a count from the
-                            // server; when paging is on, a full page hides how many more rows
-                            // exist.
-                            criteria.PagingInfo.TotalRecords = list.Count;
+                            // The total comes from the second result set, which holds the
+                            // count from the server.
+                            reader.NextResult();
+                            reader.Read();
+                            criteria.PagingInfo.TotalRecords = reader.GetInt32(0);
                         }
                     }
                 }
