@@ -128,12 +128,12 @@ namespace Jallavik.Cms.Content.Targeting.Rules.Facebook
                 //Do not proceed if we don't have a logged in facebook user
                 if (Utilities.CurrentUserId > 0 && this.CurrentUser != null)
                 {
-                    // Matches if any employer name equals the rule value after trimming,
-                    // lowercasing and removing double quotes. The selected operator is not used
-                    // here.
+                    // Matches if any employer name satisfies the selected operator against the
+                    // rule value after trimming, lowercasing and removing double quotes.
+                    string compare = rule.Values["operator"];
                     foreach (FacebookUserInfo.WorkInfo w in this.CurrentUser.work)
                     {
-                        if (w.employer.name.Trim().ToLower().Replace("\"", "") == ruleValue.Trim().ToLower().Replace("\"", ""))
+                        if (this.FieldOperator.Evaluate(w.employer.name.Trim().ToLower().Replace("\"", ""), compare, ruleValue.Trim().ToLower().Replace("\"", "")))
                         {
                             return true;
                         }
@@ -204,9 +204,10 @@ namespace Jallavik.Cms.Content.Targeting.Rules.Facebook
             {
                 try
                 {
-                    // Case-insensitive, trimmed equality with the rule value. The operator is not
-                    // used.
-                    if (this.CurrentUser.relationship_status.ToLower().Trim()==ruleValue.ToLower().Trim())
+                    // Case-insensitive, trimmed comparison with the rule value using the selected
+                    // operator.
+                    string compare = rule.Values["operator"];
+                    if (this.FieldOperator.Evaluate(this.CurrentUser.relationship_status.ToLower().Trim(), compare, ruleValue.ToLower().Trim()))
                     {                   
                             return true;
                     }
@@ -294,9 +295,13 @@ namespace Jallavik.Cms.Content.Targeting.Rules.Facebook
                     // An unset birthday leaves the age at 0, and 0 is what gets compared.
                     if (this.CurrentUser.birthday != DateTime.MinValue)
                     {
-                        // Only the years are subtracted. Someone born late in year N counts as
-                        // (current year − N) from the first day of the current year.
-                        usersAge = DateTime.UtcNow.Year - this.CurrentUser.birthday.Year;
+                        // The year difference, less one if this year's birthday has not yet come.
+                        DateTime today = DateTime.UtcNow.Date;
+                        usersAge = today.Year - this.CurrentUser.birthday.Year;
+                        if (this.CurrentUser.birthday.Date > today.AddYears(-usersAge))
+                        {
+                            usersAge--;
+                        }
                     }
                 
                     // Any error is swallowed here without logging, and the result is no match.
