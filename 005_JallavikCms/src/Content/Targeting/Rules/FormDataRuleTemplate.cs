@@ -9,8 +9,8 @@ namespace Jallavik.Cms.Content.Targeting.Rules
     [ExportRuleTemplate(Order = 2400)]
     public class FormDataRuleTemplate : RuleTemplate
     {
-        private static EkRequestInformation _reqInfo = ObjectFactory.GetRequestInfoProvider().GetRequestInformation();
-        private static EkMessageHelper ekmsg = new EkMessageHelper(_reqInfo);
+        private static EkRequestInformation _reqInfo { get { return ObjectFactory.GetRequestInfoProvider().GetRequestInformation(); } }
+        private static EkMessageHelper ekmsg { get { return new EkMessageHelper(_reqInfo); } }
         public FormDataRuleTemplate():base("formdata")
         {
         }
@@ -27,6 +27,7 @@ namespace Jallavik.Cms.Content.Targeting.Rules
         {
             get
             {
+                this._text = ekmsg.GetMessage("lbl field") + " {name} " + ekmsg.GetMessage("lbl equals")  + " {value} " + ekmsg.GetMessage("lbl forform")  + " {id}";
                 return this._text;
             }
         }
@@ -36,6 +37,7 @@ namespace Jallavik.Cms.Content.Targeting.Rules
         {
             get
             {
+                this._title = ekmsg.GetMessage("tcruletitle formdata");
                 return this._title;
             }
         }
