@@ -39,18 +39,17 @@ namespace Jallavik.Cms.Content.Targeting.Rules
     {
         private LocalizableValue _group = new LocalizableValue("searchEngine", "Search Engine", "tcrulegroup searchengine");
         /// <summary>
-        /// Field initializers run before the constructor and use the static ekmsg. Static
-        /// initializers run before any instance is created, so ekmsg already exists even though it
-        /// is declared further down.
+        /// Field initializers run before the constructor and use the static ekmsg, so each
+        /// instance takes its messages from the request that creates it.
         /// </summary>
         private string _text = ekmsg.GetMessage("lbl visitor") + " {operator} " + ekmsg.GetMessage("lbl from search engine");
         private string _title = ekmsg.GetMessage("tcruletitle searchengine");
         /// <summary>
-        /// Captured once per type, from whichever request first touches the class. Every later
-        /// instance reuses those messages, in that request's language.
+        /// Read from the request in progress on every use, so messages are in that request's
+        /// language.
         /// </summary>
-        private static EkRequestInformation _reqInfo = ObjectFactory.GetRequestInfoProvider().GetRequestInformation();
-        private static EkMessageHelper ekmsg = new EkMessageHelper(_reqInfo);
+        private static EkRequestInformation _reqInfo { get { return ObjectFactory.GetRequestInfoProvider().GetRequestInformation(); } }
+        private static EkMessageHelper ekmsg { get { return new EkMessageHelper(_reqInfo); } }
 
         private BoolOperatorField _fldOperator;
         private Dictionary<string, Field> _fields;
@@ -117,8 +116,8 @@ namespace Jallavik.Cms.Content.Targeting.Rules
         private LocalizableValue _group = new LocalizableValue("searchEngine", "Search Engine", "tcrulegroup searchengine");
         private string _text = ekmsg.GetMessage("lbl search engine type") + " {operator} {value}";
         private string _title = ekmsg.GetMessage("tcruletitle searchenginetype");
-        private static EkRequestInformation _reqInfo = ObjectFactory.GetRequestInfoProvider().GetRequestInformation();
-        private static EkMessageHelper ekmsg = new EkMessageHelper(_reqInfo);
+        private static EkRequestInformation _reqInfo { get { return ObjectFactory.GetRequestInfoProvider().GetRequestInformation(); } }
+        private static EkMessageHelper ekmsg { get { return new EkMessageHelper(_reqInfo); } }
 
         private EnumOperatorField _fldOperator;
         private Dictionary<string, Field> _fields;
@@ -193,8 +192,8 @@ namespace Jallavik.Cms.Content.Targeting.Rules
         private LocalizableValue _group = new LocalizableValue("searchEngine", "Search Engine", "tcrulegroup searchengine");
         private string _text = ekmsg.GetMessage("lbl search engine keywords") + " {operator} {value}";
         private string _title = ekmsg.GetMessage("tcruletitle searchenginekeyword");
-        private static EkRequestInformation _reqInfo = ObjectFactory.GetRequestInfoProvider().GetRequestInformation();
-        private static EkMessageHelper ekmsg = new EkMessageHelper(_reqInfo);
+        private static EkRequestInformation _reqInfo { get { return ObjectFactory.GetRequestInfoProvider().GetRequestInformation(); } }
+        private static EkMessageHelper ekmsg { get { return new EkMessageHelper(_reqInfo); } }
 
         private StringOperatorField _fldOperator;
         private Dictionary<string, Field> _fields;
@@ -260,8 +259,8 @@ namespace Jallavik.Cms.Content.Targeting.Rules
     {
         private string _text = ekmsg.GetMessage("lbl referurl") + " {operator} {value}";
         private string _title = ekmsg.GetMessage("tcruletitle referurl");
-        private static EkRequestInformation _reqInfo = ObjectFactory.GetRequestInfoProvider().GetRequestInformation();
-        private static EkMessageHelper ekmsg = new EkMessageHelper(_reqInfo);
+        private static EkRequestInformation _reqInfo { get { return ObjectFactory.GetRequestInfoProvider().GetRequestInformation(); } }
+        private static EkMessageHelper ekmsg { get { return new EkMessageHelper(_reqInfo); } }
 
         private StringOperatorField _fldOperator;
         private Dictionary<string, Field> _fields;
@@ -326,8 +325,8 @@ namespace Jallavik.Cms.Content.Targeting.Rules
     {
         private string _text = ekmsg.GetMessage("lbl url parameter") + " {key} {operator} {value}";
         private string _title = ekmsg.GetMessage("tcruletitle urlparameter");
-        private static EkRequestInformation _reqInfo = ObjectFactory.GetRequestInfoProvider().GetRequestInformation();
-        private static EkMessageHelper ekmsg = new EkMessageHelper(_reqInfo);
+        private static EkRequestInformation _reqInfo { get { return ObjectFactory.GetRequestInfoProvider().GetRequestInformation(); } }
+        private static EkMessageHelper ekmsg { get { return new EkMessageHelper(_reqInfo); } }
 
         private StringOperatorField _fldOperator;
         private Dictionary<string, Field> _fields;
@@ -391,8 +390,8 @@ namespace Jallavik.Cms.Content.Targeting.Rules
     {
         private string _text = ekmsg.GetMessage("lbl cookie") + " {name} {operator} {value}";
         private string _title = ekmsg.GetMessage("tcruletitle cookie");
-        private static EkRequestInformation _reqInfo = ObjectFactory.GetRequestInfoProvider().GetRequestInformation();
-        private static EkMessageHelper ekmsg = new EkMessageHelper(_reqInfo);
+        private static EkRequestInformation _reqInfo { get { return ObjectFactory.GetRequestInfoProvider().GetRequestInformation(); } }
+        private static EkMessageHelper ekmsg { get { return new EkMessageHelper(_reqInfo); } }
 
         private StringOperatorField _fldOperator;
         private Dictionary<string, Field> _fields;
@@ -460,8 +459,8 @@ namespace Jallavik.Cms.Content.Targeting.Rules
     {
         private string _text = ekmsg.GetMessage("lbl deviceconfiguration") + " {value}";
         private string _title = ekmsg.GetMessage("tcruletitle device");
-        private static EkRequestInformation _reqInfo = ObjectFactory.GetRequestInfoProvider().GetRequestInformation();
-        private static EkMessageHelper ekmsg = new EkMessageHelper(_reqInfo);
+        private static EkRequestInformation _reqInfo { get { return ObjectFactory.GetRequestInfoProvider().GetRequestInformation(); } }
+        private static EkMessageHelper ekmsg { get { return new EkMessageHelper(_reqInfo); } }
 
         private Dictionary<string, Field> _fields;
 
@@ -566,8 +565,8 @@ namespace Jallavik.Cms.Content.Targeting.Rules
         /// </summary>
         private string _text = "BreakpointConfig{value}";
         private string _title = "BreakpointConfig";
-        private static EkRequestInformation _reqInfo = ObjectFactory.GetRequestInfoProvider().GetRequestInformation();
-        private static EkMessageHelper ekmsg = new EkMessageHelper(_reqInfo);
+        private static EkRequestInformation _reqInfo { get { return ObjectFactory.GetRequestInfoProvider().GetRequestInformation(); } }
+        private static EkMessageHelper ekmsg { get { return new EkMessageHelper(_reqInfo); } }
 
         private Dictionary<string, Field> _fields;
 
