@@ -42,8 +42,12 @@ namespace Jallavik.Cms.Content.Targeting.Rules
             {
                 if (property.Id == this._customProperty.Id)
                 {
-                    // ToString on a null stored value throws here, and text that is not a date
+                    // A null stored value yields no match, and text that is not a date
                     // throws FormatException.
+                    if (property.Value == null)
+                    {
+                        return false;
+                    }
                     DateTime userPropValue = DateTime.Parse(property.Value.ToString());
                     return this._fldOperator.Evaluate(userPropValue, oper, val);
                 }
