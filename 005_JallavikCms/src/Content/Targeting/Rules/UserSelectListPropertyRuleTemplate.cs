@@ -40,6 +40,10 @@ namespace Jallavik.Cms.Content.Targeting.Rules
                 if (property.Id == this._customProperty.Id)
                 {
                     string userPropValue = property.Value as string;
+                    if (userPropValue == null)
+                    {
+                        return false;
+                    }
                     // The stored value is reduced to its key part so it matches the option values
                     // offered in Fields.
                     userPropValue = GetCustomPropertyLocalizableValue(userPropValue).Value;
