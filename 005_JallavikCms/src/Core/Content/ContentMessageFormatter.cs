@@ -136,7 +136,8 @@ namespace Jallavik.Cms.Core.Content
             }
             TemplateType templateType = TemplateType.User;
             if (activityData.ActivityTypeId == (long)ActivityType.GroupDocument ||
-                activityData.ActivityTypeId == (long)ActivityType.GroupDocumentApprove)
+                activityData.ActivityTypeId == (long)ActivityType.GroupDocumentApprove ||
+                activityData.ActivityTypeId == (long)ActivityType.GroupDocumentComment)
             {
                 templateType = TemplateType.Group;
             }
