@@ -414,7 +414,10 @@ namespace Jallavik.Cms.Core.Content.DataIO
                             avoidCountSQL);
 
                         command.CommandType = CommandType.Text;
-                        command.CommandText = tempSql;
+                        if (!useContentHistoryTable)
+                        {
+                            command.CommandText = tempSql;
+                        }
 
                         connection.Open();
                         // CloseConnection ties the connection's lifetime to the reader. The
@@ -579,7 +582,7 @@ namespace Jallavik.Cms.Core.Content.DataIO
 
             if (filterNonReadableContent && !useContentHistoryTable)
             {
-                privateStatus = privateStatus + "and dbo.CanReadContent(content_id, content_language," + m_objRI.UserId.ToString() + ") = 1 ";
+                privateStatus = privateStatus + "and dbo.CanReadContent(contentTbl.content_id, content_language," + m_objRI.UserId.ToString() + ") = 1 ";
             }
             // Paging values below 1 are corrected on the caller's criteria itself, so the caller
             // sees page 1 and the enlarged page size after the call.
