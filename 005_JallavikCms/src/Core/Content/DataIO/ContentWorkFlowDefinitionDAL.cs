@@ -58,10 +58,12 @@ namespace Jallavik.Cms.Core.Content.DataIO
                         command.CommandType = System.Data.CommandType.StoredProcedure;
                         command.CommandText = SqlProcAdd;
 
-                        // The size is taken from the string itself, so a null VersionMap throws
-                        // here before any call reaches the database; Update guards this case, Add
-                        // does not.
-                        command.Parameters.Add(SqlDbParameter.SqlInParameter("version_map", definitionData.VersionMap, System.Data.DbType.String,definitionData.VersionMap.Length));
+                        // The size is taken from the string itself, so a null VersionMap is left
+                        // out of the parameter list, as Update does.
+                        if (definitionData.VersionMap != null)
+                        {
+                            command.Parameters.Add(SqlDbParameter.SqlInParameter("version_map", definitionData.VersionMap, System.Data.DbType.String,definitionData.VersionMap.Length));
+                        }
                         command.Parameters.Add(SqlDbParameter.SqlInOutParameter("definition_id", definitionData.Id, System.Data.DbType.Int64,8));
                         command.Parameters.Add(SqlDbParameter.SqlInParameter("content_id", definitionData.ContentId, System.Data.DbType.Int64,8));
                         command.Parameters.Add(SqlDbParameter.SqlInParameter("folder_id", definitionData.FolderId, System.Data.DbType.Int64,8));
