@@ -278,7 +278,7 @@ namespace Jallavik.Cms.Core.Content.DataIO
                     }
                 }
                 // The limit is appended to StoreDataTo, for example "mail" with a limit of 5
-                // becomes "mail,$5". The @form_data parameter below is declared with size 10.
+                // becomes "mail,$5". The @form_data parameter below is declared without a size.
                 if (formData.LimitSubmissions)
                 {
                     storedataTo = storedataTo + ",$" + formData.AllowedNumberOfSubmissions.ToString();
@@ -301,7 +301,7 @@ namespace Jallavik.Cms.Core.Content.DataIO
                         // contentManager.Add set on the content object.
                         command.Parameters.Add(SqlDbParameter.SqlInParameter("@content_id", formContent.Id, DbType.Int64, 8));
                         command.Parameters.Add(SqlDbParameter.SqlInParameter("@send_xml_packet", formData.SendXmlPacket, DbType.Int32, 4));
-                        command.Parameters.Add(SqlDbParameter.SqlInParameter("@form_data", storedataTo, DbType.String, 10));
+                        command.Parameters.Add(SqlDbParameter.SqlInParameter("@form_data", storedataTo, DbType.String));
                         command.Parameters.Add(SqlDbParameter.SqlInParameter("@autofill", formData.Autofill, DbType.Int32, 4));
                         command.Parameters.Add(SqlDbParameter.SqlInParameter("@email_message", formData.EmailMessage, DbType.String));
 
@@ -370,7 +370,7 @@ namespace Jallavik.Cms.Core.Content.DataIO
                         command.Parameters.Add(SqlDbParameter.SqlInParameter("@mail_subject", formData.MailSubject, DbType.String, 128));
                         command.Parameters.Add(SqlDbParameter.SqlInParameter("@mail_preamble", formData.MailPreamble, DbType.String, 128));
                         command.Parameters.Add(SqlDbParameter.SqlInParameter("@send_xml_packet", formData.SendXmlPacket, DbType.Int32, 4));
-                        command.Parameters.Add(SqlDbParameter.SqlInParameter("@form_data", storedataTo, DbType.String, 10));
+                        command.Parameters.Add(SqlDbParameter.SqlInParameter("@form_data", storedataTo, DbType.String));
                         command.Parameters.Add(SqlDbParameter.SqlInParameter("@autofill", formData.Autofill, DbType.Int32, 4));
                         command.Parameters.Add(SqlDbParameter.SqlInParameter("@email_message", formData.EmailMessage, DbType.String));
 
