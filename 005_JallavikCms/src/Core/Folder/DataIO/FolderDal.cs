@@ -224,8 +224,8 @@ namespace Jallavik.Cms.Core.Folder.DataIO
             ,   { FolderProperty.SearchableContentFrom, "inherit_content_searchable_from" }
             ,   { FolderProperty.IsSearchableContent, "is_content_searchable" }
             ,   { FolderProperty.DisplaySettings, "display_settings" }
-            ,   { FolderProperty.DispalySettingsFrom, "inherit_display_settings" }
-            ,   { FolderProperty.DisplaySettingsInherited, "inherit_display_settings_from" }
+            ,   { FolderProperty.DispalySettingsFrom, "inherit_display_settings_from" }
+            ,   { FolderProperty.DisplaySettingsInherited, "inherit_display_settings" }
             ,   { FolderProperty.TemplateInheritedFrom, "inherit_template_from" }
             ,   { FolderProperty.FolderIdWithPathProperty, "FolderIdPath" }
             };
