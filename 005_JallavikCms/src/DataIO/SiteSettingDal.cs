@@ -30,6 +30,7 @@ namespace Jallavik.Cms.DataIO
                         command.CommandType = CommandType.StoredProcedure;
 
                         command.Parameters.Add(Jallavik.Cms.SqlDbParameter.SqlInParameter("settingId", setting.Id, DbType.Int64, 8));
+                        command.Parameters["settingId"].Direction = ParameterDirection.InputOutput;
                         command.Parameters.Add(Jallavik.Cms.SqlDbParameter.SqlInParameter("siteId", setting.SiteId, DbType.Int64, 8));
                         command.Parameters.Add(Jallavik.Cms.SqlDbParameter.SqlInParameter("value", setting.Value, DbType.String, 1024));
 
