@@ -77,6 +77,7 @@ namespace Jallavik.Cms.Messaging
                 case EkEnumeration.EmailMessageTypes.CheckedInGroupsMenusReady: // All implement communityGroup/user
                 case EkEnumeration.EmailMessageTypes.CheckedInGroupsReady:
                     messageTemplateDatas.Add(new SubjectUserMessageData());
+                    messageTemplateDatas.Add(new CommunityGroupMessageData());
                     messageTemplateDatas.Add(new ContentMessageData()); // This one makes no sense... but it is consistent with saveLegacyTemplate
                     break;
 
