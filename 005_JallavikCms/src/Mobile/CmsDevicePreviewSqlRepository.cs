@@ -342,10 +342,9 @@ namespace Jallavik.Cms.Mobile {
             command.Parameters.Add(InParameter("Enabled", preview.EnabledPreview, DbType.Int32, 4));
             command.Parameters.Add(InParameter("HasLandscape", preview.HasLandscape, DbType.Int32, 4));
             command.Parameters.Add(InParameter("UserAgent", preview.UserAgent, DbType.String, 512));
-            // The size is the path's current length. A null path throws NullReferenceException
-            // here, before any database call.
-            command.Parameters.Add(InParameter("ImagePath", preview.ImagePath, DbType.String, preview.ImagePath.Length));
-            command.Parameters.Add(InParameter("ThumbnailPath", preview.ThumbnailPath, DbType.String, preview.ThumbnailPath.Length));
+            // The size is the path's current length, or zero when the path is null.
+            command.Parameters.Add(InParameter("ImagePath", preview.ImagePath, DbType.String, preview.ImagePath == null ? 0 : preview.ImagePath.Length));
+            command.Parameters.Add(InParameter("ThumbnailPath", preview.ThumbnailPath, DbType.String, preview.ThumbnailPath == null ? 0 : preview.ThumbnailPath.Length));
 
             // IDs of zero or less are sent as database NULL, meaning no link. For example,
             // BreakpointId 0 becomes NULL, and 12 is sent as 12.
