@@ -38,9 +38,10 @@ namespace Jallavik.Cms.Notifications.DataIO
                     command.Parameters.Add(SqlDbParameter.SqlInParameter("userId", userSettingData.UserId, DbType.Int64, 8));
                     command.Parameters.Add(SqlDbParameter.SqlInParameter("agentId", userSettingData.AgentId, DbType.Int64, 8));
                     command.Parameters.Add(SqlDbParameter.SqlInParameter("verificationCode", userSettingData.VerificationCode, DbType.String, 50));
-                    // The settings are serialized to XML and sent with a size of 1024, so longer
-                    // XML may not fit the parameter.
-                    command.Parameters.Add(SqlDbParameter.SqlInParameter("settings", this.SerializeAgentSettings(userSettingData.AgentSettings), DbType.String, 1024));
+                    // The settings are serialized to XML and sent with a size of at least 1024,
+                    // grown to the length of the XML so the whole document fits the parameter.
+                    string settingsXml = this.SerializeAgentSettings(userSettingData.AgentSettings);
+                    command.Parameters.Add(SqlDbParameter.SqlInParameter("settings", settingsXml, DbType.String, Math.Max(1024, settingsXml == null ? 0 : settingsXml.Length)));
 
                     connection.Open();
                     command.ExecuteNonQuery();
