@@ -211,8 +211,9 @@ namespace Jallavik.Cms.Notifications
             // unknown id, throws here.
             if (settingData.VerificationCode.ToLower() == verificationCode.ToLower())
             {
-                // Clearing the code marks the setting as verified; IsEnabled is not changed here.
+                // Clearing the code marks the setting as verified, and the setting is enabled again.
                 settingData.VerificationCode = string.Empty;
+                settingData.IsEnabled = true;
                 DalInstance.Save(settingData);
                 return true;
             }
