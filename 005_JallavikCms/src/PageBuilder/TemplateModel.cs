@@ -432,9 +432,9 @@ namespace Jallavik.Cms.PageBuilder
                         ThumbnailGenerator.Generate(localFilePath, jpegLink, 180, 180);
                         if (System.IO.File.Exists(localFilePath))
                         {
-                            // This overload copies into the thumbnail folder path, while the other
-                            // overload uploads to the full file path.
-                            Storage.StorageClient.Context.File.Copy(localFilePath, thumbnailFolderPath, true);
+                            // As in the other overload, the local file is uploaded to the full
+                            // thumbnail file path.
+                            Storage.StorageClient.Context.File.UploadFile(localFilePath, thumbnailFolderPath + "\\" + newFilename);
                             System.IO.File.Delete(localFilePath);
                         }
                     }
