@@ -45,7 +45,7 @@ namespace Jallavik.Cms.Search.Rules
             // These patterns match escaped tags (&lt;...&gt;), not raw tags, so the strong tags
             // added above stay in place.
             html = System.Text.RegularExpressions.Regex.Replace(html, "&lt;.*?&gt;", "");
-            html = System.Text.RegularExpressions.Regex.Replace(html, "^[^&lt;].*?&gt;", "");
+            html = System.Text.RegularExpressions.Regex.Replace(html, "^(?!&lt;).*?&gt;", "");
             html = System.Text.RegularExpressions.Regex.Replace(html, "&lt;[^&gt;].*?$", "");
             return html;
         }
