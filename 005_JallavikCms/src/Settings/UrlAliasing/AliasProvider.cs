@@ -30,7 +30,7 @@ namespace Jallavik.Cms.Settings.UrlAliasing
 
         private static string GetCacheKey(long aliasId)
         {
-            return string.Join("urlAliasMappingData:", new string[] { aliasId.ToString() });
+            return string.Concat("urlAliasMappingData:", aliasId.ToString());
         }
 
         #endregion
