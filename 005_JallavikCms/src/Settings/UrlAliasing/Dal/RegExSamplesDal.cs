@@ -134,9 +134,9 @@ namespace Jallavik.Cms.Settings.UrlAliasing.Dal
                 using (SqlCommand command = connection.CreateCommand())
                 {
                     command.Parameters.Clear();
-                    command.Parameters.Add("@Expression", System.Data.SqlDbType.VarChar, 255).Value = data.Expression;
-                    command.Parameters.Add("@ExpressionMap", System.Data.SqlDbType.VarChar, 255).Value = data.ExpressionMap;
-                    command.Parameters.Add("@TransformedUrl", System.Data.SqlDbType.VarChar, 255).Value = data.TransformedUrl;
+                    command.Parameters.Add("@Expression", System.Data.SqlDbType.VarChar, 500).Value = data.Expression;
+                    command.Parameters.Add("@ExpressionMap", System.Data.SqlDbType.VarChar, 500).Value = data.ExpressionMap;
+                    command.Parameters.Add("@TransformedUrl", System.Data.SqlDbType.VarChar, 500).Value = data.TransformedUrl;
                     command.Parameters.Add("@Description", System.Data.SqlDbType.NVarChar, 500).Value = data.Description;
                     command.Parameters.Add("@ExpressionId", System.Data.SqlDbType.BigInt).Value = data.ExpressionId;
                     command.CommandText = updateRegEx;
