@@ -204,11 +204,10 @@ namespace Jallavik.Cms.Settings.UrlAliasing.Dal
                     
                         updateCommand.Parameters.Clear();
                         updateCommand.Parameters.Add("@SiteId", SqlDbType.BigInt).Value = data.SiteId;
-                        // Expression and ExpressionMap are sent here as VarChar of 500, while the
-                        // insert uses NVarChar of 255. Non-ANSI characters may therefore not
-                        // survive an update the way they survive an insert.
-                        updateCommand.Parameters.Add("@Expression", SqlDbType.VarChar, 500).Value = data.Expression;
-                        updateCommand.Parameters.Add("@ExpressionMap", SqlDbType.VarChar, 500).Value = data.ExpressionMap;
+                        // Expression and ExpressionMap are sent here as NVarChar of 500, while the
+                        // insert uses NVarChar of 255.
+                        updateCommand.Parameters.Add("@Expression", SqlDbType.NVarChar, 500).Value = data.Expression;
+                        updateCommand.Parameters.Add("@ExpressionMap", SqlDbType.NVarChar, 500).Value = data.ExpressionMap;
                         updateCommand.Parameters.Add("@IsEnabled", SqlDbType.Bit, 1).Value = data.IsEnabled;
                         updateCommand.Parameters.Add("@SortOrder", SqlDbType.Int, 4).Value = GetPriority(data.Priority);                        
                         updateCommand.Parameters.Add("@RegExId", SqlDbType.BigInt).Value = data.RegExId;
