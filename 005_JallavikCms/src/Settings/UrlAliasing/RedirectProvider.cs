@@ -106,8 +106,8 @@ namespace Jallavik.Cms.Settings.UrlAliasing
                 var currentRedirectData = GetItem(data.Id);
                 // True only for an inactive to active change; isDisabled below is true only for
                 // active to inactive, so at most one holds.
-                var isChanged = (currentRedirectData.Active) != data.Active && (data.Active);
-                var isDisabled = (currentRedirectData.Active) != data.Active && (!data.Active);
+                var isChanged = currentRedirectData != null && (currentRedirectData.Active) != data.Active && (data.Active);
+                var isDisabled = currentRedirectData != null && (currentRedirectData.Active) != data.Active && (!data.Active);
 
                 char[] charsToTrim = { '/' };
                 data.SourceURL = data.SourceURL.TrimStart(charsToTrim);
@@ -151,6 +151,7 @@ namespace Jallavik.Cms.Settings.UrlAliasing
                     this.OnBeforeDeleteRedirect(data);
                     RedirectDal.Delete(RedirectId);
                     this.OnAfterDeleteRedirect(data);
+                    this.cachemanager.InvalidateCacheSegment("Segment:Jallavik:UrlAliasing:NonAlias");
                 }
             }
         }
