@@ -173,6 +173,11 @@ namespace Jallavik.Cms.Settings.UrlAliasing
             {
                 sitePath = string.Empty;
             }
+            // A root site path only strips leading slashes, so "/about.aspx" becomes "about.aspx".
+            if (sitePath == "/")
+            {
+                return url.LocalPath.ToLower().TrimStart('/');
+            }
             // Lower-cases the whole path and removes every occurrence of the site path, not just a
             // leading one, so "/app/x/app/y" with "/app" gives "/x/y".
             return url.LocalPath.ToLower().Replace(sitePath.ToLower(), String.Empty);
@@ -541,17 +546,21 @@ namespace Jallavik.Cms.Settings.UrlAliasing
 
         private static bool IsAdmin(EkRequestInformation requestInfo)
         {
-            if (_EkSite == null)
+            Hashtable permissionData;
+            lock (padlock)
             {
-                _EkSite = new Jallavik.Cms.Site.EkSite(requestInfo);
+                if (_EkSite == null)
+                {
+                    _EkSite = new Jallavik.Cms.Site.EkSite(requestInfo);
+                }
+                else
+                {
+                    // The shared EkSite is re-pointed at each request before checking; callers
+                    // take padlock so only one uses this instance at a time.
+                    _EkSite.RequestInformation = requestInfo;
+                }
+                permissionData = _EkSite.GetPermissions(0, 0, "IsAdmin");
             }
-            else
-            {
-                // The shared EkSite is re-pointed at each request before checking; concurrent
-                // callers share this instance.
-                _EkSite.RequestInformation = requestInfo;
-            }
-            Hashtable permissionData = _EkSite.GetPermissions(0, 0, "IsAdmin");
             if (Convert.ToBoolean(permissionData["IsAdmin"]))
             {
                 return true;
