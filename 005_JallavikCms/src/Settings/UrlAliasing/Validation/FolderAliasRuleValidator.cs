@@ -225,7 +225,7 @@ namespace Jallavik.Cms.Settings.UrlAliasing.Validation
                 FolderData folderdata = new FolderData();
                 if (config.ExcludedPathId > 0)
                 {
-                    folderManager.GetItem(config.ExcludedPathId, false);
+                    folderdata = folderManager.GetItem(config.ExcludedPathId, false);
                     if (folderdata == null)
                     {
                         throw new DataFormatException("Invalid Exclude Path ID.");
