@@ -297,7 +297,7 @@ namespace Jallavik.Cms.Settings.UrlAliasing.Validation
                 // case-insensitive substring check, so "/News/Sport" passes when the source is
                 // "/news". If either path is empty, the check passes.
                 if (sourceId != null && excludePath != null
-                    && !string.IsNullOrEmpty(sourceId.Path) && !string.IsNullOrEmpty(excludePath.Path) && !sourceId.Path.ToString().ToLower().Contains(excludePath.Path.ToString().ToLower()))
+                    && !string.IsNullOrEmpty(sourceId.Path) && !string.IsNullOrEmpty(excludePath.Path) && !excludePath.Path.ToString().ToLower().Contains(sourceId.Path.ToString().ToLower()))
                 {
                     flag = false;
                 }
