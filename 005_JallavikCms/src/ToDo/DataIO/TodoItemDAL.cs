@@ -165,7 +165,7 @@ namespace Jallavik.Cms.ToDo.DataIO
             // AssignedTo, including empty when the list is empty. Nothing wraps the clear and the
             // re-adds together, so a failure after the clear can leave the task with fewer
             // assignments than before.
-            foreach (TodoAssignmentData item in todoItem.AssignedTo)
+            foreach (TodoAssignmentData item in todoItem.AssignedTo ?? new List<TodoAssignmentData>())
             {
                 this.AddAssignment(todoItem.Id, item.UserId);
             }
