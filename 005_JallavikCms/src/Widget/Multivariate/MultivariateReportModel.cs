@@ -130,6 +130,7 @@ namespace Jallavik.Cms.Widget.Multivariate
 
         public MultivariateReportData Update(long id, long pageId, Guid variantGuid, int hits, int conversions, bool disabled)
         {
+            SetCacheRecord(variantGuid, null);
             MultivariateReportData record = _model.Update(id, pageId, variantGuid, hits, conversions, disabled);
             SetCacheRecord(variantGuid, record);
             return record;
