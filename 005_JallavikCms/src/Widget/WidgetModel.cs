@@ -207,9 +207,11 @@ namespace Jallavik.Cms.Widget
                 }
             }
 
-            // The shift runs even when nothing was deleted, and without a transaction, so a stale
-            // WidgetData can still renumber the column.
-            this.Shift(widget.ColumnID, widget.Order, false);
+            // The shift runs only when a row was deleted, and without a transaction.
+            if (removed)
+            {
+                this.Shift(widget.ColumnID, widget.Order, false);
+            }
             return removed;
         }
 
