@@ -158,9 +158,9 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Activity
 
         public List<ActivityData> GetListForUser(Int64 userId, PagingInfo pagingInfo, Int32 returnCommentCount)
         {
-            // The key holds userId and paging but not returnCommentCount. Calls that differ only
-            // in that count share one cached list.
-            string key = GetCacheKey(userId, pagingInfo);
+            // The key holds userId, paging and returnCommentCount. Calls that differ only
+            // in that count get separate cached lists.
+            string key = GetCacheKey(userId, pagingInfo) + ":returnCommentCount:" + returnCommentCount.ToString();
             List<ActivityData> ret = GetCachedList<ActivityData>(key);
 
             if (ret == null)
