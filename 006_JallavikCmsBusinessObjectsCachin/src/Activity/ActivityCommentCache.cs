@@ -75,7 +75,12 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Activity
         /// <returns>ActivityCommentData object.</returns>
         public ActivityCommentData Update(ActivityCommentData activitycommentData)
         {
-            return Service.Update(activitycommentData);
+            ActivityCommentData ret = Service.Update(activitycommentData);
+            // The service hands back the caller's object, so the cached entries are dropped
+            // rather than replaced: the one GetItem reads and the one a cached list holds.
+            InvalidateCacheSegment(GetCacheKey(activitycommentData.Id));
+            InvalidateCacheSegment(KeyPrefix + activitycommentData.Id);
+            return ret;
         }
 
         /// <summary>
