@@ -64,9 +64,8 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Activity
             // get separate lists.
             string key = GetCacheKey<ActivityProperty>(criteria) + ":user:" + userId;
             var ret = GetCachedList<ActivityData>(key);
-            // The paging key has no user id. Users with equal criteria share one stored total, and
-            // the larger count wins on a hit.
-            string pagingKey = GetPagingInfoTotalRecordsCacheKey(criteria);
+            // The paging key also carries the user id, so each user keeps a separate stored total.
+            string pagingKey = GetPagingInfoTotalRecordsCacheKey(criteria) + ":user:" + userId;
             
             // Calculate the number of pages and carry this info to required items in case we need
             // to requery.
