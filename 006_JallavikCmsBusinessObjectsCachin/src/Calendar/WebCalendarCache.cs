@@ -171,9 +171,9 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Calendar
 
         public WebCalendarData GetPublicCalendar(long calendarId)
         {
-            // Shares its key with GetItem, so whichever call runs first fills the entry that both
-            // return.
-            var cacheKey = GetCacheKey(calendarId);
+            // The "_public" suffix keeps the public calendar apart from the calendar object cached
+            // under the same id by GetItem.
+            var cacheKey = String.Format("{0}_public", GetCacheKey(calendarId));
             var calendarData = this[cacheKey] as WebCalendarData;
 
             if (null == calendarData)
