@@ -201,10 +201,10 @@ namespace Jallavik.Cms.BusinessObjects.Caching.CampaignManagement
 
         public string GetRawHtml(long id, string lang = null, bool preview = false, CTAVersion ctaVersion = CTAVersion.Latest, CustomCampaignData customCampaignData = null)
         {
-            // Example: preview false and a version whose value is 2 give "rawHtml:False2", since
-            // an int's hash code is its own value. A full campaign key is appended even when the
-            // campaign is null.
-            var cacheKey = this.GetCTACacheKey(id, RequestInformation.ContentLanguage, "rawHtml:" + preview + ((int)ctaVersion).GetHashCode()) + this.CacheKeyByCustomCampaign(customCampaignData, "embedcustom");
+            // Example: preview false and a version whose value is 2 give "rawHtml:False2:lang:"
+            // followed by the lang argument, since an int's hash code is its own value. A full
+            // campaign key is appended even when the campaign is null.
+            var cacheKey = this.GetCTACacheKey(id, RequestInformation.ContentLanguage, "rawHtml:" + preview + ((int)ctaVersion).GetHashCode() + ":lang:" + lang) + this.CacheKeyByCustomCampaign(customCampaignData, "embedcustom");
             var cachedValue = this[cacheKey] as string;
 
             if (cachedValue is null)
