@@ -185,6 +185,12 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Community
 
         public List<DirectoryUserData> GetUserList(long communityGroupId, PagingInfo pagingInfo = null)
 		{
+            // A paged request is not cached, as the key below does not hold the page.
+            if (pagingInfo != null)
+            {
+                return this.Service.GetUserList(communityGroupId, pagingInfo);
+            }
+
             // The "directoryuserdata:" head keeps this list apart from the group entry under the
             // same id.
             var key = "directoryuserdata:" + this.GetCacheKey(communityGroupId);
