@@ -107,10 +107,10 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Community
         /// <returns>the requested folder tree</returns>
         public FavoriteTaxonomyData GetTree(long id, int depth, bool includeItems, PagingInfo pagingInfo)
         {
-            // Only CurrentPage from the paging data is in the key, and pagingInfo must not be
-            // null. For example, 5, -1, true, page 2 gives "favoriteTaxonomy:GetTree:5, -1, True,
-            // 2".
-            string cacheKey = string.Format("favoriteTaxonomy:GetTree:{0}, {1}, {2}, {3}", id, depth, includeItems, pagingInfo.CurrentPage);
+            // Only CurrentPage and RecordsPerPage from the paging data are in the key, and
+            // pagingInfo must not be null. For example, 5, -1, true, page 2 of 10 gives
+            // "favoriteTaxonomy:GetTree:5, -1, True, 2, 10".
+            string cacheKey = string.Format("favoriteTaxonomy:GetTree:{0}, {1}, {2}, {3}, {4}", id, depth, includeItems, pagingInfo.CurrentPage, pagingInfo.RecordsPerPage);
 
             FavoriteTaxonomyData folderData = this.CacheManager[cacheKey] as FavoriteTaxonomyData;
 
