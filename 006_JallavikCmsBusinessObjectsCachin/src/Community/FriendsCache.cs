@@ -83,9 +83,9 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Community
         public void Delete(long friendId, long userId)
         {
             this.Service.Delete(friendId, userId);
-            // The friend key still resolves to the request user, because 0 is passed. The
+            // The friend key uses the userId given, falling back to the request user for 0. The
             // UserCache entry uses the userId given.
-            this.InvalidateCacheSegment(GetUserCacheKey(friendId, 0));
+            this.InvalidateCacheSegment(GetUserCacheKey(friendId, userId));
             this.InvalidateCacheSegment(User.UserCache.GetStaticCacheKey(userId));
         }
 
