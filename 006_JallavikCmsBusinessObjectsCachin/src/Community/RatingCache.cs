@@ -47,8 +47,9 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Community
         /// <returns>The ratingData that was added.</returns>
         public RatingData Add(RatingData ratingData)
         {
-            // Adding a rating passes straight through and clears nothing.
+            // Adding a rating clears the rating segment so cached lists and statistics are rebuilt.
             RatingData data = this.Service.Add(ratingData);
+            this.InvalidateCacheSegment(this.KeyPrefix);
             return data;
         }
 
@@ -64,6 +65,7 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Community
             // throws, the entry stays. Cached lists list this rating's key as a dependency (see
             // CacheList).
             this.InvalidateCacheSegment(this.GetCacheKey(ratingData.Id));
+            this.InvalidateCacheSegment(this.KeyPrefix);
 
             return data;
         }
@@ -78,6 +80,7 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Community
             // Cleared after the service delete, using the same per-rating key that cached lists
             // depend on.
             this.InvalidateCacheSegment(this.GetCacheKey(ratingId));
+            this.InvalidateCacheSegment(this.KeyPrefix);
         }
 
         /// <summary>
