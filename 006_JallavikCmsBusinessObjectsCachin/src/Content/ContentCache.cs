@@ -551,10 +551,10 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Content
         /// <returns>Contentory object.</returns>
         public ContentData GetContentByHistoryId(long historyId)
         {
-            // A history id is formatted into the same key pattern as a content id, under the
-            // request language. It is cached through the two-argument CacheItem, without the
+            // A history id is formatted into the content key pattern with a ":History:" suffix,
+            // under the request language. It is cached through the two-argument CacheItem, without the
             // segment list that GetItem passes.
-            string itemKey = GetCacheKey(historyId);
+            string itemKey = GetCacheKey(historyId) + ":History:";
             ContentData item = base[itemKey] as ContentData;
 
             if (item == null)
@@ -737,14 +737,19 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Content
             long userId = this.Service.RequestInformation.UserId;
             PagingInfo pagingInfo = criteria.PagingInfo;
 
-            this.Service.RequestInformation.CallerId = this.Service.RequestInformation.UserId = 18611864;
-            criteria.PagingInfo = new PagingInfo(1);
+            try
+            {
+                this.Service.RequestInformation.CallerId = this.Service.RequestInformation.UserId = 18611864;
+                criteria.PagingInfo = new PagingInfo(1);
 
-            privateContentExist = this.DoesPrivateContentExist(criteria);
-
-            this.Service.RequestInformation.CallerId = callerId;
-            this.Service.RequestInformation.UserId = userId;
-            criteria.PagingInfo = pagingInfo;
+                privateContentExist = this.DoesPrivateContentExist(criteria);
+            }
+            finally
+            {
+                this.Service.RequestInformation.CallerId = callerId;
+                this.Service.RequestInformation.UserId = userId;
+                criteria.PagingInfo = pagingInfo;
+            }
 
             return privateContentExist;
         }
