@@ -189,8 +189,9 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Content
         /// <returns>Html Content (form Html + javascript)</returns>
         public string GetFormHtmlWithValidation(long FormID, int LangId, string clientId, string uniqueId)
         {
-            // FormID 12 and LangId 1033 give "FormID:12LangID:1033". This key has no KeyPrefix.
-            string cacheKey = "FormID:" + FormID.ToString() + "LangID:" + LangId.ToString();
+            // FormID 12, LangId 1033, clientId "c" and uniqueId "u" give
+            // "FormID:12LangID:1033ClientID:cUniqueID:u". This key has no KeyPrefix.
+            string cacheKey = "FormID:" + FormID.ToString() + "LangID:" + LangId.ToString() + "ClientID:" + clientId + "UniqueID:" + uniqueId;
 
             string html = this.CacheManager.Get(cacheKey) as string;
 
