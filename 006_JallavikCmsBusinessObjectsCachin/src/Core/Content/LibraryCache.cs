@@ -186,6 +186,10 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Core.Content
             // This is reached only on a miss; a hit has already returned without calling the
             // service.
             returnValue = Service.GetLibraryItemByContentId(contentId, languageId);
+            if (returnValue == null)
+            {
+                return null;
+            }
 
             List<string> requireSegmentKeys = CreateSegmentKeys();
             // The entry also requires the item's own key, which is the key that Update and Delete
