@@ -46,8 +46,9 @@ namespace Jallavik.Cms.BusinessObjects.Caching
         public void Add(IntegratedSearchMappingData mapping)
         {
             this.Service.Add(mapping);
-            // Only the single-mapping key is cleared here. The list key 0 is left as it is.
+            // The single-mapping key and the list key 0 are both cleared here.
             this.CacheManager.Invalidate(GetCacheKey(GetCacheId(mapping.Id)));
+            this.CacheManager.Invalidate(GetCacheKey(0));
         }
 
         public void Update(IntegratedSearchMappingData mapping)
