@@ -43,10 +43,10 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Organization
 
         public ContentCollectionData Add(ContentCollectionData collectionData)
         {
-            // The collection's segment is cleared before the service call, so lists depending on
-            // it are dropped even if the write throws.
-            InvalidateCacheSegment(GetCacheKey(collectionData.Id));
+            // The general collection segment is cleared after the service call, so all cached
+            // lists are dropped and reload with the new collection.
             var result = Service.Add(collectionData);
+            InvalidateCacheSegment(KeyPrefix);
             return result;
         }
 
