@@ -72,9 +72,10 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Organization
         public void Delete(long folderId)
         {
             Service.Delete(folderId);
-            // The segment cleared is the bare id text, for example "7" for folder 7. Every
-            // metadata, taxonomy, template, purge and move method below uses this same form.
-            InvalidateCacheSegment(folderId.ToString());
+            // The folder's own key and its tree key are cleared; the sitemap entry requires the
+            // folder key and is cleared with it.
+            InvalidateCacheSegment(GetCacheKey(folderId));
+            InvalidateCacheSegment(GetCacheKey(folderId) + ":tree:");
         }
 
         /// <summary>
@@ -110,11 +111,14 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Organization
         /// <returns>The specified folder information if the operation is successful.</returns>
         public FolderData GetItem(long folderId, bool returnChildProperties = false)
         {
-            // The key ignores returnChildProperties, so whichever flag filled the entry is what
-            // later callers receive until it is cleared.
-            string cacheKey = GetCacheKey(folderId);
+            // Entries with child properties have their own key, which requires the folder's key.
+            string cacheKey = GetCacheKey(folderId) + (returnChildProperties ? ":children:" : string.Empty);
             FolderData returnvalue = this[cacheKey] as FolderData;
             List<string> requirecachekeys = CreateSegmentKeys();
+            if (returnChildProperties)
+            {
+                requirecachekeys.Add(GetCacheKey(folderId));
+            }
 
             if (returnvalue == null)
             {
@@ -371,9 +375,11 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Organization
         public void MoveFolder(long sourceFolderId, long destinationFolderId, bool breakInheritance = false)
         {
             Service.MoveFolder(sourceFolderId, destinationFolderId, breakInheritance);
-            // Only the source folder's id segment is cleared; entries for the destination folder
-            // are left as they are.
-            InvalidateCacheSegment(sourceFolderId.ToString());
+            // The source folder's key and tree key and the destination folder's tree key are
+            // cleared.
+            InvalidateCacheSegment(GetCacheKey(sourceFolderId));
+            InvalidateCacheSegment(GetCacheKey(sourceFolderId) + ":tree:");
+            InvalidateCacheSegment(GetCacheKey(destinationFolderId) + ":tree:");
         }
 
         /// <summary>
@@ -388,8 +394,9 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Organization
         /// </param>
         public void CopyFolder(long sourceFolderId, long destinationFolderId, bool breakInheritance = false, bool copyItems = false)
         {
-            // Copying clears no cache entries.
+            // Copying clears the destination folder's tree entry.
             Service.CopyFolder(sourceFolderId, destinationFolderId, breakInheritance, copyItems);
+            InvalidateCacheSegment(GetCacheKey(destinationFolderId) + ":tree:");
         }
 
         /// <summary>
