@@ -104,6 +104,7 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Organization
             MenuItemData menuItemData = Service.GetMenuItem(id);
             Service.DeleteMenuItem(id);
             InvalidateCacheSegment(GetCacheKey(menuItemData.ParentId));
+            InvalidateCacheSegment(GetMenuItemCacheKey(id));
         }
 
         /// <summary>
@@ -305,8 +306,9 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Organization
         public MenuItemData Update(MenuItemData menuItemData)
         {
             MenuItemData returnValue = Service.Update(menuItemData);
-            // Only the item's own key is cleared here, not the parent menu's segment.
+            // The item's own key and the parent menu's segment are both cleared here.
             InvalidateCacheSegment(GetMenuItemCacheKey(menuItemData.Id));
+            InvalidateCacheSegment(GetCacheKey(menuItemData.ParentId));
 
             return returnValue;
         }
