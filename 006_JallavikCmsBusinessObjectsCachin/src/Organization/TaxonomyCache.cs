@@ -45,10 +45,11 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Organization
         /// <returns>the taxonomy added</returns>
         public TaxonomyData Add(TaxonomyData taxonomyData)
         {
-            // Runs before Service.Add, so it keys on the Id the caller passed in, and the clear
-            // happens even if Add throws.
-            InvalidateCacheSegment(GetCacheKey(taxonomyData.Id));
-            return Service.Add(taxonomyData);
+            // Runs after Service.Add and clears the whole taxonomy segment, so cached parent trees
+            // pick up the new child.
+            var added = Service.Add(taxonomyData);
+            InvalidateCacheSegment(KeyPrefix);
+            return added;
         }
 
         #endregion
@@ -78,8 +79,9 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Organization
         /// <param name="contentId">the id of the taxonomy to be deleted</param>
         public void Delete(long contentId)
         {
-            // Deletes pass straight to the service and clear no key.
+            // Deletes pass to the service, then clear the whole taxonomy segment.
             Service.Delete(contentId);
+            InvalidateCacheSegment(KeyPrefix);
         }
 
         #endregion
@@ -352,7 +354,8 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Organization
         public List<EkEnumeration.TaxonomyConfiguration> GetTaxonomyConfigurationList(long taxonomyId)
         {
             var prefix = "GetTaxonomyConfigurationList:";
-            // Built outside KeyPrefix; the entry depends on the shared segment keys only.
+            // Built outside KeyPrefix; the entry depends on the shared segment keys and the
+            // per-taxonomy key.
             string key = prefix + taxonomyId;
             List<EkEnumeration.TaxonomyConfiguration> data = this[key] as List<EkEnumeration.TaxonomyConfiguration>;
 
@@ -360,6 +363,7 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Organization
             {
                 data = Service.GetTaxonomyConfigurationList(taxonomyId);
                 var dependentKeys = CreateSegmentKeys();
+                dependentKeys.Add(GetCacheKey(taxonomyId));
                 CacheItem(key, data, dependentKeys);
             }
 
@@ -429,9 +433,11 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Organization
             Service.MoveTaxonomy(sourceTaxonomyId, destinationTaxonomyId);
             var cacheSource = GetCacheKey(sourceTaxonomyId);
             var cacheDestination = GetCacheKey(destinationTaxonomyId);
-            // Both the moved taxonomy and its new parent are cleared.
+            // The moved taxonomy, its new parent and the whole taxonomy segment are cleared, so the
+            // old parent's tree drops the child.
             InvalidateCacheSegment(cacheSource);
             InvalidateCacheSegment(cacheDestination);
+            InvalidateCacheSegment(KeyPrefix);
         }
 
         #endregion  
@@ -538,8 +544,9 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Organization
         /// <param name="LanguageId">the language to be deleted</param>
         public void Delete(long contentId, int LanguageId)
         {
-            // Passes to the service and clears no key.
+            // Passes to the service, then clears the whole taxonomy segment.
             Service.Delete(contentId, LanguageId);
+            InvalidateCacheSegment(KeyPrefix);
         }
 
         /// <summary>
@@ -550,6 +557,7 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Organization
         public void Delete(string[] ids, int LanguageId)
         {
             Service.Delete(ids, LanguageId);
+            InvalidateCacheSegment(KeyPrefix);
         }
 
         #endregion
