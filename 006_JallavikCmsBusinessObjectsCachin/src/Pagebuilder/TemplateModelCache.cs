@@ -104,8 +104,8 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Pagebuilder
             // The service update runs first and the cached entry is dropped afterwards. If
             // Service.Update throws, the old entry stays in place.
             Service.Update(template);
-            // This targets the ":item" key for the layout ID in the request's current content
-            // language, which is the key FindByID builds.
+            // This drops the ":item" key FindByID builds and the shared page builder segment,
+            // which also holds the ":content" and ":master" entries in every language.
             InvalidateCache(template);
         }
 
@@ -246,13 +246,16 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Pagebuilder
             // NullReferenceException here, after Service.Update has already run.
             string cacheKey = GetCacheKey(((CmsData<TemplateData>)template).Id, RequestInformation.ContentLanguage, ":item");
             this.InvalidateCacheSegment(cacheKey);
+            this.InvalidateCacheSegment("Segment:Jallavik:PageBuilder");
         }
 
         private void InvalidateCache(long id)
         {
-            // This builds the same ":item" key as FindByID, so it targets exactly that entry.
+            // This builds the same ":item" key as FindByID, then drops the shared page builder
+            // segment so the ":content" and ":master" entries in every language go too.
             string cacheKey = GetCacheKey(id, RequestInformation.ContentLanguage, ":item");
             InvalidateCacheSegment(cacheKey);
+            InvalidateCacheSegment("Segment:Jallavik:PageBuilder");
         }
         #endregion
     }
