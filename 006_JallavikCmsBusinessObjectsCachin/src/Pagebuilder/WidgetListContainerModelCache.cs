@@ -44,7 +44,12 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Pagebuilder
         {
             // Nothing is cached on create. The container enters the cache on its first FindByID or
             // FindAll.
-            return Service.Create(id, out widgetListContainer);
+            bool created = Service.Create(id, out widgetListContainer);
+            if (created)
+            {
+                this.InvalidateCacheSegment(GetCacheKey(0, RequestInformation.ContentLanguage, ":FindAll"));
+            }
+            return created;
         }
 
         /// <summary>
