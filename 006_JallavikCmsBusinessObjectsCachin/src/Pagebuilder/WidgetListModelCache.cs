@@ -43,7 +43,10 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Pagebuilder
         {
             // Nothing is cached on create. The new list enters the cache on its first FindByID or
             // FindAll.
-            return Service.Create(containerId, out widgetList);
+            bool created = Service.Create(containerId, out widgetList);
+            if (created)
+                InvalidateListCache(containerId);
+            return created;
         }
 
         /// <summary>
@@ -151,7 +154,10 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Pagebuilder
         public bool Duplicate(WidgetListData input, long containerId, out WidgetListData output)
         {
             output = new WidgetListData();
-            return Service.Duplicate(input, containerId, out output);
+            bool duplicated = Service.Duplicate(input, containerId, out output);
+            if (duplicated)
+                InvalidateListCache(containerId);
+            return duplicated;
         }
 
         #endregion
@@ -177,6 +183,12 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Pagebuilder
         {
             string cacheKey = GetCacheKey(id, lang, ":item");
             this.InvalidateCacheSegment(cacheKey);
+        }
+
+        private void InvalidateListCache(long containerId)
+        {
+            string listKey = GetCacheKey(0, RequestInformation.ContentLanguage, ":conId=" + containerId);
+            this.InvalidateCacheSegment(listKey);
         }
 
         private void CacheList(string listKey, IEnumerable<WidgetListData> list)
