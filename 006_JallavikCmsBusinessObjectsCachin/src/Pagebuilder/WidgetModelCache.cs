@@ -45,8 +45,10 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Pagebuilder
         public bool Create(string controlUrl, long columnId, long order, bool isMinimized, out WidgetData widget)
         {
             // Nothing is cached on create. The widget enters the cache through FindByID or through
-            // a FindAll for its column.
-            return Service.Create(controlUrl, columnId, order, isMinimized, out widget);
+            // a FindAll for its column. The column's cached list is dropped so it is read again.
+            bool created = Service.Create(controlUrl, columnId, order, isMinimized, out widget);
+            InvalidateCacheSegment(GetCacheKey(0, RequestInformation.ContentLanguage, ":colId=" + columnId));
+            return created;
         }
 
         /// <summary>
