@@ -121,8 +121,12 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Pagebuilder
                     var segmentKeys = CreateSegmentKeys();
                     foreach (var item in dictionary)
                     {
-                        CacheItem(listKey, item.Key, segmentKeys);
-                        CacheItem(listValue, item.Value, segmentKeys);
+                        list.Add(item.Key, item.Value);
+                        if (dictionary.Count == 1)
+                        {
+                            CacheItem(listKey, item.Key, segmentKeys);
+                            CacheItem(listValue, item.Value, segmentKeys);
+                        }
                     }
                 }
             }
