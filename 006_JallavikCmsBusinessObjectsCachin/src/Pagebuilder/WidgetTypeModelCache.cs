@@ -80,6 +80,7 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Pagebuilder
         /// <returns>True if widget type updated, otherwise false.</returns>
         public bool Update(long id, string title, string buttonText, string controlUrl, string settings, bool active)
         {
+            InvalidateCache(id, RequestInformation.ContentLanguage);
             return Service.Update(id, title, buttonText, controlUrl, settings, active);
         }
 
@@ -218,7 +219,7 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Pagebuilder
 
             if (list == null)
             {
-                WidgetTypeData[] types = Service.FindAll(scope);
+                WidgetTypeData[] types = roles != null ? Service.FindAll(scope, roles) : Service.FindAll(scope);
 
                 if (types != null && types.Any())
                 {
