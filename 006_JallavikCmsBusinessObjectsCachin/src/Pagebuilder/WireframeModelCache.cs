@@ -66,6 +66,7 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Pagebuilder
         {
             // Create overloads pass straight through and write nothing to the cache. A new
             // wireframe is cached the first time it is looked up.
+            this.InvalidateCacheSegment("Segment:Jallavik:PageBuilder");
             return this.Service.Create(path, thumbnailfile, description, masterlayoutid);
         }
 
@@ -78,6 +79,7 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Pagebuilder
         /// <returns>A WireframeData with the saved wireframeId and templateId</returns>
         public Data Create(string path, string thumbnailfile, string description)
         {
+            this.InvalidateCacheSegment("Segment:Jallavik:PageBuilder");
             return this.Service.Create(path, thumbnailfile, description);
         }
 
@@ -91,6 +93,7 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Pagebuilder
         /// <returns>A WireframeData with the saved wireframeId and templateId</returns>
         public Data Create(string path, long templateId, string thumbnailfile, string description)
         {
+            this.InvalidateCacheSegment("Segment:Jallavik:PageBuilder");
             return this.Service.Create(path, templateId, thumbnailfile, description);
         }
 
@@ -104,6 +107,7 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Pagebuilder
         /// <returns>A WireframeData with the saved wireframeId and templateId</returns>
         public Data Create(string path, string thumbnailfile, string description, string templatename)
         {
+            this.InvalidateCacheSegment("Segment:Jallavik:PageBuilder");
             return this.Service.Create(path, thumbnailfile, description, templatename);
         }
 
@@ -118,6 +122,7 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Pagebuilder
         /// <returns>A WireframeData with the saved wireframeId and templateId</returns>
         public Data Create(string path, long templateId, string thumbnailfile, string description, string templatename)
         {
+            this.InvalidateCacheSegment("Segment:Jallavik:PageBuilder");
             return this.Service.Create(path, templateId, thumbnailfile, description, templatename);
         }
 
@@ -128,9 +133,11 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Pagebuilder
         public void Update(Data wireframe)
         {
             // The ":item" entry is cleared before the service call, so it is already gone even if
-            // the update throws. Only the entry for the current content language is cleared.
+            // the update throws. The page builder segment is cleared too, so page-id, template-id
+            // and list entries are dropped for every language.
             this.InvalidateCacheSegment(
                 this.GetCacheKey(wireframe.ID, RequestInformation.ContentLanguage, ":item"));
+            this.InvalidateCacheSegment("Segment:Jallavik:PageBuilder");
             this.Service.Update(wireframe);
         }
 
@@ -145,6 +152,7 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Pagebuilder
             // service returns true or false.
             this.InvalidateCacheSegment(
                 this.GetCacheKey(id, RequestInformation.ContentLanguage, ":item"));
+            this.InvalidateCacheSegment("Segment:Jallavik:PageBuilder");
             return this.Service.Remove(id);
         }
 
@@ -297,6 +305,8 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Pagebuilder
         /// <param name="widgetTypeId">The widget type id.</param>
         public void AddWidgetTypeAssociation(long wireframeId, long widgetTypeId)
         {
+            string key = this.GetCacheKey(0, RequestInformation.ContentLanguage, ":wirefId:" + wireframeId);
+            this.InvalidateCacheSegment(key);
             this.Service.AddWidgetTypeAssociation(wireframeId, widgetTypeId);
         }
 
@@ -453,7 +463,7 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Pagebuilder
 
             foreach (var item in list)
             {
-                string itemKey = this.GetCacheKey(item.ID, RequestInformation.ContentLanguage, ":item");
+                string itemKey = this.GetCacheKey(item.ID, RequestInformation.ContentLanguage, ":wtItem");
 
                 ////Only cache the ones that haven't been cached yet
                 bool foundKey = itemKeys.Exists(x => x == itemKey);
