@@ -20,6 +20,7 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Settings.Authoring
         public StyleData Add(StyleData folderData)
         {
             this.InvalidateCache(folderData);
+            this.InvalidateCacheSegment(this.KeyPrefix);
             return this.Service.Add(folderData);
         }
 
@@ -32,7 +33,7 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Settings.Authoring
         public void Delete(long folderId)
         {
             this.Service.Delete(folderId);
-            this.InvalidateCacheSegment(folderId.ToString());
+            this.InvalidateCacheSegment(this.GetCacheKey(folderId));
         }
 
         public StyleData GetItem(long styleId)
