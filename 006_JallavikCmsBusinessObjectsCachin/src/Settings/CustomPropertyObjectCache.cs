@@ -44,6 +44,7 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Settings
         public CustomPropertyObjectData Add(CustomPropertyObjectData CustomPropertyObjectData)
         {
             InvalidateCache(CustomPropertyObjectData);
+            InvalidateCacheSegment("Segment:Jallavik:CustomPropertyObject");
             // The key comes from the incoming ObjectId, LanguageId, CmsObjectType and PropertyId,
             // and is cleared before the service adds the item.
             return base.Service.Add(CustomPropertyObjectData);
