@@ -186,8 +186,8 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Settings
         /// <returns>The permission</returns>
         public UserPermissionData GetUserPermissionForContent(long userid, long contentid, int languageId)
         {
-            // The key pairs the user id with the content id.
-            string key = this.GetCacheKey(userid, contentid);
+            // The key pairs the user id with the content id and the language id.
+            string key = this.GetCacheKey(userid, contentid) + ":content:" + languageId;
             UserPermissionData cachedItem = this[key] as UserPermissionData;
 
             if (cachedItem == null)
@@ -208,7 +208,7 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Settings
         /// <returns>Permissions</returns>
         public UserPermissionData GetUserPermissionForFolder(long userid, long folderid, int languageId)
         {
-            string key = this.GetCacheKey(userid, folderid);
+            string key = this.GetCacheKey(userid, folderid) + ":folder:" + languageId;
             UserPermissionData cachedItem = this[key] as UserPermissionData;
 
             if (cachedItem == null)
@@ -230,7 +230,7 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Settings
         {
             // This overload uses the current request's user id, so it shares cache entries with
             // the explicit-user overload for the same user and id.
-            string key = this.GetCacheKey(RequestInformation.UserId, contentid);
+            string key = this.GetCacheKey(RequestInformation.UserId, contentid) + ":content:" + languageId;
             UserPermissionData cachedItem = this[key] as UserPermissionData;
 
             if (cachedItem == null)
@@ -252,7 +252,7 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Settings
         {
             // This overload builds its key from the current request's user id, like the content
             // overload.
-            string key = this.GetCacheKey(RequestInformation.UserId, folderid);
+            string key = this.GetCacheKey(RequestInformation.UserId, folderid) + ":folder:" + languageId;
             UserPermissionData cachedItem = this[key] as UserPermissionData;
 
             if (cachedItem == null)
