@@ -133,6 +133,7 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Settings
             // left in place.
             this.Service.Delete(propertyId, languageId);
             this.InvalidateCacheSegment(GetCacheKey(propertyId, languageId));
+            this.InvalidateCacheSegment("Segment:Jallavik:TaxonomyCustomProperty");
         }
 
         #endregion Data Writing Members
@@ -312,6 +313,7 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Settings
         {
             string key = this.GetCacheKey(CustomPropertyData.PropertyId, CustomPropertyData.LanguageId);
             this.InvalidateCacheSegment(key);
+            this.InvalidateCacheSegment("Segment:Jallavik:TaxonomyCustomProperty");
         }
 
         /// <summary>
