@@ -74,6 +74,8 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Settings.UrlAliasing
         {
             RedirectData obj = base.Service.Update(data);
             base.CacheManager.Invalidate(this.KeyPrefix + ":URL:" + data.SourceURL);
+            // The source URL may have changed, so lookups cached under the old URL are cleared too.
+            base.CacheManager.InvalidateCacheSegment("Segment:Jallavik:UrlRedirects");
             this.InvalidateCacheSegment("Segment:Jallavik:UrlAliasing:NonAlias");    
 
             return obj;
