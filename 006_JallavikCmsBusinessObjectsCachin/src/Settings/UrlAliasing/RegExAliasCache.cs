@@ -42,6 +42,11 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Settings.UrlAliasing
         public void Delete(long regExId)
         {
             this.Service.Delete(regExId);
+            // ClearCache only reaches the service, so this wrapper drops its own entries: the
+            // item GetItem reads, the item a cached list holds, and the alias targets.
+            this.InvalidateCacheSegment(this.GetCacheKey(regExId));
+            this.InvalidateCacheSegment(this.KeyPrefix + regExId);
+            this.InvalidateCacheSegment("Segment:Jallavik:UrlAliasing");
         }
 
 #if REGEX_ALIAS_BY_SITE_AND_EXPRESSION
