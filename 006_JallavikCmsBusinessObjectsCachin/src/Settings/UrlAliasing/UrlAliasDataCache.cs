@@ -105,11 +105,14 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Settings.UrlAliasing
             this.CacheManager.Invalidate(cacheKey);
 
             // Invalidate by cache segment
-            this.InvalidateCacheSegment(string.Format(
-                "Segment:Jallavik:UrlAliasing:AliasData:ObjectId:{0}:ObjectType:{1}:LanguageID:{2}",
-                dataToDelete.TargetId,
-                dataToDelete.TargetType,
-                dataToDelete.LanguageId));
+            if (dataToDelete != null)
+            {
+                this.InvalidateCacheSegment(string.Format(
+                    "Segment:Jallavik:UrlAliasing:AliasData:ObjectId:{0}:ObjectType:{1}:LanguageID:{2}",
+                    dataToDelete.TargetId,
+                    dataToDelete.TargetType,
+                    dataToDelete.LanguageId));
+            }
         }
 
         /// <summary>
@@ -142,11 +145,14 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Settings.UrlAliasing
                 // TargetId 15 with LanguageId 1033 gives a segment ending in
                 // "ObjectId:15:ObjectType:<type>:LanguageID:1033", which Update and Delete
                 // invalidate.
-                this.CacheItem(cacheKey, mgrdata, new string[] {
-                    "Segment:Jallavik",
-                    "Segment:Jallavik:UrlAliasing",
-                    string.Format("Segment:Jallavik:UrlAliasing:AliasData:ObjectId:{0}:ObjectType:{1}:LanguageID:{2}", mgrdata.TargetId, mgrdata.TargetType, mgrdata.LanguageId)
-                });
+                if (mgrdata != null)
+                {
+                    this.CacheItem(cacheKey, mgrdata, new string[] {
+                        "Segment:Jallavik",
+                        "Segment:Jallavik:UrlAliasing",
+                        string.Format("Segment:Jallavik:UrlAliasing:AliasData:ObjectId:{0}:ObjectType:{1}:LanguageID:{2}", mgrdata.TargetId, mgrdata.TargetType, mgrdata.LanguageId)
+                    });
+                }
             }
 
             return mgrdata;
@@ -183,7 +189,7 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Settings.UrlAliasing
                 data = this.Service.GetAlias(TargetId, LanguageId, targetType);
                 // Only an alias with non-empty text is cached. An empty alias goes back to the
                 // service on the next call.
-                if (!String.IsNullOrEmpty(data.Alias))
+                if (data != null && !String.IsNullOrEmpty(data.Alias))
                 {
                     this.CacheItem(cacheKey, data);
                 }
