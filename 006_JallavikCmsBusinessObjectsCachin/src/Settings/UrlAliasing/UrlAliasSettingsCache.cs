@@ -107,9 +107,10 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Settings.UrlAliasing
 
         public FileExtension AddFileExtension(FileExtension extension)
         {
-            // Clears the full-list entry that GetAllExtensions reads.
+            // Clears the list entries that GetAllExtensions and GetAllExtensionsOnly read.
             string key = KeyPrefix_FileExtension + "All";
             base.CacheManager.Invalidate(key);
+            base.CacheManager.Invalidate(KeyPrefix_FileExtension + "ExtOnly");
             return base.Service.AddFileExtension(extension);
         }
 
@@ -117,6 +118,8 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Settings.UrlAliasing
         {
             string key = KeyPrefix_FileExtension + "All";
             base.CacheManager.Invalidate(key);
+            base.CacheManager.Invalidate(KeyPrefix_FileExtension + "ExtOnly");
+            base.CacheManager.Invalidate(KeyPrefix_FileExtension + extensionId.ToString());
             base.Service.DeleteExtension(extensionId);
         }
 
