@@ -43,7 +43,10 @@ namespace Jallavik.Cms.BusinessObjects.Caching.User
             // are dropped even if the write then throws.
             InvalidateCache(userGroup);
 
-            return Service.Add(userGroup);
+            var added = Service.Add(userGroup);
+            // Cached lists do not depend on the new group's key, so the UserGroup segment is cleared.
+            InvalidateCacheSegment("Segment:Jallavik:UserGroup");
+            return added;
         }
 
         public UserGroupData Update(UserGroupData userGroup)
@@ -138,9 +141,9 @@ namespace Jallavik.Cms.BusinessObjects.Caching.User
             // cached list.
             var cacheKeyList = GetCacheKey(userId, criteria);
             var groups = GetCachedList<UserGroupData>(cacheKeyList);
-            // The "user" argument keeps this total apart from the total GetList stores for the
-            // same criteria.
-            var pagingInfoTotalRecordsCacheKey = GetPagingInfoTotalRecordsCacheKey(criteria, "user");
+            // The "user" argument with the user id keeps this total apart from the total GetList
+            // and other users store for the same criteria.
+            var pagingInfoTotalRecordsCacheKey = GetPagingInfoTotalRecordsCacheKey(criteria, "user" + userId);
 
             if (null == groups)
             {
@@ -185,6 +188,8 @@ namespace Jallavik.Cms.BusinessObjects.Caching.User
         public void AddUser(long groupId, long userId)
         {
             Service.AddUser(groupId, userId);
+            InvalidateCacheSegment(GetCacheKey(groupId));
+            InvalidateCacheSegment(UserCache.GetStaticCacheKey(userId));
         }
 
         public void DeleteUser(long groupId, long userId)
@@ -203,6 +208,11 @@ namespace Jallavik.Cms.BusinessObjects.Caching.User
         {
             // The "userdata" prefix keeps the member list apart from the group item key. Group 5
             // gives "userdataSegment:Jallavik:UserGroup:ObjectId:5".
+            if (null != pagingInfo)
+            {
+                return Service.GetUserList(groupId, pagingInfo);
+            }
+
             var cacheKeyList = "userdata" + GetCacheKey(groupId);
             var users = GetCachedList<UserData>(cacheKeyList);
 
