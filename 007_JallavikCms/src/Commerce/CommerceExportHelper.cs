@@ -34,33 +34,37 @@ namespace Jallavik.Cms.Commerce
             /// <param name="providerType">Type of the provider.</param>
             public void StartThread(EkRequestInformation requestinfo, DateTime startDate, DateTime endDate, string providerType)
             {
-                // Set before the running check, so a request made while an export runs is still
-                // recorded as pending.
-                SpinupRequested = true;
-                
-                // Only returns early when the last run did not fail; after a failure ThreadOk is
-                // false and a new thread is started.
-                if (ThreadOk && MainThread != null && MainThread.IsAlive) // already running
-                    return; 
+                lock (_startLock)
+                {
+                    // Set before the running check, so a request made while an export runs is still
+                    // recorded as pending.
+                    SpinupRequested = true;
 
-                // These statics are read by the new thread, so they must be set before Start; a
-                // call that returns early leaves the running export's range and provider
-                // unchanged.
-                _requestinfo = requestinfo;
-                StartDate = startDate;
-                EndDate = endDate;
-                ProviderType = providerType;
+                    // Only returns early when the last run did not fail; after a failure ThreadOk is
+                    // false and a new thread is started.
+                    if (ThreadOk && MainThread != null && MainThread.IsAlive) // already running
+                        return;
 
-                ThreadRunning = true;
-                ThreadStatus = "Running...";
-              
-                // A separate instance runs the thread, but it shares every field with the
-                // singleton because they are all static.
-                ExportChecker processthis = new ExportChecker();
-                MainThread = new Thread(new ThreadStart(processthis.RootThread));
-                MainThread.Priority = ThreadPriority.Lowest;
-                MainThread.SetApartmentState(ApartmentState.STA);
-                MainThread.Start();
+                    // These statics are read by the new thread, so they must be set before Start; a
+                    // call that returns early leaves the running export's range and provider
+                    // unchanged.
+                    _requestinfo = requestinfo;
+                    StartDate = startDate;
+                    EndDate = endDate;
+                    ProviderType = providerType;
+
+                    ThreadRunning = true;
+                    ThreadStatus = "Running...";
+
+                    // A separate instance runs the thread, but it shares every field with the
+                    // singleton because they are all static.
+                    ExportChecker processthis = new ExportChecker();
+                    MainThread = new Thread(new ThreadStart(processthis.RootThread));
+                    MainThread.Priority = ThreadPriority.Lowest;
+                    MainThread.SetApartmentState(ApartmentState.STA);
+                    ThreadOk = true;
+                    MainThread.Start();
+                }
             }
             #endregion
 
@@ -157,6 +161,7 @@ namespace Jallavik.Cms.Commerce
             #region Private Members
 
             private static ExportChecker _instance = null;
+            private static readonly object _startLock = new object();
             private static EkRequestInformation _requestinfo = null;
             private static List<OrderData> _orderlist = null;
             private static int CurrentPage = 1;
