@@ -228,9 +228,12 @@ namespace Jallavik.Cms.Commerce
         /// <param name="couponId">Unique Coupon Identifier</param>
         public bool ValidateCoupon(long couponId, long productId)
         {
-            // Throws a NullReferenceException when the coupon id does not exist, since the result
-            // is used without a null check.
+            // Returns false when the coupon id does not exist.
             CouponData coupon = GetItem(couponId, true);
+            if (coupon == null)
+            {
+                return false;
+            }
             // For coupons with currency type, need to check the currency type is the same with global setting if it's fixed amount.
             if (coupon.DiscountType == EkEnumeration.CouponDiscountType.FixedAmount
                 && coupon.CurrencyId != this.RequestInformation.CommerceSettings.CurrencyId)
