@@ -194,10 +194,10 @@ namespace Jallavik.Cms.Commerce
         /// Checks if a credit card is expired by checking the date
         /// </summary>
         /// <param name="creditCard">The credit card to check</param>
-        /// <returns>True if the credit card is expired, false if it's not</returns>
+        /// <returns>True if the credit card is not expired, false if it is</returns>
         public bool IsDateValid(CreditCardPayment creditCard)
         {
-            return creditCard.ExpirationDate.IsExpired();
+            return !creditCard.ExpirationDate.IsExpired();
         }
         #endregion
         #endregion
