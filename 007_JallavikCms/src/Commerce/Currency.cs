@@ -158,7 +158,7 @@ namespace Jallavik.Cms.Commerce
             var criteria = new Criteria<CurrencyProperty>(CurrencyProperty.DisplayOrder, EkEnumeration.OrderByDirection.Ascending);
             criteria.Filters.Add(new CriteriaFilter<CurrencyProperty>(CurrencyProperty.IsActive, CriteriaFilterOperator.EqualTo, 1));
             criteria.Filters.Add(new CriteriaFilter<CurrencyProperty>(CurrencyProperty.Id, CriteriaFilterOperator.EqualTo, RequestInformation.CommerceSettings.DefaultCurrencyId));
-            criteria.Condition = LogicalOperation.And;
+            criteria.Condition = LogicalOperation.Or;
 
             return CurrencyDal.GetCurrencyList(criteria);
         }
