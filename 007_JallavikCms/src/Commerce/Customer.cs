@@ -181,8 +181,12 @@ namespace Jallavik.Cms.Commerce
                 {
                     // Need to get userdata object for older user to identify MemberShip and other information.
                     // For older user, GetUserDataById validates rights of login user to get edit rights to user.
-                    RequestInformation.CallerId = SystemUserId;
-                    RequestInformation.UserId = SystemUserId;
+                    // Only the login user's own account is read with system user rights.
+                    if (customerData.UserId == userIdBeforeOrder)
+                    {
+                        RequestInformation.CallerId = SystemUserId;
+                        RequestInformation.UserId = SystemUserId;
+                    }
                     userData = userManager.GetUserDataById(customerData.UserId, false, false);
                     userId = userData.Id;
 
