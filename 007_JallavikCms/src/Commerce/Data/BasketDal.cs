@@ -107,9 +107,8 @@ namespace Jallavik.Cms.Commerce.Data
                 this.Connection.Open();
                 using (DbDataReader objReader = this.Command.ExecuteReader())
                 {
-                    // Only the first grouped row is checked. If several items are returned, the
-                    // ones after the first are never compared.
-                    if (objReader.Read())
+                    // Each grouped row is checked in turn until one item matches exactly.
+                    while (id == 0 && objReader.Read())
                     {
                         // A kit item is reused only when its matched-row count equals the number
                         // of groups. For example, with three groups an item must match all three
@@ -1066,9 +1065,7 @@ namespace Jallavik.Cms.Commerce.Data
             {
                 item.SalePrice = EkFunctions.ReadDbDecimal(reader["sale_price"]);
             }
-            // The sale price always ends up as the row's sale_price, whatever the pricebook branch
-            // above set.
-            item.SalePrice = EkFunctions.ReadDbDecimal(reader["sale_price"]);
+            // The sale price is the pricebook price when one applies, otherwise the row's sale_price.
 
             item.ListPrice = EkFunctions.ReadDbDecimal(reader["list_price"]);
 
@@ -1143,8 +1140,7 @@ namespace Jallavik.Cms.Commerce.Data
             {
                 variant.SalePrice = EkFunctions.ReadDecimalValue(reader["sale_price"], 0.00m);
             }
-            // As with items, the row's sale_price is the final value.
-            variant.SalePrice = EkFunctions.ReadDecimalValue(reader["sale_price"], 0.00m);
+            // As with items, the pricebook price is kept when one applies.
             variant.ListPrice = EkFunctions.ReadDecimalValue(reader["list_price"], 0.00m);
             variant.TaxClassId = EkFunctions.ReadDbLong(reader["tax_class"]);
             variant.Dimensions = new Dimensions((LinearUnit)EkFunctions.ReadDbWholeNumber(reader["size_measure"]),
