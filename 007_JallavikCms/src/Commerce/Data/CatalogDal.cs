@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Data;
 using System.Data.Common;
+using System.Globalization;
 using System.Text;
 using Jallavik.Cms.Commerce.Subscriptions;
 using Jallavik.Cms.Common;
@@ -337,8 +338,8 @@ namespace Jallavik.Cms.Commerce.Data
                             CurrencyPricingData pricing = entry.Pricing.CurrencyPricelist[n];
 
                             curencys = curencys + pricing.CurrencyId + ",";
-                            salePrices = salePrices + pricing.SalePrice + ",";
-                            listPrices = listPrices + pricing.ListPrice + ",";
+                            salePrices = salePrices + Convert.ToString(pricing.SalePrice, CultureInfo.InvariantCulture) + ",";
+                            listPrices = listPrices + Convert.ToString(pricing.ListPrice, CultureInfo.InvariantCulture) + ",";
                             quantities += "1,";
                         }
 
@@ -3234,7 +3235,7 @@ namespace Jallavik.Cms.Commerce.Data
                         Command.Parameters.Add(this.InParameter("pricemodtype", (int)option.PriceModificationType, DbType.Int32, 4));
                         Command.Parameters.Add(this.InParameter("pricemodval", option.PriceModification, DbType.Currency, 4));
                         if (option.CurrencyId > 0)
-                            Command.Parameters.Add(this.InParameter("pricemodval", option.CurrencyId, DbType.Int32, 4));
+                            Command.Parameters.Add(this.InParameter("currencyid", option.CurrencyId, DbType.Int32, 4));
 
                         Command.Parameters.Add(this.InParameter("extratext", option.ExtraText, DbType.String, 50));
                         Command.Parameters.Add(this.InParameter("disporder", option.DisplayOrder, DbType.Int32, 4));
@@ -3276,7 +3277,7 @@ namespace Jallavik.Cms.Commerce.Data
                         Command.Parameters.Add(this.InParameter("pricemodtype", (int)option.PriceModificationType, DbType.Int32, 4));
                         Command.Parameters.Add(this.InParameter("pricemodval", option.PriceModification, DbType.Currency, 4));
                         if (option.CurrencyId > 0)
-                            Command.Parameters.Add(this.InParameter("pricemodval", option.CurrencyId, DbType.Int32, 4));
+                            Command.Parameters.Add(this.InParameter("currencyid", option.CurrencyId, DbType.Int32, 4));
                         Command.Parameters.Add(this.InParameter("extratext", option.ExtraText, DbType.String, 50));
                         Command.Parameters.Add(this.InParameter("disporder", option.DisplayOrder, DbType.Int32, 4));
 
