@@ -515,7 +515,7 @@ namespace Jallavik.Cms.Commerce.Data
                     Command.Parameters.Add(base.InParameter("partid", partData.PartId, DbType.Int64, 8));
                     Command.Parameters.Add(base.InParameter("orderid", partData.OrderId, DbType.Int64, 8));
                     Command.Parameters.Add(base.InParameter("shippingMethod", partData.ShippingMethod, DbType.String, 100));
-                    Command.Parameters.Add(base.InParameter("subtotal", partData.Subtotal, DbType.Int32, 4));
+                    Command.Parameters.Add(base.InParameter("subtotal", partData.Subtotal, DbType.Decimal, 4));
                     Command.Parameters.Add(base.InParameter("parttotal", partData.PartTotal, DbType.Decimal, 4));
                     Command.Parameters.Add(base.InParameter("status", partData.Status, DbType.Int32, 4));
                     Command.Parameters.Add(base.InParameter("taxcharge", partData.TaxTotal, DbType.Decimal, 4));
@@ -863,10 +863,9 @@ namespace Jallavik.Cms.Commerce.Data
                         {
                             dbConnection.Open();
                         }
-                        // CloseConnection closes whichever connection the command used when the
-                        // reader is disposed, including the transaction's connection when one was
-                        // passed.
-                        using (DbDataReader dataReader = Command.ExecuteReader(CommandBehavior.CloseConnection))
+                        // CloseConnection is used only for the method's own connection, so a
+                        // transaction's connection stays open when the reader is disposed.
+                        using (DbDataReader dataReader = Command.ExecuteReader(hasTransaction ? CommandBehavior.CloseConnection : CommandBehavior.Default))
                         {
                             while (dataReader.Read())
                             {
