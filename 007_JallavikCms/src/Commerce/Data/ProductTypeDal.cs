@@ -1020,8 +1020,8 @@ namespace Jallavik.Cms.Commerce.Data
 			retVal.Id = EkFunctions.ReadDbLong(reader["type_attribute_id"], 0L);
 			retVal.Name = EkFunctions.ReadDbString(reader["name"]);
 			// DateTime defaults are stored as text and re-written as a short date in the current
-			// culture. An empty or unparsable default throws here.
-			if (retVal.DataType == EkEnumeration.ProductTypeAttributeDataType.DateTime)
+			// culture. An empty default is kept as it is; an unparsable one throws here.
+			if (retVal.DataType == EkEnumeration.ProductTypeAttributeDataType.DateTime && !string.IsNullOrEmpty(retVal.DefaultValue as string))
 			{//don't think the SQL date format can be handled as a string (yyyy-MM-dd) so have to do it this way
 				DateTime tempDate = DateTime.Parse(retVal.DefaultValue.ToString());
 				retVal.DefaultValue = tempDate.ToString("d");
