@@ -316,10 +316,6 @@ namespace Jallavik.Cms.Commerce.Data
                     return;
                 }
 
-                // The item id is replaced with a value from GetTableMaxID on the group-item table
-                // before the update, so any Id the caller set is not the one sent.
-                recommendation.Id = GetTableMaxID(Tbl_catalog_grp_item_tbl, 1);
-
                 using (DbConnection connection = this.GetInitializedDBConnection())
                 {
                     using (Command = GetInitializedDBCommand(connection))
