@@ -112,9 +112,9 @@ namespace Jallavik.Cms.Commerce
         }
         private static FulfillmentProvider GetProviderInstance(FulfillmentProvider provider)
         {
-            // Needs a public parameterless constructor. The copy is created without Initialize, so
-            // it keeps no config attributes.
-            FulfillmentProvider _newinstance = (FulfillmentProvider)Activator.CreateInstance(provider.GetType());
+            // Needs a public parameterless constructor. The copy is built and initialized from the
+            // provider's config entry, so it keeps its name and config attributes.
+            FulfillmentProvider _newinstance = (FulfillmentProvider)ProvidersHelper.InstantiateProvider(GatewaySection.Providers[provider.Name], typeof(FulfillmentProvider));
             // Stamps the default name even when a different provider was requested through
             // GetProvider.
             _newinstance.ProviderName = FulfillmentProviderManager.DefaultProviderName;
