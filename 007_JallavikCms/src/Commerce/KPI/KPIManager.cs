@@ -104,11 +104,11 @@ namespace Jallavik.Cms.Commerce.KPI
                     endDate = DateTime.UtcNow.Date.AddDays(1 - DateTime.UtcNow.Date.Day).Date.AddMonths(-2);
                     break;
                 case EkEnumeration.KPIPeriod.LastFullCalendarYear:
-                    // Start on the first of this month a year ago, end a month later.
-                    startDate = DateTime.UtcNow.AddDays(1 - DateTime.UtcNow.Date.Day).AddYears(-1).Date;
-                    // The end is the 1st of the month after the start, one year back, so the range
-                    // covers one month.
-                    endDate = DateTime.UtcNow.Date.AddDays(1 - DateTime.UtcNow.Date.Day).Date.AddMonths(1).AddYears(-1);
+                    // Start on January 1 of last year, end on January 1 of this year.
+                    startDate = DateTime.UtcNow.AddDays(1 - DateTime.UtcNow.DayOfYear).Date.AddYears(-1);
+                    // The end is January 1 of this year, so the range
+                    // covers the whole previous year.
+                    endDate = DateTime.UtcNow.AddDays(1 - DateTime.UtcNow.DayOfYear).Date;
                     break;
                 case EkEnumeration.KPIPeriod.YearToToday:
                     // Start start of this year.
