@@ -8,8 +8,6 @@ namespace Jallavik.Cms.Commerce.KPI.Provider
     /// </summary>
     public abstract class KPIProvider : ProviderBase, IKPI
     {
-        private EkRequestInformation _requestInformation;
-
         public abstract string Indicator { get; }
         public abstract EkEnumeration.KPIPeriod CurrentPeriod { get; set; }
         public abstract EkEnumeration.KPIPeriod PreviousPeriod { get; set; }
@@ -23,13 +21,8 @@ namespace Jallavik.Cms.Commerce.KPI.Provider
         {
             get
             {
-                // Resolved once on first use, then reused for this provider instance.
-                if (_requestInformation == null)
-                {
-                    _requestInformation = ObjectFactory.GetRequestInfoProvider().GetRequestInformation();
-                }
-
-                return _requestInformation;
+                // Resolved on each use so the current request's context is returned.
+                return ObjectFactory.GetRequestInfoProvider().GetRequestInformation();
             }
         }
     }
