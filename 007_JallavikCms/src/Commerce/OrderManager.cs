@@ -392,6 +392,10 @@ namespace Jallavik.Cms.Commerce
 					else
 					{
 						orderPayment.CapturedOn = paymentManager.Authorization.CapturedOn;
+						if (orderPayment.CapturedOn == System.DateTime.MinValue)
+						{
+							orderPayment.CapturedOn = System.DateTime.UtcNow;
+						}
 						FulfillmentDal.UpdateOrderPayment(orderPayment);
 					}
 				}
@@ -704,10 +708,11 @@ namespace Jallavik.Cms.Commerce
 							this.fulfillmentmanager.OnOrderFraud(updatedOrder);
 						}
 					}
-					catch
+					catch (Exception ex)
 					{
-						this.UpdateCustomerOrderTotal(updatedOrder.Customer.Id, decimal.MinusOne * updatedOrder.OrderTotal, -1, updatedOrder.Currency.Id);
+						EkException.LogException(ex);
 					}
+					this.UpdateCustomerOrderTotal(updatedOrder.Customer.Id, decimal.MinusOne * updatedOrder.OrderTotal, -1, updatedOrder.Currency.Id);
 					break;
 				case Jallavik.Cms.Common.EkEnumeration.OrderStatus.Completed:
 					updatedOrder.DateCompleted = DateTime.UtcNow;
@@ -1013,7 +1018,7 @@ namespace Jallavik.Cms.Commerce
 
 			bool isValidChange = true;
 
-			if (newStatus == EkEnumeration.OrderStatus.Completed)
+			if (currentStatus == EkEnumeration.OrderStatus.Completed)
 			{
 				if (newStatus == EkEnumeration.OrderStatus.Cancelled || newStatus == EkEnumeration.OrderStatus.Fraud)
 				{
@@ -1031,7 +1036,7 @@ namespace Jallavik.Cms.Commerce
 			{
 				ExchangeRate exRate = new Commerce.ExchangeRate(RequestInformation);
 				ExchangeRateData exRateData = exRate.GetCurrentExchangeRate(this.RequestInformation.CommerceSettings.DefaultCurrencyId, currencyId);
-				this.FulfillmentDal.UpdateCustomerOrderTotal(customerId, exRateData.Rate * orderValue, orderTotal, null);
+				this.FulfillmentDal.UpdateCustomerOrderTotal(customerId, (1 / exRateData.Rate) * orderValue, orderTotal, null);
 			}
 			else
 			{
@@ -1786,11 +1791,16 @@ namespace Jallavik.Cms.Commerce
 			OrderData order = GetItem(orderId);
 
 			IInventory inventoryManager = ObjectFactory.GetInventory();
+			ICatalogEntry catalogEntryManagerLocal = ObjectFactory.GetCatalogEntry();
 			foreach (OrderPartData partData in order.Parts)
 			{
 				foreach (OrderLineData lineData in partData.Lines)
 				{
-					inventoryManager.IncreaseStockLevel(lineData.ProductId, lineData.Quantity);
+					long catalogId = lineData.ItemType == EkEnumeration.CatalogEntryType.Variant ? lineData.VariantId : lineData.ProductId;
+					if (!catalogEntryManagerLocal.IsInventoryManagementDisabled(catalogId))
+					{
+						inventoryManager.IncreaseStockLevel(catalogId, lineData.Quantity);
+					}
 				}
 			}
 		}
