@@ -149,9 +149,9 @@ namespace Jallavik.Cms.Commerce
             criteria.AddFilter(PasswordHistoryProperty.UserId, CriteriaFilterOperator.EqualTo, userId);
             // number sets the page size, so it caps how many entries are compared.
             criteria.PagingInfo.RecordsPerPage = number;
-            // Sorted oldest first by DateCreated. Which entries make up the page of "number"
-            // depends on how the DAL applies paging.
-            criteria.OrderByDirection = EkEnumeration.OrderByDirection.Ascending;
+            // Sorted newest first by DateCreated, so the page of "number" holds the most
+            // recent entries.
+            criteria.OrderByDirection = EkEnumeration.OrderByDirection.Descending;
             criteria.OrderByField = PasswordHistoryProperty.DateCreated;
             return PasswordHistoryDal.GetList(criteria);
         }
