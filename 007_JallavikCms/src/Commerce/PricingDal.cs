@@ -361,10 +361,10 @@ namespace Jallavik.Cms.Commerce
                                     this.Delete(tierPrice.Id, transaction);
                                     break;
                             }
-                            // Each price-book entry follows the state of the current tier. With
-                            // several tiers, every price-book entry is added, updated or deleted
-                            // once per tier, always against that tier's Id.
-                            if (currencyData.PricebookPriceList.Count > 0)
+                            // Price-book entries are written once per currency, following the
+                            // state of the last tier and against that tier's Id. Removed tiers
+                            // sort first, so that tier is one that stays whenever any does.
+                            if (currencyData.PricebookPriceList.Count > 0 && object.ReferenceEquals(tierPrice, currencyData.TierPrices[currencyData.TierPrices.Count - 1]))
                             {
                                 foreach (EntryPricebookData price in currencyData.PricebookPriceList)
                                 {
