@@ -551,9 +551,10 @@ namespace Jallavik.Cms.Commerce
 
             foreach (ProductTypeAttributeData attribute in attributeList)
             {
-                // Validation runs before the add/update decision, so updated attributes also get
-                // their Date default normalised.
-                ValidateAttribute(attribute);
+                // Updated attributes are validated here so their Date default is normalised;
+                // AddAttribute validates new ones itself.
+                if (attribute.Id > 0)
+                    ValidateAttribute(attribute);
                 
                 attribute.DisplayOrder = displayOrder++;
 
