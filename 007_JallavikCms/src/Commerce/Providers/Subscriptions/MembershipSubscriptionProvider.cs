@@ -203,6 +203,9 @@ namespace Jallavik.Cms.Commerce.Providers.Subscriptions {
             Jallavik.Cms.Commerce.Data.CatalogDal catalogDal = new Jallavik.Cms.Commerce.Data.CatalogDal(RequestInformation);
             bool isSubscribed = false;
             info = catalogDal.GetMembershipSubscriptionInfo(entryId);
+            if (info == null) {
+                return (false);
+            }
             if (info.AuthorGroupId > 0) {
                 isSubscribed = User.IsAGroupMember(userId, info.AuthorGroupId);
             }
