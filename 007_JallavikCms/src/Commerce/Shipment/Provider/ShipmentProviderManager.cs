@@ -26,21 +26,24 @@ namespace Jallavik.Cms.Commerce.Shipment.Provider
                 throw new ConfigurationErrorsException("shipmentProvider configuration section is not set correctly.");
             }
 
-            _providers = new ShipmentProviderCollection();
+            ShipmentProviderCollection providers = new ShipmentProviderCollection();
 
-            ProvidersHelper.InstantiateProviders(section.Providers, _providers, typeof(ShipmentProvider));
+            ProvidersHelper.InstantiateProviders(section.Providers, providers, typeof(ShipmentProvider));
             // Freezes the collection so no provider can be added after load.
-            _providers.SetReadOnly();
+            providers.SetReadOnly();
 
             // An unmatched name yields null, which the next check turns into a configuration
             // error.
-            _defaultProvider = _providers[section.Default];
+            ShipmentProvider defaultProvider = providers[section.Default];
 
-            if (_defaultProvider == null)
+            if (defaultProvider == null)
             {
                 throw new ConfigurationErrorsException
                 ("default provider is not specified.", section.ElementInformation.Properties["defaultProvider"].Source, section.ElementInformation.Properties["defaultProvider"].LineNumber);
             }
+
+            _providers = providers;
+            _defaultProvider = defaultProvider;
         }
 
         /// <summary>
