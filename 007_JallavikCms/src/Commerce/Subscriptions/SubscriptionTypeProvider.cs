@@ -7,17 +7,12 @@ namespace Jallavik.Cms.Commerce.Subscriptions {
     /// data.
     /// </summary>
     public abstract class SubscriptionTypeProvider : ProviderBase {
-        private Jallavik.Cms.Common.EkRequestInformation _requestInfo;
-
         /// <summary>
-        /// Fetched once per provider instance and reused after that.
+        /// Fetched for the current request on each access.
         /// </summary>
         protected Jallavik.Cms.Common.EkRequestInformation RequestInformation {
             get {
-                if (_requestInfo == null) {
-                    _requestInfo = ObjectFactory.GetRequestInfoProvider().GetRequestInformation();
-                }
-                return _requestInfo;
+                return ObjectFactory.GetRequestInfoProvider().GetRequestInformation();
             }
         }
 
