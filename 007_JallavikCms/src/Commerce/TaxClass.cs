@@ -67,8 +67,9 @@ namespace Jallavik.Cms.Commerce
         /// <param name="taxClassList">The TaxClasses to add.</param>
         public void AddList(List<TaxClassData> taxClassList)
         {
-            // No permission check is made here, unlike Add, Update and Delete. The IDs are given
+            // The same permission check is made here as in Add, Update and Delete. The IDs are given
             // by the DAL, starting at 0, and any IDs in the list are overwritten.
+            this.CheckUserPermission(0);
             this.TaxClassDal.AddList(taxClassList);
         }
 
