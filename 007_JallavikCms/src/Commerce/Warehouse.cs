@@ -187,6 +187,8 @@ namespace Jallavik.Cms.Commerce
         {
             try
             {
+                // check rights for user
+                this.CheckUserPermission();
                 warehouseDal.MarkAsDefault(warehouseId);
             }
             catch (Exception ex)
