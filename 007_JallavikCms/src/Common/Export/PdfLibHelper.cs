@@ -239,6 +239,7 @@ namespace Jallavik.Cms.Common.Export
                 if (_columns != null && InsidePage())
                 {
                     int icol = 0;
+                    stat = true;
 
                     // The first row fixes the column count and widths for the whole table; later
                     // rows with a different column count are not checked against it.
@@ -269,9 +270,8 @@ namespace Jallavik.Cms.Common.Export
                         aligns.Add(column.alignment);
                         text[icol++] = column.text;
                     }
-                    // stat is false for every row after the first because it starts false and is
-                    // never set again, so the return value only means "row written" on the first
-                    // row.
+                    // stat stays true only when the row (and, on the first row, the table
+                    // parameters) was written, so the return value means "row written".
                     stat &= _textAndTable.AddRow(false, _fontSize, "T1", (Align[])(aligns.ToArray(typeof(Align))), text);
                     _offset -= _rowHeight;
                 }
