@@ -8,12 +8,6 @@ namespace Jallavik.Cms.Common.Export.Provider
     /// </summary>
     public abstract class ExportProvider : ProviderBase, IExport
     {
-        /// <summary>
-        /// Cached per provider instance: the request information is fetched once, on first use, and
-        /// reused for the rest of the provider's lifetime.
-        /// </summary>
-        private EkRequestInformation _requestInformation;
-
         #region Constructors
 
         /// <summary>
@@ -35,13 +29,9 @@ namespace Jallavik.Cms.Common.Export.Provider
             get
             {
                 // Lazy lookup so that building a provider during configuration loading never
-                // touches request state. The factory is only asked when a subclass first reads
+                // touches request state. The factory is asked each time a subclass reads
                 // this property.
-                if (_requestInformation == null)
-                {
-                    _requestInformation = ObjectFactory.GetRequestInfoProvider().GetRequestInformation();
-                }
-                return _requestInformation;
+                return ObjectFactory.GetRequestInfoProvider().GetRequestInformation();
             }
         }
 
