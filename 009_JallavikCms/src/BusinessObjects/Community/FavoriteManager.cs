@@ -70,7 +70,7 @@ namespace Jallavik.Cms.BusinessObjects.Community
         public FavoriteItemData Add(FavoriteItemData favoriteItemData)
         {
             Log.WriteStartMethod();
-            if (RequestInformation.UserId == 0 && favoriteItemData.UserId == 0)
+            if (RequestInformation.UserId == 0)
             {
                 throw new Exception(this.GetMessage("com: user does not have permission"));
             }
