@@ -322,7 +322,7 @@ namespace Jallavik.Cms.Community
 
             T request = dal.GetActionRequest(senderId, recipientUserId, type, objectId);
 
-            if (!request.CanViewActionRequest())
+            if (request != null && !request.CanViewActionRequest())
             {
                 EkException.ThrowException(new InvalidPermissionException(Jallavik.Cms.Community.Errors.Invitation_PermissionCannotViewInvitation));
             }
@@ -350,7 +350,7 @@ namespace Jallavik.Cms.Community
 
             T request = dal.GetActionRequest(senderId, recipientEmail, type, objectId);
 
-            if (!request.CanViewActionRequest())
+            if (request != null && !request.CanViewActionRequest())
             {
                 EkException.ThrowException(new InvalidPermissionException(Jallavik.Cms.Community.Errors.Invitation_PermissionCannotViewInvitation));
             }
@@ -376,7 +376,7 @@ namespace Jallavik.Cms.Community
 
             T request = dal.GetActionRequestById(actionRequestId);
 
-            if (!request.CanViewActionRequest())
+            if (request != null && !request.CanViewActionRequest())
             {
                 EkException.ThrowException(new InvalidPermissionException(Jallavik.Cms.Community.Errors.Invitation_PermissionCannotViewInvitation));
             }
