@@ -9,19 +9,14 @@ namespace Jallavik.Cms.Community.Common
     internal class Utilities
     {
         /// <summary>
-        /// The helper is built once, from the request that first uses it, and every later call
-        /// shares it.
+        /// The helper is built on each call, from the current request, so it uses that request's
+        /// language.
         /// </summary>
-        private static EkMessageHelper _messageHelper = null;
         static EkMessageHelper MessageHelper
         {
             get
             {
-                if (null == _messageHelper)
-                {
-                    _messageHelper = new EkMessageHelper(Jallavik.Cms.ObjectFactory.GetRequestInfoProvider().GetRequestInformation());
-                }
-                return _messageHelper;
+                return new EkMessageHelper(Jallavik.Cms.ObjectFactory.GetRequestInfoProvider().GetRequestInformation());
             }
         }
         /// <summary>
