@@ -98,6 +98,16 @@ namespace Jallavik.Cms.Community.Tests
         }
 
         [Fact]
+        public void AnInvitationOrJoinRequestThatIsNotThereIsNull()
+        {
+            // With no licence key the data layer finds none, as for an id that no request has.
+            Assert.Null(Invitation.GetInvitation(9, Site.Request(7)));
+            Assert.Null(Invitation.GetInvitation(7, 5, ActionRequestType.FriendInvitation, 0, Site.Request(7)));
+            Assert.Null(Invitation.GetInvitation(7, "ann@example.com", ActionRequestType.GroupInvitation, 3, Site.Request(7)));
+            Assert.Null(GroupJoinRequest.GetRequestById(9, Site.Request(7)));
+        }
+
+        [Fact]
         public void AnAnonymousVisitorNeitherPostsToAMessageBoardNorKeepsFavourites()
         {
             Assert.Throws<CmsException>(() => ObjectFactory.GetMessageBoard(Site.Request(0)).CreateMessageBoardRecord(3, EkEnumeration.MessageBoardObjectType.Content, "Hello", false, 0));
