@@ -198,7 +198,11 @@ namespace Jallavik.Cloud.Amazon.BlobSync
                 {
                     LocalProvider = fileProvider,
                     RemoteProvider = s3Provider,
-                    Direction = (SyncDirectionOrder)Enum.Parse(typeof(SyncDirectionOrder), direction.ToString())
+                    // Up, Down and Sync (the two-way value's name) are no SyncDirectionOrder
+                    // members, so each direction is mapped: Up uploads, Down downloads, two-way does both.
+                    Direction = direction == BlobSyncDirection.Up ? SyncDirectionOrder.Upload
+                        : direction == BlobSyncDirection.Down ? SyncDirectionOrder.Download
+                        : SyncDirectionOrder.UploadAndDownload
                 };
                 orchestrator.Synchronize();
             }
