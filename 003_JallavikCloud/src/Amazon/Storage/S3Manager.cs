@@ -219,7 +219,7 @@ namespace Jallavik.Cloud.Amazon.Storage
                 {
                     foreach (global::Amazon.S3.Model.S3Object entry in response.S3Objects)
                     {
-                        this.DeleteObject(entry.BucketName, entry.Key);
+                        S3Client.DeleteObject(new DeleteObjectRequest { BucketName = entry.BucketName, Key = entry.Key });
                     }
 
                     response = S3Client.ListObjects(new ListObjectsRequest() { BucketName = BucketName, Prefix = FolderName });
