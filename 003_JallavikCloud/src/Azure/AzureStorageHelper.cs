@@ -123,7 +123,7 @@ namespace Jallavik.Cloud.Azure
                     _accountKey = StorageService.StorageServiceKeys.Primary;
                 }
               
-                _storageAccount = new CloudStorageAccount(new StorageCredentialsAccountAndKey(_accountName, _accountKey), false);
+                _storageAccount = new CloudStorageAccount(new StorageCredentialsAccountAndKey(_accountName, _accountKey), true);
             }
             catch (Exception exception)
             {
