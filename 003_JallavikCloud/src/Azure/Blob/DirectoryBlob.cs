@@ -2,6 +2,7 @@ using Jallavik.Cloud.Azure;
 using System;
 using System.Collections.Generic;
 using System.IO;
+using System.Text.RegularExpressions;
 using Microsoft.WindowsAzure.StorageClient;
 
 namespace Jallavik.Cloud.Azure.Blob
@@ -84,15 +85,30 @@ namespace Jallavik.Cloud.Azure.Blob
 			// Builds an absolute URI: endpoint plus container plus path.
 			string containerAbsoluteBasePath = CmsContainers.StorageAccount.BlobEndpoint.ToString() + containerAddress + "/" + path;
 			CloudBlobDirectory dir = CmsContainers.StorageAccount.CreateCloudBlobClient().GetBlobDirectoryReference(containerAbsoluteBasePath);
-			var items = dir.ListBlobs();
-			// Only block blobs directly under the path are returned as absolute URIs.
-			// searchPattern and searchOption are not applied.
-			foreach (var listBlobItem in items) {
+			AddFiles(dir, searchPattern, searchOption, blob);
+			return blob.ToArray();
+		}
+		/// <summary>
+		/// Adds the block blobs in the folder whose names match searchPattern, as absolute URIs;
+		/// with AllDirectories the folders below it are searched too.
+		/// </summary>
+		private static void AddFiles(CloudBlobDirectory dir, string searchPattern, SearchOption searchOption, List<string> blob) {
+			foreach (var listBlobItem in dir.ListBlobs()) {
 				if (listBlobItem.GetType() == typeof(CloudBlockBlob)) {
-					blob.Add(listBlobItem.Uri.AbsoluteUri);
+					string name = ((CloudBlockBlob)listBlobItem).Name;
+					if (MatchesPattern(name.Substring(name.LastIndexOf('/') + 1), searchPattern)) {
+						blob.Add(listBlobItem.Uri.AbsoluteUri);
+					}
+				} else if (listBlobItem.GetType() == typeof(CloudBlobDirectory) && searchOption == SearchOption.AllDirectories) {
+					AddFiles((CloudBlobDirectory)listBlobItem, searchPattern, searchOption, blob);
 				}
 			}
-			return blob.ToArray();
+		}
+		private static bool MatchesPattern(string name, string searchPattern) {
+			if (String.IsNullOrEmpty(searchPattern) || searchPattern == "*" || searchPattern == "*.*")
+				return true;
+			var regex = "^" + Regex.Escape(searchPattern).Replace("\\*", ".*").Replace("\\?", ".") + "$";
+			return Regex.IsMatch(name, regex, RegexOptions.IgnoreCase);
 		}
 	}
 }
