@@ -51,5 +51,14 @@ namespace Jallavik.Cloud.Tests
                 Assert.IsType<Jallavik.Cloud.Amazon.BlobSync.S3SyncManager>(client.BlobSyncService);
             }
         }
+
+        /// <summary>The storage helpers that the sync and the Azure deployment build from an account's name and key send blob data over https.</summary>
+        [Fact]
+        public void AStorageAccountAttachedByItsNameAndKeyIsReachedOverHttps()
+        {
+            string key = Convert.ToBase64String(new byte[64]);
+            Assert.Equal("https", new Jallavik.Cloud.Azure.AzureStorageHelper("jallaviksite", key).StorageAccount.BlobEndpoint.Scheme);
+            Assert.Equal("https", new Jallavik.Cloud.Azure.AzureStorageHelper(new StorageAccount { StorageAccountID = "jallaviksite", StorageAccountKey = key }).StorageAccount.BlobEndpoint.Scheme);
+        }
     }
 }
