@@ -44,6 +44,18 @@ namespace Jallavik.Cloud.Tests
         }
 
         [Fact]
+        public void ANewSyncManagerTakesAndDropsProgressHandlers()
+        {
+            EventHandler<BlobProgressEventArgs> handler = (sender, e) => { };
+            var amazon = new Jallavik.Cloud.Amazon.BlobSync.S3SyncManager("AKIAEXAMPLE", "secret");
+            amazon.ProgressChanged += handler;
+            amazon.ProgressChanged -= handler;
+            var azure = new Jallavik.Cloud.Azure.Sync.AzureBlobSyncManager("jallaviksite", Convert.ToBase64String(new byte[64]));
+            azure.ProgressChanged += handler;
+            azure.ProgressChanged -= handler;
+        }
+
+        [Fact]
         public void TheCommonBucketIsTheAccountsAndHoldsEachSiteUnderItsStack()
         {
             var bucket = new CommonBucketManager(new AWSAPITokens { AccessKey = "AKIAEXAMPLE", SecretKey = "secret" });
