@@ -1,5 +1,6 @@
 using System.Collections.Generic;
 using System.Web.Script.Serialization;
+using System.Xml;
 using Jallavik.Cloud.Amazon.Deployment.EC2;
 using Jallavik.Cloud.Common;
 using Xunit;
@@ -16,6 +17,35 @@ namespace Jallavik.Cloud.Tests
             var provisioning = new CloudProvisioningClient("amazon").Provisioning;
             var error = Assert.Throws<global::Amazon.CloudFormation.AmazonCloudFormationException>(() => provisioning.GetAmazonPublicDns("site1", "AKIAEXAMPLE", "secret", 1, "us-east-1"));
             Assert.Contains("cloudformation.us-east-1.amazonaws.com", error.Message);
+        }
+
+        private class CachingPackage : Jallavik.Cloud.Azure.Package.PackageHelper
+        {
+            public void Fix(XmlDocument webConfig, SiteInfo site)
+            {
+                FixDataCacheClients(webConfig, site);
+            }
+        }
+
+        /// <summary>An Azure package's web.config gets the site's cache client settings once, and its session state even where it had none.</summary>
+        [Fact]
+        public void ThePackagesWebConfigHoldsOneCacheClientSectionAndTheSessionState()
+        {
+            var site = new SiteInfo
+            {
+                CachingConfiguration = "<configSections><section name=\"dataCacheClients\" type=\"Cache.Section\" /></configSections>"
+                    + "<dataCacheClients><dataCacheClient name=\"default\" /></dataCacheClients>"
+                    + "<sessionState mode=\"Custom\" customProvider=\"CacheSession\" />",
+            };
+            var webConfig = new XmlDocument();
+            webConfig.LoadXml("<configuration><configSections><section name=\"dataCacheClients\" type=\"Cache.Section\" /></configSections>"
+                + "<dataCacheClients><dataCacheClient name=\"old\" /></dataCacheClients><system.web /></configuration>");
+
+            new CachingPackage().Fix(webConfig, site);
+
+            Assert.Equal(1, webConfig.SelectNodes("//configuration/dataCacheClients").Count);
+            Assert.Equal("default", webConfig.SelectSingleNode("//dataCacheClients/dataCacheClient").Attributes["name"].Value);
+            Assert.Equal("Custom", webConfig.SelectSingleNode("//system.web/sessionState").Attributes["mode"].Value);
         }
 
         [Theory]
