@@ -1300,7 +1300,7 @@ namespace Jallavik.Cms.Analytics.Providers
                     case "visits":
                         analyticsReport.TotalVisits = (int)aggregate.MetricValue;
                         break;
-                    case "pageviews":
+                    case "pageViews":
                         analyticsReport.TotalPageViews = (int)aggregate.MetricValue;
                         break;
                     case "timeOnPage":
