@@ -673,14 +673,14 @@ namespace Jallavik.Cms.Analytics.Providers
             {
                 int bounces = Convert.ToInt32(result.Metrics.First(m => m.Key == _metrics.bounces).Value);
                 int entrances = Convert.ToInt32(result.Metrics.First(m => m.Key == _metrics.entrances).Value);
-                double dataValue = EkFunctions.GetRatio(bounces, entrances);
+                double dataValue = EkFunctions.GetPercent(bounces, entrances);
                 ReportItem resultItem = GetTrendReportItem(result);
                 resultItem.Value = dataValue;
                 analyticsReport.Add(resultItem);  
             }
 
 
-            // The total is computed with GetPercent, while each daily point above uses GetRatio.
+            // The total is computed with GetPercent, as each daily point above is.
             analyticsReport.Total = EkFunctions.GetPercent(totalBounces, totalEntrances);
             
             return AddMissingDays(startDate, endDate, analyticsReport);
