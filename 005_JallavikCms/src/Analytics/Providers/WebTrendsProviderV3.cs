@@ -474,10 +474,9 @@ namespace Jallavik.Cms.Analytics.Providers
             {
                 foreach (GenericEntry entry in webTrendsReport.Entries)
                 {
-                    // Each day's value is its bounce count passed to GetRatio against 100, while
-                    // the total below goes through GetPercent. The daily values and the total
-                    // therefore come from different helpers.
-                    double bounceRate = EkFunctions.GetRatio(Convert.ToInt32(entry.Metrics.First(m => m.Key == _metrics.bounces).Value), 100);
+                    // Each day's value is its bounce count passed to GetPercent against 100, the
+                    // same helper the total below goes through.
+                    double bounceRate = EkFunctions.GetPercent(Convert.ToInt32(entry.Metrics.First(m => m.Key == _metrics.bounces).Value), 100);
                     ReportItem item = this.GetTrendReportItem(entry);
                     item.Value = bounceRate;
 
