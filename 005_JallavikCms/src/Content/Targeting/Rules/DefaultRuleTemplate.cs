@@ -12,8 +12,8 @@ namespace Jallavik.Cms.Content.Targeting.Rules
     [ExportRuleTemplate(Order = 2500)]
     public class DefaultRuleTemplate : RuleTemplate
     {
-        private static EkRequestInformation _reqInfo = ObjectFactory.GetRequestInfoProvider().GetRequestInformation();
-        private static EkMessageHelper ekmsg = new EkMessageHelper(_reqInfo);
+        private static EkRequestInformation _reqInfo { get { return ObjectFactory.GetRequestInfoProvider().GetRequestInformation(); } }
+        private static EkMessageHelper ekmsg { get { return new EkMessageHelper(_reqInfo); } }
         public DefaultRuleTemplate():base("default") {}
         private string _text = ekmsg.GetMessage("tcruletext otherwise");
         private string _title = ekmsg.GetMessage("tcruletitle otherwise");
