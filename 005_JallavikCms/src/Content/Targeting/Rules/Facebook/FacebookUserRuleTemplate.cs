@@ -16,8 +16,8 @@ namespace Jallavik.Cms.Content.Targeting.Rules.Facebook
     /// </summary>
     public abstract class FacebookUserRuleTemplate<T> : RuleTemplate where T : EnumField, new()
     {
-        private static EkRequestInformation _reqInfo = ObjectFactory.GetRequestInfoProvider().GetRequestInformation();
-        private static EkMessageHelper ekmsg = new EkMessageHelper(_reqInfo);
+        private static EkRequestInformation _reqInfo { get { return ObjectFactory.GetRequestInfoProvider().GetRequestInformation(); } }
+        private static EkMessageHelper ekmsg { get { return new EkMessageHelper(_reqInfo); } }
         public FacebookUserRuleTemplate(string facebookPropertyType)
             : base(facebookPropertyType)
         {
@@ -90,11 +90,10 @@ namespace Jallavik.Cms.Content.Targeting.Rules.Facebook
     [ExportRuleTemplate(Order = 2350)]
     public class FacebookUserEmploymentRuleTemplate : FacebookUserRuleTemplate<StringOperatorField>
     {
-        private static EkRequestInformation _reqInfo = ObjectFactory.GetRequestInfoProvider().GetRequestInformation();
-        private static EkMessageHelper ekmsg = new EkMessageHelper(_reqInfo);
+        private static EkRequestInformation _reqInfo { get { return ObjectFactory.GetRequestInfoProvider().GetRequestInformation(); } }
+        private static EkMessageHelper ekmsg { get { return new EkMessageHelper(_reqInfo); } }
         /// <summary>
-        /// Static initializers run in textual order, so ekmsg must be declared above this line for
-        /// the label to be read.
+        /// Set once per type, when the type is first used.
         /// </summary>
         static string myval = ekmsg.GetMessage("lbl employment");
         /// <summary>
@@ -174,8 +173,8 @@ namespace Jallavik.Cms.Content.Targeting.Rules.Facebook
     [ExportRuleTemplate(Order = 2320)]
     public class FacebookUserMaritalStatusRuleTemplate : FacebookUserRuleTemplate<StringOperatorField>
     {
-        private static EkRequestInformation _reqInfo = ObjectFactory.GetRequestInfoProvider().GetRequestInformation();
-        private static EkMessageHelper ekmsg = new EkMessageHelper(_reqInfo);
+        private static EkRequestInformation _reqInfo { get { return ObjectFactory.GetRequestInfoProvider().GetRequestInformation(); } }
+        private static EkMessageHelper ekmsg { get { return new EkMessageHelper(_reqInfo); } }
         static string myval = ekmsg.GetMessage("generic marital status");
         private string _text = string.Concat(ekmsg.GetMessage("lbl facebook users"), " {{operator}} {{value}}");
         public FacebookUserMaritalStatusRuleTemplate()
@@ -253,8 +252,8 @@ namespace Jallavik.Cms.Content.Targeting.Rules.Facebook
     [ExportRuleTemplate(Order = 2300)]
     public class FacebookUserAgeRuleTemplate : FacebookUserRuleTemplate<NumericOperatorField>
     {
-        private static EkRequestInformation _reqInfo = ObjectFactory.GetRequestInfoProvider().GetRequestInformation();
-        private static EkMessageHelper ekmsg = new EkMessageHelper(_reqInfo);
+        private static EkRequestInformation _reqInfo { get { return ObjectFactory.GetRequestInfoProvider().GetRequestInformation(); } }
+        private static EkMessageHelper ekmsg { get { return new EkMessageHelper(_reqInfo); } }
         static string myval = ekmsg.GetMessage("lbl age");
         private string _text = ekmsg.GetMessage("lbl facebook users")  + " {{operator}} {{value}}";
         public FacebookUserAgeRuleTemplate()
@@ -334,8 +333,8 @@ namespace Jallavik.Cms.Content.Targeting.Rules.Facebook
     [ExportRuleTemplate(Order = 2310)]
     public class FacebookUserGenderRuleTemplate : FacebookUserRuleTemplate<StringOperatorField>
     {
-        private static EkRequestInformation _reqInfo = ObjectFactory.GetRequestInfoProvider().GetRequestInformation();
-        private static EkMessageHelper ekmsg = new EkMessageHelper(_reqInfo);
+        private static EkRequestInformation _reqInfo { get { return ObjectFactory.GetRequestInfoProvider().GetRequestInformation(); } }
+        private static EkMessageHelper ekmsg { get { return new EkMessageHelper(_reqInfo); } }
         static string myval = ekmsg.GetMessage("generic gender");
         private string _text = string.Concat(ekmsg.GetMessage("lbl facebook users") , " {{operator}} {{value}}");
         public FacebookUserGenderRuleTemplate()
@@ -409,8 +408,8 @@ namespace Jallavik.Cms.Content.Targeting.Rules.Facebook
     [ExportRuleTemplate(Order = 2340)]
     public class FacebookUserLikesRuleTemplate : FacebookUserRuleTemplate<StringOperatorField>
     {
-        private static EkRequestInformation _reqInfo = ObjectFactory.GetRequestInfoProvider().GetRequestInformation();
-        private static EkMessageHelper ekmsg = new EkMessageHelper(_reqInfo);
+        private static EkRequestInformation _reqInfo { get { return ObjectFactory.GetRequestInfoProvider().GetRequestInformation(); } }
+        private static EkMessageHelper ekmsg { get { return new EkMessageHelper(_reqInfo); } }
         static string myval = ekmsg.GetMessage("lbl likes");
         private string _text = ekmsg.GetMessage("lbl facebookuser likes")  + " {category} {operator} {value}";
         public FacebookUserLikesRuleTemplate()
