@@ -15,12 +15,11 @@ namespace Jallavik.Cms.Content.Targeting.Rules
     public class HourOfDayRuleTemplate: RuleTemplate
     {
         /// <summary>
-        /// These are static, so the message helper is built once per type from the request
-        /// information present when the type is first used. Every label in this class comes from
-        /// it.
+        /// The message helper is built from the request in progress on every use, so every label
+        /// in this class is in that request's language.
         /// </summary>
-        private static EkRequestInformation _reqInfo = ObjectFactory.GetRequestInfoProvider().GetRequestInformation();
-        private static EkMessageHelper ekmsg = new EkMessageHelper(_reqInfo);
+        private static EkRequestInformation _reqInfo { get { return ObjectFactory.GetRequestInfoProvider().GetRequestInformation(); } }
+        private static EkMessageHelper ekmsg { get { return new EkMessageHelper(_reqInfo); } }
         public HourOfDayRuleTemplate(): base("hour")
         {
             this._fldOperator = new NumericOperatorField("operator", ekmsg.GetMessage("generic operator"));
