@@ -10,11 +10,11 @@ namespace Jallavik.Cms.Content.Targeting.Rules {
 	[ExportRuleTemplate(Order = 1600)]
 	public class LoggedInRuleTemplate: RuleTemplate {
 		/// <summary>
-		/// Static, so the request information and message helper are captured once per type and
-		/// shared by every instance.
+		/// Read from the request in progress on every use, so messages are in that request's
+		/// language.
 		/// </summary>
-		private static EkRequestInformation _reqInfo = ObjectFactory.GetRequestInfoProvider().GetRequestInformation();
-		private static EkMessageHelper ekmsg = new EkMessageHelper(_reqInfo);
+		private static EkRequestInformation _reqInfo { get { return ObjectFactory.GetRequestInfoProvider().GetRequestInformation(); } }
+		private static EkMessageHelper ekmsg { get { return new EkMessageHelper(_reqInfo); } }
 
 		private BoolOperatorField _fldOperator;
 
