@@ -12,8 +12,8 @@ namespace Jallavik.Cms.Content.Targeting.Rules.UserGeoIP
     [ExportRuleTemplate(Order = 2200)]
     public class GeoIPUserCountryRuleTemplate : GeoIPUserRuleTemplate<StringOperatorField>
     {
-        private static EkRequestInformation _reqInfo = ObjectFactory.GetRequestInfoProvider().GetRequestInformation();
-        private static EkMessageHelper ekmsg = new EkMessageHelper(_reqInfo);
+        private static EkRequestInformation _reqInfo { get { return ObjectFactory.GetRequestInfoProvider().GetRequestInformation(); } }
+        private static EkMessageHelper ekmsg { get { return new EkMessageHelper(_reqInfo); } }
         public GeoIPUserCountryRuleTemplate()
             : base(ekmsg.GetMessage("lbl country"))
         {
