@@ -13,8 +13,8 @@ namespace Jallavik.Cms.Content.Targeting.Rules.UserGeoIP
     [ExportRuleTemplate(Order = 2210)]
     public class GeoIPUserRegionRuleTemplate : GeoIPUserRuleTemplate<StringOperatorField>
     {
-        private static EkRequestInformation _reqInfo = ObjectFactory.GetRequestInfoProvider().GetRequestInformation();
-        private static EkMessageHelper ekmsg = new EkMessageHelper(_reqInfo);
+        private static EkRequestInformation _reqInfo { get { return ObjectFactory.GetRequestInfoProvider().GetRequestInformation(); } }
+        private static EkMessageHelper ekmsg { get { return new EkMessageHelper(_reqInfo); } }
         public GeoIPUserRegionRuleTemplate():base(ekmsg.GetMessage("lbl us regions")){}
         public GeoIPUserRegionRuleTemplate(string userPropertyType) : base (userPropertyType){}
         public override bool Evaluate(Rule rule)
