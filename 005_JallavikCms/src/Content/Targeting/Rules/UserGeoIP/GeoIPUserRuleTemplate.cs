@@ -8,8 +8,8 @@ namespace Jallavik.Cms.Content.Targeting.Rules.UserGeoIP
     /// </summary>
     public abstract class GeoIPUserRuleTemplate<T> : RuleTemplate where T : EnumField, new()
     {
-        private static EkRequestInformation _reqInfo = ObjectFactory.GetRequestInfoProvider().GetRequestInformation();
-        private static EkMessageHelper ekmsg = new EkMessageHelper(_reqInfo);
+        private static EkRequestInformation _reqInfo { get { return ObjectFactory.GetRequestInfoProvider().GetRequestInformation(); } }
+        private static EkMessageHelper ekmsg { get { return new EkMessageHelper(_reqInfo); } }
         /// <summary>
         /// The property type is passed to the base as the template's key. It is also used as the
         /// display title.
