@@ -10,8 +10,8 @@ namespace Jallavik.Cms.Content.Targeting.Rules {
 	/// </summary>
 	[ExportRuleTemplate(Order = 1900)]
 	public class UserHasTagRuleTemplate: RuleTemplate {
-		private static EkRequestInformation _reqInfo = ObjectFactory.GetRequestInfoProvider().GetRequestInformation();
-		private static EkMessageHelper ekmsg = new EkMessageHelper(_reqInfo);
+		private static EkRequestInformation _reqInfo { get { return ObjectFactory.GetRequestInfoProvider().GetRequestInformation(); } }
+		private static EkMessageHelper ekmsg { get { return new EkMessageHelper(_reqInfo); } }
 
 		public UserHasTagRuleTemplate()
 			: base("tag") {
