@@ -9,8 +9,8 @@ namespace Jallavik.Cms.Content.Targeting.Rules {
 	/// </summary>
 	[ExportRuleTemplate(Order = 1700)]
 	public class UserInGroupRuleTemplate: RuleTemplate {
-		private static EkRequestInformation _reqInfo = ObjectFactory.GetRequestInfoProvider().GetRequestInformation();
-		private static EkMessageHelper ekmsg = new EkMessageHelper(_reqInfo);
+		private static EkRequestInformation _reqInfo { get { return ObjectFactory.GetRequestInfoProvider().GetRequestInformation(); } }
+		private static EkMessageHelper ekmsg { get { return new EkMessageHelper(_reqInfo); } }
 
 		public UserInGroupRuleTemplate()
 			: base("group") {
