@@ -8,8 +8,8 @@ namespace Jallavik.Cms.Content.Targeting.Rules {
 	/// value its own way.
 	/// </summary>
 	public abstract class UserPropertyRuleTemplate: RuleTemplate {
-		private static EkRequestInformation _reqInfo = ObjectFactory.GetRequestInfoProvider().GetRequestInformation();
-		private static EkMessageHelper ekmsg = new EkMessageHelper(_reqInfo);
+		private static EkRequestInformation _reqInfo { get { return ObjectFactory.GetRequestInfoProvider().GetRequestInformation(); } }
+		private static EkMessageHelper ekmsg { get { return new EkMessageHelper(_reqInfo); } }
 
 		protected UserCustomPropertyData _customProperty;
 		private LocalizableValue _group;
