@@ -10,8 +10,8 @@ namespace Jallavik.Cms.Content.Targeting.Rules
     /// </summary>
     public class UserStringPropertyRuleTemplate : UserPropertyRuleTemplate
     {
-        private static EkRequestInformation _reqInfo = ObjectFactory.GetRequestInfoProvider().GetRequestInformation();
-        private static EkMessageHelper ekmsg = new EkMessageHelper(_reqInfo);
+        private static EkRequestInformation _reqInfo { get { return ObjectFactory.GetRequestInfoProvider().GetRequestInformation(); } }
+        private static EkMessageHelper ekmsg { get { return new EkMessageHelper(_reqInfo); } }
 
         private StringOperatorField _fldOperator;
 
