@@ -1,0 +1,117 @@
+using System;
+using System.Collections.Generic;
+using System.Dynamic;
+using System.IO;
+using System.Threading.Tasks;
+using Jallavik.Cms.BusinessObjects.Localization;
+using Jallavik.Cms.BusinessObjects.Organization;
+using Jallavik.Cms.BusinessObjects.Settings;
+using Jallavik.Cms.Common;
+using Jallavik.Cms.Localization;
+using Jallavik.Cms.Settings;
+using Xunit;
+using MenuItemData = Jallavik.Cms.Organization.MenuItemData;
+
+namespace Jallavik.Cms.BusinessObjects.Tests
+{
+    public class TestsMends34B
+    {
+        [Fact]
+        public void AMenuItemMovedIntoAGapBetweenOrdinalsKeepsItsPlace()
+        {
+            Func<long, int, object> sibling = (id, ordinal) =>
+            {
+                IDictionary<string, object> item = new ExpandoObject();
+                item["Id"] = id;
+                item["Ordinal"] = ordinal;
+                return item;
+            };
+            Func<List<dynamic>, long, int, string> move = (siblings, id, ordinal) =>
+                new OrdinalHelper().GetOrderedListOfIds(new MenuItemData { Id = id, Ordinal = ordinal }, siblings);
+
+            Assert.Equal("10,20,30", move(new List<dynamic> { sibling(10, 1), sibling(20, 2), sibling(30, 9) }, 30, 5));
+            Assert.Equal("10,20,30", move(new List<dynamic> { sibling(10, 2), sibling(20, 5), sibling(30, 6) }, 10, 3));
+        }
+
+        [Fact]
+        public void MovingAFileThatIsMissingLeavesTheFileAtTheDestination()
+        {
+            string folder = Path.Combine(Path.GetTempPath(), "TestsMends34B-" + Guid.NewGuid().ToString("N"));
+            Directory.CreateDirectory(folder);
+            try
+            {
+                string destination = Path.Combine(folder, "job.xlf");
+                File.WriteAllText(destination, "translated");
+
+                Assert.ThrowsAny<IOException>(() => LocalizationCommon.MoveFile(Path.Combine(folder, "gone.xlf"), folder, "job.xlf"));
+                Assert.Equal("translated", File.ReadAllText(destination));
+            }
+            finally
+            {
+                Directory.Delete(folder, true);
+            }
+        }
+
+        [Fact]
+        public void CopyingAFileThatIsMissingIsAnError()
+        {
+            string folder = Path.Combine(Path.GetTempPath(), "TestsMends34B-" + Guid.NewGuid().ToString("N"));
+            try
+            {
+                Task<string> copy = Task.Run(() => LocalizationCommon.CopyFile(Path.Combine(folder, "missing", "a.pdf"), folder, "a.pdf", LocalizationCommon.CopyExistingFileBehavior.Overwrite));
+                Assert.True(((IAsyncResult)copy).AsyncWaitHandle.WaitOne(TimeSpan.FromSeconds(20)), "the copy did not end");
+                Assert.IsType<DirectoryNotFoundException>(copy.Exception.InnerException);
+
+                File.WriteAllText(Path.Combine(folder, "b.pdf"), "old");
+                Assert.ThrowsAny<IOException>(() => LocalizationCommon.CopyFile(Path.Combine(folder, "c.pdf"), folder, "b.pdf", LocalizationCommon.CopyExistingFileBehavior.Overwrite));
+            }
+            finally
+            {
+                if (Directory.Exists(folder))
+                {
+                    Directory.Delete(folder, true);
+                }
+            }
+        }
+
+        [Fact]
+        public void ACommentTheDatabaseDoesNotStoreIsAnError()
+        {
+            EkRequestInformation request = TestRequestInfo.Request();
+            request.CallerId = 5;
+            request.UserId = 5;
+            request.IsMembershipUser = 1;
+
+            Assert.ThrowsAny<Exception>(() => new TaskCommentManager(request).Add(new TaskCommentData { TaskId = 3, UserId = 5, TaskComment = "Looks good" }));
+        }
+    }
+
+    [Collection("TestsD")]
+    public class TestsMends34BLocalization
+    {
+        [Fact]
+        public void AVersion1XliffFileGivesTheContentItsDates()
+        {
+            EkRequestInformation request = TestRequestInfo.Request();
+            string folder = Path.Combine(Path.GetTempPath(), "TestsMends34B");
+            string xliff =
+                "<xlf:xliff version=\"1.1\" xmlns:xlf=\"urn:oasis:names:tc:xliff:document:1.1\"><xlf:file original=\"cont12\" source-language=\"en-US\" target-language=\"fr-FR\" datatype=\"html\">" +
+                "<xlf:header><xlf:prop-group name=\"Jallavik\">" +
+                "<xlf:prop prop-type=\"CmsTranslatableType\">Content</xlf:prop><xlf:prop prop-type=\"SourceLanguageId\">1033</xlf:prop><xlf:prop prop-type=\"TargetLanguageId\">1036</xlf:prop>" +
+                "<xlf:prop prop-type=\"Id\">12</xlf:prop><xlf:prop prop-type=\"FolderId\">5</xlf:prop>" +
+                "<xlf:prop prop-type=\"DateModified\">2024-05-01T10:00:00</xlf:prop><xlf:prop prop-type=\"GoLiveDate\">2024-06-01T08:00:00</xlf:prop><xlf:prop prop-type=\"ExpireDate\">2025-06-01T08:00:00</xlf:prop>" +
+                "</xlf:prop-group></xlf:header><xlf:body><xlf:group resname=\"Title\"><skeleton>Soldes</skeleton></xlf:group></xlf:body></xlf:file></xlf:xliff>";
+
+            var skeleton = new XliffSkeleton(request, folder, folder);
+            skeleton.DeserializeHeader(xliff);
+            var target = new LocalizableContent(request, skeleton.TranslatableType, -1, 1036);
+            target.DeserializeXliffSkeleton(skeleton);
+
+            Assert.Equal(12, target.Id);
+            Assert.Equal(5, target.contentData.FolderId);
+            Assert.Equal(new DateTime(2024, 5, 1, 10, 0, 0), target.contentData.DateModified);
+            Assert.Equal(new DateTime(2024, 6, 1, 8, 0, 0), target.contentData.GoLiveDate);
+            Assert.Equal(new DateTime(2025, 6, 1, 8, 0, 0), target.contentData.ExpireDate);
+        }
+    }
+}
