@@ -46,7 +46,7 @@ namespace Jallavik.Cms.Search.Rules
             // added above stay in place.
             html = System.Text.RegularExpressions.Regex.Replace(html, "&lt;.*?&gt;", "");
             html = System.Text.RegularExpressions.Regex.Replace(html, "^(?!&lt;).*?&gt;", "");
-            html = System.Text.RegularExpressions.Regex.Replace(html, "&lt;[^&gt;].*?$", "");
+            html = System.Text.RegularExpressions.Regex.Replace(html, "&lt;(?!&gt;).*?$", "");
             return html;
         }
     }
