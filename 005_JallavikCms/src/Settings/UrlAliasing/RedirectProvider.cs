@@ -157,8 +157,7 @@ namespace Jallavik.Cms.Settings.UrlAliasing
         }
 
         /// <summary>
-        /// Removes every redirect without calling the validator or any strategy, and leaves the
-        /// cache segment untouched.
+        /// Removes every redirect without calling the validator or any strategy.
         /// </summary>
         public void DeleteAll()
         {
@@ -166,6 +165,7 @@ namespace Jallavik.Cms.Settings.UrlAliasing
                 && Utilities.HasAuthorPermissions(RequestInformation))
             {
                 RedirectDal.DeleteAll();
+                this.cachemanager.InvalidateCacheSegment("Segment:Jallavik:UrlAliasing:NonAlias");
             }
         }
 
