@@ -270,7 +270,7 @@ namespace Jallavik.Cms.Settings.UrlAliasing.Validation
 
                     }
                     //Excluded Path combination cannot be part of the Source path
-                    if (folderdata != null && foldData != null && !string.IsNullOrEmpty(foldData.NameWithPath) && !string.IsNullOrEmpty(folderdata.NameWithPath) && !foldData.NameWithPath.ToString().ToLower().Contains(folderdata.NameWithPath.ToString().ToLower()))
+                    if (folderdata != null && foldData != null && !string.IsNullOrEmpty(foldData.NameWithPath) && !string.IsNullOrEmpty(folderdata.NameWithPath) && !folderdata.NameWithPath.ToString().ToLower().Contains(foldData.NameWithPath.ToString().ToLower()))
                     {
 
                     isValid = false;
