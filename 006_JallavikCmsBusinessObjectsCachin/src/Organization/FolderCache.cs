@@ -237,7 +237,7 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Organization
             Service.AssignMetadata(folderId, metadataTypeId, isRequired);
             // The segment is cleared only after the service call returns; an exception leaves the
             // cache as it was.
-            InvalidateCacheSegment(folderId.ToString());
+            InvalidateCacheSegment(GetCacheKey(folderId));
         }
 
         /// <summary>
@@ -249,7 +249,7 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Organization
         public void AssignMetadata(long folderId, List<long> metadataTypeIds, bool isRequired)
         {
             Service.AssignMetadata(folderId, metadataTypeIds, isRequired);
-            InvalidateCacheSegment(folderId.ToString());
+            InvalidateCacheSegment(GetCacheKey(folderId));
         }
 
         /// <summary>
@@ -260,7 +260,7 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Organization
         public void UnassignMetadata(long folderId, long metadataTypeId)
         {
             Service.UnassignMetadata(folderId, metadataTypeId);
-            InvalidateCacheSegment(folderId.ToString());
+            InvalidateCacheSegment(GetCacheKey(folderId));
         }
 
         /// <summary>
@@ -271,7 +271,7 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Organization
         public void AllowTaxonomy(long folderId, List<long> taxonomyIdList)
         {
             Service.AllowTaxonomy(folderId, taxonomyIdList);
-            InvalidateCacheSegment(folderId.ToString());
+            InvalidateCacheSegment(GetCacheKey(folderId));
         }
 
         /// <summary>
@@ -293,7 +293,7 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Organization
         public void UnallowTaxonomy(long folderId, long taxonomyId)
         {
             Service.UnallowTaxonomy(folderId, taxonomyId);
-            InvalidateCacheSegment(folderId.ToString());
+            InvalidateCacheSegment(GetCacheKey(folderId));
         }
 
         /// <summary>
@@ -304,7 +304,7 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Organization
         public void EnableTaxonomy(long folderId, List<long> taxonomyIdList)
         {
             Service.EnableTaxonomy(folderId, taxonomyIdList);
-            InvalidateCacheSegment(folderId.ToString());
+            InvalidateCacheSegment(GetCacheKey(folderId));
         }
 
         /// <summary>
@@ -315,7 +315,7 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Organization
         public void DisableTaxonomy(long folderId, long taxonomyId)
         {
             Service.DisableTaxonomy(folderId, taxonomyId);
-            InvalidateCacheSegment(folderId.ToString());
+            InvalidateCacheSegment(GetCacheKey(folderId));
         }
 
         /// <summary>
@@ -326,7 +326,7 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Organization
         public void LinkTaxonomy(long folderId, long taxonomyId)
         {
             Service.LinkTaxonomy(folderId, taxonomyId);
-            InvalidateCacheSegment(folderId.ToString());
+            InvalidateCacheSegment(GetCacheKey(folderId));
         }
 
         /// <summary>
@@ -337,7 +337,7 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Organization
         public void UnlinkTaxonomy(long folderId, long taxonomyId)
         {
             Service.UnlinkTaxonomy(folderId, taxonomyId);
-            InvalidateCacheSegment(folderId.ToString());
+            InvalidateCacheSegment(GetCacheKey(folderId));
         }
 
         /// <summary>
@@ -348,7 +348,7 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Organization
         public void UnAssignTemplate(long folderId, long templateId)
         {
             Service.UnAssignTemplate(folderId, templateId);
-            InvalidateCacheSegment(folderId.ToString());
+            InvalidateCacheSegment(GetCacheKey(folderId));
         }
 
         /// <summary>
@@ -363,7 +363,7 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Organization
             Service.Purge(folderId, purgeDate, isRecursive, includePublished);
             // The purge clears only the segment for the given id, and only after the service
             // returns.
-            InvalidateCacheSegment(folderId.ToString());
+            InvalidateCacheSegment(GetCacheKey(folderId));
         }
 
         /// <summary>
