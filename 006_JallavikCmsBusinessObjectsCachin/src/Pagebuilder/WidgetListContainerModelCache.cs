@@ -60,7 +60,12 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Pagebuilder
         /// <returns>True if the WidgetList was created, otherwise false.</returns>
         public bool Create(Guid anonymousId, out WidgetListContainerData widgetListContainer)
         {
-            return Service.Create(anonymousId, out widgetListContainer);
+            bool created = Service.Create(anonymousId, out widgetListContainer);
+            if (created)
+            {
+                this.InvalidateCacheSegment(GetCacheKey(0, RequestInformation.ContentLanguage, ":FindAll"));
+            }
+            return created;
         }
 
         /// <summary>
@@ -154,8 +159,14 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Pagebuilder
         /// <returns>True if the duplcation succeeded, otherwise false.</returns>
         public bool Duplicate(WidgetListContainerData input, out WidgetListContainerData output)
         {
-            // This is a pass-through. The copy is cached only once it is looked up.
-            return Service.Duplicate(input, out output);
+            // The copy is cached only once it is looked up; the FindAll list is dropped, as on
+            // Create.
+            bool duplicated = Service.Duplicate(input, out output);
+            if (duplicated)
+            {
+                this.InvalidateCacheSegment(GetCacheKey(0, RequestInformation.ContentLanguage, ":FindAll"));
+            }
+            return duplicated;
         }
 
         /// <summary>
