@@ -159,7 +159,11 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Pagebuilder
         public bool Duplicate(WidgetData input, long containerId, out WidgetData output)
         {
             output = new WidgetData();
-            return Service.Duplicate(input, containerId, out output);
+            // The copy is created in the column containerId names, so that column's cached list
+            // is dropped, as on Create.
+            bool duplicated = Service.Duplicate(input, containerId, out output);
+            InvalidateCacheSegment(GetCacheKey(0, RequestInformation.ContentLanguage, ":colId=" + containerId));
+            return duplicated;
         }
 
         #endregion
