@@ -100,5 +100,28 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Tests
             Assert.Equal(new[] { "1 Welcome", "2 Reminder", "3 Invitation" }, site.ReadMessageTypes());
             Assert.Equal(3, site.MessageTypeReads);
         }
+
+        [Fact]
+        public void APermissionIsCachedForItsLanguageAndApartForAFolderOfTheSameId()
+        {
+            site.StorePermission("content", 7, 42, 1033, true);
+            site.StorePermission("content", 7, 42, 1036, false);
+            site.StorePermission("folder", 7, 42, 1033, false);
+
+            Assert.True(site.CanEditContent(7, 42, 1033));
+            Assert.False(site.CanEditContent(7, 42, 1036));
+            Assert.False(site.CanEditFolder(7, 42, 1033));
+            Assert.True(site.CanEditContent(7, 42, 1033));
+        }
+
+        [Fact]
+        public void EverySettingOfAWidgetIsReturnedOnTheFirstReadAndTheNext()
+        {
+            site.StoreWidgetSetting(3, "color", "red");
+            site.StoreWidgetSetting(3, "size", "10");
+
+            Assert.Equal(new[] { "color=red", "size=10" }, site.ReadWidgetSettings(3));
+            Assert.Equal(new[] { "color=red", "size=10" }, site.ReadWidgetSettings(3));
+        }
     }
 }

@@ -8,13 +8,15 @@ using Jallavik.Cms.Caching.Provider;
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Messaging;
 using Jallavik.Cms.Search;
+using Jallavik.Cms.Settings;
+using Jallavik.Cms.Widget;
 using Microsoft.Practices.Unity.Configuration;
 
 namespace Jallavik.Cms.BusinessObjects.Caching.Tests
 {
     /// <summary>
     /// The site in an application domain of its own, configured from 029's Web.config as the site
-    /// runs it. The site's request information (the HTTP request and SQL Server) and the two
+    /// runs it. The site's request information (the HTTP request and SQL Server) and the
     /// business objects the tests read through their caches (SQL Server) are not here: the copy of
     /// Web.config the domain reads maps them to the in-memory ones below, and nothing else.
     /// </summary>
@@ -33,6 +35,8 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Tests
                 new[] { "Jallavik.Cms.BusinessObjects.RequestInformationManager, Jallavik.Cms.ObjectFactory", typeof(TestRequestInfoProvider).FullName },
                 new[] { "Jallavik.Cms.Search.CmsSynonyms, Jallavik.Cms.Search", typeof(InMemorySynonyms).FullName },
                 new[] { "Jallavik.Cms.Messaging.CmsMessageType, Jallavik.Cms.BusinessObjects", typeof(InMemoryMessageTypes).FullName },
+                new[] { "Jallavik.Cms.BusinessObjects.Settings.PermissionManager, Jallavik.Cms.BusinessObjects", typeof(InMemoryPermissions).FullName },
+                new[] { "Jallavik.Cms.Widget.WidgetSettingsModel, Jallavik.Cms.BusinessObjects", typeof(InMemoryWidgetSettings).FullName },
             })
             {
                 string mapTo = "mapTo=\"" + inner[0] + "\"";
@@ -123,6 +127,8 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Tests
             InMemorySynonyms.Reads = 0;
             InMemoryMessageTypes.Types.Clear();
             InMemoryMessageTypes.Reads = 0;
+            InMemoryPermissions.Stored.Clear();
+            InMemoryWidgetSettings.Settings.Clear();
             TestRequestInfoProvider.PreviewMode = false;
             ObjectFactory.GetCacheManager().Clear();
         }
@@ -194,6 +200,33 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Tests
         public void Drop(string key)
         {
             ObjectFactory.GetCacheManager().InvalidateCacheSegment(key);
+        }
+
+        /// <summary>Stores whether the user may edit a content or folder in a language.</summary>
+        public void StorePermission(string kind, long userId, long id, int languageId, bool canEdit)
+        {
+            InMemoryPermissions.Stored[kind + " " + userId + " " + id + " " + languageId] = canEdit;
+        }
+
+        public bool CanEditContent(long userId, long contentId, int languageId)
+        {
+            return ObjectFactory.GetPermissionManager().GetUserPermissionForContent(userId, contentId, languageId).CanEdit;
+        }
+
+        public bool CanEditFolder(long userId, long folderId, int languageId)
+        {
+            return ObjectFactory.GetPermissionManager().GetUserPermissionForFolder(userId, folderId, languageId).CanEdit;
+        }
+
+        public void StoreWidgetSetting(long widgetId, string key, string value)
+        {
+            InMemoryWidgetSettings.Settings[widgetId + " " + key] = value;
+        }
+
+        /// <summary>The settings of a widget, read through the factory's widget settings.</summary>
+        public string[] ReadWidgetSettings(long widgetId)
+        {
+            return ObjectFactory.GetWidgetSettingsModel().FindAll(widgetId).Select(s => s.Key + "=" + s.Value).OrderBy(s => s).ToArray();
         }
 
         private static string Terms(SynonymSet set)
@@ -321,6 +354,74 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Tests
         public List<string> GetTokenList(long messageTypeId)
         {
             return new List<string>();
+        }
+    }
+
+    /// <summary>The edit right of each user on each content and folder, by language, in memory.</summary>
+    public class InMemoryPermissions : IPermissionManager
+    {
+        public static readonly Dictionary<string, bool> Stored = new Dictionary<string, bool>();
+
+        public EkRequestInformation RequestInformation { get; set; }
+
+        public UserPermissionData GetUserPermissionForContent(long userid, long contentid, int languageId)
+        {
+            return Read("content", userid, contentid, languageId);
+        }
+
+        public UserPermissionData GetUserPermissionForFolder(long userid, long folderid, int languageId)
+        {
+            return Read("folder", userid, folderid, languageId);
+        }
+
+        public UserPermissionData GetUserPermissionForContent(long contentid, int languageId)
+        {
+            return GetUserPermissionForContent(RequestInformation.UserId, contentid, languageId);
+        }
+
+        public UserPermissionData GetUserPermissionForFolder(long folderid, int languageId)
+        {
+            return GetUserPermissionForFolder(RequestInformation.UserId, folderid, languageId);
+        }
+
+        public UserPermissionData Add(UserPermissionData permissionData) { throw new NotSupportedException(); }
+        public UserPermissionData Update(UserPermissionData permissionData) { throw new NotSupportedException(); }
+        public void Delete(long id) { throw new NotSupportedException(); }
+        public UserPermissionData GetItem(long id) { throw new NotSupportedException(); }
+        public List<UserPermissionData> GetList(PermissionCriteria criteria) { throw new NotSupportedException(); }
+        public List<UserPermissionData> GetListRef(ref PermissionCriteria criteria) { throw new NotSupportedException(); }
+        public void DeletePermissionsForUser(ItemType type, long userId, long objectId) { throw new NotSupportedException(); }
+        public void DeletePermissionForGroup(ItemType type, long groupId, long objectId) { throw new NotSupportedException(); }
+        public bool IsAllowed(PermissionRequest request) { throw new NotSupportedException(); }
+        public bool IsLoggedInUserAdmin() { throw new NotSupportedException(); }
+
+        private static UserPermissionData Read(string kind, long userId, long id, int languageId)
+        {
+            bool canEdit;
+            Stored.TryGetValue(kind + " " + userId + " " + id + " " + languageId, out canEdit);
+            return new UserPermissionData { UserId = userId, CanEdit = canEdit };
+        }
+    }
+
+    /// <summary>The settings of each widget in memory.</summary>
+    public class InMemoryWidgetSettings : IWidgetSettingsModel
+    {
+        public static readonly Dictionary<string, string> Settings = new Dictionary<string, string>();
+
+        public void Set(long widgetId, string key, string value)
+        {
+            Settings[widgetId + " " + key] = value;
+        }
+
+        public bool Get(long widgetId, string key, out string value)
+        {
+            return Settings.TryGetValue(widgetId + " " + key, out value);
+        }
+
+        public Dictionary<string, string> FindAll(long widgetId)
+        {
+            string head = widgetId + " ";
+            return Settings.Where(s => s.Key.StartsWith(head)).ToDictionary(s => s.Key.Substring(head.Length), s => s.Value);
         }
     }
 }
