@@ -728,8 +728,7 @@ namespace Jallavik.Cms.Commerce.Data
             item.ProductSku = EkFunctions.ReadDbString((object)reader["sku"].ToString());
             item.ProductTitle = EkFunctions.ReadDbString((object)reader["sku_name"].ToString());
             item.Quantity = EkFunctions.ReadDbWholeNumber(reader["sku_qty"], 0);
-            // The pricebook result is overwritten on the next line, so SalePrice always comes from
-            // the sale_price column.
+            // The sale price is the pricebook price when one applies, otherwise the row's sale_price.
             if (IsPricebookApplicabletoCurrentUser(EkFunctions.ReadDbLong(reader["entry_id"]), EkFunctions.ReadDbWholeNumber(reader["CurrencyId"])))
             {
                 item.SalePrice = GetCurrentUserPricebookPrice(EkFunctions.ReadDbLong(reader["entry_id"]), EkFunctions.ReadDbWholeNumber(reader["CurrencyId"]));
@@ -738,7 +737,6 @@ namespace Jallavik.Cms.Commerce.Data
             {
                 item.SalePrice = EkFunctions.ReadDbDecimal(reader["sale_price"], 0m);
             }
-            item.SalePrice = EkFunctions.ReadDbDecimal(reader["sale_price"], 0m);
             item.ListPrice = EkFunctions.ReadDbDecimal(reader["list_price"], 0M);
             // Enum.Parse throws when the type column holds a name that is not a CatalogEntryType.
             item.ProductType = (EkEnumeration.CatalogEntryType)Enum.Parse(typeof(EkEnumeration.CatalogEntryType), EkFunctions.ReadDbString(reader["type"]));
@@ -797,8 +795,7 @@ namespace Jallavik.Cms.Commerce.Data
             {
                 variantData.Title = EkFunctions.ReadDbString(reader["content_title"]);
             }
-            // As with basket items, the pricebook price is overwritten by sale_price on the next
-            // line.
+            // As with basket items, the pricebook price is kept when one applies.
             if (IsPricebookApplicabletoCurrentUser(EkFunctions.ReadDbLong(reader["entry_id"]), m_objRI.CommerceSettings.CurrencyId))
             {
                 variantData.SalePrice = GetCurrentUserPricebookPrice(EkFunctions.ReadDbLong(reader["entry_id"]), m_objRI.CommerceSettings.CurrencyId);
@@ -807,7 +804,6 @@ namespace Jallavik.Cms.Commerce.Data
             {
                 variantData.SalePrice = EkFunctions.ReadDecimalValue(reader["sale_price"], 0.00M);
             }
-            variantData.SalePrice = EkFunctions.ReadDecimalValue(reader["sale_price"], 0.00M);
             variantData.ListPrice = EkFunctions.ReadDecimalValue(reader["list_price"], 0.00M);
             variantData.TaxClassId = EkFunctions.ReadDbLong(reader["tax_class"], 0);
             variantData.Dimensions = new Dimensions((LinearUnit)EkFunctions.ReadDbWholeNumber(reader["size_measure"], 0),
