@@ -13,19 +13,14 @@ namespace Jallavik.Cms.Commerce.Inventory.Provider
     /// </summary>
     public abstract class InventoryProvider : ProviderBase
     {
-        private EkRequestInformation _requestInformation;
         private List<InventoryStrategy> _strategyList;
 
         protected EkRequestInformation RequestInformation
         {
             get
             {
-                if (_requestInformation == null)
-                {
-                    _requestInformation = ObjectFactory.GetRequestInfoProvider().GetRequestInformation();
-                }
-
-                return _requestInformation;
+                // Resolved on each use so the current request's context is returned.
+                return ObjectFactory.GetRequestInfoProvider().GetRequestInformation();
             }
         }
 
