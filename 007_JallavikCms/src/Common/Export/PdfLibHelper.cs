@@ -16,12 +16,6 @@ namespace Jallavik.Cms.Common.Export
     internal class PdfLibHelper
     {
         private HelperPage _helperPage;
-        private EkMessageHelper _msg;
-        #region Fields
-
-        private EkRequestInformation _requestInformation;
-
-        #endregion
 
         #region Properties
 
@@ -30,12 +24,11 @@ namespace Jallavik.Cms.Common.Export
         /// </summary>
         protected EkRequestInformation RequestInformation
         {
-            // Resolved lazily, once per helper, from the current request.
+            // Resolved from the current request on each read, as one helper serves every export
+            // of its provider.
             get 
             {
-                if (_requestInformation == null)
-                    _requestInformation = ObjectFactory.GetRequestInfoProvider().GetRequestInformation();
-                return _requestInformation;
+                return ObjectFactory.GetRequestInfoProvider().GetRequestInformation();
             }
         }
 
@@ -64,15 +57,12 @@ namespace Jallavik.Cms.Common.Export
         }
        
         /// <summary>
-        /// The message helper is created on first use so it can pick up the request information.
+        /// The message helper is created for each message so it picks up the current request's
+        /// information.
         /// </summary>
         public string GetLocalizedMessage(string resourceString)
         {
-            if (_msg == null)
-            {
-                _msg = new EkMessageHelper(RequestInformation);
-            }
-            return _msg.GetMessage(resourceString);
+            return new EkMessageHelper(RequestInformation).GetMessage(resourceString);
         }
 
         #region HelperColumn
