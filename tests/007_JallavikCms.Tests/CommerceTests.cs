@@ -160,6 +160,29 @@ namespace Jallavik.Cms.Commerce.Tests
             Assert.Equal(new DateTime(today.Year, today.Month, 1).AddMonths(-1), kpi.GetStartDateForKPIPeriod(EkEnumeration.KPIPeriod.LastFullMonth));
             Assert.Equal(new DateTime(today.Year, today.Month, 1), kpi.GetEndDateForKPIPeriod(EkEnumeration.KPIPeriod.LastFullMonth));
         }
+
+        [Fact]
+        public void TheLastFullCalendarYearRunsFromJanuaryToJanuary()
+        {
+            var kpi = new KPIManager();
+            int year = DateTime.UtcNow.Year;
+
+            Assert.Equal(new DateTime(year - 1, 1, 1), kpi.GetStartDateForKPIPeriod(EkEnumeration.KPIPeriod.LastFullCalendarYear));
+            Assert.Equal(new DateTime(year, 1, 1), kpi.GetEndDateForKPIPeriod(EkEnumeration.KPIPeriod.LastFullCalendarYear));
+        }
+    }
+
+    public class CreditCardTests
+    {
+        [Fact]
+        public void ACardThatRunsUntilNextYearIsValidAndOneThatRanOutLastYearIsNot()
+        {
+            var cards = new CreditCardType(TestRequestInfo.Request());
+            int year = DateTime.UtcNow.Year;
+
+            Assert.True(cards.IsCardValid(new CreditCardPayment("4111111111111111", new CCExpirationDate(EkEnumeration.CCExpirationMonth.March, year + 1), "123"), true));
+            Assert.False(cards.IsCardValid(new CreditCardPayment("4111111111111111", new CCExpirationDate(EkEnumeration.CCExpirationMonth.March, year - 1), "123"), true));
+        }
     }
 
     public class OrderExportTests

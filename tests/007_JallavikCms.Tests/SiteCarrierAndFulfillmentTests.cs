@@ -50,6 +50,13 @@ namespace Jallavik.Cms.Commerce.Tests
         {
             Assert.Equal(new[] { typeof(ProviderException).FullName }, Site.Value.Shipped(12, Guid.Empty, "Courier"));
         }
+
+        /// <summary>The fulfilment provider handed out is the one the section configures, under its name.</summary>
+        [Fact]
+        public void TheFulfilmentProviderHandedOutKeepsItsConfiguredName()
+        {
+            Assert.Equal("Workflow", Site.Value.FulfilmentProviderName());
+        }
     }
 
     public class CommerceSiteProbe : SiteProbe
@@ -68,6 +75,12 @@ namespace Jallavik.Cms.Commerce.Tests
             ObjectFactory.GetShippingCalculator().Calculate(data);
 
             return data.TotalShippingCost.ToString("0.00", System.Globalization.CultureInfo.InvariantCulture) + " " + string.Join(",", data.ShippingRates.ConvertAll(rate => rate.Name));
+        }
+
+        /// <summary>The name of the fulfilment provider that the fulfilment manager hands out.</summary>
+        public string FulfilmentProviderName()
+        {
+            return FulfillmentProviderManager.Provider.Name;
         }
 
         /// <summary>What the trace shows when an order is shipped through the fulfilment manager, or the exception's type.</summary>
