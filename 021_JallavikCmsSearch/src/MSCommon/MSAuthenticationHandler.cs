@@ -72,7 +72,7 @@ namespace Jallavik.Cms.Search.MSCommon
 
                 if (hc != null)
                 {
-                    if (hc["user_id"] == null)
+                    if (hc["user_id"] == null || Jallavik.Cms.Common.EkFunctions.GetConfigBoolean("ek_EnableCookieEncryption", false))
                     {
                         hc = Jallavik.Cms.CookieEncryption.SecureCookie.Decode(hc);
                     }
