@@ -224,9 +224,9 @@ namespace Jallavik.Cms.WebSearch
             // cut off at the start or at the end of the text.
             html = Regex.Replace(html, "&lt;.*?&gt;",
             "");
-            html = Regex.Replace(html, "^[^&lt;].*?&gt;",
+            html = Regex.Replace(html, "^(?!&lt;).*?&gt;",
                                     "");
-            html = Regex.Replace(html, "&lt;[^&gt;].*?$",
+            html = Regex.Replace(html, "&lt;(?!&gt;).*?$",
                                     "");
             return html;
         }
