@@ -41,10 +41,10 @@ namespace Jallavik.Cms.Content.Targeting.Rules
     public class BoolOperatorField : OperatorField<bool>
     {
         /// <summary>
-        /// Captions are fixed by the request information seen when this type is first used.
+        /// Captions are read from the request information of the request in progress.
         /// </summary>
-        static EkRequestInformation _reqInfo = ObjectFactory.GetRequestInfoProvider().GetRequestInformation();
-        static EkMessageHelper ekmsg = new EkMessageHelper(_reqInfo);
+        static EkRequestInformation _reqInfo { get { return ObjectFactory.GetRequestInfoProvider().GetRequestInformation(); } }
+        static EkMessageHelper ekmsg { get { return new EkMessageHelper(_reqInfo); } }
         /// <summary />
         public BoolOperatorField() : this("operator", "operator", "")
         {
