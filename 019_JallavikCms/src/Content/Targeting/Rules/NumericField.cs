@@ -48,8 +48,8 @@ namespace Jallavik.Cms.Content.Targeting.Rules
     /// </summary>
     public class NumericOperatorField : OperatorField<double>
     {
-        static EkRequestInformation _reqInfo = ObjectFactory.GetRequestInfoProvider().GetRequestInformation();
-        static EkMessageHelper ekmsg = new EkMessageHelper(_reqInfo);
+        static EkRequestInformation _reqInfo { get { return ObjectFactory.GetRequestInfoProvider().GetRequestInformation(); } }
+        static EkMessageHelper ekmsg { get { return new EkMessageHelper(_reqInfo); } }
         /// <summary />
         public NumericOperatorField() : this("operator", "operator", "")
         {
