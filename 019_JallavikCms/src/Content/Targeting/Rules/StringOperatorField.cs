@@ -9,11 +9,11 @@ namespace Jallavik.Cms.Content.Targeting.Rules
     public class StringOperatorField : OperatorField<string>
     {
         /// <summary>
-        /// The message helper is built once per type from the request information current when the
-        /// type is first used, so these captions keep that first locale for every later instance.
+        /// The message helper is built from the request information of the request in progress, so
+        /// these captions are in that request's language.
         /// </summary>
-        static EkRequestInformation _reqInfo = ObjectFactory.GetRequestInfoProvider().GetRequestInformation();
-        static EkMessageHelper ekmsg = new EkMessageHelper(_reqInfo);
+        static EkRequestInformation _reqInfo { get { return ObjectFactory.GetRequestInfoProvider().GetRequestInformation(); } }
+        static EkMessageHelper ekmsg { get { return new EkMessageHelper(_reqInfo); } }
         /// <summary />
         public StringOperatorField() : this("operator", "operator", "")
         {
