@@ -374,7 +374,7 @@ Partial Public Class EkModuleRW
                         .Parameters.Add("@content_id", SqlDbType.BigInt).Value = FormID
                         .Parameters.Add("@send_xml_packet", SqlDbType.Int).Value = CType(calObj("SendXmlPacket"), Integer)
 
-                        .Parameters.Add("@form_data", SqlDbType.NVarChar, 10).Value = calObj("FormOutput")
+                        .Parameters.Add("@form_data", SqlDbType.NVarChar).Value = calObj("FormOutput")
                         .Parameters.Add("@autofill", SqlDbType.Int).Value = CType(calObj("Autofill"), Integer)
                         ' No size is given, so the size comes from the value's length.
                         .Parameters.Add("@email_message", SqlDbType.NVarChar).Value = calObj("EmailMessage")
