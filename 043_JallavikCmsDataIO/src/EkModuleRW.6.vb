@@ -295,7 +295,7 @@ Partial Public Class EkModuleRW
                 command.Parameters.Add("@mail_subject", SqlDbType.NVarChar, 128).Value = CObj(formObj("MailSubject"))
                 command.Parameters.Add("@mail_preamble", SqlDbType.NVarChar, 128).Value = CObj(formObj("MailPreamble"))
                 command.Parameters.Add("@send_xml_packet", SqlDbType.Int).Value = CInt(formObj("SendXmlPacket"))
-                command.Parameters.Add("@form_data", SqlDbType.NVarChar, 10).Value = CObj(formObj("FormOutput"))
+                command.Parameters.Add("@form_data", SqlDbType.NVarChar).Value = CObj(formObj("FormOutput"))
                 command.Parameters.Add("@autofill", SqlDbType.Int).Value = CInt(formObj("Autofill"))
                 command.Parameters.Add("@email_message", SqlDbType.NVarChar).Value = CObj(formObj("EmailMessage"))
                 connection.Open()
