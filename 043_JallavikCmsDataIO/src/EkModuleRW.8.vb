@@ -154,7 +154,7 @@ Partial Public Class EkModuleRW
 					command.Parameters.Add("@form_id", System.Data.SqlDbType.BigInt).Value = formID
 					command.Parameters.Add("@content_language", System.Data.SqlDbType.Int).Value = m_RequestInfo.ContentLanguage
 					' For these sized NVarChar parameters a longer string is cut to the declared
-					' size before it is sent. @form_data carries at most 10 characters.
+					' size before it is sent. @form_data has no size, so it is sent whole.
 					command.Parameters.Add("@form_title", System.Data.SqlDbType.NVarChar, 75).Value = CalObj("FormTitle")
 					command.Parameters.Add("@form_description", System.Data.SqlDbType.NVarChar, 255).Value = CalObj("FormDescription")
 					command.Parameters.Add("@mail_to", System.Data.SqlDbType.NVarChar, 255).Value = CalObj("MailTo")
@@ -164,7 +164,7 @@ Partial Public Class EkModuleRW
 					command.Parameters.Add("@mail_preamble", System.Data.SqlDbType.NVarChar, 128).Value = CalObj("MailPreamble")
 					command.Parameters.Add("@content_id", System.Data.SqlDbType.BigInt).Value = formID
 					command.Parameters.Add("@send_xml_packet", System.Data.SqlDbType.Int).Value = CInt(CalObj("SendXmlPacket"))
-					command.Parameters.Add("@form_data", System.Data.SqlDbType.NVarChar, 10).Value = CalObj("FormOutput")
+					command.Parameters.Add("@form_data", System.Data.SqlDbType.NVarChar).Value = CalObj("FormOutput")
 					' CInt of a Boolean True gives -1, not 1, so the value sent depends on whether
 					' "Autofill" holds a Boolean or a number.
 					command.Parameters.Add("@autofill", System.Data.SqlDbType.Int).Value = CInt(CalObj("Autofill"))
