@@ -92,8 +92,8 @@ Partial Public Class ApplicationAPI
                 End If
                 If (type = 2 Or type = 4 Or type = 9) Then
                     If (Trim(min) <> "" Or Trim(max) <> "") Then
-                        content.Append("var ekv_min" & id & "='" & min & "';")
-                        content.Append("var ekv_max" & id & "='" & max & "';")
+                        content.Append("var ekv_min" & id & "='" & JsString(min) & "';")
+                        content.Append("var ekv_max" & id & "='" & JsString(max) & "';")
                         content.Append("var ekv_js" & id & "='" & formvalidation & "(e.value,ekv_min" & id & ",ekv_max" & id & ")';" & vbCrLf)
                     Else
                         content.Append("var ekv_js" & id & "='" & jscall & "';" & vbCrLf)
@@ -101,7 +101,7 @@ Partial Public Class ApplicationAPI
                 Else
                     content.Append("var ekv_js" & id & "='" & jscall & "';" & vbCrLf)
                 End If
-                content.Append("var ekv_err" & id & "='" & msg & "';" & vbCrLf)
+                content.Append("var ekv_err" & id & "='" & JsString(msg) & "';" & vbCrLf)
 
             Next
         End If
