@@ -49,8 +49,8 @@ Partial Public Class ApplicationAPI
                     ' ekv_js7='isRange(e.value,ekv_min7,ekv_max7)'. With both bounds blank, the
                     ' stored function is used.
                     If (Trim(min) <> "" Or Trim(max) <> "") Then
-                        sB_FieldHtml.Append("var ekv_min" & id & "='" & min & "';")
-                        sB_FieldHtml.Append("var ekv_max" & id & "='" & max & "';")
+                        sB_FieldHtml.Append("var ekv_min" & id & "='" & JsString(min) & "';")
+                        sB_FieldHtml.Append("var ekv_max" & id & "='" & JsString(max) & "';")
                         sB_FieldHtml.Append("var ekv_js" & id & "='" & sType & "(e.value,ekv_min" & id & ",ekv_max" & id & ")';" & ControlChars.CrLf)
                     Else
                         sB_FieldHtml.Append("var ekv_js" & id & "='" & sJs & "';" & ControlChars.CrLf)
@@ -58,7 +58,7 @@ Partial Public Class ApplicationAPI
                 Else
                     sB_FieldHtml.Append("var ekv_js" & id & "='" & sJs & "';" & ControlChars.CrLf)
                 End If
-                sB_FieldHtml.Append("var ekv_err" & id & "='" & sErr & "';" & ControlChars.CrLf)
+                sB_FieldHtml.Append("var ekv_err" & id & "='" & JsString(sErr) & "';" & ControlChars.CrLf)
             Next
         End If
 
