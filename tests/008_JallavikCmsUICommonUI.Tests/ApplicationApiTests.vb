@@ -52,6 +52,16 @@ Public Class ApplicationApiTests
     End Sub
 
     <Fact>
+    Public Sub AValidationMessageWithAnApostropheStaysOneScriptString()
+        Dim form As FormData = Survey()
+        form.Validation(0).Message = "Enter an age we'd believe"
+
+        Dim html As String = NewApi().DisplayFormContentItem(New FormRequestData With {.Id = 42, .TagRequired = True}, form)
+
+        Assert.Contains("var ekv_err7='Enter an age we\u0027d believe';", html)
+    End Sub
+
+    <Fact>
     Public Sub AFormBlockShowsTheFormUntilItsEndDateThenNothingOrItsResponse()
         Dim api As ApplicationAPI = NewApi()
         Dim request = Function() New FormRequestData With {.Id = 42, .PostBackData = New Specialized.NameValueCollection()}
