@@ -1,3 +1,4 @@
+using Jallavik.Cms.Tests.Site;
 using Xunit;
 
 namespace Jallavik.ASM.BrameRia.Tests
@@ -17,7 +18,7 @@ namespace Jallavik.ASM.BrameRia.Tests
         public void AWebDavRequestIsRefusedWithoutTheDocumentManagementLicence()
         {
             int traced = site.Site.Trace.Length;
-            Response response = site.Site.Request("PROPFIND", "/ekdavroot_5_7_1033/Docs/", "Authorization: Basic ZWRpdG9yOnMzY3JldA==", "Depth: 1");
+            SiteResponse response = site.Site.Request("PROPFIND", "/ekdavroot_5_7_1033/Docs/", "Authorization: Basic ZWRpdG9yOnMzY3JldA==", "Depth: 1");
             Assert.Equal(200, response.Status);
             Assert.Equal("", response.Text);
             Assert.Null(response.Header("DAV"));

@@ -6,6 +6,7 @@ using System.Text;
 using System.Threading;
 using System.Web;
 using System.Web.Hosting;
+using Jallavik.Cms.Tests.Site;
 using Xunit;
 
 namespace Jallavik.ASM.BrameRia.Tests
@@ -72,22 +73,6 @@ namespace Jallavik.ASM.BrameRia.Tests
         }
     }
 
-    [Serializable]
-    public class Response
-    {
-        public int Status;
-        public Dictionary<string, string> Headers = new Dictionary<string, string>(StringComparer.OrdinalIgnoreCase);
-        public byte[] Body = new byte[0];
-
-        public string Text { get { return Encoding.UTF8.GetString(Body); } }
-
-        public string Header(string name)
-        {
-            string value;
-            return Headers.TryGetValue(name, out value) ? value : null;
-        }
-    }
-
     /// <summary>The site's application domain.</summary>
     public class Site : MarshalByRefObject
     {
@@ -103,16 +88,9 @@ namespace Jallavik.ASM.BrameRia.Tests
         }
 
         /// <summary>Sends a request ("Name: value" headers) through the site and returns its response.</summary>
-        public Response Request(string verb, string pathAndQuery, params string[] headers)
+        public SiteResponse Request(string verb, string pathAndQuery, params string[] headers)
         {
-            string[] parts = pathAndQuery.Split(new[] { '?' }, 2);
-            var worker = new Worker(verb, parts[0], parts.Length > 1 ? parts[1] : "", headers);
-            HttpRuntime.ProcessRequest(worker);
-            if (!worker.Done.WaitOne(60000))
-            {
-                throw new TimeoutException(verb + " " + pathAndQuery);
-            }
-            return worker.Response;
+            return SiteWorker.Send(verb, pathAndQuery, headers);
         }
 
         /// <summary>What the site traced (the asset server's warnings go there).</summary>
@@ -135,77 +113,6 @@ namespace Jallavik.ASM.BrameRia.Tests
         public override object InitializeLifetimeService()
         {
             return null;
-        }
-    }
-
-    /// <summary>A request of the site at "/": the headers it is given, the response it gets.</summary>
-    public class Worker : SimpleWorkerRequest
-    {
-        private readonly string verb, path, query;
-        private readonly Dictionary<string, string> headers = new Dictionary<string, string>(StringComparer.OrdinalIgnoreCase);
-        private readonly MemoryStream body = new MemoryStream();
-        public readonly ManualResetEvent Done = new ManualResetEvent(false);
-        public readonly Response Response = new Response();
-
-        public Worker(string verb, string path, string query, string[] headers)
-            : base(path.TrimStart('/'), query, TextWriter.Null)
-        {
-            this.verb = verb;
-            this.path = path;
-            this.query = query;
-            foreach (string header in headers)
-            {
-                string[] nameValue = header.Split(new[] { ':' }, 2);
-                this.headers[nameValue[0].Trim()] = nameValue[1].Trim();
-            }
-        }
-
-        public override string GetHttpVerbName() { return verb; }
-        public override string GetUriPath() { return path; }
-        public override string GetFilePath() { return path; }
-        public override string GetPathInfo() { return ""; }
-        public override string GetRawUrl() { return path + (query.Length > 0 ? "?" + query : ""); }
-
-        public override string GetKnownRequestHeader(int index)
-        {
-            string value;
-            return headers.TryGetValue(GetKnownRequestHeaderName(index), out value) ? value : null;
-        }
-
-        public override string GetUnknownRequestHeader(string name)
-        {
-            string value;
-            return headers.TryGetValue(name, out value) ? value : null;
-        }
-
-        public override string[][] GetUnknownRequestHeaders()
-        {
-            return headers.Where(h => GetKnownRequestHeaderIndex(h.Key) < 0).Select(h => new[] { h.Key, h.Value }).ToArray();
-        }
-
-        public override void SendStatus(int statusCode, string statusDescription) { Response.Status = statusCode; }
-        public override void SendKnownResponseHeader(int index, string value) { Response.Headers[GetKnownResponseHeaderName(index)] = value; }
-        public override void SendUnknownResponseHeader(string name, string value) { Response.Headers[name] = value; }
-        public override void SendResponseFromMemory(byte[] data, int length) { body.Write(data, 0, length); }
-
-        public override void SendResponseFromFile(string filename, long offset, long length)
-        {
-            byte[] file = File.ReadAllBytes(filename);
-            body.Write(file, (int)offset, (int)(length < 0 ? file.Length - offset : length));
-        }
-
-        public override void FlushResponse(bool finalFlush)
-        {
-            if (finalFlush)
-            {
-                EndOfRequest();
-            }
-        }
-
-        public override void EndOfRequest()
-        {
-            Response.Body = body.ToArray();
-            Done.Set();
         }
     }
 }

@@ -4,6 +4,7 @@ using System.Drawing.Imaging;
 using System.IO;
 using System.IO.Compression;
 using System.Text;
+using Jallavik.Cms.Tests.Site;
 using Xunit;
 
 namespace Jallavik.ASM.BrameRia.Tests
@@ -35,7 +36,7 @@ namespace Jallavik.ASM.BrameRia.Tests
         [Fact]
         public void ADocumentLinkWithoutCredentialsIsChallengedForBasicOnes()
         {
-            Response response = site.Site.Request("GET", "/ekdavroot_5_7_1033/Docs/report.docx");
+            SiteResponse response = site.Site.Request("GET", "/ekdavroot_5_7_1033/Docs/report.docx");
             Assert.Equal(401, response.Status);
             Assert.Equal("Basic Realm=\"CMS 400 Server\"", response.Header("WWW-Authenticate"));
 
@@ -49,7 +50,7 @@ namespace Jallavik.ASM.BrameRia.Tests
         {
             foreach (string credentials in new[] { "editor:s3cret", "INTRANET\\editor:s3cret", "editor_ekdav:7" })
             {
-                Response response = site.Site.Request("GET", "/ekdavroot_5_7_1033/Docs/report.docx", Basic(credentials));
+                SiteResponse response = site.Site.Request("GET", "/ekdavroot_5_7_1033/Docs/report.docx", Basic(credentials));
                 Assert.NotEqual(401, response.Status);
                 Assert.Null(response.Header("WWW-Authenticate"));
             }
@@ -60,12 +61,12 @@ namespace Jallavik.ASM.BrameRia.Tests
         [Fact]
         public void TheSitesOwnAnswersAreCompressedForClientsThatTakeGzip()
         {
-            Response plain = site.Site.Request("GET", "/api/ux/site/DevicePreviews");
+            SiteResponse plain = site.Site.Request("GET", "/api/ux/site/DevicePreviews");
             Assert.Equal(200, plain.Status);
             Assert.Null(plain.Header("Content-Encoding"));
             Assert.StartsWith("[{\"BrandName\"", plain.Text);
 
-            Response gzipped = site.Site.Request("GET", "/api/ux/site/DevicePreviews", "Accept-Encoding: gzip, deflate");
+            SiteResponse gzipped = site.Site.Request("GET", "/api/ux/site/DevicePreviews", "Accept-Encoding: gzip, deflate");
             Assert.Equal("gzip", gzipped.Header("Content-Encoding"));
             using (var gzip = new GZipStream(new MemoryStream(gzipped.Body), CompressionMode.Decompress))
             using (var reader = new StreamReader(gzip))
@@ -81,19 +82,19 @@ namespace Jallavik.ASM.BrameRia.Tests
         {
             SiteFile("uploadedfiles/Docs/notes.txt", Encoding.ASCII.GetBytes("0123456789"));
 
-            Response range = site.Site.Request("GET", "/uploadedfiles/Docs/notes.txt", "Range: bytes=2-5");
+            SiteResponse range = site.Site.Request("GET", "/uploadedfiles/Docs/notes.txt", "Range: bytes=2-5");
             Assert.Equal(206, range.Status);
             Assert.Equal("bytes 2-5/10", range.Header("Content-Range"));
             Assert.Equal("2345", range.Text);
 
             // The last three bytes; a range past the end from the start is the whole file; no range, all of it.
-            Response last = site.Site.Request("GET", "/uploadedfiles/Docs/notes.txt", "Range: bytes=-3");
+            SiteResponse last = site.Site.Request("GET", "/uploadedfiles/Docs/notes.txt", "Range: bytes=-3");
             Assert.Equal("bytes 7-9/10", last.Header("Content-Range"));
             Assert.Equal("789", last.Text);
-            Response all = site.Site.Request("GET", "/uploadedfiles/Docs/notes.txt", "Range: bytes=0-99");
+            SiteResponse all = site.Site.Request("GET", "/uploadedfiles/Docs/notes.txt", "Range: bytes=0-99");
             Assert.Equal(200, all.Status);
             Assert.Equal("0123456789", all.Text);
-            Response whole = site.Site.Request("GET", "/uploadedfiles/Docs/notes.txt");
+            SiteResponse whole = site.Site.Request("GET", "/uploadedfiles/Docs/notes.txt");
             Assert.Equal("bytes", whole.Header("Accept-Ranges"));
             Assert.Equal("0123456789", whole.Text);
             Assert.Equal(404, site.Site.Request("GET", "/uploadedfiles/Docs/missing.txt").Status);
@@ -112,7 +113,7 @@ namespace Jallavik.ASM.BrameRia.Tests
             SiteFile("uploadedimages/gallery/photo.png", png);
             SiteFile("uploadedfiles/photo.png", png);
 
-            Response resized = site.Site.Request("GET", "/uploadedimages/gallery/photo.png?TargetTypeID=phone");
+            SiteResponse resized = site.Site.Request("GET", "/uploadedimages/gallery/photo.png?TargetTypeID=phone");
             Assert.Equal(200, resized.Status);
             using (var image = Image.FromStream(new MemoryStream(resized.Body)))
             {
