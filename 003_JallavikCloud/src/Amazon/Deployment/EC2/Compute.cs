@@ -282,31 +282,6 @@ namespace Jallavik.Cloud.Amazon.Deployment.EC2
             }
         }
 
-        internal void StartInstances(List<string> InstanceIds)
-        {
-            try
-            {
-                this.EC2Client.StartInstances(new StartInstancesRequest() { InstanceId = InstanceIds });
-            }
-            catch (AmazonEC2Exception)
-            {
-                //Swallow Exception
-            }
-        }
-
-        internal void StopInstances(List<string> InstanceIds)
-        {
-            try
-            {
-                // Force stops the instance without waiting for the guest to shut down cleanly.
-                this.EC2Client.StopInstances(new StopInstancesRequest() { InstanceId = InstanceIds, Force = true });
-            }
-            catch (AmazonEC2Exception)
-            {
-                //Swallow Exception
-            }
-        }
-
         public void StopSite(string StackName)
         {
             try
