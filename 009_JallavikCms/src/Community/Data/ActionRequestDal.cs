@@ -840,6 +840,11 @@ namespace Jallavik.Cms.Community.Data
                 }
             }
 
+            if (safeUserIds.Length == 0)
+            {
+                return results;
+            }
+
             string sql = string.Format(@"select user_id
                             from user_to_group_tbl 
                             where User_id in ({0})
