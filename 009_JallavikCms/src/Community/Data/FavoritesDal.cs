@@ -166,7 +166,7 @@ namespace Jallavik.Cms.Community.Data
             favoriteItemData.Url = EkFunctions.ReadDbString(reader["favorite_uri"]);
             favoriteItemData.Title = EkFunctions.ReadDbString(reader["Title"]);
             favoriteItemData.Description = EkFunctions.ReadDbString(reader["FavDescription"]);
-            favoriteItemData.ObjectId = EkFunctions.ReadDbLong(reader["ID"]);
+            favoriteItemData.ObjectId = EkFunctions.ReadDbLong(reader["ObjectId"]);
             // The type column must hold an integer. A null or non-numeric value makes int.Parse
             // throw.
             favoriteItemData.ObjectType = ((FavoriteType)Enum.ToObject(typeof(FavoriteType), int.Parse(reader["taxonomy_item_type"].ToString())));
