@@ -103,8 +103,7 @@ namespace Jallavik.Cms.Community.Data
 
         /// <summary>
         /// Returns one page of flag definitions and sets the total record count on the criteria. If
-        /// anything fails, the error is swallowed and whatever rows were read so far are returned,
-        /// and TotalRecords may stay unset.
+        /// anything fails, an application exception is thrown.
         /// </summary>
         public List<FlagDefData> GetList(Jallavik.Cms.Flag.FlagDefinitionCriteria criteria)
         {
@@ -143,8 +142,14 @@ namespace Jallavik.Cms.Community.Data
                     }
                 }
             }
-            catch
+            catch (SqlException sex)
             {
+                EkException.ThrowException(new ApplicationException(sex.Message, sex));
+            }
+            catch (Exception ex)
+            {
+                // Will throw an application exception regardless
+                throw new ApplicationException(ex.Message.ToString());
             }
             finally
             {
