@@ -76,7 +76,7 @@ namespace Jallavik.Cms.Community.Data
                     }
                 }
             }
-            catch
+            finally
             {
                 Log.WriteEndMethod();
             }
