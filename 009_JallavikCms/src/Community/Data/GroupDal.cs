@@ -550,8 +550,8 @@ namespace Jallavik.Cms.Community.Data
                             while (dataReader.Read())
                             {
                                 // Only id, first name, last name and display name are filled.
-                                // Username and Avatar stay at their defaults, and the reader code
-                                // that copies them from this list copies those defaults.
+                                // Username and Avatar stay at their defaults. The group reader
+                                // takes them from its own row when that row's admin is this user.
                                 userDataList.Add(
                                     new UserData
                                     {
@@ -2116,19 +2116,21 @@ namespace Jallavik.Cms.Community.Data
             entityData.Image = EkFunctions.ReadDbString(reader["group_image"]);
 
             // With returnAdmins, the first admin in the usergroup list becomes the primary Admin.
-            // The view's own admin columns are used only when that list is empty. This costs one
-            // extra lookup, on a new connection, for every row read.
+            // The view's own admin columns are used when that list is empty, and for the username
+            // and avatar when the view's admin is that first admin. This costs one extra lookup, on
+            // a new connection, for every row read.
             if (returnAdmins)
             {
                 List<UserData> adminList = GetAllCommunityGroupAdmins(entityData.Id);
                 
                 if (adminList.Count > 0)
                 {
+                    bool rowIsAdmin = Convert.ToInt64(reader["admin_id"]) == adminList[0].Id;
                     entityData.Admin.Id = adminList[0].Id;
-                    entityData.Admin.Username = adminList[0].Username;
+                    entityData.Admin.Username = rowIsAdmin ? EkFunctions.ReadDbString(reader["user_name"]) : adminList[0].Username;
                     entityData.Admin.FirstName = adminList[0].FirstName;
                     entityData.Admin.LastName = adminList[0].LastName;
-                    entityData.Admin.Avatar = adminList[0].Avatar;
+                    entityData.Admin.Avatar = rowIsAdmin ? EkFunctions.ReadDbString(reader["avatar"]) : adminList[0].Avatar;
                     // DisplayUserName is always "First Last" with one space, so blank names give a
                     // single space. For example, "Ann" and "Lee" give "Ann Lee".
                     entityData.Admin.DisplayUserName = entityData.Admin.FirstName + " " + entityData.Admin.LastName;
