@@ -76,6 +76,10 @@ namespace Jallavik.Cms.Community.Data
                 {
                     throw new CmsException("Invalid LanguageID supplied for TagData");
                 }
+                else
+                {
+                    EkException.ThrowException(new ApplicationException(Errors.Tag_ErrorSaving, sqle));
+                }
             }
             catch (Exception ex)
             {
@@ -523,7 +527,7 @@ namespace Jallavik.Cms.Community.Data
                         command.CommandType = CommandType.StoredProcedure;
 
                         command.Parameters.Add(SqlDbParameter.SqlCreateParameter("tagId", tagId, DbType.Int64, 8, ParameterDirection.Input));
-                        command.Parameters.Add(SqlDbParameter.SqlCreateParameter("text", tagText, DbType.String, 4, ParameterDirection.Input));
+                        command.Parameters.Add(SqlDbParameter.SqlCreateParameter("text", tagText, DbType.String, 50, ParameterDirection.Input));
                         command.Parameters.Add(SqlDbParameter.SqlCreateParameter("objectType", (int)objectType, DbType.Int32, 4, ParameterDirection.Input));
                         command.Parameters.Add(SqlDbParameter.SqlCreateParameter("languageId", languageId, DbType.Int64, 4, ParameterDirection.Input));
 
