@@ -105,13 +105,20 @@ namespace Jallavik.Cms.Community
         #region Update
 
         /// <summary>
-        /// Same checks and order as Add; the Hidden flag on the incoming data, not on the stored
-        /// definition, decides which roles may update.
+        /// Same checks and order as Add; the Hidden flag on both the incoming data and the stored
+        /// definition decides which roles may update.
         /// </summary>
         public FlagDefData Update(FlagDefData flagDefinitionData)
         {
             Instrumentation.Log.WriteStartMethod();
             IsAdminRole(flagDefinitionData.Hidden);
+            Flag.FlagDefinitionCriteria storedCriteria = new Flag.FlagDefinitionCriteria();
+            storedCriteria.AddFilter(FlagDefinitionProperty.Id, CriteriaFilterOperator.EqualTo, flagDefinitionData.Id);
+            List<FlagDefData> storedList = this.flagDefinitionDal.GetList(storedCriteria);
+            if (storedList.Count > 0)
+            {
+                IsAdminRole(storedList[0].Hidden);
+            }
             try
             {
                 if (ValidateFlagDefData(flagDefinitionData))
