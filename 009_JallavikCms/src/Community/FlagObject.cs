@@ -73,9 +73,9 @@ namespace Jallavik.Cms.Community
             {
                 this.ValidateDataObject(objectFlagData);
                 Content.EkContent ekContent = new EkContent(this.RequestInformation);
-                // The id returned by AddFlagObject is stored in FlagDefinitionId, not in Id, and
+                // The id returned by AddFlagObject is stored in Id, and
                 // the same instance that was passed in is returned.
-                objectFlagData.FlagDefinitionId = ekContent.AddFlagObject(objectFlagData);
+                objectFlagData.Id = ekContent.AddFlagObject(objectFlagData);
                 return objectFlagData;
             }
             finally
