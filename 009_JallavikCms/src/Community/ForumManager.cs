@@ -175,7 +175,7 @@ namespace Jallavik.Cms.Community
                 // is "A".
                 if (topic.Forums[0].Topics[0].Status == "A")
                 {
-                    if (replyDetails[0] != null)
+                    if (!string.IsNullOrEmpty(replyDetails[0]))
                     {
                         // Replace the forum's latest post when this reply is newer, or when this
                         // topic already held the latest post. The second case lets an older reply
