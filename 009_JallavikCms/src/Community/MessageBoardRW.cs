@@ -176,6 +176,10 @@ namespace Jallavik.Cms.Community
 
 				if (isModerated && !isAdmin)
 				{
+					if (string.IsNullOrEmpty(whereClause))
+					{
+						whereClause = " Where 1=1";
+					}
 					unionWhere = whereClause + " and Status = 'P' and UserID = " + userId;
 					whereClause += " and Status = 'A'";
 				}
@@ -209,7 +213,7 @@ namespace Jallavik.Cms.Community
 								", PendingReplies" +
 							" from MessageBoardView ";
 
-					if (isModerated)
+					if (isModerated && !isAdmin)
 					{
 						unionSql = " Union All " + sql + unionWhere;
 					}
@@ -686,7 +690,7 @@ namespace Jallavik.Cms.Community
 				if (dr.HasRows)
 				{
 					dr.Read();
-					user.Email = EkFunctions.ReadDbString(dr.GetString(0), false, false);
+					user.Email = EkFunctions.ReadDbString(dr[0], false, false);
 					user.IsDisableMessage = EkFunctions.ReadDbBool(dr[1], false);
 				}
 				else
@@ -772,7 +776,7 @@ namespace Jallavik.Cms.Community
 				{
 					GroupMemberInfo temp;
 					temp = new GroupMemberInfo();
-					temp.Email = EkFunctions.ReadDbString(dr.GetString(0), false, false);
+					temp.Email = EkFunctions.ReadDbString(dr[0], false, false);
 					temp.Disable_Messaging = EkFunctions.ReadDbBool(dr[1], false);
 					temp.GroupName = argGroupName;
 					list_GroupMemberInfo.Add(temp);
@@ -880,7 +884,7 @@ namespace Jallavik.Cms.Community
 				}
 				else if (data.ObjectType == EkEnumeration.MessageBoardObjectType.Asset)
 				{
-					if ((data.UserId == callerUserId) || isAdmin || data.ObjectId == callerUserId)
+					if ((data.UserId == callerUserId) || isAdmin)
 						data.AllowDelete = true;
 
 					if (isAdmin)
