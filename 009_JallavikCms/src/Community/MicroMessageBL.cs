@@ -150,14 +150,15 @@ namespace Jallavik.Cms.Community {
              
             long siteId =  MicroMessageDal.GetSiteId();
 
-            if (IsUserAdmin(userId))
+            long CallerUserID = RequestInformation.CallerId;
+            if (IsUserAdmin(CallerUserID))
             {
                 Criteria<MicroMessageProperty> microMessageCriteria = new Criteria<MicroMessageProperty>(MicroMessageProperty.DateCreated, EkEnumeration.OrderByDirection.Descending);
                 microMessageCriteria.AddFilter(MicroMessageProperty.ParentMessageId, CriteriaFilterOperator.EqualTo, 0);
                 microMessageCriteria.AddFilter(MicroMessageProperty.SiteId, CriteriaFilterOperator.EqualTo, siteId);
 
                 microMessageCriteria.PagingInfo = paging;
-                return MicroMessageDal.GetList(microMessageCriteria, true, userId);
+                return MicroMessageDal.GetList(microMessageCriteria, true, CallerUserID);
             }
             else
             {
@@ -219,6 +220,7 @@ namespace Jallavik.Cms.Community {
                 return (null);
             }
             bool isAdmin = IsUserAdmin(this.RequestInformation.CallerId);
+            FixNullUserId(data);
             ValidateItem(EkEnumeration.EditMode.Add, data, null, this.RequestInformation.CallerId, isAdmin);
 
             data.SiteId = MicroMessageDal.GetSiteId();
