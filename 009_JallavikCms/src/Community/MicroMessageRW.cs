@@ -34,10 +34,11 @@ namespace Jallavik.Cms.Community
         private int SiteId_Ordinal;
         private EkRequestInformation _RequestInfo;
         /// <summary>
-        /// Cached owner of the parent message, looked up once and then reused for every later row
-        /// this instance reads, even rows with a different parent; zero means not yet looked up.
+        /// Cached owner of the parent message named by _ParentMessageId, looked up again when a row
+        /// has a different parent; zero means not yet looked up.
         /// </summary>
         private long _ParentUserId;
+        private long _ParentMessageId;
         public MicroMessageRW(EkRequestInformation requestInformation) : base(requestInformation)
         {
             this._RequestInfo = requestInformation;
@@ -242,7 +243,7 @@ namespace Jallavik.Cms.Community
         }
         /// <summary>
         /// Lists colleague messages of UserId as seen by ViewerId. Delete rights are worked out for
-        /// UserId, not for ViewerId.
+        /// ViewerId, not for UserId.
         /// </summary>
         public List<MicroMessageData> GetColleagueMessageList( PagingInfo paging, long SiteId, long UserId, long ViewerId)
         {
@@ -277,7 +278,7 @@ namespace Jallavik.Cms.Community
                     }
                     while (reader.Read())
                     {
-                        results.Add(this.GetDataFromReader(reader, false, UserId));
+                        results.Add(this.GetDataFromReader(reader, false, ViewerId));
                     }
                     if (reader.NextResult())
                     {
@@ -474,11 +475,11 @@ namespace Jallavik.Cms.Community
             }
             else if (data.ParentMessageId > 0)
             {
-                // A parent owner found as zero is looked up again on later rows; a nonzero one is
-                // kept for the life of this instance, even when later rows have a different
-                // parent.
-                if (this._ParentUserId == 0)
+                // A parent owner found as zero, or cached for a different parent, is looked up
+                // again.
+                if (this._ParentUserId == 0 || this._ParentMessageId != data.ParentMessageId)
                 {
+                    this._ParentMessageId = data.ParentMessageId;
                     this._ParentUserId = this.GetParentUserId(data.ParentMessageId);
                 }
                 if (this._ParentUserId == callerUserId)
