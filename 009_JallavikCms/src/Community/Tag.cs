@@ -832,7 +832,7 @@ namespace Jallavik.Cms.Community
 
                 // Community User
                 case EkEnumeration.CMSObjectTypes.User:
-                    return true;
+                    return this.CanEditUserTag(objectId);
 
                 // CommunityGroup
                 case EkEnumeration.CMSObjectTypes.CommunityGroup:
