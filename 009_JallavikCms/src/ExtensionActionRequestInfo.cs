@@ -40,7 +40,11 @@ namespace Jallavik.Cms
 
             if (actionRequestInfoNode != null)
             {
-                return actionRequestInfoNode.Attributes["ErrorMessage"].Value;
+                XmlAttribute errorMessageAttribute = actionRequestInfoNode.Attributes["ErrorMessage"];
+                if (errorMessageAttribute != null)
+                {
+                    return errorMessageAttribute.Value;
+                }
             }
 
             return "";
