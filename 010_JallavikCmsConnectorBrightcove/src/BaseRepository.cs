@@ -35,18 +35,18 @@ namespace Jallavik.Cms.Connector.Brightcove
         #region Properties
 
         /// <summary>
-        /// Per instance, unlike the static credentials below.
+        /// Per instance, like the credentials below.
         /// </summary>
         protected DateTime AccessTokenExpiredAt { get; set; }
 
         /// <summary>
-        /// Static, so every new instance overwrites the credentials used by all instances.
+        /// Per instance, so each repository keeps the credentials it was created with.
         /// </summary>
-        protected static string ClientId { get; set; }
+        protected string ClientId { get; set; }
 
-        protected static string ClientSecret { get; set; }
+        protected string ClientSecret { get; set; }
 
-        protected static string AccountId { get; set; }
+        protected string AccountId { get; set; }
 
         #endregion
 

@@ -246,7 +246,7 @@ namespace Jallavik.Cms.Connector.Brightcove
             }
 
             // Uses the same client credentials and account as this repository.
-            IngestRepository ingestRepo = new IngestRepository(BaseRepository.ClientId, BaseRepository.ClientSecret, BaseRepository.AccountId);
+            IngestRepository ingestRepo = new IngestRepository(ClientId, ClientSecret, AccountId);
 
             BucketModel result = ingestRepo.GetS3Bucket(newVideo.id, fileName);
 
