@@ -108,19 +108,19 @@ namespace Jallavik.Cms.Connector.Brightcove
                 switch (searchType)
                 {
                     case "1":
-                        parameters.Add(string.Format("q=name:{0}", term));
+                        parameters.Add(string.Format("q=name:{0}", System.Uri.EscapeDataString(term)));
                         break;
 
                     case "2":
-                        parameters.Add(string.Format("q=custom_fields:{0}", term));
+                        parameters.Add(string.Format("q=custom_fields:{0}", System.Uri.EscapeDataString(term)));
                         break;
 
                     case "3":
-                        parameters.Add(string.Format("q=reference_id:{0}", term));
+                        parameters.Add(string.Format("q=reference_id:{0}", System.Uri.EscapeDataString(term)));
                         break;
 
                     case "4":
-                        parameters.Add(string.Format("q=tags:{0}", term));
+                        parameters.Add(string.Format("q=tags:{0}", System.Uri.EscapeDataString(term)));
                         break;
                 }
             }
@@ -179,19 +179,19 @@ namespace Jallavik.Cms.Connector.Brightcove
                 switch (searchType)
                 {
                     case "1":
-                        parameters.Add(string.Format("q=name:{0}", term));
+                        parameters.Add(string.Format("q=name:{0}", System.Uri.EscapeDataString(term)));
                         break;
 
                     case "2":
-                        parameters.Add(string.Format("q=custom_fields:{0}", term));
+                        parameters.Add(string.Format("q=custom_fields:{0}", System.Uri.EscapeDataString(term)));
                         break;
 
                     case "3":
-                        parameters.Add(string.Format("q=reference_id:{0}", term));
+                        parameters.Add(string.Format("q=reference_id:{0}", System.Uri.EscapeDataString(term)));
                         break;
 
                     case "4":
-                        parameters.Add(string.Format("q=tags:{0}", term));
+                        parameters.Add(string.Format("q=tags:{0}", System.Uri.EscapeDataString(term)));
                         break;
                 }
             }
