@@ -43,6 +43,8 @@ namespace Jallavik.Cms.Commerce
             this.Image = basketItem.Image;
             this.ImageThumbnail = basketItem.ImageThumbnail;
             this.Media = basketItem.Media;
+            this.Quicklink = basketItem.Quicklink;
+            this.IsInventoryManagementDisabled = basketItem.IsInventoryManagementDisabled;
         }
 
         #endregion
