@@ -102,6 +102,8 @@ namespace Jallavik.Cms.Commerce
                     cultureCode = "en-US";
 
                 culture = new CultureInfo(cultureCode);
+                if (culture.IsNeutralCulture)
+                    culture = new CultureInfo("en-US");
             }
             catch (ArgumentException ae)
             {
