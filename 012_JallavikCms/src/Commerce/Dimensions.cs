@@ -145,9 +145,9 @@ namespace Jallavik.Cms.Commerce
         /// <returns></returns>
         public int CompareTo(Dimensions other)
         {
-            // Compares volumes after converting the other box into this box's unit, so rounding
-            // applies to the other side only. A null argument throws.
-            return this.CubicUnits.CompareTo(other.ConvertUnits(this.Units).CubicUnits);
+            // Compares volumes after converting both boxes into centimeters, so rounding
+            // applies to both sides alike. A null argument throws.
+            return this.ConvertUnits(LinearUnit.Centimeters).CubicUnits.CompareTo(other.ConvertUnits(LinearUnit.Centimeters).CubicUnits);
         }
     }
 }
