@@ -35,8 +35,7 @@ namespace Jallavik.Cms.Commerce
             }
         }
         /// <summary>
-        /// The token and payerId are read but not put on the result, so the returned payment always
-        /// has a null OrderNumber.
+        /// The token is put on the result as its OrderNumber; the payerId is read but not stored.
         /// </summary>
         public override PaymentMethod GetPayment(NameValueCollection postBackData)
         {
@@ -52,7 +51,7 @@ namespace Jallavik.Cms.Commerce
             if (msg != null)
                 payerId = msg;
 
-            GoogleCheckoutPayment googleCheckoutPayment = new GoogleCheckoutPayment();
+            GoogleCheckoutPayment googleCheckoutPayment = new GoogleCheckoutPayment(token, payerId);
             return googleCheckoutPayment;
         }
     }
