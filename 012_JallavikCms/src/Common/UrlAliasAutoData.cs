@@ -449,8 +449,8 @@ namespace Jallavik.Cms.Common
                 // end of the first segment.
                 firstSlashIndex = path.IndexOf("/", 1);
 
-                // When the path has only one segment, IndexOf returns -1 and Substring throws.
-                path = path.Substring(firstSlashIndex);
+                // When the path has only one segment, IndexOf returns -1 and nothing remains.
+                path = firstSlashIndex >= 0 ? path.Substring(firstSlashIndex) : string.Empty;
 
 
             }
