@@ -77,10 +77,10 @@ namespace Jallavik.Cms.Community
             );
 
         /// <summary>
-        /// Has the same Action as GetList but a different Name, so the two overloads get distinct
-        /// operation names. Both operations share the GetList action string.
+        /// Has a different Action and Name from GetList, so the two overloads get distinct
+        /// operation names. Each operation has its own action string.
         /// </summary>
-        [OperationContract(Action = "GetList", Name = "GetListByUser")]
+        [OperationContract(Action = "GetListByUser", Name = "GetListByUser")]
         List<CommunityGroupData> GetList(
             UserToCommunityGroupCriteria criteria
             );
