@@ -200,9 +200,9 @@ namespace Jallavik.Cms.Content
                 }
             }
 
-            // Here only And gives " AND "; every other value gives " OR ". This step runs whenever
-            // the base clause is not empty.
-            if (whereClause.Length > 0)
+            // Here only And gives " AND "; every other value gives " OR ". This step runs only when
+            // both the base clause and the collection clause are not empty.
+            if (whereClause.Length > 0 && collectionWhereClause.Length > 0)
             {
                 if (this.Condition == LogicalOperation.And)
                 {
