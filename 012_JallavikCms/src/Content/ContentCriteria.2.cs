@@ -30,18 +30,18 @@ namespace Jallavik.Cms.Content
         public bool ReturnMetadata { get; set; }
 
         /// <summary>
-        /// Carried as a data member, but it is not part of ToCacheKey below.
+        /// Carried as a data member, and it is part of ToCacheKey below.
         /// </summary>
         [DataMember]
         public bool FolderRecursive { get; set; }
 
         /// <summary>
-        /// Adds only ReturnMetadata to the base key, giving a key such as
-        /// "...returnMetadata:False". FolderRecursive does not change the key.
+        /// Adds ReturnMetadata and FolderRecursive to the base key, giving a key such as
+        /// "...returnMetadata:FalsefolderRecursive:False".
         /// </summary>
         public override string ToCacheKey()
         {
-            return base.ToCacheKey() + "returnMetadata:" + this.ReturnMetadata.ToString();
+            return base.ToCacheKey() + "returnMetadata:" + this.ReturnMetadata.ToString() + "folderRecursive:" + this.FolderRecursive.ToString();
         }
     }
 }
