@@ -54,7 +54,7 @@ namespace Jallavik.Cms.Contracts.Forms {
                 this.m_RequestInfo = ReqInfo;
                 // The server format is the current thread's format, so hidden field values follow
                 // whatever culture the request thread runs under.
-                this.m_ServerFormat = DateTimeFormatInfo.CurrentInfo;
+                this.m_ServerFormat = (DateTimeFormatInfo)DateTimeFormatInfo.CurrentInfo.Clone();
                 try
                 {
                     // ContentLanguage must convert to a culture id; any failure here drops to the
@@ -211,7 +211,7 @@ namespace Jallavik.Cms.Contracts.Forms {
                 this.m_ClientFormat = this.m_culture.DateTimeFormat;
                 // Resets the server format too, discarding any separators or patterns set through
                 // the Server properties.
-                this.m_ServerFormat = DateTimeFormatInfo.CurrentInfo;
+                this.m_ServerFormat = (DateTimeFormatInfo)DateTimeFormatInfo.CurrentInfo.Clone();
             }
         }
 
