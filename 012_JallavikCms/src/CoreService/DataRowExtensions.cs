@@ -38,12 +38,11 @@ namespace Jallavik.Cms.CoreService
         public static bool SetValue(this System.Data.DataRow row, string columnName, object columnValue)
         {
             bool success = false;
-            // columnValue.GetType() throws on null, so null or DBNull cannot be written through
-            // this overload unless the column's type is DBNull. The type must match exactly, as in
-            // the generic overload.
-            if (row.Table.Columns.Contains(columnName) && row.Table.Columns[columnName].DataType == columnValue.GetType())
+            // Null or DBNull clears the field by writing DBNull.Value where the column allows
+            // nulls. Any other value's type must match exactly, as in the generic overload.
+            if (row.Table.Columns.Contains(columnName) && (columnValue == null || columnValue is DBNull ? row.Table.Columns[columnName].AllowDBNull : row.Table.Columns[columnName].DataType == columnValue.GetType()))
             {
-                row[columnName] = columnValue;
+                row[columnName] = columnValue ?? DBNull.Value;
                 success = true;
             }
             return success;
