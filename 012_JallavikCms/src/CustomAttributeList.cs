@@ -248,7 +248,7 @@ namespace Jallavik.Cms
             var foundIndex = -1;
 
             // An empty value matches by Id only; otherwise it matches by the text of Value and
-            // ignores Id, and a null Value throws.
+            // ignores Id, and a null Value never matches.
             if (value == "")
             {
                 for (var i = 0; i <= this.customAttributeArray.Length - 1; i++)
@@ -265,7 +265,7 @@ namespace Jallavik.Cms
 
                 for (var i = 0; i <= this.customAttributeArray.Length - 1; i++)
                 {
-                    if (this.customAttributeArray[i].Value.ToString() == value)
+                    if (this.customAttributeArray[i].Value != null && this.customAttributeArray[i].Value.ToString() == value)
                     {
                         foundIndex = i;
                         break;
