@@ -45,10 +45,10 @@ namespace Jallavik.Cms.Device
 
         #region Helper Properties
         /// <summary>
-        /// A minimum length of 0 lets an empty name pass even though the message says a title is
+        /// A minimum length of 1 rejects an empty name, as the message says a title is
         /// required. A null name is still checked by the validator.
         /// </summary>
-        [StringLengthValidator(0, 100, MessageTemplate = "Title is required and has a max length of 100.")]
+        [StringLengthValidator(1, 100, MessageTemplate = "Title is required and has a max length of 100.")]
         public string Name { get; set; }
         public Nullable<int> Width { get; set; }
         public Nullable<int> Height { get; set; }
