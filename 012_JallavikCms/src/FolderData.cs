@@ -556,7 +556,14 @@ namespace Jallavik.Cms
             }
             set
             {
-                FolderType = (int)EkEnumeration.FolderType.Community;
+                if (value)
+                {
+                    FolderType = (int)EkEnumeration.FolderType.Community;
+                }
+                else if (FolderType == (int)EkEnumeration.FolderType.Community)
+                {
+                    FolderType = default(int);
+                }
             }
         }
 
