@@ -58,9 +58,9 @@ namespace Jallavik.Cms.Localization
             }
             else if (!String.IsNullOrEmpty(language) && Regex.IsMatch(language, "[a-z]{2,3}-[A-Za-z]{4}"))
             {
-                // Falls back to the text after the first hyphen when the language argument carries
+                // Falls back to the subtag after the first hyphen when the language argument carries
                 // a four-letter script, e.g. "zh-Hant" gives script "Hant".
-                this.ScriptSubtag = language.Substring(subtagIndex + 1);
+                this.ScriptSubtag = language.Substring(subtagIndex + 1).Split('-')[0];
             }
 
             if (!String.IsNullOrEmpty(regionSubtag))
@@ -71,7 +71,7 @@ namespace Jallavik.Cms.Localization
             }
             else if (!String.IsNullOrEmpty(language) && Regex.IsMatch(language, "[a-z]{2,3}-[A-Z]{2}|[0-9]{3}"))
             {
-                this.RegionSubtag = language.Substring(subtagIndex + 1);
+                this.RegionSubtag = Regex.Replace(language.Substring(subtagIndex + 1), "^[A-Za-z]{4}-", String.Empty).Split('-')[0];
             }
 
             if (!String.IsNullOrEmpty(privateUseSubtag))
