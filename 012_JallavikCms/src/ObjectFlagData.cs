@@ -94,10 +94,8 @@ namespace Jallavik.Cms
                     Byte[] bytes = null;
                     System.Text.UTF8Encoding encoding = new System.Text.UTF8Encoding();
 
-                    // The serializer is created for ContentFlagData, not this type, so serializing
-                    // succeeds only when this instance is a ContentFlagData; for a plain
-                    // ObjectFlagData it throws and the catch returns an empty string.
-                    System.Xml.Serialization.XmlSerializer xs2 = new System.Xml.Serialization.XmlSerializer(typeof(ContentFlagData));
+                    // The serializer is created for the runtime type of this instance.
+                    System.Xml.Serialization.XmlSerializer xs2 = new System.Xml.Serialization.XmlSerializer(this.GetType());
                     xs2.Serialize(stream, this);
                     bytes = stream.ToArray();
 
