@@ -56,8 +56,7 @@ namespace Jallavik.Cms
         bool m_bEditProperty = false;
         bool m_bEditSummary = false;
         /// <summary>
-        /// This field and m_bApprove... are separate; note that preview reads the view field below,
-        /// so this field is never read or written by any property shown.
+        /// This field and m_bApprove... are separate; this field backs the preview property below.
         /// </summary>
         bool m_bPreviw = false;
         bool m_bApprove = false;
@@ -530,15 +529,14 @@ namespace Jallavik.Cms
         /// </summary>
         public bool CanPreview
         {
-            // This property reads and writes the same field as CanView, so setting either one
-            // changes both.
+            // This property reads and writes its own field, separate from CanView.
             get
             {
-                return this.m_bView;
+                return this.m_bPreviw;
             }
             set
             {
-                this.m_bView = value;
+                this.m_bPreviw = value;
             }
         }
         /// <summary>
