@@ -61,7 +61,7 @@ namespace Jallavik.Cms.Settings.Mobile
         /// </summary>
         /// <param name="templateToBreakpointCriteria">object represents device criteria</param>
         /// <returns>List of TemplateToDeviceGroupData</returns>
-        [OperationContract(Action = "GetList")]
+        [OperationContract(Action = "GetListDeviceModelOs")]
         List<TemplateToDeviceGroupData> GetListDeviceModelOs(TemplateToDeviceGroupCriteria templateToBreakpointCriteria);
     }
 
