@@ -93,7 +93,7 @@ namespace Jallavik.Cms.Settings.UrlAliasing
         /// Then regenerate them
         /// </summary>
         /// <param name="data">AliasRuleData identified as unreliable to trigger the deletion and the regeneration</param>
-        [OperationContract(Action = "TriggerFullRebuild_AliasRuleData")]
+        [OperationContract(Name = "TriggerFullRebuild_AliasRuleData", Action = "TriggerFullRebuild_AliasRuleData")]
         void TriggerFullRebuild(AliasRuleData data);
 
         /// <summary>
