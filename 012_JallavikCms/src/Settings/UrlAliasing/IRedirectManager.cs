@@ -8,8 +8,8 @@ namespace Jallavik.Cms.Settings.UrlAliasing
 {
     using ContractRoot = ICmsObject;
     /// <summary>
-    /// Service contract for redirects. Delete and DeleteAll share the Action "Delete" and neither
-    /// sets a Name, so WCF cannot expose both as distinct operations in this form.
+    /// Service contract for redirects. Delete and DeleteAll each have their own Action, so WCF
+    /// exposes both as distinct operations.
     /// </summary>
     [ServiceContract]
     public interface IRedirectManager : ContractRoot
@@ -30,7 +30,7 @@ namespace Jallavik.Cms.Settings.UrlAliasing
         [OperationContract(Action = "Delete")]
         void Delete(Int64 RedirectId);
         /// <summary>Delete all existing redirects.</summary>
-        [OperationContract(Action = "Delete")]
+        [OperationContract(Action = "DeleteAll")]
         void DeleteAll();
         /// <summary>Retrieve an existing redirect.</summary>
         [OperationContract(Action = "GetItem")]
