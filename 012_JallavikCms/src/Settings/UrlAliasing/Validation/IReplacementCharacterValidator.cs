@@ -8,8 +8,8 @@ namespace Jallavik.Cms.Settings.UrlAliasing.Validation
 {
     using ContractRoot = ICmsObject;
     /// <summary>
-    /// Both overloads use the Action "validate" and set no Name, so WCF cannot expose them as two
-    /// operations in this form.
+    /// The map overload sets its own Name and Action, so WCF exposes the two overloads as two
+    /// operations.
     /// </summary>
     [ServiceContract]
     public interface IReplacementCharacterValidator : ContractRoot
@@ -24,7 +24,7 @@ namespace Jallavik.Cms.Settings.UrlAliasing.Validation
         /// <summary>
         /// Checks a whole map in a single call.
         /// </summary>
-        [OperationContract(Action = "validate")]
+        [OperationContract(Name = "validateMap", Action = "validateMap")]
         List<ReplacementCharacter> validate(List<ReplacementCharacter> characterMap,
                                            Jallavik.Cms.Common.EkEnumeration.CRUDMode mode);
     }
