@@ -17,7 +17,7 @@ namespace Jallavik.Cms
         #region Properties
 
         /// <summary>
-        /// Holds no default, so Name is null until it is set, and Validate throws on a null name.
+        /// Holds no default, so Name is null until it is set; Validate skips the name check then.
         /// </summary>
         private string m_strTaxonomyName;
         private string m_strTaxonomyImage = string.Empty;
@@ -509,9 +509,8 @@ namespace Jallavik.Cms
         {
             ValidationResults results = new ValidationResults();
 
-            // Angle brackets are rejected in names. Name must not be null here, or IndexOfAny
-            // throws.
-            if (Name.IndexOfAny(new char[] { '<', '>' }) > -1)
+            // Angle brackets are rejected in names. A null name has no characters to check.
+            if (Name != null && Name.IndexOfAny(new char[] { '<', '>' }) > -1)
             {
                 results.AddResult(new Microsoft.Practices.EnterpriseLibrary.Validation.ValidationResult(GetMessage("lbl invalid chars in name"), null, null, null, null));
             }
