@@ -315,8 +315,8 @@ namespace Jallavik.Cms
 
         /// <summary>
         /// The key lists every group and filter before the base key, so two criteria differing only
-        /// in taxonomy filters get different keys. Recursive is not part of the key, so a recursive
-        /// and a non-recursive filter on the same value produce the same key.
+        /// in taxonomy filters get different keys. Recursive is part of the key, so a recursive
+        /// and a non-recursive filter on the same value produce different keys.
         /// </summary>
         public override string ToCacheKey()
         {
@@ -326,9 +326,9 @@ namespace Jallavik.Cms
                 keyBuilder.Append(Condition + "(");
                 group.Filters.ForEach(filter =>
                 {
-                    // Example: an Or group with an EqualTo filter on Id 12 yields "Or" + "Id" +
-                    // "EqualTo" + "12" inside that group's parentheses.
-                    keyBuilder.AppendFormat("{0}{1}{2}{3}", group.Condition, filter.Field, filter.Operator, filter.Value);
+                    // Example: an Or group with a non-recursive EqualTo filter on Id 12 yields "Or" + "Id" +
+                    // "EqualTo" + "12" + "False" inside that group's parentheses.
+                    keyBuilder.AppendFormat("{0}{1}{2}{3}{4}", group.Condition, filter.Field, filter.Operator, filter.Value, filter is EventTaxonomyFilter && ((EventTaxonomyFilter)filter).Recursive);
                 });
                 keyBuilder.Append(")");
             });
