@@ -692,8 +692,8 @@ namespace Jallavik.Cms.ToolBar
         /// <value>A Boolean.</value>
         public bool EnableEditInContext
         {
-            get;
-            set;
+            get { return m_enableEditInContext; }
+            set { m_enableEditInContext = value; }
         }
 
         /// <summary>
