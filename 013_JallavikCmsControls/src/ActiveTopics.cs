@@ -415,7 +415,7 @@ namespace Jallavik.Cms.Controls
 			catch (System.Exception e)
 			{
 				writer.Write(this.ErrorNotice);
-				writer.Write(e.ToString());
+				this._Error = e.ToString();
 			}
 		}
 		protected override void BuildOutput()
