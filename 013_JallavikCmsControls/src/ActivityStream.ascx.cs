@@ -1163,7 +1163,7 @@ DefaultValue("id"),
 
         private string GetIdentifier()
         {
-            string identifier = "ActivityFeedControl_" + DefaultObjectID + "_" + LanguageID;
+            string identifier = "ActivityFeedControl_" + ObjectID + "_" + ObjectType + "_" + Connection.api.UserId + "_" + LanguageID;
             return identifier;
         }
 
