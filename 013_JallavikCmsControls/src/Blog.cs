@@ -1227,7 +1227,7 @@ namespace Jallavik.Cms.Controls
 
 						if (this.SelTaxonomyID > 0)
 						{
-							this._customparams.Add("SelTaxonomyID", this.SelTaxonomyID.ToString());
+							this.AddDataProp("SelTaxonomyID", this.SelTaxonomyID.ToString());
 						}
 
 						this._DisplayText.Append(Connection.GetBlogString(this.GetBlogID, this.ClientID, _MaxNumber, _DatetoStart, _bShowRSS, _displaymode, _archivemode, _urlpath, null, ref _customparams, LangId, this.Page.Header, _BlogStartDateType));
