@@ -142,7 +142,7 @@ namespace Jallavik.Cms.Controls
 				{
 					writer.Write(this.ErrorNotice);
 				}
-				writer.Write(ex.ToString());
+				_Error = ex.ToString();
 			}
 		}
 
