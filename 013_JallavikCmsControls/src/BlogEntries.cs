@@ -1083,7 +1083,7 @@ namespace Jallavik.Cms.Controls
             catch (Exception Ex)
             {
                 writer.Write(ErrorNotice);
-                writer.Write(Ex.ToString());
+                _Error = Ex.ToString();
             }
 		}
 
@@ -1169,13 +1169,13 @@ namespace Jallavik.Cms.Controls
                     NormalizeBaseArray(ref contents);
                     System.Text.StringBuilder xmlContents = new System.Text.StringBuilder();
                     xmlContents.Append("<Collection>");
+                    bool isnewday = true;
+                    DateTime dtnewday = DateTime.UtcNow;
+                    DateTime dtmodified;
+                    int i_currentday = 0;
                     for (int i = 0; i < contents.Length; i++)
                     {
                         #region find new days
-                        bool isnewday = true;
-                        DateTime dtnewday = DateTime.UtcNow;
-                        DateTime dtmodified;
-                        int i_currentday = 0;
 			
                         DateTime dt2 = EkFunctions.ConvertDateTimeUtcToClient(contents[i].DateCreated, CommonApi.Current.RequestInformationRef.UserTimeZone);
 
@@ -1196,6 +1196,7 @@ namespace Jallavik.Cms.Controls
                                 isnewday = false;
                             }
                         }
+                        i_currentday++;
                         #endregion
 
                         xmlContents.Append ("<Content>");
