@@ -327,9 +327,9 @@ namespace Jallavik.Cms.Controls
 		private string GetIdentifier(long BlogID, int LanguageID, Boolean Preview, int NumberRecent)
 		{
 			// Key example: blog 12, 5 posts, language 1033, not preview gives
-			// "BlogRecentPosts__12_5_1033_False". The date range is not in the key, so controls
-			// differing only by range share an entry.
-			return ("BlogRecentPosts__" + BlogID + "_" + NumberRecent + "_" + LanguageID + "_" + Preview);
+			// "BlogRecentPosts__12_5_1033_False_" followed by the date range. The date range is in
+			// the key, so controls differing only by range keep separate entries.
+			return ("BlogRecentPosts__" + BlogID + "_" + NumberRecent + "_" + LanguageID + "_" + Preview + "_" + _RangeType);
 		}
 
 		private void ReadCachedItem()
