@@ -136,7 +136,7 @@ namespace Jallavik.Cms.Controls
 				{
 					writer.Write (ErrorNotice);
 				}
-				writer.Write (ex.ToString());
+				_Error = ex.ToString ();
 			}
 		}
 
