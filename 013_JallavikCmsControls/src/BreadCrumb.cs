@@ -728,8 +728,8 @@ namespace Jallavik.Cms.Controls
                         sb.Append("<image src=\"" + NormalizeXml(item.IconPath) + "\" alt=\"" + NormalizeXml(item.IconAlt) + "\" />");
                     }
 
-                    // The last item is not linked unless LinkLastItem is set. It still gets an
-                    // anchor with no href, so the closing tag below always has a match.
+                    // The last item is not linked unless LinkLastItem is set. Outside display-only
+                    // mode it still gets an anchor with no href, so the closing tag below has a match.
                     if (currentPos == (BreadCrumbData.Count - 1) && !LinkLastItem)
                     {
                         // In the vertical style the separator comes before each item, rather than
@@ -746,7 +746,10 @@ namespace Jallavik.Cms.Controls
                                 tw.WriteEndTag("a");
                             }
                         }
-                        tw.WriteFullBeginTag("a");
+                        if (this.Mode != Modes.DisplayOnly)
+                        {
+                            tw.WriteFullBeginTag("a");
+                        }
                         // Titles are HTML-encoded here. The icon path and alt are written through
                         // WriteAttribute without encoding, and the separator is already encoded.
                         tw.Write(Jallavik.Cms.Common.EkFunctions.HtmlEncode(item.DisplayTitle));
