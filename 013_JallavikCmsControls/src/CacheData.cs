@@ -66,9 +66,9 @@ namespace Jallavik.Cms.Controls
 				totalPages = (int)Math.Floor(Convert.ToDouble(this.RecordsAffected) / Convert.ToDouble(pageSize));
 				if (RecordsAffected != (totalPages * pageSize))
 				{
-					// When there are fewer records than one page, floor gives 0 and no page is
-					// added, so 0 is returned, e.g. 5 records at 10 per page.
-					if (RecordsAffected > pageSize)
+					// When there are fewer records than one page, floor gives 0 and one page is
+					// added, so 1 is returned, e.g. 5 records at 10 per page.
+					if (RecordsAffected > (totalPages * pageSize))
 					{
 						totalPages++;
 					}
