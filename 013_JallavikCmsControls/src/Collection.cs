@@ -941,7 +941,7 @@ namespace Jallavik.Cms.Controls
                     + " function __LoadCollection" + this.ClientID + "(args,context){"
                     + "args=context+\"&\"+args;" + script + ";}");
 
-                    sb.Append("function OnCollectionItemShow(id,tag){__LoadTaxonomy(IAjax.getArguements(),'pagerequest=showcontent&__ecmid='+id+'&control=" + this.ClientID + "&__ecmdiv='+tag);}");
+                    sb.Append("function OnCollectionItemShow(id,tag){__LoadCollection" + this.ClientID + "(IAjax.getArguements(),'pagerequest=showcontent&__ecmid='+id+'&control=" + this.ClientID + "&__ecmdiv='+tag);}");
                     sb.Append("function OnCollectionBubble(id,width,event){__LoadCollection" + this.ClientID + "(IAjax.getArguements(),'pagerequest=bubble&__ecmid='+id+'&control=" + this.ClientID + "&bubblewidth='+width+'&X='+EBubble.EventX(event)+'&Y='+EBubble.EventY(event));} ");
                     sb.Append(" \n // --> \n  </script>");
 
