@@ -519,8 +519,7 @@ namespace Jallavik.Cms.Controls.Commerce.CartControl
                     newSavedCart.Id = cart.Id;
                     newSavedCart.LastUpdated = cart.DateModified.ToString();
                     newSavedCart.Name = cart.Name;
-                    // Each call recalculates coupons and replaces the cached bcd with that cart's
-                    // figures.
+                    // Each call recalculates coupons for that cart.
                     newSavedCart.Subtotal = this.GetCartSubtotal(cart);
                     returnValue.Add(newSavedCart);
                 }
@@ -557,11 +556,15 @@ namespace Jallavik.Cms.Controls.Commerce.CartControl
             //It is loaded!
 
             CouponApi myApi = new CouponApi();
-            // Also overwrites the bcd cache read by Coupons.
-            bcd = myApi.CalculateBasketCoupons(cart);
+            // For the loaded cart this also overwrites the bcd cache read by Coupons.
+            BasketCalculatorData cartBcd = myApi.CalculateBasketCoupons(cart);
+            if (cart == this._cart)
+            {
+                bcd = cartBcd;
+            }
 
             // BasketTotal is used so coupon discounts are reflected in the subtotal.
-            returnValue = this.FormatCurrency(bcd.BasketTotal);
+            returnValue = this.FormatCurrency(cartBcd.BasketTotal);
 
             return returnValue;
         }
