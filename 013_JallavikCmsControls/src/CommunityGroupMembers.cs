@@ -557,7 +557,7 @@ namespace Jallavik.Cms.Controls
 			catch (Exception e)
 			{
 				writer.Write(ErrorNotice);
-				writer.Write(e.ToString());
+				System.Diagnostics.Trace.TraceError(e.ToString());
 			}
 		}
 
