@@ -2200,17 +2200,17 @@ namespace Jallavik.Cms.Controls
                                     if (ca[j].ValueType == Jallavik.Cms.Common.EkEnumeration.CustomAttributeValueTypes.CheckBox)
                                     {
                                         sb.Append("<userPropertyName>");
-                                        sb.Append(ca[j].Name);
+                                        sb.Append(Jallavik.Cms.Common.EkFunctions.HtmlEncode(ca[j].Name));
                                         sb.Append("</userPropertyName>");
 
                                         sb.Append("<userPropertyValue>");
-                                        sb.Append(ca[j].Value);
+                                        sb.Append(Jallavik.Cms.Common.EkFunctions.HtmlEncode(Convert.ToString(ca[j].Value)));
                                         sb.Append("</userPropertyValue>");
                                     }
                                     else
                                     {
                                         sb.Append("<userPropertyName>");
-                                        sb.Append(ca[j].Name);
+                                        sb.Append(Jallavik.Cms.Common.EkFunctions.HtmlEncode(ca[j].Name));
                                         sb.Append("</userPropertyName>");
 
                                         sb.Append("<userPropertyValue>");
@@ -2221,7 +2221,7 @@ namespace Jallavik.Cms.Controls
                                             {
                                                 if (ca[j].Value.ToString().Length > 0)
                                                 {
-                                                    sb.Append(ca[j].Value.ToString());
+                                                    sb.Append(Jallavik.Cms.Common.EkFunctions.HtmlEncode(ca[j].Value.ToString()));
                                                 }
                                                 else
                                                 {
@@ -2230,7 +2230,7 @@ namespace Jallavik.Cms.Controls
                                             }
                                             else
                                             {
-                                                sb.Append(ca[j].Value.ToString());
+                                                sb.Append(Jallavik.Cms.Common.EkFunctions.HtmlEncode(ca[j].Value.ToString()));
                                             }
                                         }
                                         catch { }
