@@ -808,7 +808,8 @@ namespace Jallavik.Cms.Controls
 			}
 			catch (Exception ex)
 			{
-				this._parseControlError = "<div class=\"ParseControlException\" style=\"display:none\">" + ex.ToString() + "</div>";
+				this._Error = ex.ToString();
+				this._parseControlError = "<div class=\"ParseControlException\" style=\"display:none\"></div>";
 			}
 		}
 
@@ -855,7 +856,7 @@ namespace Jallavik.Cms.Controls
             catch(Exception ex)
             {
                 writer.Write(ErrorNotice);
-                writer.Write(ex.ToString());
+                this._Error = ex.ToString();
             }
                 
             
