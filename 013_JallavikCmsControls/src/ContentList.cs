@@ -598,7 +598,7 @@ namespace Jallavik.Cms.Controls
 							sbTemp.Append("<ID>" + _item2[i].Id + "</ID>");
 
 							sbTemp.Append("<Type>" + _item2[i].ContentType + "</Type>");
-							sbTemp.Append("<Title>" + _item2[i].Title + "</Title>");
+							sbTemp.Append("<Title>" + NormalizeXml(_item2[i].Title) + "</Title>");
 							sbTemp.Append("<QuickLink>" + _item2[i].QuickLink + "</QuickLink>");
 							if (Jallavik.Cms.Common.EkEnumeration.CMSContentType.Forms == _item2[i].ContentType || Jallavik.Cms.Common.EkEnumeration.CMSContentType.Archive_Forms == _item2[i].ContentType)
 							{
@@ -629,9 +629,9 @@ namespace Jallavik.Cms.Controls
 							sbTemp.Append("<ImageThumbnail>" + _item2[i].ImageThumbnail + "</ImageThumbnail>");
 							if (EkConstants.IsAssetContentType(Convert.ToInt64(_item2[i].ContentType), true))
 							{
-								// Only file paths are passed through NormalizeXml. The other
-								// fields are concatenated raw, so markup in them becomes part of
-								// the document or makes LoadXml throw.
+								// Title and file paths are passed through NormalizeXml. The
+								// teaser and html keep their markup as elements of the document,
+								// as in the other lists.
 								sbTemp.Append("<FilePath>" + NormalizeXml(_item2[i].AssetInfo.FileName) + "</FilePath>");
 							}
 							else
@@ -705,6 +705,14 @@ namespace Jallavik.Cms.Controls
             if (Dirty == true && CallBackCheck() == true || _ExecuteFillOnCallBack == true) {
 			_FillCount += 1;
 			Title = " ";
+            if (RunTime)
+            {
+                long dynamicId = GetContentParameter();
+                if (dynamicId > 0)
+                {
+                    DefaultContentID = dynamicId;
+                }
+            }
             CacheData clr = GetCache(GetIdentifier()) as CacheData;
 			if (RunTime == true && clr != null && clr.Data != null && Cache.Cacheable(false)) {
 				_item2 = clr.Data as Jallavik.Cms.Common.ContentBase[];
@@ -753,10 +761,11 @@ namespace Jallavik.Cms.Controls
 		private string GetIdentifier(){
 			if(string.IsNullOrEmpty(this._identifier)) {
 				// Built once per instance, from the XSLT hash, IDs, default ID, tag, flags,
-				// language and whether a user is logged in. For example, IDs "12,15", default 0,
-				// no tag, flags false and language 1033 give "listsummary_<hash>12_15_0" + "00" +
-				// "1033_0" for an anonymous visitor.
-				this._identifier = "listsummary_" + (EkFunctions.GetComputeHash(this.DisplayXslt)) + this.ContentIds.Replace(",", "_") + "_" + this.DefaultContentID.ToString() + MetaTag + this.GetIntFromBool(GetHtml) + this.GetIntFromBool(Random) + this.LanguageID + "_" + ((Connection.UserID() > 0) ? "1" : "0");
+				// language, whether a user is logged in, sort order, directions and markup file.
+				// For example, IDs "12,15", default 0, no tag, flags false and language 1033 give
+				// "listsummary_<hash>12_15_0" + "00" + "1033_0", followed by the sort and markup
+				// parts, for an anonymous visitor.
+				this._identifier = "listsummary_" + (EkFunctions.GetComputeHash(this.DisplayXslt)) + this.ContentIds.Replace(",", "_") + "_" + this.DefaultContentID.ToString() + MetaTag + this.GetIntFromBool(GetHtml) + this.GetIntFromBool(Random) + this.LanguageID + "_" + ((Connection.UserID() > 0) ? "1" : "0") + "_" + this.OrderBy.ToString() + "_" + this.OrderByDirection.ToString() + "_" + this.Direction.ToString() + "_" + this.MarkupLanguage;
             }
 			return this._identifier;
 		}
@@ -864,7 +873,7 @@ namespace Jallavik.Cms.Controls
 				catch(Exception Ex)
 				{
 					writer.Write(ErrorNotice);
-					writer.Write(Ex.ToString());
+					_Error = Ex.ToString();
 				}
 		}
 		#endregion
