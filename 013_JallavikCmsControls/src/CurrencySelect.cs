@@ -253,10 +253,9 @@ namespace Jallavik.Cms.Controls
             
             if (!Locked)
             {
-                // The script is registered under a single key per control type, and the page
-                // registers a key only once. With two selectors on a page, only the first one's
-                // function is emitted.
-                this.Page.ClientScript.RegisterClientScriptBlock(this.GetType(), "__EkCurrencySelectJS", this.GetCurrencySelectJS(), true);
+                // The script is registered under a key per control instance, so each selector on
+                // a page emits its own function.
+                this.Page.ClientScript.RegisterClientScriptBlock(this.GetType(), "__EkCurrencySelectJS_" + ClientID, this.GetCurrencySelectJS(), true);
                 if (RunTime && !this.Page.IsCallback)
                 {
                     base.AddCssLink(Stylesheet, API.Css.ManagedStyleSheet.CommerceCurrencySelect);
