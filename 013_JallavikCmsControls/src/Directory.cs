@@ -1171,11 +1171,11 @@ namespace Jallavik.Cms.Controls
                                     }
                                     if (_showcount)
                                     {
-                                        rowhtml += String.Format(hiddentags, this.ClientID, _taxonomydata.Taxonomy[i].TaxonomyId, path, name, " (" + _taxonomydata.Taxonomy[i].ItemCount + ")", _taxonomydata.Taxonomy[i].TemplateName.Replace("[$ManageCategoryLink]", ManageWorkspaceFolderToolbar(catname, _taxonomydata.Taxonomy[i].TaxonomyId)), _communityDocumentsObjcetType, GetCategoryUrl(_taxonomydata.Taxonomy[i].CategoryUrl));
+                                        rowhtml += String.Format(hiddentags, this.ClientID, _taxonomydata.Taxonomy[i].TaxonomyId, path, name, " (" + _taxonomydata.Taxonomy[i].ItemCount + ")", _taxonomydata.Taxonomy[i].TemplateName, _communityDocumentsObjcetType, GetCategoryUrl(_taxonomydata.Taxonomy[i].CategoryUrl)).Replace("[$ManageCategoryLink]", ManageWorkspaceFolderToolbar(catname, _taxonomydata.Taxonomy[i].TaxonomyId));
                                     }
                                     else
                                     {
-                                        rowhtml += String.Format(hiddentags, this.ClientID, _taxonomydata.Taxonomy[i].TaxonomyId, path, name, "", _taxonomydata.Taxonomy[i].TemplateName.Replace("[$ManageCategoryLink]", ManageWorkspaceFolderToolbar(catname, _taxonomydata.Taxonomy[i].TaxonomyId)), _communityDocumentsObjcetType, GetCategoryUrl(_taxonomydata.Taxonomy[i].CategoryUrl));
+                                        rowhtml += String.Format(hiddentags, this.ClientID, _taxonomydata.Taxonomy[i].TaxonomyId, path, name, "", _taxonomydata.Taxonomy[i].TemplateName, _communityDocumentsObjcetType, GetCategoryUrl(_taxonomydata.Taxonomy[i].CategoryUrl)).Replace("[$ManageCategoryLink]", ManageWorkspaceFolderToolbar(catname, _taxonomydata.Taxonomy[i].TaxonomyId));
                                     }
                                     iz += 1;
                                 }
@@ -1314,9 +1314,9 @@ namespace Jallavik.Cms.Controls
             }
 
             holder.Append("<table><tr><td align=\"center\">");
-            holder.Append("<input type=\"radio\" id=\"__ecmcatoption\" name=\"__ecmcatoption\" value=\"" + path + "\" " + dirSwitch + " />" + Connection.api.EkMsgRef.GetMessage("lbl the directory") + "<input type=\"radio\" id=\"__ecmcatoptionDir\" name=\"__ecmcatoption\" value=\"" + SearchPath + "\" " + catSwitch + " />" + Connection.api.EkMsgRef.GetMessage("lbl this Category"));
+            holder.Append("<input type=\"radio\" id=\"__ecmcatoption\" name=\"__ecmcatoption\" value=\"" + HttpUtility.HtmlAttributeEncode(path) + "\" " + dirSwitch + " />" + Connection.api.EkMsgRef.GetMessage("lbl the directory") + "<input type=\"radio\" id=\"__ecmcatoptionDir\" name=\"__ecmcatoption\" value=\"" + HttpUtility.HtmlAttributeEncode(SearchPath) + "\" " + catSwitch + " />" + Connection.api.EkMsgRef.GetMessage("lbl this Category"));
             holder.Append("</td></tr><tr><td>");
-            holder.Append(Connection.api.EkMsgRef.GetMessage(RES_ISRCH_BTN) + ": <input type=\"text\" id=\"__ecmcatsearchtxt\" name=\"__ecmcatsearchtxt\" onkeypress=\"return IAjax.ValidateTaxonomyKey(event,'" + ClientID + "');\" value=\"" + SearchText + "\"/><input type=\"button\" id=\"__ecmcatsearchbtn\" name=\"__ecmcatsearchbtn\" value=\"" + Connection.api.EkMsgRef.GetMessage(RES_ISRCH_BTN) + "\" onclick=\"__LoadTaxonomy(IAjax.getArguements(),'pagerequest=search&control=" + ClientID + "');\"/>");
+            holder.Append(Connection.api.EkMsgRef.GetMessage(RES_ISRCH_BTN) + ": <input type=\"text\" id=\"__ecmcatsearchtxt\" name=\"__ecmcatsearchtxt\" onkeypress=\"return IAjax.ValidateTaxonomyKey(event,'" + ClientID + "');\" value=\"" + HttpUtility.HtmlAttributeEncode(SearchText) + "\"/><input type=\"button\" id=\"__ecmcatsearchbtn\" name=\"__ecmcatsearchbtn\" value=\"" + Connection.api.EkMsgRef.GetMessage(RES_ISRCH_BTN) + "\" onclick=\"__LoadTaxonomy(IAjax.getArguements(),'pagerequest=search&control=" + ClientID + "');\"/>");
             holder.Append("</td></tr></table>");
             return holder.ToString();
         }
@@ -1417,7 +1417,7 @@ namespace Jallavik.Cms.Controls
                         {
                             if (currentKey != DynamicParameter && currentKey != "path" && currentKey != "__taxonomyshowall")
                             {
-                                removeSpecialParams = removeSpecialParams + currentKey + "=" + this.Page.Request.QueryString[currentKey] + "&";
+                                removeSpecialParams = removeSpecialParams + HttpUtility.UrlEncode(currentKey) + "=" + HttpUtility.UrlEncode(this.Page.Request.QueryString[currentKey]) + "&";
                             }
                         }
                     }
@@ -2593,7 +2593,7 @@ namespace Jallavik.Cms.Controls
                         ids.Append(this.ClientID + "_workspace_choice_" + _taxonomydata.FolderId + ",");
                         foreach (TaxonomyData data in _taxonomydata.Taxonomy)
                         {
-                            folderOpt = WorkspaceShareOption(ref parms, data.FolderId);
+                            folderOpt = (parms != null) ? WorkspaceShareOption(ref parms, data.FolderId) : 0;
                             holder.Append("<tr><td class=\"EkWksName\">" + data.Name + "</td>");
                             holder.Append("<td class=\"EkWksChoice\"><input type=\"radio\" value=\"1\" " + (folderOpt == 1 ? "checked" : string.Empty) + " name=\"" + this.ClientID + "_workspace_choice_" + data.FolderId + "\" id=\"" + this.ClientID + "_workspace_choice_" + data.FolderId + "1\"/></td>");
                             if (_communityDocumentsObjcetType != CommunityDocumentsObjectType.Group)
@@ -3158,7 +3158,7 @@ namespace Jallavik.Cms.Controls
             catch (Exception e)
             {
                 writer.Write(ErrorNotice);
-                writer.Write(e.ToString());
+                _Error = e.ToString();
             }
         }
         #region Reader
@@ -3799,7 +3799,7 @@ namespace Jallavik.Cms.Controls
                                         }
                                         else
                                         {
-                                            break;
+                                            continue;
                                         }
                                 }
                             }
