@@ -356,8 +356,7 @@ namespace Jallavik.Cms.Controls
                         return Jallavik.Cms.Common.EkFunctions.HtmlEncode(sRetVal);
                     }
 
-                    // When SearchParmXML is empty, m_SearchCol keeps whatever this editor instance
-                    // held from an earlier edit.
+                    // When SearchParmXML is empty, m_SearchCol starts out empty for this edit.
                     if (myEditor.SearchParmXML != string.Empty)
                     {
                         try
@@ -370,6 +369,10 @@ namespace Jallavik.Cms.Controls
                             // overwritten below with the encoded sRetVal before returning.
                             value = e.Message.ToString();
                         }
+                    }
+                    else
+                    {
+                        m_SearchCol = new System.Collections.Hashtable();
                     }
                     myExplorer.LoadXPaths(m_SearchCol);
                     if (myExplorer.ShowDialog() == DialogResult.OK)
@@ -386,10 +389,9 @@ namespace Jallavik.Cms.Controls
                                 // Empty entries from the dialog are left out of the output XML.
                                 if (g.Count > 0)
                                 {
-                                    // Attribute values are concatenated as they stand, so a quote
-                                    // or angle bracket inside a value ends up in the XML
-                                    // unescaped.
-                                    searchText.Append("<Param Id=\"" + g["ID"].ToString() + "\" XPath=\"" + g["XPath"].ToString() + "\" DataType=\"" + g["DataType"].ToString() + "\" SearchType=\"" + g["SearchType"].ToString() + "\" Value1=\"" + g["Value1"].ToString() + "\" Value2=\"" + g["Value2"].ToString() + "\" />");
+                                    // Attribute values are XML-escaped before being concatenated,
+                                    // so quotes or angle brackets inside a value stay well formed.
+                                    searchText.Append("<Param Id=\"" + System.Security.SecurityElement.Escape(g["ID"].ToString()) + "\" XPath=\"" + System.Security.SecurityElement.Escape(g["XPath"].ToString()) + "\" DataType=\"" + System.Security.SecurityElement.Escape(g["DataType"].ToString()) + "\" SearchType=\"" + System.Security.SecurityElement.Escape(g["SearchType"].ToString()) + "\" Value1=\"" + System.Security.SecurityElement.Escape(g["Value1"].ToString()) + "\" Value2=\"" + System.Security.SecurityElement.Escape(g["Value2"].ToString()) + "\" />");
                                 }
                             }
                             // An empty builder yields an empty string rather than an empty
