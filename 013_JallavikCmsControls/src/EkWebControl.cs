@@ -263,7 +263,7 @@ namespace Jallavik.Cms.Controls
 
                     if (param != null && 0 < param.Length)
                     {
-                        retUrl = retUrl + CommonData.EkFunctions.UrlEncode(Page.Request.RawUrl);
+                        retUrl = retUrl + q + redirectFromLoginKeyName + "=" + CommonData.EkFunctions.UrlEncode(Page.Request.RawUrl);
                     }
                 }
                 else
@@ -498,6 +498,10 @@ namespace Jallavik.Cms.Controls
                     if (separatorIndex > 0 && path.Length > separatorIndex + 1)
                     {
                         fileName = path.Substring(separatorIndex + 1);
+                    }
+                    else if (separatorIndex == -1)
+                    {
+                        fileName = path;
                     }
                     separatorIndex = fileName.LastIndexOf("\\");
                     if (separatorIndex > 0 && fileName.Length > separatorIndex + 1)
