@@ -559,9 +559,9 @@ namespace Jallavik.Cms.Controls
                 {
                     writer.Write (this.Wrap (this.Text));
                 }
-                else
+                else if (DesignTime)
                 {
-                    // When hidden, a fixed label is written in place of the trail.
+                    // When hidden, a fixed label is written in place of the trail in the designer only.
                     writer.Write ("Folder Breadcrumb");
                 }
                 if (bReload)
@@ -573,13 +573,12 @@ namespace Jallavik.Cms.Controls
             }
             catch (Exception ex)
             {
+                // The exception text is written only in the designer, after ErrorNotice.
                 if (DesignTime)
                 {
                     writer.Write (base.ErrorNotice);
+                    writer.Write (ex.ToString());
                 }
-                // The exception text is written in both design and run time; ErrorNotice precedes
-                // it only in the designer.
-                writer.Write (ex.ToString());
             }
         }
 
@@ -793,10 +792,10 @@ namespace Jallavik.Cms.Controls
                         sb.Append ("<folderid>" + node.FolderId.ToString() + "</folderid>");
                         sb.Append ("<language>" + node.Language.ToString() + "</language>");
                         sb.Append ("<order>" + node.Order.ToString() + "</order>");
-                        // Title and URL are concatenated unescaped, so markup characters in them
-                        // can make InnerXml throw; the error is caught and kept in _Error.
-                        sb.Append ("<title>" + node.Title + "</title>");
-                        sb.Append ("<url>" + node.Url + "</url>");
+                        // Title and URL are escaped so markup characters in them keep the XML well
+                        // formed; any error is caught and kept in _Error.
+                        sb.Append ("<title>" + System.Security.SecurityElement.Escape(node.Title) + "</title>");
+                        sb.Append ("<url>" + System.Security.SecurityElement.Escape(node.Url) + "</url>");
                         sb.Append ("</entry>");
                     }
                     sb.Append ("</FolderBreadcrumb>");
