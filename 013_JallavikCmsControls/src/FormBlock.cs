@@ -385,6 +385,11 @@ namespace Jallavik.Cms.Controls
                         // remove this querystring
                         qStr = qStr.Replace("&" + INPUTQUERY, "");
                     }
+                    // only a relative path on this site may be used as the post page
+                    if (!Uri.IsWellFormedUriString(_action, UriKind.Relative) || _action.StartsWith("//") || _action.StartsWith("/\\") || _action.StartsWith("\\"))
+                    {
+                        _action = string.Empty;
+                    }
                 }
                 if (_action == string.Empty)
                 {
