@@ -1110,8 +1110,9 @@ namespace Jallavik.Cms.Controls
 							{
 								for (int iLoop = 0; iLoop < emsg.FileAttachments.Length; iLoop++)
 								{
-									_DisplayText.Append("   	    <div id=\"ekfile_" + emsg.FileAttachments[iLoop].ID + "\" onMouseOver=\"doselect(this,'over','" + emsg.FileAttachments[iLoop].Filepath + "');\" onMouseOut=\"doselect(this,'out','" + emsg.FileAttachments[iLoop].Filepath + "');\" onClick=\"doselect(this,'toggle','" + emsg.FileAttachments[iLoop].Filepath + "');\">" + Environment.NewLine);
-									_DisplayText.Append("			        <img alt=\"Attachment\" src=\"" + Connection.api.AppImgPath + "doc.gif\" border=\"0\">&nbsp;" + emsg.FileAttachments[iLoop].Filename + " (" + emsg.FileAttachments[iLoop].FileSize + " bytes) <input type=\"hidden\" name=\"ek_attachedfile_id_" + emsg.FileAttachments[iLoop].ID + "\" id=\"ek_attachedfile_id_" + emsg.FileAttachments[iLoop].ID + "\" value=\"" + emsg.FileAttachments[iLoop].ID + "\" />" + Environment.NewLine);
+									string attachPath = EkFunctions.HtmlEncode(Jallavik.Cms.API.JS.Escape(emsg.FileAttachments[iLoop].Filepath));
+									_DisplayText.Append("   	    <div id=\"ekfile_" + emsg.FileAttachments[iLoop].ID + "\" onMouseOver=\"doselect(this,'over','" + attachPath + "');\" onMouseOut=\"doselect(this,'out','" + attachPath + "');\" onClick=\"doselect(this,'toggle','" + attachPath + "');\">" + Environment.NewLine);
+									_DisplayText.Append("			        <img alt=\"Attachment\" src=\"" + Connection.api.AppImgPath + "doc.gif\" border=\"0\">&nbsp;" + EkFunctions.HtmlEncode(emsg.FileAttachments[iLoop].Filename) + " (" + emsg.FileAttachments[iLoop].FileSize + " bytes) <input type=\"hidden\" name=\"ek_attachedfile_id_" + emsg.FileAttachments[iLoop].ID + "\" id=\"ek_attachedfile_id_" + emsg.FileAttachments[iLoop].ID + "\" value=\"" + emsg.FileAttachments[iLoop].ID + "\" />" + Environment.NewLine);
 									_DisplayText.Append("               </div>" + Environment.NewLine);
 								}
 							}
