@@ -238,7 +238,7 @@ namespace Jallavik.Cms.Controls
             {
                 string content = "";
                 writer.Write(ErrorNotice);
-                content = ex.ToString();
+                _Error = ex.ToString();
                 writer.Write(content);
             }
         }
