@@ -90,7 +90,7 @@ namespace Jallavik.Cms.Controls {
                                 if (_Board.Forums[0].Topics != null) {
                                     if (_Board.Forums[0].Topics[0] != null) {
                                         _DisplayText.Append("&#187;").Append(System.Environment.NewLine);
-                                        _DisplayText.Append("<a href=\"").Append(EkFunctions.HtmlEncode(_urlpath)).Append(getencodedurlstring(new string[] { _dynamicGroupParam, _dynamicForumParam, _dynamicThreadParam, "m", "u", "objectid", "objecttype", "page", "tellara", "pm", "topicstarter" }, new string[] { "posts", "", _Board.Forums[0].Topics[0].Id.ToString() }, _urlparams)).Append("\">" + _Board.Forums[0].Topics[0].Title + "</a>").Append(System.Environment.NewLine);
+                                        _DisplayText.Append("<a href=\"").Append(EkFunctions.HtmlEncode(_urlpath)).Append(getencodedurlstring(new string[] { _dynamicGroupParam, _dynamicForumParam, _dynamicThreadParam, "m", "u", "objectid", "objecttype", "page", "tellara", "pm", "topicstarter" }, new string[] { "posts", "", _Board.Forums[0].Topics[0].Id.ToString() }, _urlparams)).Append("\">" + EkFunctions.HtmlEncode(_Board.Forums[0].Topics[0].Title) + "</a>").Append(System.Environment.NewLine);
                                     }
                                 }
                             }
@@ -110,7 +110,7 @@ namespace Jallavik.Cms.Controls {
                 stext = HttpUtility.UrlDecode(stext); 
             }
             string[] AllowedTags = allowedhtml.Split(',');
-            RegexOptions options = RegexOptions.IgnoreCase;
+            RegexOptions options = RegexOptions.IgnoreCase | RegexOptions.Singleline;
             MatchCollection matches = System.Text.RegularExpressions.Regex.Matches(stext, "<.*?>", options);
             for (int i = matches.Count - 1; i >= 0; i--) {
                 if (matches[i].Length > 0) {
@@ -477,7 +477,7 @@ namespace Jallavik.Cms.Controls {
                     tax.TaxonomyCols = this.TaxonomyCols;
                     tax.MarkupLanguage = this.TaxonomyMarkupLanguage;
                     tax.ID = "EkForumCategoryView";
-                    TaxonomyBaseData[] directoryTaxonomy = BoardData.FolderTaxonomy;
+                    TaxonomyBaseData[] directoryTaxonomy = BoardData != null ? BoardData.FolderTaxonomy : null;
                     if (directoryTaxonomy != null && directoryTaxonomy.Length > 0) {
                         tax.TaxonomyId = directoryTaxonomy[0].TaxonomyId;
                     }
