@@ -94,6 +94,7 @@ namespace Jallavik.Cms.Controls
         private bool _seccache = false;
         private bool _canedit = false;
         private string _identifier = string.Empty;
+        private bool _skipcache = false;
         #region Public Properties
 
         [Bindable(true)]
@@ -476,7 +477,7 @@ namespace Jallavik.Cms.Controls
 
         private void ReadCacheItem()
         {
-            if (!Preview && _currentPage == 1)
+            if (!Preview && _currentPage == 1 && !_skipcache)
             {
                 try
                 {
@@ -510,7 +511,7 @@ namespace Jallavik.Cms.Controls
         {
             if (string.IsNullOrEmpty(_identifier))
             {
-                _identifier = "Friends_" + DisplayMode + "_" + LanguageID + "_ " + GetIntFromBool(Preview) + "_" + UserID + "_" + _MaxNumber + "_" + _nodeid;
+                _identifier = "Friends_" + DisplayMode + "_" + LanguageID + "_ " + GetIntFromBool(Preview) + "_" + UserID + "_" + _MaxNumber + "_" + _nodeid + "_" + GetIntFromBool(CanEdit());
             }
             return _identifier;
 
@@ -1066,7 +1067,8 @@ namespace Jallavik.Cms.Controls
                     string duplfolder = "";
                     if (!(Connection.BookmarkFolderExists(UserID, folderid, this.ClientID, itemlist, dirid, ref duplfolder)))
                     {
-                        Connection.MoveItems(UserID, this.ClientID, itemlist, dirid,"friends");
+                        if (CanEdit())
+                            Connection.MoveItems(UserID, this.ClientID, itemlist, dirid,"friends");
                     }
                     else
                     {
@@ -1080,7 +1082,8 @@ namespace Jallavik.Cms.Controls
                     {
                         this._showdirectory = (eDisplayMode)Enum.Parse(typeof(eDisplayMode), PostBackData["__sort"].ToString());
                     }
-                    Connection.ApproveFriends(UserID, this.ClientID, approveitemlist);
+                    if (CanEdit())
+                        Connection.ApproveFriends(UserID, this.ClientID, approveitemlist);
                     break;
                 case "updatefriends":
                     string itemDirlist = PostBackData["itemlist"];
@@ -1089,7 +1092,8 @@ namespace Jallavik.Cms.Controls
                         this._showdirectory = (eDisplayMode)Enum.Parse(typeof(eDisplayMode), PostBackData["__sort"].ToString());
                     }
                     this.hdnPageIndex = "<input type=\"hidden\" id=\"" + this.ClientID + "_pageindex\" value=\"" + pageindex + "\">";
-                    Connection.RemovePersonalFolderItems(UserID, folderid, this.ClientID, itemDirlist, "updatefriends");
+                    if (CanEdit())
+                        Connection.RemovePersonalFolderItems(UserID, folderid, this.ClientID, itemDirlist, "updatefriends");
                     this._nodeid = folderid;
                     break;
                 case "removeitems":
@@ -1098,6 +1102,7 @@ namespace Jallavik.Cms.Controls
                     {
                         this._showdirectory = (eDisplayMode)Enum.Parse(typeof(eDisplayMode), PostBackData["__sort"].ToString());
                     }
+                    if (CanEdit())
                     switch (_showdirectory)
                     {
                         case eDisplayMode.Pending:
@@ -1143,7 +1148,8 @@ namespace Jallavik.Cms.Controls
                 case "removefolder":
                     string rFolderItemlist = PostBackData["_itemlist"];
                     this._showdirectory = eDisplayMode.Directory;
-                    Connection.RemovePersonalFolderItems(UserID, folderid, this.ClientID, rFolderItemlist, "friends");
+                    if (CanEdit())
+                        Connection.RemovePersonalFolderItems(UserID, folderid, this.ClientID, rFolderItemlist, "friends");
                     this._nodeid = folderid;
                     break;
                 default:
@@ -1157,8 +1163,9 @@ namespace Jallavik.Cms.Controls
                     break;
             }
 
+            _skipcache = true;
             Fill();
-            if (_Friends.Length < 1)
+            if (_Friends != null && _Friends.Length < 1)
             {
                 eventArgs = eventArgs.Replace("__ecmcurrentpage=" + Convert.ToString(_currentPage), "__ecmcurrentpage=" + Convert.ToString(_currentPage - 1));
                 PostBackData = System.Web.HttpUtility.ParseQueryString(eventArgs);
