@@ -1543,7 +1543,7 @@ namespace Jallavik.Cms.Controls
                         {
                             ContentAPI objAPI = new ContentAPI();
                             objAPI.ContentLanguage = idLanguage;
-                            ContentEditData objContentData = SiteConnection.api.EkContentRef.GetContentForEditing(idContent);
+                            ContentEditData objContentData = objAPI.EkContentRef.GetContentForEditing(idContent);
                             int iContentType                = -1;
                             if (null != objContentData)
                             {
