@@ -58,7 +58,7 @@ namespace Jallavik.Cms.Controls
 
         /// <summary>
         /// Editing needs run time and the document licence. An existing image needs edit permission
-        /// on the content. Without one, add permission is checked, also against ImageID.
+        /// on the content. Without one, add permission is checked against FolderID.
         /// </summary>
         private bool UserCanOperate()
         {
@@ -72,7 +72,7 @@ namespace Jallavik.Cms.Controls
                     }
                     else
                     {
-                        return this.Connection.contentapi.EkContentRef.IsAllowed(this.ImageID, this.Language, "Folder", "add", this.Connection.contentapi.RequestInformationRef.CallerId);
+                        return this.Connection.contentapi.EkContentRef.IsAllowed(this.FolderID, this.Language, "Folder", "add", this.Connection.contentapi.RequestInformationRef.CallerId);
                     }
                 }
                 else
@@ -561,8 +561,8 @@ namespace Jallavik.Cms.Controls
                 if (DesignTime)
                 {
                     writer.Write(this.ErrorNotice);
+                    writer.Write(ex.ToString());
                 }
-                writer.Write(ex.ToString());
             }
         }
 
