@@ -876,7 +876,8 @@ namespace Jallavik.Cms.Controls
                             myFriendsApi = new Jallavik.Cms.Community.FriendsAPI();
                             try
                             {
-                                nonuserMessageId = userMessageId;
+                                userMessageId = _friendMessageId;
+                                nonuserMessageId = _inviteMessageId;
                                 requestData.UserMessageId = userMessageId;
                                 requestData.NonuserMessageId = nonuserMessageId;
                                 requestData.OptionalText = sMessage;
