@@ -345,6 +345,7 @@ namespace Jallavik.Cms.Controls
                     Collection collection = new Collection();
                     collection.ID = this.ID + "_col";
                     collection.Page = this.Page;
+                    collection.DefaultCollectionID = DefaultCollectionID;
                     webparts.Add(description.ID, collection);
                 }
                 if (EnableBlogControl)
@@ -354,6 +355,7 @@ namespace Jallavik.Cms.Controls
                     Blog blog = new Blog();
                     blog.ID = this.ID + "_BlogID";
                     blog.Page = this.Page;
+                    blog.BlogID = BlogID;
                     webparts.Add(description.ID, blog);
                 }
                 if (EnableFormBlockControl)
