@@ -353,9 +353,15 @@ namespace Jallavik.Cms.Controls
         public bool IsValid(int LanguageID)
         {
             // IDArray holds whatever the source returned (strings at design time, possibly boxed
-            // ints at run time), and Contains compares with Equals, so an int only matches boxed
-            // ints.
-            return IDArray.Contains(LanguageID);
+            // ints at run time), so each entry is converted to an int before comparing.
+            foreach (object id in IDArray)
+            {
+                if (Convert.ToInt32(id.ToString().Trim()) == LanguageID)
+                {
+                    return true;
+                }
+            }
+            return false;
         }
         public bool IsValid(string Language)
         {
