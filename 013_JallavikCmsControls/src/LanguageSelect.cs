@@ -110,10 +110,13 @@ namespace Jallavik.Cms.Controls
                 if (DesignTime)
                 {
                     writer.Write(ErrorNotice);
+                    // The full exception text is written into the page only at design time.
+                    writer.Write(ex.ToString());
                 }
-                // The full exception text is always written into the page, both at design time and
-                // at run time.
-                writer.Write(ex.ToString());
+                else
+                {
+                    _Error = ex.ToString();
+                }
             }
         }
 
