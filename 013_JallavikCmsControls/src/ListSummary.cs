@@ -590,10 +590,10 @@ namespace Jallavik.Cms.Controls
 
             TeasersRequestRef.OrderByDirection = OrderByDirection;
 
-            // The request is ascending if either the current OrderByDirection or the obsolete
-            // Direction says ascending. Descending therefore needs both set to descending, and the
+            // The request is ascending only if both the current OrderByDirection and the obsolete
+            // Direction say ascending. Descending therefore needs either set to descending, and the
             // assignment two lines above is always overwritten.
-            if (this.OrderByDirection == EkEnumeration.OrderByDirection.Ascending || Direction == CmsWebService.OrderByDirection.Ascending)
+            if (this.OrderByDirection == EkEnumeration.OrderByDirection.Ascending && Direction == CmsWebService.OrderByDirection.Ascending)
             {
                 TeasersRequestRef.OrderByDirection = EkEnumeration.OrderByDirection.Ascending;
             }
@@ -1084,7 +1084,7 @@ namespace Jallavik.Cms.Controls
                     // Only page 1 of a non-preview run with no private items is cached, so a
                     // cached copy never holds content that only some users may see.
                     if (RunTime && false == Preview && _currentPage == 1 && _privateExists == false
-                        && _Item2 != null && Cache.Cacheable() == true)
+                        && _Item2 != null && Cache.Cacheable() == true && GetContentParameter() == 0)
                     {
                         // The XML document is built before caching so later hits can restore _Doc
                         // without another fetch.
@@ -1275,7 +1275,7 @@ namespace Jallavik.Cms.Controls
             catch (Exception ex)
             {
                 writer.Write(ErrorNotice);
-                writer.Write(ex.ToString());	
+                _Error = ex.ToString();
             }
         }
 
