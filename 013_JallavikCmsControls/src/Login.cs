@@ -179,11 +179,13 @@ namespace Jallavik.Cms.Controls
             }
             catch (System.Exception ex)
             {
+                // The error notice and the exception text are written to the page only at design
+                // time.
                 if (this.DesignTime)
+                {
                     writer.Write(this.ErrorNotice);
-                // The exception text is written to the page in every mode; only the error notice
-                // before it is limited to design time.
-                writer.Write(ex.ToString() );
+                    writer.Write(ex.ToString() );
+                }
             }
         }
         #endregion
