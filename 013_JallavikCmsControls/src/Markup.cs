@@ -141,9 +141,9 @@ namespace Jallavik.Cms.Controls
             {
                 markupdata.BubbleFormat = GetUrlParam(markupdata.BubbleFormat, HttpParam);
                 markupdata.ContentFormat = GetUrlParam(markupdata.ContentFormat, HttpParam);
-                // View is null when the template had no <ekoutput> blocks, and this loop would
-                // then throw.
-                for (int i = 0; i < markupdata.View.Length; i++)
+                // View is null when the template had no <ekoutput> blocks, and this loop is then
+                // skipped.
+                for (int i = 0; markupdata.View != null && i < markupdata.View.Length; i++)
                 {
                     markupdata.View[i].Repeater = GetUrlParam(markupdata.View[i].Repeater, HttpParam);
                     markupdata.View[i].OuterHtml = GetUrlParam(markupdata.View[i].OuterHtml, HttpParam);
@@ -214,11 +214,10 @@ namespace Jallavik.Cms.Controls
                 }
                 // The query value is HTML-encoded before it goes into the markup. A missing key
                 // becomes an empty string, not null.
-                html = html.Replace(lookupkey, System.Web.HttpUtility.HtmlEncode(ReadQueryString(try_html, HttpParam)));
-                // This recursion ends because each pass removes the token it found. If a token has
-                // no closing "]", lookupkey runs to the end of the text and still matches, so that
-                // pass removes it too.
-                html = GetUrlParam(html, HttpParam);
+                // This recursion ends because each pass continues only with the text after the
+                // token it found, so inserted values are not parsed again. If a token has no
+                // closing "]", lookupkey runs to the end of the text, so that pass consumes it too.
+                html = html.Substring(0, index) + System.Web.HttpUtility.HtmlEncode(ReadQueryString(try_html, HttpParam)) + GetUrlParam(html.Substring(index + lookupkey.Length), HttpParam);
             }
             return html;
         }
