@@ -29,10 +29,10 @@ namespace Jallavik.Cms.Controls
 		private string _identifier = "";
 
 		/// <summary>
-		/// Static, so the flag is shared by every Menu in the process; each constructor clears it,
-		/// and the first tree-menu render after that sets it again.
+		/// Held per instance, so concurrent requests never share it; the constructor clears it,
+		/// and the first tree-menu render of this instance sets it.
 		/// </summary>
-		private static bool s_bRenderedInclude = false;
+		private bool s_bRenderedInclude = false;
 
 		protected Jallavik.Cms.UI.CommonUI.ApiSupport.MenuDataResult m_menuData = null;
 
@@ -860,9 +860,9 @@ namespace Jallavik.Cms.Controls
 				// assumed to define that function.
 				jsInclude = "\n<script src=\"" + AppPath + "java/cmsmenuapi.js\" type=\"text/javascript\"></script>\n";
 
-				// The include is emitted only while the shared flag is clear. Later tree menus
-				// rendered before another Menu is constructed get an empty string and rely on the
-				// script already on the page.
+				// The include is emitted only while this instance's flag is clear. Later renders
+				// of the same instance get an empty string and rely on the script already on the
+				// page.
 				if (!s_bRenderedInclude)
 				{
 					s_bRenderedInclude = true;
@@ -1036,8 +1036,9 @@ namespace Jallavik.Cms.Controls
 				if (DesignTime)
 				{
 					writer.Write(ErrorNotice);
+					writer.Write(e.ToString());
 				}
-				writer.Write(e.ToString());
+				_Error = e.ToString();
 			}
 		}
 		#endregion
