@@ -621,7 +621,7 @@ namespace Jallavik.Cms.Controls
         /// <returns>string: Identifier</returns>
         private string GetIdentifier()
         {
-            return "messageboard_" + this.DefaultObjectID + "_" + this.LanguageID;
+            return "messageboard_" + this.ObjectType + "_" + this.ObjectID + "_" + this.LanguageID;
         }
 
         /// <summary>
@@ -1180,7 +1180,7 @@ namespace Jallavik.Cms.Controls
                             }
                             _repeatertext = this._DisplayText.ToString();
                             this._DisplayText.Length = 0;
-                            this._DisplayText.Append(String.Format(this._markupdata.View[0].OuterHtml.Replace("[$ekrepeat]", _repeatertext.Replace("{", "{{").Replace("}", "}}")), "", "", "", "", "", "", "", "", "", "", "", AddComment(), this._Page.TotalRecords.ToString()));
+                            this._DisplayText.Append(String.Format(this._markupdata.View[0].OuterHtml.Replace("[$ekrepeat]", _repeatertext.Replace("{", "{{").Replace("}", "}}")), "", "", "", "", "", "", "", "", "", "", "", AddComment(), (this._Page != null ? this._Page.TotalRecords : this._MessageBoard.Length).ToString()));
                             this.Text = this._DisplayText.ToString();
                         }
                         else
@@ -1653,6 +1653,7 @@ namespace Jallavik.Cms.Controls
             {
                 this.username = item.DisplayName;
             }
+            this.username = HttpUtility.HtmlEncode(this.username);
             _buffer.AppendLine("<span class=\"username\">");
             if (TemplateUserProfile != null && TemplateUserProfile.Length > 0)
             {
@@ -1686,14 +1687,14 @@ namespace Jallavik.Cms.Controls
             this.CommentForReply = HttpUtility.HtmlEncode(item.MessageText).Replace("\n", "<br />").Replace("\r", "");
             this.CommentForReply = Jallavik.Cms.API.JS.EscapeAndEncode(this.CommentForReply);
 
-            string messageHtml = ConvertURLs(HttpUtility.HtmlEncode(item.MessageText));
+            string messageHtml = HttpUtility.HtmlEncode(item.MessageText);
             if (messageHtml.Length > ShowMaxCharacter && ShowMaxCharacter > 0)
             {
-                _buffer.AppendLine(this.makeMoreLink(messageHtml, ShowMaxCharacter));
+                _buffer.AppendLine(ConvertURLs(this.makeMoreLink(messageHtml, ShowMaxCharacter).Replace("<br />", "<br />\n")));
             }
             else
             {
-                _buffer.AppendLine(messageHtml.Replace("\n", "<br />").Replace("\r", ""));
+                _buffer.AppendLine(ConvertURLs(messageHtml).Replace("\n", "<br />").Replace("\r", ""));
 
             }
             _buffer.AppendLine("</p>");
