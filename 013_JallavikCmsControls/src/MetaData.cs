@@ -572,8 +572,17 @@ namespace Jallavik.Cms.Controls
                 long ItemList = Convert.ToInt64(arrItemList[i].Replace("]", "").Split(';')[0]);
                 contentItem = contentManager.GetItem(ItemList, true);
                 // The teaser is wrapped in a root element so HTML fragments with several top-level
-                // nodes load as one XML document; malformed teaser markup throws here.
-                xmlItem.LoadXml("<root>" + contentItem.Teaser + "</root>");
+                // nodes load as one XML document; markup that is not well-formed XML falls back to
+                // the teaser text with tags removed and entities decoded.
+                try
+                {
+                    xmlItem.LoadXml("<root>" + contentItem.Teaser + "</root>");
+                }
+                catch (XmlException)
+                {
+                    xmlItem.LoadXml("<root></root>");
+                    xmlItem.DocumentElement.InnerText = HttpUtility.HtmlDecode(System.Text.RegularExpressions.Regex.Replace("" + contentItem.Teaser, "<[^>]*>", " "));
+                }
                 System.Globalization.DateTimeFormatInfo dtFormat = new System.Globalization.DateTimeFormatInfo();
                 // The "d" format below therefore renders the modified date as year-month-day, e.g.
                 // 2015-03-09, whatever the culture.
@@ -646,11 +655,11 @@ namespace Jallavik.Cms.Controls
 
         /// <summary>
         /// Cache key combines the item list and language, e.g. "[12]" in language 1033 gives
-        /// "metadata_[12]_1033"; the dynamic query-string ID is not part of it.
+        /// "metadata_[12]_1033"; the dynamic query-string ID is part of the item list.
         /// </summary>
         private string GetIdentifier()
         {
-            return (("metadata_" + this.DefaultItemList + "_" + this.LanguageID));
+            return (("metadata_" + this.ItemList + "_" + this.LanguageID));
         }
 
         protected override bool IsCached()
