@@ -1203,9 +1203,9 @@ namespace Jallavik.Cms.Controls
                 string s = string.Empty;
                 try
                 {
-                    // Prebuilt display text is used only when a template was loaded. Markup and
-                    // XSLT output go through the default path.
-                    if (_DisplayText != null && _DisplayText.ToString().Length > 0 && _metalistTemplate.Length > 0)
+                    // Prebuilt display text is used only when a template or markup file was
+                    // loaded. XSLT output goes through the default path.
+                    if (_DisplayText != null && _DisplayText.ToString().Length > 0 && (_metalistTemplate.Length > 0 || MarkupLanguage.Length > 0))
                     {
                         Text = _DisplayText.ToString();
                         s = Text;
