@@ -1659,7 +1659,14 @@ namespace Jallavik.Cms.Controls
                                     }
                                     else
                                     {
-                                        _address.Update(_addressData_shipping);
+                                        if (_addressData_shipping.Id > 0)
+                                        {
+                                            _address.Update(_addressData_shipping);
+                                        }
+                                        else
+                                        {
+                                            _address.Add(_addressData_shipping, _customerData.Id);
+                                        }
                                         _customerData.ShippingAddressId = _addressData_shipping.Id;
                                     }
                                 }
