@@ -359,10 +359,9 @@ namespace Jallavik.Cms.Controls.Personalization
                     break;
             }
 
-            // The ClientID is saved here. The Get method turns '_' back into '$' to rebuild the
-            // posted name. For example, "ctl00_x" becomes "ctl00$x". Ids that themselves contain
-            // '_' would be changed as well.
-            this.ViewState.Add(DisplayValue, EditorDisplayType.ClientID);
+            // The UniqueID is saved here. It is the posted name, so the Get method uses it as the
+            // form key directly.
+            this.ViewState.Add(DisplayValue, EditorDisplayType.UniqueID);
 
         }
 
@@ -402,8 +401,8 @@ namespace Jallavik.Cms.Controls.Personalization
                     break;
             }
 
-            // Read back through GetCalendarDisplayValue with the same '_' to '$' rewrite.
-            this.ViewState.Add(CalendarDisplayValue, EditorDisplayType.ClientID);
+            // Read back through GetCalendarDisplayValue using the saved UniqueID as the form key.
+            this.ViewState.Add(CalendarDisplayValue, EditorDisplayType.UniqueID);
 
         }
 
@@ -420,11 +419,11 @@ namespace Jallavik.Cms.Controls.Personalization
 
         private string GetDisplayValue()
         {
-            return (Page.Request.Form[ViewState[DisplayValue].ToString().Replace("_", "$")].ToString());
+            return (Page.Request.Form[ViewState[DisplayValue].ToString()].ToString());
         }
         private string GetCalendarDisplayValue()
         {
-            return (Page.Request.Form[ViewState[CalendarDisplayValue].ToString().Replace("_", "$")].ToString());
+            return (Page.Request.Form[ViewState[CalendarDisplayValue].ToString()].ToString());
         }
 
         /// <summary>
