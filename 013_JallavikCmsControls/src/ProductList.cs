@@ -573,7 +573,8 @@ namespace Jallavik.Cms.Controls
                 // later property changes are not seen by GetIdentifier.
                 _identifier = "Productlist_" + EkFunctions.GetComputeHash(DisplayXslt) + "_" +
                     this.SourceId + "_" + this.SourceType + "_" + SortMode + "_" + _pagingInfo.CurrentPage + "_" +
-                    GetIntFromBool(this.Recursive) + "_" + PageSize + "_" + LanguageID + "_" + _pagingInfo.TotalRecords + "_" + (this.Connection.UserID() > 0 ? "1" : "0");
+                    GetIntFromBool(this.Recursive) + "_" + PageSize + "_" + LanguageID + "_" + _pagingInfo.TotalRecords + "_" + (this.Connection.UserID() > 0 ? "1" : "0") + "_" +
+                    EkFunctions.GetComputeHash(this.IdList);
             }
 
             return _identifier;
@@ -1236,7 +1237,7 @@ namespace Jallavik.Cms.Controls
                 sb.Append("  else{" + System.Environment.NewLine);
                 // Polls every 50 ms until the client library script has loaded, then registers the
                 // setup on its load event.
-                sb.Append("    setTimeout('Initialize_Jallavik_Ecommerce_ProductListClass_" + this.ClientID + "', 50);" + System.Environment.NewLine);
+                sb.Append("    setTimeout('Initialize_Jallavik_Ecommerce_ProductListClass_" + this.ClientID + "()', 50);" + System.Environment.NewLine);
                 sb.Append("  }" + System.Environment.NewLine);
                 sb.Append("}" + System.Environment.NewLine + System.Environment.NewLine);
                 sb.Append("         Initialize_Jallavik_Ecommerce_ProductListClass_" + this.ClientID + "();" + System.Environment.NewLine);
