@@ -684,7 +684,7 @@ namespace Jallavik.Cms.Controls
                             outputXml.Append("<title>").Append(_recommendations[ctr].Title).Append("</title>");
                             outputXml.Append("<type>").Append(_recommendations[ctr].Type).Append("</type>");
                             outputXml.Append("<typeName>").Append(Enum.GetName(typeof(Jallavik.Cms.Common.EkEnumeration.RecommendationType), _recommendations[ctr].Type)).Append("</typeName>");
-                            outputXml.Append("<productLink>").Append(GetProductLink(_recommendations[ctr].Quicklink, _recommendations[ctr].EntryId.ToString())).Append("</productLink>");
+                            outputXml.Append("<productLink>").Append(EkFunctions.HtmlEncode(GetProductLink(_recommendations[ctr].Quicklink, _recommendations[ctr].EntryId.ToString()))).Append("</productLink>");
                             // Bundles always get an empty addToCartLink element. Other items get a
                             // link only when TemplateCart is set.
                             if (_recommendations[ctr].EntryType != Cms.Common.EkEnumeration.CatalogEntryType.Bundle)
