@@ -315,7 +315,7 @@ namespace Jallavik.Cms.Controls
                       _encodedTitle));
                     _DisplayText.Append(String.Format(_rssTemplate,
                       "Teaser",
-                      this._Item2[i].Description));
+                      EkFunctions.HtmlEncode(this._Item2[i].Description)));
                     _DisplayText.Append(String.Format(_rssTemplate,
                       "QuickLink",
                       EkFunctions.HtmlEncode(this._Item2[i].Link)));
@@ -329,7 +329,7 @@ namespace Jallavik.Cms.Controls
                   _DisplayText.Append(String.Format(
                    _rssTemplate,
                     strLink,
-                    this._Item2[i].Description, ""));
+                    EkFunctions.HtmlEncode(this._Item2[i].Description), ""));
                 }
               }
 
