@@ -354,8 +354,8 @@ namespace Jallavik.Cms.Controls
                 if (DesignTime)
                 {
                     writer.Write(base.ErrorNotice);
+                    writer.Write(ex.ToString());
                 }
-                writer.Write(ex.ToString());
             }
         }
 
@@ -390,10 +390,9 @@ namespace Jallavik.Cms.Controls
         /// <returns></returns>
         string GetIdentifier(long folderId, int languageId, bool preview)
         {
-            // The key joins the parts with no separator, so folder 1 with language 23 and folder
-            // 12 with language 3 give the same key. Level and flat settings are not part of the
-            // key.
-            return ("sitemap_" + folderId + (languageId) + GetIntFromBool(preview));
+            // The key separates the parts with underscores and includes the flat setting. Level
+            // settings are not part of the key.
+            return ("sitemap_" + folderId + "_" + (languageId) + "_" + GetIntFromBool(preview) + "_" + GetIntFromBool(this.bFlatTopLevel));
         }
         #endregion
 
