@@ -555,9 +555,11 @@ namespace Jallavik.Cms.Controls
 
             // IsCached sets _identifier as a side effect. The PutCache calls below depend on that,
             // so IsCached must be evaluated before them.
+            bool itemsFromCache = false;
             if (RunTime && IsCached() && Cache.Cacheable(false))
             {
                 _Items = (Jallavik.Cms.SocialBarItem[])Cache.GetCache(_identifier);
+                itemsFromCache = (_Items != null);
             }
             // While designing, a dirty control always rebuilds, even when items are already
             // loaded, so property edits show at once.
@@ -635,11 +637,11 @@ namespace Jallavik.Cms.Controls
                         string _pagetitle = string.Empty;
                         if (ObjectID > 0)
                         {
-                            // When ObjectID is positive, cdata is used without a null check, so a
-                            // missing content item throws here.
+                            // When ObjectID is positive, a missing content item leaves the title
+                            // empty.
                             ContentBase cdata = Connection.GetContentByID(ObjectID);
-                            _pagetitle = cdata.Title;
-                            if (!String.IsNullOrEmpty(cdata.QuickLink))
+                            _pagetitle = (cdata != null) ? cdata.Title : string.Empty;
+                            if (cdata != null && !String.IsNullOrEmpty(cdata.QuickLink))
                             {
                                 // A quick link replaces the page URL with scheme, host and quick
                                 // link. The port and site path added above are dropped.
@@ -650,7 +652,7 @@ namespace Jallavik.Cms.Controls
                                 _pagetitle = Jallavik.Cms.Common.EkFunctions.HtmlDecode(_pagetitle);
                                 _Title = _pagetitle;
                             }
-                            else
+                            else if (cdata != null)
                             {
                                 _pagetitle = Connection.GetContentTitle(ObjectID);
                                 if (_pagetitle.Length > 0)
@@ -733,10 +735,9 @@ namespace Jallavik.Cms.Controls
                         case "groupinvite":
                             if ((_ObjectType == CMSSocialBarTypes.CommunityGroup) && (isGroupAdmin))
                             {
-                                // The querystring ampersands are already written as "&amp;"
-                                // because NavURL is later inserted into HTML. The HtmlEncode pass
-                                // below will encode them again.
-                                item = new Jallavik.Cms.Common.SocialBarItems.InviteLink(_currentURL, _Title, _appPath + "Community/GroupInvite.aspx?groupid=" + ObjectID.ToString() + "&amp;EkTB_iframe=true&amp;height=500&amp;width=500&amp;modal=true", "ek_thickbox", _appimgpath + "bookmarks/", ObjectID, ObjectType, _strings);
+                                // The querystring uses plain ampersands; the HtmlEncode pass
+                                // below encodes NavURL before it is inserted into HTML.
+                                item = new Jallavik.Cms.Common.SocialBarItems.InviteLink(_currentURL, _Title, _appPath + "Community/GroupInvite.aspx?groupid=" + ObjectID.ToString() + "&EkTB_iframe=true&height=500&width=500&modal=true", "ek_thickbox", _appimgpath + "bookmarks/", ObjectID, ObjectType, _strings);
                             }
                             break;
                         case "email":
@@ -785,15 +786,14 @@ namespace Jallavik.Cms.Controls
                 }
                 //make an array
                 this._Items = rtn.ToArray();
-                // TeasersRequest is a new object created in this method, so PrivateExists reflects
-                // only its defaults. The per-user cache check relies on the "_p" value stored from
-                // it.
+                // Only items built for anonymous visitors are cached. The "_p" value is stored as
+                // true so logged-in visitors never reuse them.
                 if (RunTime && _Items != null && Cache.Cacheable(false) && !Preview)
                 {
-                    if (Connection.UserID() == 0 || (Connection.UserID() > 0 && !(TeasersRequest.PrivateExists)))
+                    if (Connection.UserID() == 0)
                     {
                         Cache.PutCache(_identifier, _Items, CacheInterval);
-                        Cache.PutCache(_identifier + "_p", TeasersRequest.PrivateExists, CacheInterval);
+                        Cache.PutCache(_identifier + "_p", true, CacheInterval);
                     }
                 }
             }
@@ -833,11 +833,11 @@ namespace Jallavik.Cms.Controls
                 }
             }
             #region HtmlEncode
-            // Items are encoded in place. Cached arrays hold the same objects, so a later cache
-            // hit re-encodes already encoded text on each render.
+            // Items are encoded in place. Cached arrays hold the same objects, so items read
+            // from the cache are not encoded again.
             try
             {
-                for (int i = 0; i < _Items.Length; i++)
+                for (int i = 0; !itemsFromCache && i < _Items.Length; i++)
                 {
                     SocialBarItem si = _Items[i];
                     si.Text = Jallavik.Cms.Common.EkFunctions.HtmlEncode(si.Text);
@@ -1239,7 +1239,7 @@ namespace Jallavik.Cms.Controls
             catch (Exception ex)
             {
                 writer.Write(ErrorNotice);
-                writer.Write(ex.ToString());
+                _Error = ex.ToString();
             }
         }
 
