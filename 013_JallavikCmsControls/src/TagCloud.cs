@@ -522,7 +522,7 @@ namespace Jallavik.Cms.Controls
             catch (Exception ex)
             {
                 writer.Write(ErrorNotice);
-                writer.Write(ex.ToString());
+                _Error = ex.ToString();
             }
         }
 
