@@ -631,13 +631,17 @@ namespace Jallavik.Cms.Controls
             }
             catch (Exception error)
             {
-                // Errors are written into the page instead of thrown; at design time the error
-                // notice comes first.
+                // At design time errors are written into the page after the error notice;
+                // otherwise they are rethrown.
                 if (DesignTime)
                 {
                     writer.Write(ErrorNotice);
+                    writer.Write(error.ToString());
                 }
-                writer.Write(error.ToString());
+                else
+                {
+                    throw;
+                }
             }
         }
 
