@@ -2506,7 +2506,7 @@ namespace Jallavik.Cms.Controls
                 }
                 _DisplayText.Append("</li>");
             }
-            if (_bTeaser)
+            else if (_bTeaser)
             {
                 if ((int)ContentType.Discussion == nContentType || (int)ContentType.BlogComment == nContentType)
                 {
@@ -3643,7 +3643,7 @@ namespace Jallavik.Cms.Controls
             _searchFor = SearchFor.ToString().ToLower();
             resultcount = DoSearch(searchReqData);
             if (ShowCategories == true && ShowSearchBoxAlways == true)
-                result = result + "<script type=\"text/javascript\" defer=\"true\">if (typeof(EkSearch)!='undefined') EkSearch.loadTaxonomy('" + _categoryXml + "','control=" + ResultTagId + "&__ecmcurrentpage=1'); </script>";
+                result = result + "<script type=\"text/javascript\" defer=\"true\">if (typeof(EkSearch)!='undefined') EkSearch.loadTaxonomy('" + _categoryXml.Replace("'", "\\'") + "','control=" + ResultTagId + "&__ecmcurrentpage=1'); </script>";
 
             if (resultcount > 0 && curPageSize > 0)
             {
