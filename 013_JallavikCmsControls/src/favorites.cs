@@ -606,7 +606,7 @@ namespace Jallavik.Cms.Controls
                         if (UserID > 0)
                         {
                             _FavoritesDir = Connection.GetFavoritesDirectoryForUser(UserID, _nodeid, _currentPage, _MaxNumber, ref _totalpages, ref _totalfavorites);
-                            _UriFavorite = Connection.GetUriFavoritesForUser(UserID, _FavoritesDir.TaxonomyId, _currentPage, _MaxNumber, ref _totalpages, ref _linkCount);
+                            _UriFavorite = (_FavoritesDir != null) ? Connection.GetUriFavoritesForUser(UserID, _FavoritesDir.TaxonomyId, _currentPage, _MaxNumber, ref _totalpages, ref _linkCount) : new List<UriFavorite>();
                             if (_FavoritesDir != null)
                             {
                                 if (_FavoritesDir.Path.ToLower() == "\\" + UserID.ToString() + "\\favorites")
@@ -614,6 +614,10 @@ namespace Jallavik.Cms.Controls
                                     //if we are the root node, set it to zero
                                     _nodeid = 0;
                                 }
+                            }
+                            if (_FavoritesDir == null)
+                            {
+                                _FavoritesDir = new Jallavik.Cms.TaxonomyData();
                             }
                             _Favorites = StepTo(_FavoritesDir.TaxonomyItems);
                         }
@@ -952,6 +956,7 @@ namespace Jallavik.Cms.Controls
 			{
 				if (_Favorites == null && _UriFavorite == null && !HasCalledCreateXml)
 				{
+					HasCalledCreateXml = true;
 					Fill();
 				}
 			}
@@ -1324,7 +1329,7 @@ namespace Jallavik.Cms.Controls
                             }
                             tempbuilder.Append("				<td class=\"ekFavoritesListName\"> ").Append(Environment.NewLine);
                             tempbuilder.Append("                    " + "<a href=\"#\" onclick=\"_LoadFriendDir" + this.ClientID + "(IAjax.getArguements(),'control=" + this.ClientID + "&amp;__ecmmsgaction" + this.ClientID + "=loaddir&amp;__ecmid=" + dir.TaxonomyId + "&amp;__sort=" + _showdirectory + "');return false;\" >").Append(dir.Name).Append("</a>");
-                            tempbuilder.Append("                    <br/>" + HttpUtility.UrlDecode(dir.Description)).Append(Environment.NewLine);
+                            tempbuilder.Append("                    <br/>" + HttpUtility.HtmlEncode(HttpUtility.UrlDecode(dir.Description))).Append(Environment.NewLine);
                             tempbuilder.Append("		      	</td>             ").Append(Environment.NewLine);
                             tempbuilder.Append("			</tr> ").Append(Environment.NewLine);
                         }
@@ -1640,6 +1645,10 @@ namespace Jallavik.Cms.Controls
             Int64 linkid = Convert.ToInt64(PostBackData["__ecmid"]);
             string cbaction = (string)(PostBackData["__ecmmsgaction" + this.ClientID]);
             this._ExecuteFillOnCallBack = true;
+            if (!CanEdit() && (cbaction == "movefavs" || cbaction == "removeitems" || cbaction == "addfolder" || cbaction == "editfolder" || cbaction == "removefolder" || cbaction == "addlink" || cbaction == "deleteitem"))
+            {
+                cbaction = "view";
+            }
             
             switch (cbaction)
             {
@@ -1702,6 +1711,9 @@ namespace Jallavik.Cms.Controls
                     _nodeid = linkid;
                     break;
 
+                case "view":
+                    this._nodeid = linkid;
+                    break;
                 case "loaddir":
                     this._showdirectory = (eDisplayMode)(Enum.Parse(typeof(eDisplayMode), PostBackData["__sort"].ToString()));
                     this._nodeid = linkid;
@@ -1715,7 +1727,8 @@ namespace Jallavik.Cms.Controls
                     string textlname = EkFunctions.HtmlEncode(PostBackData[this.ClientID + "_LName"]);
                     string textllink = EkFunctions.HtmlEncode(PostBackData[this.ClientID + "_Link"]);
                     string textldesc = EkFunctions.HtmlEncode(PostBackData[this.ClientID + "_LDesc"]);
-                    if (textllink.IndexOf("://") == -1) { textllink = "http://" + textllink;}
+                    string linkscheme = (textllink.IndexOf("://") == -1) ? "" : textllink.Substring(0, textllink.IndexOf("://")).ToLower();
+                    if (!Uri.CheckSchemeName(linkscheme) || linkscheme == "javascript" || linkscheme == "vbscript" || linkscheme == "data") { textllink = "http://" + textllink;}
                     if (textldesc != null && textldesc.Length > _imaxdesclength)
                     {
                         textldesc = textldesc.Substring(0, _imaxdesclength);
