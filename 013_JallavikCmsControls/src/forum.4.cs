@@ -63,7 +63,7 @@ namespace Jallavik.Cms.Controls
 					string AppImgPath = this.GetTheme();
 					if (AppImgPath.Length <= 0)
 					{
-						AppImgPath = System.IO.Path.GetDirectoryName(_Board.StyleSheet);
+						AppImgPath = string.IsNullOrEmpty(_Board.StyleSheet) ? "" : (System.IO.Path.GetDirectoryName(_Board.StyleSheet) ?? "");
 						if (AppImgPath.Length > 0)
 						{
 							AppImgPath = AppImgPath.Replace("\\", "/");
@@ -217,7 +217,7 @@ namespace Jallavik.Cms.Controls
                                 string AppImgPath = this.GetTheme();
                                 if (AppImgPath.Length <= 0)
                                 {
-                                    AppImgPath = System.IO.Path.GetDirectoryName(_Board.StyleSheet);
+                                    AppImgPath = string.IsNullOrEmpty(_Board.StyleSheet) ? "" : (System.IO.Path.GetDirectoryName(_Board.StyleSheet) ?? "");
                                     if (AppImgPath.Length > 0)
                                     {
                                         AppImgPath = AppImgPath.Replace("\\", "/");
@@ -236,7 +236,7 @@ namespace Jallavik.Cms.Controls
                                 string AppImgPath = this.GetTheme();
                                 if (AppImgPath.Length <= 0)
                                 {
-                                    AppImgPath = System.IO.Path.GetDirectoryName(_Board.StyleSheet);
+                                    AppImgPath = string.IsNullOrEmpty(_Board.StyleSheet) ? "" : (System.IO.Path.GetDirectoryName(_Board.StyleSheet) ?? "");
                                     if (AppImgPath.Length > 0)
                                     {
                                         AppImgPath = AppImgPath.Replace("\\", "/");
@@ -295,7 +295,7 @@ namespace Jallavik.Cms.Controls
                                         }
                                         if (m_Replies[tempi].UserInfo.Avatar.Length > 0)
                                         {
-                                            _DisplayText.Append("<img src=\"" + m_Replies[tempi].UserInfo.Avatar + "\" border=\"0\" />").Append(Environment.NewLine + "<br/>");
+                                            _DisplayText.Append("<img src=\"" + HttpUtility.HtmlAttributeEncode(m_Replies[tempi].UserInfo.Avatar) + "\" border=\"0\" />").Append(Environment.NewLine + "<br/>");
                                         }
                                         else
                                         {
@@ -371,7 +371,7 @@ namespace Jallavik.Cms.Controls
                                 string AppImgPath = this.GetTheme();
                                 if (AppImgPath.Length <= 0)
                                 {
-                                    AppImgPath = System.IO.Path.GetDirectoryName(_Board.StyleSheet);
+                                    AppImgPath = string.IsNullOrEmpty(_Board.StyleSheet) ? "" : (System.IO.Path.GetDirectoryName(_Board.StyleSheet) ?? "");
                                     if (AppImgPath.Length > 0)
                                     {
                                         AppImgPath = AppImgPath.Replace("\\", "/");
@@ -389,7 +389,7 @@ namespace Jallavik.Cms.Controls
                                 string AppImgPath = this.GetTheme();
                                 if (AppImgPath.Length <= 0)
                                 {
-                                    AppImgPath = System.IO.Path.GetDirectoryName(_Board.StyleSheet);
+                                    AppImgPath = string.IsNullOrEmpty(_Board.StyleSheet) ? "" : (System.IO.Path.GetDirectoryName(_Board.StyleSheet) ?? "");
                                     if (AppImgPath.Length > 0)
                                     {
                                         AppImgPath = AppImgPath.Replace("\\", "/");
