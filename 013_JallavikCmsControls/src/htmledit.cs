@@ -154,7 +154,7 @@ namespace Jallavik.Cms.Controls
             // These page globals are statements without a var. They end in "\r" and no semicolon,
             // so they rely on JavaScript automatic semicolon insertion at the line break.
             strHtml.Append("CommentPopUpPage=\"commentpopup.aspx?ref_type=C&id=");
-            strHtml.Append(m_strEditorName);
+            strHtml.Append(iContentId.ToString());
             strHtml.Append("&LangType=");
             strHtml.Append(iLanguageID.ToString());
             strHtml.Append("\"\r");
@@ -492,7 +492,7 @@ namespace Jallavik.Cms.Controls
 
             strHtml.Append("eWebEditProExecCommandHandlers[\"jshyperlink\"] = function(sEditorName, strCmdName, strTextData, lData)\r");
             strHtml.Append("{\r");
-            strHtml.Append("\twindow.open(eWebEditProPath + '" + CatPath(m_strWorkareaPath, "hyperlinkpopup", false) + ".htm?editorName=' + escape(sEditorName), 'HyperlinkList', '');\r");
+            strHtml.Append("\twindow.open('" + CatPath(m_strWorkareaPath, "hyperlinkpopup", false) + ".htm?editorName=' + escape(sEditorName), 'HyperlinkList', '');\r");
             strHtml.Append("}\r");
 
             return (strHtml.ToString());
