@@ -178,7 +178,13 @@ namespace Jallavik.Cms.Framework.Analytics
                     // database.
                     Thread _Thread = new Thread(delegate()
                     {
-                        WriteToDatabase();
+                        try
+                        {
+                            WriteToDatabase();
+                        }
+                        catch
+                        {
+                        }
                     });
                     _Thread.Start();
                 }
