@@ -51,7 +51,7 @@ namespace Jallavik.Cms.Settings.UrlAliasing.Validation
 
             // workarea prohibited
             Regex workareaRegex = new Regex(@"^/?workarea/", RegexOptions.IgnoreCase);
-            if (workareaRegex.IsMatch(url.PathAndQuery))
+            if (workareaRegex.IsMatch(alias))
             {
                 responseCodes.Add(RequestValidatorCode.RedirectOfSystemFile);
             }
