@@ -98,16 +98,33 @@ namespace Jallavik.Cms.Framework.Services.Activity
 
         List<ActivityCommentData> IActivityComment.GetList(Criteria<ActivityCommentProperty> criteria)
         {
-            // A plain Criteria that is not an ActivityCommentCriteria becomes null under "as" and
-            // fails inside GetList.
-            return GetList(criteria as ActivityCommentCriteria);
+            // An ActivityCommentCriteria goes through GetList; any other Criteria goes to the service as is.
+            var commentCriteria = criteria as ActivityCommentCriteria;
+            if (commentCriteria != null)
+            {
+                return GetList(commentCriteria);
+            }
+            try
+            {
+                return ServiceInstance.GetList(criteria);
+            }
+            finally
+            {
+                CloseService();
+            }
         }
 
         List<ActivityCommentData> IActivityComment.GetListRef(ref Criteria<ActivityCommentProperty> criteria)    
         {
-            // The ref argument is never reassigned here, so the caller sees changes only through
-            // the shared PagingInfo.
-            return GetList(criteria as ActivityCommentCriteria);
+            // The ref argument receives the criteria instance handed back by the service.
+            try
+            {
+                return ServiceInstance.GetListRef(ref criteria);
+            }
+            finally
+            {
+                CloseService();
+            }
         }
 
         /// <summary>
