@@ -219,6 +219,10 @@ namespace Jallavik.Cms.Framework.Services.CampaignManagement
                 EkException.LogException(e);
                 throw;
             }
+            finally
+            {
+                CloseService();
+            }
         }
 
         /// <summary>
@@ -239,6 +243,10 @@ namespace Jallavik.Cms.Framework.Services.CampaignManagement
                 EkException.LogException(e);
                 throw;
             }
+            finally
+            {
+                CloseService();
+            }
         }
 
         /// <summary>
@@ -257,6 +265,10 @@ namespace Jallavik.Cms.Framework.Services.CampaignManagement
                 // failure itself rather than a wrapper.
                 EkException.LogException(e);
                 throw;
+            }
+            finally
+            {
+                CloseService();
             }
         }
 
