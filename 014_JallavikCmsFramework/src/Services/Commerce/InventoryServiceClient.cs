@@ -36,8 +36,8 @@ namespace Jallavik.Cms.Framework.Services.Commerce
         /// <returns>Returns the added InventoryData object.</returns>
         public InventoryData Add(InventoryData inventoryData)
         {
-            // Unlike the other methods in this client, Add and Update catch the exception to log
-            // it instead of using a finally block.
+            // Unlike the other methods in this client, Add and Update also catch the exception to log
+            // it before the finally block runs.
             try
             {
                 return this.ServiceInstance.Add(inventoryData);
@@ -48,6 +48,10 @@ namespace Jallavik.Cms.Framework.Services.Commerce
                 EkException.LogException(ex);
                 // A bare throw rethrows the same exception with its original stack trace.
                 throw;
+            }
+            finally
+            {
+                this.CloseService();
             }
         }
 
@@ -67,6 +71,10 @@ namespace Jallavik.Cms.Framework.Services.Commerce
             {
                 EkException.LogException(ex);
                 throw;
+            }
+            finally
+            {
+                this.CloseService();
             }
         }
 
