@@ -21,11 +21,11 @@ namespace Jallavik.Cms.Framework.Services.Notifications
         }
 
         /// <summary>
-        /// This overload passes an empty service name, unlike the default constructor, so the two
-        /// constructors do not reach the same endpoint name.
+        /// This overload passes the same service name as the default constructor, along with the
+        /// authentication token.
         /// </summary>
         public NotificationServiceClient( string authenticationToken )
-            : base( "", authenticationToken )
+            : base( "NotificationService.svc", authenticationToken )
         {
         }
 
