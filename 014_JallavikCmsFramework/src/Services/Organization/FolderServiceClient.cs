@@ -312,8 +312,21 @@ namespace Jallavik.Cms.Framework.Services.Organization
         List<FolderData> IFolderManager.GetListRef(ref Criteria<FolderProperty> criteria)
         {
             // The "as" cast gives null when criteria is a Criteria<FolderProperty> but not a
-            // FolderCriteria. That null is then passed into GetList.
-            return this.GetList(criteria as FolderCriteria);
+            // FolderCriteria. Such criteria are passed straight to the service call instead.
+            var folderCriteria = criteria as FolderCriteria;
+            if (folderCriteria != null)
+            {
+                return this.GetList(folderCriteria);
+            }
+
+            try
+            {
+                return this.ServiceInstance.GetListRef(ref criteria);
+            }
+            finally
+            {
+                this.CloseService();
+            }
         }
 
         /// <summary>
@@ -324,8 +337,8 @@ namespace Jallavik.Cms.Framework.Services.Organization
         List<FolderData> IFolderManager.GetList(Criteria<FolderProperty> criteria)
         {
             // This is the same conversion as the ref overload. The non-ref interface method ends
-            // up on the ref service call through GetList.
-            return this.GetList(criteria as FolderCriteria);
+            // up on the ref service call through the ref overload.
+            return ((IFolderManager)this).GetListRef(ref criteria);
         }
 
         /// <summary>
