@@ -212,6 +212,10 @@ namespace Jallavik.Cms.Framework.Services.Organization
                 EkException.LogException(e);
                 throw;
             }
+            finally
+            {
+                this.CloseService();
+            }
         }
 
         /// <summary>
