@@ -23,17 +23,31 @@ namespace Jallavik.Cms.Framework.Services.Settings
         }
 
         /// <summary>
-        /// Unlike the other clients, these two calls have no finally block, so CloseService is not
+        /// Like the other clients, these two calls have a finally block, so CloseService is
         /// called here.
         /// </summary>
         public string GetContentAlias(long contentId)
         {
-            return ServiceInstance.GetContentAlias(contentId);
+            try
+            {
+                return ServiceInstance.GetContentAlias(contentId);
+            }
+            finally
+            {
+                CloseService();
+            }
         }
 
         public string GetTarget(Uri url)
         {
-            return ServiceInstance.GetTarget(url);
+            try
+            {
+                return ServiceInstance.GetTarget(url);
+            }
+            finally
+            {
+                CloseService();
+            }
         }
 
         EkRequestInformation ICmsObject.RequestInformation
