@@ -103,20 +103,37 @@ namespace Jallavik.Cms.Framework.Services.Settings
         }
 
         /// <summary>
-        /// Explicit ref-based contract. The "as" cast gives null for criteria that is not a
-        /// LocaleCriteria, and GetList then reads PagingInfo from that null.
+        /// Explicit ref-based contract. The criteria is passed to the service by reference as given.
         /// </summary>
         List<LocaleData> ILocaleManager.GetListRef(ref Criteria<LocaleProperty> criteria)
         {
-            return GetList(criteria as LocaleCriteria);
+            try
+            {
+                return ServiceInstance.GetListRef(ref criteria);
+            }
+            finally
+            {
+                CloseService();
+            }
         }
 
         /// <summary>
-        /// Base-typed GetList from the interface, narrowed with the same "as" cast as above.
+        /// Base-typed GetList from the interface. Only TotalRecords is copied back to the caller.
         /// </summary>
         List<LocaleData> ILocaleManager.GetList(Criteria<LocaleProperty> criteria)
         {
-            return GetList(criteria as LocaleCriteria);
+            try
+            {
+                Criteria<LocaleProperty> criterion = criteria;
+                List<LocaleData> result = ServiceInstance.GetListRef(ref criterion);
+                criteria.PagingInfo.TotalRecords = criterion.PagingInfo.TotalRecords;
+
+                return result;
+            }
+            finally
+            {
+                CloseService();
+            }
         }
 
         /// <summary>
