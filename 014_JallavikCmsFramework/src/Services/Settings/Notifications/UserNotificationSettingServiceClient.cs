@@ -90,15 +90,18 @@ namespace Jallavik.Cms.Framework.Services.Settings.Notifications
         }
 
         /// <summary>
-        /// Only a UserNotificationSettingCriteria passes the "as" cast; any other type arrives as
-        /// null.
+        /// Only a UserNotificationSettingCriteria passes the "as" cast; any other type is passed
+        /// to the service as is.
         /// </summary>
         List<UserNotificationSettingData> IUserNotificationSetting.GetList(
             Criteria<UserNotificationSettingProperty> criteria)
         {
             try
             {
-                return this.GetList(criteria as UserNotificationSettingCriteria);
+                var specificCriteria = criteria as UserNotificationSettingCriteria;
+                return specificCriteria != null
+                    ? this.GetList(specificCriteria)
+                    : this.ServiceInstance.GetList(criteria);
             }
             finally
             {
