@@ -306,9 +306,14 @@ namespace Jallavik.Cms.Framework.Services.User
         {
             try
             {
-                // The "as" cast yields null for any criteria that is not a UserCriteria, and that
-                // null reaches GetList, which dereferences criteria.PagingInfo.
-                return this.GetList(criteria as UserCriteria);
+                // A UserCriteria goes through GetList so the caller receives the total; any other
+                // criteria is passed to the service as it is.
+                UserCriteria userCriteria = criteria as UserCriteria;
+                if (userCriteria != null)
+                {
+                    return this.GetList(userCriteria);
+                }
+                return this.ServiceInstance.GetList(criteria);
 
             }
             finally
