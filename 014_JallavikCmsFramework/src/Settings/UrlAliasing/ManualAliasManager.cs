@@ -173,7 +173,7 @@ namespace Jallavik.Cms.Framework.Settings.UrlAliasing
 
 
             // "a/b/" gives extension "/" and name "a/b". "page.aspx" gives ".aspx" and "page". An
-            // alias with no slash at the end and no dot throws in Substring.
+            // alias with no slash at the end and no dot gives "" and the whole alias.
             string isDir = aliasData.Alias.EndsWith("/") ? "/" : "";
             if (isDir.Length > 0)
             {
@@ -183,8 +183,9 @@ namespace Jallavik.Cms.Framework.Settings.UrlAliasing
             }
             else
             {
-                oldAlias.FileExtension = aliasData.Alias.Substring(aliasData.Alias.LastIndexOf("."));
-                oldAlias.AliasName = aliasData.Alias.Substring(0, aliasData.Alias.LastIndexOf("."));
+                int dotIndex = aliasData.Alias.LastIndexOf(".");
+                oldAlias.FileExtension = dotIndex >= 0 ? aliasData.Alias.Substring(dotIndex) : "";
+                oldAlias.AliasName = dotIndex >= 0 ? aliasData.Alias.Substring(0, dotIndex) : aliasData.Alias;
             }
 
 
@@ -225,7 +226,7 @@ namespace Jallavik.Cms.Framework.Settings.UrlAliasing
         }
 
         /// <summary>
-        /// Maps an old property to an alias property. AliasName maps to Id, and ContentTitle,
+        /// Maps an old property to an alias property. AliasName, ContentTitle,
         /// DisplayAlias and AliasPageName all map to Alias. Unlisted values default to Id.
         /// </summary>
         private AliasProperty convertProperty(Jallavik.Cms.UrlAliasing.ManualAliasProperty oldProperty)
@@ -236,7 +237,7 @@ namespace Jallavik.Cms.Framework.Settings.UrlAliasing
             {
                 case Jallavik.Cms.UrlAliasing.ManualAliasProperty.AliasName:
                     {
-                        ret = AliasProperty.Id;
+                        ret = AliasProperty.Alias;
                         break;
                     }
                 case Jallavik.Cms.UrlAliasing.ManualAliasProperty.AliasPageName:
