@@ -165,7 +165,7 @@ namespace Jallavik.Cms.Framework.Settings.UrlAliasing
 
             newCriteria.UseAggregation = criteria.UseAggregation;
 
-            // Each rule is converted in turn, and every conversion makes three taxonomy lookups
+            // Each rule is converted in turn, and every conversion makes two taxonomy lookups
             // and one extension lookup.
             foreach (var item in GetRuleManager.GetList(newCriteria))
             {
@@ -236,18 +236,32 @@ namespace Jallavik.Cms.Framework.Settings.UrlAliasing
                     oldAlias.AutoAliasType = Common.EkEnumeration.AutoAliasType.Default;
                     break;
             }
-            // GetItem is called with whatever ids the rule holds, and .Path or .Extension is read
-            // straight from the result, so a null result throws NullReferenceException.
-            oldAlias.ExcludedPath = taxMan.GetItem(aliasRuleData.ExcludedPathId).Path;
-            oldAlias.FileExtension = asm.GetExtension(aliasRuleData.FileExtensionId).Extension;
+            // GetItem is called with whatever ids the rule holds; a null result leaves the
+            // matching field at its default value.
+            var excludedPathItem = taxMan.GetItem(aliasRuleData.ExcludedPathId);
+            if (excludedPathItem != null)
+            {
+                oldAlias.ExcludedPath = excludedPathItem.Path;
+            }
+            var extensionItem = asm.GetExtension(aliasRuleData.FileExtensionId);
+            if (extensionItem != null)
+            {
+                oldAlias.FileExtension = extensionItem.Extension;
+            }
             oldAlias.Id = aliasRuleData.Id;
+            oldAlias.SiteId = aliasRuleData.SiteId;
+            oldAlias.SourceId = aliasRuleData.SourceId;
             oldAlias.IsEnabled = aliasRuleData.IsEnabled;
             oldAlias.LanguageId = aliasRuleData.LanguageId;
             oldAlias.PageNameType = aliasRuleData.PageTypeId;
-            // The same SourceId is looked up twice: its Name goes to SelectedPath and its Path
-            // goes to SourceName.
-            oldAlias.SelectedPath = taxMan.GetItem(aliasRuleData.SourceId).Name;
-            oldAlias.SourceName = taxMan.GetItem(aliasRuleData.SourceId).Path;
+            // The SourceId lookup gives its Name to SelectedPath and its Path to SourceName; a
+            // null result leaves both at their default value.
+            var sourceItem = taxMan.GetItem(aliasRuleData.SourceId);
+            if (sourceItem != null)
+            {
+                oldAlias.SelectedPath = sourceItem.Name;
+                oldAlias.SourceName = sourceItem.Path;
+            }
             oldAlias.SourceParmName = aliasRuleData.SourceParamName;
             return oldAlias;
         }
