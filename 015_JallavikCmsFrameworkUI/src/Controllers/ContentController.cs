@@ -358,7 +358,7 @@ namespace Jallavik.Cms.Framework.UI.Controllers
         public void LoadList(List<ICriteriaFilter<ContentProperty>> filters, List<ICriteriaFilter<ContentTaxonomyProperty>> taxonomyFilters, PagingInfo paging, ContentProperty orderBy, Jallavik.Cms.Common.EkEnumeration.OrderByDirection orderDirection, bool ReturnMetada)
         {
             ContentTaxonomyCriteria criteria = new ContentTaxonomyCriteria();
-            filters.ForEach(filter => criteria.AddFilter(filter.Field, filter.Operator, filter.Value));
+            filters.ForEach(filter => criteria.AddFilter(filter.Field, filter.Operator, TransformFilterValue(filter)));
             taxonomyFilters.ForEach(filter => criteria.AddFilter(filter.Field, filter.Operator, TransformFilterValue(filter), false));
 
             criteria.OrderByDirection = orderDirection;
@@ -397,7 +397,7 @@ namespace Jallavik.Cms.Framework.UI.Controllers
         public void LoadList(List<ICriteriaFilter<ContentProperty>> filters, List<ICriteriaFilter<ContentCollectionProperty>> collectionFilters, PagingInfo paging, ContentProperty orderBy, Jallavik.Cms.Common.EkEnumeration.OrderByDirection orderDirection, bool ReturnMetada)
         {
             ContentCollectionCriteria criteria = new ContentCollectionCriteria();
-            filters.ForEach(filter => criteria.AddFilter(filter.Field, filter.Operator, filter.Value));
+            filters.ForEach(filter => criteria.AddFilter(filter.Field, filter.Operator, TransformFilterValue(filter)));
             collectionFilters.ForEach(filter => criteria.AddFilter(filter.Field, filter.Operator, TransformFilterValue(filter)));
 
             criteria.OrderByDirection = orderDirection;
