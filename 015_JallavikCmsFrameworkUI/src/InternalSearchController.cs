@@ -110,12 +110,12 @@ namespace Jallavik.Cms.Framework.UI
 
             try
             {
-                // Unlike the basic and advanced paths, a failure here leaves Results as they were.
-                // The state then reflects the previous results.
+                // As in the basic and advanced paths, a failure here clears Results.
                 _service.XmlSearch(_model);
             }
             catch (Exception)
             {
+                _model.Results = new List<SiteSearchResultData>();
             }
 
             SetSearchState();
