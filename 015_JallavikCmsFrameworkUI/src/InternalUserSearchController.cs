@@ -243,9 +243,9 @@ namespace Jallavik.Cms.Framework.UI
             this.model.State = SearchState.Initialized;
             this.model.SelectedFacets = new List<Facet>();
             this.model.FacetGroups = new List<FacetGroup>();
-            // Replaces the list, so facet views added before Initialize are dropped and no longer
-            // receive updates.
-            this.facetsViews = new List<IFacetsView>();
+            // Keeps the existing list, so facet views added before Initialize still receive
+            // updates.
+            this.facetsViews = this.facetsViews ?? new List<IFacetsView>();
 
             this.views.ForEach(v => v.Update(this.model));
             this.facetsViews.ForEach(v => v.Update(this.model));
