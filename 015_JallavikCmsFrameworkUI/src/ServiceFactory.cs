@@ -124,7 +124,7 @@ namespace Jallavik.Cms.Framework.UI
 
             // Registered per thread, so the instance resolves only on the thread that called
             // Register.
-            _unityContainer.RegisterInstance(instance, new PerThreadLifetimeManager());
+            _unityContainer.RegisterInstance(instance.GetType(), null, instance, new PerThreadLifetimeManager());
         }
     }
 
