@@ -473,7 +473,7 @@ namespace Jallavik.Cms.Framework.UI.Controls
                 try
                 {
                     //Render the form if it is not a submission and the submission threshold is not passed.
-                    if (this.isSubmission == false && this.currentNumberOfSubmissions <= (this.numberOfSubmissions ?? 0))
+                    if (this.isSubmission == false && (this.limitFormSubmissions == false || this.currentNumberOfSubmissions < (this.numberOfSubmissions ?? 0)))
                     {
                         //Write out form based on form ID
                         writer.Write(GetFormWithValidation(this.formId, this.formManager.RequestInformation.ContentLanguage));
