@@ -235,7 +235,8 @@ namespace Jallavik.Cms.Framework.UI
 
             // Each extracted entry is written back only when its value is a string and the target
             // property is Int32, Int64, Double, Single, Boolean, an enum, DateTime or string;
-            // entries with any other value or property type are skipped.
+            // entries with any other value or property type, and empty strings for any type but
+            // string, are skipped.
             foreach (DictionaryEntry entry in dictionary)
             {
                 // The lookup ignores case, so a key of "title" still matches a property named
@@ -245,32 +246,32 @@ namespace Jallavik.Cms.Framework.UI
 
                 if (entry.Value is string)
                 {
-                    if (property.PropertyType == typeof(Int32))
+                    if (property.PropertyType == typeof(Int32) && ((string)entry.Value).Length > 0)
                     {
                         value = Int32.Parse((string)entry.Value);
                         property.SetValue(dataItem, value);
                     }
-                    else if (property.PropertyType == typeof(Int64))
+                    else if (property.PropertyType == typeof(Int64) && ((string)entry.Value).Length > 0)
                     {
                         value = Int64.Parse((string)entry.Value);
                         property.SetValue(dataItem, value);
                     }
-                    else if (property.PropertyType == typeof(Double))
+                    else if (property.PropertyType == typeof(Double) && ((string)entry.Value).Length > 0)
                     {
                         value = Double.Parse((string)entry.Value);
                         property.SetValue(dataItem, value);
                     }
-                    else if (property.PropertyType == typeof(Single))
+                    else if (property.PropertyType == typeof(Single) && ((string)entry.Value).Length > 0)
                     {
                         value = Single.Parse((string)entry.Value);
                         property.SetValue(dataItem, value);
                     }
-                    else if (property.PropertyType == typeof(Boolean))
+                    else if (property.PropertyType == typeof(Boolean) && ((string)entry.Value).Length > 0)
                     {
                         value = Boolean.Parse((string)entry.Value);
                         property.SetValue(dataItem, value);
                     }
-                    else if (property.PropertyType.BaseType == typeof (Enum))
+                    else if (property.PropertyType.BaseType == typeof (Enum) && ((string)entry.Value).Length > 0)
                     {
                         value = Enum.Parse(property.PropertyType, (string) entry.Value);
                         property.SetValue(dataItem, value);
