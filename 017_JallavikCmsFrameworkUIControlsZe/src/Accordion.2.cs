@@ -263,6 +263,10 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo
 			// Re-Initialize the Control
 			this.TrackViewState();
 			this.AddContainers();
+			if (this._hiddenField != null)
+			{
+				this.Controls.Add(this._hiddenField);
+			}
 			// Items that are not TabData are skipped without an error. A null or non-enumerable
 			// DataSource produces no tabs.
 			this.BuildDataBoundChildControls();
@@ -642,6 +646,10 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo
 			set
 			{
 				this.activeTabIndex = value;
+				if (this._hiddenField != null)
+				{
+					this.SetActiveTab(value);
+				}
 			}
 		}
 
