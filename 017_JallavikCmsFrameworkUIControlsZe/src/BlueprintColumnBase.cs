@@ -370,9 +370,9 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
         {
             if (String.IsNullOrEmpty(this.ID) == true)
             {
-                // The ID is set only when none is given. Sibling columns without IDs in the same
-                // naming container would then all share "BlueprintColumn".
-                this.ID = "BlueprintColumn";
+                // The ID is set only when none is given. The naming container generates a unique
+                // automatic ID, so sibling columns without IDs do not collide.
+                this.EnsureID();
             }
 
             base.OnInit(e);
