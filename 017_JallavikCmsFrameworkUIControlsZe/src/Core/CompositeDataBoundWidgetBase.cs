@@ -460,15 +460,23 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Core
             {
                 PropertyDescriptor p;
 
-                // Find returns null when no property matches a key, and the later p.PropertyType
-                // would then throw.
+                // Find returns null when no property matches a key, and that entry is skipped.
                 p = properties.Find((string)currentEntry.Key, true);
+                if (p == null)
+                {
+                    continue;
+                }
                 object newValue = currentEntry.Value;
 
-                // Only non-empty strings are applied. Empty strings and values that are not
-                // strings are skipped, so a cleared field leaves the old property value in place.
+                // Values that are not strings are applied as they are. Empty strings are applied
+                // only to string or nullable properties; elsewhere a cleared field leaves the old
+                // property value in place.
                 // A parse failure throws FormatException.
-                if (currentEntry.Value is string && ((string)currentEntry.Value).Length > 0)
+                if (!(currentEntry.Value is string))
+                {
+                    p.SetValue(dataItem, newValue);
+                }
+                else if (((string)currentEntry.Value).Length > 0 || p.PropertyType == typeof(string) || Nullable.GetUnderlyingType(p.PropertyType) != null)
                 {
                     // Handle the case where the property needs to be cast
                     if (p.PropertyType == typeof(Int32))
@@ -502,9 +510,13 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Core
                     {
                         newValue = DateTime.Parse(((string)currentEntry.Value));
                     }
+                    else if (p.Converter.CanConvertFrom(typeof(string)))
+                    {
+                        newValue = p.Converter.ConvertFromString(((string)currentEntry.Value));
+                    }
                     
-                    // Types not listed above receive the raw string, which SetValue rejects unless
-                    // the property accepts a string.
+                    // Types not listed above and without a string converter receive the raw
+                    // string, which SetValue rejects unless the property accepts a string.
                     p.SetValue(dataItem, newValue);
                 }
             }
