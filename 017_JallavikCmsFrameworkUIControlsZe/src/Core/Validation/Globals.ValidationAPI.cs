@@ -249,12 +249,12 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Core.Validation
         #endregion
 
         /// <summary>
-        /// Apply always overwrites ValidationGroup, with null becoming "". So a group set through a
-        /// factory is lost unless it is passed in again here.
+        /// Apply sets ValidationGroup when a group is passed in; otherwise the group already set
+        /// (for example through a factory) is kept, with null becoming "".
         /// </summary>
         public void Apply(Control controlToValidate, string validationGroup = null)
         {
-            this.ValidationGroup = validationGroup ?? string.Empty;
+            this.ValidationGroup = validationGroup ?? this.ValidationGroup ?? string.Empty;
             ValidationAPI.AddRule(controlToValidate, this);
         }
 
