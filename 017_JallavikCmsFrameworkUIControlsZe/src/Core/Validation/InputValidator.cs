@@ -160,12 +160,14 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Core.Validation
                 return validatableObject.Text;
             }
 
-            // Falls back to the property named by ValidationPropertyAttribute; the value is cast
-            // to string, so a property of another type throws an InvalidCastException.
+            // Falls back to the property named by ValidationPropertyAttribute; a ListItem yields its
+            // Value and any other value is converted to a string.
             string attributeName = ValidationUtilities.GetAttributePropertyName<System.Web.UI.ValidationPropertyAttribute>(controlToValidate);
             if (!string.IsNullOrEmpty(attributeName))
             {
-                return (string)ValidationUtilities.GetProperty(controlToValidate, attributeName) ?? string.Empty;
+                object propertyValue = ValidationUtilities.GetProperty(controlToValidate, attributeName);
+                var listItem = propertyValue as ListItem;
+                return listItem != null ? listItem.Value ?? string.Empty : Convert.ToString(propertyValue) ?? string.Empty;
             }
 
             // Controls that match none of the three forms cannot be validated, and Validate throws
