@@ -125,7 +125,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Core.Validation
                 // Empty optional fields pass, matching the server validator, which also accepts
                 // empty values.
                 sb.AppendLine("    return this.optional(element) || regexp.test(value);");
-                sb.AppendLine(" }, \"" + this.ErrorMessage + "\");");
+                sb.AppendLine(" }, \"" + EscapeForScript(this.ErrorMessage) + "\");");
 
                 sb.AppendLine(Environment.NewLine);
 
@@ -136,10 +136,37 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Core.Validation
                 sb.AppendLine(string.Format("    regexp_{0}: {1},", uniqueSeed, this.ClientRegex));
                 sb.AppendLine("    messages:");
                 sb.AppendLine("    {");
-                sb.AppendLine(string.Format("        regexp: \"{0}\"", this.ErrorMessage));
+                sb.AppendLine(string.Format("        regexp: \"{0}\"", EscapeForScript(this.ErrorMessage)));
                 sb.AppendLine("    }");
                 sb.AppendLine("});");
             }
+        }
+
+        private static string EscapeForScript(string value)
+        {
+            if (value == null)
+            {
+                return String.Empty;
+            }
+
+            StringBuilder escaped = new StringBuilder(value.Length);
+            foreach (char c in value)
+            {
+                if (c == '\\' || c == '"' || c == '\'')
+                {
+                    escaped.Append('\\').Append(c);
+                }
+                else if (c < ' ' || c == '\u2028' || c == '\u2029')
+                {
+                    escaped.Append("\\u").Append(((int)c).ToString("x4"));
+                }
+                else
+                {
+                    escaped.Append(c);
+                }
+            }
+
+            return escaped.ToString();
         }
 
         public override Rule Clone()
