@@ -105,13 +105,16 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Core.Validation
             {
                 throw new InvalidOperationException("Rule cannot be applied until the control has been added to the page!");
             }
-            // IsDuplicate also records the rule's type name for this control, and it runs only
-            // when the rule forbids copies. Rules that allow copies are never entered in the
-            // control table, so RemoveRule and RemoveRules, which check that table, do nothing for
+            // IsDuplicate also records the rule's type name for this control. Rules that allow
+            // copies are recorded too, so RemoveRule and RemoveRules, which check that table, find
             // them.
             if (validationRule.PreventCopiesOfThisTypeOnAControl && IsDuplicate(controlToValidate, validationRule))
             {
                 throw new InvalidOperationException("Only one of this type of rule is allowed per control: " + validationRule.GetType().Name);
+            }
+            if (validationRule.PreventCopiesOfThisTypeOnAControl == false)
+            {
+                IsDuplicate(controlToValidate, validationRule);
             }
             // The work is done on a clone, so the caller's rule object is never tied to this
             // control.
