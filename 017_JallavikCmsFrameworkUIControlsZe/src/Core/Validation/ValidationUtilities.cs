@@ -190,13 +190,13 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Core.Validation
 
             if (page.Validators != null)
             {
-                // Each item in page.Validators is cast to IValidationPackage; a plain IValidator
-                // that is not one throws InvalidCastException.
-                foreach (IValidationPackage validator in page.Validators)
+                // Only items in page.Validators that implement IValidationPackage are considered.
+                foreach (IValidationPackage validator in page.Validators.OfType<IValidationPackage>())
                 {
-                    // This is a prefix match on UniqueID, so a sibling whose ID begins with the
-                    // container's ID, such as "Form1" and "Form10", is also included.
-                    if (validator.ControlToValidateUniqueID.StartsWith(containerControl.UniqueID))
+                    // This matches the container's UniqueID or IDs nested beneath it, so a sibling
+                    // such as "Form10" is not included for the container "Form1".
+                    if (validator.ControlToValidateUniqueID == containerControl.UniqueID
+                        || validator.ControlToValidateUniqueID.StartsWith(containerControl.UniqueID + "$"))
                     {
                         // The search starts at page.Form, so it never finds controls that lie
                         // outside the form.
