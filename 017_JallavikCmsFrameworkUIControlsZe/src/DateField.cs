@@ -48,7 +48,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo
             {
                 // Writes the date with two-digit day and month, e.g. "d/M/yyyy" becomes
                 // "dd/MM/yyyy", so 3 March is "03/03/yyyy".
-                Text = value.ToString( GetPaddedShortDataFormatter() );
+                Text = value.ToString( GetPaddedShortDataFormatter(), OverrideDefaultCulture );
             }
         }
 
@@ -57,9 +57,9 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo
         /// </summary>
         protected String GetPaddedShortDataFormatter()
         {
-            // Splits the current culture's short date pattern on the first character of the
+            // Splits the override culture's short date pattern on the first character of the
             // override culture's separator, then joins with that culture's full separator.
-            var shortDatePattern = CultureInfo.CurrentCulture.DateTimeFormat.ShortDatePattern.Split( OverrideDefaultCulture.DateTimeFormat.DateSeparator[0] );
+            var shortDatePattern = OverrideDefaultCulture.DateTimeFormat.ShortDatePattern.Split( OverrideDefaultCulture.DateTimeFormat.DateSeparator[0] );
             String formatter = String.Empty;
             for (int i = 0; i < shortDatePattern.Length; i++)
             {
