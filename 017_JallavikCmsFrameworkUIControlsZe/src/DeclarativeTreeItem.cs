@@ -234,6 +234,8 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo
         /// <param name="source">Node whose values are copied into this item.</param>
         public DeclarativeTreeItem(ITreeNode source)
         {
+            this.InnerNode = new TNode();
+            this.InnerNode.Visible = true;
             if (source != null)
             {
                 this.Clone(this, source);
