@@ -363,10 +363,9 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo
         {
             if (ZenteToEnabled)
             {
-                // DataItem is only set while data binding, not when rows are rebuilt from view
-                // state. A postback without rebinding therefore leaves hasRows false, and Render
-                // writes nothing.
-                if((e.Row.RowType == DataControlRowType.DataRow) && e.Row.DataItem != null) {
+                // Any data row counts, whether bound now or rebuilt from view state on a postback
+                // without rebinding, so Render still writes the grid.
+                if(e.Row.RowType == DataControlRowType.DataRow) {
                     this.hasRows = true;
                 }
 
@@ -521,8 +520,8 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo
         /// Renders the control as HTML.
         /// </summary>
         protected override void Render(HtmlTextWriter writer) {
-            // When no data row was bound this request, nothing is written, not even the wrapper or
-            // sort field.
+            // When no data row was created this request, nothing is written, not even the wrapper
+            // or sort field.
             if(this.hasRows) {
                 if(this.Visible && ZenteToEnabled) {
                     this.SortingData.OrderByDirection = this.ZenteToOrderByDirection;
