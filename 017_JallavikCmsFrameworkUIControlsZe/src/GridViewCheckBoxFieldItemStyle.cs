@@ -60,7 +60,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo
         /// If bound, expects Boolean.
         /// </remarks>
         [Category("ZenteTo")]
-        [DefaultValue(true)]
+        [DefaultValue(false)]
         public bool Checked { get; set; }
 
         /// <summary>
