@@ -244,7 +244,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo
                 writer.Write(" dropzone=\"" + Enum.GetName(typeof(DropzoneItem), Dropzone).ToLower() + "\"");
 
             // A bool? prints "True" or "False", which is lowercased to "true" or "false".
-            if (Hidden.HasValue)
+            if (Hidden == true)
                 writer.Write(" hidden=\"" + Hidden.ToString().ToLower() + "\"");
 
             if (!String.IsNullOrEmpty(Lang))
@@ -301,7 +301,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo
 
             // Browsers that support srcdoc show its content in place of src.
             if (!String.IsNullOrEmpty(SrcDoc))
-                writer.Write(" srcdoc=\"" + SrcDoc + "\"");
+                writer.Write(" srcdoc=\"" + HttpUtility.HtmlAttributeEncode(SrcDoc) + "\"");
 
             if (Width.HasValue)
                 writer.Write(" width=\"" + Width.ToString() + "px\"");
