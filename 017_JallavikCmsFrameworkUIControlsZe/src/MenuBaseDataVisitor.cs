@@ -269,9 +269,8 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo
             string idQueryString = "id";
             if (!string.IsNullOrEmpty(HttpContext.Current.Request.QueryString[idQueryString]))
             {
-                // A value that is not a number makes Convert.ToInt64 throw, which fails
-                // construction of the visitor.
-                this.CurrentContentId = System.Convert.ToInt64(HttpContext.Current.Request.QueryString[idQueryString]);
+                // A value that is not a number, or is out of range, leaves CurrentContentId at zero.
+                long.TryParse(HttpContext.Current.Request.QueryString[idQueryString], out this.CurrentContentId);
                 if (CurrentContentId > 0)
                 {
                     // Content is looked up only for positive ids; zero or negative leaves
@@ -344,9 +343,9 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo
                 {
                     path = "/" + sitePath + "/" + path;
                 }
-                // A single pass replaces each pair of slashes with one, e.g. site path "/" and
+                // Passes repeat until no pair of slashes remains, e.g. site path "/" and
                 // "page.aspx" give "//page.aspx", then "/page.aspx".
-                if (path.Contains("//"))
+                while (path.Contains("//"))
                 {
                     path = path.Replace("//", "/");
                 }
