@@ -19,9 +19,13 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo
         /// Serializable state covers the node fields; event subscribers also serialize unless
         /// marked otherwise.
         /// </summary>
+        [field: NonSerialized]
         public event EventHandler ClickHandler;
 
+        [NonSerialized]
+        private CommandEventHandler commandHandler;
+
         [Browsable( false )]
-        public CommandEventHandler CommandHandler { get; set; }
+        public CommandEventHandler CommandHandler { get { return commandHandler; } set { commandHandler = value; } }
     }
 }
