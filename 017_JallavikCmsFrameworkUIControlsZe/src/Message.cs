@@ -61,6 +61,8 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo
 
         protected override void OnPreRender( System.EventArgs e )
         {
+            base.OnPreRender( e );
+
             // Hidden messages skip class assignment, so their classes stay null.
             if ( this.Visible == false ) return;
 
