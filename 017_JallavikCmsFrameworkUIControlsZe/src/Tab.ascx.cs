@@ -345,6 +345,11 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo
         /// <param name="eventArgument">The event argument.</param>
         public void RaisePostBackEvent(string eventArgument)
         {
+            if (this.CausesValidation)
+            {
+                this.Page.Validate(this.ValidationGroup);
+            }
+
             // The tab is made active before any handler runs, so handlers already see the new
             // selection.
             if (this.ParentControl != null)
