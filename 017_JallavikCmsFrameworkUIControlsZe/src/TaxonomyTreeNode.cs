@@ -281,14 +281,13 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo
         /// </summary>
         private void InitializeDateValues()
         {
-            // DateTime.MinValue has Kind Unspecified, and ToUniversalTime treats it as local time.
-            // In a UTC-5 zone the result is 0001-01-01 05:00 UTC. East of UTC the conversion would
-            // fall below the minimum, so it is clamped to MinValue with Kind Utc.
-            this.CreateDate = DateTime.MinValue.ToUniversalTime();
-            this.EndDate = DateTime.MinValue.ToUniversalTime();
-            this.GoLiveDate = DateTime.MinValue.ToUniversalTime();
-            this.DateCreated = DateTime.MinValue.ToUniversalTime();
-            this.DateModified = DateTime.MinValue.ToUniversalTime();
+            // DateTime.MinValue has Kind Unspecified. SpecifyKind marks it as UTC without
+            // shifting its value, so every server zone gets MinValue with Kind Utc.
+            this.CreateDate = DateTime.SpecifyKind(DateTime.MinValue, DateTimeKind.Utc);
+            this.EndDate = DateTime.SpecifyKind(DateTime.MinValue, DateTimeKind.Utc);
+            this.GoLiveDate = DateTime.SpecifyKind(DateTime.MinValue, DateTimeKind.Utc);
+            this.DateCreated = DateTime.SpecifyKind(DateTime.MinValue, DateTimeKind.Utc);
+            this.DateModified = DateTime.SpecifyKind(DateTime.MinValue, DateTimeKind.Utc);
         }
 
     }
