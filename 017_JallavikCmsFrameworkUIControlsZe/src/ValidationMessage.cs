@@ -75,10 +75,9 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo
             if ((e != null) && (!string.IsNullOrEmpty(e.ErrorMessage)))
             {
                 this.Text = e.ErrorMessage;
-                // Replaces the whole class list, dropping the hidden class. For example, user
-                // class "note" gives "note zenteto-invalid", and no user class gives
-                // "zenteto-invalid".
-                CssClass = (_userCss.Length > 0 ? _userCss + " " : "") + "zenteto-invalid";
+                // Replaces the whole class list, dropping only the hidden class. For example, user
+                // class "note" gives "zenteto-control zenteto-validationMessage note zenteto-invalid".
+                base.CssClass = "zenteto-control zenteto-validationMessage " + (_userCss.Length > 0 ? _userCss + " " : "") + "zenteto-invalid";
             }
         }
 
