@@ -105,8 +105,8 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
 
                         StringBuilder script = new StringBuilder();
                         // Line breaks are removed because the CSS goes inside a single-quoted
-                        // script string; single quotes in the CSS are not escaped.
-                        script.Append("$jallavik('head').append('<style type=\"text/css\"" + media + ">" + content.ToString().Trim().Replace(Environment.NewLine, string.Empty) + "</style>');");
+                        // script string; backslashes and single quotes in the CSS are escaped.
+                        script.Append("$jallavik('head').append('<style type=\"text/css\"" + media + ">" + content.ToString().Trim().Replace(Environment.NewLine, string.Empty).Replace("\\", "\\\\").Replace("'", "\\'") + "</style>');");
                         JavaScriptResolver.RegisterJavaScriptBlock(this, script.ToString(), false);
                     }
                     else
