@@ -513,7 +513,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
 
             // MinValue becomes "01-01-0001" when Text is empty or unparsable; setDate below runs
             // only when Text is not empty.
-            string date = this.Value.ToString("dd-MM-yyyy");
+            string date = this.Value.ToString("dd-MM-yyyy", System.Globalization.CultureInfo.InvariantCulture);
             // The fixed "dd-mm-yy" client format matches "dd-MM-yyyy" on the server, since client
             // "yy" is a four-digit year.
             sb.Append("var parsedDate = $.datepicker.parseDate('dd-mm-yy', '" + date + "');" + Environment.NewLine);
@@ -686,15 +686,15 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
         /// <param name="date">The date value to place in the datepicker</param>
         public string ToString(string formId, DateTime date, bool isRequired, bool enabled, DateTime minDate, DateTime maxDate)
         {
-            // DateTime.MinValue means "no limit"; the limits use ToShortDateString, which follows
-            // the thread culture, not OverrideDefaultCulture.
+            // DateTime.MinValue means "no limit"; the limits use the short date of
+            // OverrideDefaultCulture, matching the client dateFormat.
             if (minDate != DateTime.MinValue)
             {
-                this.Options.MinDate = minDate.ToShortDateString();
+                this.Options.MinDate = minDate.ToString("d", this.OverrideDefaultCulture);
             }
             if (maxDate != DateTime.MinValue)
             {
-                this.Options.MaxDate = maxDate.ToShortDateString();
+                this.Options.MaxDate = maxDate.ToString("d", this.OverrideDefaultCulture);
             }
 
             this.TokenID = formId;
