@@ -84,7 +84,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
         /// <summary>
         /// Gets or sets a function that maps a date to a week of the year.
         /// </summary>
-        [JsonProperty(PropertyName = "CalculateWeek")]
+        [JsonProperty(PropertyName = "calculateWeek")]
         [DefaultValue(null)]
         [JsonConverter(typeof(RawStringJsonConverter))]
         public string CalculateWeek { get; set; }
@@ -190,7 +190,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
         /// Gets or sets whether the "Today" (renamed to "Current" as of 1.9) button should move the current date when viewing 
         /// a different month.
         /// </summary>
-        [JsonProperty(PropertyName = "goToCurrent")]
+        [JsonProperty(PropertyName = "gotoCurrent")]
         [DefaultValue(false)]
         public bool GoToCurrent { get; set; }
 
