@@ -179,10 +179,9 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
                                 if (!string.IsNullOrEmpty(button.OnClientClick))
                                 {
                                     // If OnClientClick is a whole function such as
-                                    // "function(){a();}", only the body "a();" is inlined; a body
-                                    // containing a closing brace does not match and the raw text
-                                    // is inlined as is.
-                                    var clientClickRegex = new System.Text.RegularExpressions.Regex("^[^{]*{([^}]*)\\}$");
+                                    // "function(){a();}", only the body "a();" is inlined, nested
+                                    // braces included; other text is inlined as is.
+                                    var clientClickRegex = new System.Text.RegularExpressions.Regex("^\\s*(?:function\\b[^{]*|\\([^)]*\\)\\s*=>\\s*)\\{([\\s\\S]*)\\}\\s*$");
                                     var match = clientClickRegex.Match(button.OnClientClick);
                                     if (!string.IsNullOrEmpty(match.Groups[1].Value))
                                     {
@@ -280,10 +279,9 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
                 else
                 {
                     // User declared a custom onCreate function. Append it.
-                    var onCreateRegex = new System.Text.RegularExpressions.Regex("^[^{]*{([^}]*)\\}$");
-                    // Only the body of the user function is kept and placed after the generated
-                    // code; its parameters are dropped, and a body containing '}' gives an empty
-                    // group, so the user code is lost.
+                    var onCreateRegex = new System.Text.RegularExpressions.Regex("^[^{]*{([\\s\\S]*)\\}\\s*$");
+                    // Only the body of the user function, nested braces included, is kept and
+                    // placed after the generated code; its parameters are dropped.
                     var onCreateMatch = onCreateRegex.Match(this.ClientEvents.Create);
 
                     var newOnCreate = new System.Text.StringBuilder();
