@@ -54,7 +54,8 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
             }
             else
             {
-                this.ContentControl.TagName = "div";
+                ContentControl = new HtmlGenericControl("div");
+                ContentControl.ID = "Content";
             }
         }
         #endregion
@@ -302,9 +303,9 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
             {
                 StringBuilder callBackJS = new StringBuilder();
                 callBackJS.AppendLine("Jallavik.Controls.Editor.Aloha.isLoaded = true;");
-                // On a callback the element id is prefixed with the owning control's ClientID and
-                // "_", unlike the page-load path, which uses Selector alone.
-                callBackJS.AppendLine("var jcb = Aloha.jQuery('#" + control.ClientID + "_" + this.Selector + "');");
+                // On a callback for another owning control the element id is prefixed with that
+                // control's ClientID and "_"; for this editor itself Selector is used alone.
+                callBackJS.AppendLine("var jcb = Aloha.jQuery('#" + (control == this ? string.Empty : control.ClientID + "_") + this.Selector + "');");
                 // On a callback the content may be injected before Aloha is available. This polls
                 // once a second until both the element and the jQuery aloha plugin exist, then
                 // attaches once and stops the timer.
