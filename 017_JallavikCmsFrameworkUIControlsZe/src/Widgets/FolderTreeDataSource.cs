@@ -47,16 +47,22 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
         {
             if (UseInternalAdmin)
             {
-                // Begin and End are not in a try/finally, so an exception from the helper leaves
-                // the request running with the elevated identity.
+                // End runs in a finally block, so the elevated identity is released even when
+                // the helper throws.
                 this.ImpersonateInternalAdmin.Begin();
             }
 
-            FolderData result = this.GetTreeHelper(treeCriteria, orderByDirection, orderByField);
-
-            if (UseInternalAdmin)
+            FolderData result;
+            try
             {
-                this.ImpersonateInternalAdmin.End();
+                result = this.GetTreeHelper(treeCriteria, orderByDirection, orderByField);
+            }
+            finally
+            {
+                if (UseInternalAdmin)
+                {
+                    this.ImpersonateInternalAdmin.End();
+                }
             }
 
             return result;
@@ -174,14 +180,19 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
                 this.ImpersonateInternalAdmin.Begin();
             }
 
-            if (long.TryParse(rootId, out folderId))
+            try
             {
-                result = this.GetTreeHelper(folderId, countTable, orderByDirection, orderByField);
+                if (long.TryParse(rootId, out folderId))
+                {
+                    result = this.GetTreeHelper(folderId, countTable, orderByDirection, orderByField);
+                }
             }
-
-            if (UseInternalAdmin)
+            finally
             {
-                this.ImpersonateInternalAdmin.End();
+                if (UseInternalAdmin)
+                {
+                    this.ImpersonateInternalAdmin.End();
+                }
             }
 
             return result;
