@@ -52,7 +52,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
 
         /// <summary>
         /// With no IDs, yields a single empty string rather than nothing. Each ID is looked up
-        /// before trimming; a found control yields its ClientID, otherwise the ID itself, trimmed.
+        /// after trimming; a found control yields its ClientID, otherwise the ID itself, trimmed.
         /// </summary>
         public IEnumerable<string> GetTargetIDs()
         {            
@@ -65,7 +65,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
                 string[] ids = AssociatedTargetIDs.Split(",".ToCharArray());
                 foreach (string id in ids)
                 {
-                    var targetControl = ValidationUtilities.GetAssociatedControl(this, id);
+                    var targetControl = ValidationUtilities.GetAssociatedControl(this, id.Trim());
 
                     yield return (targetControl != null ? targetControl.ClientID : id).Trim();
                 }
