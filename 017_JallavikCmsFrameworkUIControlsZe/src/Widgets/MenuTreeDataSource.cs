@@ -51,6 +51,8 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
                 this.ImpersonateInternalAdmin.Begin();
             }
 
+            try
+            {
             if (id == 0)
             {
                 MenuCriteria menuCriteria = new MenuCriteria();
@@ -93,10 +95,13 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
             {
                 result = this.MenuManager.GetTree(id);
             }
-
-            if (UseInternalAdmin)
+            }
+            finally
             {
-                this.ImpersonateInternalAdmin.End();
+                if (UseInternalAdmin)
+                {
+                    this.ImpersonateInternalAdmin.End();
+                }
             }
 
             return result;
