@@ -147,6 +147,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
             set
             {
                 _activeTabIndex = value;
+                SetActiveTab(value);
             }
         }
         //store this for when tabs are added
@@ -170,16 +171,17 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
                 // The hidden field must be added before the posted value is read, because its
                 // UniqueID depends on its place in the control tree.
                 AddHiddenField();
-                SelectTabFromHiddenField();
-                // The select handler uses the hidden field's ClientID, so it must be built after
-                // the field is added.
-                SetSelectEvent();
 
                 //set the active tab if specified
                 if (_activeTabIndex != null)
                 {
                     SetActiveTab(_activeTabIndex.Value);
                 }
+
+                SelectTabFromHiddenField();
+                // The select handler uses the hidden field's ClientID, so it must be built after
+                // the field is added.
+                SetSelectEvent();
             }
             base.OnInit(e);
         }
@@ -225,9 +227,13 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
             // rebuilt controls.
             this.ClearChildViewState();
             this.TrackViewState();
-            // Controls.Clear removed the template and placeholder, so they are added again before
-            // the tabs. The hidden field is not re-added.
+            // Controls.Clear removed the template, placeholder and hidden field, so they are added
+            // again before the tabs.
             AddContainers();
+            if (_hiddenField != null)
+            {
+                this.Controls.Add(_hiddenField);
+            }
 
             BuildDataBoundChildControls();
             this.ChildControlsCreated = true;
