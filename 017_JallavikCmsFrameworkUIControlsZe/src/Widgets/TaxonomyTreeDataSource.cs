@@ -66,11 +66,17 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
                 this.ImpersonateInternalAdmin.Begin();
             }
 
-            TaxonomyData result = this.GetTreeHelper(criteria, includeItems, type, orderByDirection, taxonomyOrderByField, taxonomyItemOrderByField);
-
-            if (UseInternalAdmin)
+            TaxonomyData result;
+            try
             {
-                this.ImpersonateInternalAdmin.End();
+                result = this.GetTreeHelper(criteria, includeItems, type, orderByDirection, taxonomyOrderByField, taxonomyItemOrderByField);
+            }
+            finally
+            {
+                if (UseInternalAdmin)
+                {
+                    this.ImpersonateInternalAdmin.End();
+                }
             }
 
             return result;
