@@ -119,11 +119,11 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
         public string GetTooltip()
         {
             // The doubled braces emit literal braces around the options, so with no JSON this
-            // still produces a valid empty object, e.g. "$jallavik('document').tooltip({});". Only
-            // single quotes in the selector are escaped, because the selector sits inside a
-            // single-quoted script string.
-            return string.Format("$jallavik('{0}').tooltip({{{1}}});",
-                this.Selector.Replace("'", "\\'"),
+            // still produces a valid empty object, e.g. "$jallavik(document).tooltip({});". The
+            // document selector is emitted as the document object itself; any other selector
+            // sits inside a single-quoted script string, so only its single quotes are escaped.
+            return string.Format("$jallavik({0}).tooltip({{{1}}});",
+                this.Selector == "document" ? "document" : "'" + this.Selector.Replace("'", "\\'") + "'",
                 this.Options.HasJson ? this.Options.ToJsonString() : string.Empty);
         }
     }
