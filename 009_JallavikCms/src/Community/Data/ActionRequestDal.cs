@@ -416,6 +416,11 @@ namespace Jallavik.Cms.Community.Data
                 select.Append(") ");
             }
 
+            if (select.Length == 0)
+            {
+                return newRecipients;
+            }
+
             
             // The WHERE clause is composed from the id and email lists built above. Email literals
             // come already quoted with embedded quotes doubled, and ids come from long values, so
