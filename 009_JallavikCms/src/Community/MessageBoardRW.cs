@@ -351,6 +351,10 @@ namespace Jallavik.Cms.Community
 
 				if (isModerated && !isAdmin)
 				{
+					if (string.IsNullOrEmpty(whereClause))
+					{
+						whereClause = " Where 1=1";
+					}
 					unionWhere = whereClause + " and Status = 'P' and UserID = " + userId;
 					whereClause += " and Status = 'A'";
 				}
