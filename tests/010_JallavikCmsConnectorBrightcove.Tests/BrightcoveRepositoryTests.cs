@@ -109,6 +109,21 @@ namespace Jallavik.Cms.Connector.Brightcove.Tests
         }
 
         [Fact]
+        public void Videos_Search_SendsATermWithSpacesAndAmpersandsAsOneValue()
+        {
+            Answer("{\"count\":1}", "[]");
+
+            int total;
+            new TestVideoRepository().Search("cats & dogs", "1", "name", "asc", 0, 0, out total);
+
+            Assert.Equal(new[]
+            {
+                "GET " + Service.Account + "counts/videos?q=name:cats%20%26%20dogs&sort=name",
+                "GET " + Service.Account + "videos?q=name:cats%20%26%20dogs&sort=name"
+            }, Sent());
+        }
+
+        [Fact]
         public void Videos_Read_GetsOneVideo()
         {
             Answer(null, "{\"id\":\"5\",\"name\":\"Launch\",\"duration\":1200,\"tags\":[\"news\"]}");
