@@ -115,6 +115,21 @@ namespace Jallavik.Cms.Community.Tests
         }
 
         [Fact]
+        public void AnExtensionReplyWithoutAnErrorMessageGivesAnEmptyMessage()
+        {
+            Assert.Equal("", ExtensionActionRequestInfo.GetErrorMessage("<ExtensionInfo><ActionRequestInfo Id=\"5\" /></ExtensionInfo>"));
+            Assert.Equal("Full", ExtensionActionRequestInfo.GetErrorMessage("<ExtensionInfo><ActionRequestInfo ErrorMessage=\"Full\" /></ExtensionInfo>"));
+        }
+
+        [Fact]
+        public void AFlagDefinitionOrFriendListThatCannotBeReadIsAnErrorNotAnEmptyList()
+        {
+            // The request has no connection string, so no database can be reached.
+            Assert.ThrowsAny<Exception>(() => new Data.FlagDefinitionDal(Site.Request(7)).GetList(new Flag.FlagDefinitionCriteria()));
+            Assert.ThrowsAny<Exception>(() => new Data.FriendsDal(Site.Request(7)).GetList(new FriendsCriteria()));
+        }
+
+        [Fact]
         public void TheSiteRegistersEveryObjectFactoryInterfaceOfTheCommunitysClasses()
         {
             var getters = typeof(ObjectFactory).GetMethods(BindingFlags.Public | BindingFlags.Static).Select(m => m.ReturnType).ToList();
