@@ -214,22 +214,22 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo
         {
             // The order matters. The wrapper is added before the hidden field, so the hidden field
             // follows the wrapper in the markup; the ChangeStart script finds the field with
-            // .next() from the wrapper. The posted index is applied before the declared
-            // ActiveTabIndex, so the declared value wins when both exist.
+            // .next() from the wrapper. The declared ActiveTabIndex is applied before the posted
+            // index, so the user's choice wins on a postback.
             if (!this.DesignMode)
             {
                 AddContainers();
                 // The hidden field must be in the control tree before SelectTabFromHiddenField
                 // reads its UniqueID.
                 AddHiddenField();
-                SelectTabFromHiddenField();
-                SetChangeStartEvent();
-                SetCreateEvent();
 				if(this.activeTabIndex.HasValue)
 				{
 					// ActiveTabIndex stores its value here, and OnInit passes it on to TabManager.
 					this.SetActiveTab(this.activeTabIndex.Value);
 				}
+                SelectTabFromHiddenField();
+                SetChangeStartEvent();
+                SetCreateEvent();
 			}
             base.OnInit(e);
         }
