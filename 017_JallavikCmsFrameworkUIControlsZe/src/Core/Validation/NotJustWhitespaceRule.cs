@@ -62,9 +62,9 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Core.Validation
             sb.AppendLine("    notjustwhitespace: true,");
             sb.AppendLine("    messages:");
             sb.AppendLine("    {");
-            // ErrorMessage is inserted into a double-quoted script string as it stands, so a quote
-            // in the message ends the string early.
-            sb.AppendLine(string.Format("        notjustwhitespace: \"{0}\"", ErrorMessage));
+            // ErrorMessage is encoded for a double-quoted script string, so a quote in the message
+            // does not end the string early.
+            sb.AppendLine(string.Format("        notjustwhitespace: \"{0}\"", System.Web.HttpUtility.JavaScriptStringEncode(ErrorMessage)));
             sb.AppendLine("    }");
             sb.AppendLine("});");
         }
