@@ -78,14 +78,14 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Core.Validation
         [System.ComponentModel.EditorBrowsable(System.ComponentModel.EditorBrowsableState.Never)]
         public override void BuildClientSideValidator(StringBuilder sb)
         {
-            // The delimiter and error message are inserted into JavaScript string literals without
-            // escaping. A double quote or backslash in either one changes the generated script.
+            // The delimiter is inserted into a JavaScript string literal without escaping; the
+            // error message is encoded for a script string.
             sb.AppendLine(string.Format("$jallavik(\"#{0}\"){1}.rules(\"add\",", this.ClientID, this.GetClientSideGroupValidationString()));
             sb.AppendLine("{");
             sb.AppendLine(string.Format("    emaillist: \"{0}\", ", this.ListDelimitor));
             sb.AppendLine("    messages:");
             sb.AppendLine("    {");
-            sb.AppendLine(string.Format("        emaillist: \"{0}\"", this.ErrorMessage));
+            sb.AppendLine(string.Format("        emaillist: \"{0}\"", System.Web.HttpUtility.JavaScriptStringEncode(this.ErrorMessage)));
             sb.AppendLine("    }");
             sb.AppendLine("});");
         }
