@@ -44,8 +44,8 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Core.Validation
             sb.AppendLine("    decimal: true,");
             sb.AppendLine("    messages:");
             sb.AppendLine("    {");
-            // The message is inserted between double quotes without escaping.
-            sb.AppendLine(string.Format("        decimal: \"{0}\"", this.ErrorMessage));
+            // The message is encoded for a script string and inserted between double quotes.
+            sb.AppendLine(string.Format("        decimal: \"{0}\"", System.Web.HttpUtility.JavaScriptStringEncode(this.ErrorMessage)));
             sb.AppendLine("    }");
             sb.AppendLine("});");
         }
