@@ -97,9 +97,8 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Core.Validation
             sb.AppendLine(string.Format("    urlSchema: \"{0}\", ", sbSchemas.ToString()));
             sb.AppendLine("    messages:");
             sb.AppendLine("    {");
-            // The message is inserted into a JavaScript string without escaping, so it must not
-            // contain double quotes.
-            sb.AppendLine(string.Format("        urlSchema: \"{0}\"", this.ErrorMessage));
+            // The message is encoded for a JavaScript string, so it may contain double quotes.
+            sb.AppendLine(string.Format("        urlSchema: \"{0}\"", System.Web.HttpUtility.JavaScriptStringEncode(this.ErrorMessage)));
             sb.AppendLine("    }");
             sb.AppendLine("});");
         }
