@@ -82,9 +82,9 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Core.Validation
 			sb.AppendLine(string.Format("    accept: \"{0}\", ", sbExtensions));
 			sb.AppendLine("    messages:");
 			sb.AppendLine("    {");
-			// ErrorMessage is placed inside a double-quoted script string as is, so a message
-			// holding a double quote or line break ends the string early.
-			sb.AppendLine(string.Format("        accept: \"{0}\"",ErrorMessage));
+			// ErrorMessage is encoded for a double-quoted script string, so a double quote or
+			// line break in the message does not end the string early.
+			sb.AppendLine(string.Format("        accept: \"{0}\"",System.Web.HttpUtility.JavaScriptStringEncode(ErrorMessage)));
 			sb.AppendLine("    }");
 			sb.AppendLine("});");
 		}
@@ -125,7 +125,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Core.Validation
 			sb.AppendLine("    lettersonly: true,");
 			sb.AppendLine("    messages:");
 			sb.AppendLine("    {");
-			sb.AppendLine(string.Format("        lettersonly: \"{0}\"", ErrorMessage));
+			sb.AppendLine(string.Format("        lettersonly: \"{0}\"", System.Web.HttpUtility.JavaScriptStringEncode(ErrorMessage)));
 			sb.AppendLine("    }");
 			sb.AppendLine("});");
 		}
@@ -174,7 +174,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Core.Validation
             sb.AppendLine("    },");
             sb.AppendLine("    messages:");
             sb.AppendLine("    {");
-            sb.AppendLine(string.Format("        compare: \"{0}\"", ErrorMessage));
+            sb.AppendLine(string.Format("        compare: \"{0}\"", System.Web.HttpUtility.JavaScriptStringEncode(ErrorMessage)));
             sb.AppendLine("    }");
             sb.AppendLine("});");
 
@@ -187,7 +187,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Core.Validation
             sb.AppendLine("    },");
             sb.AppendLine("    messages:");
             sb.AppendLine("    {");
-            sb.AppendLine(string.Format("        compare: \"{0}\"", ErrorMessage));
+            sb.AppendLine(string.Format("        compare: \"{0}\"", System.Web.HttpUtility.JavaScriptStringEncode(ErrorMessage)));
             sb.AppendLine("    }");
             sb.AppendLine("});");
         }
@@ -239,7 +239,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Core.Validation
 			sb.AppendLine("    alluppercase: true,");
 			sb.AppendLine("    messages:");
 			sb.AppendLine("    {");
-			sb.AppendLine(string.Format("        alluppercase: \"{0}\"", ErrorMessage));
+			sb.AppendLine(string.Format("        alluppercase: \"{0}\"", System.Web.HttpUtility.JavaScriptStringEncode(ErrorMessage)));
 			sb.AppendLine("    }");
 			sb.AppendLine("});");
 		}
@@ -275,7 +275,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Core.Validation
 			sb.AppendLine("    url: true,");
 			sb.AppendLine("    messages:");
 			sb.AppendLine("    {");
-			sb.AppendLine(string.Format("        url: \"{0}\"", ErrorMessage));
+			sb.AppendLine(string.Format("        url: \"{0}\"", System.Web.HttpUtility.JavaScriptStringEncode(ErrorMessage)));
 			sb.AppendLine("    }");
 			sb.AppendLine("});");
 		}
@@ -313,7 +313,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Core.Validation
 			sb.AppendLine("    alllowercase: true,");
 			sb.AppendLine("    messages:");
 			sb.AppendLine("    {");
-			sb.AppendLine(string.Format("        alllowercase: \"{0}\"", ErrorMessage));
+			sb.AppendLine(string.Format("        alllowercase: \"{0}\"", System.Web.HttpUtility.JavaScriptStringEncode(ErrorMessage)));
 			sb.AppendLine("    }");
 			sb.AppendLine("});");
 		}
@@ -348,7 +348,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Core.Validation
 			sb.AppendLine("    digits: true,");
 			sb.AppendLine("    messages:");
 			sb.AppendLine("    {");
-			sb.AppendLine(string.Format("        digits: \"{0}\"", ErrorMessage));
+			sb.AppendLine(string.Format("        digits: \"{0}\"", System.Web.HttpUtility.JavaScriptStringEncode(ErrorMessage)));
 			sb.AppendLine("    }");
 			sb.AppendLine("});");
 		}
@@ -384,7 +384,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Core.Validation
 			sb.AppendLine("    email: true,");
 			sb.AppendLine("    messages:");
 			sb.AppendLine("    {");
-			sb.AppendLine(string.Format("        email: \"{0}\"", ErrorMessage));
+			sb.AppendLine(string.Format("        email: \"{0}\"", System.Web.HttpUtility.JavaScriptStringEncode(ErrorMessage)));
 			sb.AppendLine("    }");
 			sb.AppendLine("});");
 		}
@@ -420,7 +420,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Core.Validation
 			sb.AppendLine("    creditcard: true,");
 			sb.AppendLine("    messages:");
 			sb.AppendLine("    {");
-			sb.AppendLine(string.Format("        creditcard: \"{0}\"", ErrorMessage));
+			sb.AppendLine(string.Format("        creditcard: \"{0}\"", System.Web.HttpUtility.JavaScriptStringEncode(ErrorMessage)));
 			sb.AppendLine("    }");
 			sb.AppendLine("});");
 		}
@@ -468,7 +468,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Core.Validation
 			sb.AppendLine("    maxlength: " + MaxLength.ToString() + ",");
 			sb.AppendLine("    messages:");
 			sb.AppendLine("    {");
-			sb.AppendLine(string.Format("        maxlength: \"{0}\"", ErrorMessage));
+			sb.AppendLine(string.Format("        maxlength: \"{0}\"", System.Web.HttpUtility.JavaScriptStringEncode(ErrorMessage)));
 			sb.AppendLine("    }");
 			sb.AppendLine("});");
 		}
@@ -519,7 +519,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Core.Validation
 			sb.AppendLine("    minlength: " + MinLength.ToString() + ",");
 			sb.AppendLine("    messages:");
 			sb.AppendLine("    {");
-			sb.AppendLine(string.Format("        minlength: \"{0}\"", ErrorMessage));
+			sb.AppendLine(string.Format("        minlength: \"{0}\"", System.Web.HttpUtility.JavaScriptStringEncode(ErrorMessage)));
 			sb.AppendLine("    }");
 			sb.AppendLine("});");
 		}
