@@ -100,7 +100,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Core.Validation
             if (!string.IsNullOrEmpty(this.JavascriptFunctionName))
             {
                 // Prepare the variables needed to build the javascript lines
-                string errorMessage = (this.ErrorMessage ?? string.Empty);
+                string errorMessage = System.Web.HttpUtility.JavaScriptStringEncode(this.ErrorMessage ?? string.Empty);
                 string contextInfo = (this.ContextInfo ?? string.Empty);
                 // A new GUID per call makes the method name unique, so several custom rules on one
                 // page or control do not overwrite each other's method.
@@ -111,7 +111,8 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Core.Validation
                     + uniqueId + JavascriptFunctionName.Replace('.', '_') + "\"" +
                     ", function (value, element, errorMessage, contextInfo) {");
                 // The function is resolved from window at run time, so it must be reachable there;
-                // the message and context text are inserted between double quotes as given.
+                // the message is encoded for a script string and the context text is inserted
+                // between double quotes as given.
                 sb.AppendLine("    return window." + this.JavascriptFunctionName + "(value, element, \"" + errorMessage + "\", \"" + contextInfo + "\");");
                 sb.AppendLine("}, \"" + errorMessage + "\");");
 
