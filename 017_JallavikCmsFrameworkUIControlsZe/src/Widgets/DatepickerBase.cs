@@ -673,6 +673,11 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
         /// </summary>
         public void RaisePostBackEvent(string eventArgument)
         {
+            if (this.CausesValidation)
+            {
+                this.Page.Validate(this.ValidationGroup);
+            }
+
             if (this.DateChanged != null)
             {
                 this.DateChanged(this, new DateChangedEventArgs(this.Text));
@@ -772,7 +777,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
             // MinValue is kept as an empty Text, so a required rule fails for "no date".
             this.Text = date == DateTime.MinValue
                 ? string.Empty
-                : date.ToString(OverrideDefaultCulture.DateTimeFormat.ShortDatePattern);
+                : date.ToString(OverrideDefaultCulture.DateTimeFormat.ShortDatePattern, OverrideDefaultCulture);
 
             this.Enabled = enabled;
         }
