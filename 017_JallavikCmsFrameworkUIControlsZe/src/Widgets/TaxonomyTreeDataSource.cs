@@ -183,14 +183,19 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
                 this.ImpersonateInternalAdmin.Begin();
             }
 
-            if (long.TryParse(rootId, out taxonomyId))
+            try
             {
-                result = this.GetTreeHelper(taxonomyId, countTable, includeItems, type, orderByDirection, taxonomyOrderByField, taxonomyItemOrderByField, currentNode);
+                if (long.TryParse(rootId, out taxonomyId))
+                {
+                    result = this.GetTreeHelper(taxonomyId, countTable, includeItems, type, orderByDirection, taxonomyOrderByField, taxonomyItemOrderByField, currentNode);
+                }
             }
-
-            if (UseInternalAdmin)
+            finally
             {
-                this.ImpersonateInternalAdmin.End();
+                if (UseInternalAdmin)
+                {
+                    this.ImpersonateInternalAdmin.End();
+                }
             }
 
             return result;
