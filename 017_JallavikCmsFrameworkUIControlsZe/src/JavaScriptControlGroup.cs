@@ -64,9 +64,9 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo
                 var ids = AssociatedTriggerIDs.Split(",".ToCharArray());
                 foreach(var id in ids)
                 {
-                    var control = ValidationUtilities.GetAssociatedControl(this, id);
-                    // Trimming happens after lookup, so an entry with surrounding spaces is looked
-                    // up untrimmed.
+                    var control = ValidationUtilities.GetAssociatedControl(this, id.Trim());
+                    // The entry is trimmed before lookup, so surrounding spaces do not stop a
+                    // match.
                     yield return (control != null ? control.ClientID : id).Trim();
                 }
             }
