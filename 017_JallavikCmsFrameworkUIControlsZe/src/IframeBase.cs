@@ -290,7 +290,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo
                 writer.Write(" sandbox=" + "\"" + val + "\"");
             }
 
-            if (Seamless.HasValue)
+            if (Seamless == true)
                 writer.Write(" seamless=" + "\"" + Seamless.ToString().ToLower() + "\"");
             
 
