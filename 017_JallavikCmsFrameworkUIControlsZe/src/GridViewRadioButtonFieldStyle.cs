@@ -107,7 +107,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo
         /// </summary>
         /// <value><c>true</c> if [data checked]; otherwise, <c>false</c>.</value>
         [Category("ZenteTo")]
-        [DefaultValue(true)]
+        [DefaultValue(false)]
         public Boolean Checked
         { 
             get
