@@ -1,5 +1,7 @@
 using System;
 using System.Globalization;
+using System.Text;
+using System.Text.RegularExpressions;
 using System.Web.UI;
 using System.Web.UI.WebControls;
 using Jallavik.Cms.Framework.UI.Controls.ZenteTo.Core.Validation;
@@ -81,6 +83,63 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Tests
             Assert.False(Passes(field.DateRule, box));
             box.Text = "31/12/2020";
             Assert.True(Passes(field.DateRule, box));
+        }
+
+        /// <summary>
+        /// A drop-down list is validated by the value of its selected item: a required rule
+        /// refuses the empty choice and passes a chosen one.
+        /// </summary>
+        [Fact]
+        public void ARequiredDropDownListIsValidatedByItsSelectedValue()
+        {
+            var page = new Page();
+            var list = new DropDownList { ID = "colour" };
+            list.Items.Add(new ListItem("Choose", string.Empty));
+            list.Items.Add(new ListItem("Red", "red"));
+            page.Controls.Add(list);
+            Rule required = new RequiredRule("Required");
+
+            list.SelectedIndex = 0;
+            Assert.False(Passes(required, list));
+            list.SelectedIndex = 1;
+            Assert.True(Passes(required, list));
+        }
+
+        /// <summary>
+        /// A date field whose culture differs from the thread's writes a date it reads back as the
+        /// same date.
+        /// </summary>
+        [Fact]
+        public void ADateFieldReadsBackTheDateItWasGiven()
+        {
+            CultureInfo thread = CultureInfo.CurrentCulture;
+            CultureInfo.CurrentCulture = new CultureInfo("en-US");
+            try
+            {
+                var field = new DateField { ID = "date", OverrideDefaultCulture = new CultureInfo("fr-FR") };
+                field.Value = new DateTime(2020, 3, 5);
+                Assert.Equal(new DateTime(2020, 3, 5), field.Value);
+            }
+            finally
+            {
+                CultureInfo.CurrentCulture = thread;
+            }
+        }
+
+        /// <summary>
+        /// A rule's message that holds double quotes stays one string in the client script.
+        /// </summary>
+        [Fact]
+        public void AMessageWithQuotesStaysOneScriptString()
+        {
+            var regex = new Regex("^\"(?:[^\"\\\\]|\\\\.)*\"$");
+            foreach (Rule rule in new Rule[] { new RequiredRule("Enter the \"name\""), new Core.Validation.IntegerRule("Enter a \"number\"") })
+            {
+                var sb = new StringBuilder();
+                rule.BuildClientSideValidator(sb);
+                string line = Array.Find(sb.ToString().Split('\n'), l => l.Contains("Enter"));
+                Assert.Matches(regex, line.Substring(line.IndexOf(':') + 1).Trim());
+            }
         }
 
         private class CultureDateField : DateField

@@ -159,8 +159,50 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Tests
         }
     }
 
+    /// <summary>A data-bound widget whose edited values are copied onto its data item.</summary>
+    public class ItemWidget : Core.CompositeDataBoundWidgetBase
+    {
+        public void Update(object item, System.Collections.Specialized.IOrderedDictionary values)
+        {
+            UpdateDataItem(item, values);
+        }
+    }
+
+    public class EditedItem
+    {
+        public string Name { get; set; }
+        public int Count { get; set; }
+        public decimal Price { get; set; }
+        public bool Active { get; set; }
+    }
+
     public class WidgetsTests
     {
+        /// <summary>
+        /// The values edited in a widget's template reach its data item: a cleared text, a number,
+        /// a decimal and a check box; a value with no matching property is passed over.
+        /// </summary>
+        [Fact]
+        public void EditedValuesReachTheDataItem()
+        {
+            var item = new EditedItem { Name = "old", Count = 1, Price = 1m, Active = false };
+            var values = new System.Collections.Specialized.OrderedDictionary
+            {
+                { "Name", string.Empty },
+                { "Count", "7" },
+                { "Price", "3" },
+                { "Active", true },
+                { "Comment", "not a property" },
+            };
+
+            new ItemWidget().Update(item, values);
+
+            Assert.Equal(string.Empty, item.Name);
+            Assert.Equal(7, item.Count);
+            Assert.Equal(3m, item.Price);
+            Assert.True(item.Active);
+        }
+
         /// <summary>
         /// A tree bound to a parent node with a child renders its template with the tree's state
         /// fields, and hands it the nodes nested as given: the child inside the parent's items.
