@@ -1237,7 +1237,7 @@ DefaultValue("id"),
             catch (Exception e)
             {
                 writer.Write(ErrorNotice);
-                writer.Write(e.ToString());
+                _Error = e.ToString();
             }
         }
         #endregion Overrides
