@@ -157,9 +157,8 @@ namespace Jallavik.Cms.Controls
 				{
 					writer.Write(this.ErrorNotice);
 				}
-				// The exception text is written to the output at run time as well as at design
-				// time.
-				writer.Write(ex.ToString());
+				// The exception text is kept in _Error, not written to the output.
+				_Error = ex.ToString();
 			}
 		}
 
