@@ -651,10 +651,10 @@ namespace Jallavik.Cms.Controls
             }
             catch (Exception e)
             {
-                // Any render failure writes the full exception text into the page instead of
-                // ending the request.
+                // Any render failure writes the error notice into the page instead of ending the
+                // request; the exception text is kept in _Error.
                 writer.Write(ErrorNotice);
-                writer.Write(e.ToString());
+                _Error = e.ToString();
             }
         }
 
