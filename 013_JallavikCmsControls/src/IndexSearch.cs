@@ -2173,7 +2173,7 @@ namespace Jallavik.Cms.Controls
                 {
                     output.Write(ErrorNotice);
                 }
-                output.Write(e.ToString());
+                _Error = e.ToString();
             }
         }
 
