@@ -186,7 +186,7 @@ namespace Jallavik.Cms.Controls
 				{
 					writer.Write(this.ErrorNotice);
 				}
-				writer.Write(ex.ToString());
+				_Error = ex.ToString();
 			}
 		}
 
