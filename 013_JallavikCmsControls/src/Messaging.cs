@@ -536,7 +536,7 @@ namespace Jallavik.Cms.Controls
             catch (System.Exception ex)
             {
                 writer.Write(ErrorNotice);
-                writer.Write(ex.ToString());
+                _Error = ex.ToString();
             }
         }
         
