@@ -534,7 +534,7 @@ namespace Jallavik.Cms.Controls
                 {
                     writer.Write(ErrorNotice);
                 }
-                writer.Write(exc.ToString());
+                _Error = exc.ToString();
             }
         }
         public override string ToString()
