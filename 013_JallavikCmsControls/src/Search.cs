@@ -2268,7 +2268,7 @@ namespace Jallavik.Cms.Controls
                     {
                         writer.Write(ErrorNotice);
                     }
-                    writer.Write(System.Web.HttpUtility.HtmlEncode(ex.ToString()));
+                    _Error = ex.ToString();
                 }
             }
             else
