@@ -2201,7 +2201,7 @@ namespace Jallavik.Cms.Controls
                     {
                         repeat.Append(string.Format(repeatmarkup, ServerName, CategoryId,
                                             "", i + 1, result[i].ContentID, result[i].ContentLanguage, result[i].Title,
-                                            result[i].ContentType, result[i].Summary, "", result[i].QuickLink, "<a href=\"" + result[i].QuickLink + "\">" + result[i].Title + "</a>", "<img border=\"0\" src=\"" + result[i].FileImage + "\"/>", LinkTarget.ToString(), "", result[i].FolderID, result[i].LastAuthor, "", "", "", "", "", "", "", "", SearchText, result[i].Characterization, TimeTaken, result[i].Size, ""));
+                                            result[i].ContentType, result[i].Summary, "", result[i].QuickLink, "<a href=\"" + result[i].QuickLink + "\">" + result[i].Title + "</a>", "<img border=\"0\" src=\"" + result[i].FileImage + "\"/>", LinkTarget.ToString(), "", result[i].FolderID, result[i].LastAuthor, "", "", "", "", "", "", "", "", HttpUtility.HtmlEncode(SearchText), result[i].Characterization, TimeTaken, result[i].Size, ""));
                     }
 
                 }
