@@ -442,7 +442,7 @@ namespace Jallavik.Cms.Controls
 
 		private string GetIdentifier()
 		{
-			return "micromessage_" + DefaultObjectID + "_" + LanguageID;
+			return "micromessage_" + ObjectID + "_" + Mode + "_" + Connection.api.UserId + "_" + LanguageID;
 		}
 
 		protected override bool IsCached()
