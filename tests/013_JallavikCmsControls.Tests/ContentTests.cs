@@ -51,6 +51,16 @@ namespace Jallavik.Cms.Controls.Tests
         }
 
         [Fact]
+        public void CachedListCountsAtLeastOnePageAndAPageForARemainder()
+        {
+            CacheData data = new CacheData { RecordsAffected = 5 };
+            Assert.Equal(1, data.TotalPages(10));
+
+            data.RecordsAffected = 25;
+            Assert.Equal(3, data.TotalPages(10));
+        }
+
+        [Fact]
         public void WithoutTheSitesWebServiceTheDesignTimeConnectionThrowsWsDne()
         {
             // The controls catch WsDneException and show their placeholder (no site path: WSPath unset).

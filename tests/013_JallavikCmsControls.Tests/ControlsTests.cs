@@ -32,6 +32,18 @@ namespace Jallavik.Cms.Controls.Tests
         }
 
         [Fact]
+        public void BreadCrumbInDisplayOnlyModeWritesNoAnchor()
+        {
+            // Design time: three sample items, the last one unlinked.
+            BreadCrumb crumb = new BreadCrumb { Mode = BreadCrumb.Modes.DisplayOnly, MaxItems = 4 };
+
+            string html = crumb.GenerateTrail_HTML();
+
+            Assert.Contains("Page2", html);
+            Assert.DoesNotContain("<a", html);
+        }
+
+        [Fact]
         public void LoginRefusesAnEmptyUserName()
         {
             Login login = new Login { UserName = string.Empty, Password = "secret" };
