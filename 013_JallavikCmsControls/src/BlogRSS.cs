@@ -135,8 +135,8 @@ namespace Jallavik.Cms.Controls
 				if (DesignTime)
 				{
 					writer.Write (ErrorNotice);
+					writer.Write (ex.ToString());
 				}
-				writer.Write (ex.ToString());
 			}
 		}
 
