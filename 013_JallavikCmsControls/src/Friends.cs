@@ -818,7 +818,7 @@ namespace Jallavik.Cms.Controls
             catch (Exception e)
             {
                 writer.Write(ErrorNotice);
-                writer.Write(e.ToString());
+                _Error = e.ToString();
             }
         }
         #endregion
