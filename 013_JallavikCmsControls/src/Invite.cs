@@ -476,7 +476,7 @@ namespace Jallavik.Cms.Controls
             catch (System.Exception e)
             {
                 writer.Write(ErrorNotice);
-                writer.Write(e.ToString());
+                _Error = e.ToString();
             }
         }
 
