@@ -174,7 +174,7 @@ namespace Jallavik.Cms.Controls
                 if (this.Hide == false)
 					writer.Write(this.Wrap(Text));
 				else
-					writer.Write("Blog Archive");
+					writer.Write(DesignTimeParse("Blog Archive"));
 
 				if (EmptyText == true) ClearText();
 
