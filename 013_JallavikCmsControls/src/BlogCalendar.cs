@@ -145,7 +145,7 @@ namespace Jallavik.Cms.Controls
 				if (this.Hide == false)
 					writer.Write(this.Wrap(Text));
 				else
-					writer.Write("Blog Calendar");
+					writer.Write(DesignTimeParse("Blog Calendar"));
 
 				if (EmptyText == true) ClearText();
 
