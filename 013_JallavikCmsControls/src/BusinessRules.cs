@@ -138,7 +138,7 @@ namespace Jallavik.Cms.Controls
 				}
 				else
 				{
-					writer.Write("Business Rules");
+					writer.Write(DesignTimeParse("Business Rules"));
 				}
 				if (Message)
 				{
