@@ -172,7 +172,7 @@ namespace Jallavik.Cms.Controls
                 if (!this.Hide)
                     writer.Write(this.Wrap(this.Text));
                 else
-                    writer.Write("Login Button"); // hide
+                    writer.Write(DesignTimeParse("Login Button")); // hide
                 if (returnBlank) { this.ClearText(); }
 
                 base.RenderContents(writer);
