@@ -432,7 +432,7 @@ namespace Jallavik.Cms.Controls
                     _objStringBuilder.Append("    });" + Environment.NewLine);
                     _objStringBuilder.Append("  }" + Environment.NewLine);
                     _objStringBuilder.Append("  else{" + Environment.NewLine);
-                    _objStringBuilder.Append("    setTimeout('Initialize_CartClass_" + this.ClientID + "', 50);" + Environment.NewLine);
+                    _objStringBuilder.Append("    setTimeout('Initialize_CartClass_" + this.ClientID + "()', 50);" + Environment.NewLine);
                     _objStringBuilder.Append("  }" + Environment.NewLine);
                     _objStringBuilder.Append("}" + Environment.NewLine);
                     _objStringBuilder.Append(Environment.NewLine);
