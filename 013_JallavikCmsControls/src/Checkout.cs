@@ -2069,7 +2069,7 @@ namespace Jallavik.Cms.Controls
 
                 sb.Append("  }" + Environment.NewLine);
                 sb.Append("  else{" + Environment.NewLine);
-                sb.Append("    setTimeout('Initialize_Jallavik_Ecommerce_CheckoutClass_" + ClientID + "', 50);" + Environment.NewLine);
+                sb.Append("    setTimeout('Initialize_Jallavik_Ecommerce_CheckoutClass_" + ClientID + "()', 50);" + Environment.NewLine);
                 sb.Append("  }" + Environment.NewLine);
                 sb.Append("}" + Environment.NewLine);
 
