@@ -390,9 +390,9 @@ namespace Jallavik.Cms.Controls
             }
             catch (Exception ex)
             {
-                // Render failures are written into the page as the exception text instead of
-                // propagating.
-                writer.Write(ex.ToString());
+                // Render failures are kept in _Error instead of propagating or being written into
+                // the page.
+                _Error = ex.ToString();
             }
         }
 
