@@ -487,7 +487,7 @@ namespace Jallavik.Cms.Controls
       catch (Exception ex)
       {
         writer.Write(ErrorNotice);
-        writer.Write(ex.ToString());
+        _Error = ex.ToString();
       }
     }
 
