@@ -867,7 +867,7 @@ namespace Jallavik.Cms.Controls
 			catch (Exception exc)
 			{
                 writer.Write(ErrorNotice);
-                writer.Write(exc.ToString());
+                _Error = exc.ToString();
 			}
         }//end RenderContents
 		
