@@ -1061,7 +1061,7 @@ namespace Jallavik.Cms.Controls
             catch (Exception ex)
             {
                 writer.Write(this.ErrorNotice);
-                writer.Write(ex.ToString());
+                _Error = ex.ToString();
             }
         }
 
