@@ -1,0 +1,57 @@
+using System.IO;
+using System.Web;
+using System.Web.UI;
+using Xunit;
+
+namespace Jallavik.Cms.Controls.Tests
+{
+    /// <summary>A control that fails as it renders on a visitor's page (no CMS here).</summary>
+    public class RenderErrorTests
+    {
+        private class SitemapOnPage : Sitemap
+        {
+            public string Rendered()
+            {
+                StringWriter html = new StringWriter();
+                RenderContents(new HtmlTextWriter(html));
+                return html.ToString();
+            }
+        }
+
+        private class BlogCalendarOnPage : BlogCalendar
+        {
+            public string Rendered()
+            {
+                StringWriter html = new StringWriter();
+                RenderContents(new HtmlTextWriter(html));
+                return html.ToString();
+            }
+        }
+
+        private class TagCloudOnPage : TagCloud
+        {
+            public string Rendered()
+            {
+                StringWriter html = new StringWriter();
+                RenderContents(new HtmlTextWriter(html));
+                return html.ToString();
+            }
+        }
+
+        [Fact]
+        public void FailingControlsKeepTheExceptionOutOfThePage()
+        {
+            HttpContext.Current = new HttpContext(new HttpRequest("map.aspx", "http://localhost/map.aspx", string.Empty), new HttpResponse(new StringWriter()));
+            try
+            {
+                string html = new SitemapOnPage().Rendered() + new BlogCalendarOnPage().Rendered() + new TagCloudOnPage().Rendered();
+
+                Assert.DoesNotContain("Exception", html);
+            }
+            finally
+            {
+                HttpContext.Current = null;
+            }
+        }
+    }
+}
