@@ -102,9 +102,9 @@ namespace Jallavik.Cms.Commerce
         /// <returns>int</returns>
         public int CompareTo(Weight other)
         {
-            // Compares after converting the other weight into this weight's unit. A null argument
-            // throws.
-            return this.Amount.CompareTo(other.ConvertUnits(this.Units).Amount);
+            // Compares after converting both weights into kilograms, so rounding applies to both
+            // sides alike. A null argument throws.
+            return this.ConvertUnits(WeightUnit.Kilograms).Amount.CompareTo(other.ConvertUnits(WeightUnit.Kilograms).Amount);
         }
     }
 }
