@@ -263,9 +263,9 @@ namespace Jallavik.Cms.User
                     whereBuilder.AppendLine(")");
             }
 
-            // This checks the group count, not the built text, so groups that produce no SQL can
-            // still leave a trailing AND or OR.
-            if (this.TaxonomyGroupFilters.Count > 0 && whereClause.Length > 0)
+            // This checks the built text, so groups that produce no SQL leave no trailing AND or
+            // OR.
+            if (whereBuilder.Length > 0 && whereClause.Length > 0)
             {
                 if (this.Condition == LogicalOperation.And)
                 {
