@@ -293,9 +293,9 @@ namespace Jallavik.Cms
                 }
 
                 string taxonomySql = taxTextWhereBuilder.ToString();
-                // The joining operator is only added when the base produced a clause, so a
-                // taxonomy-only search has no leading AND or OR.
-                if (!string.IsNullOrEmpty(whereClause))
+                // The joining operator is only added when the base and the groups both produced a
+                // clause, so neither side is left with a dangling AND or OR.
+                if (!string.IsNullOrEmpty(whereClause) && taxonomySql.Length > 0)
                 {
                     // Here only And joins with AND and every other value joins with OR, the
                     // reverse of the default used between groups above.
