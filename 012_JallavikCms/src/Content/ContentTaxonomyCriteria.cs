@@ -36,6 +36,12 @@ namespace Jallavik.Cms.Content
             base.GenerateSql(whereGroupBuilder, command, columnName);
             whereGroupBuilder.Append(")");
         }
+
+        /// <summary>Recursive is part of the key, as it changes the view the filter reads.</summary>
+        public override string ToCacheKey()
+        {
+            return base.ToCacheKey() + " recursive:" + this.Recursive;
+        }
     }
 
     [Serializable]
