@@ -11,7 +11,7 @@ namespace Jallavik.Cms.Analytics
 {
     /// <summary>
     /// Analytics reporting contract. Most reports come as a pair: one overload names the provider
-    /// explicitly and the other takes no provider name. Each pair shares the same Action string.
+    /// explicitly and the other takes no provider name. Each overload has its own Action and Name.
     /// </summary>
     [ServiceContract]
     public interface IAnalytics : ICmsObject
@@ -43,7 +43,7 @@ namespace Jallavik.Cms.Analytics
         /// for the version compare portlet in the Workarea
         /// </summary>
         /// <returns>list of the four version compare date/times for the Version Compare portlet</returns>
-        [OperationContract(Action = "GetVersionDates")]
+        [OperationContract(Action = "GetVersionDatesByLanguage", Name = "GetVersionDatesByLanguage")]
         VersionCompare GetVersionDates(long itemId, int itemLanguage, long baseHistoryId, long comparisonHistoryId);
 
         /// <summary>
@@ -54,7 +54,7 @@ namespace Jallavik.Cms.Analytics
         /// <param name="endDate">date range end date for retrieving report data</param>
         /// <param name="criteria">criteria to use to associate to provider</param>
         /// <returns>result set of items by country</returns>
-        [OperationContract(Action = "GetLocations")]
+        [OperationContract(Action = "GetLocationsByProvider", Name = "GetLocationsByProvider")]
         AnalyticsReportData GetLocations(string provider, DateTime startDate, DateTime endDate, AnalyticsCriteria criteria);
         /// <summary>
         /// This interface method will get the number of Visitors visiting within each
@@ -74,7 +74,7 @@ namespace Jallavik.Cms.Analytics
         /// <param name="endDate">date range end date for retrieving report data</param>
         /// <param name="criteria">criteria to use to associate to provider</param>
         /// <returns>result set of items that are New vs Returning Visitors</returns>
-        [OperationContract(Action = "GetNewVsReturningVisitors")]
+        [OperationContract(Action = "GetNewVsReturningVisitorsByProvider", Name = "GetNewVsReturningVisitorsByProvider")]
         AnalyticsReportData GetNewVsReturningVisitors(string provider, DateTime startDate, DateTime endDate, AnalyticsCriteria criteria);
         /// <summary>
         /// This interface method will get the number of New Visitors on the site and,
@@ -95,7 +95,7 @@ namespace Jallavik.Cms.Analytics
         /// <param name="endDate">date range end date for retrieving report data</param>
         /// <param name="criteria">criteria to use to associate to provider</param>
         /// <returns>result set of items visited by language</returns>
-        [OperationContract(Action = "GetLanguages")]
+        [OperationContract(Action = "GetLanguagesByProvider", Name = "GetLanguagesByProvider")]
         AnalyticsReportData GetLanguages(string provider, DateTime startDate, DateTime endDate, AnalyticsCriteria criteria);
         /// <summary>
         /// This interface method will get the number of visits for each user language 
@@ -115,7 +115,7 @@ namespace Jallavik.Cms.Analytics
         /// <param name="endDate">date range end date for retrieving report data</param>
         /// <param name="criteria">criteria to use to associate to provider</param>
         /// <returns>result set of the trending visits within the date range</returns>
-        [OperationContract(Action = "GetVisitsTrend")]
+        [OperationContract(Action = "GetVisitsTrendByProvider", Name = "GetVisitsTrendByProvider")]
         TrendReportData GetVisitsTrend(string provider, DateTime startDate, DateTime endDate, AnalyticsCriteria criteria);
         /// <summary>
         /// This interface method will get the trending numbers of visits on the site for use by the report views.
@@ -134,7 +134,7 @@ namespace Jallavik.Cms.Analytics
         /// <param name="endDate">date range end date for retrieving report data</param>
         /// <param name="criteria">criteria to use to associate to provider</param>
         /// <returns>result set of the trending absolute unique visitors within the date range specified</returns>
-        [OperationContract(Action = "GetAbsoluteUniqueVisitorsTrend")]
+        [OperationContract(Action = "GetAbsoluteUniqueVisitorsTrendByProvider", Name = "GetAbsoluteUniqueVisitorsTrendByProvider")]
         TrendReportData GetAbsoluteUniqueVisitorsTrend(string provider, DateTime startDate, DateTime endDate, AnalyticsCriteria criteria);
         /// <summary>
         /// This interface method will get the trending numbers of absolute unique visitors on the site 
@@ -154,7 +154,7 @@ namespace Jallavik.Cms.Analytics
         /// <param name="endDate">date range end date for retrieving report data</param>
         /// <param name="criteria">criteria to use to associate to provider</param>
         /// <returns>result set of number of page views for each date duration</returns>
-        [OperationContract(Action = "GetPageViewsTrend")]
+        [OperationContract(Action = "GetPageViewsTrendByProvider", Name = "GetPageViewsTrendByProvider")]
         TrendReportData GetPageViewsTrend(string provider, DateTime startDate, DateTime endDate, AnalyticsCriteria criteria);
         /// <summary>
         /// This interface method will get the number of page views for each date duration for use by 
@@ -174,7 +174,7 @@ namespace Jallavik.Cms.Analytics
         /// <param name="endDate">date range end date for retrieving report data</param>
         /// <param name="criteria">criteria to use to associate to provider</param>
         /// <returns>result set of number of pages (or content) viewed each visit</returns>
-        [OperationContract(Action = "GetAveragePageViewsTrend")]
+        [OperationContract(Action = "GetAveragePageViewsTrendByProvider", Name = "GetAveragePageViewsTrendByProvider")]
         TrendReportData GetAveragePageViewsTrend(string provider, DateTime startDate, DateTime endDate, AnalyticsCriteria criteria);
         /// <summary>
         /// This interface method will get the number of pages (or content) viewed each visit  for use 
@@ -194,7 +194,7 @@ namespace Jallavik.Cms.Analytics
         /// <param name="endDate">date range end date for retrieving report data</param>
         /// <param name="criteria">criteria to use to associate to provider</param>
         /// <returns>result set of the trending average time spent on site per visit within the date range</returns>
-        [OperationContract(Action = "GetTimeOnSiteTrend")]
+        [OperationContract(Action = "GetTimeOnSiteTrendByProvider", Name = "GetTimeOnSiteTrendByProvider")]
         TrendReportData GetTimeOnSiteTrend(string provider, DateTime startDate, DateTime endDate, AnalyticsCriteria criteria);
         /// <summary>
         /// This interface method will get the trending average time spent on site per visit 
@@ -215,7 +215,7 @@ namespace Jallavik.Cms.Analytics
         /// <param name="criteria">criteria to use to associate to provider</param>
         /// <returns>result set of the trending percentage of visits that viewed only one page of the site 
         /// within the date range</returns>
-        [OperationContract(Action = "GetBounceRateTrend")]
+        [OperationContract(Action = "GetBounceRateTrendByProvider", Name = "GetBounceRateTrendByProvider")]
         TrendReportData GetBounceRateTrend(string provider, DateTime startDate, DateTime endDate, AnalyticsCriteria criteria);
         /// <summary>
         /// This interface method will get the trending percentage of visits that viewed 
@@ -236,7 +236,7 @@ namespace Jallavik.Cms.Analytics
         /// <param name="endDate">date range end date for retrieving report data</param>
         /// <param name="criteria">criteria to use to associate to provider</param>
         /// <returns>result set</returns>
-        [OperationContract(Action = "GetReportTrend")]
+        [OperationContract(Action = "GetReportTrendByProvider", Name = "GetReportTrendByProvider")]
         TrendReportData GetReportTrend(string provider, ReportType reportName, DateTime startDate, DateTime endDate, AnalyticsCriteria criteria);
         /// <summary>
         /// This is a generic report method used to call any of the name value reports and trend reports. 
@@ -256,7 +256,7 @@ namespace Jallavik.Cms.Analytics
         /// <param name="endDate">date range end date for retrieving report data</param>
         /// <param name="criteria">criteria to use to associate to provider</param>
         /// <returns>result set of items by browser</returns>
-        [OperationContract(Action = "GetBrowsers")]
+        [OperationContract(Action = "GetBrowsersByProvider", Name = "GetBrowsersByProvider")]
         AnalyticsReportData GetBrowsers(string provider, DateTime startDate, DateTime endDate, AnalyticsCriteria criteria);
         /// <summary>
         /// This interface method will get the browsers used within each
@@ -276,7 +276,7 @@ namespace Jallavik.Cms.Analytics
         /// <param name="endDate">date range end date for retrieving report data</param>
         /// <param name="criteria">criteria to use to associate to provider</param>
         /// <returns>result set of items by operating system</returns>
-        [OperationContract(Action = "GetOperatingSystems")]
+        [OperationContract(Action = "GetOperatingSystemsByProvider", Name = "GetOperatingSystemsByProvider")]
         AnalyticsReportData GetOperatingSystems(string provider, DateTime startDate, DateTime endDate, AnalyticsCriteria criteria);
         /// <summary>
         /// This interface method will get the operating systems used within each
@@ -296,7 +296,7 @@ namespace Jallavik.Cms.Analytics
         /// <param name="endDate">date range end date for retrieving report data</param>
         /// <param name="criteria">criteria to use to associate to provider</param>
         /// <returns>result set of items by platform</returns>
-        [OperationContract(Action = "GetPlatforms")]
+        [OperationContract(Action = "GetPlatformsByProvider", Name = "GetPlatformsByProvider")]
         AnalyticsReportData GetPlatforms(string provider, DateTime startDate, DateTime endDate, AnalyticsCriteria criteria);
         /// <summary>
         /// This interface method will get the platforms used within each
@@ -316,7 +316,7 @@ namespace Jallavik.Cms.Analytics
         /// <param name="endDate">date range end date for retrieving report data</param>
         /// <param name="criteria">criteria to use to associate to provider</param>
         /// <returns>result set of items by screen color</returns>
-        [OperationContract(Action = "GetScreenColors")]
+        [OperationContract(Action = "GetScreenColorsByProvider", Name = "GetScreenColorsByProvider")]
         AnalyticsReportData GetScreenColors(string provider, DateTime startDate, DateTime endDate, AnalyticsCriteria criteria);
         /// <summary>
         /// This interface method will get the screen colors used within each
@@ -336,7 +336,7 @@ namespace Jallavik.Cms.Analytics
         /// <param name="endDate">date range end date for retrieving report data</param>
         /// <param name="criteria">criteria to use to associate to provider</param>
         /// <returns>result set of items by screen resolution</returns>
-        [OperationContract(Action = "GetScreenResolutions")]
+        [OperationContract(Action = "GetScreenResolutionsByProvider", Name = "GetScreenResolutionsByProvider")]
         AnalyticsReportData GetScreenResolutions(string provider, DateTime startDate, DateTime endDate, AnalyticsCriteria criteria);
         /// <summary>
         /// This interface method will get the screen resolutions used within each
@@ -356,7 +356,7 @@ namespace Jallavik.Cms.Analytics
         /// <param name="endDate">date range end date for retrieving report data</param>
         /// <param name="criteria">criteria to use to associate to provider</param>
         /// <returns>result set of items by flash version</returns>
-        [OperationContract(Action = "GetFlashVersions")]
+        [OperationContract(Action = "GetFlashVersionsByProvider", Name = "GetFlashVersionsByProvider")]
         AnalyticsReportData GetFlashVersions(string provider, DateTime startDate, DateTime endDate, AnalyticsCriteria criteria);
         /// <summary>
         /// This interface method will get the flash versions used within each
@@ -376,7 +376,7 @@ namespace Jallavik.Cms.Analytics
         /// <param name="endDate">date range end date for retrieving report data</param>
         /// <param name="criteria">criteria to use to associate to provider</param>
         /// <returns>result set of if Java is supported or not</returns>
-        [OperationContract(Action = "GetJavaSupport")]
+        [OperationContract(Action = "GetJavaSupportByProvider", Name = "GetJavaSupportByProvider")]
         AnalyticsReportData GetJavaSupport(string provider, DateTime startDate, DateTime endDate, AnalyticsCriteria criteria);
         /// <summary>
         /// This interface method will get whether or not Java was supported for each
@@ -396,7 +396,7 @@ namespace Jallavik.Cms.Analytics
         /// <param name="endDate">date range end date for retrieving report data</param>
         /// <param name="criteria">criteria to use to associate to provider</param>
         /// <returns>result set of items by network location</returns>
-        [OperationContract(Action = "GetNetworkLocations")]
+        [OperationContract(Action = "GetNetworkLocationsByProvider", Name = "GetNetworkLocationsByProvider")]
         AnalyticsReportData GetNetworkLocations(string provider, DateTime startDate, DateTime endDate, AnalyticsCriteria criteria);
         /// <summary>
         /// This interface method will get the network locations used within each
@@ -416,7 +416,7 @@ namespace Jallavik.Cms.Analytics
         /// <param name="endDate">date range end date for retrieving report data</param>
         /// <param name="criteria">criteria to use to associate to provider</param>
         /// <returns>result set of items by host name</returns>
-        [OperationContract(Action = "GetHostnames")]
+        [OperationContract(Action = "GetHostnamesByProvider", Name = "GetHostnamesByProvider")]
         AnalyticsReportData GetHostnames(string provider, DateTime startDate, DateTime endDate, AnalyticsCriteria criteria);
         /// <summary>
         /// This interface method will get the Host name of the visitors who visited 
@@ -436,7 +436,7 @@ namespace Jallavik.Cms.Analytics
         /// <param name="endDate">date range end date for retrieving report data</param>
         /// <param name="criteria">criteria to use to associate to provider</param>
         /// <returns>result set of items by connection speed</returns>
-        [OperationContract(Action = "GetConnectionSpeeds")]
+        [OperationContract(Action = "GetConnectionSpeedsByProvider", Name = "GetConnectionSpeedsByProvider")]
         AnalyticsReportData GetConnectionSpeeds(string provider, DateTime startDate, DateTime endDate, AnalyticsCriteria criteria);
         /// <summary>
         /// This interface method will get the connection speeds used within each
@@ -456,7 +456,7 @@ namespace Jallavik.Cms.Analytics
         /// <param name="endDate">date range end date for retrieving report data</param>
         /// <param name="criteria">criteria to use to associate to provider</param>
         /// <returns>result set of items by user defined value</returns>
-        [OperationContract(Action = "GetUserDefinedValue")]
+        [OperationContract(Action = "GetUserDefinedValueByProvider", Name = "GetUserDefinedValueByProvider")]
         AnalyticsReportData GetUserDefinedValue(string provider, DateTime startDate, DateTime endDate, AnalyticsCriteria criteria);
         /// <summary>
         /// This interface method will get the user defined values(custom data)
@@ -478,7 +478,7 @@ namespace Jallavik.Cms.Analytics
         /// <param name="criteria">criteria to use to associate to provider</param>
         /// <returns>The visitors who have visited the site by directly typeing the site url 
         /// into the browser, where none of the bookmarks were stored as a favorite for use by the report views</returns>
-        [OperationContract(Action = "GetDirectTraffic")]
+        [OperationContract(Action = "GetDirectTrafficByProvider", Name = "GetDirectTrafficByProvider")]
         AnalyticsReportData GetDirectTraffic(string provider, DateTime startDate, DateTime endDate, AnalyticsCriteria criteria);
         /// <summary>
         /// This interface method will get the data related to visitors who 
@@ -501,7 +501,7 @@ namespace Jallavik.Cms.Analytics
         /// <param name="endDate">date range end date for retrieving report data</param>
         /// <param name="criteria">criteria to use to associate to provider</param>
         /// <returns>list of the referring sites data</returns>
-        [OperationContract(Action = "GetReferringSites")]
+        [OperationContract(Action = "GetReferringSitesByProvider", Name = "GetReferringSitesByProvider")]
         AnalyticsReportData GetReferringSites(string provider, DateTime startDate, DateTime endDate, AnalyticsCriteria criteria);
         /// <summary>
         /// This interface method will get the referring sites that the visitors 
@@ -523,7 +523,7 @@ namespace Jallavik.Cms.Analytics
         /// <param name="endDate">date range end date for retrieving report data</param>
         /// <param name="criteria">criteria to use to associate to provider</param>
         /// <returns>list of the search engines data</returns>
-        [OperationContract(Action = "GetSearchEngines")]
+        [OperationContract(Action = "GetSearchEnginesByProvider", Name = "GetSearchEnginesByProvider")]
         AnalyticsReportData GetSearchEngines(string provider, DateTime startDate, DateTime endDate, AnalyticsCriteria criteria);
         /// <summary>
         /// This interface method will get the search engines that the visitors 
@@ -544,7 +544,7 @@ namespace Jallavik.Cms.Analytics
         /// <param name="endDate">date range end date for retrieving report data</param>
         /// <param name="criteria">criteria to use to associate to provider</param>
         /// <returns>list of the trafic sources data</returns>
-        [OperationContract(Action = "GetAllTrafficSources")]
+        [OperationContract(Action = "GetAllTrafficSourcesByProvider", Name = "GetAllTrafficSourcesByProvider")]
         AnalyticsReportData GetAllTrafficSources(string provider, DateTime startDate, DateTime endDate, AnalyticsCriteria criteria);
         /// <summary>
         /// This interface method will get how the visitors and then how many 
@@ -565,7 +565,7 @@ namespace Jallavik.Cms.Analytics
         /// <param name="endDate">date range end date for retrieving report data</param>
         /// <param name="criteria">criteria to use to associate to provider</param>
         /// <returns>list of the keywords that the visitor used to get to the site</returns>
-        [OperationContract(Action = "GetKeywords")]
+        [OperationContract(Action = "GetKeywordsByProvider", Name = "GetKeywordsByProvider")]
         AnalyticsReportData GetKeywords(string provider, DateTime startDate, DateTime endDate, AnalyticsCriteria criteria);
         /// <summary>
         /// This interface method will get the keywords that the visitors 
@@ -587,7 +587,7 @@ namespace Jallavik.Cms.Analytics
         /// <param name="endDate">date range end date for retrieving report data</param>
         /// <param name="criteria">criteria to use to associate to provider</param>
         /// <returns>list of the campaigns that the visitor used to get to the site</returns>
-        [OperationContract(Action = "GetCampaigns")]
+        [OperationContract(Action = "GetCampaignsByProvider", Name = "GetCampaignsByProvider")]
         AnalyticsReportData GetCampaigns(string provider, DateTime startDate, DateTime endDate, AnalyticsCriteria criteria);
         /// <summary>
         /// This interface method will get the campaign links that the visitors 
@@ -610,7 +610,7 @@ namespace Jallavik.Cms.Analytics
         /// <param name="endDate">date range end date for retrieving report data</param>
         /// <param name="criteria">criteria to use to associate to provider</param>
         /// <returns>list of the ad versions that the visitor used to get to the site</returns>
-        [OperationContract(Action = "GetAdVersions")]
+        [OperationContract(Action = "GetAdVersionsByProvider", Name = "GetAdVersionsByProvider")]
         AnalyticsReportData GetAdVersions(string provider, DateTime startDate, DateTime endDate, AnalyticsCriteria criteria);
         /// <summary>
         /// This interface method will get the ad versions that the visitors 
@@ -632,7 +632,7 @@ namespace Jallavik.Cms.Analytics
         /// <param name="endDate">date range end date for retrieving report data</param>
         /// <param name="criteria">criteria to use to associate to provider</param>
         /// <returns>result set</returns>
-        [OperationContract(Action = "GetReportRanked")]
+        [OperationContract(Action = "GetReportRankedByProvider", Name = "GetReportRankedByProvider")]
         AnalyticsReportData GetReportRanked(string provider, ReportType reportName, DateTime startDate, DateTime endDate, AnalyticsCriteria criteria);
         /// <summary>
         /// This is a rankable report method used to call any of the data that can be ranked. 
@@ -653,7 +653,7 @@ namespace Jallavik.Cms.Analytics
         /// <param name="endDate">date range end date for retrieving report data</param>
         /// <param name="criteria">criteria to use to associate to provider</param>
         /// <returns>The results of how the results performed within the date range specified</returns>
-        [OperationContract(Action = "GetTopContent")]
+        [OperationContract(Action = "GetTopContentByProvider", Name = "GetTopContentByProvider")]
         AnalyticsReportData GetTopContent(string provider, DateTime startDate, DateTime endDate, AnalyticsCriteria criteria);
         /// <summary>
         /// This interface method will get the data related to the content 
@@ -675,7 +675,7 @@ namespace Jallavik.Cms.Analytics
         /// <param name="endDate">date range end date for retrieving report data</param>
         /// <param name="criteria">criteria to use to associate to provider</param>
         /// <returns>The results of how the content titles performed within the date range specified</returns>
-        [OperationContract(Action = "GetContentbyTitle")]
+        [OperationContract(Action = "GetContentbyTitleByProvider", Name = "GetContentbyTitleByProvider")]
         AnalyticsReportData GetContentbyTitle(string provider, DateTime startDate, DateTime endDate, AnalyticsCriteria criteria);
         /// <summary>
         /// This interface method will get the data related to the individual content titles
@@ -697,7 +697,7 @@ namespace Jallavik.Cms.Analytics
         /// <param name="endDate">date range end date for retrieving report data</param>
         /// <param name="criteria">criteria to use to associate to provider</param>
         /// <returns>The results of how the results performed within the date range specified</returns>
-        [OperationContract(Action = "GetTopLandingPages")]
+        [OperationContract(Action = "GetTopLandingPagesByProvider", Name = "GetTopLandingPagesByProvider")]
         AnalyticsReportData GetTopLandingPages(string provider, DateTime startDate, DateTime endDate, AnalyticsCriteria criteria);
         /// <summary>
         /// This interface method will get the data related to the top landing pages 
@@ -719,7 +719,7 @@ namespace Jallavik.Cms.Analytics
         /// <param name="endDate">date range end date for retrieving report data</param>
         /// <param name="criteria">criteria to use to associate to provider</param>
         /// <returns>The results of how the results performed within the date range specified</returns>
-        [OperationContract(Action = "GetTopExitPages")]
+        [OperationContract(Action = "GetTopExitPagesByProvider", Name = "GetTopExitPagesByProvider")]
         AnalyticsReportData GetTopExitPages(string provider, DateTime startDate, DateTime endDate, AnalyticsCriteria criteria);
         /// <summary>
         /// This interface method will get the data related to the top exit pages 
@@ -741,7 +741,7 @@ namespace Jallavik.Cms.Analytics
         /// <param name="endDate">date range end date for retrieving report data</param>
         /// <param name="criteria">criteria to use to associate to provider</param>
         /// <returns>The results of the next page paths that the visitors visited after that page.</returns>
-        [OperationContract(Action = "GetNextPagePaths")]
+        [OperationContract(Action = "GetNextPagePathsByProvider", Name = "GetNextPagePathsByProvider")]
         AnalyticsReportData GetNextPagePaths(string provider, DateTime startDate, DateTime endDate, AnalyticsCriteria criteria);
         /// <summary>
         /// This interface method will get the page paths that visitors visited
@@ -771,7 +771,7 @@ namespace Jallavik.Cms.Analytics
         /// <param name="endDate">date range end date for retrieving report data</param>
         /// <param name="criteria">criteria to use to associate to provider</param>
         /// <returns>The results of the content detail report</returns>
-        [OperationContract(Action = "GetContentDetail")]
+        [OperationContract(Action = "GetContentDetailByProvider", Name = "GetContentDetailByProvider")]
         AnalyticsReportData GetContentDetail(string provider, DateTime startDate, DateTime endDate, AnalyticsCriteria criteria);
         /// <summary>
         /// This interface method will get the detail report data for content
@@ -844,7 +844,7 @@ namespace Jallavik.Cms.Analytics
         /// <param name="host">this is a string that specifies the host name where the Analytics Reports are contained</param>
         /// <param name="providerType">The type of provider that will be used to get provider-specific report URL.</param>
         /// <returns>A list of the providers report views and Content keywords asssociated with the GUI</returns>
-        [OperationContract(Action = "GetBeaconData")]
+        [OperationContract(Action = "GetBeaconDataByProviderType", Name = "GetBeaconDataByProviderType")]
         List<BeaconData> GetBeaconData(string host, Type providerType);
 
         /// <summary>
