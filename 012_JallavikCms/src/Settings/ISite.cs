@@ -52,8 +52,8 @@ namespace Jallavik.Cms.Settings
         // The rest of the site service that EkSite (041) implements.
         [OperationContract(Action = "GetLanguageDataById")] LanguageData GetLanguageDataById(int Id);
         [OperationContract(Action = "GetSiteVariables")] Hashtable GetSiteVariables();
-        [OperationContract(Action = "GetSiteVariablesFlush")] Hashtable GetSiteVariables(bool FlushCache);
-        [OperationContract(Action = "GetSiteVariablesForCaller")] Hashtable GetSiteVariables(object CallerId, bool FlushCache = false);
+        [OperationContract(Action = "GetSiteVariablesFlush", Name = "GetSiteVariablesFlush")] Hashtable GetSiteVariables(bool FlushCache);
+        [OperationContract(Action = "GetSiteVariablesForCaller", Name = "GetSiteVariablesForCaller")] Hashtable GetSiteVariables(object CallerId, bool FlushCache = false);
         [OperationContract(Action = "GetSiteSettings")] SettingsData GetSiteSettings(long Id, bool flushcache);
         [OperationContract(Action = "GetSiteFolders")] List<FolderData> GetSites();
         [OperationContract(Action = "GetMultiSiteList")] List<FolderDomainData> GetMultiSiteList(bool RevertLinks);
@@ -61,7 +61,7 @@ namespace Jallavik.Cms.Settings
         [OperationContract(Action = "CMSGetStatus")] string CMSGetStatus();
         [OperationContract(Action = "EncryptString")] string EncryptString(bool bEncrypt, string szText);
         [OperationContract(Action = "GetEditorInternal")] string GetEditorInternal();
-        [OperationContract(Action = "GetEditorInternalBytes")] byte[] GetEditorInternal(int type);
+        [OperationContract(Action = "GetEditorInternalBytes", Name = "GetEditorInternalBytes")] byte[] GetEditorInternal(int type);
         [OperationContract(Action = "GetInternal")] string GetInternal();
         [OperationContract(Action = "GetCorrectInfo")] bool GetCorrectInfo(string Info);
         [OperationContract(Action = "GetLanguageByID")] Hashtable GetLanguageByID(int LanguageId);
@@ -73,7 +73,7 @@ namespace Jallavik.Cms.Settings
         [OperationContract(Action = "IsTaskPermissionInherited")] bool IsTaskPermissionInherited(long ID);
         [OperationContract(Action = "BreakTaskPermissionInherit")] bool BreakTaskPermissionInherit(long ID);
         [OperationContract(Action = "IsSyncReviewPending")] bool IsSyncReviewPending();
-        [OperationContract(Action = "GetSyncConflictListByType")] List<SyncResolveData> GetSyncConflictList(EkEnumeration.CMSObjectTypes objectType, bool reviewed);
+        [OperationContract(Action = "GetSyncConflictListByType", Name = "GetSyncConflictListByType")] List<SyncResolveData> GetSyncConflictList(EkEnumeration.CMSObjectTypes objectType, bool reviewed);
         [OperationContract(Action = "GetSyncConflictList")] List<SyncResolveData> GetSyncConflictList(bool reviewed);
         [OperationContract(Action = "UpdateConflictReview")] void UpdateConflictReview(List<SyncResolveData> data);
         [OperationContract(Action = "ResolveSyncConflicts")] void ResolveSyncConflicts();
@@ -81,7 +81,7 @@ namespace Jallavik.Cms.Settings
         [OperationContract(Action = "IsValidVersion")] bool IsValidVersion();
         [OperationContract(Action = "GetAllSynchedRows")] System.Data.DataSet GetAllSynchedRows(string tableName);
         [OperationContract(Action = "GetSyncLog")] List<global::SyncLogData> GetSyncLog();
-        [OperationContract(Action = "GetSyncLogById")] global::SyncLogData GetSyncLog(int logId);
+        [OperationContract(Action = "GetSyncLogById", Name = "GetSyncLogById")] global::SyncLogData GetSyncLog(int logId);
         [OperationContract(Action = "GetAllCustomEntities")] List<string> GetAllCustomEntities();
         [OperationContract(Action = "GetWorkflowType")] string GetWorkflowType(EkEnumeration.WorkflowType flowType);
         [OperationContract(Action = "UpdateWorkflowType")] void UpdateWorkflowType(string typeName, EkEnumeration.WorkflowType flowType);
