@@ -51,7 +51,7 @@ namespace Jallavik.Cms.Common.Calendar
         /// <param name="calendar">Calendar to add</param>
         /// <param name="Type">The calendar association type.</param>
         /// <param name="ownerId"></param>
-        [OperationContract(Action = "Add")]
+        [OperationContract(Action = "AddForOwner", Name = "AddForOwner")]
         WebCalendarData Add(WebCalendarData calendar, EnumCommon.WorkSpace Type, long ownerId);
 
         /// <summary>
