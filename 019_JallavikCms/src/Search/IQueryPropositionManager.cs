@@ -23,7 +23,7 @@ namespace Jallavik.Cms.Search
         /// </summary>
         /// <param name="request">the request should include searchText, maxCount and locale</param>
         /// <returns>QuerySuggestionResponse</returns>
-        [OperationContract(Action = "GetQuerySuggestionsFromRequest")]
+        [OperationContract(Action = "GetQuerySuggestionsFromRequest", Name = "GetQuerySuggestionsFromRequest")]
         QuerySuggestionResponse GetQuerySuggestions(QuerySuggestionRequest request);
 
         /// <summary>
@@ -40,7 +40,7 @@ namespace Jallavik.Cms.Search
         /// <param name="searchText">text of search box</param>
         /// <param name="maxCount">maximum number of search query completions a response will include</param>
         /// <returns>QueryCompletionResponse</returns>
-        [OperationContract(Action = "GetQueryCompletionsFromQueryMaxCount")]
+        [OperationContract(Action = "GetQueryCompletionsFromQueryMaxCount", Name = "GetQueryCompletionsFromQueryMaxCount")]
         QueryCompletionResponse GetQueryCompletions(string searchText, int maxCount);
 
         /// <summary>
@@ -50,7 +50,7 @@ namespace Jallavik.Cms.Search
         /// <param name="maxCount">maximum number of search query completions a response will include</param>
         /// <param name="sortOrder">sorting order of the query completion</param>
         /// <returns>QueryCompletionResponse</returns>
-        [OperationContract(Action = "GetQueryCompletionsFromQueryMaxCountSortOrder")]
+        [OperationContract(Action = "GetQueryCompletionsFromQueryMaxCountSortOrder", Name = "GetQueryCompletionsFromQueryMaxCountSortOrder")]
         QueryCompletionResponse GetQueryCompletions(string searchText, int maxCount, QueryCompletionSortOrder sortOrder);
     }
 }
