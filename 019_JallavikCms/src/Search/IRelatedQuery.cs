@@ -27,8 +27,8 @@ namespace Jallavik.Cms.Search
         RelatedQuery GetItem(string id);
 
         /// <summary>
-        /// Saves changes to one related query. It shares an Action with the list overload, so both
-        /// cannot be exposed as-is on one WCF service.
+        /// Saves changes to one related query. The list overload has its own Action and Name, so
+        /// both can be exposed on one WCF service.
         /// </summary>
         [OperationContract(Action = "Update")]
         void Update(RelatedQuery data);
@@ -36,7 +36,7 @@ namespace Jallavik.Cms.Search
         /// <summary>
         /// Saves changes to several related queries at once.
         /// </summary>
-        [OperationContract(Action = "Update")]
+        [OperationContract(Action = "UpdateList", Name = "UpdateList")]
         void Update(List<RelatedQuery> data);
 
         /// <summary>
@@ -48,7 +48,7 @@ namespace Jallavik.Cms.Search
         /// <summary>
         /// Adds several related queries and returns them as stored.
         /// </summary>
-        [OperationContract(Action = "Add")]
+        [OperationContract(Action = "AddList", Name = "AddList")]
         List<RelatedQuery> Add(List<RelatedQuery> data);
 
         /// <summary>
