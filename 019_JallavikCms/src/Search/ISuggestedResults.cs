@@ -37,7 +37,7 @@ namespace Jallavik.Cms.Search
 		/// </summary>
 		/// <param name="phrase">The phrase.</param>
 		/// <param name="loadPublishedOnly">if set to <c>true</c> will search only published entries, otherwise all entries.</param>
-		[OperationContract(Action = "GetItem")]
+		[OperationContract(Action = "GetItemByPhrase", Name = "GetItemByPhrase")]
 		SuggestedResultSet GetItem(string phrase, bool loadPublishedOnly = true);
 
 		/// <summary>
