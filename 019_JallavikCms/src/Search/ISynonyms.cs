@@ -42,7 +42,7 @@ namespace Jallavik.Cms.Search
 		/// Updates the specified synonym sets.
 		/// </summary>
 		/// <param name="data">The data.</param>
-		[OperationContract(Action = "Update")]
+		[OperationContract(Action = "UpdateList", Name = "UpdateList")]
 		void Update(List<SynonymSet> data);
 
 		/// <summary>
@@ -59,7 +59,7 @@ namespace Jallavik.Cms.Search
 		/// </summary>
 		/// <param name="data">The data.</param>
 		/// <returns>The newly added set of synonyms.</returns>
-		[OperationContract(Action = "Add")]
+		[OperationContract(Action = "AddList", Name = "AddList")]
 		List<SynonymSet> Add(List<SynonymSet> data);
 
 
