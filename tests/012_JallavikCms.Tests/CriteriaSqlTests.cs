@@ -184,6 +184,36 @@ namespace Jallavik.Cms.Tests
         }
 
         [Fact]
+        public void CollectionOrTaxonomyGroupsThatGiveNoSqlLeaveNoDanglingJoiner()
+        {
+            string where, orderBy;
+            var collection = new ContentCollectionCriteria();
+            collection.AddFilter(ContentProperty.Id, CriteriaFilterOperator.EqualTo, 5L);
+            collection.GenerateSql(new SqlCommand(), new Dictionary<ContentProperty, string> { { ContentProperty.Id, "content_id" } }, out where, out orderBy);
+            Assert.Equal("((content_id = @p0))", where);
+
+            var users = new UserTaxonomyCriteria();
+            users.AddFilter(UserProperty.UserName, CriteriaFilterOperator.EqualTo, "ann");
+            users.TaxonomyGroupFilters.Add(new UserTaxonomyFilterGroup());
+            users.GenerateSql(new SqlCommand(), new Dictionary<UserProperty, string> { { UserProperty.UserName, "user_name" } }, out where, out orderBy);
+            Assert.Equal("((user_name = @p0))", where);
+        }
+
+        [Fact]
+        public void CacheKeysDifferWhenOnlyRecursionDiffers()
+        {
+            Func<bool, string> content = recursive => new ContentCriteria { FolderRecursive = recursive }.ToCacheKey();
+            Func<bool, string> events = recursive => { var c = new EventTaxonomyCriteria(); c.AddFilter(12L, recursive); return c.ToCacheKey(); };
+            Func<bool, string> users = recursive => { var c = new UserTaxonomyCriteria(); c.AddFilter(12L, recursive); return c.ToCacheKey(); };
+            Func<bool, string> contents = recursive => { var c = new ContentTaxonomyCriteria(); c.AddFilter(12L, recursive); return c.ToCacheKey(); };
+
+            Assert.NotEqual(content(false), content(true));
+            Assert.NotEqual(events(false), events(true));
+            Assert.NotEqual(users(false), users(true));
+            Assert.NotEqual(contents(false), contents(true));
+        }
+
+        [Fact]
         public void CacheKeysDifferWhenSelectionOrPageDiffers()
         {
             Func<string, int, string> key = (name, page) =>

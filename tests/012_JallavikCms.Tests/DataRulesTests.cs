@@ -85,6 +85,35 @@ namespace Jallavik.Cms.Tests
         }
 
         [Fact]
+        public void BoxesAndWeightsInDifferentUnitsCompareTheSameBothWays()
+        {
+            var inches = new Dimensions(LinearUnit.Inches, 10, 10, 10);
+            var centimeters = new Dimensions(LinearUnit.Centimeters, 25.4f, 25.4f, 25.4f);
+            Assert.Equal(-Math.Sign(inches.CompareTo(centimeters)), Math.Sign(centimeters.CompareTo(inches)));
+
+            var pounds = new Weight(WeightUnit.Pounds, 1);
+            var kilograms = new Weight(WeightUnit.Kilograms, 0.45f);
+            Assert.Equal(-Math.Sign(pounds.CompareTo(kilograms)), Math.Sign(kilograms.CompareTo(pounds)));
+        }
+
+        [Fact]
+        public void ServiceContractsWithOverloadsLoad()
+        {
+            foreach (Type contract in new[] { typeof(Jallavik.Cms.Settings.UrlAliasing.IAliasGenerator), typeof(Jallavik.Cms.Settings.UrlAliasing.Validation.IReplacementCharacterValidator), typeof(Jallavik.Cms.Settings.ISite), typeof(Jallavik.Cms.Analytics.IAnalytics) })
+            {
+                System.ServiceModel.Description.ContractDescription.GetContract(contract);
+            }
+        }
+
+        [Fact]
+        public void GoogleCheckoutPaymentKeepsThePostedTokenAsOrderNumber()
+        {
+            var posted = new System.Collections.Specialized.NameValueCollection { { "param__token", "GC-1234" }, { "param__payerId", "P9" } };
+            var payment = (GoogleCheckoutPayment)new GoogleCheckoutPayment().GetPayment(posted);
+            Assert.Equal("GC-1234", payment.OrderNumber);
+        }
+
+        [Fact]
         public void LanguageTagsParseIntoSubtagsAndWriteBack()
         {
             var tag = new LanguageTag("zh-Hant-TW-x-old");
@@ -97,6 +126,10 @@ namespace Jallavik.Cms.Tests
             Assert.Equal("und-US", new LanguageTag(null, null, "us", null).ToString());
             Assert.Equal("sr-Latn", new LanguageTag("sr-Latn", null, null, "").ToString());
             Assert.Throws<ArgumentException>(() => new LanguageTag("123"));
+
+            var fromLanguage = new LanguageTag("zh-Hant-TW", null, null, null);
+            Assert.Equal("Hant", fromLanguage.ScriptSubtag);
+            Assert.Equal("TW", fromLanguage.RegionSubtag);
         }
 
         [Fact]
