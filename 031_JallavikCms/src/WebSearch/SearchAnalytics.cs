@@ -118,7 +118,7 @@ namespace Jallavik.Cms.WebSearch
                 if (WriteToDB)
                 {
                     // Do this a different thread
-                    Thread t = new Thread(new ThreadStart(delegate { WriteToDatabase(); }));
+                    Thread t = new Thread(new ThreadStart(delegate { try { WriteToDatabase(); } catch { } }));
                     t.Start();
                 }
             }
