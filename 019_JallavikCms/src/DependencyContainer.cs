@@ -244,7 +244,7 @@ namespace Jallavik.Cms
             object instance = Type.GetType(fullTypeName, true).Assembly.CreateInstance(className);
             // A per-thread lifetime means the instance is only returned on the thread that
             // registered it.
-            _unityContainer.RegisterInstance(instance, new PerThreadLifetimeManager());
+            _unityContainer.RegisterInstance(instance.GetType(), null, instance, new PerThreadLifetimeManager());
         }
 
         public void Register(Type fromType, Type toType)
