@@ -64,14 +64,26 @@ namespace Jallavik.Cms.Framework.Services.Activity
 
         List<ActivityData> IActivity.GetListRef(ref Criteria<ActivityProperty> criteria)
         {
-            // A criteria that is not an ActivityCriteria becomes null under "as" and fails inside
-            // GetList.
-            return GetList(criteria as ActivityCriteria);
+            // An ActivityCriteria goes through GetList; any other criteria goes to the service as
+            // it is.
+            var activityCriteria = criteria as ActivityCriteria;
+            if (activityCriteria != null)
+            {
+                return GetList(activityCriteria);
+            }
+            try
+            {
+                return ServiceInstance.GetListRef(ref criteria);
+            }
+            finally
+            {
+                CloseService();
+            }
         }
 
         List<ActivityData> IActivity.GetList(Criteria<ActivityProperty> criteria)
         {
-            return GetList(criteria as ActivityCriteria);
+            return ((IActivity)this).GetListRef(ref criteria);
         }
 
         /// <summary>
