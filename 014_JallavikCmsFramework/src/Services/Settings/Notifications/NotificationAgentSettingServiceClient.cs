@@ -90,17 +90,29 @@ namespace Jallavik.Cms.Framework.Services.Settings.Notifications
         }
 
         /// <summary>
-        /// Interface calls are routed to the public GetList. The criteria must be a
-        /// NotificationAgentCriteria, because the "as" cast yields null for any other type.
+        /// Interface calls with a NotificationAgentCriteria are routed to the public GetList; any
+        /// other criteria goes to the service as it is.
         /// </summary>
         List<NotificationAgentData> INotificationAgentSetting.GetListRef(ref Criteria<NotificationAgentProperty> criteria)
         {
-            return this.GetList(criteria as NotificationAgentCriteria);
+            var agentCriteria = criteria as NotificationAgentCriteria;
+            if (agentCriteria != null)
+            {
+                return this.GetList(agentCriteria);
+            }
+            try
+            {
+                return this.ServiceInstance.GetListRef(ref criteria);
+            }
+            finally
+            {
+                this.CloseService();
+            }
         }
 
         List<NotificationAgentData> INotificationAgentSetting.GetList(Criteria<NotificationAgentProperty> criteria)
         {
-            return this.GetList(criteria as NotificationAgentCriteria);
+            return ((INotificationAgentSetting)this).GetListRef(ref criteria);
         }
 
         public NotificationAgentData Update(NotificationAgentData agentData)
