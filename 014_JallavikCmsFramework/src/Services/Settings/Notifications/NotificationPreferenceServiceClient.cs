@@ -103,14 +103,17 @@ namespace Jallavik.Cms.Framework.Services.Settings.Notifications
         }
 
         /// <summary>
-        /// The criteria must be a NotificationPreferenceCriteria; any other Criteria type becomes
-        /// null through the "as" cast.
+        /// A NotificationPreferenceCriteria goes through the public GetList; any other Criteria
+        /// type goes to the service as it is.
         /// </summary>
         List<NotificationPreferenceData> INotificationPreference.GetList(Criteria<NotificationPreferenceProperty> criteria)
         {
             try
             {
-                return this.GetList(criteria as NotificationPreferenceCriteria);
+                var preferenceCriteria = criteria as NotificationPreferenceCriteria;
+                return preferenceCriteria != null
+                    ? this.GetList(preferenceCriteria)
+                    : this.ServiceInstance.GetList(criteria);
             }
             finally
             {
