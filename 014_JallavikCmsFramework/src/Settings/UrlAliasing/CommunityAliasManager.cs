@@ -216,11 +216,11 @@ namespace Jallavik.Cms.Framework.Settings.UrlAliasing
             }
             else
             {
-                // An alias with neither a trailing slash nor a dot makes LastIndexOf return -1,
-                // and Substring then throws.
-                oldAlias.FileExtension = aliasData.Alias.Substring(aliasData.Alias.LastIndexOf("."));
+                // An alias with neither a trailing slash nor a dot gives "" and the whole alias.
+                int dotIndex = aliasData.Alias.LastIndexOf(".");
+                oldAlias.FileExtension = dotIndex >= 0 ? aliasData.Alias.Substring(dotIndex) : "";
 
-                oldAlias.AliasName = aliasData.Alias.Substring(0, aliasData.Alias.LastIndexOf("."));               
+                oldAlias.AliasName = dotIndex >= 0 ? aliasData.Alias.Substring(0, dotIndex) : aliasData.Alias;
           
             }
             oldAlias.AliasPath = aliasData.Alias;
