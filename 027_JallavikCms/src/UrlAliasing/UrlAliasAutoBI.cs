@@ -494,11 +494,11 @@ namespace Jallavik.Cms.UrlAliasing
             else
             {
                 // Any other alias is split at its last dot, so "news/item.aspx" gives extension
-                // ".aspx" and name "news/item". An alias with no dot makes LastIndexOf return -1
-                // and Substring throw ArgumentOutOfRangeException, and a null alias throws before
-                // either branch.
-                UrlAliasAutoData.FileExtension = aliasData.Alias.Substring(aliasData.Alias.LastIndexOf("."));
-                UrlAliasAutoData.AliasName = aliasData.Alias.Substring(0, aliasData.Alias.LastIndexOf("."));
+                // ".aspx" and name "news/item". An alias with no dot gives "" and the whole
+                // alias, and a null alias throws before either branch.
+                int dotIndex = aliasData.Alias.LastIndexOf(".");
+                UrlAliasAutoData.FileExtension = dotIndex >= 0 ? aliasData.Alias.Substring(dotIndex) : "";
+                UrlAliasAutoData.AliasName = dotIndex >= 0 ? aliasData.Alias.Substring(0, dotIndex) : aliasData.Alias;
             }
 
             UrlAliasAutoData.IsEnabled = aliasData.IsEnabled;
