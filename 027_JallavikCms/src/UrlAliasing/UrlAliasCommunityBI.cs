@@ -220,8 +220,9 @@ namespace Jallavik.Cms.UrlAliasing
             }
             else
             {
-                data.FileExtension = aliasData.Alias.Substring(aliasData.Alias.LastIndexOf("."));
-                data.AliasName = aliasData.Alias.Substring(0, aliasData.Alias.LastIndexOf("."));
+                int dotIndex = aliasData.Alias.LastIndexOf(".");
+                data.FileExtension = dotIndex >= 0 ? aliasData.Alias.Substring(dotIndex) : "";
+                data.AliasName = dotIndex >= 0 ? aliasData.Alias.Substring(0, dotIndex) : aliasData.Alias;
             }
             data.AliasPath = aliasData.Alias;
 
