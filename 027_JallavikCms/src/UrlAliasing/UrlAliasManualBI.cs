@@ -642,8 +642,9 @@ namespace Jallavik.Cms.UrlAliasing
                 // For "products/shoes.aspx" the last dot is at index 14, so FileExtension becomes
                 // ".aspx" and AliasName becomes "products/shoes". ConvertOldAliasToNew joins the
                 // two back into the same stored alias.
-                data.FileExtension = aliasData.Alias.Substring(aliasData.Alias.LastIndexOf("."));
-                data.AliasName = aliasData.Alias.Substring(0, aliasData.Alias.LastIndexOf("."));
+                int dotIndex = aliasData.Alias.LastIndexOf(".");
+                data.FileExtension = dotIndex >= 0 ? aliasData.Alias.Substring(dotIndex) : "";
+                data.AliasName = dotIndex >= 0 ? aliasData.Alias.Substring(0, dotIndex) : aliasData.Alias;
             }
             data.IsDefault = aliasData.IsDefault;
             data.IsEnabled = aliasData.IsEnabled;
