@@ -345,13 +345,16 @@ Partial Public Class EkContentRW
         ExecLibrarySql("UPDATE forum_tbl SET num_topics = num_topics - 1, num_posts = num_posts - @replies WHERE forum_tbl_id = @source; UPDATE forum_tbl SET num_topics = num_topics + 1, num_posts = num_posts + @replies WHERE forum_tbl_id = @target", "@source", sourceForumId, "@target", targetForumId, "@replies", replies)
     End Sub
 
-    ''' <summary>The latest reply of a topic: its id, date, author id and name, and the topic's reply count.</summary>
+    ''' <summary>The latest reply of a topic: its id, date, author id and name, the topic's reply count, and its forum's approved topics and their posts.</summary>
     Public Function GetLatestReplyForTopic(ByVal topicId As Long) As String()
-        Dim result(4) As String
+        Dim result(6) As String
         Dim latest = ReadList(Function(r) New String() {Convert.ToString(r("task_id")), Convert.ToString(r("date_created")), Convert.ToString(r("created_by")), Text(r, "user_name")},
             "SELECT TOP 1 t.task_id, t.date_created, t.created_by, u.user_name FROM tasks t LEFT JOIN users u ON u.user_id = t.created_by WHERE t.content_id = @id AND t.task_type_id = @reply ORDER BY t.date_created DESC", "@id", topicId, "@reply", ReplyType).FirstOrDefault()
         If latest IsNot Nothing Then Array.Copy(latest, result, 4)
         result(4) = Convert.ToString(ScalarLong("SELECT COUNT(*) FROM tasks WHERE content_id = @id AND task_type_id = @reply", "@id", topicId, "@reply", ReplyType))
+        Dim forumId As Long = ScalarLong("SELECT TOP 1 folder_id FROM content WHERE content_id = @id", "@id", topicId)
+        result(5) = Convert.ToString(ScalarLong("SELECT COUNT(*) FROM content c INNER JOIN topic_tbl t ON t.topic_tbl_id = c.content_id WHERE c.folder_id = @forum AND c.content_status = 'A'", "@forum", forumId))
+        result(6) = Convert.ToString(ScalarLong("SELECT COUNT(*) FROM tasks r INNER JOIN content c ON c.content_id = r.content_id AND c.content_language = r.content_language WHERE c.folder_id = @forum AND c.content_status = 'A' AND r.task_type_id = @reply", "@forum", forumId, "@reply", ReplyType))
         Return result
     End Function
 
