@@ -711,7 +711,7 @@ namespace Jallavik.Cms.Controls
 			catch (Exception Err)
 			{
 				writer.Write(ErrorNotice);
-				writer.Write(Err.ToString());
+				_Error = Err.ToString();
 			}
 		}
 		#endregion
