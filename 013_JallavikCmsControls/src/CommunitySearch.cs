@@ -2524,7 +2524,7 @@ namespace Jallavik.Cms.Controls
                 sb.Append("      searchObj.Initialize();" + Environment.NewLine);
                 sb.Append("  }" + Environment.NewLine);
                 sb.Append("  else{" + Environment.NewLine);
-                sb.Append("    setTimeout('Initialize_CommunitySearchClass_" + this.ClientID + "', 50);" + Environment.NewLine);
+                sb.Append("    setTimeout('Initialize_CommunitySearchClass_" + this.ClientID + "()', 50);" + Environment.NewLine);
                 sb.Append("  }" + Environment.NewLine);
                 sb.Append("}" + Environment.NewLine);
                 sb.Append(Environment.NewLine);
