@@ -193,8 +193,7 @@ namespace Jallavik.Cms.Controls
 				{
 					writer.Write (ErrorNotice);
 				}
-				// The exception text is written in both design and run time.
-				writer.Write (ex.ToString());
+				_Error = ex.ToString ();
 			}
 		}
 
