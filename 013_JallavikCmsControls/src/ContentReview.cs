@@ -472,7 +472,7 @@ namespace Jallavik.Cms.Controls
                 }
 
                 // Fill may raise after BuildOutput has already swallowed its own exceptions; any
-                // exception here is written out together with the error notice.
+                // exception here writes the error notice and is kept in _Error.
                 Fill();
                 if (!Hide && (Text.Trim().Length > 0))
                 {
@@ -491,7 +491,7 @@ namespace Jallavik.Cms.Controls
             catch (Exception Exc)
             {
                 writer.Write(ErrorNotice);
-                writer.Write(Exc.ToString());
+                _Error = Exc.ToString();
             }
         }
 
