@@ -130,7 +130,7 @@ namespace Jallavik.Cms.Controls
                 if (this.Hide == false)
 					writer.Write(this.Wrap(Text));
 				else
-					writer.Write("Blog Roll");
+					writer.Write(DesignTimeParse("Blog Roll"));
 
 				if (EmptyText == true) ClearText();
 
