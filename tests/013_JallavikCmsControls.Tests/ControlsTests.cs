@@ -1,6 +1,3 @@
-using System.IO;
-using System.Web;
-using System.Web.UI;
 using System.Xml;
 using Jallavik.Cms.Controls;
 using Xunit;
@@ -52,33 +49,6 @@ namespace Jallavik.Cms.Controls.Tests
             Login login = new Login { UserName = string.Empty, Password = "secret" };
 
             Assert.False(login.LogUserIn());
-        }
-
-        private class LanguageSelectOutput : LanguageSelect
-        {
-            public string Rendered()
-            {
-                StringWriter html = new StringWriter();
-                RenderContents(new HtmlTextWriter(html));
-                return html.ToString();
-            }
-        }
-
-        /// <summary>At run time a control that fails to render (here: it is on no page) writes no exception text.</summary>
-        [Fact]
-        public void LanguageSelectWritesNoExceptionTextAtRunTime()
-        {
-            HttpContext.Current = new HttpContext(new HttpRequest("page.aspx", "http://localhost/page.aspx", string.Empty), new HttpResponse(new StringWriter()));
-            try
-            {
-                string html = new LanguageSelectOutput().Rendered();
-
-                Assert.DoesNotContain("Exception", html);
-            }
-            finally
-            {
-                HttpContext.Current = null;
-            }
         }
     }
 }

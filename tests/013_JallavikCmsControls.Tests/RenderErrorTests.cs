@@ -38,13 +38,24 @@ namespace Jallavik.Cms.Controls.Tests
             }
         }
 
+        private class LanguageSelectOnPage : LanguageSelect
+        {
+            public string Rendered()
+            {
+                StringWriter html = new StringWriter();
+                RenderContents(new HtmlTextWriter(html));
+                return html.ToString();
+            }
+        }
+
         [Fact]
         public void FailingControlsKeepTheExceptionOutOfThePage()
         {
             HttpContext.Current = new HttpContext(new HttpRequest("map.aspx", "http://localhost/map.aspx", string.Empty), new HttpResponse(new StringWriter()));
             try
             {
-                string html = new SitemapOnPage().Rendered() + new BlogCalendarOnPage().Rendered() + new TagCloudOnPage().Rendered();
+                string html = new SitemapOnPage().Rendered() + new BlogCalendarOnPage().Rendered() + new TagCloudOnPage().Rendered()
+                    + new LanguageSelectOnPage().Rendered();
 
                 Assert.DoesNotContain("Exception", html);
             }
