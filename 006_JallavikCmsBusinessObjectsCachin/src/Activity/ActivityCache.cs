@@ -145,15 +145,17 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Activity
         
         List<ActivityData> IActivity.GetListRef(ref Jallavik.Cms.Common.Criteria<ActivityProperty> criteria)
         {
-            // Any criteria that is not an ActivityCriteria reaches GetList as null. The ref
-            // parameter is never reassigned, so the caller sees only changes made to the same
-            // object.
-            return GetList(criteria as ActivityCriteria);
+            // An ActivityCriteria goes through the cached GetList; any other criteria goes to the
+            // service as it is. The cached path never reassigns the ref parameter, so the caller
+            // sees only changes made to the same object.
+            var activityCriteria = criteria as ActivityCriteria;
+            return activityCriteria != null ? GetList(activityCriteria) : Service.GetListRef(ref criteria);
         }
         
         List<ActivityData> IActivity.GetList(Jallavik.Cms.Common.Criteria<ActivityProperty> criteria)
         {
-            return GetList(criteria as ActivityCriteria);
+            var activityCriteria = criteria as ActivityCriteria;
+            return activityCriteria != null ? GetList(activityCriteria) : Service.GetList(criteria);
         }
 
         public List<ActivityData> GetListForUser(Int64 userId, PagingInfo pagingInfo, Int32 returnCommentCount)
