@@ -108,13 +108,9 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Core.Validation
             // IsDuplicate also records the rule's type name for this control. Rules that allow
             // copies are recorded too, so RemoveRule and RemoveRules, which check that table, find
             // them.
-            if (validationRule.PreventCopiesOfThisTypeOnAControl && IsDuplicate(controlToValidate, validationRule))
+            if (IsDuplicate(controlToValidate, validationRule) && validationRule.PreventCopiesOfThisTypeOnAControl)
             {
                 throw new InvalidOperationException("Only one of this type of rule is allowed per control: " + validationRule.GetType().Name);
-            }
-            if (validationRule.PreventCopiesOfThisTypeOnAControl == false)
-            {
-                IsDuplicate(controlToValidate, validationRule);
             }
             // The work is done on a clone, so the caller's rule object is never tied to this
             // control.
