@@ -45,27 +45,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
         /// <param name="orderByField">Provides the order by property to order by.</param>
         internal FolderData GetTree(TreeCriteria treeCriteria, EkEnumeration.OrderByDirection orderByDirection = EkEnumeration.OrderByDirection.Ascending, FolderProperty orderByField = FolderProperty.Path)
         {
-            if (UseInternalAdmin)
-            {
-                // End runs in a finally block, so the elevated identity is released even when
-                // the helper throws.
-                this.ImpersonateInternalAdmin.Begin();
-            }
-
-            FolderData result;
-            try
-            {
-                result = this.GetTreeHelper(treeCriteria, orderByDirection, orderByField);
-            }
-            finally
-            {
-                if (UseInternalAdmin)
-                {
-                    this.ImpersonateInternalAdmin.End();
-                }
-            }
-
-            return result;
+            return this.RunWithInternalAdmin(() => this.GetTreeHelper(treeCriteria, orderByDirection, orderByField));
         }
 
         /// <summary>
@@ -172,30 +152,16 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
         /// <param name="orderByField">Provides the order by property to order by.</param>
         internal FolderData GetTree(string rootId, Dictionary<string, int> countTable = null, EkEnumeration.OrderByDirection orderByDirection = EkEnumeration.OrderByDirection.Ascending, FolderProperty orderByField = FolderProperty.Path)
         {
-            FolderData result = null;
-            long folderId;
-
-            if (UseInternalAdmin)
+            return this.RunWithInternalAdmin(() =>
             {
-                this.ImpersonateInternalAdmin.Begin();
-            }
-
-            try
-            {
+                long folderId;
                 if (long.TryParse(rootId, out folderId))
                 {
-                    result = this.GetTreeHelper(folderId, countTable, orderByDirection, orderByField);
+                    return this.GetTreeHelper(folderId, countTable, orderByDirection, orderByField);
                 }
-            }
-            finally
-            {
-                if (UseInternalAdmin)
-                {
-                    this.ImpersonateInternalAdmin.End();
-                }
-            }
 
-            return result;
+                return null;
+            });
         }
 
         /// <summary>

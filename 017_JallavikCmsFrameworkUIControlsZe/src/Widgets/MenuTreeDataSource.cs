@@ -41,18 +41,19 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
         /// <returns>The menu tree, or null when nothing was found.</returns>
         internal MenuData GetTree(TreeCriteria criteria)
         {
-            MenuData result = null;
             // The criteria id is narrowed to int; an id 0 means build a synthetic root over all
             // menus in the content language.
             int id = (int)criteria.Id;
 
-            if (UseInternalAdmin)
-            {
-                this.ImpersonateInternalAdmin.Begin();
-            }
+            return this.RunWithInternalAdmin(() => this.GetTreeHelper(id));
+        }
 
-            try
-            {
+        /// <summary>
+        /// Gets the menu tree for an id, or a synthetic root over all menus for id 0.
+        /// </summary>
+        private MenuData GetTreeHelper(int id)
+        {
+            MenuData result = null;
             if (id == 0)
             {
                 MenuCriteria menuCriteria = new MenuCriteria();
@@ -94,14 +95,6 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
             else
             {
                 result = this.MenuManager.GetTree(id);
-            }
-            }
-            finally
-            {
-                if (UseInternalAdmin)
-                {
-                    this.ImpersonateInternalAdmin.End();
-                }
             }
 
             return result;

@@ -61,25 +61,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
         /// <param name="taxonomyItemOrderByField">Provides the order by property to order TaxonomyItems by.</param>
         internal TaxonomyData GetTree(TreeCriteria criteria, bool includeItems = false, EkEnumeration.TaxonomyType type = EkEnumeration.TaxonomyType.Category, EkEnumeration.OrderByDirection orderByDirection = EkEnumeration.OrderByDirection.Ascending, TaxonomyProperty taxonomyOrderByField = TaxonomyProperty.Name, TaxonomyItemProperty taxonomyItemOrderByField = TaxonomyItemProperty.Title)
         {
-            if (UseInternalAdmin)
-            {
-                this.ImpersonateInternalAdmin.Begin();
-            }
-
-            TaxonomyData result;
-            try
-            {
-                result = this.GetTreeHelper(criteria, includeItems, type, orderByDirection, taxonomyOrderByField, taxonomyItemOrderByField);
-            }
-            finally
-            {
-                if (UseInternalAdmin)
-                {
-                    this.ImpersonateInternalAdmin.End();
-                }
-            }
-
-            return result;
+            return this.RunWithInternalAdmin(() => this.GetTreeHelper(criteria, includeItems, type, orderByDirection, taxonomyOrderByField, taxonomyItemOrderByField));
         }
 
         /// <summary>
@@ -175,30 +157,16 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
         [SuppressMessage("Microsoft.Design", "CA1026:DefaultParametersShouldNotBeUsed", Justification = "This is a private class and currentNode enables a note fetch optimization")]
         internal TaxonomyData GetTree(string rootId, Dictionary<string, int> countTable = null, bool includeItems = false, EkEnumeration.TaxonomyType type = EkEnumeration.TaxonomyType.Category, EkEnumeration.OrderByDirection orderByDirection = EkEnumeration.OrderByDirection.Ascending, TaxonomyProperty taxonomyOrderByField = TaxonomyProperty.Name, TaxonomyItemProperty taxonomyItemOrderByField = TaxonomyItemProperty.Title, TaxonomyData currentNode = null)
         {
-            TaxonomyData result = null;
-            long taxonomyId;
-
-            if (UseInternalAdmin)
+            return this.RunWithInternalAdmin(() =>
             {
-                this.ImpersonateInternalAdmin.Begin();
-            }
-
-            try
-            {
+                long taxonomyId;
                 if (long.TryParse(rootId, out taxonomyId))
                 {
-                    result = this.GetTreeHelper(taxonomyId, countTable, includeItems, type, orderByDirection, taxonomyOrderByField, taxonomyItemOrderByField, currentNode);
+                    return this.GetTreeHelper(taxonomyId, countTable, includeItems, type, orderByDirection, taxonomyOrderByField, taxonomyItemOrderByField, currentNode);
                 }
-            }
-            finally
-            {
-                if (UseInternalAdmin)
-                {
-                    this.ImpersonateInternalAdmin.End();
-                }
-            }
 
-            return result;
+                return null;
+            });
         }
 
         /// <summary>

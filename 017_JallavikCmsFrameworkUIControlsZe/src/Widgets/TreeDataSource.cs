@@ -1,3 +1,4 @@
+using System;
 using Jallavik.Cms.Common;
 
 namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
@@ -25,6 +26,30 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
         }
 
         internal bool UseInternalAdmin { get; set; }
+
+        /// <summary>
+        /// Runs the work as the internal admin when UseInternalAdmin is set. End runs in a finally
+        /// block, so the elevated identity is released even when the work throws.
+        /// </summary>
+        protected T RunWithInternalAdmin<T>(Func<T> work)
+        {
+            if (UseInternalAdmin)
+            {
+                this.ImpersonateInternalAdmin.Begin();
+            }
+
+            try
+            {
+                return work();
+            }
+            finally
+            {
+                if (UseInternalAdmin)
+                {
+                    this.ImpersonateInternalAdmin.End();
+                }
+            }
+        }
 
         private IRequestInfoProvider _requestInfoProvider;
         private EkRequestInformation _requestInformation;
