@@ -244,39 +244,39 @@ namespace Jallavik.Cms.Framework.UI
                 var property = dataItemType.Find((string)entry.Key, true);
                 var value = entry.Value;
 
-                if (entry.Value is string)
+                if (entry.Value is string && (((string)entry.Value).Length > 0 || property.PropertyType == typeof(string)))
                 {
-                    if (property.PropertyType == typeof(Int32) && ((string)entry.Value).Length > 0)
+                    if (property.PropertyType == typeof(Int32))
                     {
                         value = Int32.Parse((string)entry.Value);
                         property.SetValue(dataItem, value);
                     }
-                    else if (property.PropertyType == typeof(Int64) && ((string)entry.Value).Length > 0)
+                    else if (property.PropertyType == typeof(Int64))
                     {
                         value = Int64.Parse((string)entry.Value);
                         property.SetValue(dataItem, value);
                     }
-                    else if (property.PropertyType == typeof(Double) && ((string)entry.Value).Length > 0)
+                    else if (property.PropertyType == typeof(Double))
                     {
                         value = Double.Parse((string)entry.Value);
                         property.SetValue(dataItem, value);
                     }
-                    else if (property.PropertyType == typeof(Single) && ((string)entry.Value).Length > 0)
+                    else if (property.PropertyType == typeof(Single))
                     {
                         value = Single.Parse((string)entry.Value);
                         property.SetValue(dataItem, value);
                     }
-                    else if (property.PropertyType == typeof(Boolean) && ((string)entry.Value).Length > 0)
+                    else if (property.PropertyType == typeof(Boolean))
                     {
                         value = Boolean.Parse((string)entry.Value);
                         property.SetValue(dataItem, value);
                     }
-                    else if (property.PropertyType.BaseType == typeof (Enum) && ((string)entry.Value).Length > 0)
+                    else if (property.PropertyType.BaseType == typeof (Enum))
                     {
                         value = Enum.Parse(property.PropertyType, (string) entry.Value);
                         property.SetValue(dataItem, value);
                     }
-                    else if (property.PropertyType == typeof(DateTime) && ((string)entry.Value).Length > 0)
+                    else if (property.PropertyType == typeof(DateTime))
                     {
                         value = DateTime.Parse((string)entry.Value);
                         property.SetValue(dataItem, value);
