@@ -243,9 +243,6 @@ namespace Jallavik.Cms.Framework.UI
             this.model.State = SearchState.Initialized;
             this.model.SelectedFacets = new List<Facet>();
             this.model.FacetGroups = new List<FacetGroup>();
-            // Keeps the existing list, so facet views added before Initialize still receive
-            // updates.
-            this.facetsViews = this.facetsViews ?? new List<IFacetsView>();
 
             this.views.ForEach(v => v.Update(this.model));
             this.facetsViews.ForEach(v => v.Update(this.model));
