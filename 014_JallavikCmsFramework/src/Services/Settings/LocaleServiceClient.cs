@@ -86,20 +86,7 @@ namespace Jallavik.Cms.Framework.Services.Settings
         /// </summary>
         public List<LocaleData> GetList(LocaleCriteria criteria)
         {
-            try
-            {
-                // Widening keeps the same object, so the caller's reference is untouched unless
-                // the service returns a different one.
-                Criteria<LocaleProperty> criterion = criteria;
-                List<LocaleData> result = ServiceInstance.GetListRef(ref criterion);
-                criteria.PagingInfo.TotalRecords = criterion.PagingInfo.TotalRecords;
-
-                return result;
-            }
-            finally
-            {
-                CloseService();
-            }
+            return ((ILocaleManager)this).GetList(criteria);
         }
 
         /// <summary>
