@@ -74,8 +74,7 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Organization
             Service.Delete(folderId);
             // The folder's own key and its tree key are cleared; the sitemap entry requires the
             // folder key and is cleared with it.
-            InvalidateCacheSegment(GetCacheKey(folderId));
-            InvalidateCacheSegment(GetCacheKey(folderId) + ":tree:");
+            InvalidateCache(folderId);
         }
 
         /// <summary>
@@ -377,8 +376,7 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Organization
             Service.MoveFolder(sourceFolderId, destinationFolderId, breakInheritance);
             // The source folder's key and tree key and the destination folder's tree key are
             // cleared.
-            InvalidateCacheSegment(GetCacheKey(sourceFolderId));
-            InvalidateCacheSegment(GetCacheKey(sourceFolderId) + ":tree:");
+            InvalidateCache(sourceFolderId);
             InvalidateCacheSegment(GetCacheKey(destinationFolderId) + ":tree:");
         }
 
@@ -506,7 +504,16 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Organization
         /// <param name="folderData">Specifies the folder to invalidate.</param>
         private void InvalidateCache(FolderData folderData)
         {
-            string key = GetCacheKey(folderData.Id);
+            InvalidateCache(folderData.Id);
+        }
+
+        /// <summary>
+        /// Invalidates the folder with the given identifier and its tree in the cache.
+        /// </summary>
+        /// <param name="folderId">Specifies the folder to invalidate.</param>
+        private void InvalidateCache(long folderId)
+        {
+            string key = GetCacheKey(folderId);
             InvalidateCacheSegment(key);
             // The tree key is the folder key plus ":tree:", which matches the key GetTree builds.
             InvalidateCacheSegment(key + ":tree:");
