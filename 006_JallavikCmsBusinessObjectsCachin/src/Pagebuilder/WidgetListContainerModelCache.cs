@@ -47,7 +47,7 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Pagebuilder
             bool created = Service.Create(id, out widgetListContainer);
             if (created)
             {
-                this.InvalidateCacheSegment(GetCacheKey(0, RequestInformation.ContentLanguage, ":FindAll"));
+                InvalidateFindAll();
             }
             return created;
         }
@@ -63,7 +63,7 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Pagebuilder
             bool created = Service.Create(anonymousId, out widgetListContainer);
             if (created)
             {
-                this.InvalidateCacheSegment(GetCacheKey(0, RequestInformation.ContentLanguage, ":FindAll"));
+                InvalidateFindAll();
             }
             return created;
         }
@@ -164,7 +164,7 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Pagebuilder
             bool duplicated = Service.Duplicate(input, out output);
             if (duplicated)
             {
-                this.InvalidateCacheSegment(GetCacheKey(0, RequestInformation.ContentLanguage, ":FindAll"));
+                InvalidateFindAll();
             }
             return duplicated;
         }
@@ -201,6 +201,11 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Pagebuilder
         {
             string cacheKey = GetCacheKey(id, lang, ":item");
             this.InvalidateCacheSegment(cacheKey);
+        }
+
+        private void InvalidateFindAll()
+        {
+            this.InvalidateCacheSegment(GetCacheKey(0, RequestInformation.ContentLanguage, ":FindAll"));
         }
 
         private void CacheList(string listKey, IEnumerable<WidgetListContainerData> list)
