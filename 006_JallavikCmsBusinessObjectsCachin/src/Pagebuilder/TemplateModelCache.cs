@@ -244,9 +244,7 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Pagebuilder
         {
             // The cast reaches the Id declared on CmsData<TemplateData>. A null template throws
             // NullReferenceException here, after Service.Update has already run.
-            string cacheKey = GetCacheKey(((CmsData<TemplateData>)template).Id, RequestInformation.ContentLanguage, ":item");
-            this.InvalidateCacheSegment(cacheKey);
-            this.InvalidateCacheSegment("Segment:Jallavik:PageBuilder");
+            InvalidateCache(((CmsData<TemplateData>)template).Id);
         }
 
         private void InvalidateCache(long id)
