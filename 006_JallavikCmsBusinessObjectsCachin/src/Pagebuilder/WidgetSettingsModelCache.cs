@@ -118,15 +118,15 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Pagebuilder
 
                 if (dictionary != null && dictionary.Any())
                 {
-                    var segmentKeys = CreateSegmentKeys();
-                    foreach (var item in dictionary)
+                    list = new Dictionary<string, string>(dictionary);
+                    // The two entries hold one setting, so only a widget with a single setting is
+                    // cached.
+                    if (dictionary.Count == 1)
                     {
-                        list.Add(item.Key, item.Value);
-                        if (dictionary.Count == 1)
-                        {
-                            CacheItem(listKey, item.Key, segmentKeys);
-                            CacheItem(listValue, item.Value, segmentKeys);
-                        }
+                        var item = dictionary.First();
+                        var segmentKeys = CreateSegmentKeys();
+                        CacheItem(listKey, item.Key, segmentKeys);
+                        CacheItem(listValue, item.Value, segmentKeys);
                     }
                 }
             }
