@@ -64,8 +64,8 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Pagebuilder
         /// <returns>A WireframeData with the saved wireframeId and templateId</returns>
         public Data Create(string path, string thumbnailfile, string description, long masterlayoutid)
         {
-            // Create overloads pass straight through and write nothing to the cache. A new
-            // wireframe is cached the first time it is looked up.
+            // Create overloads clear the page builder segment and write nothing to the cache. A
+            // new wireframe is cached the first time it is looked up.
             this.InvalidateCacheSegment("Segment:Jallavik:PageBuilder");
             return this.Service.Create(path, thumbnailfile, description, masterlayoutid);
         }
@@ -346,8 +346,8 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Pagebuilder
         /// <returns>An array of WidgetTypeData objects.</returns>
         public WidgetTypeData[] GetAssociatedWidgetTypes(long wireframeId)
         {
-            // The key must stay identical to the one built in the two remove methods, or they no
-            // longer clear this list.
+            // The key must stay identical to the one built in the add and remove methods, or they
+            // no longer clear this list.
             string key = this.GetCacheKey(0, RequestInformation.ContentLanguage, ":wirefId:" + wireframeId);
             List<WidgetTypeData> cachedFound = this.GetCachedGetList<WidgetTypeData>(key);
 
