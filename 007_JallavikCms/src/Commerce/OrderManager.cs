@@ -1755,6 +1755,15 @@ namespace Jallavik.Cms.Commerce
 		/// <param name="orderId"></param>
 		private void ProcessOrderInventory(OrderData order)
 		{
+			ChangeOrderInventory(order, (inventoryManager, catalogId, quantity) => inventoryManager.DecreaseStockLevel(catalogId, quantity));
+		}
+
+		/// <summary>
+		/// Applies a stock change to each order line whose catalog entry (the variant, for a variant
+		/// line) has inventory management enabled.
+		/// </summary>
+		private static void ChangeOrderInventory(OrderData order, Action<IInventory, long, int> changeStockLevel)
+		{
 			IInventory inventoryManagerLocal = ObjectFactory.GetInventory();
 			ICatalogEntry catalogEntryManagerLocal = ObjectFactory.GetCatalogEntry();
 			foreach (OrderPartData partData in order.Parts)
@@ -1773,7 +1782,7 @@ namespace Jallavik.Cms.Commerce
 
 					if (!catalogEntryManagerLocal.IsInventoryManagementDisabled(catalogId))
 					{
-						inventoryManagerLocal.DecreaseStockLevel(catalogId, lineData.Quantity);
+						changeStockLevel(inventoryManagerLocal, catalogId, lineData.Quantity);
 					}
 				}
 			}
@@ -1790,19 +1799,7 @@ namespace Jallavik.Cms.Commerce
 		{
 			OrderData order = GetItem(orderId);
 
-			IInventory inventoryManager = ObjectFactory.GetInventory();
-			ICatalogEntry catalogEntryManagerLocal = ObjectFactory.GetCatalogEntry();
-			foreach (OrderPartData partData in order.Parts)
-			{
-				foreach (OrderLineData lineData in partData.Lines)
-				{
-					long catalogId = lineData.ItemType == EkEnumeration.CatalogEntryType.Variant ? lineData.VariantId : lineData.ProductId;
-					if (!catalogEntryManagerLocal.IsInventoryManagementDisabled(catalogId))
-					{
-						inventoryManager.IncreaseStockLevel(catalogId, lineData.Quantity);
-					}
-				}
-			}
+			ChangeOrderInventory(order, (inventoryManager, catalogId, quantity) => inventoryManager.IncreaseStockLevel(catalogId, quantity));
 		}
 
 		public void DeleteOrder(long orderId)
