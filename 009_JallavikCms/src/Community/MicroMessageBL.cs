@@ -224,7 +224,6 @@ namespace Jallavik.Cms.Community {
             ValidateItem(EkEnumeration.EditMode.Add, data, null, this.RequestInformation.CallerId, isAdmin);
 
             data.SiteId = MicroMessageDal.GetSiteId();
-            FixNullUserId(data);
 
             OnBeforeAdd(data);
             ValidateItem(EkEnumeration.EditMode.Add, data, null, data.UserId, false);
