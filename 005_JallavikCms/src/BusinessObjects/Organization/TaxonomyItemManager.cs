@@ -148,14 +148,8 @@ namespace Jallavik.Cms.BusinessObjects.Organization
                 ValidateDataObject(taxonomyItemData);
 
                 // delete the existing taxononomy data.
-                EkContent m_refContent = new EkContent(this.RequestInformation);
-                m_refContent.RemoveTaxonomyItem(new TaxonomyRequest
-                    {
-                        TaxonomyId = taxonomyItemData.TaxonomyId, TaxonomyIdList = taxonomyItemData.ItemId.ToString(),
-                        TaxonomyItemType = taxonomyItemData.ItemType,
-                        TaxonomyLanguage = taxonomyItemData.TaxonomyLanguageId > 0 ? taxonomyItemData.TaxonomyLanguageId : RequestInformation.ContentLanguage
-                    });
-                OnAfterDeleteTaxonomyItem(taxonomyItemData.ItemId);
+                RemoveItem(taxonomyItemData.TaxonomyId, taxonomyItemData.ItemId, taxonomyItemData.ItemType,
+                    taxonomyItemData.TaxonomyLanguageId > 0 ? taxonomyItemData.TaxonomyLanguageId : RequestInformation.ContentLanguage);
                 // create new items and assign it to the taxonomy.
                 Add(taxonomyItemData);
                 
@@ -181,23 +175,30 @@ namespace Jallavik.Cms.BusinessObjects.Organization
             try
             {
                 CheckLogin();
-                EkContent m_refContent = new EkContent(this.RequestInformation);
-                int m_intTaxLanguage;
-                TaxonomyRequest m_refRequest = new TaxonomyRequest();
-
-                m_intTaxLanguage = RequestInformation.ContentLanguage;
-                m_refRequest.TaxonomyId = taxonomyId;
-                m_refRequest.TaxonomyIdList = taxonomyItemId.ToString();
-                m_refRequest.TaxonomyItemType = type;
-                m_refRequest.TaxonomyLanguage = m_intTaxLanguage;
-                m_refContent.RemoveTaxonomyItem(m_refRequest);
-
-                OnAfterDeleteTaxonomyItem(taxonomyItemId);
+                RemoveItem(taxonomyId, taxonomyItemId, type, RequestInformation.ContentLanguage);
             }
             finally
             {
                 Log.WriteEndMethod();
             }     
+        }
+
+        /// <summary>
+        /// Removes the item from the taxonomy in the language given, then runs the after-delete
+        /// strategies.
+        /// </summary>
+        private void RemoveItem(long taxonomyId, long taxonomyItemId, EkEnumeration.TaxonomyItemType type, int language)
+        {
+            EkContent m_refContent = new EkContent(this.RequestInformation);
+            TaxonomyRequest m_refRequest = new TaxonomyRequest();
+
+            m_refRequest.TaxonomyId = taxonomyId;
+            m_refRequest.TaxonomyIdList = taxonomyItemId.ToString();
+            m_refRequest.TaxonomyItemType = type;
+            m_refRequest.TaxonomyLanguage = language;
+            m_refContent.RemoveTaxonomyItem(m_refRequest);
+
+            OnAfterDeleteTaxonomyItem(taxonomyItemId);
         }
 
         /// <summary>
