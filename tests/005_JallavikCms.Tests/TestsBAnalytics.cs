@@ -23,7 +23,7 @@ namespace Jallavik.Cms.BusinessObjects.Tests
     {
         private const string Secret = "s3cret";
 
-        private static SiteCatalystProvider CreateProvider(string endpoint)
+        internal static SiteCatalystProvider CreateProvider(string endpoint)
         {
             var provider = new SiteCatalystProvider();
             provider.Initialize("SiteCatalyst", new NameValueCollection
@@ -120,7 +120,7 @@ namespace Jallavik.Cms.BusinessObjects.Tests
         /// Answers the queue call with report 4711, the status call and the report call with the
         /// given JSON, on 127.0.0.1; keeps what each call sent.
         /// </summary>
-        private sealed class AnalyticsService : IDisposable
+        internal sealed class AnalyticsService : IDisposable
         {
             private readonly HttpListener _listener = new HttpListener();
             private readonly Thread _thread;
