@@ -236,10 +236,8 @@ namespace Jallavik.Cms.Controls
             }
             catch (Exception ex)
             {
-                string content = "";
                 writer.Write(ErrorNotice);
                 _Error = ex.ToString();
-                writer.Write(content);
             }
         }
 
