@@ -29,8 +29,8 @@ namespace Jallavik.Cms.Controls
 		private string _identifier = "";
 
 		/// <summary>
-		/// Held per instance, so concurrent requests never share it; the constructor clears it,
-		/// and the first tree-menu render of this instance sets it.
+		/// Held per instance, so concurrent requests never share it; it starts clear, and the
+		/// first tree-menu render of this instance sets it.
 		/// </summary>
 		private bool s_bRenderedInclude = false;
 
@@ -40,14 +40,6 @@ namespace Jallavik.Cms.Controls
 		private bool _SuppressAddEdit = false;
 		private string m_Stylesheet = "";
 		private string m_DefaultStylesheet = "";
-
-		public Menu()
-			: base()
-		{
-			// Clearing here lets the next tree-menu output carry the script include that
-			// WrapJSInclude would otherwise emit only once.
-			s_bRenderedInclude = false;
-		}
 
 		[
 		Category("Jallavik"), 
