@@ -530,17 +530,6 @@ namespace Jallavik.Cms.Controls
 
         private void PopulateData()
 		{
-			if (RunTime) {
-                long dynamicId = 0;
-                // A positive query-string ID overrides DefaultContentID for this request. It goes
-                // through the property setter, so it also needs IsValid and marks the control
-                // dirty.
-                dynamicId = GetContentParameter();
-                if (dynamicId > 0)
-                {
-                    DefaultContentID = dynamicId;
-                }
-			}	
 		    _request = new ContentRequest();
 		    _request.Ids = @ContentIds.ToString(); 
 			if (!(DesignTime))
@@ -705,6 +694,9 @@ namespace Jallavik.Cms.Controls
             if (Dirty == true && CallBackCheck() == true || _ExecuteFillOnCallBack == true) {
 			_FillCount += 1;
 			Title = " ";
+            // A positive query-string ID overrides DefaultContentID for this request, before the
+            // cache key is built. It goes through the property setter, so it also needs IsValid
+            // and marks the control dirty.
             if (RunTime)
             {
                 long dynamicId = GetContentParameter();
