@@ -1172,14 +1172,13 @@ namespace Jallavik.Cms.Controls
                     bool isnewday = true;
                     DateTime dtnewday = DateTime.UtcNow;
                     DateTime dtmodified;
-                    int i_currentday = 0;
                     for (int i = 0; i < contents.Length; i++)
                     {
                         #region find new days
 			
                         DateTime dt2 = EkFunctions.ConvertDateTimeUtcToClient(contents[i].DateCreated, CommonApi.Current.RequestInformationRef.UserTimeZone);
 
-                        if (i_currentday == 0)
+                        if (i == 0)
                         {
                             dtnewday = new DateTime(dt2.Year, dt2.Month, dt2.Day);
                         }
@@ -1196,7 +1195,6 @@ namespace Jallavik.Cms.Controls
                                 isnewday = false;
                             }
                         }
-                        i_currentday++;
                         #endregion
 
                         xmlContents.Append ("<Content>");
