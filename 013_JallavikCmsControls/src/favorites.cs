@@ -606,17 +606,18 @@ namespace Jallavik.Cms.Controls
                         if (UserID > 0)
                         {
                             _FavoritesDir = Connection.GetFavoritesDirectoryForUser(UserID, _nodeid, _currentPage, _MaxNumber, ref _totalpages, ref _totalfavorites);
-                            _UriFavorite = (_FavoritesDir != null) ? Connection.GetUriFavoritesForUser(UserID, _FavoritesDir.TaxonomyId, _currentPage, _MaxNumber, ref _totalpages, ref _linkCount) : new List<UriFavorite>();
                             if (_FavoritesDir != null)
                             {
+                                _UriFavorite = Connection.GetUriFavoritesForUser(UserID, _FavoritesDir.TaxonomyId, _currentPage, _MaxNumber, ref _totalpages, ref _linkCount);
                                 if (_FavoritesDir.Path.ToLower() == "\\" + UserID.ToString() + "\\favorites")
                                 {
                                     //if we are the root node, set it to zero
                                     _nodeid = 0;
                                 }
                             }
-                            if (_FavoritesDir == null)
+                            else
                             {
+                                _UriFavorite = new List<UriFavorite>();
                                 _FavoritesDir = new Jallavik.Cms.TaxonomyData();
                             }
                             _Favorites = StepTo(_FavoritesDir.TaxonomyItems);
