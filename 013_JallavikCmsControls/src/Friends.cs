@@ -94,7 +94,6 @@ namespace Jallavik.Cms.Controls
         private bool _seccache = false;
         private bool _canedit = false;
         private string _identifier = string.Empty;
-        private bool _skipcache = false;
         #region Public Properties
 
         [Bindable(true)]
@@ -477,7 +476,8 @@ namespace Jallavik.Cms.Controls
 
         private void ReadCacheItem()
         {
-            if (!Preview && _currentPage == 1 && !_skipcache)
+            // A callback's fill reads fresh data rather than the cached page.
+            if (!Preview && _currentPage == 1 && !_ExecuteFillOnCallBack)
             {
                 try
                 {
@@ -1163,7 +1163,6 @@ namespace Jallavik.Cms.Controls
                     break;
             }
 
-            _skipcache = true;
             Fill();
             if (_Friends != null && _Friends.Length < 1)
             {
