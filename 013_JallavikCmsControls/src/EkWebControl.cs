@@ -257,16 +257,9 @@ namespace Jallavik.Cms.Controls
                 {
                     q = "&";
                 }
-                if (Page.Request.RawUrl.Contains(redirectFromLoginKeyName))
-                {
-                    string param = Page.Request.QueryString[redirectFromLoginKeyName];
-
-                    if (param != null && 0 < param.Length)
-                    {
-                        retUrl = retUrl + q + redirectFromLoginKeyName + "=" + CommonData.EkFunctions.UrlEncode(Page.Request.RawUrl);
-                    }
-                }
-                else
+                // When the current page's URL already names the key, the return code is added only
+                // if the key has a value there.
+                if (!Page.Request.RawUrl.Contains(redirectFromLoginKeyName) || !string.IsNullOrEmpty(Page.Request.QueryString[redirectFromLoginKeyName]))
                 {
                     retUrl = retUrl + q + redirectFromLoginKeyName + "=" + CommonData.EkFunctions.UrlEncode(Page.Request.RawUrl);
                 }
