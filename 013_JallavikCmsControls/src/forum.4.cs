@@ -63,7 +63,7 @@ namespace Jallavik.Cms.Controls
 					string AppImgPath = this.GetTheme();
 					if (AppImgPath.Length <= 0)
 					{
-						AppImgPath = string.IsNullOrEmpty(_Board.StyleSheet) ? "" : (System.IO.Path.GetDirectoryName(_Board.StyleSheet) ?? "");
+						AppImgPath = BoardStyleSheetFolder();
 						if (AppImgPath.Length > 0)
 						{
 							AppImgPath = AppImgPath.Replace("\\", "/");
@@ -217,7 +217,7 @@ namespace Jallavik.Cms.Controls
                                 string AppImgPath = this.GetTheme();
                                 if (AppImgPath.Length <= 0)
                                 {
-                                    AppImgPath = string.IsNullOrEmpty(_Board.StyleSheet) ? "" : (System.IO.Path.GetDirectoryName(_Board.StyleSheet) ?? "");
+                                    AppImgPath = BoardStyleSheetFolder();
                                     if (AppImgPath.Length > 0)
                                     {
                                         AppImgPath = AppImgPath.Replace("\\", "/");
@@ -236,7 +236,7 @@ namespace Jallavik.Cms.Controls
                                 string AppImgPath = this.GetTheme();
                                 if (AppImgPath.Length <= 0)
                                 {
-                                    AppImgPath = string.IsNullOrEmpty(_Board.StyleSheet) ? "" : (System.IO.Path.GetDirectoryName(_Board.StyleSheet) ?? "");
+                                    AppImgPath = BoardStyleSheetFolder();
                                     if (AppImgPath.Length > 0)
                                     {
                                         AppImgPath = AppImgPath.Replace("\\", "/");
@@ -371,7 +371,7 @@ namespace Jallavik.Cms.Controls
                                 string AppImgPath = this.GetTheme();
                                 if (AppImgPath.Length <= 0)
                                 {
-                                    AppImgPath = string.IsNullOrEmpty(_Board.StyleSheet) ? "" : (System.IO.Path.GetDirectoryName(_Board.StyleSheet) ?? "");
+                                    AppImgPath = BoardStyleSheetFolder();
                                     if (AppImgPath.Length > 0)
                                     {
                                         AppImgPath = AppImgPath.Replace("\\", "/");
@@ -389,7 +389,7 @@ namespace Jallavik.Cms.Controls
                                 string AppImgPath = this.GetTheme();
                                 if (AppImgPath.Length <= 0)
                                 {
-                                    AppImgPath = string.IsNullOrEmpty(_Board.StyleSheet) ? "" : (System.IO.Path.GetDirectoryName(_Board.StyleSheet) ?? "");
+                                    AppImgPath = BoardStyleSheetFolder();
                                     if (AppImgPath.Length > 0)
                                     {
                                         AppImgPath = AppImgPath.Replace("\\", "/");
@@ -418,6 +418,11 @@ namespace Jallavik.Cms.Controls
             }
 			_DisplayText.Append("</table>").Append(Environment.NewLine);
 		}
+        /// <summary>The folder of the board's style sheet, or "" when it has none.</summary>
+        private string BoardStyleSheetFolder()
+        {
+            return string.IsNullOrEmpty(_Board.StyleSheet) ? "" : (System.IO.Path.GetDirectoryName(_Board.StyleSheet) ?? "");
+        }
         private bool UserLoggedIn()
         {
             bool userLogin = false;
