@@ -933,6 +933,20 @@ namespace Jallavik.Cms.Controls
         }
 
         /// <summary>
+        /// The HTML for an HTML-encoded message body. A body longer than ShowMaxCharacter is cut
+        /// with a "more" link; URLs and e-mail addresses become links and line breaks become br
+        /// tags.
+        /// </summary>
+        private string MessageBodyHtml(string encodedText)
+        {
+            if (encodedText.Length > ShowMaxCharacter && ShowMaxCharacter > 0)
+            {
+                return ConvertURLs(this.makeMoreLink(encodedText, ShowMaxCharacter).Replace("<br />", "<br />\n"));
+            }
+            return ConvertURLs(encodedText).Replace("\n", "<br />").Replace("\r", "");
+        }
+
+        /// <summary>
         /// Modifies the string passed in by setting any URLs to HTML links.
         /// </summary>
         /// <param name="m">Match. Regex match object.</param>
@@ -1131,48 +1145,21 @@ namespace Jallavik.Cms.Controls
                                         string _dateModified = Jallavik.Cms.Common.EkFunctions.FormatDisplayDate(_item.DateModified, Jallavik.Cms.CommonApi.Current.RequestInformationRef);
                                         if ((_item.UserId != Connection.api.UserId) && (!_item.AllowDelete))
                                         {
-                                            if (_item.MessageText.Length > ShowMaxCharacter && ShowMaxCharacter > 0)
-                                            {
-                                                this._DisplayText.Append(string.Format(this._markupdata.View[0].Repeater, _dateCreated, _dateModified, ConvertURLs(this.makeMoreLink(_item.MessageText, ShowMaxCharacter).Replace("<br />", "<br />\n")), _item.UserName, _item.UserFirstName, _item.UserLastname, _item.DisplayName, _item.UserAvatar, _item.UserEmailAddress, "", "", ""));
-                                            }
-                                            else
-                                            {
-                                                this._DisplayText.Append(string.Format(this._markupdata.View[0].Repeater, _dateCreated, _dateModified, ConvertURLs(_item.MessageText).Replace("\n", "<br />").Replace("\r", ""), _item.UserName, _item.UserFirstName, _item.UserLastname, _item.DisplayName, _item.UserAvatar, _item.UserEmailAddress, "", "", ""));
-                                            }
-
-
+                                            this._DisplayText.Append(string.Format(this._markupdata.View[0].Repeater, _dateCreated, _dateModified, MessageBodyHtml(_item.MessageText), _item.UserName, _item.UserFirstName, _item.UserLastname, _item.DisplayName, _item.UserAvatar, _item.UserEmailAddress, "", "", ""));
                                         }
                                         else
                                         {
-                                            if (_item.MessageText.Length > ShowMaxCharacter && ShowMaxCharacter > 0)
+                                            if (_item.AllowApproval && AllowModeration())
                                             {
-                                                if (_item.AllowApproval && AllowModeration())
-                                                {
-                                                    this._DisplayText.Append(string.Format(this._markupdata.View[0].Repeater, _dateCreated, _dateModified, ConvertURLs(this.makeMoreLink(_item.MessageText, ShowMaxCharacter).Replace("<br />", "<br />\n")), _item.UserName, _item.UserFirstName, _item.UserLastname, _item.DisplayName, _item.UserAvatar, _item.UserEmailAddress, "<a title=\"" + Connection.api.EkMsgRef.GetMessage("generic delete message") + "\" href=\"#\" onclick=\"_DeleteMessageEntry" + this.ClientID + "(IAjax.getArguements(),'control=" + this.ClientID + "&amp;__ecmmsgaction" + this.ClientID + "=deletemessage&amp;__ecmid=" + _item.MessageId + "' );return false;\">" + Connection.api.EkMsgRef.GetMessage("generic delete title") + "</a>", "<a title=\"" + Connection.api.EkMsgRef.GetMessage("generic approve title") + "\" class=\"ApproveMessage\" href=\"#\"onclick=\"_ApproveMessageEntry" + this.ClientID + "(IAjax.getArguements(),'control=" + this.ClientID + "&amp;__ecmmsgaction" + this.ClientID + "=approvemessage&amp;__ecmid=" + _item.MessageId + "&__ecmcurrentpage=" + this.pageindex + "' );return false;\">" + Connection.api.EkMsgRef.GetMessage("generic approve title") + "</a>", ""));
-                                                }
-                                                else if (_item.Status == "P" && AllowModeration())
-                                                {
-                                                    this._DisplayText.Append(string.Format(this._markupdata.View[0].Repeater, _dateCreated, _dateModified, ConvertURLs(this.makeMoreLink(_item.MessageText, ShowMaxCharacter).Replace("<br />", "<br />\n")), _item.UserName, _item.UserFirstName, _item.UserLastname, _item.DisplayName, _item.UserAvatar, _item.UserEmailAddress, "<a title=\"" + Connection.api.EkMsgRef.GetMessage("generic delete message") + "\" href=\"#\" onclick=\"_DeleteMessageEntry" + this.ClientID + "(IAjax.getArguements(),'control=" + this.ClientID + "&amp;__ecmmsgaction" + this.ClientID + "=deletemessage&amp;__ecmid=" + _item.MessageId + "' );return false;\">" + Connection.api.EkMsgRef.GetMessage("generic delete title") + "</a>", "<span class=\"ekPendingApproval\" title=\"" + Connection.api.EkMsgRef.GetMessage("generic approval pending") + "\">" + Connection.api.EkMsgRef.GetMessage("generic approval pending") + "</span>", ""));
-                                                }
-                                                else
-                                                {
-                                                    this._DisplayText.Append(string.Format(this._markupdata.View[0].Repeater, _dateCreated, _dateModified, ConvertURLs(this.makeMoreLink(_item.MessageText, ShowMaxCharacter).Replace("<br />", "<br />\n")), _item.UserName, _item.UserFirstName, _item.UserLastname, _item.DisplayName, _item.UserAvatar, _item.UserEmailAddress, "<a title=\"" + Connection.api.EkMsgRef.GetMessage("generic delete message") + "\" href=\"#\" onclick=\"_DeleteMessageEntry" + this.ClientID + "(IAjax.getArguements(),'control=" + this.ClientID + "&amp;__ecmmsgaction" + this.ClientID + "=deletemessage&amp;__ecmid=" + _item.MessageId + "' );return false;\">" + Connection.api.EkMsgRef.GetMessage("generic delete title") + "</a>", "", ""));
-                                                }
+                                                this._DisplayText.Append(string.Format(this._markupdata.View[0].Repeater, _dateCreated, _dateModified, MessageBodyHtml(_item.MessageText), _item.UserName, _item.UserFirstName, _item.UserLastname, _item.DisplayName, _item.UserAvatar, _item.UserEmailAddress, "<a title=\"" + Connection.api.EkMsgRef.GetMessage("generic delete message") + "\" href=\"#\" onclick=\"_DeleteMessageEntry" + this.ClientID + "(IAjax.getArguements(),'control=" + this.ClientID + "&amp;__ecmmsgaction" + this.ClientID + "=deletemessage&amp;__ecmid=" + _item.MessageId + "' );return false;\">" + Connection.api.EkMsgRef.GetMessage("generic delete title") + "</a>", "<a title=\"" + Connection.api.EkMsgRef.GetMessage("generic approve title") + "\" class=\"ApproveMessage\" href=\"#\"onclick=\"_ApproveMessageEntry" + this.ClientID + "(IAjax.getArguements(),'control=" + this.ClientID + "&amp;__ecmmsgaction" + this.ClientID + "=approvemessage&amp;__ecmid=" + _item.MessageId + "&__ecmcurrentpage=" + this.pageindex + "' );return false;\">" + Connection.api.EkMsgRef.GetMessage("generic approve title") + "</a>", ""));
+                                            }
+                                            else if (_item.Status == "P" && AllowModeration())
+                                            {
+                                                this._DisplayText.Append(string.Format(this._markupdata.View[0].Repeater, _dateCreated, _dateModified, MessageBodyHtml(_item.MessageText), _item.UserName, _item.UserFirstName, _item.UserLastname, _item.DisplayName, _item.UserAvatar, _item.UserEmailAddress, "<a title=\"" + Connection.api.EkMsgRef.GetMessage("generic delete message") + "\" href=\"#\" onclick=\"_DeleteMessageEntry" + this.ClientID + "(IAjax.getArguements(),'control=" + this.ClientID + "&amp;__ecmmsgaction" + this.ClientID + "=deletemessage&amp;__ecmid=" + _item.MessageId + "' );return false;\">" + Connection.api.EkMsgRef.GetMessage("generic delete title") + "</a>", "<span class=\"ekPendingApproval\" title=\"" + Connection.api.EkMsgRef.GetMessage("generic approval pending") + "\">" + Connection.api.EkMsgRef.GetMessage("generic approval pending") + "</span>", ""));
                                             }
                                             else
                                             {
-                                                if (_item.AllowApproval && AllowModeration())
-                                                {
-                                                    this._DisplayText.Append(string.Format(this._markupdata.View[0].Repeater, _dateCreated, _dateModified, ConvertURLs(_item.MessageText).Replace("\n", "<br />").Replace("\r", ""), _item.UserName, _item.UserFirstName, _item.UserLastname, _item.DisplayName, _item.UserAvatar, _item.UserEmailAddress, "<a title=\"" + Connection.api.EkMsgRef.GetMessage("generic delete message") + "\" href=\"#\" onclick=\"_DeleteMessageEntry" + this.ClientID + "(IAjax.getArguements(),'control=" + this.ClientID + "&amp;__ecmmsgaction" + this.ClientID + "=deletemessage&amp;__ecmid=" + _item.MessageId + "' );return false;\">" + Connection.api.EkMsgRef.GetMessage("generic delete title") + "</a>", "<a title=\"" + Connection.api.EkMsgRef.GetMessage("generic approve title") + "\" class=\"ApproveMessage\" href=\"#\"onclick=\"_ApproveMessageEntry" + this.ClientID + "(IAjax.getArguements(),'control=" + this.ClientID + "&amp;__ecmmsgaction" + this.ClientID + "=approvemessage&amp;__ecmid=" + _item.MessageId + "&__ecmcurrentpage=" + this.pageindex + "' );return false;\">" + Connection.api.EkMsgRef.GetMessage("generic approve title") + "</a>", ""));
-                                                }
-                                                else if (_item.Status == "P" && AllowModeration())
-                                                {
-                                                    this._DisplayText.Append(string.Format(this._markupdata.View[0].Repeater, _dateCreated, _dateModified, ConvertURLs(_item.MessageText).Replace("\n", "<br />").Replace("\r", ""), _item.UserName, _item.UserFirstName, _item.UserLastname, _item.DisplayName, _item.UserAvatar, _item.UserEmailAddress, "<a title=\"" + Connection.api.EkMsgRef.GetMessage("generic delete message") + "\" href=\"#\" onclick=\"_DeleteMessageEntry" + this.ClientID + "(IAjax.getArguements(),'control=" + this.ClientID + "&amp;__ecmmsgaction" + this.ClientID + "=deletemessage&amp;__ecmid=" + _item.MessageId + "' );return false;\">" + Connection.api.EkMsgRef.GetMessage("generic delete title") + "</a>", "<span class=\"ekPendingApproval\" title=\"" + Connection.api.EkMsgRef.GetMessage("generic approval pending") + "\">" + Connection.api.EkMsgRef.GetMessage("generic approval pending") + "</span>", ""));
-                                                }
-                                                else
-                                                {
-                                                    this._DisplayText.Append(string.Format(this._markupdata.View[0].Repeater, _dateCreated, _dateModified, ConvertURLs(_item.MessageText).Replace("\n", "<br />").Replace("\r", ""), _item.UserName, _item.UserFirstName, _item.UserLastname, _item.DisplayName, _item.UserAvatar, _item.UserEmailAddress, "<a title=\"" + Connection.api.EkMsgRef.GetMessage("generic delete message") + "\" href=\"#\" onclick=\"_DeleteMessageEntry" + this.ClientID + "(IAjax.getArguements(),'control=" + this.ClientID + "&amp;__ecmmsgaction" + this.ClientID + "=deletemessage&amp;__ecmid=" + _item.MessageId + "' );return false;\">" + Connection.api.EkMsgRef.GetMessage("generic delete title") + "</a>", "", ""));
-                                                }
+                                                this._DisplayText.Append(string.Format(this._markupdata.View[0].Repeater, _dateCreated, _dateModified, MessageBodyHtml(_item.MessageText), _item.UserName, _item.UserFirstName, _item.UserLastname, _item.DisplayName, _item.UserAvatar, _item.UserEmailAddress, "<a title=\"" + Connection.api.EkMsgRef.GetMessage("generic delete message") + "\" href=\"#\" onclick=\"_DeleteMessageEntry" + this.ClientID + "(IAjax.getArguements(),'control=" + this.ClientID + "&amp;__ecmmsgaction" + this.ClientID + "=deletemessage&amp;__ecmid=" + _item.MessageId + "' );return false;\">" + Connection.api.EkMsgRef.GetMessage("generic delete title") + "</a>", "", ""));
                                             }
                                         }
                                     }
@@ -1687,16 +1674,7 @@ namespace Jallavik.Cms.Controls
             this.CommentForReply = HttpUtility.HtmlEncode(item.MessageText).Replace("\n", "<br />").Replace("\r", "");
             this.CommentForReply = Jallavik.Cms.API.JS.EscapeAndEncode(this.CommentForReply);
 
-            string messageHtml = HttpUtility.HtmlEncode(item.MessageText);
-            if (messageHtml.Length > ShowMaxCharacter && ShowMaxCharacter > 0)
-            {
-                _buffer.AppendLine(ConvertURLs(this.makeMoreLink(messageHtml, ShowMaxCharacter).Replace("<br />", "<br />\n")));
-            }
-            else
-            {
-                _buffer.AppendLine(ConvertURLs(messageHtml).Replace("\n", "<br />").Replace("\r", ""));
-
-            }
+            _buffer.AppendLine(MessageBodyHtml(HttpUtility.HtmlEncode(item.MessageText)));
             _buffer.AppendLine("</p>");
             _buffer.AppendLine("<ul class=\"commands\">");
 
