@@ -1,3 +1,4 @@
+using System;
 using System.IO;
 using System.Web;
 using System.Web.UI;
@@ -8,44 +9,31 @@ namespace Jallavik.Cms.Controls.Tests
     /// <summary>A control that fails as it renders on a visitor's page (no CMS here).</summary>
     public class RenderErrorTests
     {
+        private static string Html(Action<HtmlTextWriter> renderContents)
+        {
+            StringWriter html = new StringWriter();
+            renderContents(new HtmlTextWriter(html));
+            return html.ToString();
+        }
+
         private class SitemapOnPage : Sitemap
         {
-            public string Rendered()
-            {
-                StringWriter html = new StringWriter();
-                RenderContents(new HtmlTextWriter(html));
-                return html.ToString();
-            }
+            public string Rendered() { return Html(RenderContents); }
         }
 
         private class BlogCalendarOnPage : BlogCalendar
         {
-            public string Rendered()
-            {
-                StringWriter html = new StringWriter();
-                RenderContents(new HtmlTextWriter(html));
-                return html.ToString();
-            }
+            public string Rendered() { return Html(RenderContents); }
         }
 
         private class TagCloudOnPage : TagCloud
         {
-            public string Rendered()
-            {
-                StringWriter html = new StringWriter();
-                RenderContents(new HtmlTextWriter(html));
-                return html.ToString();
-            }
+            public string Rendered() { return Html(RenderContents); }
         }
 
         private class LanguageSelectOnPage : LanguageSelect
         {
-            public string Rendered()
-            {
-                StringWriter html = new StringWriter();
-                RenderContents(new HtmlTextWriter(html));
-                return html.ToString();
-            }
+            public string Rendered() { return Html(RenderContents); }
         }
 
         [Fact]
