@@ -3,7 +3,6 @@ using Amazon.S3.Model;
 using System;
 using System.Collections.Generic;
 using System.IO;
-using System.Text.RegularExpressions;
 
 namespace Jallavik.Cloud.Amazon
 {
@@ -118,19 +117,12 @@ namespace Jallavik.Cloud.Amazon
                 {
                     if (entry.Key.EndsWith("/"))
                         continue;
-                    if (!MatchesPattern(entry.Key.Substring(entry.Key.LastIndexOf('/') + 1), searchPattern))
+                    if (!BlobSearchPattern.Matches(entry.Key, searchPattern))
                         continue;
                     names.Add(entry.Key);
                 }
             }
             return names.ToArray();
-        }
-        private static bool MatchesPattern(string name, string searchPattern)
-        {
-            if (String.IsNullOrEmpty(searchPattern) || searchPattern == "*" || searchPattern == "*.*")
-                return true;
-            var regex = "^" + Regex.Escape(searchPattern).Replace("\\*", ".*").Replace("\\?", ".") + "$";
-            return Regex.IsMatch(name, regex, RegexOptions.IgnoreCase);
         }
     }
 }

@@ -2,7 +2,6 @@ using Jallavik.Cloud.Azure;
 using System;
 using System.Collections.Generic;
 using System.IO;
-using System.Text.RegularExpressions;
 using Microsoft.WindowsAzure.StorageClient;
 
 namespace Jallavik.Cloud.Azure.Blob
@@ -95,20 +94,13 @@ namespace Jallavik.Cloud.Azure.Blob
 		private static void AddFiles(CloudBlobDirectory dir, string searchPattern, SearchOption searchOption, List<string> blob) {
 			foreach (var listBlobItem in dir.ListBlobs()) {
 				if (listBlobItem.GetType() == typeof(CloudBlockBlob)) {
-					string name = ((CloudBlockBlob)listBlobItem).Name;
-					if (MatchesPattern(name.Substring(name.LastIndexOf('/') + 1), searchPattern)) {
+					if (BlobSearchPattern.Matches(((CloudBlockBlob)listBlobItem).Name, searchPattern)) {
 						blob.Add(listBlobItem.Uri.AbsoluteUri);
 					}
 				} else if (listBlobItem.GetType() == typeof(CloudBlobDirectory) && searchOption == SearchOption.AllDirectories) {
 					AddFiles((CloudBlobDirectory)listBlobItem, searchPattern, searchOption, blob);
 				}
 			}
-		}
-		private static bool MatchesPattern(string name, string searchPattern) {
-			if (String.IsNullOrEmpty(searchPattern) || searchPattern == "*" || searchPattern == "*.*")
-				return true;
-			var regex = "^" + Regex.Escape(searchPattern).Replace("\\*", ".*").Replace("\\?", ".") + "$";
-			return Regex.IsMatch(name, regex, RegexOptions.IgnoreCase);
 		}
 	}
 }
