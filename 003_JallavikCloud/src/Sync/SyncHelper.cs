@@ -1,3 +1,4 @@
+using Jallavik.Cloud.Common;
 using Jallavik.FileSync.Common;
 using Microsoft.Synchronization;
 using Microsoft.Synchronization.Files;
@@ -77,6 +78,18 @@ namespace Jallavik.Cloud.Sync
         internal static bool IsMoveOrRename(string oldName, string newName)
         {
             return oldName.Replace("//", "/") != newName.Replace("//", "/");
+        }
+
+        /// <summary>
+        /// The orchestrator's direction of a blob sync. Up, Down and Sync (the two-way value's
+        /// name) are no SyncDirectionOrder members, so each direction is mapped: Up uploads, Down
+        /// downloads, two-way does both.
+        /// </summary>
+        internal static SyncDirectionOrder GetDirectionOrder(BlobSyncDirection direction)
+        {
+            return direction == BlobSyncDirection.Up ? SyncDirectionOrder.Upload
+                : direction == BlobSyncDirection.Down ? SyncDirectionOrder.Download
+                : SyncDirectionOrder.UploadAndDownload;
         }
        
         /// <summary>

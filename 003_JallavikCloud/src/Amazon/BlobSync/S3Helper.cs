@@ -198,11 +198,7 @@ namespace Jallavik.Cloud.Amazon.BlobSync
                 {
                     LocalProvider = fileProvider,
                     RemoteProvider = s3Provider,
-                    // Up, Down and Sync (the two-way value's name) are no SyncDirectionOrder
-                    // members, so each direction is mapped: Up uploads, Down downloads, two-way does both.
-                    Direction = direction == BlobSyncDirection.Up ? SyncDirectionOrder.Upload
-                        : direction == BlobSyncDirection.Down ? SyncDirectionOrder.Download
-                        : SyncDirectionOrder.UploadAndDownload
+                    Direction = SyncHelper.GetDirectionOrder(direction)
                 };
                 orchestrator.Synchronize();
             }

@@ -203,11 +203,7 @@ namespace Jallavik.Cloud.Azure.Sync
                 SyncOrchestrator orchestrator = new SyncOrchestrator();
                 orchestrator.LocalProvider = clientSync;
                 orchestrator.RemoteProvider = azureProvider;
-                // Up, Down and Sync (the two-way value's name) are no SyncDirectionOrder members,
-                // so each direction is mapped: Up uploads, Down downloads, two-way does both.
-                orchestrator.Direction = direction == BlobSyncDirection.Up ? SyncDirectionOrder.Upload
-                    : direction == BlobSyncDirection.Down ? SyncDirectionOrder.Download
-                    : SyncDirectionOrder.UploadAndDownload;
+                orchestrator.Direction = SyncHelper.GetDirectionOrder(direction);
                 orchestrator.Synchronize();
             }
 
