@@ -596,35 +596,10 @@ namespace Jallavik.Cloud.Amazon.Deployment.EC2
                     ParameterList.Add(SecurityGroupParameter);
                 }
 
-                var autoscalingInstancemaxCounthasAValue = false;
-                // Any nonzero maximum, including a negative one, selects the auto-scaling
-                // template. CombinedTemplateBody then falls back to InstanceCount for a maximum of
-                // zero or less.
-                switch (Arguments.ComputeArguments.AutoScalingInstanceMaxCount)
-                {
-                    case 0:
-                        break;
-                    default:
-                        autoscalingInstancemaxCounthasAValue = true;
-                        break;
-                }
-
-                string body;
-                if (!autoscalingInstancemaxCounthasAValue)
-                {
-                    body = Arguments.ComputeArguments.InstanceCount == 1 ?
-                        SingleInstanceTemplateBody(Arguments, cloudServiceRequest.CMSVersion) :
-                        LoadBalancedTemplateBody(Arguments, cloudServiceRequest.CMSVersion);
-                }
-                else
-                {
-                    body = LoadBalancedWithAutoScalingTemplateBody(Arguments, cloudServiceRequest.CMSVersion);
-                }
-
                 CreateStackRequest request = new CreateStackRequest()
                 {
                     StackName = Arguments.ComputeArguments.Name,
-                    TemplateBody = body,
+                    TemplateBody = StackTemplateBody(Arguments, cloudServiceRequest.CMSVersion),
                     DisableRollback = true,
                     Capabilities = new List<string>() { "CAPABILITY_IAM" },
                     Parameters = ParameterList
@@ -664,7 +639,7 @@ namespace Jallavik.Cloud.Amazon.Deployment.EC2
                 UpdateStackRequest request = new UpdateStackRequest()
                 {
                     StackName = Arguments.ComputeArguments.Name,
-                    TemplateBody = Arguments.ComputeArguments.AutoScalingInstanceMaxCount != 0 ? LoadBalancedWithAutoScalingTemplateBody(Arguments, cloudServiceRequest.CMSVersion) : (Arguments.ComputeArguments.InstanceCount == 1 ? SingleInstanceTemplateBody(Arguments, cloudServiceRequest.CMSVersion) : LoadBalancedTemplateBody(Arguments, cloudServiceRequest.CMSVersion)),
+                    TemplateBody = StackTemplateBody(Arguments, cloudServiceRequest.CMSVersion),
                     Capabilities = new List<string>() { "CAPABILITY_IAM" },
                     Parameters = ParameterList
                 };
@@ -695,6 +670,23 @@ namespace Jallavik.Cloud.Amazon.Deployment.EC2
             }
             // Always returns false, even after a successful delete request.
             return IsStackDeleted;
+        }
+
+        /// <summary>
+        /// The template of the stack, as CreateStack and UpdateStack send it. Any nonzero
+        /// maximum, including a negative one, selects the auto-scaling template. CombinedTemplateBody
+        /// then falls back to InstanceCount for a maximum of zero or less.
+        /// </summary>
+        private string StackTemplateBody(ServiceArguments Arguments, string CMS_BuildNumber)
+        {
+            if (Arguments.ComputeArguments.AutoScalingInstanceMaxCount != 0)
+            {
+                return LoadBalancedWithAutoScalingTemplateBody(Arguments, CMS_BuildNumber);
+            }
+
+            return Arguments.ComputeArguments.InstanceCount == 1 ?
+                SingleInstanceTemplateBody(Arguments, CMS_BuildNumber) :
+                LoadBalancedTemplateBody(Arguments, CMS_BuildNumber);
         }
 
         private string SingleInstanceTemplateBody(ServiceArguments Arguments, string CMS_BuildNumber)
