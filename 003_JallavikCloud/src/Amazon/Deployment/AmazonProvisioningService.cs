@@ -719,23 +719,8 @@ namespace Jallavik.Cloud.Amazon.Deployment
                                 // of 3 with 1 listed writes 2.
                                 for (int i = 0; i < Arguments.ComputeArguments.PreviousInstanceCount-response.S3Objects.Count; i++)
                                 {
-                                    using (MemoryStream ms = new MemoryStream())
-                                    {
-                                        //Using prechecker and instances were manually destoryed from console.
-                                        using (StreamWriter sw = new StreamWriter(ms))
-                                        {
-                                            sw.Write(Dns.GetHostName(), "Completed");
-                                            sw.Flush();
-
-                                            // The stream is rewound so the upload reads the text
-                                            // just written from the start.
-                                            ms.Position = 0;
-
-                                            string name = Dns.GetHostName() + "_" + Guid.NewGuid().ToString("N") + ".txt";
-
-                                            storage.PutObject(addPath, name, ms, true);
-                                        }
-                                    }
+                                    //Using prechecker and instances were manually destoryed from console.
+                                    PutCompletedMarker(addPath);
                                 }
                             }
                             
@@ -773,18 +758,7 @@ namespace Jallavik.Cloud.Amazon.Deployment
                             // and previous 2 and new 4 also writes 2.
                             for (int i = 0; i < outterCheck; i++)
                             {
-                                using (MemoryStream ms = new MemoryStream())
-                                {
-                                    using (StreamWriter sw = new StreamWriter(ms))
-                                    {
-                                        sw.Write(Dns.GetHostName(), "Completed");
-                                        sw.Flush();
-
-                                        ms.Position = 0;
-
-                                        storage.PutObject(addPath, Dns.GetHostName() + "_" + Guid.NewGuid().ToString("N") + ".txt", ms, true);
-                                    }
-                                }
+                                PutCompletedMarker(addPath);
                             }
                         }
                         #endregion
@@ -950,6 +924,30 @@ namespace Jallavik.Cloud.Amazon.Deployment
                         }
                         break;
                     }
+            }
+        }
+
+        /// <summary>
+        /// Uploads one completed-instance marker under addPath, named by the host and a new GUID so
+        /// that each marker has a key of its own.
+        /// </summary>
+        private void PutCompletedMarker(string addPath)
+        {
+            using (MemoryStream ms = new MemoryStream())
+            {
+                using (StreamWriter sw = new StreamWriter(ms))
+                {
+                    sw.Write(Dns.GetHostName(), "Completed");
+                    sw.Flush();
+
+                    // The stream is rewound so the upload reads the text just written from the
+                    // start.
+                    ms.Position = 0;
+
+                    string name = Dns.GetHostName() + "_" + Guid.NewGuid().ToString("N") + ".txt";
+
+                    storage.PutObject(addPath, name, ms, true);
+                }
             }
         }
 
