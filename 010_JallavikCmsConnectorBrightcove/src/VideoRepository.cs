@@ -102,28 +102,7 @@ namespace Jallavik.Cms.Connector.Brightcove
         {
             List<string> parameters = new List<string>();
 
-            if (!string.IsNullOrEmpty(term))
-            {
-                // Only "1" to "4" add a query; any other type lists videos with no filter.
-                switch (searchType)
-                {
-                    case "1":
-                        parameters.Add(string.Format("q=name:{0}", System.Uri.EscapeDataString(term)));
-                        break;
-
-                    case "2":
-                        parameters.Add(string.Format("q=custom_fields:{0}", System.Uri.EscapeDataString(term)));
-                        break;
-
-                    case "3":
-                        parameters.Add(string.Format("q=reference_id:{0}", System.Uri.EscapeDataString(term)));
-                        break;
-
-                    case "4":
-                        parameters.Add(string.Format("q=tags:{0}", System.Uri.EscapeDataString(term)));
-                        break;
-                }
-            }
+            AddSearchTerm(parameters, term, searchType);
 
             if (!string.IsNullOrEmpty(searchSort))
             {
@@ -174,8 +153,32 @@ namespace Jallavik.Cms.Connector.Brightcove
         {
             List<string> parameters = new List<string>();
 
+            AddSearchTerm(parameters, term, searchType);
+
+            if (!string.IsNullOrEmpty(searchSort))
+            {
+                parameters.Add(string.Format("sort={0}", string.Format("{0}{1}", sortOrder.Equals("desc", System.StringComparison.OrdinalIgnoreCase) ? "-" : "", searchSort)));
+            }
+
+            var path = string.Format("counts/videos{0}", parameters.Count > 0 ? string.Format("?{0}", string.Join("&", parameters.ToArray())) : string.Empty);
+
+            Task<CountModel> task = Task.Run(async () =>
+                {
+                    return await this.GET<CountModel>(path);
+                });
+
+            return task.Result;
+        }
+
+        /// <summary>
+        /// Adds the query of a search for term (escaped as one value) in the field searchType
+        /// names; Search and Count send the same one.
+        /// </summary>
+        private static void AddSearchTerm(List<string> parameters, string term, string searchType)
+        {
             if (!string.IsNullOrEmpty(term))
             {
+                // Only "1" to "4" add a query; any other type lists videos with no filter.
                 switch (searchType)
                 {
                     case "1":
@@ -195,20 +198,6 @@ namespace Jallavik.Cms.Connector.Brightcove
                         break;
                 }
             }
-
-            if (!string.IsNullOrEmpty(searchSort))
-            {
-                parameters.Add(string.Format("sort={0}", string.Format("{0}{1}", sortOrder.Equals("desc", System.StringComparison.OrdinalIgnoreCase) ? "-" : "", searchSort)));
-            }
-
-            var path = string.Format("counts/videos{0}", parameters.Count > 0 ? string.Format("?{0}", string.Join("&", parameters.ToArray())) : string.Empty);
-
-            Task<CountModel> task = Task.Run(async () =>
-                {
-                    return await this.GET<CountModel>(path);
-                });
-
-            return task.Result;
         }
 
         public VideoModel Create(VideoCreateModel video)
