@@ -214,22 +214,21 @@ namespace Jallavik.ASM.BrameRia
                         data = parentFolder.FillImageGalleryMetadata();
                     }
 
-                    string fName = webSharePath + Name + assetId;
                     // Example: for ID "42" and name "a.jpg" the copy is "orig_42.jpg" in the web
                     // share folder.
                     string newFile = webSharePath + "orig_" + ID + System.IO.Path.GetExtension(Name);
 
                     try
                     {
-                        StorageClient.Context.File.Copy(fName, newFile, true);
+                        StorageClient.Context.File.Copy(dstFile, newFile, true);
                     }
                     catch (Exception ex)
                     {
-                        Jallavik.ASM.EkDavProtocol.Logger.FileLogger.WriteMessage("Error copying " + fName + " to " + newFile + ": " + ex.Message);
+                        Jallavik.ASM.EkDavProtocol.Logger.FileLogger.WriteMessage("Error copying " + dstFile + " to " + newFile + ": " + ex.Message);
                         System.Diagnostics.EventLog el = new System.Diagnostics.EventLog();
                         el.Log = "Application";
                         el.Source = "CMS400";
-                        el.WriteEntry("Error copying " + fName + " to " + newFile + ": " + ex.Message);
+                        el.WriteEntry("Error copying " + dstFile + " to " + newFile + ": " + ex.Message);
                         throw ex;
                     }
                     // Thumbnails are made only when the parent folder supplies gallery metadata
