@@ -101,8 +101,9 @@ namespace Jallavik.ASM.BrameRia.AdaptiveImages
         }
 
         /// <summary>
-        /// Removes one image's entries for every breakpoint; keys are the cached paths, matching
-        /// how GetImage and InsertImage store them.
+        /// Removes one image's entries for every breakpoint: its level 1 info, keyed by the image's
+        /// file name as InsertImageInfo stores it, and its level 2 image, keyed by the cached path
+        /// as GetImage and InsertImage store them.
         /// </summary>
         public void ClearVolatileCache(string imageFilePath)
         {
