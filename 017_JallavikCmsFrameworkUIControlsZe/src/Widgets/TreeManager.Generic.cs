@@ -224,8 +224,8 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
             node.Level = level;
             TreeUtility.SetNodeAction(node, ITreeControl.SelectionMode);
 
-            // A node flagged ChildrenNotLoaded but with a null Items collection would throw in the
-            // foreach below.
+            // A node flagged ChildrenNotLoaded may have a null Items collection, which the
+            // foreach below treats as empty.
             if ((node.Items != null && node.Items.Count > 0) || node.ChildrenNotLoaded)
             {
                 node.Type = node.Type ?? "declarativeDataBranch";
@@ -233,7 +233,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
                 node.HasChildren = true;
                 // SetNodeAction ran before the type and flags were set here, so the Action string
                 // reflects HasChildren as it was declared.
-                foreach (var childNode in node.Items)
+                foreach (var childNode in node.Items ?? new TreeNodeCollection())
                 {
                     InitializeDeclarativeNode(childNode, node.Path, rootId, node.Id, level + 1);
                 }
