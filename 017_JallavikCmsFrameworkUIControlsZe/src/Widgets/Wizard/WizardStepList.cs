@@ -192,12 +192,16 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets.Wizard
             {
                 throw new ArgumentNullException("item", "Cannot set an item to null in a wizard step list");
             }
-            // The same ID keeps the lookup entry, which still points to the old step object. A new
+            // The same ID keeps the lookup entry, which is pointed at the new step object. A new
             // ID that is already in use throws after the old key has been removed.
             if (!this[index].ID.Equals(item.ID))
             {
                 this.stepsById.Remove(this[index].ID);
                 this.stepsById.Add(item.ID, item);
+            }
+            else
+            {
+                this.stepsById[item.ID] = item;
             }
             base.SetItem(index, item);
         }
