@@ -90,7 +90,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo
         {
             get
             {
-                return _label.ID;
+                return base.ID;
             }
             set
             {
