@@ -35,12 +35,12 @@ namespace Jallavik.Cms.Framework.UI
             {
                 if (this._next == null)
                 {
-                    // The search starts at this control's own index, so a control with no cached
-                    // next finds itself first.
+                    // The search starts just after this control's own index, so this control is
+                    // not found itself.
                     int offset = this.Parent.Controls.IndexOf(this);
-                    for (int i = offset; i < this.Parent.Controls.Count; i++)
+                    for (int i = offset + 1; i < this.Parent.Controls.Count; i++)
                     {
-                        if (this.Parent.Controls[i].GetType() == typeof(JallavikCssControl))
+                        if (this.Parent.Controls[i] is JallavikCssControl)
                         {
                             this._next = (JallavikCssControl)this.Parent.Controls[i];
                             break;
@@ -70,11 +70,11 @@ namespace Jallavik.Cms.Framework.UI
                 if (this._previous == null)
                 {
                     int offset = this.Parent.Controls.IndexOf(this);
-                    // The search starts at this control's own index and goes backwards, so it also
-                    // finds this control first.
-                    for (int i = offset; i >= 0; i--)
+                    // The search starts just before this control's own index and goes backwards, so
+                    // this control is not found itself.
+                    for (int i = offset - 1; i >= 0; i--)
                     {
-                        if (this.Parent.Controls[i].GetType() == typeof(JallavikCssControl))
+                        if (this.Parent.Controls[i] is JallavikCssControl)
                         {
                             this._previous = (JallavikCssControl)this.Parent.Controls[i];
                             break;
@@ -217,8 +217,9 @@ namespace Jallavik.Cms.Framework.UI
         /// <param name="aggregate">Whether to aggregate the css.</param>
         public virtual void Prepend(string path, string media, bool minify, bool aggregate)
         {
-            // This tests Next, not Previous, before delegating to Previous.
-            if (aggregate && this.Next is AggregatedCssControl)
+            // A preceding aggregated control absorbs the file; anything else gets a new control
+            // inserted before this one.
+            if (aggregate && this.Previous is AggregatedCssControl)
             {
                 this.Previous.Prepend(path, media, minify, aggregate);
             }
