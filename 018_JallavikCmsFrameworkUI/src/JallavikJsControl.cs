@@ -42,6 +42,7 @@ namespace Jallavik.Cms.Framework.UI
             TagName = "script";
             Attributes.Add("type", "text/javascript");
             code = string.Empty;
+            Code = string.Empty;
             IsJsBlock = false;
         }
 
@@ -98,11 +99,11 @@ namespace Jallavik.Cms.Framework.UI
             {
                 if (_next == null)
                 {
-                    // The search starts at this control's own index, so the first match is always
-                    // itself, never a later sibling.
-                    for (int i = Parent.Controls.IndexOf(this); i < Parent.Controls.Count; i++)
+                    // The search starts after this control's own index and matches any script
+                    // control, including derived ones.
+                    for (int i = Parent.Controls.IndexOf(this) + 1; i < Parent.Controls.Count; i++)
                     {
-                        if (Parent.Controls[i].GetType() == (typeof(JallavikJsControl)))
+                        if (Parent.Controls[i] is JallavikJsControl)
                         {
                             _next = (JallavikJsControl)Parent.Controls[i];
                             break;
@@ -274,8 +275,8 @@ namespace Jallavik.Cms.Framework.UI
 
         public virtual void Prepend(string path, bool minify, bool aggregate)
         {
-            // The test reads Next but the call goes to Previous, as written.
-            if (aggregate && Next is AggregatedJsControl)
+            // Merges into an aggregated control that precedes when possible.
+            if (aggregate && Previous is AggregatedJsControl)
             {
                 Previous.Prepend(path, minify, aggregate);
             }
