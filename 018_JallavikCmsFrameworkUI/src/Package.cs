@@ -46,7 +46,7 @@ namespace Jallavik.Cms.Framework.UI
             // front, the list keeps its order.
             IEnumerable<Component> components = prepend ? Enumerable.Reverse(this.Components) : this.Components;
            
-            foreach (AggregatableComponent component in components)
+            foreach (AggregatableComponent component in components.OfType<AggregatableComponent>())
             {
                 if (component is JavaScript)
                 {
@@ -74,7 +74,7 @@ namespace Jallavik.Cms.Framework.UI
         {
             IEnumerable<Component> components = prepend ? Enumerable.Reverse(this.Components) : this.Components;
             
-            foreach (AggregatableComponent component in components)
+            foreach (AggregatableComponent component in components.OfType<AggregatableComponent>())
             {
                 if (component is Css)
                 {
