@@ -469,19 +469,19 @@ namespace Jallavik.Cms.Framework.UI
         }
 
         /// <summary>
-        /// Builds the same key as GetAllowJSMinificationCacheKey, so values stored under these
-        /// three keys share one entry.
+        /// Builds a key distinct from GetAllowJSMinificationCacheKey, so values stored under these
+        /// three keys keep separate entries.
         /// </summary>
         public static Uri GetAllowJSAggregationCacheKey()
         {
-            var cacheKey = new Uri("urn:Jallavik:" + ApplicationName + ":Register:AllowMinification");
+            var cacheKey = new Uri("urn:Jallavik:" + ApplicationName + ":Register:AllowAggregation");
 
             return cacheKey;
         }
 
         public static Uri GetAllowJSRegistrationCacheKey()
         {
-            var cacheKey = new Uri("urn:Jallavik:" + ApplicationName + ":Register:AllowMinification");
+            var cacheKey = new Uri("urn:Jallavik:" + ApplicationName + ":Register:AllowRegistration");
 
             return cacheKey;
         }
@@ -832,12 +832,15 @@ namespace Jallavik.Cms.Framework.UI
 
         /// <summary>
         /// Adds five random lower case letters. Random.Next excludes its upper bound, so 'z' never
-        /// appears. The shared Random is used without a lock.
+        /// appears. The shared Random is used under a lock.
         /// </summary>
         public static string UniqueId(string id)
         {
-            return id + new string(Enumerable.Repeat(1, 5)
-                .Select(i => (char)random.Next('A', 'Z')).ToArray()).ToLower();
+            lock (random)
+            {
+                return id + new string(Enumerable.Repeat(1, 5)
+                    .Select(i => (char)random.Next('A', 'Z')).ToArray()).ToLower();
+            }
         }
 
         /// <summary>
