@@ -60,11 +60,11 @@ namespace Jallavik.Cms.Framework.UI
             try
             {
                 string path;
-                var compareTo = "^url(?::)?\\((?:'|\\\\'|\"|\\\\\")?(.*?)(?:'|\\\\'|\"|\\\\\")*\\)$";
+                var compareTo = "^url\\s*(?::)?\\s*\\(\\s*(?:'|\\\\'|\"|\\\\\")?(.*?)(?:'|\\\\'|\"|\\\\\")*\\s*\\)$";
                 var whereMatchReplacement = "$1";
-                // Spaces are removed and the quotes and url() wrapper are stripped. For example,
+                // Surrounding spaces are removed and the quotes and url() wrapper are stripped. For example,
                 // "url( 'img/a.png' )" becomes "img/a.png".
-                path = Regex.Replace(res.Replace(" ", string.Empty), compareTo, whereMatchReplacement, RegexOptions.Multiline);
+                path = Regex.Replace(res.Trim(), compareTo, whereMatchReplacement, RegexOptions.Multiline);
 
                 ////If it starts with site name skip it. if it starts with http, skip it
                 if (path.StartsWith(this.siteRoot) == false && path.StartsWith("http") == false)
