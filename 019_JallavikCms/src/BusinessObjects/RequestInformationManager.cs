@@ -38,8 +38,6 @@ namespace Jallavik.Cms.BusinessObjects
 		const string CookieName = "ecm";
         private static bool _complianceMode = false;
 	    const string SecureCookieName = "ecmSecure";
-	    static bool _usingSSL = false;
-	    static bool _complianceRequired;
         static bool _isCookieEncryptionAllowed;
         static bool _isMultidomainAllowed;
 
@@ -234,6 +232,8 @@ namespace Jallavik.Cms.BusinessObjects
             long UserId = 0;
             int SessionCurrency;
             bool IsASPNetControlLogin = false;
+            bool usingSSL = false;
+            bool complianceRequired = false;
             try
             {
                 string cTimeZone;
@@ -255,12 +255,12 @@ namespace Jallavik.Cms.BusinessObjects
                     {
                         if (HttpContext.Current.Request != null)
                         {
-                            _usingSSL = (HttpContext.Current.Request.Url.Scheme == "https");
+                            usingSSL = (HttpContext.Current.Request.Url.Scheme == "https");
                         }
 
                         if (HttpContext.Current.Session != null && HttpContext.Current.Session["ecmComplianceRequired"] != null)
                         {
-                            _complianceRequired = EkFunctions.GetBoolFromYesNo(HttpContext.Current.Session["ecmComplianceRequired"].ToString());
+                            complianceRequired = EkFunctions.GetBoolFromYesNo(HttpContext.Current.Session["ecmComplianceRequired"].ToString());
                         }
 
                         if (HttpContext.Current.Session != null && HttpContext.Current.Session.Mode == SessionStateMode.InProc && HttpContext.Current.Session != null) 
@@ -399,7 +399,7 @@ namespace Jallavik.Cms.BusinessObjects
 					}
 
 					HttpCookie cookObj = GetEcmCookie();
-					if (cookObj != null || !_complianceMode || !(_complianceRequired || _usingSSL) || GetEcmCookie(false) == null)
+					if (cookObj != null || !_complianceMode || !(complianceRequired || usingSSL) || GetEcmCookie(false) == null)
 					{
 						if (cookObj != null && cookObj.HasKeys && !isLogout && GetCookieValue(cookObj, "new_site").ToLower() == this._requestInformation.SitePath.ToLower())
 						{
@@ -741,7 +741,7 @@ namespace Jallavik.Cms.BusinessObjects
 						}
 					}
 
-					if (_complianceMode && (_complianceRequired || _usingSSL))
+					if (_complianceMode && (complianceRequired || usingSSL))
 					{
 						HttpCookie plainCookObj = GetEcmCookie(false);
 
@@ -1269,8 +1269,26 @@ namespace Jallavik.Cms.BusinessObjects
 		/// <returns>HttpCookie</returns>
 		public static HttpCookie GetEcmCookie()
 		{
-			return GetEcmCookie(_complianceMode && (_complianceRequired || _usingSSL));
+			return GetEcmCookie(IsSecureCookieRequired());
 		}
+
+        private static bool IsSecureCookieRequired()
+        {
+            bool usingSSL = false;
+            bool complianceRequired = false;
+            if (HttpContext.Current != null)
+            {
+                if (HttpContext.Current.Request != null)
+                {
+                    usingSSL = (HttpContext.Current.Request.Url.Scheme == "https");
+                }
+                if (HttpContext.Current.Session != null && HttpContext.Current.Session["ecmComplianceRequired"] != null)
+                {
+                    complianceRequired = EkFunctions.GetBoolFromYesNo(HttpContext.Current.Session["ecmComplianceRequired"].ToString());
+                }
+            }
+            return _complianceMode && (complianceRequired || usingSSL);
+        }
 
         public static HttpCookie GetEcmCookie(bool secure)
         {
