@@ -294,8 +294,8 @@ namespace Jallavik.Cms.Common.Calendar
             //so the Allday flag should be false when earsecheck is checked out
             //And: not whole day means all day's hour and Min not equal occurance's hour and Min
             if(this.IsAllDay && 
-                occurrenceStartUtc.Hour != this.startUtc.Hour &&
-                occurrenceStartUtc.Minute != this.startUtc.Minute)
+                (occurrenceStartUtc.Hour != this.startUtc.Hour ||
+                occurrenceStartUtc.Minute != this.startUtc.Minute))
               newEvent.IsAllDay  = false;
            
             // OriginalStartUtc records which occurrence is being replaced, while EventStartUtc can
@@ -400,8 +400,8 @@ namespace Jallavik.Cms.Common.Calendar
                 throw new InvalidOperationException(Errors.WebEvent_RecurringMethodException);
             }
 
-            // Despite the method name, this converts with CurrentTimeZone, not OriginalTimeZone.
-            return eventData.ConvertUtcToTimeZoneTime(eventData.EventStartUtc);
+            // Converts with OriginalTimeZone, which falls back to CurrentTimeZone when unset.
+            return eventData.OriginalTimeZone.ConvertUtcToTimeZone(eventData.EventStartUtc);
         }
 
         /// <summary>
@@ -425,7 +425,7 @@ namespace Jallavik.Cms.Common.Calendar
             // Takes the occurrence's date with the master's local time of day. For example, a
             // master at 09:00 local and an occurrence on May 3 give May 3 at 09:00 local.
             var newDateInOriginalTimeZone = new DateTime(occurrenceDate.Year, occurrenceDate.Month, occurrenceDate.Day, originalNonRecurringTimeZoneTime.Hour, originalNonRecurringTimeZoneTime.Minute, originalNonRecurringTimeZoneTime.Second);
-            var newDateInOriginalTimeZoneUtc = eventData.ConvertTimeZoneTimeToUtcTime(newDateInOriginalTimeZone);
+            var newDateInOriginalTimeZoneUtc = eventData.OriginalTimeZone.ConvertToUtc(newDateInOriginalTimeZone);
             // The UTC time is put back onto the occurrence date, so a conversion that crosses
             // midnight keeps the occurrence's calendar day. For example, 20:00 at UTC-5 becomes
             // 01:00 UTC on the occurrence day, not the next day.
