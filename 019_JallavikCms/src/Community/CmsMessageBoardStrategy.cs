@@ -127,7 +127,7 @@ namespace Jallavik.Cms.Community
 
         /// <summary>
         /// Derives a group id from a content path containing "/Workspace/" and "_g", parsing the
-        /// text before the first "_g". Returns 0 when the path does not match or the parse fails.
+        /// path segment text before the first "_g". Returns 0 when the path does not match or the parse fails.
         /// </summary>
         private long GetCommunityGroup(long contentId)
         {
@@ -136,9 +136,10 @@ namespace Jallavik.Cms.Community
             if (content.Path.Contains("/Workspace/") && content.Path.Contains("_g"))
             {
                 int idx = content.Path.IndexOf("_g");
-                // The parse is over the whole prefix from the start of the path, so any
-                // non-numeric leading text makes TryParse fail and leaves groupId at 0.
-                long.TryParse(content.Path.Substring(0, idx), out groupId);
+                // The parse is over the path segment that ends at "_g"; non-numeric text in
+                // that segment makes TryParse fail and leaves groupId at 0.
+                int start = content.Path.LastIndexOf('/', idx) + 1;
+                long.TryParse(content.Path.Substring(start, idx - start), out groupId);
             }
 
             return groupId;
