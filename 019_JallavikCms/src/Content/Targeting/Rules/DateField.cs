@@ -24,9 +24,9 @@ namespace Jallavik.Cms.Content.Targeting.Rules
         [JsonIgnore]
         public System.DateTime DefaultValue
         {
-            // Parsed with the current culture; a null default gives DateTime.MinValue, while
-            // unparsable text throws FormatException.
-            get { return System.Convert.ToDateTime(this.p_defaultValue); }
+            // Parsed with the current culture; a null or empty default gives DateTime.MinValue, while
+            // other unparsable text throws FormatException.
+            get { return string.IsNullOrEmpty(this.p_defaultValue) ? System.DateTime.MinValue : System.Convert.ToDateTime(this.p_defaultValue); }
             // Only the date part is kept, so a time of day is lost on a round trip.
             set { this.p_defaultValue = value.ToString("yyyy-MM-dd"); }
         }
