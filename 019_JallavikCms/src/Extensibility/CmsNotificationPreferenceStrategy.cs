@@ -28,7 +28,7 @@ namespace Jallavik.Cms.Extensibility
         /// <param name="eventArgs">framework event arguments</param>
         public override void OnAfterUpdateNotificationPreference(NotificationPreferenceData notificationPreferenceData, CmsEventArgs eventArgs)
         {
-            base.OnAfterDeleteNotificationPreference(notificationPreferenceData.Id, eventArgs);
+            base.OnAfterUpdateNotificationPreference(notificationPreferenceData, eventArgs);
             // Adds and edits both land here, so the same key is cleared after every save of a
             // preference.
             Context.Cache.Invalidate("notificationPreference:" + notificationPreferenceData.Id);
