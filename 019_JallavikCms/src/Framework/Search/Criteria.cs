@@ -417,9 +417,11 @@ namespace Jallavik.Cms.Framework.Search
         }
         public void ClearFilters()
         {
-            // This also removes the internal group, so later AddFilter calls add to a group that
-            // GetFilters no longer returns.
+            // The internal group is emptied and kept, so later AddFilter calls still appear in
+            // GetFilters.
             this._filterGroups.Clear();
+            this._internalfilterGroups.Filters.Clear();
+            this._filterGroups.Add(this._internalfilterGroups);
         }
 
         public List<string> GetReturnProperties()
