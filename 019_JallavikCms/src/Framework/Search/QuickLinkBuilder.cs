@@ -75,7 +75,7 @@ namespace Jallavik.Cms.Framework.Search
                 // exactly as GetAbsoluteQuicklink built it, or nothing matches.
                 output = output.Replace(GetHostNameAndSitePath(origin, sitepath, requestInformation), string.Empty);
                 // The result always starts with a single backslash.
-                output = "\\" + output.TrimStart('\\');
+                output = "\\" + output.TrimStart('\\', '/');
             }
 
             return output;
