@@ -29,14 +29,14 @@ namespace Jallavik.Cms.Framework.Search
 
                         // Replace removes every occurrence of the text, and the '#' itself stays
                         // in the path.
-                        sourcePath = sourcePath.Replace(this.Fragment, string.Empty);
+                        sourcePath = string.IsNullOrEmpty(this.Fragment) ? sourcePath : sourcePath.Replace(this.Fragment, string.Empty);
                     }
 
                     if (sourcePath.Contains("?"))
                     {
                         this.Query = sourcePath.Substring(sourcePath.IndexOf("?")).Trim('?');
 
-                        sourcePath = sourcePath.Replace(this.Query, string.Empty);
+                        sourcePath = string.IsNullOrEmpty(this.Query) ? sourcePath : sourcePath.Replace(this.Query, string.Empty);
                     }
 
                      // A blank remainder keeps the default path.
