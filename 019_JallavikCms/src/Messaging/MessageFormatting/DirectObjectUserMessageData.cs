@@ -70,7 +70,7 @@ namespace Jallavik.Cms.Messaging.MessageFormatting
             {   
                 "@DirectObjectUser.Id@",
                 "@DirectObjectUser.UserName@",
-                "@SubjectUser.DisplayName@",
+                "@DirectObjectUser.DisplayName@",
                 "@DirectObjectUser.FirstName@",
                 "@DirectObjectUser.LastName@",
                 "@DirectObjectUser.TemplateAlias@"
