@@ -25,9 +25,9 @@ namespace Jallavik.Cms.ObjectStrategies.Implementations.XmlConfiguration
         public override void OnAfterDeleteXmlConfiguration(long id, CmsEventArgs eventArgs)
         {
             base.OnAfterDeleteXmlConfiguration(id, eventArgs);
-            // This key has a double colon, unlike the single colon used on update, so the two
-            // handlers clear different keys.
-            Context.Cache.Invalidate("smartformconfiguration::" + id);
+            // This key has a single colon, like the one used on update, so the two
+            // handlers clear the same key.
+            Context.Cache.Invalidate("smartformconfiguration:" + id);
         }
     }
 }
