@@ -178,9 +178,9 @@ namespace Jallavik.Cms.PageBuilder
             sb.Append("<ul>");
             foreach (DropZoneData dz in pd.Zones) {
                 sb.Append("<li>");
-                sb.Append("<span>" + dz.DropZoneID + "</span>");
+                sb.Append("<span>" + System.Net.WebUtility.HtmlEncode(dz.DropZoneID) + "</span>");
                 sb.Append("<ul>");
-                foreach (ColumnDataSerialize cd in dz.Columns) {
+                foreach (ColumnDataSerialize cd in dz.Columns ?? new List<ColumnDataSerialize>()) {
                     sb.Append("<li>");
                     sb.Append("<span>Column: " + cd.columnID.ToString() + "</span>");
                     sb.Append("<span>[Width=");
@@ -191,7 +191,7 @@ namespace Jallavik.Cms.PageBuilder
                         sb.Append(cd.width.ToString() + cd.unit.ToString());
                     }
                     if (!String.IsNullOrWhiteSpace(cd.CssClass)) {
-                        sb.Append(", CssClass=" + cd.CssClass);
+                        sb.Append(", CssClass=" + System.Net.WebUtility.HtmlEncode(cd.CssClass));
                     }
                     sb.Append("]</span>");
                     sb.Append("<ul>");
@@ -199,7 +199,7 @@ namespace Jallavik.Cms.PageBuilder
                     widgets.Sort((l, r) => l.Order.CompareTo(r.Order));
                     foreach (WidgetData wd in widgets) {
                         sb.Append("<li>");
-                        sb.Append("<span>"+wd.ControlURL.Replace(".ascx", "") +"</span><ul><li>Settings:");
+                        sb.Append("<span>"+System.Net.WebUtility.HtmlEncode(wd.ControlURL.Replace(".ascx", "")) +"</span><ul><li>Settings:");
                         try {
                             if (wd.Settings != "") {
                                 xdoc.LoadXml(wd.Settings);
