@@ -13,9 +13,10 @@ namespace Jallavik.Cms.Search.Expressions
         #region Public Properties
 
         /// <summary>
-        /// No DataMember attribute, so a DataContract serializer leaves this property out of the
+        /// Marked as a DataMember, so a DataContract serializer includes this property in the
         /// transfer.
         /// </summary>
+        [DataMember]
         public PropertyExpression Property { get; set; }
 
         #endregion Public Properties
