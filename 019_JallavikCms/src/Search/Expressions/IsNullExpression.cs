@@ -13,9 +13,10 @@ namespace Jallavik.Cms.Search.Expressions
         #region Public Properties
 
         /// <summary>
-        /// No DataMember attribute, so a DataContract serializer leaves this property out of the
+        /// The property tested for null; a DataContract serializer includes it in the
         /// transfer.
         /// </summary>
+        [DataMember]
         public PropertyExpression Property { get; set; }
 
         #endregion Public Properties
