@@ -11,11 +11,6 @@ namespace Jallavik.Cms.Search
     public class Locale
     {
         /// <summary>
-        /// Cached once per application domain and shared by every request after the first.
-        /// </summary>
-        private static Locale defaultLocale;
-
-        /// <summary>
         /// Starting from a language identifier, returns a locale with its id and code.
         /// </summary>
         /// <param name="languageId">The language id (content language).</param>
@@ -37,25 +32,17 @@ namespace Jallavik.Cms.Search
         {
             get
             {
-                // The first caller's content language fixes the default for later callers; there
-                // is no locking, so concurrent first calls may each build one.
-                if (defaultLocale == null)
-                {
-                    var rig = ObjectFactory.GetRequestInfoProvider().GetRequestInformation();
-					var contentLanguage = rig.ContentLanguage;
+                // Each call builds the default from the current request's content language.
+                var rig = ObjectFactory.GetRequestInfoProvider().GetRequestInformation();
+                var contentLanguage = rig.ContentLanguage;
 
-					// A content language of zero or less is treated as unset and falls back to the
-					// default content language.
-					if( contentLanguage > 0)
-					{
-						defaultLocale = Locale.Create( contentLanguage );
-					}
-					else
-					{
-						defaultLocale = Locale.Create(rig.DefaultContentLanguage); // e.g. en-us
-					}
+                // A content language of zero or less is treated as unset and falls back to the
+                // default content language.
+                if( contentLanguage > 0)
+                {
+                    return Locale.Create( contentLanguage );
                 }
-                return defaultLocale;
+                return Locale.Create(rig.DefaultContentLanguage); // e.g. en-us
             }
         }
 
