@@ -112,5 +112,13 @@ namespace Jallavik.Cms.Search
 
             return returnValue;
         }
+
+        /// <summary>
+        /// Hash code consistent with Equals: based on the trimmed, lower-cased Term.
+        /// </summary>
+        public override Int32 GetHashCode()
+        {
+            return (null == this.Term) ? 0 : this.Term.Trim().ToLowerInvariant().GetHashCode();
+        }
     }
 }
