@@ -131,9 +131,9 @@ namespace Jallavik.Cms.Widget.Serialization
             additionalTypesList.Add(typeof(ColumnDataSerialize)); 
             additionalTypes = additionalTypesList.ToArray(); 
 
-            // Only the types go into this key; overrides, root attribute and namespace are left
-            // out, so calls differing only in those share one cached serializer.
-            string fingerprint = GetFingerprint(baseType, additionalTypes); 
+            // The types, overrides, root attribute and namespace all go into this key, so calls
+            // differing in any of them get their own cached serializer.
+            string fingerprint = GetFingerprint(baseType, additionalTypes, overrides, rootAttribute, defaultNamespace); 
             if (fingerprint == String.Empty) 
             { 
                 // the type is something we want to avoid caching and reusing 
