@@ -144,6 +144,7 @@ namespace Jallavik.Cms.Search
                     catch
                     {
                         transaction.Rollback();
+                        throw;
                     }
                 }
             }
@@ -177,6 +178,7 @@ namespace Jallavik.Cms.Search
                     catch
                     {
                         transaction.Rollback();
+                        throw;
                     }
                 }
             }
