@@ -83,13 +83,13 @@ namespace Jallavik.Cms.Search
                     try
                     {
                         // Settings is read twice here and each read calls the settings provider
-                        // again. Any exception from the provider disables the crawler for the rest
-                        // of the process, because false is cached just like a real answer.
+                        // again. An exception from the provider reports false for this call only;
+                        // nothing is cached, so a later access asks the provider again.
                         _isEnabled = Settings != null && Settings != SearchSettingsData.Empty;
                     }
                     catch
                     {
-                        _isEnabled = false;
+                        return false;
                     }
                 }
 
