@@ -85,8 +85,7 @@ namespace Jallavik.Cms.Search
             Log.WriteInfo("SearchServerCrawler: REQUESTING AddDocumentPromotion");
             SearchRequestService.ISearchRequestService proxy = null;
 
-            // Failures are logged and swallowed, so callers get no sign that the promotion was not
-            // sent.
+            // Failures are logged and rethrown, so callers learn that the promotion was not sent.
             try
             {
                 proxy = SearchRequestServiceFactory.Create(this.ServiceEndpoint);
@@ -101,6 +100,7 @@ namespace Jallavik.Cms.Search
             catch (Exception ex)
             {
                 Log.WriteError(ex);
+                throw;
             }
             finally
             {
@@ -139,8 +139,8 @@ namespace Jallavik.Cms.Search
                 SearchProfile sp = new SearchProfile();
                 sp.Name =  name;
                 sp.KeywordProfiles = kwProfiles;
-                // Errors inside AddDocumentPromotion are already logged there, so this catch only
-                // sees errors from building the profile.
+                // Errors inside AddDocumentPromotion are logged there and rethrown, so this catch
+                // sees them as well as errors from building the profile.
                 this.AddDocumentPromotion(sp);
             }
             catch (Exception ex)
