@@ -84,7 +84,7 @@ namespace Jallavik.Cms.Search.FS2010
 
         public override void Visit(DecimalValueExpression expression)
         {
-            sb.AppendFormat("float({0})", expression.Value.ToString());
+            sb.AppendFormat("float({0})", expression.Value.ToString(System.Globalization.CultureInfo.InvariantCulture));
         }
 
         public override void Visit(BooleanValueExpression expression)
