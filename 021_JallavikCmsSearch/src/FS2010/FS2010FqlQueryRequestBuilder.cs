@@ -118,8 +118,8 @@ namespace Jallavik.Cms.Search.FS2010
 
             string fqlQueryText = null;
 
-            // With no tree, fqlQueryText stays null; if scopes exist it is then formatted as an
-            // empty first operand, as in "and(, contentsource:"x")".
+            // With no tree, fqlQueryText stays null; if scopes exist the scope filter alone then
+            // forms the query.
             if (null != tree)
             {
                 FS2010TransformVisitor transformVisitor = new FS2010TransformVisitor(language);
@@ -141,11 +141,11 @@ namespace Jallavik.Cms.Search.FS2010
                 // them qualifies.
                 if (this.scopes.Count == 1)
                 {
-                    fqlQueryText = string.Format("and({0}, {1})", fqlQueryText, scopeQuery);
+                    fqlQueryText = null == fqlQueryText ? scopeQuery : string.Format("and({0}, {1})", fqlQueryText, scopeQuery);
                 }
                 else
                 {
-                    fqlQueryText = string.Format("and({0}, or({1}))", fqlQueryText, scopeQuery);
+                    fqlQueryText = null == fqlQueryText ? string.Format("or({0})", scopeQuery) : string.Format("and({0}, or({1}))", fqlQueryText, scopeQuery);
                 }
             }
             this.request.QueryText = fqlQueryText;
