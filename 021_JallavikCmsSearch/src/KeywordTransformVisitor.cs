@@ -51,11 +51,13 @@ namespace Jallavik.Cms.Search
             expression.Right.Accept(this);
             var right = Tree;
 
-            // With implicit AND, two keyword leaves collapse into one AND keyword; "red" AND "car"
-            // becomes the phrase "red car". A mixed pair keeps the AndExpression.
-            if (ImplicitAnd && left is KeywordExpression && right is KeywordExpression)
+            // With implicit AND, two keyword leaves on the same property collapse into one AND
+            // keyword; "red" AND "car" becomes the phrase "red car". A mixed pair keeps the
+            // AndExpression.
+            if (ImplicitAnd && left is KeywordExpression && right is KeywordExpression
+                && Equals((left as KeywordExpression).Property, (right as KeywordExpression).Property))
             {
-                Tree = new KeywordExpression((left as KeywordExpression).Phrase.Value + " " + (right as KeywordExpression).Phrase.Value, KeywordMode.And);
+                Tree = new KeywordExpression((left as KeywordExpression).Property, (left as KeywordExpression).Phrase.Value + " " + (right as KeywordExpression).Phrase.Value, KeywordMode.And);
             }
             else
             {
