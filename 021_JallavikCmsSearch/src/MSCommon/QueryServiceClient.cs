@@ -119,7 +119,7 @@ namespace Jallavik.Cms.Search.MSCommon
                 var cookie = System.Web.HttpContext.Current.Request.Cookies.Get("ecm");
                 if(cookie != null)
                 {
-                    if (cookie["user_id"] == null)
+                    if (cookie["user_id"] == null || Jallavik.Cms.Common.EkFunctions.GetConfigBoolean("ek_EnableCookieEncryption", false))
                     {
                         cookie = SecureCookie.Decode(cookie);
                     }
