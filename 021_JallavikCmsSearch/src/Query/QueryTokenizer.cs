@@ -47,6 +47,8 @@ namespace Jallavik.Cms.Search.Query
             // length. An all-blank input still enters the loop and then ends when the first read
             // finds nothing.
             this.reader = text.Trim().GetEnumerator();
+            this.peek = ' ';
+            this.Line = 0;
             this.EndOfString = text.Length == 0;
 
             while (EndOfString == false)
@@ -179,10 +181,10 @@ namespace Jallavik.Cms.Search.Query
                         else
                         {
                             // Any character that has no case of its own and cannot start a word,
-                            // such as '~', becomes a one-character Word. peek is reset to a space
-                            // so the loop moves on instead of producing it forever.
+                            // such as '~', becomes a one-character Word. peek is advanced to the
+                            // next character so the loop moves on instead of producing it forever.
                             var commentChar = new Word(peek.ToString());
-                            peek = ' ';
+                            peek = ReadNext();
                             yield return commentChar;
                         }
 
