@@ -188,7 +188,7 @@ namespace Jallavik.Cms.Search.Query
                                         break;
                                 }
                             }
-                            else if ((parseTree.Children[1].Children[1].Value.StartsWith("0") == false) && double.TryParse(parseTree.Children[1].Children[1].Value, out decimalVal))
+                            else if ((parseTree.Children[1].Children[1].Value.StartsWith("0") == false || parseTree.Children[1].Children[1].Value.StartsWith("0.")) && double.TryParse(parseTree.Children[1].Children[1].Value, out decimalVal))
                             {
                                 switch (parseTree.Children[1].Children[0].Value)
                                 {
