@@ -287,8 +287,8 @@ namespace Jallavik.Cms.Search.SearchServer
             // here.
             ValueExpression<string> stringValueExpression = (ValueExpression<string>)this.Tree;
 
-            // The rebuilt keyword always uses AllKeywords.
-            Expression interim = new KeywordExpression(propertyTree, stringValueExpression.Value, KeywordMode.AllKeywords);
+            // The rebuilt keyword keeps the mode of the original keyword.
+            Expression interim = new KeywordExpression(propertyTree, stringValueExpression.Value, expression.Mode);
 
             if (this.applySynonyms)
             {
