@@ -1,6 +1,7 @@
 namespace Jallavik.Cms.Search.SearchServer
 {
     using System;
+    using System.Globalization;
     using System.Text;
     using Jallavik.Cms.Search.Expressions;
 
@@ -153,7 +154,7 @@ namespace Jallavik.Cms.Search.SearchServer
 
         public override void Visit(DecimalValueExpression expression)
         {
-            this.sb.Append(expression.Value);
+            this.sb.Append(Convert.ToString(expression.Value, CultureInfo.InvariantCulture));
         }
 
         public override void Visit(BooleanValueExpression expression)
