@@ -174,13 +174,21 @@ namespace Jallavik.Cms.Search
 
                     var channel = statsChannelFactory.CreateChannel();
 
-                    // The channel is neither closed nor aborted after the call.
-                    var response = channel.Publish(serviceData);
+                    // The channel and factory are released after the call, whether it succeeds or throws.
+                    try
+                    {
+                        var response = channel.Publish(serviceData);
 
-                    retrVal.Status = response.Status;
-                    retrVal.Code = response.Code;
+                        retrVal.Status = response.Status;
+                        retrVal.Code = response.Code;
 
-                    Jallavik.Cms.Instrumentation.Log.WriteInfo("SharepointRecordQueryStatisticsService:PublishStatistics - Returned Code/Status " + retrVal.Code.ToString() + "/" + retrVal.Status);
+                        Jallavik.Cms.Instrumentation.Log.WriteInfo("SharepointRecordQueryStatisticsService:PublishStatistics - Returned Code/Status " + retrVal.Code.ToString() + "/" + retrVal.Status);
+                    }
+                    finally
+                    {
+                        ((IClientChannel)channel).Abort();
+                        statsChannelFactory.Abort();
+                    }
                 }
             }
             catch (Exception e)
@@ -326,12 +334,12 @@ namespace Jallavik.Cms.Search
             }
 
             // Rejected only when every query field is blank. One non-blank field among text,
-            // all-words, any-word or without-words is enough. WithAnyWord is tested twice.
+            // all-words, any-word, exact phrase or without-words is enough.
             if (
                 (string.IsNullOrWhiteSpace(item.QueryInfo.QueryText)) &&
                 (string.IsNullOrWhiteSpace(item.QueryInfo.WithAllWords)) &&
                 (string.IsNullOrWhiteSpace(item.QueryInfo.WithAnyWord)) &&
-                (string.IsNullOrWhiteSpace(item.QueryInfo.WithAnyWord)) &&
+                (string.IsNullOrWhiteSpace(item.QueryInfo.ExactPhrase)) &&
                 (string.IsNullOrWhiteSpace(item.QueryInfo.WithoutWords))
                 )
             {
