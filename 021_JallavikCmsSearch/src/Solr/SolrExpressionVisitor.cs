@@ -263,9 +263,9 @@ namespace Jallavik.Cms.Search.Solr
 
                 // This strips the "^n" suffix from value.Value in place, mutating the expression,
                 // so later visits see the value without the boost. HasBoostExpression is then
-                // overwritten here, which can reset a true set by an earlier BoostExpression.
+                // set when a weight is found, keeping a true set by an earlier BoostExpression.
                 string solrBoostWeightValue = GetBoostWeightValue(value);
-                this.HasBoostExpression = string.IsNullOrEmpty(solrBoostWeightValue) ? false : true ;               
+                this.HasBoostExpression = this.HasBoostExpression || !string.IsNullOrEmpty(solrBoostWeightValue);
 
                 if (this.IsLanguageSensitive(property, value))
                 {
