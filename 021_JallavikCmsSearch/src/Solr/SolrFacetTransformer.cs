@@ -2,6 +2,7 @@ using Jallavik.Cms.Search.Contracts;
 using Jallavik.Cms.Search.Expressions;
 using Jallavik.Cms.Search.Proxies.SolrQueryService;
 using System;
+using System.Globalization;
 
 namespace Jallavik.Cms.Search.Solr
 {
@@ -25,9 +26,9 @@ namespace Jallavik.Cms.Search.Solr
                 foreach (string key in facet.Data.Keys)
                 {
                     double keyLocalAsDouble;
-                    // Parsing uses the current culture. A key such as "1.5" can fail or be read
-                    // differently under a culture that uses a comma as its decimal separator.
-                    var parseSucceeded = double.TryParse(key, out keyLocalAsDouble);
+                    // Parsing uses the invariant culture, so a key such as "1.5" is read the same
+                    // way regardless of the server's culture.
+                    var parseSucceeded = double.TryParse(key, NumberStyles.Float | NumberStyles.AllowThousands, CultureInfo.InvariantCulture, out keyLocalAsDouble);
                     if (parseSucceeded)
                     {
                         var bucket = new BoundedFacetBucket<double>(CreateValue(keyLocalAsDouble, keyLocalAsDouble), (long)facet.Data[key]);
