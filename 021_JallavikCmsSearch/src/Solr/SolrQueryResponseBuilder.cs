@@ -157,10 +157,10 @@ namespace Jallavik.Cms.Search.Solr
         {
             // Needs query terms first, so AddQueryTerms must run before this or no suggestions are
             // added.
-            if (this.response.Terms != null && this.response.Terms.Count > 0)
+            if (this.suggestedResultsManager != null && this.response.Terms != null && this.response.Terms.Count > 0)
             {
-                // Throws when the builder was made with the two-argument constructor, since the
-                // manager is then null.
+                // Adds nothing when the builder was made with the two-argument constructor, since
+                // the manager is then null.
                 List<SuggestedResultSet> suggestedResultSets = suggestedResultsManager.GetList(true);
                 if (suggestedResultSets != null)
                 {
