@@ -144,11 +144,18 @@ namespace Jallavik.Cms.Search.Solr
             Proxy.SolrResponse response;
             try
             {
-                // Disposing the channel after a single call closes it. The cached factory stays
-                // open for later channels.
-                using (ISolrQueryServiceChannel channel = this.GetClient())
+                // The channel is closed after a single call, or aborted if the call or close fails.
+                // The cached factory stays open for later channels.
+                ISolrQueryServiceChannel channel = this.GetClient();
+                try
                 {
                     response = channel.Search(request);
+                    channel.Close();
+                }
+                catch
+                {
+                    channel.Abort();
+                    throw;
                 }
             }
             catch (FaultException<ExceptionDetail> ex)
