@@ -406,7 +406,7 @@ namespace Jallavik.Cms.Search.Solr
             // This will allow us to tokenize the remaining phrase into separate words.
             phrase = quotePattern.Replace(phrase, m => string.Empty);
 
-            var tokenPattern = new System.Text.RegularExpressions.Regex("\\b.+?\\b");
+            var tokenPattern = new System.Text.RegularExpressions.Regex("\\b\\w+\\b");
             foreach (System.Text.RegularExpressions.Match match in tokenPattern.Matches(phrase))
             {
                 tokens.Add(match.Value.ToLowerInvariant().Trim());
