@@ -57,8 +57,8 @@ namespace Jallavik.Cms.Settings.UrlAliasing.Strategies
             }
         }
         /// <summary>
-        /// Only the value "1" triggers work here. IsAliasingEnabled is left out, so turning global
-        /// aliasing back on does not re-enable rules.
+        /// Only the value "1" triggers work here. Turning global aliasing back on re-enables the
+        /// rules of the enabled types.
         /// </summary>
         public override void OnAfterUpdateSetting(AliasSettingName settingsName, object settingsValue, long siteID, CmsEventArgs eventArgs)
         {
@@ -66,6 +66,9 @@ namespace Jallavik.Cms.Settings.UrlAliasing.Strategies
             {
                 switch (settingsName)
                 {
+                    case AliasSettingName.IsAliasingEnabled:
+                        processEnableDisableAliasing(true);
+                        break;
                     case AliasSettingName.IsManualAliasingEnabled:
                         processEnableDisableManualAliasing(true);
                         break;
@@ -137,11 +140,9 @@ namespace Jallavik.Cms.Settings.UrlAliasing.Strategies
                 // we are looping through all the types and if they are enabled that we do something with them
                 criteria.AddFilter(AliasRuleProperty.IsEnabled, CriteriaFilterOperator.EqualTo, !enable);
 
-                // The type filters are joined with And. A rule has only one type, so with two or
-                // more types enabled this group may match nothing, depending on how
-                // CriteriaFilterGroup applies Condition.
+                // The type filters are joined with Or, so a rule of any enabled type matches.
                 CriteriaFilterGroup<AliasRuleProperty> criteriaGroup = new CriteriaFilterGroup<AliasRuleProperty>();
-                criteriaGroup.Condition = LogicalOperation.And;
+                criteriaGroup.Condition = LogicalOperation.Or;
 
                 if (aliasSettings.IsManualAliasingEnabled)
                 {
