@@ -845,7 +845,7 @@ namespace Jallavik.Cms.Sync.Presenters
 						    newRelationship = Relationship.CreateRelationship(localSite, siteConfig, remoteDomain, multiSiteFolderId, direction, ProfileType.CloudBound);
 					    }
 					    catch
-					    { }
+					    { throw; }
 
                         // Add a default one-way push profile
                         Profile uploadProfile = newRelationship.AddProfile(true);
@@ -945,7 +945,7 @@ namespace Jallavik.Cms.Sync.Presenters
 					}
 
 					// Define a new site configuration for the remote cloud instance
-					string blobUriBase = "http://s3.amazonaws.com/" + storageAccountName;
+					string blobUriBase = "http://s3.amazonaws.com/" + storageAccountName + "/";
 
                     SiteConfiguration siteConfig = new SiteConfiguration
                     {
@@ -970,7 +970,7 @@ namespace Jallavik.Cms.Sync.Presenters
 						    newRelationship = Relationship.CreateRelationship(localSite, siteConfig, remoteDomain, multiSiteFolderId, direction, ProfileType.AmazonBound);
 					    }
 						catch
-						{ }
+						{ throw; }
 
 						if (newRelationship != null)
 						{
