@@ -61,7 +61,11 @@ namespace Jallavik.Cms.Sync.Presenters
         public void ResolveConflictData(long profileID)
         {
             long resolvedCount = 0;
-            resolvedCount = Profile.GetProfile(profileID).RunDCC();
+            var profile = Profile.GetProfile(profileID);
+            if (null != profile)
+            {
+                resolvedCount = profile.RunDCC();
+            }
             _view.DisplayResolved(resolvedCount);
         }
 
