@@ -15,6 +15,7 @@ namespace Jallavik.Cms.Sync.Client
             this.SyncImpediments = new List<ImpedimentDetail>();
         }
 
+        [DataMember]
         public List<ImpedimentDetail> SyncImpediments
         {
             get;
