@@ -85,9 +85,12 @@ namespace Jallavik.Cms.Sync.Client
                         break;
                     case IntegratedSecurityKey:
                         Boolean integratedSecurity = false;
-                        // An unparseable value such as "SSPI" leaves the flag false, because
-                        // TryParse only accepts "true" or "false".
-                        Boolean.TryParse( connectionStringComponents[1], out integratedSecurity );
+                        // "SSPI" counts as true; any other value that TryParse rejects leaves the
+                        // flag false, because TryParse only accepts "true" or "false".
+                        if( !Boolean.TryParse( connectionStringComponents[1], out integratedSecurity ) )
+                        {
+                            integratedSecurity = String.Equals( connectionStringComponents[1].Trim(), "sspi", StringComparison.OrdinalIgnoreCase );
+                        }
                         IntegratedSecurity = integratedSecurity;
                         break;
                 }
