@@ -14,6 +14,7 @@ namespace Jallavik.Cms.Sync.Client
 			this.UnVerifiedProfiles = new List<Profile>();
 		}
 
+		[DataMember]
 		public List<Profile> UnVerifiedProfiles { get; set; }
 	}
 }
