@@ -711,7 +711,7 @@ namespace Jallavik.Cms.Sync.Client
         /// <summary>
         /// Maps the profile's direction and conflict policy onto the service's enums. A direction
         /// other than the three listed leaves SyncDirection at its default. Any unlisted conflict
-        /// policy becomes KeepBoth. The client created here is never closed or aborted.
+        /// policy becomes KeepBoth. The client used for the call is closed or aborted afterwards.
         /// </summary>
         public long RunDCC(Profile profile)
         {
@@ -761,7 +761,14 @@ namespace Jallavik.Cms.Sync.Client
             pSyncParams.DBScope = profile.Scope;
             pSyncParams.SyncID = profile.Id.ToString();
 
-            retVal = communicationScheduleClient.RunDCC861(pSyncParams);
+            try
+            {
+                retVal = communicationScheduleClient.RunDCC861(pSyncParams);
+            }
+            finally
+            {
+                CloseCommunicationObject(communicationScheduleClient);
+            }
 
             return retVal;
         }
