@@ -38,8 +38,8 @@ namespace Jallavik.Cms.Sync.Client
                 JallavikWinServicePerfCounters.Default.IncrementRemoteWCFCallsMadeCounter();                
                 siteConfig = siteCommunicationChannel.GetCMSSiteInformationSecured(ServiceConfiguration.GetHostName(), connectionInfo, sitePhysicalPath);
 
-                // siteConfig is only decrypted when it is not null. A null result still reaches
-                // the code after the finally block and throws a NullReferenceException there.
+                // siteConfig is only decrypted when it is not null. A null result is reported as
+                // a failed call after the finally block.
                 if (siteConfig != null)
                 {
                     siteConfig.Decrypt(ServiceConfiguration.GetHostName());
@@ -48,6 +48,11 @@ namespace Jallavik.Cms.Sync.Client
             finally
             {
                 channelManager.Close();
+            }
+
+            if (siteConfig == null)
+            {
+                return false;
             }
 
             // This is an upload-only, complete sync in which this host is both the source and the
