@@ -53,7 +53,7 @@ namespace Jallavik.Cms.Sync.Client
                 scheduleServiceClient = new ScheduleServiceClient(FileSyncUtils.GetBindingForCommunication(), endpointAddress);
             }
             
-            scheduleServiceClient.ClientCredentials.ServiceCertificate.Authentication.CertificateValidationMode = X509CertificateValidationMode.None;
+            scheduleServiceClient.ClientCredentials.ServiceCertificate.Authentication.CertificateValidationMode = X509CertificateValidationMode.ChainTrust;
 
             WebCertificateProxy<IScheduleService>.Configure(scheduleServiceClient, ServiceConfiguration.GetHostName());
 
@@ -96,7 +96,7 @@ namespace Jallavik.Cms.Sync.Client
                 client = new SyncCommunicationScheduleClient(FileSyncUtils.GetBindingForCommunication(), endpointAddress);
             }
 
-            client.ClientCredentials.ServiceCertificate.Authentication.CertificateValidationMode = X509CertificateValidationMode.None;
+            client.ClientCredentials.ServiceCertificate.Authentication.CertificateValidationMode = X509CertificateValidationMode.ChainTrust;
 
             WebCertificateProxy<SyncCommunicationSchedule>.Configure(client, ServiceConfiguration.GetHostName());
 
