@@ -1630,8 +1630,9 @@ namespace Jallavik.Cms.Sync.Client
             history.UserId = LegacyDataParser.GetInt64(reader["sync_user_id"], -1);
             history.SyncScopePosition = LegacyDataParser.GetInt32(reader["sync_scope_position"], -1);
             history.SyncScopeId = LegacyDataParser.GetString(reader["sync_scope_id"], string.Empty);
-            // Casts directly to byte[], so a null sync_scope_conflict throws InvalidCastException.
-            history.SyncScopeConflict = Encoding.UTF8.GetString((byte[])reader["sync_scope_conflict"]);
+            // A null sync_scope_conflict gives an empty string.
+            var scopeConflictBytes = reader["sync_scope_conflict"] as byte[];
+            history.SyncScopeConflict = scopeConflictBytes != null ? Encoding.UTF8.GetString(scopeConflictBytes) : string.Empty;
             history.SyncDirection = LegacyDataParser.GetInt32(reader["sync_scope_direction"], -1);
             history.ProfileId = LegacyDataParser.GetInt64(reader["sync_profile_id"], -1);
             long parentid = LegacyDataParser.GetInt64(reader["parentsyncid"], -1);
