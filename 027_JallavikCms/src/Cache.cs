@@ -110,6 +110,10 @@ namespace Jallavik.Cms
                 {
                     _tail.Next = null;
                 }
+                else
+                {
+                    _head = null;
+                }
                 _count--;
             }
 
@@ -141,7 +145,7 @@ namespace Jallavik.Cms
                 {
                     node.Previous.Next = node.Next;
                 }
-                if (node.Next != null)
+                if (node.Next != null && node != _head)
                 {
                     node.Next.Previous = node.Previous;
                 }
@@ -183,8 +187,17 @@ namespace Jallavik.Cms
                     node.Previous.Next = node.Next;
                 }
 
-                // The Next neighbour's Previous link is not updated here, and a node moved off the
-                // tail does not move _tail.
+                // The Next neighbour's Previous link is updated here, and a node moved off the
+                // tail moves _tail to its predecessor.
+                if (node.Next != null)
+                {
+                    node.Next.Previous = node.Previous;
+                }
+                if (node == _tail)
+                {
+                    _tail = node.Previous;
+                }
+                node.Previous = null;
                 node.Next = _head;
                 _head.Previous = node;
                 _head = node;
@@ -210,6 +223,10 @@ namespace Jallavik.Cms
             if (node.Previous != null)
             {
                 node.Previous.Next = null;
+            }
+            else
+            {
+                _head = null;
             }
             _count--;
         }
