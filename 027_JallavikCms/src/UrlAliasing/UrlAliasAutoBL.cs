@@ -90,9 +90,10 @@ namespace Jallavik.Cms.UrlAliasing
         public string GetTarget(string urlAlias, string host, EkEnumeration.AutoAliasType autoAliasType, Tracing tracing, string queryString)
         {
             string target = string.Empty;
+            string cacheKey = (Utilities.GetSite(_RequestInfo, host) ?? string.Empty) + "|" + urlAlias;
             if (UrlAliasSettingsBL.EnableAutoCaching)
             {
-                target = GetCachedTarget(urlAlias);
+                target = GetCachedTarget(cacheKey);
                 Utilities.WriteToTrace(tracing, " Target from auto aliasing cache: " + target);
             }
             // Only database hits are cached, so an alias that does not resolve is looked up again
@@ -102,7 +103,7 @@ namespace Jallavik.Cms.UrlAliasing
                 target = GetTaxonomyItem(urlAlias, host, tracing);
                 if (!string.IsNullOrEmpty(target))
                 {
-                    AddToCache(urlAlias, target);
+                    AddToCache(cacheKey, target);
                 }
             }
             if (autoAliasType == EkEnumeration.AutoAliasType.Collection && string.IsNullOrEmpty(target))
@@ -110,7 +111,7 @@ namespace Jallavik.Cms.UrlAliasing
                 target = GetFolderItem(urlAlias, host, tracing);
                 if (!string.IsNullOrEmpty(target))
                 {
-                    AddToCache(urlAlias, target);
+                    AddToCache(cacheKey, target);
                 }
             }
             if (!string.IsNullOrEmpty(queryString) && !string.IsNullOrEmpty(target))
