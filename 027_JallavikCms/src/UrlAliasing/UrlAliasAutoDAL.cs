@@ -265,7 +265,7 @@ namespace Jallavik.Cms.UrlAliasing
                         {
                             reader.Read();
                             int recordCount = EkFunctions.ReadDbWholeNumber(reader[0]);
-                            paging.TotalPages = recordCount;
+                            paging.TotalRecords = recordCount;
                         }
                     }
                 }
