@@ -321,7 +321,7 @@ namespace Jallavik.Cms.UrlAliasing
             {
                 // An entry counts as expired when more than the duration in seconds has passed
                 // since its time stamp. At exactly the duration it is still valid.
-                itemExpired = (DateTime.UtcNow - row.TimeStamp).TotalSeconds > UrlAliasSettingsBL.ManualCacheDuration;
+                itemExpired = (DateTime.UtcNow - row.TimeStamp).TotalSeconds > UrlAliasSettingsBL.AutoCacheDuration;
 
                 // Check for the time stamp of this site map alias 
                 // If expired remove the data from the cache else return the value
@@ -347,7 +347,7 @@ namespace Jallavik.Cms.UrlAliasing
 
                 if (row != null)
                 {
-                    itemExpired = (DateTime.UtcNow - row.TimeStamp).TotalSeconds > UrlAliasSettingsBL.ManualCacheDuration;
+                    itemExpired = (DateTime.UtcNow - row.TimeStamp).TotalSeconds > UrlAliasSettingsBL.AutoCacheDuration;
 
                     // Check for the time stamp of this site map alias 
                     // If expired remove the data from the cache else return the value
@@ -380,7 +380,7 @@ namespace Jallavik.Cms.UrlAliasing
 
             if (row != null)
             {
-                itemExpired = (DateTime.UtcNow - row.TimeStamp).TotalSeconds > UrlAliasSettingsBL.ManualCacheDuration;
+                itemExpired = (DateTime.UtcNow - row.TimeStamp).TotalSeconds > UrlAliasSettingsBL.AutoCacheDuration;
 
                 if (itemExpired)
                 {
@@ -400,7 +400,7 @@ namespace Jallavik.Cms.UrlAliasing
                     
                 if (row != null)
                 {
-                    itemExpired = (DateTime.UtcNow - row.TimeStamp).TotalSeconds > UrlAliasSettingsBL.ManualCacheDuration;
+                    itemExpired = (DateTime.UtcNow - row.TimeStamp).TotalSeconds > UrlAliasSettingsBL.AutoCacheDuration;
 
                     if (itemExpired)
                     {
@@ -756,7 +756,7 @@ namespace Jallavik.Cms.UrlAliasing
         {
             lock (_PadLock)
             {
-                _NonAliasCache.Remove(row);
+                NonAliasCache.Remove(row);
             }
         }
         private static void RemoveExcessNonAlias()
