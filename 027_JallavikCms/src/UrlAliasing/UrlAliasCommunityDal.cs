@@ -129,7 +129,7 @@ namespace Jallavik.Cms.UrlAliasing
                     mySqlCmd.Parameters.Add("@SiteId", SqlDbType.BigInt).Value = data.SiteId;
                     mySqlCmd.Parameters.Add("@CommunityAliasType", SqlDbType.Int).Value = (int)data.CommunityAliasType;
                     mySqlCmd.Parameters.Add("@LanguageId", SqlDbType.Int).Value = data.LanguageId;
-                    mySqlCmd.Parameters.Add("@AliasPath", SqlDbType.NVarChar).Value = data.AliasPath;
+                    mySqlCmd.Parameters.Add("@AliasPath", SqlDbType.NVarChar).Value = data.AliasPath == "[Site Root]" ? string.Empty : data.AliasPath;
                     mySqlCmd.Parameters.Add("@FileExtension", SqlDbType.VarChar).Value = data.FileExtension;
                     mySqlCmd.Parameters.Add("@IsEnabled", SqlDbType.Bit).Value = data.IsEnabled;
                     mySqlCmd.Parameters.Add("@IsDefault", SqlDbType.Bit).Value = data.IsDefault;
@@ -165,7 +165,7 @@ namespace Jallavik.Cms.UrlAliasing
                     mySqlCmd.Parameters.Add("@SiteId", SqlDbType.BigInt).Value = newData.SiteId;
                     mySqlCmd.Parameters.Add("@CommunityAliasType", SqlDbType.Int).Value = (int)newData.CommunityAliasType;
                     mySqlCmd.Parameters.Add("@LanguageId", SqlDbType.Int).Value = newData.LanguageId;
-                    mySqlCmd.Parameters.Add("@AliasPath", SqlDbType.NVarChar).Value = newData.AliasPath;
+                    mySqlCmd.Parameters.Add("@AliasPath", SqlDbType.NVarChar).Value = newData.AliasPath == "[Site Root]" ? string.Empty : newData.AliasPath;
                     mySqlCmd.Parameters.Add("@FileExtension", SqlDbType.VarChar).Value = newData.FileExtension;
                     mySqlCmd.Parameters.Add("@IsEnabled", SqlDbType.Bit).Value = newData.IsEnabled;
                     mySqlCmd.Parameters.Add("@NewIsDefault", SqlDbType.Bit).Value = newData.IsDefault;
@@ -232,8 +232,8 @@ namespace Jallavik.Cms.UrlAliasing
             aliasData.CommunityAliasType = (EkEnumeration.CommunityAliasType)EkFunctions.ReadDbWholeNumber(reader[CommunityAliasType_Ordinal]);
             aliasData.LanguageId = JallavikCms.EkFunctions.ReadDbWholeNumber(reader[LanguageId_Ordinal]);
             aliasData.AliasPath = JallavikCms.EkFunctions.ReadDbString(reader[AliasPath_Ordinal]);
-            // An empty path is the alias at the site root. It is shown as a label, so writing this
-            // object back through AddData or UpdateData stores the label text, not an empty path.
+            // An empty path is the alias at the site root. It is shown as a label, and AddData and
+            // UpdateData store that label back as an empty path.
             if (string.IsNullOrEmpty(aliasData.AliasPath))
             {
                 aliasData.AliasPath = "[Site Root]";
