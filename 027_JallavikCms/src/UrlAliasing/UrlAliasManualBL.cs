@@ -1211,6 +1211,8 @@
             CachePredicate predicate = new CachePredicate(aliasName, site, languageId, true); //caseSensitiveSearch
             List<UrlAliasManualData> data = null;
             UrlAliasManualData row = Utilities.NullUrlAliasManualData;
+            lock (padlock)
+            {
             // Ensures the cache exists, because ResetCache may have set it to null since the last
             // call.
             this.CreateCacheObject();
@@ -1219,13 +1221,17 @@
             if (_Cache.ContainsKey(site))
             {
                 _Cache.TryGetValue(site, out data);
-                // The per-site list is read without taking the lock, while AddtoCache may be
-                // adding to the same list under the lock.
-                UrlAliasManualData found = data.Find(predicate.findTarget);
-                if (found != null)
+                // The per-site list is read under the same lock that AddtoCache holds while
+                // adding to it.
+                if (data != null)
                 {
-                    row = found;
+                    UrlAliasManualData found = data.Find(predicate.findTarget);
+                    if (found != null)
+                    {
+                        row = found;
+                    }
                 }
+            }
             }
             return row;
         }
