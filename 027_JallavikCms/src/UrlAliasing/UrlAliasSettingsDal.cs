@@ -37,8 +37,8 @@ namespace Jallavik.Cms.UrlAliasing
             settings.Add("CommunityCacheDuration", "3600");
             settings.Add("CommunityCacheSize", "1000");
             settings.Add("DefaultPage", "Default.aspx");
-            // This reports the fallback flag as is, while IgnoreLanguage and IsLanguageSpecific
-            // below report its inverse.
+            // This reports the fallback flag as is, as does IgnoreLanguage, while IsLanguageSpecific
+            // below reports its inverse.
             settings.Add("DisableLanguageAwareness", aliasSettings.IsAliasFallbackEnabled ? "True" : "False");
             // This is True if folder or taxonomy aliasing is enabled, so one enabled and one
             // disabled still reads as True.
@@ -53,7 +53,7 @@ namespace Jallavik.Cms.UrlAliasing
             settings.Add("EnableRegExAlias", aliasSettings.IsRegExAliasingEnabled ? "True" : "False");
             settings.Add("EnableRegExCaching", "True");
             settings.Add("EnableTracing", "False");
-            settings.Add("IgnoreLanguage", aliasSettings.IsAliasFallbackEnabled ? "False" : "True");
+            settings.Add("IgnoreLanguage", aliasSettings.IsAliasFallbackEnabled ? "True" : "False");
             settings.Add("IsLanguageSpecific", aliasSettings.IsAliasFallbackEnabled ? "False" : "True");
             settings.Add("ManualCacheDuration", "3600");
             settings.Add("ManualCacheSize", "1000");
@@ -126,7 +126,7 @@ namespace Jallavik.Cms.UrlAliasing
                     aliasSettingsManager.Update(AliasSettingName.IsAliasFallbackEnabled, argValue, 0L);
                     break;
                 case "IsLanguageSpecific":
-                    aliasSettingsManager.Update(AliasSettingName.IsAliasFallbackEnabled, argValue, 0L);
+                    aliasSettingsManager.Update(AliasSettingName.IsAliasFallbackEnabled, argValue == "1" ? "0" : argValue == "0" ? "1" : argValue, 0L);
                     break;
                 case "OverrideTemplate":
                     aliasSettingsManager.Update(AliasSettingName.OverrideTemplate, argValue, 0L);
