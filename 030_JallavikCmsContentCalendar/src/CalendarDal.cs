@@ -422,6 +422,7 @@ namespace Jallavik.Cms.Content.Calendar
         {
             WebCalendarData calendarData = null;
             long currentCallerId = this.RequestInformation.CallerId;
+            long currentUserId = this.RequestInformation.UserId;
             int currentUniqueId = this.RequestInformation.UniqueId;
             try
             {
@@ -446,7 +447,7 @@ namespace Jallavik.Cms.Content.Calendar
             finally
             {
                 this.RequestInformation.CallerId = currentCallerId;
-                this.RequestInformation.UserId = currentCallerId;
+                this.RequestInformation.UserId = currentUserId;
                 this.RequestInformation.UniqueId = currentUniqueId;
             }
             return calendarData;
