@@ -508,8 +508,8 @@ namespace Jallavik.Cms.Content.Calendar
                 throw new InvalidContentException( "Event title is invalid. Cannot contain any of the following: '*', '/', '|', '\\', '>', '<', '\"'." );
             }
 
-            // Every failure inside this block except EventCancelledException is swallowed, and
-            // check-in and approval still run. A cancel raised by a Before hook propagates to the
+            // Any other failure inside this block checks the event back in, restores the language
+            // and propagates to the caller. A cancel raised by a Before hook propagates to the
             // caller.
             try
             {
@@ -580,7 +580,16 @@ namespace Jallavik.Cms.Content.Calendar
             {
                 throw;
             }
-            catch {}
+            catch
+            {
+                try
+                {
+                    CheckEventIn( eventData.Id, eventData.LanguageId );
+                }
+                catch { }
+                RequestInformation.ContentLanguage = oldEventDataLanguage;
+                throw;
+            }
 
             // check the Event back in, releasing any existing lock and also saving changes
             try
@@ -619,7 +628,11 @@ namespace Jallavik.Cms.Content.Calendar
                 // succeeded. Any exception skips them along with the cache and the After hooks.
                 EnableEventPrivacySettings( eventData );
             }
-            catch {}
+            catch
+            {
+                RequestInformation.ContentLanguage = oldEventDataLanguage;
+                throw;
+            }
             
             RequestInformation.ContentLanguage = oldEventDataLanguage;
         }
@@ -1655,7 +1668,7 @@ namespace Jallavik.Cms.Content.Calendar
                     }
 
                     // if greater then add xml
-                    if (result == string.Empty && eventAddress != string.Empty)
+                    if (result == string.Empty && !string.IsNullOrEmpty(eventAddress))
                     {
                         // Group 1 starts right after the '>' of the address element, so the
                         // location is inserted as that element's text.
