@@ -526,7 +526,7 @@ namespace Jallavik.Cms.Content.Calendar.EventPersistence {
                         }
                         var monthlyRecurrence = thisRoot.ReoccursMonthly[0];
                         multiple = Jallavik.Cms.Common.EkFunctions.ReadDbWholeNumber(monthlyRecurrence.Multiple);
-                        recType = (Jallavik.Cms.Common.RecurrenceType)Jallavik.Cms.Common.EkFunctions.ReadDbWholeNumber(monthlyRecurrence.RepeatMonthBy);
+                        recType = (monthlyRecurrence.RepeatMonthBy == "date") ? Jallavik.Cms.Common.RecurrenceType.MonthlyByDate : ((monthlyRecurrence.RepeatMonthBy == "day") ? Jallavik.Cms.Common.RecurrenceType.MonthlyByDay : recType);
                         break;
 
 
