@@ -36,9 +36,20 @@ namespace Jallavik.Cms.Content.Calendar.RecurrenceManagers
                 if (multiplesDouble - multiples > 0) { multiples++; }
                 if (intervals > 0 )
                 {
-                    // Steps skipped before the period count against the limit; if none are left,
+                    // Occurrences skipped before the period count against the limit; if none are left,
                     // no occurrences remain to return.
-                    intervals -= multiples;
+                    int skipped = multiples;
+                    if (eventData.Recurrence.Days != RecurrenceDaysOfWeek.None)
+                    {
+                        skipped = 0;
+                        for (int i = 0; i < multiples && skipped < intervals; i++)
+                        {
+                            DateTime skippedStart = WebEventData.GetEventStartUtcForOccurrence(eventData, eventData.EventStartUtc.AddDays(i * eventData.Recurrence.RecurrenceMultiple));
+                            RecurrenceDaysOfWeek skippedWeekday = (RecurrenceDaysOfWeek)Enum.Parse(typeof(RecurrenceDaysOfWeek), skippedStart.ToString("dddd"));
+                            if ((eventData.Recurrence.Days & skippedWeekday) == skippedWeekday) { skipped++; }
+                        }
+                    }
+                    intervals -= skipped;
                     if (intervals < 1)
                     {
                         return eventOccurrences;
