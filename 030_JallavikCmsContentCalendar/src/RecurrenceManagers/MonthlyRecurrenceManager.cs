@@ -126,7 +126,7 @@ namespace Jallavik.Cms.Content.Calendar.RecurrenceManagers
             {
                 DateTime eventStartUtc = WebEventData.GetEventStartUtcForOccurrence(eventData, new DateTime(currentDateTime.Year, currentDateTime.Month, displayDayOfMonth));
                 // create object
-                if (eventStartUtc >= startPeriod && eventStartUtc <= endPeriod && occurrences < intervals)
+                if (eventStartUtc >= startPeriod && eventStartUtc <= endDateTime && occurrences < intervals)
                 {
                     WebEventData variance = eventData.Clone();
                     variance.EventStartUtc = eventStartUtc;
