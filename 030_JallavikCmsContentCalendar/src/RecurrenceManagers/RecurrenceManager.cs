@@ -143,9 +143,8 @@ namespace Jallavik.Cms.Content.Calendar.RecurrenceManagers
                     }
                 }
 
-                // Drops the trailing comma and ends the part with a semicolon, so a later part
-                // appended after this one gets a doubled separator.
-                days = days.Remove(days.Length - 1) + ";";
+                // Drops the trailing comma; a later part adds its own separator before itself.
+                days = days.Remove(days.Length - 1);
                 calendarFeedBuilder.AppendFormat("BYDAY={0}", days);
             }
         }
