@@ -57,11 +57,13 @@ namespace Jallavik.Cms.Content.Calendar.RecurrenceManagers
 
             System.Collections.ObjectModel.Collection<DayOfWeek> dayList = eventData.Recurrence.GetDayOfWeekList();
             DateTime recurrenceEndDate = endPeriod;
+            DateTime recurrenceEndUtc = endPeriod;
             // The recurrence end replaces the period end only when it is earlier and not a
             // sentinel near either end of the DateTime range.
             if (eventData.Recurrence.EndDateUtc > DateTime.MinValue.AddDays(5) && eventData.Recurrence.EndDateUtc < DateTime.MaxValue.AddDays(-5) && eventData.Recurrence.EndDateUtc < recurrenceEndDate)
             {
                 recurrenceEndDate = eventData.OriginalTimeZone.ConvertUtcToTimeZone(eventData.Recurrence.EndDateUtc);
+                recurrenceEndUtc = eventData.Recurrence.EndDateUtc;
             }
 
             // Zero or a negative count means no count limit.
@@ -78,10 +80,10 @@ namespace Jallavik.Cms.Content.Calendar.RecurrenceManagers
                     // Days in the first week before the series start are skipped and not counted.
                     if (possibleDate >= startingDay)
                     {
-                        DateTime utcPossibleDate = eventData.OriginalTimeZone.ConvertToUtc(possibleDate);
+                        DateTime utcPossibleDate = eventData.IsAllDay ? possibleDate : eventData.OriginalTimeZone.ConvertToUtc(possibleDate);
                         // A date outside the requested period is not returned but still counts
                         // toward the occurrence limit below.
-                        if (utcPossibleDate >= startPeriod && utcPossibleDate <= endPeriod && foundIterations < intervalCount && utcPossibleDate <= recurrenceEndDate)
+                        if (utcPossibleDate >= startPeriod && utcPossibleDate <= endPeriod && foundIterations < intervalCount && utcPossibleDate <= recurrenceEndUtc)
                         {
                             WebEventData clonedEventData = eventData.Clone();
                             clonedEventData.EventStartUtc = utcPossibleDate;
