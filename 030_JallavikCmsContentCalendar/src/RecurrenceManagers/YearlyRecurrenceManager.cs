@@ -141,7 +141,7 @@ namespace Jallavik.Cms.Content.Calendar.RecurrenceManagers
                 // Dates before the series start are neither returned nor counted.
                 if (possibleDate >= eventData.EventStartUtc)
                 {
-                    if (possibleDate >= startPeriod && possibleDate <= endPeriod)
+                    if (possibleDate >= startPeriod && possibleDate <= recurrenceEndDate)
                     {
                         WebEventData clonedEventData = eventData.Clone();
                         clonedEventData.EventStartUtc = possibleDate;
