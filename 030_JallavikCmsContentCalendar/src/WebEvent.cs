@@ -238,8 +238,8 @@ namespace Jallavik.Cms.Content.Calendar
             EkRequestInformation requestInfo = this.RequestInformation;
 
             // When the event has no owner the request user takes over; otherwise the request's
-            // user id is overwritten with the event owner, which changes the shared request
-            // object.
+            // user id is set to the event owner for the owner lookup and restored afterwards.
+            var originalRequestUserId = requestInfo.UserId;
             if (this.UserId == 0 && requestInfo.UserId > 0)
             {
                 this.UserId = requestInfo.UserId;
@@ -291,6 +291,8 @@ namespace Jallavik.Cms.Content.Calendar
                 }
             }
 
+            requestInfo.UserId = originalRequestUserId;
+
             if (!IsAllDay) // dates
             {
                 // Recurring timed events skip this block; their DTSTART and DTEND come later from
@@ -308,7 +310,7 @@ namespace Jallavik.Cms.Content.Calendar
                 iCalendar.AppendLine("DTEND;VALUE=DATE:" + EventEndUtc.ToString("yyyyMMdd"));
             }
 
-            iCalendar.AppendLine("SUMMARY:" + this.DisplayTitle);
+            iCalendar.AppendLine(WrapAndCleanLines("SUMMARY:" + EscapeICalText(this.DisplayTitle)));
             string hrefHost = ("on" == requestInformation.HttpsProtocol.ToLower() ? "https://" : "http://");
             hrefHost = hrefHost + requestInformation.HostUrl;
             // The port is appended whenever it is not "80", including 443 under https.
@@ -320,14 +322,14 @@ namespace Jallavik.Cms.Content.Calendar
             // one content line; this changes the event's Description itself.
             Description = Description.Replace("\r\n", "");
 
-            desc = string.Format(desc, DisplayTitle, Description, sLink);
-            iCalendar.AppendLine(desc);
-            iCalendar.AppendLine("LOCATION:" + Location);
+            desc = string.Format(desc, EscapeICalText(DisplayTitle), EscapeICalText(Description), EscapeICalText(sLink));
+            iCalendar.AppendLine(WrapAndCleanLines(desc));
+            iCalendar.AppendLine(WrapAndCleanLines("LOCATION:" + EscapeICalText(Location)));
             iCalendar.AppendLine("URL:" + sLink);
 
 
             // The plain DESCRIPTION is the same text with its HTML tags removed.
-            iCalendar.AppendLine("DESCRIPTION:" + EkFunctions.RemoveHTML(Description));
+            iCalendar.AppendLine(WrapAndCleanLines("DESCRIPTION:" + EscapeICalText(EkFunctions.RemoveHTML(Description))));
 
 
             if (IsPrivate)
@@ -384,7 +386,14 @@ namespace Jallavik.Cms.Content.Calendar
 
                 if (excludeDates.Length > 0)
                 {
-                    iCalendar.AppendLine("EXDATE:" + excludeDates);
+                    if (this.IsAllDay)
+                    {
+                        iCalendar.AppendLine("EXDATE;VALUE=DATE:" + excludeDates);
+                    }
+                    else
+                    {
+                        iCalendar.AppendLine("EXDATE;TZID=\"" + this.OriginalTimeZone.DisplayName + "\":" + excludeDates);
+                    }
                 }
             }
 
@@ -408,6 +417,13 @@ namespace Jallavik.Cms.Content.Calendar
             Regex reg = new Regex(@"^[a-zA-Z0-9._%+-]+@[a-zA-Z0-9.-]+[.]{1}[a-zA-Z]{2,4}$");
             return reg.IsMatch(email);
         }
+        private static string EscapeICalText(string value)
+        {
+            if (value == null) return string.Empty;
+            return value.Replace("\\", "\\\\").Replace(";", "\\;").Replace(",", "\\,")
+                .Replace("\r\n", "\\n").Replace("\n", "\\n").Replace("\r", "\\n");
+        }
+
         string WrapAndCleanLines(string inputText)
         {
             // Line breaks become spaces; input shorter than 75 characters is returned unbroken.

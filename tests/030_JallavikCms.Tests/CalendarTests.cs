@@ -85,7 +85,7 @@ namespace Jallavik.Cms.Content.Calendar.Tests
             Assert.Contains("DTSTART;TZID=\"" + NewYork.DisplayName + "\":20240226T100000", lines);
             Assert.Contains("DTEND;TZID=\"" + NewYork.DisplayName + "\":20240226T110000", lines);
             Assert.Contains("RRULE:FREQ=WEEKLY;INTERVAL=1;COUNT=10;WKST=SU;BYDAY=MO,WE", lines);
-            Assert.Contains("EXDATE:20240306T100000", lines);
+            Assert.Contains("EXDATE;TZID=\"" + NewYork.DisplayName + "\":20240306T100000", lines);
             // The moved occurrence is its own event of the series, naming the occurrence it replaces.
             Assert.Contains("RECURRENCE-ID:20240304T150000Z", lines);
             Assert.Contains("DTSTART;TZID=\"" + NewYork.DisplayName + "\":20240305T100000", lines);
