@@ -164,9 +164,9 @@ namespace Jallavik.Cms.Content.Calendar
                 webEvent.Recurrence.StartDateUtc = webEvent.EventStartUtc;
             }
             ValidationResults valid = webEvent.Validate();
-            // For recurring events this overload keeps only the variance validation result and
+            // For variances this overload keeps only the variance validation result and
             // discards the result of Validate().
-            if (webEvent.IsRecurring)
+            if (webEvent.IsVariance)
                 valid = webEvent.ValidateVariance();
 
             if (!valid.IsValid)
@@ -203,8 +203,8 @@ namespace Jallavik.Cms.Content.Calendar
                 webEvent.Recurrence.StartDateUtc = webEvent.EventStartUtc;
             }
             ValidationResults valid = webEvent.Validate();
-            // This overload runs variance validation only for variances, unlike the MetaXml
-            // overload, which runs it for any recurring event.
+            // This overload runs variance validation only for variances, like the MetaXml
+            // overload.
             if (webEvent.IsVariance)
                 valid = webEvent.ValidateVariance();
 
