@@ -31,11 +31,15 @@ namespace Jallavik.Cms.Content.Calendar {
 				case EkEnumeration.ActivityType.CheckedIn:
 
 					WebEventData eventData = GetEvent(activityData.ObjectId, languageId);
+					string originalQuicklink = eventData != null ? eventData.Quicklink : null;
 					ProcessWorkspaceEvent(activityData, eventData);
 
 					WebEventMessageData webEventMessageData = new WebEventMessageData(eventData);
 
 					messageTemplate = this.ProcessTemplate(webEventMessageData, messageTemplate);
+					if (eventData != null) {
+						eventData.Quicklink = originalQuicklink;
+					}
 					break;
 			}
 
