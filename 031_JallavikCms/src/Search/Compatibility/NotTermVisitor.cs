@@ -109,10 +109,10 @@ namespace Jallavik.Cms.Search.Compatibility
             // consumed and not added again, e.g. [a, NOT, b] becomes [a, (NOT b)].
             if (this.termEnumerator.MoveNext())
             {
-                // The new NOT wraps the term as it stood in the list, not the value that Accept
-                // leaves in this.term.
-                var temp = this.termEnumerator.Current;
+                // The new NOT wraps the processed operand, the value that Accept leaves in
+                // this.term.
                 this.termEnumerator.Current.Accept(this);
+                var temp = this.term;
                 this.term = new NotOperator { Operand = temp };
             }
         }
