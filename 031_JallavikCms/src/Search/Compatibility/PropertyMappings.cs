@@ -38,6 +38,8 @@ namespace Jallavik.Cms.Search.Compatibility
         /// </summary>
         private static HashSet <PropertyExpression> _communitySearchProperties;
 
+        private static readonly object _initLock = new object();
+
         /// <summary>
         /// A WebSearchOrder without an entry here makes the indexer throw KeyNotFoundException; use
         /// TryGetValue when the order may be absent.
@@ -86,12 +88,15 @@ namespace Jallavik.Cms.Search.Compatibility
         {
             get
             {
-                if (_contentSearchMappings == null)
+                lock (_initLock)
                 {
-                    InitializeContentSearchProperties();
-                }
+                    if (_contentSearchMappings == null)
+                    {
+                        InitializeContentSearchProperties();
+                    }
 
-                return _contentSearchMappings;
+                    return _contentSearchMappings;
+                }
             }
         }
 
@@ -183,47 +188,50 @@ namespace Jallavik.Cms.Search.Compatibility
         {
             get
             {
-                if (_communitySearchProperties == null)
+                lock (_initLock)
                 {
-                    // The set is assigned before it is filled. A caller that reads it while it is
-                    // being built can see it incomplete.
-                    _communitySearchProperties = new HashSet <PropertyExpression>();
+                    if (_communitySearchProperties == null)
+                    {
+                        // The set is assigned before it is filled, inside the lock, so no caller
+                        // reads it while it is being built.
+                        _communitySearchProperties = new HashSet <PropertyExpression>();
 
-                    // User properties. UserFriends, MembershipUser and TaxonomyCategory are in the
-                    // user map but are not added here.
-                    _communitySearchProperties.Add(SearchUserProperty.EmailAddress);
-                    _communitySearchProperties.Add(SearchUserProperty.Tags);
-                    _communitySearchProperties.Add(SearchUserProperty.DisplayName);
-                    _communitySearchProperties.Add(SearchUserProperty.UserName);
-                    _communitySearchProperties.Add(SearchUserProperty.FirstName);
-                    _communitySearchProperties.Add(SearchUserProperty.LastName);
-                    _communitySearchProperties.Add(SearchUserProperty.Type);
-                    _communitySearchProperties.Add(SearchUserProperty.Id);
-                    _communitySearchProperties.Add(SearchUserProperty.Language);
-                    _communitySearchProperties.Add(SearchUserProperty.Avatar);
-                    _communitySearchProperties.Add(SearchUserProperty.MapLongitude);
-                    _communitySearchProperties.Add(SearchUserProperty.MapLatitude);
-                    _communitySearchProperties.Add(SearchUserProperty.MapAddress);
-                    _communitySearchProperties.Add(SearchUserProperty.HighlightedSummary);
-                    _communitySearchProperties.Add(SearchUserProperty.Size);
-                    _communitySearchProperties.Add(SearchUserProperty.DateModified);
-                    _communitySearchProperties.Add(SearchUserProperty.PrivateProfile);
+                        // User properties. UserFriends, MembershipUser and TaxonomyCategory are in the
+                        // user map but are not added here.
+                        _communitySearchProperties.Add(SearchUserProperty.EmailAddress);
+                        _communitySearchProperties.Add(SearchUserProperty.Tags);
+                        _communitySearchProperties.Add(SearchUserProperty.DisplayName);
+                        _communitySearchProperties.Add(SearchUserProperty.UserName);
+                        _communitySearchProperties.Add(SearchUserProperty.FirstName);
+                        _communitySearchProperties.Add(SearchUserProperty.LastName);
+                        _communitySearchProperties.Add(SearchUserProperty.Type);
+                        _communitySearchProperties.Add(SearchUserProperty.Id);
+                        _communitySearchProperties.Add(SearchUserProperty.Language);
+                        _communitySearchProperties.Add(SearchUserProperty.Avatar);
+                        _communitySearchProperties.Add(SearchUserProperty.MapLongitude);
+                        _communitySearchProperties.Add(SearchUserProperty.MapLatitude);
+                        _communitySearchProperties.Add(SearchUserProperty.MapAddress);
+                        _communitySearchProperties.Add(SearchUserProperty.HighlightedSummary);
+                        _communitySearchProperties.Add(SearchUserProperty.Size);
+                        _communitySearchProperties.Add(SearchUserProperty.DateModified);
+                        _communitySearchProperties.Add(SearchUserProperty.PrivateProfile);
 
-                    // Group properties. EmailAddress, Type, Size and DateModified are in the group
-                    // map but are not added here.
-                    _communitySearchProperties.Add(SearchGroupProperty.Tags);
-                    _communitySearchProperties.Add(SearchGroupProperty.Name);
-                    _communitySearchProperties.Add(SearchGroupProperty.Title);
-                    _communitySearchProperties.Add(SearchGroupProperty.ShortDescription);
-                    _communitySearchProperties.Add(SearchGroupProperty.LongDescription);
-                    _communitySearchProperties.Add(SearchGroupProperty.Id);
-                    _communitySearchProperties.Add(SearchGroupProperty.Avatar);
-                    _communitySearchProperties.Add(SearchGroupProperty.HighlightedSummary);
-                    _communitySearchProperties.Add(SearchGroupProperty.QuickLink);
-                    _communitySearchProperties.Add(SearchGroupProperty.TaxonomyCategory);
+                        // Group properties. EmailAddress, Type, Size and DateModified are in the group
+                        // map but are not added here.
+                        _communitySearchProperties.Add(SearchGroupProperty.Tags);
+                        _communitySearchProperties.Add(SearchGroupProperty.Name);
+                        _communitySearchProperties.Add(SearchGroupProperty.Title);
+                        _communitySearchProperties.Add(SearchGroupProperty.ShortDescription);
+                        _communitySearchProperties.Add(SearchGroupProperty.LongDescription);
+                        _communitySearchProperties.Add(SearchGroupProperty.Id);
+                        _communitySearchProperties.Add(SearchGroupProperty.Avatar);
+                        _communitySearchProperties.Add(SearchGroupProperty.HighlightedSummary);
+                        _communitySearchProperties.Add(SearchGroupProperty.QuickLink);
+                        _communitySearchProperties.Add(SearchGroupProperty.TaxonomyCategory);
+                    }
+
+                    return _communitySearchProperties;
                 }
-
-                return _communitySearchProperties;
             }
         }
 
