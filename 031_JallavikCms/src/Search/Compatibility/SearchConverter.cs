@@ -145,7 +145,7 @@ namespace Jallavik.Cms.Search.Compatibility
             {
                 // The default scope is replaced by the configured content source name. _settings
                 // is null when the settings lookup returned Empty.
-                string scopeValue = (scope.Value == Expressions.ScopeExpression.Default.Value) ? _settings.ContentSourceName : scope.Value;
+                string scopeValue = (scope.Value == Expressions.ScopeExpression.Default.Value && _settings != null) ? _settings.ContentSourceName : scope.Value;
                 if (scopeExpression == null)
                 {
                     scopeExpression = new Expressions.EqualsExpression(Expressions.PropertyExpression.CreateStringProperty("Scope"), scopeValue);
