@@ -445,7 +445,7 @@ namespace Jallavik.Cms.WebSearch
                     tagCmd += " @docKeyWords " + word + " or ";
                 }
 
-                tagCmd = tagCmd.Substring(0, tagCmd.LastIndexOf(" or "));
+                tagCmd = " ( " + tagCmd.Substring(0, tagCmd.LastIndexOf(" or ")) + " ) ";
 
                 return tagCmd + this.Query;
             }
@@ -674,7 +674,7 @@ namespace Jallavik.Cms.WebSearch
             opText = lexer.Current;
             if (IsOperator(opText.Trim()))
             {
-                lexer.MoveNext();
+                propToken = lexer.MoveNext();
                 if (propToken == TokenType.QuotedString)
                 {
                     propText = GetQuotedText(lexer);
@@ -1018,11 +1018,11 @@ namespace Jallavik.Cms.WebSearch
 
             if (requestData.OrderDirection == SearchData.WebSearchOrderByDirection.Ascending)
             {
-                tempSearchReqData.OrderDirection = "[a]";
+                tempSearchReqData.OrderDirection = "a";
             }
             else
             {
-                tempSearchReqData.OrderDirection = "[d]";
+                tempSearchReqData.OrderDirection = "d";
             }
 
             tempSearchReqData.PageSize = requestData.PageSize;
