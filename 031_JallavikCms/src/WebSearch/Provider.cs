@@ -385,7 +385,8 @@ namespace Jallavik.Cms.WebSearch
                 {
                     // Setting the primary key throws if two rows share the same ID and language.
                     // The outer catch then logs it and returns the empty result.
-                    dataTable.PrimaryKey = new DataColumn[] { dataTable.Columns["ContentID64"], dataTable.Columns["ContentLanguage"] };
+                    DataTable dtKeyed = new DataView(dataTable, "ContentID64 IS NOT NULL", "", DataViewRowState.CurrentRows).ToTable();
+                    dtKeyed.PrimaryKey = new DataColumn[] { dtKeyed.Columns["ContentID64"], dtKeyed.Columns["ContentLanguage"] };
 
                     DatabaseProviderFactory dpf = new DatabaseProviderFactory();
                     Database db = dpf.CreateDefault();
@@ -797,10 +798,10 @@ namespace Jallavik.Cms.WebSearch
                                 {
                                     if (hasAlphaNum(searchWords[i]) && !IsNoiseWordOrOperator(searchWords[i]))
                                     {
-                                        // Everything after the first real word, including that
-                                        // word, is placed inside one quoted "and not" phrase.
+                                        // Everything after the first real word is placed inside
+                                        // one quoted "and not" phrase.
                                         // Example: tokens "(", "a", "b", ")" give "( a and not
-                                        // \"ab)\"", since the tokens are joined with no spaces.
+                                        // \"b )\"", since the tokens are joined with spaces.
                                         searchText = searchText + searchWords[i] + " and not \"";
                                         andnotindx = i;
                                         break;
@@ -810,9 +811,9 @@ namespace Jallavik.Cms.WebSearch
                                         searchText = searchText + searchWords[i] + " ";
                                     }
                                 }
-                                for (int j = andnotindx; j < searchWords.Length; j++)
+                                for (int j = andnotindx + 1; j < searchWords.Length; j++)
                                 {
-                                    searchText += searchWords[j];
+                                    searchText += (j > andnotindx + 1 ? " " : "") + searchWords[j];
                                 }
                                 searchText += "\"";
                             }
@@ -1153,15 +1154,15 @@ namespace Jallavik.Cms.WebSearch
                 // and 2020/05/04 become "2020/05/04 00:00:00" and "2020/05/05 00:00:00".
                 if (meta.MetaDataValue != null && meta.MetaDataValue2 != null && (DateTime)meta.MetaDataValue == (DateTime)meta.MetaDataValue2)
                 {
-                    meta.MetaDataValue = ((DateTime)meta.MetaDataValue).ToString(@"yyyy/MM/dd 00:00:00");
-                    meta.MetaDataValue2 = ((DateTime)meta.MetaDataValue2).AddDays(1).ToString(@"yyyy/MM/dd 00:00:00");
+                    meta.MetaDataValue = ((DateTime)meta.MetaDataValue).ToString(@"yyyy/MM/dd 00:00:00", System.Globalization.CultureInfo.InvariantCulture);
+                    meta.MetaDataValue2 = ((DateTime)meta.MetaDataValue2).AddDays(1).ToString(@"yyyy/MM/dd 00:00:00", System.Globalization.CultureInfo.InvariantCulture);
                 }
                 else
                 {
                     if (meta.MetaDataValue != null)
-                        meta.MetaDataValue = ((DateTime)meta.MetaDataValue).ToString(@"yyyy/MM/dd");
+                        meta.MetaDataValue = ((DateTime)meta.MetaDataValue).ToString(@"yyyy/MM/dd", System.Globalization.CultureInfo.InvariantCulture);
                     if (meta.MetaDataValue2 != null)
-                        meta.MetaDataValue2 = ((DateTime)meta.MetaDataValue2).ToString(@"yyyy/MM/dd");
+                        meta.MetaDataValue2 = ((DateTime)meta.MetaDataValue2).ToString(@"yyyy/MM/dd", System.Globalization.CultureInfo.InvariantCulture);
                 }
             }
         }
