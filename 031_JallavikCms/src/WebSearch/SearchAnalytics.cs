@@ -186,11 +186,15 @@ namespace Jallavik.Cms.WebSearch
                 IsOracle = ConfigurationManager.ConnectionStrings["Jallavik.DbConnection"].ProviderName.ToLower().IndexOf("oracle") > -1;
                 IsOracleBitSet = true;
             }
-            DataRow NewRow = InMemoryKeyWords.NewRow();
-            NewRow["keywords"] = keywords;
-            NewRow["datecreated"] = DateTime.UtcNow;
-            NewRow["language_id"] = language_id;
-            NewRow["workarea_search"] = (workarea_search ? 1 : 0);
+            DataRow NewRow;
+            lock (SyncLock)
+            {
+                NewRow = InMemoryKeyWords.NewRow();
+                NewRow["keywords"] = keywords;
+                NewRow["datecreated"] = DateTime.UtcNow;
+                NewRow["language_id"] = language_id;
+                NewRow["workarea_search"] = (workarea_search ? 1 : 0);
+            }
             if (IsOracle) //For Oracle
             {
                 OracleConnection conn = null;
@@ -219,7 +223,10 @@ namespace Jallavik.Cms.WebSearch
             }
             else //For MSSQL DB
             {
-                InMemoryKeyWords.Rows.Add(NewRow);
+                lock (SyncLock)
+                {
+                    InMemoryKeyWords.Rows.Add(NewRow.ItemArray);
+                }
                 ConditionalWriteToDatabase();
             }
         }
