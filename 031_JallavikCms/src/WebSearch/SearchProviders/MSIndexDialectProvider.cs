@@ -53,7 +53,7 @@ namespace Jallavik.Cms.WebSearch.SearchProviders
             }
 
             string[] catArray = category.TrimEnd(',').Split(',');
-            for (int i = 0; i < catArray.Length; ++i)
+            for (int i = 0; i < catArray.Length - 1; ++i)
             {
                 switch (taxOperator)
                 {
