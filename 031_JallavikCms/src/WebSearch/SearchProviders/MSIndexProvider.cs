@@ -108,8 +108,8 @@ namespace Jallavik.Cms.WebSearch.SearchProviders
 
                             //If the number of private results is not already stored in the cache, do a search to get the
                             //number, and then add it to the cache
-                            if (context.Cache[searchReqData.SearchText + searchReqData.UserId.ToString()] == null ||
-                                ((int)context.Cache[searchReqData.SearchText + searchReqData.UserId.ToString()]) == 0)
+                            if (context.Cache[searchReqData.SearchText + "|" + searchReqData.UserId.ToString()] == null ||
+                                ((int)context.Cache[searchReqData.SearchText + "|" + searchReqData.UserId.ToString()]) == 0)
                             {
 
                                 DataTable dCount = new DataTable("Count");
@@ -133,21 +133,22 @@ namespace Jallavik.Cms.WebSearch.SearchProviders
                                 resultCount = resultCount + dCountPrivate.Rows.Count;
 
                                 dCountPrivate = null;
+                                query.PrivateSearch = false;
 
 
-                                context.Cache.Add((searchReqData.SearchText + searchReqData.UserId.ToString()), privateResults, null,
+                                context.Cache.Add((searchReqData.SearchText + "|" + searchReqData.UserId.ToString()), privateResults, null,
                                     System.DateTime.UtcNow.AddSeconds(180), System.Web.Caching.Cache.NoSlidingExpiration, CacheItemPriority.Normal, null);
 
-                                if (context.Cache[searchReqData.SearchText + searchReqData.UserId.ToString() + "table"] != null)
+                                if (context.Cache[searchReqData.SearchText + "|" + searchReqData.UserId.ToString() + "table"] != null)
                                 {
-                                    context.Cache.Remove(searchReqData.SearchText + searchReqData.UserId.ToString() + "table");
+                                    context.Cache.Remove(searchReqData.SearchText + "|" + searchReqData.UserId.ToString() + "table");
                                 }
                             }
                         }
  
                         if (searchReqData.UserId > 0)
                         {
-                            privateResults = (int)context.Cache[(searchReqData.SearchText + searchReqData.UserId.ToString())];
+                            privateResults = (int)context.Cache[(searchReqData.SearchText + "|" + searchReqData.UserId.ToString())];
 
                             if (((searchReqData.CurrentPage - 1) * m_pageSize) < resultCount - privateResults)
                             {
@@ -161,7 +162,7 @@ namespace Jallavik.Cms.WebSearch.SearchProviders
                             if (d[0].Rows.Count < m_pageSize && d[0].Rows.Count > 0)
                             {
                                 int fillPageSize = (int)(m_pageSize - d[0].Rows.Count);
-                                DataTable dPrivatePermitted = (DataTable)context.Cache[searchReqData.SearchText + searchReqData.UserId.ToString() + "table"];
+                                DataTable dPrivatePermitted = (DataTable)context.Cache[searchReqData.SearchText + "|" + searchReqData.UserId.ToString() + "table"];
                                 if (dPrivatePermitted == null)
                                 {
                                     DataTable[] dp = new DataTable[1];
@@ -174,7 +175,7 @@ namespace Jallavik.Cms.WebSearch.SearchProviders
                                     Privatedata.SelectCommand.CommandText = SQL;
                                     Privatedata.Fill(0, privateResults, dp);
                                     dPrivatePermitted = GetPermittedRows(dp[0], searchReqData.UserId);
-                                    context.Cache.Add((searchReqData.SearchText + searchReqData.UserId.ToString() + "table"), dPrivatePermitted,
+                                    context.Cache.Add((searchReqData.SearchText + "|" + searchReqData.UserId.ToString() + "table"), dPrivatePermitted,
                                              null, System.DateTime.UtcNow.AddSeconds(180), System.Web.Caching.Cache.NoSlidingExpiration, CacheItemPriority.Normal, null);
                                 }
 
@@ -191,7 +192,7 @@ namespace Jallavik.Cms.WebSearch.SearchProviders
                                 int resultsFromPublic = resultCount - privateResults;
                                 int skipRows = ((searchReqData.CurrentPage - 1) * m_pageSize) - resultsFromPublic;
 
-                                DataTable PrivatePermitted = (DataTable)context.Cache[searchReqData.SearchText + searchReqData.UserId.ToString() + "table"];
+                                DataTable PrivatePermitted = (DataTable)context.Cache[searchReqData.SearchText + "|" + searchReqData.UserId.ToString() + "table"];
                                 if (PrivatePermitted == null)
                                 {
                                     DataTable[] dp = new DataTable[1];
@@ -204,7 +205,7 @@ namespace Jallavik.Cms.WebSearch.SearchProviders
                                     Privatedata.SelectCommand.CommandText = SQL;
                                     Privatedata.Fill(0, privateResults, dp);
                                     PrivatePermitted = GetPermittedRows(dp[0], searchReqData.UserId);
-                                    context.Cache.Add((searchReqData.SearchText + searchReqData.UserId.ToString() + "table"), PrivatePermitted,
+                                    context.Cache.Add((searchReqData.SearchText + "|" + searchReqData.UserId.ToString() + "table"), PrivatePermitted,
                                              null, System.DateTime.UtcNow.AddSeconds(180), System.Web.Caching.Cache.NoSlidingExpiration, CacheItemPriority.Normal, null);
                                 }
 
@@ -281,7 +282,7 @@ namespace Jallavik.Cms.WebSearch.SearchProviders
                 switch (taxOperator)
                 {
                     case TaxonomyOperator.and:
-                        searchText = searchText + " @TaxCategory  \"" + catArray[i].Trim() + "\" or ";
+                        searchText = searchText + " @TaxCategory  \"" + catArray[i].Trim() + "\" and ";
                         break;
                     case TaxonomyOperator.not:
                         searchText = searchText + " @TaxCategory  \"" + catArray[i].Trim() + "\" not ";
