@@ -265,15 +265,15 @@ namespace Jallavik.Cms.WebSearch
 
                 if (match >= 0)
                 {
-                    // fileExt is never assigned from GetExtension, so the lookup below runs with
-                    // an empty string.
+                    // fileExt is taken from GetExtension, and stays empty when that call
+                    // fails.
                     string fileExt = "";
 
 
 
                     try
                     {
-                        System.IO.Path.GetExtension((cacheKey));
+                        fileExt = System.IO.Path.GetExtension((cacheKey)) ?? "";
                     }
                     catch { }
 
@@ -410,7 +410,7 @@ namespace Jallavik.Cms.WebSearch
                                 // query.
                                 if (DateTime.TryParse(indexSearchFieldData.Value, System.Globalization.CultureInfo.InvariantCulture, System.Globalization.DateTimeStyles.None, out ToDate))
                                 {
-                                    var FromDate = ToDate.ToString("yyyy/MM/dd");
+                                    var FromDate = ToDate.ToString("yyyy/MM/dd", System.Globalization.CultureInfo.InvariantCulture);
 
                                     switch (indexSearchFieldData.SearchType)
                                     {
@@ -428,7 +428,7 @@ namespace Jallavik.Cms.WebSearch
                                             if (DateTime.TryParse(indexSearchFieldData.RangeValue, System.Globalization.CultureInfo.InvariantCulture, System.Globalization.DateTimeStyles.None, out ToDate))
                                             {
 
-                                                var ToDateFormatted = ToDate.ToString("yyyy/MM/dd");
+                                                var ToDateFormatted = ToDate.ToString("yyyy/MM/dd", System.Globalization.CultureInfo.InvariantCulture);
                                                 // A range becomes two conditions on the same
                                                 // property. When RangeValue does not parse, the
                                                 // field name is left with no comparison.
