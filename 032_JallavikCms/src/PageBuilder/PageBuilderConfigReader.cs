@@ -113,6 +113,7 @@ namespace Jallavik.Cms.PageBuilder
                                             var classes = fnode.ChildNodes;
                                             foreach (XmlNode cssClassNode in classes)
                                             {
+                                                if (cssClassNode.NodeType != XmlNodeType.Element) continue;
                                                 CssClass cssClass = new CssClass();
                                                 cssClass.Class = getAttr<String>(cssClassNode, "ClassName", "");
                                                 cssClass.Label = getAttr<String>(cssClassNode, "Label", "");
