@@ -37,9 +37,8 @@ namespace Jallavik.Cms.PageBuilder
         #region Ctor
 
         /// <summary>
-        /// The Init handler is attached here so ClearView runs before controls load. At that point
-        /// Pagedata and Status are read while _pageID may still be 0, because Pagedata sets it on
-        /// first read.
+        /// The Init handler is attached here so ClearView runs before controls load. ClearView reads
+        /// Pagedata first, which sets _pageID, before Status and viewType are read.
         /// </summary>
         public PageBuilder()
         {
@@ -243,6 +242,7 @@ namespace Jallavik.Cms.PageBuilder
         {
             if (WidgetMenuRepeater != null)
             {
+                WidgetMenuRepeater.ItemDataBound -= new RepeaterItemEventHandler(repWidgetMenus_ItemDataBound);
                 WidgetMenuRepeater.ItemDataBound += new RepeaterItemEventHandler(repWidgetMenus_ItemDataBound);
                 WidgetMenuRepeater.DataSource = _widgetMenus;
                 WidgetMenuRepeater.DataBind();
@@ -391,6 +391,7 @@ namespace Jallavik.Cms.PageBuilder
         }
         public void ClearView()
         {
+            PageData current = Pagedata;
             if (Status == Mode.Editing || viewType == layoutVersion.Staged) {
                 ClearView(layoutVersion.Staged, false);
             }
@@ -425,8 +426,7 @@ namespace Jallavik.Cms.PageBuilder
             PageBuilderMenu widgetMenu = e.Item.DataItem as PageBuilderMenu;
             Repeater repWidgetMenuItems = e.Item.FindControl("repWidgetMenuItems") as Repeater;
             // This handler is attached on every data bind of the outer item, and the outer handler
-            // is attached on each RenderWidgetMenu call. Repeated calls in one request therefore
-            // stack handlers.
+            // is attached once per repeater by RenderWidgetMenu.
             repWidgetMenuItems.ItemDataBound += new RepeaterItemEventHandler(repWidgetMenuItems_ItemDataBound);
             repWidgetMenuItems.DataSource = widgetMenu.Items;
             repWidgetMenuItems.DataBind();
