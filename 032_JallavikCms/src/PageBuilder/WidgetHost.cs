@@ -150,6 +150,8 @@ namespace Jallavik.Cms.PageBuilder
                 ((PageBuilder)this.Page).AddWidgetMenu(this._menu);
             }
 
+            base.OnLoad(e);
+
 
             
         }
@@ -394,7 +396,7 @@ namespace Jallavik.Cms.PageBuilder
             IWidgetDropInfo _widget = new WidgetDropInfo();
 
             _widget.ColumnID = this.ColumnID;
-            _widget.dropZoneID = this.ID;
+            _widget.dropZoneID = this.ZoneID;
             _widget.OrderID = this.SortOrder;
             _widget.columnGuid = this._columnGuid;
             this._dropZone.DeleteWidget(_widget);
