@@ -49,11 +49,10 @@ namespace Jallavik.Cms.Widget.Multivariate
 
 			//add the provided one, either by adding new or updating existing
 			int index = tck.Combinations.FindIndex(c =>
-							c.ExperimentPageID == combination.ExperimentPageID &&
-							c.CombinationGuid == combination.CombinationGuid);
+							c.ExperimentPageID == combination.ExperimentPageID);
 			
-			// An entry matches only when both the experiment page and the combination GUID agree;
-			// a new GUID for the same page adds a second entry.
+			// An entry matches when the experiment page agrees;
+			// a new GUID for the same page replaces the existing entry.
 			if (index >= 0)
 				tck.Combinations[index] = combination;
 			else
@@ -187,10 +186,9 @@ namespace Jallavik.Cms.Widget.Multivariate
 
 		public static Combination Current
 		{
-			// Application state is shared by all users, so one request's combination is visible to
-			// every other request.
-			get { return HttpContext.Current.Application["multivariate-combination"] as Combination; }
-			set { HttpContext.Current.Application["multivariate-combination"] = value; }
+			// Request items are per request, so each request sees only its own combination.
+			get { return HttpContext.Current.Items["multivariate-combination"] as Combination; }
+			set { HttpContext.Current.Items["multivariate-combination"] = value; }
 		}
 	}
 
