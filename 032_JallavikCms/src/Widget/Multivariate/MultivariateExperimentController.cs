@@ -338,11 +338,11 @@ namespace Jallavik.Cms.Widget.Multivariate
                     {
                         w.ColumnGuid = widg.ColumnGuid;
                         w.ColumnID = widg.ColumnID;
-                        // The moved widgets' column is now the section's, so the shift check below
-                        // also applies to them when their new order exceeds the section's.
+                        // The moved widgets' column is now the section's; the shift below is
+                        // skipped for them, as their orders already start at the section's.
                         w.Order = widg.Order + w.Order;
                     }
-                    if (w.ColumnGuid == widg.ColumnGuid
+                    else if (w.ColumnGuid == widg.ColumnGuid
                         && w.ColumnID == widg.ColumnID
                         && w.DropID == widg.DropID
                         && w.Order > widg.Order)
