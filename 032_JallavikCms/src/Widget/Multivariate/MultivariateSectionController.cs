@@ -245,8 +245,8 @@ namespace Jallavik.Cms.Widget.Multivariate
                 return;
 
             this._dz = this.GetDropzone(this._view as System.Web.UI.Control);
-            // After a removal the selection is set to 1, whatever the column count.
-            _selectedIndex = 1;
+            // After a removal the selection is set to 1, or to 0 when only one column remains.
+            _selectedIndex = Math.Min(1, _columns.Count - 2);
             _view.SelectedIndex = _selectedIndex;
             _updateIndex = true;
             // The column is removed from the host, the local list, the view and the drop zone's
