@@ -239,10 +239,9 @@ namespace Jallavik.DbSync.Framework
                         // only that slice of the table.
                         BulkInsertProvider localProvider = (BulkInsertProvider)_localDatabaseInstance.GetBulkInsertProvider(table, i);
 
-                        // The remote provider's type follows the URL and not connectionMode. A
-                        // proxy is expected whenever a URL is set, even if the connection mode was
-                        // resolved to Local.
-                        if (string.IsNullOrEmpty(dataSyncRequest.RemoteServiceUrl))
+                        // The remote provider's type follows connectionMode. A local remote side
+                        // returns a plain provider, and any other mode returns a proxy.
+                        if (connectionMode == Enum.ConnectionMode.Local)
                         {
                             remoteProvider = (BulkInsertProvider)_remoteDatabaseInstance.GetBulkInsertProvider(table, i);
                         }
