@@ -58,14 +58,15 @@ namespace Jallavik.DbSync.Framework
                     catch (Exception e)
                     {
                         // Two known exception texts from Synchronize are ignored silently, and any
-                        // other exception is only logged as a warning. PreviewData is read in
-                        // either case.
+                        // other exception is logged as a warning and rethrown. PreviewData is read
+                        // only after a completed or ignored run.
                         if (e.ToString().ToLower().IndexOf("System.Exception: Exception of type 'System.Exception' was thrown.".ToLower()) == -1
                             && e.ToString().ToLower().IndexOf("at Microsoft.Synchronization.CoreInterop.ISyncSession.Start(CONFLICT_RESOLUTION_POLICY resolutionPolicy,".ToLower()) == -1)
                         {
                             var cat = WriterCategories.Join("dbsync", "warning");
 
                             ConsoleWriter.WriteLine(cat, "An internal error was thrown, which can be ignored if the operation completed without any other issues: " + e.ToString());
+                            throw;
                         }
                     }
                     changes = remoteProvider.PreviewData;
