@@ -66,6 +66,7 @@ namespace Jallavik.DbSync.Framework
 			DebugWriter.WriteLine("dbsync", ">>>>>>>>>><<<<<<<<<<********** Entered **********<<<<<<<<<<>>>>>>>>>>");
 
 			_connectionMode = connectionMode;
+			_hasError = true;
 
 			Utility.ValidateConfiguration(_manager.ReleaseVersion);
 
@@ -266,10 +267,10 @@ namespace Jallavik.DbSync.Framework
 			}
 			finally
 			{
-				// Runs on both success and failure. "HasError" is added to the dictionary, so a
-				// second call on the same instance throws here; _hasError is never set back to
-				// true.
-				_customStatisticsLookUp.Add("HasError", _hasError);
+				// Runs on both success and failure. "HasError" is set in the dictionary, so a
+				// second call on the same instance overwrites it; _hasError is set back to true
+				// at the start of each call.
+				_customStatisticsLookUp["HasError"] = _hasError;
 				if (localProvider != null)
 				{
 					localProvider.Dispose();
