@@ -47,8 +47,7 @@ namespace Jallavik.DbSync.Framework {
 			{
 				foreach (KeyValuePair<string, long> site in sites)
 				{
-					TrustAllCertificatePolicy policy = new TrustAllCertificatePolicy();
-					ServicePointManager.ServerCertificateValidationCallback = new RemoteCertificateValidationCallback(policy.ValidateServerCertificate);
+					ServicePointManager.ServerCertificateValidationCallback = new RemoteCertificateValidationCallback((sender, certificate, chain, sslPolicyErrors) => sslPolicyErrors == SslPolicyErrors.None);
 
                     // The secure binding is chosen for https endpoints; both binding names must
                     // exist in the client configuration.
