@@ -27,9 +27,10 @@ namespace Jallavik.DbSync.Framework {
 			this._processor.RemoteServerConfig = this._remoteDatabaseInstance.GetServerInfo();
 			DebugWriter.WriteLine(WriterCategories.Join("dbsync"), "Got remote db server info");
 
-			// Requires SyncProfile to be non-null; for a RemoteDatabase it is restored after
+			// SyncProfile may be null here; for a RemoteDatabase it is restored after
 			// Initialize only when the clone succeeded.
-			this._dataSyncRequest.SyncProfile.RemoteDatabaseVersion = this._processor.RemoteServerConfig.DatabaseVersion;
+			if (this._dataSyncRequest.SyncProfile != null)
+				this._dataSyncRequest.SyncProfile.RemoteDatabaseVersion = this._processor.RemoteServerConfig.DatabaseVersion;
 		}
 
 		internal ISyncDatabase RemoteDatabaseInstance {
