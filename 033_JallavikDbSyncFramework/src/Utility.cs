@@ -200,7 +200,7 @@ namespace Jallavik.DbSync.Framework
         {
             StringBuilder stringBuilder = new StringBuilder();
             // A null or empty CMSVersion on either side adds a message here but does not stop the
-            // checks. The later ToLower calls on CMSVersion can then throw NullReferenceException.
+            // checks. The later comparisons treat a null CMSVersion as an empty string.
             if (string.IsNullOrEmpty(localServerInfo.CMSVersion) || string.IsNullOrEmpty(remoteServerInfo.CMSVersion) || localServerInfo.CMSVersion.ToLower() != remoteServerInfo.CMSVersion.ToLower())
             {
                 stringBuilder.AppendLine(string.Format(DataMessageResource.InvalidSiteVersion, localServerInfo.CMSVersion, remoteServerInfo.CMSVersion));
@@ -210,12 +210,12 @@ namespace Jallavik.DbSync.Framework
             // versions. Otherwise each side's CMS version must equal its own product version.
             if (localServerInfo.ProductVersion.ToLower() == remoteServerInfo.ProductVersion.ToLower() && dataVersion.ToLower() != localServerInfo.ProductVersion.ToLower())
             {
-                if (localServerInfo.CMSVersion.ToLower() != dataVersion.ToLower() || remoteServerInfo.CMSVersion.ToLower() != dataVersion.ToLower())
+                if ((localServerInfo.CMSVersion ?? string.Empty).ToLower() != dataVersion.ToLower() || (remoteServerInfo.CMSVersion ?? string.Empty).ToLower() != dataVersion.ToLower())
                 {
                     stringBuilder.AppendLine(string.Format(DataMessageResource.InvalidSyncRequestVersion, localServerInfo.ProductVersion, remoteServerInfo.ProductVersion, localServerInfo.CMSVersion, remoteServerInfo.CMSVersion, dataVersion));
                 }
             }
-            else if (localServerInfo.CMSVersion.ToLower() != localServerInfo.ProductVersion.ToLower() || remoteServerInfo.CMSVersion.ToLower() != remoteServerInfo.ProductVersion.ToLower())
+            else if ((localServerInfo.CMSVersion ?? string.Empty).ToLower() != localServerInfo.ProductVersion.ToLower() || (remoteServerInfo.CMSVersion ?? string.Empty).ToLower() != remoteServerInfo.ProductVersion.ToLower())
             {
                 stringBuilder.AppendLine(string.Format(DataMessageResource.InvalidReleaseVersion, localServerInfo.ProductVersion, remoteServerInfo.ProductVersion, localServerInfo.CMSVersion, remoteServerInfo.CMSVersion));
             }
