@@ -1,3 +1,4 @@
+using System;
 using System.IO;
 using System.Runtime.Serialization;
 using System.Runtime.Serialization.Formatters.Binary;
@@ -7,6 +8,50 @@ namespace Jallavik.FileSync.Common
 {
     public static class BinaryObjectSerializer<T> where T : class
         {
+          private sealed class RestrictedBinder : SerializationBinder
+             {
+               public override Type BindToType(string assemblyName, string typeName)
+                  {
+                    var type = Type.GetType(typeName + ", " + assemblyName, false);
+                    if (type == null || !IsAllowed(type))
+                       {
+                         throw new SerializationException("Type is not allowed: " + typeName);
+                       }
+                    return type;
+                  }
+
+               private static bool IsAllowed(Type type)
+                  {
+                    if (type.HasElementType)
+                       {
+                         return IsAllowed(type.GetElementType());
+                       }
+                    if (typeof(Delegate).IsAssignableFrom(type) || (type.FullName ?? string.Empty).StartsWith("System.DelegateSerializationHolder", StringComparison.Ordinal))
+                       {
+                         return false;
+                       }
+                    var assemblyName = type.Assembly.GetName().Name;
+                    if (!type.IsEnum && !assemblyName.StartsWith("Jallavik", StringComparison.Ordinal)
+                        && !assemblyName.StartsWith("Microsoft.Synchronization", StringComparison.Ordinal))
+                       {
+                         var ns = type.Namespace ?? string.Empty;
+                         if ((type.Assembly != typeof(object).Assembly && type.Assembly != typeof(Uri).Assembly && type.Assembly != typeof(System.Data.DataSet).Assembly)
+                             || !(ns == "System" || ns == "System.Globalization" || ns == "System.Data" || ns.StartsWith("System.Collections", StringComparison.Ordinal)))
+                            {
+                              return false;
+                            }
+                       }
+                    foreach (var argument in type.GetGenericArguments())
+                       {
+                         if (!IsAllowed(argument))
+                            {
+                              return false;
+                            }
+                       }
+                    return true;
+                  }
+             }
+
           public static byte[] Serialize(object graph)
              {
                if (graph == null)
@@ -35,6 +80,7 @@ namespace Jallavik.FileSync.Common
                 using (var memoryStream = new MemoryStream(data))
                     {
                         var binaryFormatter = new BinaryFormatter();
+                        binaryFormatter.Binder = new RestrictedBinder();
                         try
                            {
                               if (memoryStream.CanSeek)
