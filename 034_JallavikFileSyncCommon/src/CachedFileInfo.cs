@@ -28,7 +28,7 @@ namespace Jallavik.FileSync.Common
             this.DirectoryName = info.DirectoryName;
             this.Exists = info.Exists;
             this.IsReadOnly = info.IsReadOnly;
-            this.Length = info.Length;
+            this.Length = this.Exists ? info.Length : 0;
             this.Name = info.Name;
             this.FullName = info.FullName;
             // Refresh re-reads the file's attributes, so the two times below reflect the disk at
