@@ -133,9 +133,10 @@ namespace Jallavik.FileSync.Common
               CompressionOutput output = new CompressionOutput();
               output.Compressed = false;
               output.FileName = fi.FullName;
+              string _dest_name = null;
               try
               {
-                    string _dest_name = fi.FullName + "_" + Guid.NewGuid().ToString().Replace("-","_") + ".gz"; 
+                    _dest_name = fi.FullName + "_" + Guid.NewGuid().ToString().Replace("-","_") + ".gz"; 
                     using (FileStream inFile = new FileStream(fi.FullName , FileMode.Open, FileAccess.Read, FileShare.ReadWrite))
                     {
                         // Prevent compressing already compressed files.
@@ -179,6 +180,7 @@ namespace Jallavik.FileSync.Common
                                 {
                                 output.Compressed = false;
                                 output.FileName = fi.FullName;
+                                File.Delete(_dest_name);
                                 }
                         }
                         else
@@ -191,6 +193,16 @@ namespace Jallavik.FileSync.Common
             }
             catch
             {
+                try
+                {
+                    if (_dest_name != null && File.Exists(_dest_name))
+                    {
+                        File.Delete(_dest_name);
+                    }
+                }
+                catch
+                {
+                }
             }
             return output;
         }
