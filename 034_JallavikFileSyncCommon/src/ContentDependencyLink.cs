@@ -188,7 +188,7 @@ namespace Jallavik.FileSync.Common
             _queryString = null;
             _urlWithoutQueryString = null;
             _fullFolderName = null;
-            _queryStringLookUp.Clear();
+            _queryStringLookUp = new NameValueCollection();
         }
 
         private void GenerateLinkUrlMetadata()
