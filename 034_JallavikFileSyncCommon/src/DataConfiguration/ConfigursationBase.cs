@@ -591,11 +591,13 @@ namespace Jallavik.FileSync.Common.DataConfiguration
 						    && "smtpport" != cp.Name && "smtpusername" != cp.Name
 						    && "smtppassword" != cp.Name && "webconfigsitepath" != cp.Name
                             && "siteid" != cp.Name && "uniqueid" != cp.Name
+                            && "loadbalanced" != cp.Name && "esyncloadbalanced" != cp.Name
+                            && "EnableSyncQueue" != cp.Name
                             )
 						{
 							// Every property that gets past the filter is cast to string. Typed
-							// properties that are not excluded here (loadbalanced,
-							// esyncloadbalanced, EnableSyncQueue) are not strings, and "active",
+							// properties (loadbalanced, esyncloadbalanced, EnableSyncQueue) are
+							// excluded above because they are not strings, and "active",
 							// "version", "versionInstallBuild", "customdirsexpa" and
 							// "assetlibraryloc" also pass the filter and end up among the
 							// parameters.
@@ -655,6 +657,8 @@ namespace Jallavik.FileSync.Common.DataConfiguration
                     current.Name != "smtpusername" && current.Name != "smtppassword" &&
                     current.Name != "webconfigsitepath" && current.Name != "siteid" &&
                     current.Name != "uniqueid" &&
+                    current.Name != "loadbalanced" && current.Name != "esyncloadbalanced" &&
+                    current.Name != "EnableSyncQueue" &&
                     null == _propertyNames.Get(current.Name))
                {
                   // Step 2, identify the ones that need to be removed.
@@ -680,7 +684,7 @@ namespace Jallavik.FileSync.Common.DataConfiguration
                   // Only names that are neither in the fixed list above nor in Parameters get
                   // removed. This list differs from the one in Parameters: here "active",
                   // "version" and "versionInstallBuild" are protected, and typed properties such
-                  // as loadbalanced are not.
+                  // as loadbalanced are protected in both.
                   _properties.Remove(s);
                }
             }
