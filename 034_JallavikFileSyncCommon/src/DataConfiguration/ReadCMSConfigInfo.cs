@@ -339,11 +339,14 @@ namespace Jallavik.FileSync.Common.DataConfiguration
             // try connecting to see if it is really a DB that exits and we can connect to
             try
             {
-                // A false result without an exception is not cached, yet control still falls
-                // through to return true.
+                // A false result without an exception is not cached and is reported as invalid.
                 if (ConfigurationValidator.IsConnectionStringValid(connectionString.ConnectionString))
                 {
                     _connStringValidityCacheHelper.AddToCache(connectionString.ConnectionString, true);
+                }
+                else
+                {
+                    return false;
                 }
             }
             catch (Exception ex)
