@@ -102,10 +102,10 @@ namespace Jallavik.FileSync.Common.DataConfiguration
                     {
                         // Uses the second ':'-separated field of the binding, e.g. ":8080:host"
                         // gives "8080". Without a ':' the port stays "80".
-                        string[] srvBindingAry = objEntry.Properties["ServerBindings"].Value.ToString().Split(':');
+                        string[] srvBindingAry = objEntry.Properties["ServerBindings"][0].ToString().Split(':');
                         if (srvBindingAry.Length > 1)
                         {
-                            httpPort = objEntry.Properties["ServerBindings"].Value.ToString().Split(':')[1];
+                            httpPort = srvBindingAry[1];
                         }
                     }
 
