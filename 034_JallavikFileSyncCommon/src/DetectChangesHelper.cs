@@ -599,7 +599,6 @@ namespace Jallavik.FileSync.Common
 					    else
 					    {
 						    folderToFolders[excludedFolderKey] = matchingExcludedFolders;
-						    break;
 					    }
 				    }
 
@@ -666,14 +665,13 @@ namespace Jallavik.FileSync.Common
 		    }
 
 		    /// <summary>
-		    /// Fails only when both inputs are null, or both are non-null and empty. One null input
-		    /// with the other non-null passes.
+		    /// Fails when either input is null, or both are non-null and empty.
 		    /// </summary>
 		    private static bool ValidateEntry(FileInfo[] allLocalFiles, List<CachedFileInfo> allRemoteFiles)
 		    {
-			    if (allLocalFiles == null && allRemoteFiles == null)
+			    if (allLocalFiles == null || allRemoteFiles == null)
 			    {
-				    DebugWriter.WriteLine("filesync", "Exiting as allLocalFiles and allRemoteFiles are null.");
+				    DebugWriter.WriteLine("filesync", "Exiting as allLocalFiles or allRemoteFiles is null.");
 				    return false;
 			    }
 			    if (allLocalFiles != null && allLocalFiles.Length == 0 && allRemoteFiles != null && allRemoteFiles.Count == 0)
