@@ -3,6 +3,7 @@ using System.Security.Cryptography.X509Certificates;
 using System.DirectoryServices;
 using System.Configuration;
 using System.Linq;
+using System.Text.RegularExpressions;
 using System.ServiceModel;
 using System.ServiceModel.Channels;
 using System.ServiceModel.Configuration;
@@ -62,11 +63,10 @@ namespace Jallavik.FileSync.Common
             {
                 siteName = "cloudapp_SyncClient.cer";
             }
-            // Host name matching ignores case, but Replace is case-sensitive, so a name that
-            // differs from the host only in case passes this check without being rewritten.
+            // Host name matching and replacement both ignore case.
             if (siteName.ToLower().IndexOf(ServiceConfiguration.GetHostName().ToLower()) > -1)
             {
-                siteName = siteName.Replace(ServiceConfiguration.GetHostName(), ServiceConfiguration.GetCertificatePrefix());
+                siteName = Regex.Replace(siteName, Regex.Escape(ServiceConfiguration.GetHostName()), ServiceConfiguration.GetCertificatePrefix().Replace("$", "$$"), RegexOptions.IgnoreCase);
             }
             if (section.PublicCertificates.GetElementByKey(siteName) == null)
             {
