@@ -143,9 +143,13 @@ namespace Jallavik.FileSync.Common
             {
                 lock (_fileNameHashMatchingCodeLookUpSyncLock)
                 {
-                    // The list is read outside the lock afterwards, so a concurrent Add may change
-                    // it during the loop.
-                    hashCodeStringList = _fileNameHashMatchingCodeLookUp[fullFileName.ToLower()];
+                    // A copy is taken inside the lock, so a concurrent Add cannot change the list
+                    // being read during the loop. A concurrent Remove may have dropped the key.
+                    List<string> hashCodes;
+                    if (_fileNameHashMatchingCodeLookUp.TryGetValue(fullFileName.ToLower(), out hashCodes))
+                    {
+                        hashCodeStringList = new List<string>(hashCodes);
+                    }
                 }
 
                 foreach (var hashCodeString in hashCodeStringList)
@@ -209,8 +213,8 @@ namespace Jallavik.FileSync.Common
         }
 
         /// <summary>
-        /// Removes the file's codes from the hash dictionary but leaves the file name key in place,
-        /// so ContainsFileName stays true after removal.
+        /// Removes the file's codes from the hash dictionary and the file name key from the name
+        /// lookup, so ContainsFileName is false after removal.
         /// </summary>
         private void InternalRemove(string fullFileName)
         {
@@ -218,7 +222,11 @@ namespace Jallavik.FileSync.Common
 
             lock (_fileNameHashMatchingCodeLookUpSyncLock)
             {
-                oldHashMatchingCodeList = _fileNameHashMatchingCodeLookUp[fullFileName.ToLower()];
+                if (!_fileNameHashMatchingCodeLookUp.TryGetValue(fullFileName.ToLower(), out oldHashMatchingCodeList))
+                {
+                    return;
+                }
+                _fileNameHashMatchingCodeLookUp.Remove(fullFileName.ToLower());
             }
 
             foreach (string hashMatchingCode in oldHashMatchingCodeList)
@@ -276,7 +284,8 @@ namespace Jallavik.FileSync.Common
                 // takes the locks in the other order could deadlock against it.
                 lock (_fileNameHashMatchingCodeLookUpSyncLock)
                 {
-                    List<string> hashStringsByte = _fileNameHashMatchingCodeLookUp[hashCode.FullFileName.ToLower()];
+                    List<string> hashStringsByte;
+                    _fileNameHashMatchingCodeLookUp.TryGetValue(hashCode.FullFileName.ToLower(), out hashStringsByte);
                     if (hashStringsByte == null)
                     {
                         hashStringsByte = new List<string>();
