@@ -42,7 +42,7 @@ namespace Jallavik.FileSync.Common
                             // it matches a filter.
                             if (IsAnErrorContent) //The last line was an Error, any content after the error is appended to the error, till we find the next time stamp.
                             {
-                                results.Add(strFileName + ">" + line);
+                                results.Add(filters == null ? line : strFileName + ">" + line);
                                 IsAnErrorContent = false;
                                 continue;
                             }
@@ -54,7 +54,7 @@ namespace Jallavik.FileSync.Common
                             {
                                 if (line.ToLower().IndexOf(errorCode) == -1) //It must be a previous error
                                 {
-                                    results.Add(strFileName + ">" + line);
+                                    results.Add(filters == null ? line : strFileName + ">" + line);
                                     IsAnErrorContent = false;
                                     continue;
                                 }
