@@ -15,7 +15,8 @@ namespace Jallavik.FileSync.Common
     {        
         /// <summary>
         /// Turns forward slashes into backslashes, then halves doubled backslashes in one pass, so
-        /// a/b//c.txt becomes a\b\c.txt. A null instance or empty paths are left alone.
+        /// a/b//c.txt becomes a\b\c.txt. A leading network share prefix on CurrentFilePath is kept.
+        /// A null instance or empty paths are left alone.
         /// </summary>
         public static void FixPathsForSyncRetry(FileSyncStatusInfo instance) 
         {
@@ -27,7 +28,14 @@ namespace Jallavik.FileSync.Common
             if (!string.IsNullOrEmpty(instance.CurrentFilePath))
             {
                 instance.CurrentFilePath = instance.CurrentFilePath.Replace("/", @"\");
-                instance.CurrentFilePath = instance.CurrentFilePath.Replace("\\\\", "\\");
+                if (instance.CurrentFilePath.StartsWith(@"\\"))
+                {
+                    instance.CurrentFilePath = @"\\" + instance.CurrentFilePath.Substring(2).Replace("\\\\", "\\");
+                }
+                else
+                {
+                    instance.CurrentFilePath = instance.CurrentFilePath.Replace("\\\\", "\\");
+                }
             }
 
             if (!string.IsNullOrEmpty(instance.NewFilePath))
