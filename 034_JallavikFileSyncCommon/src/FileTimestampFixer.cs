@@ -104,11 +104,12 @@ namespace Jallavik.FileSync.Common
                         _processedFileFolderPaths.Add(fullPath.ToLower());    
                     }
 
-                    // A missing file is skipped but not removed, so it stays in the queue and is
-                    // checked again on every later call.
+                    // A missing file is skipped and removed from the queue, since there is no
+                    // file left to fix.
                     if (!File.Exists(state.Key.FullFileName))
                     {
                         DebugWriter.WriteLine(Categories.FileSync, String.Format("Skipping non-existent file: {0}", state.Key.FullFileName));
+                        processed.Add(state.Key);
                         continue;
                     }
 
@@ -349,14 +350,14 @@ namespace Jallavik.FileSync.Common
         private static void SetLastAccessTimeUtc(IFileAttributes attribute, FileInfo info, int retryCount = 0)
         {
               // A MinValue source time means there is nothing to apply. The file's time is
-              // overwritten only when it is MinValue or more than 15 minutes old, which compares
-              // the local-time property against a UTC cutoff.
+              // overwritten only when it is MinValue or more than 15 minutes old, with both
+              // sides of the comparison in UTC.
               if (attribute.LastAccessTimeUtc != DateTime.MinValue)
                 {
                     if (
-                        info.LastAccessTime == DateTime.MinValue
+                        info.LastAccessTimeUtc == DateTime.MinValue
                         ||
-                        info.LastAccessTime < DateTime.UtcNow.AddMinutes(-15)
+                        info.LastAccessTimeUtc < DateTime.UtcNow.AddMinutes(-15)
                         )
                     {
                       try
@@ -399,9 +400,9 @@ namespace Jallavik.FileSync.Common
         {
             if (attribute.LastWriteTimeUtc != DateTime.MinValue)
             {
-                if (info.LastWriteTime == DateTime.MinValue
+                if (info.LastWriteTimeUtc == DateTime.MinValue
                     ||
-                    info.LastWriteTime < DateTime.UtcNow.AddMinutes(-15)
+                    info.LastWriteTimeUtc < DateTime.UtcNow.AddMinutes(-15)
                     )
                 {
                     try
@@ -442,9 +443,9 @@ namespace Jallavik.FileSync.Common
         {
             if (attribute.CreationTimeUtc != DateTime.MinValue)
             {
-                if (info.CreationTime == DateTime.MinValue
+                if (info.CreationTimeUtc == DateTime.MinValue
                     ||
-                    info.CreationTime < DateTime.UtcNow.AddMinutes(-15)
+                    info.CreationTimeUtc < DateTime.UtcNow.AddMinutes(-15)
                     )
                 {
                     try
@@ -486,7 +487,7 @@ namespace Jallavik.FileSync.Common
             if (fileWasReadOnly)
             {
                 // Runs only when EnsureFileWriteable reported that it cleared ReadOnly.
-                File.SetAttributes(info.FullName, info.Attributes & FileAttributes.ReadOnly);
+                File.SetAttributes(info.FullName, info.Attributes | FileAttributes.ReadOnly);
             }
         }
 
@@ -494,9 +495,9 @@ namespace Jallavik.FileSync.Common
         {
             bool fileWasInitiallyReadOnly = false;
 
-            // This is an equality test, so it matches only when ReadOnly is the sole attribute
-            // set. A file with ReadOnly plus other flags is not made writable.
-            if (info.Attributes == FileAttributes.ReadOnly)
+            // This tests the ReadOnly flag alone, so a file with ReadOnly plus other flags is
+            // also made writable.
+            if ((info.Attributes & FileAttributes.ReadOnly) == FileAttributes.ReadOnly)
             {
                 fileWasInitiallyReadOnly = true;
                 File.SetAttributes(info.FullName, info.Attributes & ~FileAttributes.ReadOnly);
