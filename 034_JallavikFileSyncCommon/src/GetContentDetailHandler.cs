@@ -119,7 +119,10 @@ namespace Jallavik.FileSync.Common
 
             // The key joins connection name, content id and language, for example
             // "Main::42::1033", so the same content on another database or language is cached
-            // apart. Value is read without a null check, so this assumes validation has passed.
+            // apart. Value is read only once both ids are known to be present.
+            if (parameter == null || !parameter.ContentId.HasValue || !parameter.ContentLanguageId.HasValue) {
+                return InternalExecute(parameter);
+            }
             var key = parameter.ConnectionStringName + "::" + parameter.ContentId.Value + "::" + parameter.ContentLanguageId.Value;
             results = null;
 
