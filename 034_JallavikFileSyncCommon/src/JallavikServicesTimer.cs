@@ -67,7 +67,7 @@ namespace Jallavik.FileSync.Common
                 {
                     // Pausing keeps the same Timer, so ContinuePolling can reschedule it without a
                     // new instance or a counter change.
-                    this.pollTimer.Change(9999999, 999999);
+                    this.pollTimer.Change(Timeout.Infinite, Timeout.Infinite);
                 }
             }
         }
