@@ -24,10 +24,10 @@ namespace Jallavik.FileSync.Common
 			{
 				if (number != null)
 				{
-					// On a failed parse TryParse writes zero into the variable, so the default is
-					// lost and 0 is returned, e.g. "abc" gives 0, not defaultValue; values above
-					// 255 fail the same way.
-					byte.TryParse(number.ToString(), out legacyCeByteValue);
+					// On a failed parse defaultValue is returned, e.g. "abc" gives defaultValue;
+					// values above 255 fail the same way.
+					if (!byte.TryParse(number.ToString(), out legacyCeByteValue))
+						legacyCeByteValue = defaultValue;
 				}
 			}
 			return legacyCeByteValue;
@@ -45,9 +45,9 @@ namespace Jallavik.FileSync.Common
 			{
 				if (number != null)
 				{
-					// A failed parse returns 0 rather than defaultValue, because TryParse
-					// overwrites the out variable.
-					int.TryParse(number.ToString(), out legacyCeIntValue);
+					// A failed parse returns defaultValue.
+					if (!int.TryParse(number.ToString(), out legacyCeIntValue))
+						legacyCeIntValue = defaultValue;
 				}
 			}
 			return legacyCeIntValue;
@@ -69,8 +69,9 @@ namespace Jallavik.FileSync.Common
 			{
 				if (number != null)
 				{
-					// A failed parse returns 0 rather than defaultValue.
-					long.TryParse(number.ToString(), out legacyCeLongValue);
+					// A failed parse returns defaultValue.
+					if (!long.TryParse(number.ToString(), out legacyCeLongValue))
+						legacyCeLongValue = defaultValue;
 				}
 			}
 			return legacyCeLongValue;
@@ -88,9 +89,9 @@ namespace Jallavik.FileSync.Common
 			{
 				if (dateTime != null)
 				{
-					// A failed parse yields DateTime.MinValue rather than defaultValue; parsing
-					// uses the current culture.
-					DateTime.TryParse(dateTime.ToString(), out legacyCeDateTimeValue);
+					// A failed parse yields defaultValue; parsing uses the current culture.
+					if (!DateTime.TryParse(dateTime.ToString(), out legacyCeDateTimeValue))
+						legacyCeDateTimeValue = defaultValue;
 				}
 			}
 			return legacyCeDateTimeValue;
@@ -183,9 +184,10 @@ namespace Jallavik.FileSync.Common
 			{
 				if (boolValue != null)
 				{
-					// A failed parse returns false rather than defaultValue; numeric text such as
+					// A failed parse returns defaultValue; numeric text such as
 					// "1" does not parse as a boolean.
-					bool.TryParse(boolValue.ToString(), out legacyCeBoolValue);
+					if (!bool.TryParse(boolValue.ToString(), out legacyCeBoolValue))
+						legacyCeBoolValue = defaultValue;
 				}
 			}
 			return legacyCeBoolValue;
