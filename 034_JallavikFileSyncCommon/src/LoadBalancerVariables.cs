@@ -158,6 +158,11 @@ namespace Jallavik.FileSync.Common
                 foreach (var loadBalancerStopDetail in ClientLoadBalancerStopDetailsLookUp)
                 {
                     var loadBalancingProfiles = loadBalancerStopDetail.Value.Profiles;
+                    if (loadBalancingProfiles == null)
+                    {
+                        continue;
+                    }
+
                     var profileOfDifferentClientSync = loadBalancingProfiles.Where(p => SyncProfileLBMatcher.SyncedFolderPathsOverlapForLB(p, profile)).FirstOrDefault();
 
                     if (profileOfDifferentClientSync != null)
