@@ -38,8 +38,8 @@ namespace Jallavik.FileSync.Common
         }
 
         /// <summary>
-        /// Does not call Initialize, so a null queueData leaves both LBWorkQueue lists and
-        /// SyncingFolders null; the later Count and copy calls then throw.
+        /// Calls Initialize, so a null queueData still leaves both LBWorkQueue lists and
+        /// SyncingFolders empty rather than null.
         /// </summary>
         public LoadBalancingProfile(List<LoadBalanceQueuedFile> queueData)
         {
@@ -54,6 +54,7 @@ namespace Jallavik.FileSync.Common
                 this.LBWorkQueueUniqueFolders = queueData.Select(p => p.WatchedFolderFullName).Distinct().ToList();
                 this.LBWorkQueueUniqueFiles = queueData.Select(p => p.FullFileName).Distinct().ToList();
             }
+            Initialize();
         }
         private void Initialize()
         {
