@@ -65,7 +65,15 @@ namespace Jallavik.FileSync.Common
                                 else
                                 {
                                     // handle the Sync state setup
-                                    for (int x = 0; x < objectOfList.Count; x++)
+                                    if (existingValue is System.Array)
+                                    {
+                                        var merged = System.Array.CreateInstance(existingValue.GetType().GetElementType(), existingValue.Count + objectOfList.Count);
+                                        existingValue.CopyTo(merged, 0);
+                                        objectOfList.CopyTo(merged, existingValue.Count);
+                                        toPropertyInfo.SetValue(toObject, merged, null);
+                                    }
+                                    else
+                                    for (int x = 0, count = objectOfList.Count; x < count; x++)
                                     {
                                         existingValue.Add(objectOfList[x]);
                                     }
@@ -125,7 +133,15 @@ namespace Jallavik.FileSync.Common
                             else
                             {
                                 // handle the Sync state setup
-                                for (int x = 0; x < objectOfList.Count; x++)
+                                if (existingValue is System.Array)
+                                {
+                                    var merged = System.Array.CreateInstance(existingValue.GetType().GetElementType(), existingValue.Count + objectOfList.Count);
+                                    existingValue.CopyTo(merged, 0);
+                                    objectOfList.CopyTo(merged, existingValue.Count);
+                                    properties[i].SetValue(toObject, merged, null);
+                                }
+                                else
+                                for (int x = 0, count = objectOfList.Count; x < count; x++)
                                 {
                                     existingValue.Add(objectOfList[x]);
                                 }
