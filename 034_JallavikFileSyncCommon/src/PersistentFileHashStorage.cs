@@ -22,6 +22,7 @@ namespace Jallavik.FileSync.Common
 		/// </summary>
 		private static bool _initialized = false;
 		private static bool _savingState = false;
+		private static int _loadedSiteCount = -1;
 		private static object _initializeLock = new object();
 
 		private static Dictionary<string, FileHashState> _stateBySitePathHashLookUp = new Dictionary<string, FileHashState>();
@@ -74,8 +75,8 @@ namespace Jallavik.FileSync.Common
                     return;
                 }
                 
-				// On repeat calls, nothing is reloaded while the number of loaded site states
-				// equals SiteInfo.Count. Adding or removing a site changes the count and forces a
+				// On repeat calls, nothing is reloaded while SiteInfo.Count equals the site count
+				// of the last load. Adding or removing a site changes the count and forces a
 				// full reload through LoadStateFromFile.
 				if (_initialized == true)
                 {
@@ -83,7 +84,7 @@ namespace Jallavik.FileSync.Common
 
 					lock (_stateBySitePathHashLookUpSyncLock)
 					{
-						if (SiteInfo != null && SiteInfo.Count > 0 && SiteInfo.Count == _stateBySitePathHashLookUp.Count)
+						if (SiteInfo != null && SiteInfo.Count > 0 && SiteInfo.Count == _loadedSiteCount)
 						{
 							return;
 						}
@@ -98,6 +99,7 @@ namespace Jallavik.FileSync.Common
 					{
 						LoadStateFromFile();
 
+						_loadedSiteCount = SiteInfo.Count;
 						_initialized = true;
 					}
 				}
@@ -218,6 +220,8 @@ namespace Jallavik.FileSync.Common
 
 				for (i = 0; i < SiteInfo.Count; i++)
 				{
+					try
+					{
 					// Each site is keyed by the CRC32 of its path, and that key also names its
 					// cache file on disk. Characters that are illegal in file names are removed
 					// from the hash string so the key stays a valid file name; the key then
@@ -285,6 +289,11 @@ namespace Jallavik.FileSync.Common
 						{
 							_siteAssetLibraryHashBySiteAssetLibraryPathLookUp.Add(SiteInfo[i].AssetLibraryPath.ToLower(), assetLibraryHash);
 						}
+					}
+					}
+					catch (Exception ex)
+					{
+						ConsoleWriter.WriteLine(ex);
 					}
 				}
 			}
