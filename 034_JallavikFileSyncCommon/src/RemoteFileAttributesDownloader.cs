@@ -77,37 +77,33 @@ namespace Jallavik.FileSync.Common
             {
                 var partitionedList = DataPartitioner.PartitionBy(250, fileAttributeInputForWeb);
                 var remoteFileAttributeResultSyncLock = new object();
-                // Sub-results can arrive in any order, and a failed or empty chunk is dropped
-                // without notice. This means Results may not line up with the lookup's order by
-                // position.
+                var orderedResults = new SyncedFileAttributes[fileAttributeInputForWeb.Count];
+                // Sub-results can arrive in any order, so each chunk's results are placed at the
+                // chunk's position in the request. A failed or empty chunk leaves nulls there.
                 ForLoopParallelizer.ExecuteInParallel(partitionedList, (List<SyncedFileAttributes> items) =>
                                                                            {
                                                                                var subResult = remoteFileAttributesRetrieverFunction(items);
                                                                                if (subResult != null && subResult.Success.HasValue && subResult.Success.Value && subResult.Results != null && subResult.Results.Count > 0)
                                                                                {
                                                                                    // The lock guards both the first assignment and
-                                                                                   // AddRange, because List<T> is not safe under
-                                                                                   // concurrent writes.
+                                                                                   // the copy into the shared array.
                                                                                    lock (remoteFileAttributeResultSyncLock)
                                                                                    {
                                                                                        if (remoteFileAttributeResult == null)
                                                                                        {
                                                                                            // The first successful sub-result is used as the
-                                                                                           // accumulator. Later chunks are appended to its
-                                                                                           // Results list.
+                                                                                           // accumulator. Its Results list is replaced by the
+                                                                                           // ordered results once every chunk has finished.
                                                                                            remoteFileAttributeResult = subResult;
                                                                                        }
-                                                                                       else
-                                                                                       {
-                                                                                           if (remoteFileAttributeResult.Results == null)
-                                                                                           {
-                                                                                               remoteFileAttributeResult.Results = new List<SyncedFileAttributes>();
-                                                                                           }
-                                                                                           remoteFileAttributeResult.Results.AddRange(subResult.Results);
-                                                                                       }
+                                                                                       subResult.Results.CopyTo(0, orderedResults, fileAttributeInputForWeb.IndexOf(items[0]), Math.Min(subResult.Results.Count, items.Count));
                                                                                    }
                                                                                }
                                                                            });
+                if (remoteFileAttributeResult != null)
+                {
+                    remoteFileAttributeResult.Results = new List<SyncedFileAttributes>(orderedResults);
+                }
             }
 
             // If no chunk succeeded, no temporary file gets any attributes.
@@ -123,6 +119,11 @@ namespace Jallavik.FileSync.Common
                 // method.
                 foreach (var remoteFileAndLocalPath in remoteFilePathToLocalPathLookUp)
                 {
+                    if (remoteFileAttributeResult.Results[remoteFileIndex] == null)
+                    {
+                        remoteFileIndex++;
+                        continue;
+                    }
                     // The remote key is mapped to a local path using the profile's RemoteSitePath
                     // and SitePath, which the log line below records.
                     tempFilePath = FilePathAdjuster.ToLocalFilePath(remoteFileAndLocalPath.Key, profile);
@@ -164,16 +165,18 @@ namespace Jallavik.FileSync.Common
             {
                 var partitionedList = DataPartitioner.PartitionBy(250, fileAttributeInputForWeb);
                 ActionResult<SyncedFileAttributes> subResult = null;
+                int skippedFileCount = 0;
                 foreach (var items in partitionedList)
                 {
-                    // A chunk that fails or returns nothing is skipped, and the positions of the
-                    // chunks after it shift.
+                    // A chunk that fails or returns nothing is filled with nulls, so the positions
+                    // of the chunks after it do not shift.
                     subResult = remoteFileAttributesRetrieverFunction(items);
                     if (subResult != null && subResult.Success.HasValue && subResult.Success.Value && subResult.Results != null && subResult.Results.Count > 0)
                     {
                         if (remoteFileAttributeResult == null)
                         {
                             remoteFileAttributeResult = subResult;
+                            remoteFileAttributeResult.Results.InsertRange(0, new SyncedFileAttributes[skippedFileCount]);
                         }
                         else
                         {
@@ -184,6 +187,14 @@ namespace Jallavik.FileSync.Common
                             remoteFileAttributeResult.Results.AddRange(subResult.Results);
                         }
                     }
+                    else if (remoteFileAttributeResult == null)
+                    {
+                        skippedFileCount += items.Count;
+                    }
+                    else
+                    {
+                        remoteFileAttributeResult.Results.AddRange(new SyncedFileAttributes[items.Count]);
+                    }
                 }
             }
 
@@ -192,10 +203,15 @@ namespace Jallavik.FileSync.Common
                 // now save temp file landmarks
                 int remoteFileIndex = 0;
                 string tempFilePath = null;
-                // Position-based matching applies here too, so a skipped chunk misaligns the later
-                // entries or runs past the end of Results.
+                // Position-based matching applies here too, and entries left null by a skipped
+                // chunk are passed over.
                 foreach (var remoteFileAndLocalPath in remoteFilePathToLocalPathLookUp)
                 {
+                    if (remoteFileAttributeResult.Results[remoteFileIndex] == null)
+                    {
+                        remoteFileIndex++;
+                        continue;
+                    }
                     tempFilePath = FilePathAdjuster.ToLocalFilePath(remoteFileAndLocalPath.Key, profile);
                     TempFileHelper.SetTempFileAttribute(remoteFileAndLocalPath.Value, remoteFileAttributeResult.Results[remoteFileIndex], tempFilePath);
                     if (LogLevel.Allowed(LogLevel.Warning))
