@@ -50,6 +50,7 @@ namespace Jallavik.FileSync.Common
                 return;
             }
             DebugWriter.WriteLine("filesync", "Going to get hash codes in parallel.");
+            var hashCodeByRemotePath = new Dictionary<string, FileHashCode>();
             var fileInfoForWeb = new List<FileHashCode>();
             foreach (var remoteFileAndLocalPath in remoteFilePathToLocalPathLookUp)
             {
@@ -62,13 +63,14 @@ namespace Jallavik.FileSync.Common
             if (fileInfoForWeb.Count < 250)
             {
                 remoteFileHashCodeResult = remoteHashCodeRetrieverFunction(fileInfoForWeb);
+                AddHashCodesByRemotePath(hashCodeByRemotePath, fileInfoForWeb, remoteFileHashCodeResult);
             }
             else
             {
                 var partitionedList = DataPartitioner.PartitionBy(250, fileInfoForWeb);
                 var remoteFileHashCodeResultSyncLock = new object();
-                // Chunks complete in any order, so the merged Results order is not guaranteed to
-                // follow the request order.
+                // Chunks complete in any order, so each chunk's results are recorded by the remote
+                // paths of that chunk.
                 ForLoopParallelizer.ExecuteInParallel(partitionedList, (List<FileHashCode> items) =>
                                                                               {
                                                                                   var subResult = remoteHashCodeRetrieverFunction(items);
@@ -78,6 +80,7 @@ namespace Jallavik.FileSync.Common
                                                                                       // AddRange on the shared list.
                                                                                       lock (remoteFileHashCodeResultSyncLock)
                                                                                       {
+                                                                                          AddHashCodesByRemotePath(hashCodeByRemotePath, items, subResult);
                                                                                           if (remoteFileHashCodeResult == null)
                                                                                           {
                                                                                               remoteFileHashCodeResult = subResult;
@@ -98,18 +101,22 @@ namespace Jallavik.FileSync.Common
             if (remoteFileHashCodeResult != null && remoteFileHashCodeResult.Success.HasValue && remoteFileHashCodeResult.Success.Value && remoteFileHashCodeResult.Results != null && remoteFileHashCodeResult.Results.Count > 0)
             {
                 // now save temp file landmarks
-                int remoteFileIndex = 0;
                 string tempFilePath = null;
-                // Each lookup entry is paired with Results[index] by position, which assumes a
-                // complete result in request order.
+                // Each lookup entry is paired with the result recorded for its remote path within
+                // its own chunk; entries without a result are skipped.
                 foreach (var remoteFileAndLocalPath in remoteFilePathToLocalPathLookUp)
                 {
+                    FileHashCode remoteHashCode;
+                    if (!hashCodeByRemotePath.TryGetValue(remoteFileAndLocalPath.Key, out remoteHashCode))
+                    {
+                        continue;
+                    }
                     tempFilePath = FilePathAdjuster.ToLocalFilePath(remoteFileAndLocalPath.Key, profile);
-                    TempFileHelper.SetTempFileHashCode(remoteFileAndLocalPath.Value, remoteFileHashCodeResult.Results[remoteFileIndex], tempFilePath);
+                    TempFileHelper.SetTempFileHashCode(remoteFileAndLocalPath.Value, remoteHashCode, tempFilePath);
 
                     // The result is cloned so that renaming it to the local path does not change
                     // the shared result entry.
-                    var clonedCloudFile = remoteFileHashCodeResult.Results[remoteFileIndex].DeepClone();
+                    var clonedCloudFile = remoteHashCode.DeepClone();
                     clonedCloudFile.FullFileName = tempFilePath;
                     // The clone is added only if a storage state already exists for that path. No
                     // state is created here.
@@ -125,8 +132,23 @@ namespace Jallavik.FileSync.Common
                         DebugWriter.WriteLine("filesync", string.Format("Set hash code for temp file '{0}' corresponding to {1}. Used profile properties RemoteSitePath={2} and SitePath={3}.",
                             remoteFileAndLocalPath.Value, clonedCloudFile.FullFileName, profile.RemoteSitePath, profile.SitePath), LogLevel.Warning);
                     }
-                    remoteFileIndex++;
                 }
+            }
+        }
+
+        /// <summary>
+        /// Records each result of a successful call against the remote path requested at the same
+        /// position of that call.
+        /// </summary>
+        private static void AddHashCodesByRemotePath(Dictionary<string, FileHashCode> hashCodeByRemotePath, List<FileHashCode> requested, ActionResult<FileHashCode> result)
+        {
+            if (result == null || !result.Success.HasValue || !result.Success.Value || result.Results == null)
+            {
+                return;
+            }
+            for (int i = 0; i < requested.Count && i < result.Results.Count; i++)
+            {
+                hashCodeByRemotePath[requested[i].FullFileName] = result.Results[i];
             }
         }
 
@@ -141,6 +163,7 @@ namespace Jallavik.FileSync.Common
                 return;
             }
             DebugWriter.WriteLine("filesync", "Going to get hash codes in sequence.");
+            var hashCodeByRemotePath = new Dictionary<string, FileHashCode>();
             var fileInfoForWeb = new List<FileHashCode>();
             foreach (var remoteFileAndLocalPath in remoteFilePathToLocalPathLookUp)
             {
@@ -151,6 +174,7 @@ namespace Jallavik.FileSync.Common
             if (fileInfoForWeb.Count < 250)
             {
                 remoteFileHashCodeResult = remoteHashCodeRetrieverFunction(fileInfoForWeb);
+                AddHashCodesByRemotePath(hashCodeByRemotePath, fileInfoForWeb, remoteFileHashCodeResult);
             }
             else
             {
@@ -158,8 +182,9 @@ namespace Jallavik.FileSync.Common
                 ActionResult<FileHashCode> subResult = null;
                 foreach (var items in partitionedList)
                 {
-                    // A failed chunk is dropped, which shifts the positions of the later results.
+                    // A failed chunk records no results, and its files are skipped below.
                     subResult = remoteHashCodeRetrieverFunction(items);
+                    AddHashCodesByRemotePath(hashCodeByRemotePath, items, subResult);
                     if (subResult != null && subResult.Success.HasValue && subResult.Success.Value && subResult.Results != null && subResult.Results.Count > 0)
                     {
                         if (remoteFileHashCodeResult == null)
@@ -181,17 +206,21 @@ namespace Jallavik.FileSync.Common
             if (remoteFileHashCodeResult != null && remoteFileHashCodeResult.Success.HasValue && remoteFileHashCodeResult.Success.Value && remoteFileHashCodeResult.Results != null && remoteFileHashCodeResult.Results.Count > 0)
             {
                 // now save temp file landmarks
-                int remoteFileIndex = 0;
                 string tempFilePath = null;
-                // Pairing is by position, as in the parallel method.
+                // Pairing is by remote path within each chunk, as in the parallel method.
                 foreach (var remoteFileAndLocalPath in remoteFilePathToLocalPathLookUp)
                 {
+                    FileHashCode remoteHashCode;
+                    if (!hashCodeByRemotePath.TryGetValue(remoteFileAndLocalPath.Key, out remoteHashCode))
+                    {
+                        continue;
+                    }
                     tempFilePath = FilePathAdjuster.ToLocalFilePath(remoteFileAndLocalPath.Key, profile);
-                    TempFileHelper.SetTempFileHashCode(remoteFileAndLocalPath.Value, remoteFileHashCodeResult.Results[remoteFileIndex], tempFilePath);
+                    TempFileHelper.SetTempFileHashCode(remoteFileAndLocalPath.Value, remoteHashCode, tempFilePath);
 
                     // The clone keeps the shared result unchanged while its FullFileName is set to
                     // the local path.
-                    var clonedCloudFile = remoteFileHashCodeResult.Results[remoteFileIndex].DeepClone();
+                    var clonedCloudFile = remoteHashCode.DeepClone();
                     clonedCloudFile.FullFileName = tempFilePath;
                     if (PersistentFileHashStorage.GetState(clonedCloudFile.FullFileName) != null)
                     {
@@ -203,7 +232,6 @@ namespace Jallavik.FileSync.Common
                         DebugWriter.WriteLine("filesync", string.Format("Set hash code for temp file '{0}' corresponding to {1}. Used profile properties RemoteSitePath={2} and SitePath={3}.",
                             remoteFileAndLocalPath.Value, clonedCloudFile.FullFileName, profile.RemoteSitePath, profile.SitePath), LogLevel.Warning);
                     }
-                    remoteFileIndex++;
                 }
             }
         }
