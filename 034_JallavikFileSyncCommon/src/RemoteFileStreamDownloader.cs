@@ -71,9 +71,9 @@ namespace Jallavik.FileSync.Common
                     {
                         lock (_remoteFilePathToLocalPathLookUpSyncLock)
                         {
-                            // Add throws on a duplicate remote path. The exception is logged, null
-                            // is returned, and the temporary file has already been written.
-                            _remoteFilePathToLocalPathLookUp.Add(remoteAbsoluteFilePath, tempFilePath);
+                            // A repeated remote path replaces the earlier pair with the newest
+                            // temporary copy.
+                            _remoteFilePathToLocalPathLookUp[remoteAbsoluteFilePath] = tempFilePath;
                         }
                     }
                     return remoteStream;
