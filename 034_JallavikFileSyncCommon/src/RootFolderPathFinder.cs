@@ -13,15 +13,23 @@ namespace Jallavik.FileSync.Common
         /// <returns> True if path matches. </returns>
         private static bool Matches(string subFolderPath, string rootFolderPath)
         {
+            // An empty root is not configured and matches nothing.
+            if (rootFolderPath.Length == 0)
+            {
+                return false;
+            }
+
             // An equal path matches regardless of case.
             if (string.Compare(subFolderPath, rootFolderPath, true) == 0)
             {
                 return true;
             }
 
-            // This is a substring test, not a prefix test, so a root that shows up anywhere in the
-            // path matches; a null path or root throws here.
-            return subFolderPath.ToLower().IndexOf(rootFolderPath.ToLower()) > -1;
+            // This is a prefix test on whole folder names, so a root only matches paths beneath it;
+            // a null path or root throws here.
+            string root = rootFolderPath.TrimEnd('\\', '/');
+            return subFolderPath.StartsWith(root + "\\", System.StringComparison.OrdinalIgnoreCase)
+                || subFolderPath.StartsWith(root + "/", System.StringComparison.OrdinalIgnoreCase);
         }
 
         /// <summary>
