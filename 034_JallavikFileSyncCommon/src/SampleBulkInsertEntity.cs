@@ -73,7 +73,7 @@ namespace Jallavik.FileSync.Common
         private bool ValidateRow(BusinessLogicEntity entity) {
         int countRows = this.Rows.Cast<DataRow>().Where(p=>p["SampleBulkId"] !=null 
                                                            && p["SampleBulkId"] != System.DBNull.Value 
-                                                           && Guid.Parse(p["SampleBulkId"].ToString()) == entity.SampleBulkId.Value).Count();
+                                                           && Guid.Parse(p["SampleBulkId"].ToString()) == entity.SampleBulkId).Count();
           if (!entity.SampleBulkId.HasValue)
               {
                DebugWriter.WriteLine("database", 
