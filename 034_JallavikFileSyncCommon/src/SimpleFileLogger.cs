@@ -23,9 +23,9 @@ namespace Jallavik.FileSync.Common
         private static string _folderName = Path.GetDirectoryName(@Assembly.GetExecutingAssembly().Location) + "\\log\\";
         private static string _logFilePrefix = ".winservice";
         /// <summary>
-        /// Built during type initialization, so LogFolderName here still returns the default folder
-        /// beside the assembly, not any configured one. Placeholders are process id, user name, UTC
-        /// date and rollover index.
+        /// Built during type initialization with the default folder beside the assembly, and rebuilt
+        /// by the static constructor when a configured folder is used. Placeholders are process id,
+        /// user name, UTC date and rollover index.
         /// </summary>
         private static string _fileTempateName = LogFolderName + GetValidFileName() + _logFilePrefix + ".{0}.{1}.{2}.{3}.log";
         private static string _fileName = "";
@@ -55,6 +55,7 @@ namespace Jallavik.FileSync.Common
                 if (!string.IsNullOrEmpty(CommonConfig.LogFolder()) && Directory.Exists(CommonConfig.LogFolder()))
                 {
                     _folderName = CommonConfig.LogFolder();
+                    _fileTempateName = Path.Combine(LogFolderName, GetValidFileName() + _logFilePrefix + ".{0}.{1}.{2}.{3}.log");
                 }
 
                 _fileName = CreateFileName();
