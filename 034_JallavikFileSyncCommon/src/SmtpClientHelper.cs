@@ -445,9 +445,9 @@ namespace Jallavik.FileSync.Common {
                     }
                 }
 
-                // The returned name is the compressed output even when nothing was attached. The
-                // caller deletes it.
-                return compressedFile.FileName;
+                // The returned name is the compressed copy even when nothing was attached. The
+                // caller deletes it, so no name is returned when the original log was used as is.
+                return compressedFile.FileName != logFileFullName ? compressedFile.FileName : null;
             } catch (System.Exception ex) {
                 Console.WriteLine(ex.ToString());
             }
