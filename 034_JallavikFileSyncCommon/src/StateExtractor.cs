@@ -139,15 +139,14 @@ namespace Jallavik.FileSync.Common
             if (statefulObject is IEnumerable)
             {
                 int index = 0;
-                // Each item goes through the public overload, starting a fresh visited list and
-                // builder, so cycle tracking does not carry across collection items. Every
-                // non-empty item is formatted twice.
+                // Each item is formatted into its own builder but shares the visited list, so
+                // cycle tracking carries across collection items.
                 foreach (var item in (IEnumerable)statefulObject)
                 {
-                    var obtainedResult = GetPropertyValues(item, maxLength, logLevel);
+                    var obtainedResult = InternalGetPropertyValues(item, maxLength, new StringBuilder(), alreadyParsed, logLevel);
                     if (!string.IsNullOrEmpty(obtainedResult))
                     {
-                        valueBuilder.AppendFormat("item[{0}]={1},", index, GetPropertyValues(item, maxLength, logLevel));
+                        valueBuilder.AppendFormat("item[{0}]={1},", index, obtainedResult);
                     }
                     index++;
                 }
@@ -181,14 +180,15 @@ namespace Jallavik.FileSync.Common
             var propertyValueString = "";
             int index = 0;
 
-            if (property.PropertyType is IEnumerable)
+            if (property.PropertyType != typeof(string) && typeof(IEnumerable).IsAssignableFrom(property.PropertyType)
+                && !(property.PropertyType.IsGenericType && property.PropertyType.GetGenericTypeDefinition() == typeof(IDictionary<,>)))
             {
                 valueBuilder.AppendFormat("{0}=(", property.Name);
 
                 var currentIndex = 0;
                 index = 0;
 
-                foreach (var item in (IEnumerable)property.GetValue(statefulObject, null))
+                foreach (var item in (IEnumerable)property.GetValue(statefulObject, null) ?? new object[0])
                 {
                     // At most four non-empty items are listed before "..."; currentIndex still
                     // counts skipped empty items so printed indexes match positions.
@@ -212,7 +212,8 @@ namespace Jallavik.FileSync.Common
 
             if (property.PropertyType.IsGenericType && property.PropertyType.GetGenericTypeDefinition() == typeof(IDictionary<,>))
             {
-                IEnumerable keys = (IEnumerable)property.PropertyType.GetProperty("Keys").GetValue(statefulObject, null);
+                var dictionary = property.GetValue(statefulObject, null);
+                IEnumerable keys = (IEnumerable)property.PropertyType.GetProperty("Keys").GetValue(dictionary, null);
                 valueBuilder.AppendFormat("{0}=[", property.Name);
                 index = 0;
                 foreach (object key in keys)
@@ -223,7 +224,7 @@ namespace Jallavik.FileSync.Common
                         break;
                     }
 
-                    var value = property.PropertyType.GetMethod("get_Item").Invoke(statefulObject, new object[] { key });
+                    var value = property.PropertyType.GetMethod("get_Item").Invoke(dictionary, new object[] { key });
                     // Pairs with a null key or value are skipped and do not count toward the
                     // four-entry limit.
                     if (key != null && value != null)
@@ -243,9 +244,9 @@ namespace Jallavik.FileSync.Common
                             property.PropertyType.IsClass
                )
             {
-                // Nested objects share the same builder and visited list, so their text is
-                // appended to the builder and then added again as the returned string.
-                valueBuilder.Append(string.Format("{0}=({1})", property.Name, InternalGetPropertyValues(property.GetValue(statefulObject, null), maxLength, valueBuilder, alreadyParsed, logLevel)));
+                // Nested objects get their own builder but share the visited list, so their text
+                // is appended once as the returned string.
+                valueBuilder.Append(string.Format("{0}=({1})", property.Name, InternalGetPropertyValues(property.GetValue(statefulObject, null), maxLength, new StringBuilder(), alreadyParsed, logLevel)));
                 alreadyParsed.Add(statefulObject);
                 return;
             }
