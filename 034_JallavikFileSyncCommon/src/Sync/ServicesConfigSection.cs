@@ -80,7 +80,7 @@ namespace Jallavik.FileSync.Common.Sync
                 {
                     // Uses the same cut-and-append rule as the server certificate, with "client"
                     // appended, so "site_abc" loads "siteclient".
-                    yield return CertificateHelper.LoadFromFile(clCertName.Substring(0, clCertName.LastIndexOf("_")) + "client");
+                    yield return CertificateHelper.LoadFromFile(trimmedCertName.Substring(0, trimmedCertName.LastIndexOf("_")) + "client");
                 }
                 else
                 {
