@@ -175,10 +175,6 @@ namespace Jallavik.FileSync.Common
                     DBScope.Add(temp);
                 }
             }
-            // This line runs after the preview block, so SyncAssets always ends up equal to the
-            // source value; only SyncAssetLibrary keeps the paired value from the non-preview
-            // case.
-            SyncAssets = syncParams.SyncAssets;
             SyncBin = syncParams.SyncBin;
             SyncDatabase = syncParams.SyncDatabase;
             SyncDirection = syncParams.SyncDirection;
