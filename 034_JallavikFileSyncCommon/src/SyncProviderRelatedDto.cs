@@ -184,11 +184,10 @@ namespace Jallavik.FileSync.Common
                     System.Data.SqlClient.SqlConnectionStringBuilder profileLocalConnectionString = new System.Data.SqlClient.SqlConnectionStringBuilder(profile.LocalSiteConnString);
 
                     // Names are compared without regard to case, using either the catalog name or
-                    // the attached file name, and the data source must also match. Two empty
-                    // AttachDBFilename values count as equal, so matching server names alone are
-                    // enough.
+                    // the attached file name, and the data source must also match. Empty
+                    // AttachDBFilename values never count as a match.
                     if ((profileConnectionString.InitialCatalog.ToLower() == profileLocalConnectionString.InitialCatalog.ToLower() ||
-                         profileConnectionString.AttachDBFilename.ToLower() == profileLocalConnectionString.AttachDBFilename.ToLower())
+                         (!string.IsNullOrEmpty(profileConnectionString.AttachDBFilename) && profileConnectionString.AttachDBFilename.ToLower() == profileLocalConnectionString.AttachDBFilename.ToLower()))
                         && profileConnectionString.DataSource.ToLower() == profileLocalConnectionString.DataSource.ToLower())
                     {
                         profile.AssetLibraryPath = this.AssetLibraryPath;
@@ -234,7 +233,7 @@ namespace Jallavik.FileSync.Common
                     // fills the Remote* members, although IsESyncLoadBalancingEnabled and
                     // RemoteServerName are shared with the local side.
                     if (profileConnectionString.InitialCatalog.ToLower() == profileRemoteConnectionString.InitialCatalog.ToLower() ||
-                        profileConnectionString.AttachDBFilename.ToLower() == profileRemoteConnectionString.AttachDBFilename.ToLower())
+                        (!string.IsNullOrEmpty(profileConnectionString.AttachDBFilename) && profileConnectionString.AttachDBFilename.ToLower() == profileRemoteConnectionString.AttachDBFilename.ToLower()))
                     {
                         if (profileConnectionString.DataSource.ToLower() == profileRemoteConnectionString.DataSource.ToLower())
                         {
