@@ -171,7 +171,7 @@ namespace Jallavik.FileSync.Common
 							IEnumerable<SyncServerInfo> collection = from p in (from xElem in (from p in xDocument.Descendants("SyncServerInfo")
 							where ConnStringParser.GetValue(p, "ConnectionInfo", "initial catalog", "database") == ConnStringParser.GetValue(connectionInfo, "initial catalog", "database") && ConnStringParser.GetValue(p, "ConnectionInfo", "server") == ConnStringParser.GetValue(connectionInfo, "server")
 							select p)
-							where (ConnStringParser.GetValue(xElem, "RemoteConnectionInfo", "initial catalog", "database") == ConnStringParser.GetValue(remoteConnectionInfo, "initial catalog", "database") && ConnStringParser.GetValue(xElem, "RemoteConnectionInfo", "server") == ConnStringParser.GetValue(remoteConnectionInfo, "server")) || xElem.Element("RemoteConnectionInfo").Value == ""
+							where (xElem.Element("RemoteConnectionInfo")?.Value ?? "") == "" || (ConnStringParser.GetValue(xElem, "RemoteConnectionInfo", "initial catalog", "database") == ConnStringParser.GetValue(remoteConnectionInfo, "initial catalog", "database") && ConnStringParser.GetValue(xElem, "RemoteConnectionInfo", "server") == ConnStringParser.GetValue(remoteConnectionInfo, "server"))
 							select xElem)
 							select SyncServerInfo.CreateInstance(p);
 							Clear();
