@@ -39,8 +39,8 @@ namespace Jallavik.FileSync.Common
         static object _saveLock = new object();
         
         /// <summary>
-        /// This flag is read and written outside any lock. Two Save calls that overlap can
-        /// therefore both pass the check, or one of them can return without writing.
+        /// This flag is read and written only while _saveLock is held, so overlapping Save
+        /// calls wait for each other and each one writes.
         /// </summary>
         static bool _saving = false;
 
@@ -123,6 +123,10 @@ namespace Jallavik.FileSync.Common
                                                       StatusType = xElem.Element("StatusType") != null ? (StatusType)Enum.Parse(typeof(StatusType), xElem.Element("StatusType").Value) : StatusType.Information
                                                   };
 
+                                // ToList runs the query once. If parsing throws here, the
+                                // list and the cache entry for this path are left as they were.
+                                List<SyncStatusInfo> parsedInfos = statusInfos.ToList();
+
                                 lock (_listSyncLock)
                                 {
                                     Clear();
@@ -131,9 +135,7 @@ namespace Jallavik.FileSync.Common
                                 lock (_xmlFileItemLookUpSyncLock)
                                 {
 
-                                    // ToList runs the query once. If parsing throws here, the
-                                    // cache entry for this path is left as it was.
-                                    _xmlFileItemLookUp[filepath] = statusInfos.ToList();
+                                    _xmlFileItemLookUp[filepath] = parsedInfos;
                                     lock (_listSyncLock)
                                     {
                                         AddRange(_xmlFileItemLookUp[filepath]);
@@ -154,7 +156,7 @@ namespace Jallavik.FileSync.Common
             catch (Exception e)
             {
                 // Every failure is only logged, so the caller cannot tell a failed load from an
-                // empty file. The list may already have been cleared by then.
+                // empty file. A parse failure leaves the list as it was.
                 ConsoleWriter.WriteLine(e, args: new object[] { sitePath, syncId, currentTime });
             }
         }
@@ -266,27 +268,27 @@ namespace Jallavik.FileSync.Common
         }
 
         /// <summary>
-        /// If a save is already under way, this call returns at once without writing.
+        /// If a save is already under way, this call waits for it and then writes.
         /// </summary>
         public void Save(string sitePath, string syncId)
         {
-            if (_saving)
+            lock (_saveLock)
             {
-                return;
-            }
-            try
-            {
-                _saving = true;
-
-                lock (_saveLock)
+                if (_saving)
                 {
+                    return;
+                }
+                try
+                {
+                    _saving = true;
+
                     SyncStatusInfoListPersister.Save(sitePath, syncId, this);
 
                 }
-            }
-            finally
-            {
-                _saving = false;
+                finally
+                {
+                    _saving = false;
+                }
             }
         }
 
