@@ -64,7 +64,7 @@ namespace Jallavik.FileSync.Common
             }
 
             // Persist a final copy of the state
-            SaveState();
+            WriteState();
         }
 
         /// <summary>
@@ -93,7 +93,7 @@ namespace Jallavik.FileSync.Common
         public static void SaveState()
         {
             // A call made while another save is running returns at once instead of waiting, so
-            // saves never queue up. The lock below still keeps two writers out of the file.
+            // saves never queue up. The lock in WriteState still keeps two writers out of the file.
             if (_savingState)
             {
                 return;
@@ -104,16 +104,24 @@ namespace Jallavik.FileSync.Common
             try
             {
                 // Let only 1 thread save state at any given time.            
-                lock (_saveStateSyncLock)
-                {
-                    ObjectSerializer.SerializeToBinaryFile(_stateFileName, _state);
-                }
+                WriteState();
             }
             finally
             {
                 _savingState = false;
             }
 
+        }
+
+        private static void WriteState()
+        {
+            lock (_saveStateSyncLock)
+            lock (_state.LoadBalancerQueueDataSyncLock)
+            lock (_state.LoadBalancerQueuedWaitingDataSyncLock)
+            lock (_state.LoadBalancerWorkQueueSyncLock)
+            {
+                ObjectSerializer.SerializeToBinaryFile(_stateFileName, _state);
+            }
         }
 
         /// <summary>
