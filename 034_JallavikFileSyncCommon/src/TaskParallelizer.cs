@@ -84,7 +84,7 @@ namespace Jallavik.FileSync.Common
 
         /// <summary>
         /// Both tasks start before either is awaited, so they overlap. If action1 faults, action2
-        /// is not waited on before the exception propagates.
+        /// is waited on before the exception from action1 propagates.
         /// </summary>
         public static void ExecuteInParallel(Action action1, Action action2, TaskCreationOptions options = TaskCreationOptions.None, bool followConfigRule = true)
         {
@@ -118,6 +118,14 @@ namespace Jallavik.FileSync.Common
                             catch (AggregateException e)
                             {
                                 ConsoleWriter.WriteLine(e);
+                                try
+                                {
+                                    actionTask2.Wait();
+                                }
+                                catch (AggregateException e2)
+                                {
+                                    ConsoleWriter.WriteLine(e2);
+                                }
                                 throw e.Flatten();
                             }
                             try
