@@ -218,10 +218,12 @@ namespace Jallavik.FileSync.Common {
                 if (TempFileHelper._realFileLookUpByTempFileName.ContainsKey(fullFileName.ToLower())) {
                     string realFileName = TempFileHelper._realFileLookUpByTempFileName[fullFileName.ToLower()];
                     lock (_tempFileLookUpByRealFileNameSyncLock) {
-                        // Both mappings are removed only when the forward entry still exists.
-                        // Otherwise the reverse entry stays in place.
+                        // The reverse entry is removed only when the forward entry still exists, and the
+                        // forward entry only when it points to this temp file. Otherwise the reverse entry stays in place.
                         if (TempFileHelper._tempFileLookUpByRealFileName.ContainsKey(realFileName.ToLower())) {
-                            TempFileHelper._tempFileLookUpByRealFileName.Remove(realFileName.ToLower());
+                            if (TempFileHelper._tempFileLookUpByRealFileName[realFileName.ToLower()] == fullFileName.ToLower()) {
+                                TempFileHelper._tempFileLookUpByRealFileName.Remove(realFileName.ToLower());
+                            }
                             TempFileHelper._realFileLookUpByTempFileName.Remove(fullFileName.ToLower());
                         }
                     }
