@@ -58,7 +58,7 @@ namespace Jallavik.FileSync.Common
 
                 cycleCount++;
 
-                if (_maxCallCount.HasValue && cycleCount >= _maxCallCount.Value)
+                if (_maxCallCount.HasValue && cycleCount > _maxCallCount.Value)
                 {
                     break;
                 }
