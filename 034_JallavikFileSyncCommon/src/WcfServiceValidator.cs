@@ -64,13 +64,16 @@ namespace Jallavik.FileSync.Common
         /// </summary>
         public static ListenerStatus GetHttpServiceStatus(string serverUrl)
         {
-            if(_listenerStatusCache.ContainsKey(serverUrl))
+            lock(_listenerStatusCacheSyncLock)
             {
-                ListenerDetail detail = _listenerStatusCache[serverUrl];
-                if(detail.DetailUpdateTime != null && ((DateTime.UtcNow - detail.DetailUpdateTime.Value).TotalMinutes < 5))
+                if(_listenerStatusCache.ContainsKey(serverUrl))
                 {
-                    // 5 minute caching for better response time.
-                    return detail.Status;
+                    ListenerDetail detail = _listenerStatusCache[serverUrl];
+                    if(detail.DetailUpdateTime != null && ((DateTime.UtcNow - detail.DetailUpdateTime.Value).TotalMinutes < 5))
+                    {
+                        // 5 minute caching for better response time.
+                        return detail.Status;
+                    }
                 }
             }
 
