@@ -193,10 +193,10 @@ namespace Jallavik.FileSync.Framework
 				// seconds per file. Exceptions are not retried here; they go to the outer catch.
 				while (downloadRequest == null && retryCounter < 5)
 				{
-					// OpenOrCreate creates an empty file if the source vanished after filtering.
+					// Open throws if the source vanished after filtering, so the file is skipped.
 					// FileShare.ReadWrite lets other writers keep the file open during the upload.
 					using (Stream fileStream = new FileStream(
-						targetFile, FileMode.OpenOrCreate, FileAccess.Read, FileShare.ReadWrite))
+						targetFile, FileMode.Open, FileAccess.Read, FileShare.ReadWrite))
 					{
 						request.FileByteStream = fileStream;
 
@@ -401,9 +401,10 @@ namespace Jallavik.FileSync.Framework
 			}
 			catch (Exception ex)
 			{
-				// Any failure during upload or bookkeeping is reported as a skip and swallowed, so
-				// the caller never sees an exception from this method.
+				// Any failure during upload or bookkeeping is reported as a skip and rethrown, so
+				// the caller can decide whether to retry.
 				_remoteFileSyncProviderState.RaiseUploadSkipEvent(targetFile, ex);
+				throw;
 			}
 			finally
 			{
