@@ -255,6 +255,7 @@ namespace Jallavik.FileSync.Framework
             {
                 ConsoleWriter.WriteLine(ex, position, syncSessionContext);
                 ExceptionPolicy.HandleException(ex, "Log Policy");
+                throw;
             }
             finally
             {
@@ -315,15 +316,12 @@ namespace Jallavik.FileSync.Framework
             catch (Exception ex)
             {
                 ConsoleWriter.WriteLine(ex, batchSize, destinationKnowledge);
+                throw;
             }
             finally
             {
                 InitiatingServerLocalFileSyncProviderState.RaiseFileSyncProviderEvent("Getting Change Batch", DateTime.UtcNow, false);
             }
-            // This is reached only after the inner call threw. The exception is logged, and a null
-            // batch and a null retriever are returned.
-            changeDataRetriever = null;
-            return null;
         }
 
         // called by SyncOrchestrator
@@ -369,7 +367,7 @@ namespace Jallavik.FileSync.Framework
             try
             {
                 // Any other retriever type throws InvalidCastException here. The outer catch logs
-                // it, so the batch is not applied.
+                // it and throws it on, so the batch is not applied.
                 HashModeCachedChangeDataRetriever hashModeCachedChangeDataRetriever = (HashModeCachedChangeDataRetriever)changeDataRetriever;
                 StoreCachedChangeDataRetrievers(hashModeCachedChangeDataRetriever);
                 DebugWriter.WriteLine("filesync", "<<<<<<< Going to _internalProvider.ProcessChangeBatch() >>>>>>>", 1, 362);
@@ -409,6 +407,7 @@ namespace Jallavik.FileSync.Framework
             {
                 ConsoleWriter.WriteLine(ex, resolutionPolicy, sourceChanges, changeDataRetriever, syncCallbacks, sessionStatistics);
                 ExceptionPolicy.HandleException(ex, "Log Policy");
+                throw;
             }
             finally
             {
