@@ -32,7 +32,7 @@ namespace Jallavik.Telerik.WebControls.RadEditorUtils
 			{
 				if ((args[i] != null) && (args[i] is string))
 				{
-					args[i] = ((string)args[i]).Replace("'", @"\'");
+					args[i] = ((string)args[i]).Replace(@"\", @"\\").Replace("'", @"\'").Replace("\r", @"\r").Replace("\n", @"\n");
 				}
 			}
 			_writer.AppendFormat(format, args);
