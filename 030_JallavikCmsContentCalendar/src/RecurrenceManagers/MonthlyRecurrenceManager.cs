@@ -230,7 +230,7 @@ namespace Jallavik.Cms.Content.Calendar.RecurrenceManagers
                     // before the start day, are neither produced nor counted.
                     if (eventStartUtc >= eventData.EventStartUtc)
                     {
-                        if (eventStartUtc >= startPeriod && eventStartUtc <= endPeriod && occurrences < intervals)
+                        if (eventStartUtc >= startPeriod && eventStartUtc <= endDateTime && occurrences < intervals)
                         {
                             // create object
                             WebEventData variance = eventData.Clone();
