@@ -49,7 +49,7 @@ namespace Jallavik.Cms.Search.Compatibility
         public override void Visit(OrOperator orOperator)
         {
             Term left = this.term;
-            if (this.termEnumerator.MoveNext())
+            if (this.TermCollection.Terms.Count > 0 && this.termEnumerator.MoveNext())
             {
                 this.termEnumerator.Current.Accept(this);
                 Term right = this.term;
