@@ -50,12 +50,15 @@ namespace Jallavik.Cms.Search.Compatibility
             {
                 // The field is assigned before any entry is added. If Add throws, a partly filled
                 // dictionary stays cached and is returned on every later read without a retry.
-                if (_orderMappings == null)
+                lock (_initLock)
                 {
-                    InitializeOrderMappings();
-                }
+                    if (_orderMappings == null)
+                    {
+                        InitializeOrderMappings();
+                    }
 
-                return _orderMappings;
+                    return _orderMappings;
+                }
             }
         }
 
@@ -63,12 +66,15 @@ namespace Jallavik.Cms.Search.Compatibility
         {
             get
             {
-                if (_userSearchMappings == null)
+                lock (_initLock)
                 {
-                    InitializeUserSearchMapping();
-                }
+                    if (_userSearchMappings == null)
+                    {
+                        InitializeUserSearchMapping();
+                    }
 
-                return _userSearchMappings;
+                    return _userSearchMappings;
+                }
             }
         }
 
@@ -112,12 +118,15 @@ namespace Jallavik.Cms.Search.Compatibility
         {
             get
             {
-                if (_groupSearchMappings == null)
+                lock (_initLock)
                 {
-                    InitializeGroupSearchMapping();
-                }
+                    if (_groupSearchMappings == null)
+                    {
+                        InitializeGroupSearchMapping();
+                    }
 
-                return _groupSearchMappings;
+                    return _groupSearchMappings;
+                }
             }
         }
 
@@ -137,12 +146,15 @@ namespace Jallavik.Cms.Search.Compatibility
         {
             get
             {
-                if (_mapSearchMappings == null)
+                lock (_initLock)
                 {
-                    InitializeMapSearchMapping();
-                }
+                    if (_mapSearchMappings == null)
+                    {
+                        InitializeMapSearchMapping();
+                    }
 
-                return _mapSearchMappings;
+                    return _mapSearchMappings;
+                }
             }
         }
 
@@ -158,12 +170,15 @@ namespace Jallavik.Cms.Search.Compatibility
         {
             get
             {
-                if (_productSearchMappings == null)
+                lock (_initLock)
                 {
-                    InitializeProductSearchMapping();
-                }
+                    if (_productSearchMappings == null)
+                    {
+                        InitializeProductSearchMapping();
+                    }
 
-                return _productSearchMappings;
+                    return _productSearchMappings;
+                }
             }
         }
 
