@@ -103,6 +103,16 @@ namespace Jallavik.Cms.Content.Calendar.Tests
         }
 
         [Fact]
+        public void ADailyCountOnWeekdaysIsNotUsedUpByTheWeekendBeforeTheRange()
+        {
+            // Five weekdays from Friday 1 March: Friday, then Monday to Thursday.
+            var series = Event(RecurrenceData.CreateDailyRecurrence(RecurrenceDaysOfWeek.Weekdays), new DateTime(2024, 3, 1, 15, 0, 0));
+            series.Recurrence.Intervals = 5;
+
+            Assert.Equal(new[] { "03-05 10:00", "03-06 10:00", "03-07 10:00" }, Days(series.GetEventOccurrenceList(new DateTime(2024, 3, 5), new DateTime(2024, 3, 31))));
+        }
+
+        [Fact]
         public void ARecurrenceStopsAtItsEndDate()
         {
             var series = Event(RecurrenceData.CreateWeeklyRecurrence(2, RecurrenceDaysOfWeek.Friday), new DateTime(2024, 3, 1, 15, 0, 0));
