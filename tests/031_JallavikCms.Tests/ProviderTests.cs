@@ -39,5 +39,13 @@ namespace Jallavik.Cms.WebSearch.Tests
             Assert.Equal(1033, result["ContentLanguage"]);
             Assert.Equal("Red car", result["DocTitle"]);
         }
+
+        [Fact]
+        public void AnAndNotSearchExcludesOnlyTheWordsAfterTheFirst()
+        {
+            string text = Manager.Provider.MakeSearchText(new SearchRequestData { SearchText = "red car", SearchType = WebSearchType.andnot, Category = "" });
+
+            Assert.StartsWith(" ( red and not \"car", text);
+        }
     }
 }
