@@ -47,5 +47,13 @@ namespace Jallavik.Cms.WebSearch.Tests
 
             Assert.StartsWith(" ( red and not \"car", text);
         }
+
+        [Fact]
+        public void ACategorySearchWithOneCategoryNamesItOnce()
+        {
+            string text = Manager.Provider.MakeSearchText(new SearchRequestData { SearchText = "red", Category = "Cars", TaxOperator = TaxonomyOperator.not });
+
+            Assert.Single(System.Text.RegularExpressions.Regex.Matches(text, "Cars").Cast<System.Text.RegularExpressions.Match>());
+        }
     }
 }
