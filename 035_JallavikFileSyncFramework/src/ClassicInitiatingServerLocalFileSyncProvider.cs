@@ -451,9 +451,10 @@ namespace Jallavik.FileSync.Framework
             {
                 ConsoleWriter.WriteLine(ex, position, syncSessionContext);
 
-                // Errors are handed to the "Log Policy" and not rethrown here. Whether the session
-                // continues depends on that policy.
+                // Errors are handed to the "Log Policy" and then thrown on, so the session does
+                // not go on with an inner provider that did not begin.
                 ExceptionPolicy.HandleException(ex, "Log Policy");
+                throw;
             }
             finally
             {
@@ -520,7 +521,7 @@ namespace Jallavik.FileSync.Framework
             out object changeDataRetriever)
         {
             // The end event is raised in finally, so it is sent on both the success path and the
-            // null-returning failure path.
+            // failure path.
             InitiatingServerLocalFileSyncProviderState.RaiseFileSyncProviderEvent("Getting Change Batch", DateTime.UtcNow, true);
             try
             {
@@ -557,19 +558,14 @@ namespace Jallavik.FileSync.Framework
             }
             catch (Exception ex)
             {
-                // Exceptions here are logged but not rethrown, and the method falls through to
-                // return a null batch.
+                // Exceptions here are logged and thrown on to the orchestrator.
                 ConsoleWriter.WriteLine(ex, batchSize, destinationKnowledge);
+                throw;
             }
             finally
             {
                 InitiatingServerLocalFileSyncProviderState.RaiseFileSyncProviderEvent("Getting Change Batch", DateTime.UtcNow, false);
             }
-
-            // Out parameters must be assigned on every path. On failure the caller gets a null
-            // batch and a null retriever.
-            changeDataRetriever = null;
-            return null;
         }
 
         /// <summary>
@@ -723,9 +719,10 @@ namespace Jallavik.FileSync.Framework
                     syncCallbacks, 
                     sessionStatistics);
 
-                // Errors are passed to the "Log Policy" and not rethrown here, so a failed batch
-                // does not by itself stop the caller.
+                // Errors are passed to the "Log Policy" and then thrown on, so a failed batch is
+                // not taken for an applied one.
                 ExceptionPolicy.HandleException(ex, "Log Policy");
+                throw;
             }
             finally
             {
