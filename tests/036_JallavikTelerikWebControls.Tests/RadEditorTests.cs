@@ -175,6 +175,21 @@ namespace Jallavik.Telerik.WebControls.Tests
         }
 
         [Fact]
+        public void DropDownItemsWithABackslashOrALineBreakStayInsideTheirScriptStrings()
+        {
+            var page = Site.Page();
+            page.Editor.ToolsFile = Site.Write("ItemTools.xml",
+                "<root><tools name=\"Main\"><tool name=\"Signature\"><item name=\"Share\" value=\"\\\\server\\docs\" />" +
+                "<item name=\"Regards\" value=\"Regards,&#10;Ann\" /></tool></tools></root>");
+            page.Run(Site.Firefox);
+
+            string script = (string)typeof(RadEditor).GetMethod("GetClientSettingsScript", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance)
+                .Invoke(page.Editor, new object[] { "loc" });
+            Assert.Contains(@"'\\\\server\\docs'", script);
+            Assert.Contains(@"'Regards,\nAnn'", script);
+        }
+
+        [Fact]
         public void ToolsButtonWithAChildThatIsNoButtonFailsTheLoad()
         {
             var page = Site.Page();
