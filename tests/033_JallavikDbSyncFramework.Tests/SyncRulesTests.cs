@@ -54,6 +54,15 @@ namespace Jallavik.DbSync.Framework.Tests
         }
 
         [Fact]
+        public void ServerWithoutACmsVersionIsReportedNotCrashedOn()
+        {
+            SyncServerData local = Server(1), remote = Server(2);
+            remote.CMSVersion = null;
+            DatabaseSyncValidationException error = Assert.Throws<DatabaseSyncValidationException>(() => Utility.ValidateServer(local, remote, "9.1", SyncScopeProvider.FullSync));
+            Assert.Contains(string.Format(DataMessageResource.InvalidSiteVersion, "9.1", null), error.Message);
+        }
+
+        [Fact]
         public void DatabaseVersionMustBeAtLeastSqlServer2005Sp2()
         {
             Assert.True(Utility.IsValidDbVersion("9.00.3042"));
