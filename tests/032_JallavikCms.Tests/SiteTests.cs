@@ -33,6 +33,13 @@ namespace Jallavik.Cms.Widget.Tests
             // Sections a (columns a0, a1) and b (b0, b1) make four combinations; only a1 with b0 is enabled.
             Assert.Equal(new[] { "combination a1b0", "dz/1/0 variation 1", "dz/2/0 variation 0", "hit 10 a1b0", "cookie 20 a1b0" }, visit);
         }
+
+        [Fact]
+        public void NewCombinationOfAPageReplacesTheOneInItsCookie()
+        {
+            var host = (SiteHost)ApplicationHost.CreateApplicationHost(typeof(SiteHost), "/", Site.Create());
+            Assert.Equal("second", host.SetCombinationTwice());
+        }
     }
 
     /// <summary>
@@ -169,6 +176,18 @@ namespace Jallavik.Cms.Widget.Tests
                     "; session page " + ((PageData)session[EkFunctions.EkSessionWidgetBag + 10]).pageID + ((bool)session[EkFunctions.EkSessionWidgetDirty + 10] ? " dirty" : ""));
             }
             return after.ToArray();
+        }
+
+        /// <summary>Page 10's combination set for target page 20, then set anew from the cookie; the combination read back.</summary>
+        public string SetCombinationTwice()
+        {
+            HttpContext.Current = new HttpContext(new SimpleWorkerRequest("page.aspx", "", new StringWriter()));
+            foreach (string guid in new[] { "first", "second" })
+            {
+                MultivariateCookieHandler.SetPageCombination(20, new Combination { ExperimentPageID = 10, CombinationGuid = guid });
+                HttpContext.Current.Request.Cookies.Set(HttpContext.Current.Response.Cookies["20"]);
+            }
+            return MultivariateCookieHandler.GetPageCombination(10, 20).CombinationGuid;
         }
 
         public string[] Visit()
