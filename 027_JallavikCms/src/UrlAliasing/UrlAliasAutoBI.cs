@@ -149,8 +149,7 @@ namespace Jallavik.Cms.UrlAliasing
 
         /// <summary>
         /// Same as the first overload, narrowed to one site and language. The type group here
-        /// compares with GreaterThan, not EqualTo, so the rule types returned differ from the first
-        /// overload.
+        /// admits the same Path and Taxonomy rule types as the first overload.
         /// </summary>
         public List<UrlAliasAutoData> GetList(PagingInfo paging, long siteId, int contentLanguage, EkEnumeration.AutoAliasSearchField field, string value, EkEnumeration.AutoAliasOrderBy orderBy)
         {
@@ -161,8 +160,8 @@ namespace Jallavik.Cms.UrlAliasing
             Criteria.AddFilter(AliasRuleProperty.LanguageId, CriteriaFilterOperator.EqualTo, contentLanguage);
             CriteriaFilterGroup<AliasRuleProperty> grp = new CriteriaFilterGroup<AliasRuleProperty>();
             grp.Condition = LogicalOperation.Or;
-            grp.AddFilter(AliasRuleProperty.Type, CriteriaFilterOperator.GreaterThan, EkEnumeration.AliasRuleType.Path);
-            grp.AddFilter(AliasRuleProperty.Type, CriteriaFilterOperator.GreaterThan, EkEnumeration.AliasRuleType.Taxonomy);
+            grp.AddFilter(AliasRuleProperty.Type, CriteriaFilterOperator.EqualTo, EkEnumeration.AliasRuleType.Path);
+            grp.AddFilter(AliasRuleProperty.Type, CriteriaFilterOperator.EqualTo, EkEnumeration.AliasRuleType.Taxonomy);
             Criteria.FilterGroups.Add(grp);
 
             CriteriaFilterGroup<AliasRuleProperty> grp2 = new CriteriaFilterGroup<AliasRuleProperty>();
