@@ -203,7 +203,7 @@ namespace Jallavik.Cms.UrlAliasing
         /// Splits a stored alias into name and extension. A trailing slash makes "/" the extension;
         /// otherwise the text from the last dot on is the extension, e.g. "members/jo.aspx" gives
         /// name "members/jo" and extension ".aspx". An alias with neither a trailing slash nor a
-        /// dot makes LastIndexOf return -1 and Substring throw.
+        /// dot gets an empty extension and keeps the whole alias as its name.
         /// </summary>
         private UrlAliasCommunityData convertAliasData(AliasData aliasData)
         {
@@ -278,6 +278,7 @@ namespace Jallavik.Cms.UrlAliasing
         private AliasRuleData convertToNewConfig(UrlAliasCommunityData data)
         {
             AliasRuleData result = new AliasRuleData();
+            result.Id = data.Id;
             result.IsEnabled = data.IsEnabled;
 
             if (data.CommunityAliasType == EkEnumeration.CommunityAliasType.Group)
