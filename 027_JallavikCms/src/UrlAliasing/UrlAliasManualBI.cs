@@ -629,7 +629,7 @@ namespace Jallavik.Cms.UrlAliasing
             data.DisplayAlias = aliasData.Alias;
             // An alias ending in "/" is treated as a folder-style address, so its extension is
             // stored as "/" rather than a dot suffix. Every other alias is split at its last ".",
-            // so an alias with no dot makes LastIndexOf return -1 and Substring throw.
+            // and an alias with no dot keeps its whole text as the name with an empty extension.
             string seperator = aliasData.Alias.EndsWith("/") ? "/" : "";
             if (seperator.Length > 0)
             {
