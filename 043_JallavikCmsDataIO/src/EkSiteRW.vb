@@ -1574,9 +1574,9 @@ Public Class EkSiteRW : Inherits EkDataAccess
         returnData.SyncEndTime = EkFunctions.ReadDbDate(reader("sync_end_time"))
         returnData.SyncScopePosition = EkFunctions.ReadDbWholeNumber(reader("sync_scope_position"))
         returnData.SyncScopeId = EkFunctions.ReadDbString(reader("sync_scope_id"))
-        ' sync_scope_conflict must hold bytes, because a NULL makes the Byte() cast throw. The
-        ' bytes are decoded as UTF-8.
-        returnData.SyncScopeConflict = System.Text.Encoding.UTF8.GetString(CType(reader("sync_scope_conflict"), Byte()))
+        ' The sync_scope_conflict bytes are decoded as UTF-8; a NULL gives an empty string.
+        Dim scopeConflictBytes As Byte() = TryCast(reader("sync_scope_conflict"), Byte())
+        returnData.SyncScopeConflict = If(scopeConflictBytes IsNot Nothing, System.Text.Encoding.UTF8.GetString(scopeConflictBytes), String.Empty)
         returnData.SyncDirection = EkFunctions.ReadDbWholeNumber(reader("sync_scope_direction"))
         Return returnData
     End Function
