@@ -616,19 +616,22 @@ namespace Jallavik.Cms.UrlAliasing
         private string GetCachedTarget(string aliasName)
         {
             string target = string.Empty;
-            CreateCache();
-            if (_Cache.ContainsKey(aliasName))
+            lock (padlock)
             {
-                _Cache.TryGetValue(aliasName, out target);
+                CreateCache();
+                if (_Cache.ContainsKey(aliasName))
+                {
+                    _Cache.TryGetValue(aliasName, out target);
+                }
             }
             return target;
         }
         private void AddToCache(string aliasName, string target)
         {
 
-            CreateCache();
             lock (padlock)
             {
+                CreateCache();
                 // Keys are lower-cased and the first target stored for a key is kept; later adds
                 // for the same key are ignored until ClearCache.
                 if (!_Cache.ContainsKey(aliasName.ToLower()))
