@@ -1243,12 +1243,12 @@
         /// <param name="data">The data.</param>
         private void AddtoCache(string site, UrlAliasManualData data)
         {
-            this.CreateCacheObject();
             // The empty list is used only when the site has no entry yet. TryGetValue then swaps
             // in whichever list is actually stored.
             List<UrlAliasManualData> temp = new List<UrlAliasManualData>();
             lock (padlock)
             {
+                this.CreateCacheObject();
                 // Keys are always lower case, so the same site with different casing shares one
                 // list.
                 if (!_Cache.ContainsKey(site.ToLower()))
