@@ -272,6 +272,7 @@ namespace Jallavik.Cms.Framework.Settings.UrlAliasing
         private AliasRuleData convertToNewConfig(Common.UrlAliasCommunityData data)
         {
             AliasRuleData aliasRule = new AliasRuleData();
+            aliasRule.Id = data.Id;
             aliasRule.IsEnabled = data.IsEnabled;
             if (data.CommunityAliasType == Cms.Common.EkEnumeration.CommunityAliasType.CommunityGroup)
                 aliasRule.Type = Cms.Common.EkEnumeration.AliasRuleType.DisplayCommunityGroup;
