@@ -1,0 +1,24 @@
+using System;
+using System.Collections.Generic;
+using System.Threading;
+using Xunit;
+
+namespace Jallavik.FileSync.Common.Tests
+{
+    public class HelperTests
+    {
+        [Fact]
+        public void TheRealFileKeepsItsNewestTempFileWhenAnOlderOneIsDeleted()
+        {
+            string realFile = "/site/uploadedimages/b.png";
+            string olderTempFile = TempFileHelper.GetTempFileFullName(realFile);
+            string newerTempFile = TempFileHelper.GetTempFileFullName(realFile);
+            var attributes = new SyncedFileAttributes { FullFileName = realFile };
+            TempFileHelper.SetTempFileAttribute(newerTempFile, attributes, realFile);
+
+            TempFileHelper.QueueDeleteTempFile(olderTempFile);
+
+            Assert.Same(attributes, TempFileHelper.GetAttributeCorrespondingToRealFile(realFile));
+        }
+    }
+}
