@@ -20,5 +20,16 @@ namespace Jallavik.FileSync.Common.Tests
 
             Assert.Same(attributes, TempFileHelper.GetAttributeCorrespondingToRealFile(realFile));
         }
+
+        [Fact]
+        public void TheFirstActionsErrorReachesTheCallerWhileTheSecondStillRuns()
+        {
+            var error = Assert.Throws<AggregateException>(() => TaskParallelizer.ExecuteInParallel(
+                () => { throw new ArgumentException("first failed"); },
+                () => Thread.Sleep(500),
+                followConfigRule: false));
+
+            Assert.IsType<ArgumentException>(error.InnerExceptions[0]);
+        }
     }
 }
