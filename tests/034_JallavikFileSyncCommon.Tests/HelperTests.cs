@@ -31,5 +31,18 @@ namespace Jallavik.FileSync.Common.Tests
 
             Assert.IsType<ArgumentException>(error.InnerExceptions[0]);
         }
+
+        public class SiteCounts
+        {
+            public IDictionary<string, int> Counts { get; set; }
+        }
+
+        [Fact]
+        public void ADictionaryPropertyIsDumpedByKey()
+        {
+            var state = new SiteCounts { Counts = new Dictionary<string, int> { { "a", 1 } } };
+
+            Assert.Equal("Counts=[key[a]=1,]", StateExtractor.GetPropertyValues(state));
+        }
     }
 }
