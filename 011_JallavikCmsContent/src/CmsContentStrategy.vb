@@ -85,8 +85,9 @@ Public Class CmsContentStrategy
 				ElseIf data.Path.Contains("_g") Then
 					' Scope activity to the Photos folder in case we decide to add other folders under the Photos folder
 					Dim indexPhotosSubFolder As Integer = data.Path.IndexOf("_g")
+					Dim startPhotosSubFolder As Integer = data.Path.LastIndexOf("/"c, indexPhotosSubFolder) + 1
 					Dim scopeId As Long = 0
-					Long.TryParse(data.Path.Substring(0, indexPhotosSubFolder), scopeId)
+					Long.TryParse(data.Path.Substring(startPhotosSubFolder, indexPhotosSubFolder - startPhotosSubFolder), scopeId)
 					If scopeId > 0 Then
 						contentActivity.ScopeObjectId = scopeId
 						If ctUpdated Then
