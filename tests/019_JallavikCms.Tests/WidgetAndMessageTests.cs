@@ -1,7 +1,11 @@
 using System;
 using System.Collections.Generic;
+using System.IO;
+using System.Xml.Linq;
+using System.Xml.Serialization;
 using Jallavik.Cms.Messaging.MessageFormatting;
 using Jallavik.Cms.Widget;
+using Jallavik.Cms.Widget.Serialization;
 using Xunit;
 
 namespace Jallavik.Cms.Tests
@@ -28,6 +32,18 @@ namespace Jallavik.Cms.Tests
             Assert.Equal(25, read[1].Value);
             Assert.Equal(new DateTime(2020, 5, 17), read[2].Value);
             Assert.Equal(typeof(int), read[1].Type);
+        }
+
+        [Fact]
+        public void SerializersDifferingOnlyInTheRootNameWriteTheirOwnRoot()
+        {
+            PBXmlSerializer.GetXmlSerializer(typeof(List<string>), null, new Type[] { }, new XmlRootAttribute("titles"), null);
+            XmlSerializer serializer = PBXmlSerializer.GetXmlSerializer(typeof(List<string>), null, new Type[] { }, new XmlRootAttribute("tags"), null);
+
+            var text = new StringWriter();
+            serializer.Serialize(text, new List<string> { "news" });
+
+            Assert.Equal("tags", XDocument.Parse(text.ToString()).Root.Name.LocalName);
         }
 
         [Fact]
