@@ -1,4 +1,5 @@
 using System.Linq;
+using Jallavik.Cms.Common;
 using Jallavik.Cms.Framework.Search;
 using Xunit;
 
@@ -17,6 +18,16 @@ namespace Jallavik.Cms.Tests
             criteria.AddFilter(filter);
 
             Assert.Same(filter, criteria.GetFilters().Single().Filters.Single());
+        }
+
+        [Fact]
+        public void AnAbsoluteUrlIsBuiltFromAPathEndingInABareQueryMarker()
+        {
+            var requestInformation = new EkRequestInformation { HttpsProtocol = "off" };
+
+            string url = QuickLinkBuilder.BuildAbsoluteUrl("www.example.com", "news/page.aspx?", requestInformation);
+
+            Assert.StartsWith("http://www.example.com/news/page.aspx", url);
         }
     }
 }
