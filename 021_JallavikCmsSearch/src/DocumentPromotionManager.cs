@@ -146,6 +146,7 @@ namespace Jallavik.Cms.Search
             catch (Exception ex)
             {
                 Log.WriteError(ex);
+                throw;
             }
             finally
             {
