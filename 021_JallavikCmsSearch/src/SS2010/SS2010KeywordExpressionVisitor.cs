@@ -259,7 +259,7 @@ namespace Jallavik.Cms.Search.SS2010
         /// <param name="expression">Expression tree element representing the value</param>
         public override void Visit(DecimalValueExpression expression)
         {
-            sb.Append(expression.Value.ToString());
+            sb.Append(expression.Value.ToString(System.Globalization.CultureInfo.InvariantCulture));
         }
 
         /// <summary>
