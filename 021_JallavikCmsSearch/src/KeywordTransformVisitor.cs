@@ -73,11 +73,12 @@ namespace Jallavik.Cms.Search
             expression.Right.Accept(this);
             var right = Tree;
 
-            // The mirror of the AND case: only when AND is not implicit do two keyword leaves
-            // under OR collapse into one OR keyword phrase.
-            if (!ImplicitAnd && left is KeywordExpression && right is KeywordExpression)
+            // The mirror of the AND case: only when AND is not implicit do two keyword leaves on
+            // the same property under OR collapse into one OR keyword phrase.
+            if (!ImplicitAnd && left is KeywordExpression && right is KeywordExpression
+                && Equals((left as KeywordExpression).Property, (right as KeywordExpression).Property))
             {
-                Tree = new KeywordExpression((left as KeywordExpression).Phrase.Value + " " + (right as KeywordExpression).Phrase.Value, KeywordMode.Or);
+                Tree = new KeywordExpression((left as KeywordExpression).Property, (left as KeywordExpression).Phrase.Value + " " + (right as KeywordExpression).Phrase.Value, KeywordMode.Or);
             }
             else
             {
