@@ -304,7 +304,7 @@ namespace Jallavik.Cms.Search.SS2010
             // InvalidCastException here.
             ValueExpression<string> phrase = (ValueExpression<string>)this.Tree;
 
-            Expression keywordExpression = new KeywordExpression(keywordProperty, phrase.Value, KeywordMode.Normal);
+            Expression keywordExpression = new KeywordExpression(keywordProperty, phrase.Value, expression.Mode);
 
             if (this.applySynonyms)
             {
