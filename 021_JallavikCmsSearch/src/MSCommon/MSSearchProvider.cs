@@ -82,6 +82,7 @@ namespace Jallavik.Cms.Search.MSCommon
                 }
                 catch (Exception exception)
                 {
+                    queryClient.Abort();
                     throw new SearchException(exception);
                 }
             }
@@ -135,6 +136,7 @@ namespace Jallavik.Cms.Search.MSCommon
                 }
                 catch (Exception exception)
                 {
+                    queryClient.Abort();
                     throw new SearchException(exception) { Details = null };
                 }
             }
