@@ -45,6 +45,7 @@ namespace Jallavik.Cms.Search.Tests
         [InlineData(true, "\"annual report\" OR budget -draft", "(\"annual report\" OR (budget AND  -draft ) )")]
         [InlineData(false, "annual report", "annual report")]
         [InlineData(true, "title:report", "\"title\":\"report\"")]
+        [InlineData(true, "report~", "report ~")]
         public void QueryTextIsParsedIntoWordsPhrasesOperatorsAndProperties(bool implicitAnd, string text, string expected)
         {
             var builder = new SS2010KeywordQueryRequestBuilder(new TestSearchSettings()) { ImplicitAnd = implicitAnd };
