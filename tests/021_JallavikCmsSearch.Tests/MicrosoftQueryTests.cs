@@ -46,6 +46,7 @@ namespace Jallavik.Cms.Search.Tests
         [InlineData(false, "annual report", "annual report")]
         [InlineData(true, "title:report", "\"title\":\"report\"")]
         [InlineData(true, "report~", "report ~")]
+        [InlineData(true, "rating<0.5", "\"rating\"<0.5")]
         public void QueryTextIsParsedIntoWordsPhrasesOperatorsAndProperties(bool implicitAnd, string text, string expected)
         {
             var builder = new SS2010KeywordQueryRequestBuilder(new TestSearchSettings()) { ImplicitAnd = implicitAnd };
