@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using Jallavik.Cms.Search.Expressions;
+using Jallavik.Cms.Search.FS2010;
 using Jallavik.Cms.Search.SS2010;
 using Xunit;
 
@@ -52,6 +53,14 @@ namespace Jallavik.Cms.Search.Tests
             var builder = new SS2010KeywordQueryRequestBuilder(new TestSearchSettings()) { ImplicitAnd = implicitAnd };
             builder.AddQueryText(text);
             Assert.Equal(expected, builder.Build(1033).QueryText);
+        }
+
+        [Fact]
+        public void AScopeWithoutQueryTextIsTheWholeFqlQuery()
+        {
+            var builder = new FS2010FqlQueryRequestBuilder(new TestSearchSettings());
+            builder.AddScope(new List<ScopeExpression> { ScopeExpression.Default });
+            Assert.Equal("contentsource:\"cms\"", builder.Build(1033).QueryText);
         }
 
         [Fact]
