@@ -153,6 +153,21 @@ namespace Jallavik.Cms.Settings.UrlAliasing.Strategies.Tests
         }
 
         [Fact]
+        public void SwitchingAliasingOffAndOnAgainSetsTheRulesOfTheEnabledTypesOffAndOn()
+        {
+            AliasRecorder.Reset(On(folder: true, taxonomy: true));
+            AliasRecorder.Rules.Add(new AliasRuleData { Id = 8, Type = EkEnumeration.AliasRuleType.Folder, IsEnabled = true });
+            var strategy = new AliasSettingsStrategy();
+
+            strategy.OnBeforeUpdateSetting(AliasSettingName.IsAliasingEnabled, "0", 0, new CmsEventArgs());
+            strategy.OnAfterUpdateSetting(AliasSettingName.IsAliasingEnabled, "1", 0, new CmsEventArgs());
+
+            AssertCalls(Call("Update", 8L, false), Call("Update", 8L, true));
+            // A rule has one type, so it is matched by any enabled type.
+            Assert.All(AliasRecorder.Queries, q => Assert.Equal(LogicalOperation.Or, Assert.Single(q.FilterGroups).Condition));
+        }
+
+        [Fact]
         public void AChangedProfileTemplateRebuildsTheUserRules()
         {
             AliasRecorder.Reset(On(user: true));
