@@ -57,11 +57,12 @@ namespace Jallavik.Cms.Sync.Presenters.Tests
             public List<ScopeConfiguration> ScopeConfigs { get; set; }
             public List<SyncHistoryData> List;
             public SyncHistoryData Log;
+            public long? Resolved;
             public void DisplayError(string message) { Errors.Add(message); }
             public void Bind() { Bound++; }
             public void DisplayList(List<SyncHistoryData> logs) { List = logs; }
             public void DisplayLog(SyncHistoryData log) { Log = log; }
-            public void DisplayResolved(long resultCount) { }
+            public void DisplayResolved(long resultCount) { Resolved = resultCount; }
         }
 
         private static readonly FieldInfo Provider = typeof(DataProviderFactory).GetField("_provider", BindingFlags.NonPublic | BindingFlags.Static);
@@ -167,6 +168,14 @@ namespace Jallavik.Cms.Sync.Presenters.Tests
 
             presenter.ShowLog(6);
             Assert.Null(_view.Log);
+        }
+
+        [Fact]
+        public void Resolving_the_conflicts_of_a_profile_that_is_gone_resolves_none()
+        {
+            new SyncHistoryPresenter(_view).ResolveConflictData(12);
+
+            Assert.Equal(0L, _view.Resolved);
         }
 
         [Fact]
