@@ -263,9 +263,9 @@ namespace Jallavik.Sync.Communication
                 DebugWriter.WriteLine("contentdp", $"topMostFolder={topMostFolder}");
 
                 // Joining the root and a prefix that starts with "\" can give "\\". Collapsing
-                // that also collapses a leading UNC "\\".
-                string optimizedLocalPath = (localPath + topMostFolder).Replace(@"\\", @"\");
-                string optimizedRemotePath = (remotePath + topMostFolder).Replace(@"\\", @"\");
+                // that keeps a leading UNC "\\".
+                string optimizedLocalPath = CollapseSeparators(localPath + topMostFolder);
+                string optimizedRemotePath = CollapseSeparators(remotePath + topMostFolder);
                 DebugWriter.WriteLine("contentdp", $"optimizedLocalPath={optimizedLocalPath}, optimizedRemotePath={optimizedRemotePath}");
 
                 // The existence checks step the narrowed paths up to parent folders until they
@@ -358,11 +358,20 @@ namespace Jallavik.Sync.Communication
             string toBeRemoved = Path.GetFileName(optimizedLocalPath);
             // Replace removes every occurrence of the segment name, not only the last one.
             // Example: "C:\a\x\a" becomes "C:\x\" after the "\\" collapse.
-            optimizedLocalPath = optimizedLocalPath.Replace(toBeRemoved, string.Empty).Replace(@"\\", @"\");
+            optimizedLocalPath = CollapseSeparators(optimizedLocalPath.Replace(toBeRemoved, string.Empty));
             toBeRemoved = Path.GetFileName(optimizedRemotePath);
-            optimizedRemotePath = optimizedRemotePath.Replace(toBeRemoved, string.Empty).Replace(@"\\", @"\");
+            optimizedRemotePath = CollapseSeparators(optimizedRemotePath.Replace(toBeRemoved, string.Empty));
 
             DebugWriter.WriteLine("contentdp", $"optimizedLocalPath={optimizedLocalPath}, optimizedRemotePath={optimizedRemotePath}");
+        }
+
+        private static string CollapseSeparators(string path)
+        {
+            if (path.StartsWith(@"\\"))
+            {
+                return @"\\" + path.Substring(2).Replace(@"\\", @"\");
+            }
+            return path.Replace(@"\\", @"\");
         }
 
         private static bool FolderExistsRemotely(CheckFolderExistenceResponse response)
