@@ -12,5 +12,20 @@ namespace Jallavik.FileSync.Common.Tests
 
             Assert.Equal("0 folders, 0 files", profile.GetFilesBeingSent());
         }
+
+        public class Named
+        {
+            public string[] Names { get; set; }
+        }
+
+        [Fact]
+        public void MergingArraysAppendsTheSourceItems()
+        {
+            var target = new Named { Names = new[] { "a" } };
+
+            ObjectMerger.MergeState(new Named { Names = new[] { "b" } }, target, false);
+
+            Assert.Equal(new[] { "a", "b" }, target.Names);
+        }
     }
 }
