@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.IO;
 using System.Threading;
 using Xunit;
 
@@ -43,6 +44,46 @@ namespace Jallavik.FileSync.Common.Tests
             var state = new SiteCounts { Counts = new Dictionary<string, int> { { "a", 1 } } };
 
             Assert.Equal("Counts=[key[a]=1,]", StateExtractor.GetPropertyValues(state));
+        }
+
+        [Fact]
+        public void AQueueProfileWithoutQueueDataSummarisesAsEmpty()
+        {
+            var profile = new LoadBalancingProfile((List<LoadBalanceQueuedFile>)null);
+
+            Assert.Equal("0 folders, 0 files", profile.GetFilesBeingSent());
+        }
+
+        public class Named
+        {
+            public string[] Names { get; set; }
+        }
+
+        [Fact]
+        public void MergingArraysAppendsTheSourceItems()
+        {
+            var target = new Named { Names = new[] { "a" } };
+
+            ObjectMerger.MergeState(new Named { Names = new[] { "b" } }, target, false);
+
+            Assert.Equal(new[] { "a", "b" }, target.Names);
+        }
+
+        [Fact]
+        public void ReadingALogWithoutFiltersGivesEveryLineUnchanged()
+        {
+            string file = Path.GetTempFileName();
+            try
+            {
+                var lines = new[] { "2024-05-01 10:00|error|failed", "   at Sync.Run()", "2024-05-01 10:01|info|done" };
+                File.WriteAllLines(file, lines);
+
+                Assert.Equal(lines, FileReader.GetFileContents(file));
+            }
+            finally
+            {
+                File.Delete(file);
+            }
         }
     }
 }
