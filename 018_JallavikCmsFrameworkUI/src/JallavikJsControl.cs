@@ -128,10 +128,11 @@ namespace Jallavik.Cms.Framework.UI
             {
                 if (_previous == null)
                 {
-                    // Also starts at its own index, so the first match is this control itself.
-                    for (int i = Parent.Controls.IndexOf(this); i >= 0; i--)
+                    // The search starts before this control's own index and matches any script
+                    // control, including derived ones.
+                    for (int i = Parent.Controls.IndexOf(this) - 1; i >= 0; i--)
                     {
-                        if (Parent.Controls[i].GetType() == (typeof(JallavikJsControl)))
+                        if (Parent.Controls[i] is JallavikJsControl)
                         {
                             _previous = (JallavikJsControl)Parent.Controls[i];
                             break;
