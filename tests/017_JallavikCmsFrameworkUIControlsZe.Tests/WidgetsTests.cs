@@ -287,6 +287,22 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Tests
         }
 
         /// <summary>
+        /// A step put in the place of a step with the same ID is the one found by that ID, and the
+        /// step after it is the next one in the list.
+        /// </summary>
+        [Fact]
+        public void AStepReplacedUnderTheSameIdIsFoundByIt()
+        {
+            var steps = new WizardStepList(new IWizardStep[] { new Step { ID = "first" }, new Step { ID = "last" } });
+            var replacement = new Step { ID = "first" };
+
+            steps[0] = replacement;
+
+            Assert.Same(replacement, steps["first"]);
+            Assert.Equal("last", steps.GetFollowingStep("first", true).ID);
+        }
+
+        /// <summary>
         /// The pager hands the page it is set to, with its own results per page, to the pageable
         /// control that listens.
         /// </summary>
