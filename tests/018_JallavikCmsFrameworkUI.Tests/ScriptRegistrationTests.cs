@@ -154,6 +154,19 @@ namespace Jallavik.Cms.Framework.UI.Tests
         }
 
         /// <summary>
+        /// A script block given no code renders as an empty script tag.
+        /// </summary>
+        [Fact]
+        public void AScriptBlockWithNoCodeRendersEmpty()
+        {
+            var output = new StringWriter();
+
+            new JallavikJsControl { IsJsBlock = true }.RenderControl(new HtmlTextWriter(output));
+
+            Assert.Matches("^<script[^>]*></script>$", output.ToString());
+        }
+
+        /// <summary>
         /// jQuery UI registered twice, and jQuery once more by itself, puts each script on the page
         /// once: jQuery and the core scripts it needs first, jQuery UI after them; each file is
         /// recorded in the registration store.
