@@ -115,6 +115,12 @@ namespace Jallavik.Cms.Framework.UI.Tests
             ObjectFactory.GetCacheManager().Get("018");
         }
 
+        /// <summary>The first url() in the given style sheet text, as a sheet at /css/site.css roots it.</summary>
+        public string RootedUrl(string css)
+        {
+            return new UrlRegExEvaluator("/css/site.css").MatchEvaluator(Regex.Match(css, "url\\(.*?\\)"));
+        }
+
         public string Registrations()
         {
             try
@@ -164,6 +170,25 @@ namespace Jallavik.Cms.Framework.UI.Tests
             new JallavikJsControl { IsJsBlock = true }.RenderControl(new HtmlTextWriter(output));
 
             Assert.Matches("^<script[^>]*></script>$", output.ToString());
+        }
+
+        /// <summary>
+        /// A style sheet's url() of a quoted file name with a space is rooted at the sheet's folder
+        /// and keeps the name.
+        /// </summary>
+        [Fact]
+        public void AStyleSheetUrlKeepsASpaceInItsFileName()
+        {
+            string root = Path.Combine(Path.GetTempPath(), "018-site-" + Guid.NewGuid().ToString("N"));
+            Directory.CreateDirectory(root);
+            try
+            {
+                Assert.Equal("url('/css/img/my photo.png')", Site.Start(root).RootedUrl("body { background: url('img/my photo.png'); }"));
+            }
+            finally
+            {
+                Directory.Delete(root, true);
+            }
         }
 
         /// <summary>
