@@ -88,6 +88,8 @@ namespace Jallavik.Cms.WebSearch.SearchProviders
 
                     if (searchReqData.EnablePaging == true)
                     {
+                        // The private result count and rows are cached per search text and user.
+                        string privateCacheKey = searchReqData.SearchText + "|" + searchReqData.UserId.ToString();
                         //if this is a new query and the result number has not been set, do a seperate count query
                         //in order to produce the full number of results
                         if (resultCount == 0)
@@ -108,8 +110,8 @@ namespace Jallavik.Cms.WebSearch.SearchProviders
 
                             //If the number of private results is not already stored in the cache, do a search to get the
                             //number, and then add it to the cache
-                            if (context.Cache[searchReqData.SearchText + "|" + searchReqData.UserId.ToString()] == null ||
-                                ((int)context.Cache[searchReqData.SearchText + "|" + searchReqData.UserId.ToString()]) == 0)
+                            if (context.Cache[privateCacheKey] == null ||
+                                ((int)context.Cache[privateCacheKey]) == 0)
                             {
 
                                 DataTable dCount = new DataTable("Count");
@@ -136,19 +138,19 @@ namespace Jallavik.Cms.WebSearch.SearchProviders
                                 query.PrivateSearch = false;
 
 
-                                context.Cache.Add((searchReqData.SearchText + "|" + searchReqData.UserId.ToString()), privateResults, null,
+                                context.Cache.Add(privateCacheKey, privateResults, null,
                                     System.DateTime.UtcNow.AddSeconds(180), System.Web.Caching.Cache.NoSlidingExpiration, CacheItemPriority.Normal, null);
 
-                                if (context.Cache[searchReqData.SearchText + "|" + searchReqData.UserId.ToString() + "table"] != null)
+                                if (context.Cache[privateCacheKey + "table"] != null)
                                 {
-                                    context.Cache.Remove(searchReqData.SearchText + "|" + searchReqData.UserId.ToString() + "table");
+                                    context.Cache.Remove(privateCacheKey + "table");
                                 }
                             }
                         }
  
                         if (searchReqData.UserId > 0)
                         {
-                            privateResults = (int)context.Cache[(searchReqData.SearchText + "|" + searchReqData.UserId.ToString())];
+                            privateResults = (int)context.Cache[privateCacheKey];
 
                             if (((searchReqData.CurrentPage - 1) * m_pageSize) < resultCount - privateResults)
                             {
@@ -162,7 +164,7 @@ namespace Jallavik.Cms.WebSearch.SearchProviders
                             if (d[0].Rows.Count < m_pageSize && d[0].Rows.Count > 0)
                             {
                                 int fillPageSize = (int)(m_pageSize - d[0].Rows.Count);
-                                DataTable dPrivatePermitted = (DataTable)context.Cache[searchReqData.SearchText + "|" + searchReqData.UserId.ToString() + "table"];
+                                DataTable dPrivatePermitted = (DataTable)context.Cache[privateCacheKey + "table"];
                                 if (dPrivatePermitted == null)
                                 {
                                     DataTable[] dp = new DataTable[1];
@@ -175,7 +177,7 @@ namespace Jallavik.Cms.WebSearch.SearchProviders
                                     Privatedata.SelectCommand.CommandText = SQL;
                                     Privatedata.Fill(0, privateResults, dp);
                                     dPrivatePermitted = GetPermittedRows(dp[0], searchReqData.UserId);
-                                    context.Cache.Add((searchReqData.SearchText + "|" + searchReqData.UserId.ToString() + "table"), dPrivatePermitted,
+                                    context.Cache.Add((privateCacheKey + "table"), dPrivatePermitted,
                                              null, System.DateTime.UtcNow.AddSeconds(180), System.Web.Caching.Cache.NoSlidingExpiration, CacheItemPriority.Normal, null);
                                 }
 
@@ -192,7 +194,7 @@ namespace Jallavik.Cms.WebSearch.SearchProviders
                                 int resultsFromPublic = resultCount - privateResults;
                                 int skipRows = ((searchReqData.CurrentPage - 1) * m_pageSize) - resultsFromPublic;
 
-                                DataTable PrivatePermitted = (DataTable)context.Cache[searchReqData.SearchText + "|" + searchReqData.UserId.ToString() + "table"];
+                                DataTable PrivatePermitted = (DataTable)context.Cache[privateCacheKey + "table"];
                                 if (PrivatePermitted == null)
                                 {
                                     DataTable[] dp = new DataTable[1];
@@ -205,7 +207,7 @@ namespace Jallavik.Cms.WebSearch.SearchProviders
                                     Privatedata.SelectCommand.CommandText = SQL;
                                     Privatedata.Fill(0, privateResults, dp);
                                     PrivatePermitted = GetPermittedRows(dp[0], searchReqData.UserId);
-                                    context.Cache.Add((searchReqData.SearchText + "|" + searchReqData.UserId.ToString() + "table"), PrivatePermitted,
+                                    context.Cache.Add((privateCacheKey + "table"), PrivatePermitted,
                                              null, System.DateTime.UtcNow.AddSeconds(180), System.Web.Caching.Cache.NoSlidingExpiration, CacheItemPriority.Normal, null);
                                 }
 
