@@ -840,12 +840,7 @@ namespace Jallavik.Cms.Sync.Presenters
 
 					try
 					{                        
-					    try
-					    {
-						    newRelationship = Relationship.CreateRelationship(localSite, siteConfig, remoteDomain, multiSiteFolderId, direction, ProfileType.CloudBound);
-					    }
-					    catch
-					    { throw; }
+					    newRelationship = Relationship.CreateRelationship(localSite, siteConfig, remoteDomain, multiSiteFolderId, direction, ProfileType.CloudBound);
 
                         // Add a default one-way push profile
                         Profile uploadProfile = newRelationship.AddProfile(true);
@@ -965,12 +960,7 @@ namespace Jallavik.Cms.Sync.Presenters
 
 					try
 					{
-                        try
-					    {
-						    newRelationship = Relationship.CreateRelationship(localSite, siteConfig, remoteDomain, multiSiteFolderId, direction, ProfileType.AmazonBound);
-					    }
-						catch
-						{ throw; }
+                        newRelationship = Relationship.CreateRelationship(localSite, siteConfig, remoteDomain, multiSiteFolderId, direction, ProfileType.AmazonBound);
 
 						if (newRelationship != null)
 						{
