@@ -22,5 +22,17 @@ namespace Jallavik.FileSync.Common
             returnString = profile != null ? returnString.ToLower().Replace(profile.AssetLibraryPath.ToLower(), profile.RemoteAssetLibraryPath.ToLower()) : returnString;
             return returnString;
         }
+
+        /// <summary>
+        /// Collapses doubled backslashes into one, keeping the two that open a network share path.
+        /// </summary>
+        public static string CollapseSeparators(string path)
+        {
+            if (path.StartsWith(@"\\"))
+            {
+                return @"\\" + path.Substring(2).Replace(@"\\", @"\");
+            }
+            return path.Replace(@"\\", @"\");
+        }
     }
 }

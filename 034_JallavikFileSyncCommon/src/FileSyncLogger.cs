@@ -28,14 +28,7 @@ namespace Jallavik.FileSync.Common
             if (!string.IsNullOrEmpty(instance.CurrentFilePath))
             {
                 instance.CurrentFilePath = instance.CurrentFilePath.Replace("/", @"\");
-                if (instance.CurrentFilePath.StartsWith(@"\\"))
-                {
-                    instance.CurrentFilePath = @"\\" + instance.CurrentFilePath.Substring(2).Replace("\\\\", "\\");
-                }
-                else
-                {
-                    instance.CurrentFilePath = instance.CurrentFilePath.Replace("\\\\", "\\");
-                }
+                instance.CurrentFilePath = FilePathAdjuster.CollapseSeparators(instance.CurrentFilePath);
             }
 
             if (!string.IsNullOrEmpty(instance.NewFilePath))

@@ -215,11 +215,7 @@ namespace Jallavik.Sync.Communication
             {
                 for (int j = 0; j < uniqueRootFolderPaths.Count; j++)
                 {
-                    string newIncludedFolder = (uniqueRootFolderPaths[j] + "\\" + includedFolders[i]).ToLower();
-                    // A leading network share prefix (two backslashes) is kept; other doubled separators collapse.
-                    newIncludedFolder = newIncludedFolder.StartsWith("\\\\")
-                        ? "\\\\" + newIncludedFolder.Substring(2).Replace("\\\\", "\\")
-                        : newIncludedFolder.Replace("\\\\", "\\");
+                    string newIncludedFolder = FilePathAdjuster.CollapseSeparators((uniqueRootFolderPaths[j] + "\\" + includedFolders[i]).ToLower());
                     // An entry already present in the input list is skipped, so an input that was
                     // already a full lower-case path is not repeated in the result.
                     if (!newIncludedFolders.Contains(newIncludedFolder) && !includedFolders.Contains(newIncludedFolder))

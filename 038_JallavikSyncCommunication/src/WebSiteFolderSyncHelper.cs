@@ -264,8 +264,8 @@ namespace Jallavik.Sync.Communication
 
                 // Joining the root and a prefix that starts with "\" can give "\\". Collapsing
                 // that keeps a leading UNC "\\".
-                string optimizedLocalPath = CollapseSeparators(localPath + topMostFolder);
-                string optimizedRemotePath = CollapseSeparators(remotePath + topMostFolder);
+                string optimizedLocalPath = FilePathAdjuster.CollapseSeparators(localPath + topMostFolder);
+                string optimizedRemotePath = FilePathAdjuster.CollapseSeparators(remotePath + topMostFolder);
                 DebugWriter.WriteLine("contentdp", $"optimizedLocalPath={optimizedLocalPath}, optimizedRemotePath={optimizedRemotePath}");
 
                 // The existence checks step the narrowed paths up to parent folders until they
@@ -358,20 +358,11 @@ namespace Jallavik.Sync.Communication
             string toBeRemoved = Path.GetFileName(optimizedLocalPath);
             // Replace removes every occurrence of the segment name, not only the last one.
             // Example: "C:\a\x\a" becomes "C:\x\" after the "\\" collapse.
-            optimizedLocalPath = CollapseSeparators(optimizedLocalPath.Replace(toBeRemoved, string.Empty));
+            optimizedLocalPath = FilePathAdjuster.CollapseSeparators(optimizedLocalPath.Replace(toBeRemoved, string.Empty));
             toBeRemoved = Path.GetFileName(optimizedRemotePath);
-            optimizedRemotePath = CollapseSeparators(optimizedRemotePath.Replace(toBeRemoved, string.Empty));
+            optimizedRemotePath = FilePathAdjuster.CollapseSeparators(optimizedRemotePath.Replace(toBeRemoved, string.Empty));
 
             DebugWriter.WriteLine("contentdp", $"optimizedLocalPath={optimizedLocalPath}, optimizedRemotePath={optimizedRemotePath}");
-        }
-
-        private static string CollapseSeparators(string path)
-        {
-            if (path.StartsWith(@"\\"))
-            {
-                return @"\\" + path.Substring(2).Replace(@"\\", @"\");
-            }
-            return path.Replace(@"\\", @"\");
         }
 
         private static bool FolderExistsRemotely(CheckFolderExistenceResponse response)

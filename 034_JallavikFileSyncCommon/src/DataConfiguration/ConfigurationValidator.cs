@@ -113,7 +113,7 @@ namespace Jallavik.FileSync.Common.DataConfiguration
                             webConfigPath.AssetLocation = webConfigPath.SitePhysicalPath + @"\assets";
                             // Collapses the doubled separator produced when SitePhysicalPath
                             // already ends in a backslash, e.g. "C:\site\" + "\assets".
-                            webConfigPath.AssetLocation = CollapseSeparators(webConfigPath.AssetLocation);
+                            webConfigPath.AssetLocation = FilePathAdjuster.CollapseSeparators(webConfigPath.AssetLocation);
 
                             // assetLocationSection is dereferenced here without the null check
                             // used above; a missing DocumentManagerData section ends in the outer
@@ -127,7 +127,7 @@ namespace Jallavik.FileSync.Common.DataConfiguration
                             }
 
                             webConfigPath.PrivateAssetLocation = webConfigPath.SitePhysicalPath + @"\privateassets";
-                            webConfigPath.PrivateAssetLocation = CollapseSeparators(webConfigPath.PrivateAssetLocation);
+                            webConfigPath.PrivateAssetLocation = FilePathAdjuster.CollapseSeparators(webConfigPath.PrivateAssetLocation);
 
                             if (!Directory.Exists(webConfigPath.PrivateAssetLocation))
                             {
@@ -135,7 +135,7 @@ namespace Jallavik.FileSync.Common.DataConfiguration
                             }
 
                             webConfigPath.UploadedFilesLocation = webConfigPath.SitePhysicalPath + @"\uploadedFiles";
-                            webConfigPath.UploadedFilesLocation = CollapseSeparators(webConfigPath.UploadedFilesLocation);
+                            webConfigPath.UploadedFilesLocation = FilePathAdjuster.CollapseSeparators(webConfigPath.UploadedFilesLocation);
 
                             if (!Directory.Exists(webConfigPath.UploadedFilesLocation))
                             {
@@ -145,10 +145,10 @@ namespace Jallavik.FileSync.Common.DataConfiguration
                             // The workarea folder is never looked up from the CMS, so it is always
                             // derived from the site path.
                             webConfigPath.WorkareaPath = webConfigPath.SitePhysicalPath + @"\workarea";
-                            webConfigPath.WorkareaPath = CollapseSeparators(webConfigPath.WorkareaPath);
+                            webConfigPath.WorkareaPath = FilePathAdjuster.CollapseSeparators(webConfigPath.WorkareaPath);
 
                             webConfigPath.UploadedImagesPath = webConfigPath.SitePhysicalPath + @"\uploadedImages";
-                            webConfigPath.UploadedImagesPath = CollapseSeparators(webConfigPath.UploadedImagesPath);
+                            webConfigPath.UploadedImagesPath = FilePathAdjuster.CollapseSeparators(webConfigPath.UploadedImagesPath);
 
                             if (!Directory.Exists(webConfigPath.UploadedImagesPath))
                             {
@@ -338,15 +338,6 @@ namespace Jallavik.FileSync.Common.DataConfiguration
             {
                 return "(unreadable connection string)";
             }
-        }
-
-        private static string CollapseSeparators(string path)
-        {
-            if (path.StartsWith(@"\\"))
-            {
-                return @"\\" + path.Substring(2).Replace(@"\\", @"\");
-            }
-            return path.Replace(@"\\", @"\");
         }
     }
 }
