@@ -56,14 +56,12 @@ namespace Jallavik.FileSync.Common
             {
                 fileInfoForWeb.Add(new FileHashCode { FullFileName = remoteFileAndLocalPath.Key });
             }
-            ActionResult<FileHashCode> remoteFileHashCodeResult = null;
             DebugWriter.WriteLine("filesync", string.Format("{0} hash codes need to be retrieved.", fileInfoForWeb.Count));
             // The same rule applies here: fewer than 250 entries go in a single call, and larger
             // lists are split into chunks of 250.
             if (fileInfoForWeb.Count < 250)
             {
-                remoteFileHashCodeResult = remoteHashCodeRetrieverFunction(fileInfoForWeb);
-                AddHashCodesByRemotePath(hashCodeByRemotePath, fileInfoForWeb, remoteFileHashCodeResult);
+                AddHashCodesByRemotePath(hashCodeByRemotePath, fileInfoForWeb, remoteHashCodeRetrieverFunction(fileInfoForWeb));
             }
             else
             {
@@ -74,31 +72,15 @@ namespace Jallavik.FileSync.Common
                 ForLoopParallelizer.ExecuteInParallel(partitionedList, (List<FileHashCode> items) =>
                                                                               {
                                                                                   var subResult = remoteHashCodeRetrieverFunction(items);
-                                                                                  if (subResult != null && subResult.Success.HasValue && subResult.Success.Value && subResult.Results != null && subResult.Results.Count > 0)
+                                                                                  // The lock serialises writes to the shared lookup.
+                                                                                  lock (remoteFileHashCodeResultSyncLock)
                                                                                   {
-                                                                                      // The lock serialises both the accumulator swap and
-                                                                                      // AddRange on the shared list.
-                                                                                      lock (remoteFileHashCodeResultSyncLock)
-                                                                                      {
-                                                                                          AddHashCodesByRemotePath(hashCodeByRemotePath, items, subResult);
-                                                                                          if (remoteFileHashCodeResult == null)
-                                                                                          {
-                                                                                              remoteFileHashCodeResult = subResult;
-                                                                                          }
-                                                                                          else
-                                                                                          {
-                                                                                              if (remoteFileHashCodeResult.Results == null)
-                                                                                              {
-                                                                                                  remoteFileHashCodeResult.Results = new List<FileHashCode>();
-                                                                                              }
-                                                                                              remoteFileHashCodeResult.Results.AddRange(subResult.Results);
-                                                                                          }
-                                                                                      }
+                                                                                      AddHashCodesByRemotePath(hashCodeByRemotePath, items, subResult);
                                                                                   }
                                                                               });
             }
 
-            if (remoteFileHashCodeResult != null && remoteFileHashCodeResult.Success.HasValue && remoteFileHashCodeResult.Success.Value && remoteFileHashCodeResult.Results != null && remoteFileHashCodeResult.Results.Count > 0)
+            if (hashCodeByRemotePath.Count > 0)
             {
                 // now save temp file landmarks
                 string tempFilePath = null;
@@ -169,41 +151,22 @@ namespace Jallavik.FileSync.Common
             {
                 fileInfoForWeb.Add(new FileHashCode { FullFileName = remoteFileAndLocalPath.Key });
             }
-            ActionResult<FileHashCode> remoteFileHashCodeResult = null;
             DebugWriter.WriteLine("filesync", string.Format("{0} hash codes need to be retrieved.", fileInfoForWeb.Count));
             if (fileInfoForWeb.Count < 250)
             {
-                remoteFileHashCodeResult = remoteHashCodeRetrieverFunction(fileInfoForWeb);
-                AddHashCodesByRemotePath(hashCodeByRemotePath, fileInfoForWeb, remoteFileHashCodeResult);
+                AddHashCodesByRemotePath(hashCodeByRemotePath, fileInfoForWeb, remoteHashCodeRetrieverFunction(fileInfoForWeb));
             }
             else
             {
                 var partitionedList = DataPartitioner.PartitionBy(250, fileInfoForWeb);
-                ActionResult<FileHashCode> subResult = null;
                 foreach (var items in partitionedList)
                 {
                     // A failed chunk records no results, and its files are skipped below.
-                    subResult = remoteHashCodeRetrieverFunction(items);
-                    AddHashCodesByRemotePath(hashCodeByRemotePath, items, subResult);
-                    if (subResult != null && subResult.Success.HasValue && subResult.Success.Value && subResult.Results != null && subResult.Results.Count > 0)
-                    {
-                        if (remoteFileHashCodeResult == null)
-                        {
-                            remoteFileHashCodeResult = subResult;
-                        }
-                        else
-                        {
-                            if (remoteFileHashCodeResult.Results == null)
-                            {
-                                remoteFileHashCodeResult.Results = new List<FileHashCode>();
-                            }
-                            remoteFileHashCodeResult.Results.AddRange(subResult.Results);
-                        }
-                    }
+                    AddHashCodesByRemotePath(hashCodeByRemotePath, items, remoteHashCodeRetrieverFunction(items));
                 }
             }
 
-            if (remoteFileHashCodeResult != null && remoteFileHashCodeResult.Success.HasValue && remoteFileHashCodeResult.Success.Value && remoteFileHashCodeResult.Results != null && remoteFileHashCodeResult.Results.Count > 0)
+            if (hashCodeByRemotePath.Count > 0)
             {
                 // now save temp file landmarks
                 string tempFilePath = null;
