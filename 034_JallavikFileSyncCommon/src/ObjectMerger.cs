@@ -65,19 +65,7 @@ namespace Jallavik.FileSync.Common
                                 else
                                 {
                                     // handle the Sync state setup
-                                    if (existingValue is System.Array)
-                                    {
-                                        var merged = System.Array.CreateInstance(existingValue.GetType().GetElementType(), existingValue.Count + objectOfList.Count);
-                                        existingValue.CopyTo(merged, 0);
-                                        objectOfList.CopyTo(merged, existingValue.Count);
-                                        toPropertyInfo.SetValue(toObject, merged, null);
-                                    }
-                                    else
-                                    for (int x = 0, count = objectOfList.Count; x < count; x++)
-                                    {
-                                        existingValue.Add(objectOfList[x]);
-                                    }
-
+                                    AppendList(toObject, toPropertyInfo, existingValue, objectOfList);
                                 }
                             }
                             else
@@ -133,19 +121,7 @@ namespace Jallavik.FileSync.Common
                             else
                             {
                                 // handle the Sync state setup
-                                if (existingValue is System.Array)
-                                {
-                                    var merged = System.Array.CreateInstance(existingValue.GetType().GetElementType(), existingValue.Count + objectOfList.Count);
-                                    existingValue.CopyTo(merged, 0);
-                                    objectOfList.CopyTo(merged, existingValue.Count);
-                                    properties[i].SetValue(toObject, merged, null);
-                                }
-                                else
-                                for (int x = 0, count = objectOfList.Count; x < count; x++)
-                                {
-                                    existingValue.Add(objectOfList[x]);
-                                }
-
+                                AppendList(toObject, properties[i], existingValue, objectOfList);
                             }
                         }
                         else
@@ -155,6 +131,27 @@ namespace Jallavik.FileSync.Common
                     }
 
                 }
+            }
+        }
+
+        /// <summary>
+        /// Appends the source items to the target list. An array cannot grow, so the property gets
+        /// a merged copy instead. The source count is read once, so a list merged into itself is
+        /// doubled once.
+        /// </summary>
+        private static void AppendList(object toObject, PropertyInfo property, System.Collections.IList existingValue, System.Collections.IList objectOfList)
+        {
+            if (existingValue is System.Array)
+            {
+                var merged = System.Array.CreateInstance(existingValue.GetType().GetElementType(), existingValue.Count + objectOfList.Count);
+                existingValue.CopyTo(merged, 0);
+                objectOfList.CopyTo(merged, existingValue.Count);
+                property.SetValue(toObject, merged, null);
+                return;
+            }
+            for (int x = 0, count = objectOfList.Count; x < count; x++)
+            {
+                existingValue.Add(objectOfList[x]);
             }
         }
     }
