@@ -117,9 +117,9 @@ namespace Jallavik.Telerik.WebControls.RadEditorUtils
 			for (int i = 0; i < fileNames.Length; i++)
 			{
 				string jsPath = getMappedFileName(fileNames[i]);
-                // The cache key holds the file name but not the language or path, so the first
-                // language loaded for a file name is reused for every other language.
-                Dictionary<string, string> storedValues = Jallavik.Cms.Context.Cache.Get("urn:Jallavik.LocalizationEditor:" + fileNames[i]) as Dictionary<string, string>;
+                // The cache key holds the mapped file path, so each language and path is cached
+                // separately.
+                Dictionary<string, string> storedValues = Jallavik.Cms.Context.Cache.Get("urn:Jallavik.LocalizationEditor:" + jsPath) as Dictionary<string, string>;
 				if (null == storedValues)
 				{
 					XmlDocument xmlLocalization = CreateLocalizationFromFile(jsPath);
@@ -127,7 +127,7 @@ namespace Jallavik.Telerik.WebControls.RadEditorUtils
 					// A file that is missing or fails to parse is not cached, so it is read again
 					// on each request.
 					if (null != storedValues)
-                        Jallavik.Cms.Context.Cache.Put("urn:Jallavik.LocalizationEditor:" + fileNames[i], storedValues);
+                        Jallavik.Cms.Context.Cache.Put("urn:Jallavik.LocalizationEditor:" + jsPath, storedValues);
 				}
 				LoadFromDictionary(storedValues);
 			}
@@ -201,8 +201,8 @@ namespace Jallavik.Telerik.WebControls.RadEditorUtils
 				node = nodeList[i];
 				id = string.Empty;
 				// Child nodes with no attributes, such as comments or text, make Attributes null,
-				// so reading "id" throws here.
-				XmlAttribute attr = node.Attributes["id"];
+				// so they are skipped.
+				XmlAttribute attr = node.Attributes == null ? null : node.Attributes["id"];
 				if (attr != null)
 				{
 					id = attr.Value;
@@ -225,10 +225,18 @@ namespace Jallavik.Telerik.WebControls.RadEditorUtils
 			foreach (KeyValuePair<string, string> value in storedValues)
 			{
 				InnerHashtable[value.Key] = value.Value;
-				// Keys and values are written inside double quotes without escaping, so a double
-				// quote or backslash in a text changes the script.
-				_jsBuilder.AppendFormat(@"loc[""{0}""] = ""{1}"";", value.Key, value.Value);
+				// Keys and values are written inside double quotes, escaped for a script string.
+				_jsBuilder.AppendFormat(@"loc[""{0}""] = ""{1}"";", EscapeScriptString(value.Key), EscapeScriptString(value.Value));
 			}
+		}
+
+		private static string EscapeScriptString(string text)
+		{
+			if (text == null)
+			{
+				return text;
+			}
+			return text.Replace("\\", "\\\\").Replace("\"", "\\\"").Replace("\r", "\\r").Replace("\n", "\\n").Replace("\u2028", "\\u2028").Replace("\u2029", "\\u2029");
 		}
 
 		private string CreateLocalizationName()
