@@ -63,9 +63,13 @@ namespace Jallavik.Storage
         /// <param name="destFileName">Name of the dest file.</param>
         public static void UploadFile(string sourceFileName, string destFileName)
         {
-            // Only an empty file named by sourceFileName is created; destFileName is not used.
-            FileStream fs = File.Create(sourceFileName);
-            fs.Close();
+            // The contents of sourceFileName are copied to destFileName, replacing any existing file.
+            using (FileStream src = File.OpenRead(sourceFileName))
+            using (FileStream fs = File.Create(destFileName))
+            {
+                src.CopyTo(fs);
+                fs.Close();
+            }
         }
 
         public static void Copy(string sourceFileName, string destFileName, bool overwrite)
@@ -231,18 +235,20 @@ namespace Jallavik.Storage
         {
             foreach (string file in inputFiles)
             {
-                Mp3FileReader mp3Reader = new Mp3FileReader(file);
-                // An ID3v2 tag is written only while output is still at position 0, so only the
-                // first file's tag is kept, and only if output started empty.
-                if (output.Position == 0 && mp3Reader.Id3v2Tag != null)
+                using (Mp3FileReader mp3Reader = new Mp3FileReader(file))
                 {
-                    output.Write(mp3Reader.Id3v2Tag.RawData, 0, mp3Reader.Id3v2Tag.RawData.Length);
+                    // An ID3v2 tag is written only while output is still at position 0, so only the
+                    // first file's tag is kept, and only if output started empty.
+                    if (output.Position == 0 && mp3Reader.Id3v2Tag != null)
+                    {
+                        output.Write(mp3Reader.Id3v2Tag.RawData, 0, mp3Reader.Id3v2Tag.RawData.Length);
+                    }
+                    Mp3Frame frame;
+                    // Frames are copied raw without re-encoding, so inputs with different formats are
+                    // joined as they are.
+                    while ((frame = mp3Reader.ReadNextFrame()) != null)
+                        output.Write(frame.RawData, 0, frame.RawData.Length);
                 }
-                Mp3Frame frame;
-                // Frames are copied raw without re-encoding, so inputs with different formats are
-                // joined as they are.
-                while ((frame = mp3Reader.ReadNextFrame()) != null)
-                    output.Write(frame.RawData, 0, frame.RawData.Length);
             }
         }
     }
