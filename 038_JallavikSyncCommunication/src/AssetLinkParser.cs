@@ -693,7 +693,7 @@ namespace Jallavik.Sync.Communication
         /// Sets the link's asset identity, folder, type and URL from the first record.
         /// AssetLinkDetail is only built when the link has none, so an entry set by an earlier pass
         /// is kept and only re-synced. A failed result leaves the link untouched. A successful
-        /// result with no records throws when the first record is read.
+        /// result with no records also leaves the link untouched.
         /// </summary>
         private static void UpdateAssetLinkUrlWithProperRelativePath(
             ContentDependencyLink assetLink,
@@ -704,7 +704,7 @@ namespace Jallavik.Sync.Communication
         {
             DebugWriter.WriteLine(WriterCategories.Content, "Entered", 1);
 
-            if (!result.IsSuccessful())
+            if (!result.IsSuccessful() || result.Records.Count == 0)
             {
                 DebugWriter.WriteLine(WriterCategories.Content, "Cannot proceed further as DB operations failed.", 1);
                 return;
