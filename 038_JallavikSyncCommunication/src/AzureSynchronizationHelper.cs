@@ -56,7 +56,7 @@ namespace Jallavik.Sync.Communication
                 // When the remote site path equals the subscription ID, case-insensitively, it is
                 // replaced with a fixed approot path and the change is written back into
                 // syncParams.
-                if (syncParams.RemoteSitePath.ToLower() == cloudRequest.SubscriptionID.ToLower())
+                if (cloudRequest.SubscriptionID != null && syncParams.RemoteSitePath.ToLower() == cloudRequest.SubscriptionID.ToLower())
                 {
                     syncParams.RemoteSitePath = "e:\\approot";
                 }
