@@ -43,15 +43,21 @@ namespace Jallavik.Sync.Communication
         {
             var fileSyncResult = new FileSyncResult();
 
-            lock (_synchronizeSyncLock)
+            while (true)
             {
-                // The loop holds _synchronizeSyncLock while it sleeps, so every other caller, even
-                // one for different folders, blocks until this wait ends. The check and the later
-                // registration happen under separate lock scopes, so two callers released together
-                // can both pass the check before either registers.
-                while (ServiceSyncStatus.PresentInCurrentlyRunningFileSyncIdentifiers(localFolderPath, remoteFolderPath,
-                    profileActions.SourceServerName, profileActions.RemoteServerName))
+                // _synchronizeSyncLock is held only for the check and the registration, so the
+                // wait below does not block callers for other folders, and two callers cannot
+                // both pass the check before either registers.
+                lock (_synchronizeSyncLock)
                 {
+                    if (!ServiceSyncStatus.PresentInCurrentlyRunningFileSyncIdentifiers(localFolderPath, remoteFolderPath,
+                        profileActions.SourceServerName, profileActions.RemoteServerName))
+                    {
+                        ServiceSyncStatus.AddToCurrentlyRunningFileSyncIdentifiers(localFolderPath, remoteFolderPath, 
+                            profileActions.SourceServerName, profileActions.RemoteServerName);
+                        break;
+                    }
+
                     // When skipping is configured, the caller gets an empty FileSyncResult rather
                     // than an error, so it cannot tell a skipped sync from one that found nothing
                     // to do.
@@ -65,20 +71,15 @@ namespace Jallavik.Sync.Communication
                     // The wait is logged through a NonVerboseWriter created with 5, so the line
                     // repeats each second only as far as that writer lets it through.
                     _fileSyncWaitLogWriter.WriteLine("filesync", "Waiting for another file sync on the same folders to get over.", 2);
-
-                    System.Threading.Thread.Sleep(1000);
                 }
+
+                System.Threading.Thread.Sleep(1000);
             }
-            // Registration is inside the try so the finally always removes the identifier, even
-            // when InternalSynchronize throws. Without that removal, later calls for the same
+            // The finally always removes the identifier registered above, even when
+            // InternalSynchronize throws. Without that removal, later calls for the same
             // folders would wait forever or always skip.
             try
             {
-                lock (_synchronizeSyncLock)
-                {
-                    ServiceSyncStatus.AddToCurrentlyRunningFileSyncIdentifiers(localFolderPath, remoteFolderPath, 
-                        profileActions.SourceServerName, profileActions.RemoteServerName);
-                }
                 fileSyncResult = InternalSynchronize(localFolderPath, remoteFolderPath, profileActions, folderToSync, dependencyLinks);
             }
             finally
@@ -599,13 +600,13 @@ namespace Jallavik.Sync.Communication
                 var rootFolderNames = GetRootFolderNames(dependencyLinks[i].SpecialFolderType, profileActions);
 
                 // When the link's folder type has no roots, the folder from a three-token URL
-                // under the site paths is used instead. Without that folder the method returns at
-                // once, so folders gathered from earlier links are never written as excludes.
+                // under the site paths is used instead. Without that folder the link is skipped and
+                // the remaining links are still processed.
                 if (rootFolderNames == null || rootFolderNames.Count == 0)
                 {
                     if (String.IsNullOrEmpty(rootLevelFolder))
                     {
-                        return;
+                        continue;
                     }
                     rootFolderNames = new List<FileSyncOrchestratorRootFolder>();
                     GenerateRootFolderNames(profileActions, profileActions.SitePath + "\\" + rootLevelFolder,
