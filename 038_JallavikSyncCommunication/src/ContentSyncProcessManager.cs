@@ -421,8 +421,8 @@ namespace Jallavik.Sync.Communication
                     }
 
                     // The clone is taken after PreviewMode is set, so the file sync profile
-                    // carries preview mode. Later changes to envelope.SyncProfile, such as
-                    // Recursive, are not seen by this clone.
+                    // carries preview mode. Later changes to envelope.SyncProfile are not seen
+                    // by this clone.
                     SyncProfileActions profile = envelope.SyncProfile.Clone(
                         envelope.SyncProfile.RequestState) as SyncProfileActions;
 
@@ -455,7 +455,7 @@ namespace Jallavik.Sync.Communication
                                                               profile, FolderToSync.PrivateAssets, null);
                         }
 
-                        envelope.SyncProfile.Recursive = true;
+                        profile.Recursive = true;
                         // The asset library is synced once for all asset items, not once per item.
                         WebSiteFolderSyncHelper.SyncFiles(siteConfigData, remoteSiteConfigData,
                                                               profile, FolderToSync.AssetLibrary, null);
