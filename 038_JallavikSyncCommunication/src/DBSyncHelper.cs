@@ -229,7 +229,7 @@ namespace Jallavik.Sync.Communication
             DebugWriter.WriteLine("dbsync", string.Format("SiteVersion={0}", parameters.SiteVersion));
 
             DebugWriter.WriteLine("dbsync", "----------------------------------------------------------------------------");
-            DebugWriter.WriteLine("dbsync", "The DataSyncRequest state is: " + StateExtractor.GetPropertyValues(dataSyncRequest));
+            DebugWriter.WriteLine("dbsync", string.Format("The DataSyncRequest state is: Direction={0}, ConflictPolicy={1}, SyncScopeProvider={2}, SyncScopes={3}, IsInitialSync={4}, ForceInitialSync={5}", dataSyncRequest.Direction, dataSyncRequest.ConflictPolicy, dataSyncRequest.SyncScopeProvider, string.Join(",", dataSyncRequest.SyncScopes), dataSyncRequest.IsInitialSync, dataSyncRequest.ForceInitialSync));
             DebugWriter.WriteLine("dbsync", "----------------------------------------------------------------------------");
             return dataSyncRequest;
         }
