@@ -130,9 +130,11 @@ namespace Jallavik.Sync.Communication
                     filterData.ReceivingFolderPath = localFolderPath;
                     filterData.SendingServerName = profileActions.RemoteServerName;
                     filterData.ReceivingServerName = profileActions.SourceServerName;
+                    filterData.SenderFilesHashCodeLookUp = null;
+                    filterData.ReceiverFilesHashCodeLookUp = null;
 
-                    // If a hash lookup fails in this second pass, the lookup from the first pass
-                    // is still set on filterData and goes out with the request.
+                    // If a hash lookup fails in this second pass, that side's lookup stays unset
+                    // and the request is still sent.
                     hashCodesResult = this.GetHashCodesForFiles(profileActions.RemoteServerName, remoteFolderPath, filterData.IncludedFileNames);
                     if (hashCodesResult != null && hashCodesResult.ResultSafe())
                     {
