@@ -150,7 +150,7 @@ namespace Jallavik.Sync.Communication
                     ExecuteDBQueryForContentLink(param, connectionStringName, handler, contentBlockLink, parameters);
                 }
 
-                // In both directions the remote result is also written to the clone, which becomes
+                // In both directions the remote result is written only to the clone, which becomes
                 // an extra link, so a content block ends up with one link for the local side and
                 // one for the remote side.
                 GetDependentContentDetailForRemoteContentBlock(remoteContentBlockLink, parameters, contentBlockLink, contentBlockContentId, extraContentBlockLinks, addNewLink: true);
@@ -159,7 +159,7 @@ namespace Jallavik.Sync.Communication
 
         /// <summary>
         /// Gets the content detail from the remote site and writes it into contentBlockLink; when
-        /// addNewLink is set, it also writes it into originalLink and adds that link to
+        /// addNewLink is set, it instead writes it into originalLink and adds that link to
         /// extraContentBlockLinks.
         /// </summary>
         private static void GetDependentContentDetailForRemoteContentBlock(ContentDependencyLink originalLink, BasicSyncProfile parameters, ContentDependencyLink contentBlockLink, long contentId, List<ContentDependencyLink> extraContentBlockLinks, bool addNewLink)
@@ -219,9 +219,11 @@ namespace Jallavik.Sync.Communication
 
                 DebugWriter.WriteLine("contentdp", string.Format("Retrieved entity: {0}", StateExtractor.GetPropertyValues(entity, logLevel: 2)), LogLevels.Detailed);
 
-                UpdateContentLinkWithContentSyncParameters(contentBlockLink, parameters, result);
-
-                if (addNewLink)
+                if (!addNewLink)
+                {
+                    UpdateContentLinkWithContentSyncParameters(contentBlockLink, parameters, result);
+                }
+                else
                 {
                     UpdateContentLinkWithContentSyncParameters(origLink, parameters, result);
 
