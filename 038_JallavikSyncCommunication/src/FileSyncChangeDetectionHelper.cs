@@ -80,7 +80,7 @@ namespace Jallavik.Sync.Communication
                 if (changeDetectionResponse.IncludedFiles != null && changeDetectionResponse.IncludedFiles.Count > 0)
                 {
                     // The filter list is shared across concurrent syncs, so additions happen under
-                    // the filter's own lock. Removal in CleanupAfterSynchronize does not take this
+                    // the filter's own lock. Removal in CleanupAfterSynchronize takes the same
                     // lock.
                     lock (syncParams.ScopeFilter.FileNameIncludesSyncLock)
                     {
@@ -179,22 +179,42 @@ namespace Jallavik.Sync.Communication
 
             if (changeDetectionResponse.ExcludedFolders != null && changeDetectionResponse.ExcludedFolders.Count > 0)
             {
-                for (int cntr = 0; cntr < changeDetectionResponse.ExcludedFolders.Count; cntr++)
+                // The entries are taken as they were added: lower-cased and de-duplicated.
+                var excludedFolders = changeDetectionResponse.ExcludedFolders.Select(p => p.ToLower()).Distinct().ToList();
+                lock (syncParams.ScopeFilter.SubdirectoryExcludesSyncLock)
                 {
-                    // RemoveAll deletes every equal entry, including one with the same value that
-                    // was added by another sync sharing the filter.
-                    syncParams.ScopeFilter.SubdirectoryExcludes.RemoveAll(p => String.Compare(p,
-                        changeDetectionResponse.ExcludedFolders[cntr], StringComparison.CurrentCultureIgnoreCase) == 0);
+                    for (int cntr = 0; cntr < excludedFolders.Count; cntr++)
+                    {
+                        // Only one equal entry is removed, so an entry with the same value that
+                        // was added by another sync sharing the filter stays.
+                        int index = syncParams.ScopeFilter.SubdirectoryExcludes.FindIndex(p => String.Compare(p,
+                            excludedFolders[cntr], StringComparison.CurrentCultureIgnoreCase) == 0);
+                        if (index >= 0)
+                        {
+                            syncParams.ScopeFilter.SubdirectoryExcludes.RemoveAt(index);
+                        }
+                    }
                 }
             }
 
-            if (changeDetectionResponse.IncludedFiles != null && changeDetectionResponse.IncludedFiles.Count > 0)
+            // Included file names are added to the filter only by the file inclusion filter; a
+            // folder exclusion response lists them too, but they were never added.
+            if (changeDetectionResponse.ChangeType == DetectChangesHelper.ResponseType.IncludedFiles &&
+                changeDetectionResponse.IncludedFiles != null && changeDetectionResponse.IncludedFiles.Count > 0)
             {
-                for (int cntr = 0; cntr < changeDetectionResponse.IncludedFiles.Count; cntr++)
+                var includedFiles = changeDetectionResponse.IncludedFiles.Select(p => p.ToLower()).Distinct().ToList();
+                lock (syncParams.ScopeFilter.FileNameIncludesSyncLock)
                 {
-                    syncParams.ScopeFilter.FileNameIncludes.RemoveAll(
-                        p => String.Compare(p, changeDetectionResponse.IncludedFiles[cntr],
-                            StringComparison.CurrentCultureIgnoreCase) == 0);
+                    for (int cntr = 0; cntr < includedFiles.Count; cntr++)
+                    {
+                        int index = syncParams.ScopeFilter.FileNameIncludes.FindIndex(
+                            p => String.Compare(p, includedFiles[cntr],
+                                StringComparison.CurrentCultureIgnoreCase) == 0);
+                        if (index >= 0)
+                        {
+                            syncParams.ScopeFilter.FileNameIncludes.RemoveAt(index);
+                        }
+                    }
                 }
             }
         }
