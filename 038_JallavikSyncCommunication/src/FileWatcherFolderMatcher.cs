@@ -14,7 +14,7 @@ namespace Jallavik.Sync.Communication
     internal static class FileWatcherFolderMatcher
     {
         /// <summary>
-        /// Checks whether the watcher's folder is one of, or lies within, the profile's syncing folders of the given source.
+        /// Checks whether the watcher's folder is one of, lies within, or holds one of the profile's syncing folders of the given source.
         /// </summary>
         /// <param name="watcherFilePath">The file system watcher's folder.</param>
         /// <param name="detail">The load balancing profile object.</param>
@@ -39,10 +39,14 @@ namespace Jallavik.Sync.Communication
                 }
                 else
                 {
-                    // Matches whenever the watcher path appears anywhere inside a syncing path,
-                    // not only at its start. For example, a watcher on c:\a matches the syncing
-                    // path c:\a\b.
-                    if (syncingPaths[i].IndexOf(watcherFilePath) > -1)
+                    // Matches when both paths name the same folder or one lies within the other.
+                    // For example, a watcher on c:\a matches the syncing paths c:\a\ and c:\a\b,
+                    // and a watcher on c:\a\b matches the syncing path c:\a, but a watcher on
+                    // c:\ab matches none of them.
+                    string syncingRoot = syncingPaths[i].TrimEnd(Path.DirectorySeparatorChar, Path.AltDirectorySeparatorChar) + Path.DirectorySeparatorChar;
+                    string watcherRoot = watcherFilePath.TrimEnd(Path.DirectorySeparatorChar, Path.AltDirectorySeparatorChar) + Path.DirectorySeparatorChar;
+                    if (watcherRoot.StartsWith(syncingRoot, StringComparison.Ordinal) ||
+                        syncingRoot.StartsWith(watcherRoot, StringComparison.Ordinal))
                     {
                         return true;
                     }
