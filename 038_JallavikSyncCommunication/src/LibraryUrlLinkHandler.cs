@@ -186,7 +186,8 @@ namespace Jallavik.Sync.Communication
                         DebugWriter.WriteLine("contentdp", "Cannot process null or empty file name.");
                         return;
                     }
-                    if (link.GetFileNameWithQueryString().StartsWith("/"))
+                    if (link.GetFileNameWithQueryString().StartsWith("/") &&
+                        !processList.Contains(link.GetFileNameWithQueryString().Substring(1)))
                     {
                         queryParams.LinkUrl = link.GetFileNameWithQueryString().Substring(1,
                             link.GetFileNameWithQueryString().Length - 1);
