@@ -116,11 +116,14 @@ namespace Jallavik.Sync.Communication
                 }
                 else
                 {
-                    // For a new client the profile is added to the list even when it is null, so
-                    // the first null pause is stored as a list entry and not as the flag.
+                    // For a new client a null pause is stored as the flag and not as a list
+                    // entry, the same as for an existing client.
                     loadBalancerStopDetail = new LoadBalancerStopDetail();
                     loadBalancerStopDetail.ClientName = clientName;
-                    loadBalancerStopDetail.Profiles.Add(profile);
+                    if (profile != null)
+                        loadBalancerStopDetail.Profiles.Add(profile);
+                    else
+                        loadBalancerStopDetail.ProfilesIncludeNull = true;
 
                     LoadBalancerVariables.ClientLoadBalancerStopDetailsLookUp.Add(clientName, loadBalancerStopDetail);
                 }
@@ -223,7 +226,8 @@ namespace Jallavik.Sync.Communication
                     if (!enable)
                     {
                         //If this method getting called for nonprofile specific call - then set variable.
-                        _allLoadBalancingAlreadyStoppedForSomeClient = profile == null;
+                        if (profile == null)
+                            _allLoadBalancingAlreadyStoppedForSomeClient = true;
 
                         // Recorded after the actual stop, so if stopping throws, no pause is
                         // recorded for the client.
