@@ -706,7 +706,7 @@ namespace Jallavik.Sync.Communication
                                     if (!Safe.List(validatedServerListResponse.ServerNames))
                                     {
                                         DebugWriter.WriteLine(DebugWriter.WARNING, "Returning as there are no validated LB servers available.");
-                                        return;
+                                        continue;
                                     }
 
                                     Action<LoadBalanceQueueEvent> progressCallback = (queueEvent) =>
