@@ -51,8 +51,8 @@ namespace Jallavik.Sync.Communication
             // Special mode for fast execution or troubleshooting: every server is treated as responding.
             if (CommonConfig.LBPeerConnectCheckBehavior() == LBPeerConnectCheckBehaviorType.NO_PING_BUT_ACTUAL_LB_WILL_HAPPEN)
             {
-                // If the list is null or empty, control falls through to the parallel path below,
-                // which then reads servers.Count on the same list.
+                // A null list returns the empty response. An empty list falls through to the
+                // parallel path below, which then reads servers.Count on the same list.
                 if (servers != null)
                 {
                     if(servers.Count > 0)
@@ -62,6 +62,10 @@ namespace Jallavik.Sync.Communication
                             StateExtractor.GetPropertyValues(response.RespondingServers, 3)), LogLevel.Levels.Detail);
                         return response;
                     }
+                }
+                else
+                {
+                    return response;
                 }
             }
 
