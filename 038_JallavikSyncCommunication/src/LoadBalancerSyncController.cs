@@ -320,33 +320,35 @@ namespace Jallavik.Sync.Communication
                         "Loadbalancing started for " + server,
                         "");
 
-                    _loadBalancedSyncThreadParams = new LoadBalancedSyncThreadParams();
-                    _loadBalancedSyncThreadParams.Server = server;
-                    _loadBalancedSyncThreadParams.Parameters = loadBalParams;
+                    LoadBalancedSyncThreadParams threadParams = new LoadBalancedSyncThreadParams();
+                    threadParams.Server = server;
+                    threadParams.Parameters = loadBalParams;
+                    _loadBalancedSyncThreadParams = threadParams;
 
-                    LoadBalancerSyncThreadWorker threadWorker = new LoadBalancerSyncThreadWorker(_loadBalancedSyncThreadParams);
-                    _loadBalancedSyncThread = new Thread(new ThreadStart(threadWorker.Synchronize));
-                    _loadBalancedSyncThread.Priority = ThreadPriority.BelowNormal;
+                    LoadBalancerSyncThreadWorker threadWorker = new LoadBalancerSyncThreadWorker(threadParams);
+                    Thread syncThread = new Thread(new ThreadStart(threadWorker.Synchronize));
+                    syncThread.Priority = ThreadPriority.BelowNormal;
+                    _loadBalancedSyncThread = syncThread;
 
                     // The checker is set up before the thread starts so it can observe the remote
                     // peer from the beginning. It polls the peer's SiteCommunicationService2
                     // endpoint on port 8732.
-                    syncChecker = new LoadBalancingSyncCompletionChecker(_loadBalancedSyncThreadParams, _loadBalancedSyncThread, 
+                    syncChecker = new LoadBalancingSyncCompletionChecker(threadParams, syncThread, 
                         _loadBalancingSyncProgressEvent, threadWorker); 
                     syncChecker.CheckRemoteLoadBalancerSyncStatus("http://" + server + ":8732/Jallavik.Sync.SyncServices/SiteCommunicationService2.svc", false, loadBalParams);
 
                     try
                     {
-                        _loadBalancedSyncThread.Start();
+                        syncThread.Start();
                         // Join blocks until the worker thread finishes, so this server's sync is
                         // synchronous from the caller's point of view.
-                        _loadBalancedSyncThread.Join();
+                        syncThread.Join();
                     }
                     finally
                     {
                         // The shared parameters are cleared and the timer is disarmed even when
                         // Start or Join throws. The End status, however, is saved only on success.
-                        _loadBalancedSyncThreadParams = null;
+                        Interlocked.CompareExchange(ref _loadBalancedSyncThreadParams, null, threadParams);
                         // We're done, kill the timer.
                         syncChecker.EnsureTimerFires = false;
                     }
