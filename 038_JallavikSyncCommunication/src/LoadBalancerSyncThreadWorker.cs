@@ -200,25 +200,33 @@ namespace Jallavik.Sync.Communication
 
         /// <summary>
         /// Runs one ExecuteFileSync per entry in TargetFolderPaths. Each run appends the entry to
-        /// the assets and private assets paths, and those appended values stay in the shared config
-        /// objects afterwards. With an empty list, nothing runs.
+        /// the original assets and private assets paths, and the original values are put back in
+        /// the shared config objects afterwards. With an empty list, nothing runs.
         /// </summary>
         private static void SyncAllFoldersAlternate(LoadBalancerParameters loadBalParams, SiteConfigurationData remoteSiteConfigData,
             SiteConfigurationData siteConfigData, SyncProfileActions lbSyncProfileActions)
         {
+            var siteAssetsPath = siteConfigData.AssetsPath;
+            var remoteAssetsPath = remoteSiteConfigData.AssetsPath;
+            var sitePrivateAssetsPath = siteConfigData.PrivateAssetsPath;
+            var remotePrivateAssetsPath = remoteSiteConfigData.PrivateAssetsPath;
             for (var i = 0; i < loadBalParams.TargetFolderPaths.Count; i++)
             {
                 var path = loadBalParams.TargetFolderPaths[i];
-                siteConfigData.AssetsPath = siteConfigData.AssetsPath + path;
-                remoteSiteConfigData.AssetsPath = remoteSiteConfigData.AssetsPath + path;
-                siteConfigData.PrivateAssetsPath = siteConfigData.PrivateAssetsPath + path;
-                remoteSiteConfigData.PrivateAssetsPath = remoteSiteConfigData.PrivateAssetsPath + path;
+                siteConfigData.AssetsPath = siteAssetsPath + path;
+                remoteSiteConfigData.AssetsPath = remoteAssetsPath + path;
+                siteConfigData.PrivateAssetsPath = sitePrivateAssetsPath + path;
+                remoteSiteConfigData.PrivateAssetsPath = remotePrivateAssetsPath + path;
 
                 FileSyncRetryProcessManager.ExecuteFileSync(lbSyncProfileActions, remoteSiteConfigData, siteConfigData,
                     new SyncOperationParams { Filter = lbSyncProfileActions.GetFileSyncFilters(true), 
                         FoldersConfiguredForRecursiveSync = new List<FolderToSync> { FolderToSync.Images, FolderToSync.Files, 
                             FolderToSync.Quicklinks } }, true);
             }
+            siteConfigData.AssetsPath = siteAssetsPath;
+            remoteSiteConfigData.AssetsPath = remoteAssetsPath;
+            siteConfigData.PrivateAssetsPath = sitePrivateAssetsPath;
+            remoteSiteConfigData.PrivateAssetsPath = remotePrivateAssetsPath;
         }
 
         /// <summary>
