@@ -250,9 +250,9 @@ namespace Jallavik.Sync.Communication
                         _loadBalancerSyncThread.ThreadState == ThreadState.WaitSleepJoin)
                     {
                         _loadBalancerSyncThread.Abort();
-                        // Blocks in one-second steps until the abort finishes; the failure is
-                        // recorded only after the thread has reached Aborted.
-                        while (_loadBalancerSyncThread.ThreadState != ThreadState.Aborted)
+                        // Blocks in one-second steps until the abort request is no longer pending;
+                        // the failure is recorded only after that.
+                        while ((_loadBalancerSyncThread.ThreadState & ThreadState.AbortRequested) != 0)
                         {
                             Thread.Sleep(1000);
                         }
@@ -344,9 +344,6 @@ namespace Jallavik.Sync.Communication
                     DebugWriter.WriteLine(WriterCategories.Join(WriterCategories.LOAD_BALANCING, WriterCategories.WARNING),
                         "Disposed faulty Timer.");
                 }
-                // Does the status check directly this time, because the timer that should have
-                // done it never fired.
-                TimerWork(parameters);
                 DebugWriter.WriteLine(WriterCategories.Join(WriterCategories.LOAD_BALANCING, WriterCategories.WARNING),
                     "Resetting flags.");
                 // The flag is cleared before the new timer starts, so the next pass tests only
@@ -356,10 +353,14 @@ namespace Jallavik.Sync.Communication
                 DebugWriter.WriteLine(WriterCategories.Join(WriterCategories.LOAD_BALANCING, WriterCategories.WARNING),
                     "Restarting new Timer.");
                 // The old timer was disposed above and cannot be restarted, so a fresh instance
-                // takes its place in the field and in Dispose.
+                // takes its place in the field, in the state array and in Dispose.
                 _serviceDataTimer = new JallavikServicesTimer();
+                parameters[1] = _serviceDataTimer;
                 _serviceDataTimer.StartPolling(new TimerCallback(CheckRemoteLoadBalancerSyncStatus),
                     parameters, _timerInterval * 1000);
+                // Does the status check directly this time, because the timer that should have
+                // done it never fired.
+                TimerWork(parameters);
                 DebugWriter.WriteLine(WriterCategories.Join(WriterCategories.LOAD_BALANCING, WriterCategories.WARNING),
                     "Sleeping for Timer.");
                 Thread.Sleep((_timerInterval + 1) * 1000);
