@@ -142,7 +142,7 @@ namespace Jallavik.Sync.Communication
                     sParam.SyncUploadedImages = true;
                     sParam.SyncUploadedFiles = true;
                 }
-                else if (isExtendedSupported)
+                else if (isExtendedSupported && scheduleData.ExtendedSyncItems != null)
                 {
                     // Extended items only switch flags on and never clear ones set by SyncItems.
                     // Unlike SyncItems, they are matched ignoring case.
