@@ -122,7 +122,14 @@ namespace Jallavik.Sync.Communication
                     //
                     // This lets the parent thread to finish, whether or not, the async method completes.
                     //
-                    action.EndInvoke(result);
+                    try
+                    {
+                        action.EndInvoke(result);
+                    }
+                    catch (Exception ex)
+                    {
+                        DebugWriter.WriteLine(SubArea.ServerInfo, "UpdateServerInfo() on remote server failed: " + ex);
+                    }
 
                 
             }
