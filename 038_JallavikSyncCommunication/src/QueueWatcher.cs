@@ -79,7 +79,15 @@ namespace Jallavik.Sync.Communication
                     {
                         qm.UpdateJobStatus(job.Id, JobState.Processing);
                         IJobHandler handler = JobHandlerFactory.GetHandler(site, job.Parameters.GetType());
-                        handler.Process(job);
+                        try
+                        {
+                            handler.Process(job);
+                        }
+                        catch
+                        {
+                            qm.UpdateJobItem(job.Id, job.RetryCount + 1, JobState.Failed);
+                            throw;
+                        }
                         ProfileManager pm = new ProfileManager(site);
                         ProfileEntity profile = pm.GetProfile(job.ProfileId);
                         if (profile != null)
