@@ -32,9 +32,9 @@ namespace Jallavik.Sync.Communication
         public int getQueueCount()
         {
             int count;
-            lock (QueueWatchers)
+            lock (_stopStartSyncLock)
             {
-                count = QueueWatchers.Count;
+                count = QueueWatchers == null ? 0 : QueueWatchers.Count;
             }
             return count;
         }
