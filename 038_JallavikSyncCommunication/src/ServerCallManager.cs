@@ -106,8 +106,8 @@ namespace Jallavik.Sync.Communication
 
 			lock (_serverCallDetailsSyncLock)
 			{
-				// Only the lookup is locked; durations are later added to the found entry outside
-				// the lock.
+				// The lookup is locked; durations are later added to the found entry under the
+				// same lock.
 				detail = _serverCallDetails.Where(p => p.ServerName == serverName).FirstOrDefault();
 			}
 
@@ -124,7 +124,10 @@ namespace Jallavik.Sync.Communication
 			}
 			else
 			{
-				detail.RemoteCallDurations.Add(end - start);
+				lock (_serverCallDetailsSyncLock)
+				{
+					detail.RemoteCallDurations.Add(end - start);
+				}
 			}
 		}
 
