@@ -130,6 +130,10 @@ namespace Jallavik.Sync.Communication
             {
                 syncParamsCopy.RequestState.SkippedFileCurrentRetries = 0;
             }
+            if (syncParamsCopy.RequestState.SkippedFileCurrentRetries == CommonConfig.FileSyncFailureMaxRetries())
+            {
+                return localRetryFailedChanges;
+            }
             // if synchronizatio failed and no locked files are found or we are below the limit then make another attempt at synchronizing.
             // Possibility exists, that we might end up having a wicked recursion scenario in a failure attempt.
             return RecursivelyExecuteFolderSync(folder, remoteSiteConfigData, syncParamsCopy, skippedChangeListLookUp,
@@ -158,8 +162,8 @@ namespace Jallavik.Sync.Communication
         }
 
         /// <summary>
-        /// Each call clears the skipped lookup, sleeps, bumps the counter and runs a fresh pass. It
-        /// calls itself again while failures or skipped changes remain.
+        /// Each call drops this folder's skipped entries, sleeps, bumps the counter and runs a fresh
+        /// pass. It calls itself again while failures or skipped changes remain.
         /// </summary>
         internal static List<FileSyncResult> RecursivelyExecuteFolderSync(
             FolderToSync folder,
@@ -174,18 +178,18 @@ namespace Jallavik.Sync.Communication
 
             List<FileSyncResult> localRetryFailedChanges = new List<FileSyncResult>();
 
-            if (skippedChangeListLookUp != null)
-            {
-                // Entries from the previous attempt are dropped so that the lookup only describes
-                // the latest pass.
-                skippedChangeListLookUp.Clear();
-            }
-
             // Check if maximum tries have reached
             if (syncParamsCopy.RequestState.SkippedFileCurrentRetries == CommonConfig.FileSyncFailureMaxRetries())
             {
                 DebugWriter.WriteLine(SubArea.FileSync, "Exiting as max skip file retry count has been reached.");
                 return localRetryFailedChanges;
+            }
+
+            if (skippedChangeListLookUp != null)
+            {
+                // This folder's entries from the previous attempt are dropped so that the lookup only
+                // describes the latest pass.
+                skippedChangeListLookUp.Remove(folder);
             }
             
             // The increment has to happen before the nested pass, otherwise the equality check
@@ -200,7 +204,8 @@ namespace Jallavik.Sync.Communication
             FileSyncStatusInfoList skippedChangeList = FileSyncResult.GetAllSkippedChanges(localRetryFailedChanges);
 
             // If skipped files or failures were found, then call the method recursively. 
-            if (SyncFailed(localRetryFailedChanges) || (skippedChangeList != null && skippedChangeList.Count > 0))
+            if ((SyncFailed(localRetryFailedChanges) || (skippedChangeList != null && skippedChangeList.Count > 0))
+                && syncParamsCopy.RequestState.SkippedFileCurrentRetries != CommonConfig.FileSyncFailureMaxRetries())
             {
                 // Results of the failed attempt are thrown away, so the caller only sees the
                 // results of the last attempt.
