@@ -304,6 +304,7 @@ namespace Jallavik.Sync.Communication
                         {
                             var result = new FileSyncResult();
                             resultsFolderBased.Add(result);
+                            int resultIndex = i;
                             string localFolderPath = fileSyncParms[i].LocalFolderPath;
                             string remoteFolderPath = fileSyncParms[i].RemoteFolderPath;
                             SyncProfileActions profileActions = fileSyncParms[i].SyncProfile;
@@ -311,7 +312,7 @@ namespace Jallavik.Sync.Communication
                             tasks.Add(() =>
                             {
                                 DebugWriter.WriteLine("filesync", string.Format("---------- Going to Sync Template Folder {0} ----------", localFolderPath));
-                                result = FileSyncOrchestrationManager.CreateOrchestrator().Synchronize(
+                                resultsFolderBased[resultIndex] = FileSyncOrchestrationManager.CreateOrchestrator().Synchronize(
                                     localFolderPath,
                                     remoteFolderPath,
                                     profileActions,
