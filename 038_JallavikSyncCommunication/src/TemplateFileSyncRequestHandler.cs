@@ -18,6 +18,11 @@ using Jallavik.WindowsServices.Common;
     /// </summary>
     internal class TemplateFileSyncRequestHandler
     {
+        /// <summary>
+        /// True once HandleError has recorded an error for the current template file sync run
+        /// </summary>
+        private bool syncFailed;
+
         #region Methods
         /// <summary>
         /// Perform initialization tasks for an eSync run
@@ -135,6 +140,7 @@ using Jallavik.WindowsServices.Common;
             // ServerInfoCleanup. Either one is still null if the failure came before or during the
             // configuration lookup.
             SiteConfigurationData siteConfigData = null;
+            this.syncFailed = false;
 
             try
             {
@@ -278,7 +284,10 @@ using Jallavik.WindowsServices.Common;
         /// <param name="siteConfigData"></param>
         internal void ServerInfoCleanup(BasicSyncProfile profile, SiteConfigurationData remoteSiteConfigData, SiteConfigurationData siteConfigData)
         {
-            SyncStatusInfoList.SaveSyncInformation(profile, SyncStatusCode.SYNC_COMPELETED_SUCCESFULLY, profile.RequestState.StatusInfo, StatusType.Success, "", "");
+            if (!this.syncFailed)
+            {
+                SyncStatusInfoList.SaveSyncInformation(profile, SyncStatusCode.SYNC_COMPELETED_SUCCESFULLY, profile.RequestState.StatusInfo, StatusType.Success, "", "");
+            }
             // The list is built from both configuration objects in the order they are received as
             // arguments.
             profile.RequestState.ServerInfo.Load(profile.SitePath, new List<SiteConfigurationData>() { siteConfigData, remoteSiteConfigData });
@@ -313,6 +322,7 @@ using Jallavik.WindowsServices.Common;
         {
             // The error is first written to the console log, then recorded by the manager, then
             // added to the status list.
+            this.syncFailed = true;
             ConsoleWriter.WriteLine(ex, "c:\\Git\\v920\\CMS\\CoreService\\Jallavik.Sync.Communication\\ESync\\RequestHandlers\\TemplateFileSyncRequestHandler.cs", 187, profile);
             manager.UpdateSyncDetailsInDatabaseOnError(profile, ex, true);
             SyncStatusInfoList.SaveSyncInformation(profile, SyncStatusCode.ERROR_DURING_COMMUNICATION, profile.RequestState.StatusInfo, StatusType.Error, "", ex.Message);
