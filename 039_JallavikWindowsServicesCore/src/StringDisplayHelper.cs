@@ -1,3 +1,4 @@
+using System;
 using System.IO;
 
 namespace Jallavik.WindowsServices.Core
@@ -17,7 +18,7 @@ namespace Jallavik.WindowsServices.Core
                 // the result is one character over maxLength. Example: a 40-character
                 // "report.docx" name with maxLength 35 keeps 30 characters, giving 30 + 1 + 5 =
                 // 36.
-                fileName = fileName.Substring(0, maxLength - extension.Length);
+                fileName = fileName.Substring(0, Math.Max(0, maxLength - extension.Length));
                 fileName = fileName + "*" + extension;
             }
 
