@@ -73,13 +73,12 @@ namespace Jallavik.DbSync.Core
 
         /// <summary>
         /// This query always reads the plain users table and always uses alias c, whatever the site
-        /// version. In SQL, and binds tighter than or, so the user id list limits only the
-        /// requestee branch.
+        /// version. The user id list limits both the requester and the requestee branch.
         /// </summary>
         public string GenerateUsersSyncQuery(string selectStatement, string userIdFilter)
         {
             var query = selectStatement + $@" where exists (select 'x' from users usr
-                                                      where c.RequesterUserId = usr.user_id or c.RequesteeUserId = usr.user_id and
+                                                      where (c.RequesterUserId = usr.user_id or c.RequesteeUserId = usr.user_id) and
                                                       usr.user_id in ({userIdFilter}) 
                                                      )
                                         and {TimestampFilterClause.Generate("t")}";
