@@ -31,8 +31,8 @@ namespace Jallavik.DbSync.Core
         [CodeOrigin(CodeOriginAttribute.OriginVersion.PreJalvaviaIn86RTM)]
         public string GenerateFolderSyncQuery(string selectStatement, string folderIdFilter)
         {
-            // Folder sync picks an approval row in either of two cases: some content in a listed
-            // folder exists, or the row's own folder_id is in the list. folderIdFilter is inserted
+            // Folder sync picks an approval row in either of two cases: its own content sits in a
+            // listed folder, or the row's own folder_id is in the list. folderIdFilter is inserted
             // in two places, so it must be a valid list both times.
             if (EWSCompatibilityHelper.IsCompatible(EWSFunctionality.Tracking, Version.SiteVersion))
             {
@@ -43,6 +43,8 @@ namespace Jallavik.DbSync.Core
                                                         inner join content_folder_tbl_tracking cf on con.folder_id = cf.folder_id and 
                                                                                             cf.folder_id in ("
                        + folderIdFilter + @")
+                                                        where con.content_id = t.content_id and 
+                                                              con.content_language = t.content_language
                                                     )
                                                     or 	
                                                     t.folder_id in (" + folderIdFilter + @")
@@ -57,8 +59,8 @@ namespace Jallavik.DbSync.Core
                                                     (select 'x' from content con 
                                                         inner join content_folder_tbl cf on con.folder_id = cf.folder_id and 
                                                                                             cf.folder_id in (" + folderIdFilter + @")
-                                                        where c.content_id = c.content_id and 
-                                                              c.content_language = c.content_language
+                                                        where con.content_id = c.content_id and 
+                                                              con.content_language = c.content_language
                                                     )
                                                     or 	
                                                     c.folder_id in (" + folderIdFilter + @")
