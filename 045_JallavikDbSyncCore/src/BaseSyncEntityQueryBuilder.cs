@@ -56,48 +56,51 @@ namespace Jallavik.DbSync.Core
             // with different database or site versions therefore never share cached builders.
             string key = queryBuilderInterfaceType.FullName + _versionDetail;
 
-            //Check if it's in the cache and build the querybuilders from the cached items.
-            if (BuiltQueryBuildersFromCache(key))
-            {
-                return;
-            }
-
-            DebugWriter.WriteLine("info", "Using Reflection Start");
-            // Linker types contribute a builder only if they expose both a TableName property and
-            // a CreateQueryBuilder method. Types without either are skipped silently.
-            _linkerTypes = DatabaseSyncReflector.GetLinkerTypes(queryBuilderInterfaceType);
             StringBuilder linkerTypeText = new StringBuilder();
-            for (int i = 0; i < _linkerTypes.Count; i++)
+            lock (_queryBuilderCacheLookUpSyncLock)
             {
-                PropertyInfo propInfo = _linkerTypes[i].GetProperties().Where(p => p.Name == "TableName").FirstOrDefault();
-                if (propInfo != null)
+                //Check if it's in the cache and build the querybuilders from the cached items.
+                if (BuiltQueryBuildersFromCache(key))
                 {
-                    MethodInfo methodInfo = _linkerTypes[i].GetMethods().Where(p => p.Name == "CreateQueryBuilder").FirstOrDefault();
-                    if (methodInfo != null)
+                    return;
+                }
+
+                DebugWriter.WriteLine("info", "Using Reflection Start");
+                // Linker types contribute a builder only if they expose both a TableName property and
+                // a CreateQueryBuilder method. Types without either are skipped silently.
+                _linkerTypes = DatabaseSyncReflector.GetLinkerTypes(queryBuilderInterfaceType);
+                for (int i = 0; i < _linkerTypes.Count; i++)
+                {
+                    PropertyInfo propInfo = _linkerTypes[i].GetProperties().Where(p => p.Name == "TableName").FirstOrDefault();
+                    if (propInfo != null)
                     {
-                        CachedQueryBuilder<T> queryBuilder = new CachedQueryBuilder<T>();
-                        queryBuilder.TableName = propInfo.GetValue(_linkerTypes[i]).ToString();
-                        // The factory receives the version detail. The result is cast with "as T",
-                        // so a factory returning another type adds a null builder.
-                        queryBuilder.Builder = _linkerTypes[i].InvokeMember("CreateQueryBuilder", BindingFlags.InvokeMethod, null, "", new object[] { _versionDetail }) as T;
-
-
-                        // AddTable throws on a duplicate table name. Two linker types reporting
-                        // the same table therefore abort construction.
-                        AddTable(queryBuilder.TableName, queryBuilder.Builder);
-
-                        //Cache the query builders for faster processing.
-                        StoreQueryBuildersInCache(key, queryBuilder);
-
-                        // When the first linker type is skipped, the list text starts with ", ".
-                        // This only affects the log message.
-                        if (i == 0)
+                        MethodInfo methodInfo = _linkerTypes[i].GetMethods().Where(p => p.Name == "CreateQueryBuilder").FirstOrDefault();
+                        if (methodInfo != null)
                         {
-                            linkerTypeText.Append(propInfo.GetValue(_linkerTypes[i]).ToString());
-                        }
-                        else
-                        {
-                            linkerTypeText.Append(", " + propInfo.GetValue(_linkerTypes[i]).ToString());
+                            CachedQueryBuilder<T> queryBuilder = new CachedQueryBuilder<T>();
+                            queryBuilder.TableName = propInfo.GetValue(_linkerTypes[i]).ToString();
+                            // The factory receives the version detail. The result is cast with "as T",
+                            // so a factory returning another type adds a null builder.
+                            queryBuilder.Builder = _linkerTypes[i].InvokeMember("CreateQueryBuilder", BindingFlags.InvokeMethod, null, "", new object[] { _versionDetail }) as T;
+
+
+                            // AddTable throws on a duplicate table name. Two linker types reporting
+                            // the same table therefore abort construction.
+                            AddTable(queryBuilder.TableName, queryBuilder.Builder);
+
+                            //Cache the query builders for faster processing.
+                            StoreQueryBuildersInCache(key, queryBuilder);
+
+                            // When the first linker type is skipped, the list text starts with ", ".
+                            // This only affects the log message.
+                            if (i == 0)
+                            {
+                                linkerTypeText.Append(propInfo.GetValue(_linkerTypes[i]).ToString());
+                            }
+                            else
+                            {
+                                linkerTypeText.Append(", " + propInfo.GetValue(_linkerTypes[i]).ToString());
+                            }
                         }
                     }
                 }
