@@ -21,14 +21,15 @@ namespace Jallavik.DbSync.Core
             var contentTableName = isTracking ? "content_tracking" : "content";
             var folderTableName = isTracking ? "content_folder_tbl_tracking" : "content_folder_tbl";
 
-            // The inner users subquery is not tied to utb.user_id, so any board that has a user
-            // link qualifies once any user owns content in the chosen folders.
+            // The inner users subquery is tied to utb.user_id, so a board qualifies only when one
+            // of its linked users owns content in the chosen folders.
             var query = selectStatement + $@" where exists (select 'x' from {userToBoardTableName} utb 
                                                         where utb.board_id = t.board_tbl_id and exists 
                                                             (select 'x' from {userTableName} usr 
                                                                 inner join {contentTableName} con on con.user_id = usr.user_id
                                                                 inner join {folderTableName} cf on cf.folder_id = con.folder_id and
                                                                 cf.folder_id in ({folderIdFilter})
+                                                                where usr.user_id = utb.user_id
                                                             ) 
                                                      )
                                         and {TimestampFilterClause.Generate("t")}";
@@ -37,7 +38,7 @@ namespace Jallavik.DbSync.Core
         }
 
         /// <summary>
-        /// Unlike the folder query, this one ties the content owner to the board's own user through
+        /// Like the folder query, this one ties the content owner to the board's own user through
         /// usr.user_id = utb.user_id.
         /// </summary>
         public string GenerateContentSyncQuery(string selectStatement, ContentSyncFilterTemplate template)
