@@ -75,8 +75,8 @@ namespace Jallavik.DbSync.Core
         }
 
         /// <summary>
-        /// Because and binds tighter than or, the user id list limits only the author group branch;
-        /// a member group match passes without it.
+        /// The member group and author group comparisons are grouped, so the user id list limits
+        /// both branches.
         /// </summary>
         public string GenerateUsersSyncQuery(string selectStatement, string userIdFilter)
         {
@@ -89,7 +89,7 @@ namespace Jallavik.DbSync.Core
             var query = selectStatement + $@" where exists (select 'x' from {usergroupTableName} ug 
                                                       inner join {userToGroupTableName} utg on utg.usergroup_id = ug.usergroup_id
                                                       inner join {usersTableName} usr on usr.user_id = utg.user_id
-                                                      where ug.usergroup_id = {alias}.membergroup_id or ug.usergroup_id = {alias}.authorgroup_id and
+                                                      where (ug.usergroup_id = {alias}.membergroup_id or ug.usergroup_id = {alias}.authorgroup_id) and
                                                       usr.user_id in ({userIdFilter}) 
                                                      )
                                         and {TimestampFilterClause.Generate("t")}";
@@ -97,8 +97,8 @@ namespace Jallavik.DbSync.Core
         }
 
         /// <summary>
-        /// The same precedence applies here: the group id list limits only the author group
-        /// comparison.
+        /// The same grouping applies here: the group id list limits both the member group and
+        /// author group comparisons.
         /// </summary>
         public string GenerateGroupsSyncQuery(string selectStatement, string groupIdFilter)
         {
@@ -107,7 +107,7 @@ namespace Jallavik.DbSync.Core
             var alias = isTracking ? "t" : "c";
 
             var query = selectStatement + $@" where exists (select 'x' from {usergroupTableName} ug 
-                                                      where ug.usergroup_id = {alias}.membergroup_id or ug.usergroup_id = {alias}.authorgroup_id and
+                                                      where (ug.usergroup_id = {alias}.membergroup_id or ug.usergroup_id = {alias}.authorgroup_id) and
                                                       ug.usergroup_id in ({groupIdFilter}) 
                                                      )
                                         and  {TimestampFilterClause.Generate("t")}";
