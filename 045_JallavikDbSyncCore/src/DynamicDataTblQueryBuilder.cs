@@ -118,9 +118,7 @@ namespace Jallavik.DbSync.Core
         [CodeOriginAttribute(CodeOriginAttribute.OriginVersion.PreJalvaviaIn86RTM)]
         public string GenerateContentSyncQuery(string selectStatement, ContentSyncFilterTemplate template)
         {
-            // In the newer branch, the second exists mixes tracking data with the live
-            // dynamic_definition_tbl and live content. The first exists uses tracking tables
-            // throughout.
+            // In the newer branch, both exists subqueries use tracking tables throughout.
             if (EWSCompatibilityHelper.IsCompatible(EWSFunctionality.DbSyncContentLanguages, this.Version.SiteVersion))
             {
                 // The content filter is appended with "and" inside the join condition, not in the
@@ -146,10 +144,10 @@ namespace Jallavik.DbSync.Core
                                                 exists (select 'x' from 
                                                             (select dynde.id as definition_id, dynde.object_type, dynda.object_id, dynda.content_language, dynda.definition_object_id, dynda.value_order 
                                                                 from dynamic_data_tbl_tracking dynda
-                                                                inner join dynamic_definition_tbl dynde
+                                                                inner join dynamic_definition_tbl_tracking dynde
                                                                     on dynde.id = dynda.definition_id and dynde.object_type in (0,1,2,8)
                                                             ) dyno
-                                                        inner join content con on con.folder_id = dyno.object_id
+                                                        inner join content_tracking con on con.folder_id = dyno.object_id
                                                         and 
                                                         " + BaseSyncFilter<ContentSyncFilter>.GetInstance().Generate("con", template.GetIdAndLangClause(), null, null, null) + @" 
                                                               where dyno.object_id = t.object_id and
