@@ -32,7 +32,7 @@ namespace Jallavik.DbSync.Core
                 // The two EXISTS branches match on definition id and language. The type-1 branch
                 // reads flag_def_tbl_tracking, and the type-0 branch reads the base flag_def_tbl;
                 // only the folder tables are tracking tables in both.
-                return selectStatement + @" where exists (select 'x' from flag_def_tbl_tracking fd
+                return selectStatement + @" where (exists (select 'x' from flag_def_tbl_tracking fd
                                                         inner join folder_flag_tbl_tracking ff
                                                             on ff.flag_def_id = fd.flag_def_id and ff.flag_def_language = fd.flag_def_lang
                                                         inner join content_folder_tbl_tracking cf
@@ -47,14 +47,14 @@ namespace Jallavik.DbSync.Core
                                                             on ff.folder_id = cf.folder_id 
                                                         where cf.folder_id in (" + folderIdFilter + @")
                                                             and fd.flag_def_id = t.flag_def_id and fd.flag_def_lang = t.flag_def_lang and t.flag_object_type = 0
-                                                    )
+                                                    ))
                                             and " + TimestampFilterClause.Generate("t");
             }
             else
             {
                 // Same shape as the tracking branch, but every table is a base table and the outer
                 // row is referenced as "c".
-                return selectStatement + @" where exists (select 'x' from flag_def_tbl fd
+                return selectStatement + @" where (exists (select 'x' from flag_def_tbl fd
                                                         inner join folder_flag_tbl ff
                                                             on ff.flag_def_id = fd.flag_def_id and ff.flag_def_language = fd.flag_def_lang
                                                         inner join content_folder_tbl cf
@@ -69,7 +69,7 @@ namespace Jallavik.DbSync.Core
                                                             on ff.folder_id = cf.folder_id 
                                                         where cf.folder_id in (" + folderIdFilter + @")
                                                             and fd.flag_def_id = c.flag_def_id and fd.flag_def_lang = c.flag_def_lang and c.flag_object_type = 0
-                                                    )
+                                                    ))
                                             and " + TimestampFilterClause.Generate("t");
             }
         }
@@ -88,7 +88,7 @@ namespace Jallavik.DbSync.Core
                 // The template filter is appended to the join's ON condition rather than a where
                 // clause. The definition and type tests that follow are part of the same ON
                 // condition.
-                return selectStatement + @" where exists (select 'x' from flag_def_tbl_tracking fd
+                return selectStatement + @" where (exists (select 'x' from flag_def_tbl_tracking fd
                                                         inner join folder_flag_tbl_tracking ff
                                                             on ff.flag_def_id = fd.flag_def_id and ff.flag_def_language = fd.flag_def_lang
                                                         inner join content_folder_tbl_tracking cf
@@ -107,14 +107,14 @@ namespace Jallavik.DbSync.Core
                                                             on con.folder_id = cf.folder_id
                                                         and " + ContentSyncFilter.GetInstance().Generate("con", template.GetIdAndLangClause()) + @" 
                                                         and fd.flag_def_id = t.flag_def_id and fd.flag_def_lang = t.flag_def_lang and t.flag_object_type = 1
-                                                    )
+                                                    ))
                                             and " + TimestampFilterClause.Generate("t");
             }
             else
             {
                 // Base-table form: content replaces content_tracking, and the outer row is
                 // referenced as "c". The timestamp test still targets "t".
-                return selectStatement + @" where exists (select 'x' from flag_def_tbl fd
+                return selectStatement + @" where (exists (select 'x' from flag_def_tbl fd
                                                         inner join folder_flag_tbl ff
                                                             on ff.flag_def_id = fd.flag_def_id and ff.flag_def_language = fd.flag_def_lang
                                                         inner join content_folder_tbl cf
@@ -133,7 +133,7 @@ namespace Jallavik.DbSync.Core
                                                             on con.folder_id = cf.folder_id
                                                         and " + ContentSyncFilter.GetInstance().Generate("con", template.GetIdAndLangClause()) + @" 
                                                         and fd.flag_def_id = c.flag_def_id and fd.flag_def_lang = c.flag_def_lang and c.flag_object_type = 1
-                                                    )
+                                                    ))
                                             and " + TimestampFilterClause.Generate("t");
             }
         }
@@ -149,18 +149,18 @@ namespace Jallavik.DbSync.Core
             {
                 // A row matches through its definition (id and language) or through its flag item
                 // id. The timestamp clause is appended after these two tests.
-                return selectStatement + @" where exists (select 'x' from flag_def_tbl_tracking fd 
+                return selectStatement + @" where (exists (select 'x' from flag_def_tbl_tracking fd 
                                                       where fd.flag_def_id = t.flag_def_id and fd.flag_def_lang = t.flag_def_lang)
                                         or exists (select 'x' from flag_item_tbl_tracking fi 
-                                                   where fi.flag_item_id = t.flag_item_id)	
+                                                   where fi.flag_item_id = t.flag_item_id))	
                                         and " + TimestampFilterClause.Generate("t");
             }
             else 
             {
-                return selectStatement + @" where exists (select 'x' from flag_def_tbl fd 
+                return selectStatement + @" where (exists (select 'x' from flag_def_tbl fd 
                                                       where fd.flag_def_id = c.flag_def_id and fd.flag_def_lang = c.flag_def_lang)
                                         or exists (select 'x' from flag_item_tbl fi 
-                                                   where fi.flag_item_id = c.flag_item_id)	
+                                                   where fi.flag_item_id = c.flag_item_id))	
                                         and " + TimestampFilterClause.Generate("t");
             }
         }
