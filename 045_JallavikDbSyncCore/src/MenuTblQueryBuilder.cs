@@ -16,7 +16,7 @@ namespace Jallavik.DbSync.Core
 
         /// <summary>
         /// A menu is kept when one of its own entries of item_type 1 in the same language refers to
-        /// content in a chosen folder. The join matches that entry's mnu_id to content_id.
+        /// content in a chosen folder. The join matches that entry's item_id to content_id.
         /// </summary>
         public string GenerateFolderSyncQuery(string selectStatement, string folderIdFilter)
         {
@@ -26,7 +26,7 @@ namespace Jallavik.DbSync.Core
                 // version of a menu is filtered on its own.
                 return selectStatement +
                                       @" where exists (select 'x' from menu_to_item_tbl_tracking mi
-                                                        inner join content_tracking con on con.content_id = mi.mnu_id and 
+                                                        inner join content_tracking con on con.content_id = mi.item_id and 
                                                                                   con.content_language = mi.content_language
                                                         inner join content_folder_tbl_tracking cf on cf.folder_id = con.folder_id and
                                                                                             cf.folder_id in (" + folderIdFilter + @")
@@ -39,7 +39,7 @@ namespace Jallavik.DbSync.Core
 
             return selectStatement +
                                         @" where exists (select 'x' from menu_to_item_tbl mi
-                                                        inner join content con on con.content_id = mi.mnu_id and 
+                                                        inner join content con on con.content_id = mi.item_id and 
                                                                                   con.content_language = mi.content_language
                                                         inner join content_folder_tbl cf on cf.folder_id = con.folder_id and
                                                                                             cf.folder_id in (" + folderIdFilter + @")
