@@ -92,7 +92,7 @@ namespace Jallavik.DbSync.Core
             // The branch chooses the table names only. Both branches apply the same type rules.
             if (EWSCompatibilityHelper.IsCompatible(EWSFunctionality.ShadowTable, Version.SiteVersion))
             {
-                return selectStatement + @" where exists (select 'x' from dbo.content_tracking con 
+                return selectStatement + @" where (exists (select 'x' from dbo.content_tracking con 
                                                       where con.content_id = t.objectid and con.content_language = t.LanguageID and t.objecttype = 0)
                                         or exists (select 'x' from dbo.users_tracking usr 
                                                    where usr.user_id = t.objectid and t.objecttype =1)
@@ -106,12 +106,12 @@ namespace Jallavik.DbSync.Core
                                                                                                   where usr.user_id = m0.objectid and m0.objecttype in (1)))
                                                    and m.objecttype = 3 and m.messageid = t.messageid)	
                                         -- Defect: 69845 -End
-                                        and " + TimestampFilterClause.Generate("t");
+                                        ) and " + TimestampFilterClause.Generate("t");
             }
 
             // As with the folder query, this branch uses alias c for the owner checks but t for
             // messageid and the timestamp, so both aliases must be present.
-            return selectStatement + @" where exists (select 'x' from dbo.content con 
+            return selectStatement + @" where (exists (select 'x' from dbo.content con 
                                                       where con.content_id = c.objectid and con.content_language = c.LanguageID and c.objecttype = 0)
                                         or exists (select 'x' from dbo.users usr 
                                                    where usr.user_id = c.objectid and c.objecttype =1)
@@ -125,7 +125,7 @@ namespace Jallavik.DbSync.Core
                                                                                                   where usr.user_id = m0.objectid and m0.objecttype in (1)))
                                                    and m.objecttype = 3 and m.messageid = t.messageid)	
                                         -- Defect: 69845 -End
-                                        and " + TimestampFilterClause.Generate("t");
+                                        ) and " + TimestampFilterClause.Generate("t");
         }
     }
 }
