@@ -18,8 +18,8 @@ namespace Jallavik.DbSync.Core
         { }
 
         /// <summary>
-        /// Keeps a permission entry if any user owns content in the given folders. The inner EXISTS
-        /// does not refer back to up, so it only tests whether such content exists at all.
+        /// Keeps a permission entry if its user owns content in the given folders. The inner EXISTS
+        /// refers back to up.user_id, so only that user's content counts.
         /// </summary>
         public string GenerateFolderSyncQuery(string selectStatement, string folderIdFilter)
         {
@@ -30,6 +30,7 @@ namespace Jallavik.DbSync.Core
                                                             inner join content_tracking con on con.user_id = usr.user_id
                                                             inner join content_folder_tbl_tracking cf on cf.folder_id = con.folder_id and
                                                             cf.folder_id in (" + folderIdFilter + @")
+                                                            WHERE up.user_id = usr.user_id
                                                         )
                                                      )
                                         and " + TimestampFilterClause.Generate("t");
@@ -40,13 +41,14 @@ namespace Jallavik.DbSync.Core
                                                             inner join content con on con.user_id = usr.user_id
                                                             inner join content_folder_tbl cf on cf.folder_id = con.folder_id and
                                                             cf.folder_id in (" + folderIdFilter + @")
+                                                            WHERE up.user_id = usr.user_id
                                                         )
                                                      )
                                         and " + TimestampFilterClause.Generate("t");
         }
 
         /// <summary>
-        /// Unlike the folder query, here the inner EXISTS is tied to up.user_id, so only entries
+        /// As in the folder query, here the inner EXISTS is tied to up.user_id, so only entries
         /// whose user owns matching content qualify.
         /// </summary>
         public string GenerateContentSyncQuery(string selectStatement, ContentSyncFilterTemplate template)
