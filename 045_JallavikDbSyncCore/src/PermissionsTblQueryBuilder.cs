@@ -29,7 +29,7 @@ namespace Jallavik.DbSync.Core
                 // always hold the same ids.
                 return selectStatement + $@" where 
                                             -- Check for CONTENT permissions
-                                            exists 	(select 'x' from content_tracking con
+                                            (exists 	(select 'x' from content_tracking con
                                                         inner join content_folder_tbl_tracking cf on cf.folder_id = con.folder_id
                                                      where con.content_id = t.content_id and 
                                                            con.content_language = t.content_language and
@@ -41,7 +41,7 @@ namespace Jallavik.DbSync.Core
                                                         select 'x' from content_folder_tbl_tracking cf
                                                         where cf.folder_id = t.folder_id and
                                                               cf.folder_id in ({folderIdFilter})
-                                                    )
+                                                    ))
                                                 and " + TimestampFilterClause.Generate("t");
             }
             else
@@ -51,7 +51,7 @@ namespace Jallavik.DbSync.Core
                 // must expose c as well as t.
                 return selectStatement + $@" where 
                                             -- Check for CONTENT permissions
-                                            exists 	(select 'x' from content con
+                                            (exists 	(select 'x' from content con
                                                         inner join content_folder_tbl cf on cf.folder_id = con.folder_id
                                                      where con.content_id = c.content_id and 
                                                            con.content_language = c.content_language and			
@@ -63,7 +63,7 @@ namespace Jallavik.DbSync.Core
                                                         select 'x' from content_folder_tbl cf
                                                         where cf.folder_id = c.folder_id and
                                                               cf.folder_id in ({folderIdFilter})
-                                                    )
+                                                    ))
                                                 and " + TimestampFilterClause.Generate("t");
             }
         }
@@ -98,7 +98,7 @@ namespace Jallavik.DbSync.Core
             {
                 // This branch keeps a single statement with OR between the folder test and the
                 // content test. Its correlation uses alias c.
-                return selectStatement + @" where 
+                return selectStatement + @" where (
                                             /* Check for FOLDER permissions from CONTENT */
                                             exists 	(select 'x' from content_folder_tbl cf 
                                                         inner join content con on con.folder_id = cf.folder_id and
@@ -107,7 +107,7 @@ namespace Jallavik.DbSync.Core
                                                     )
                                             OR
                                             /* Check for CONTENT permissions */
-                                            " + BaseSyncFilter<ContentSyncFilter>.GetInstance().Generate("c", template.GetIdAndLangClause()) + @" and
+                                            " + BaseSyncFilter<ContentSyncFilter>.GetInstance().Generate("c", template.GetIdAndLangClause()) + @") and
                                         " + TimestampFilterClause.Generate("t");
             }
         }
@@ -140,7 +140,7 @@ namespace Jallavik.DbSync.Core
         {
             if (EWSCompatibilityHelper.IsCompatible(EWSFunctionality.IntelligenceRelatedContentRule, Version.SiteVersion))
             {
-                return selectStatement + $@" where exists (select 'x' from usergroups_tracking ug
+                return selectStatement + $@" where (exists (select 'x' from usergroups_tracking ug
                                                         inner join user_to_group_tbl_tracking utg on ug.usergroup_id = utg.usergroup_id
                                                         inner join users_tracking usr on usr.user_id = utg.user_id
                                                         where t.usergroup_id = ug.usergroup_id and
@@ -149,12 +149,12 @@ namespace Jallavik.DbSync.Core
                                         or exists (select 'x' from users_tracking usr
                                                    where usr.user_id = t.user_id and
                                                    usr.user_id in ({userIdFilter}) 
-                                                  )
+                                                  ))
                                         and " + TimestampFilterClause.Generate("t");
             }
             else
             {
-                return selectStatement + $@" where exists (select 'x' from usergroups ug
+                return selectStatement + $@" where (exists (select 'x' from usergroups ug
                                                         inner join user_to_group_tbl utg on ug.usergroup_id = utg.usergroup_id
                                                         inner join users usr on usr.user_id = utg.user_id
                                                         where c.usergroup_id = ug.usergroup_id and
@@ -163,7 +163,7 @@ namespace Jallavik.DbSync.Core
                                         or exists (select 'x' from users usr
                                                    where usr.user_id = c.user_id and
                                                    usr.user_id in ({userIdFilter}) 
-                                                  )
+                                                  ))
                                         and " + TimestampFilterClause.Generate("t");
             }
         }
