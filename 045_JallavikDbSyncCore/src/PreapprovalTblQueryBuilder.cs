@@ -61,12 +61,12 @@ namespace Jallavik.DbSync.Core
         }
 
         /// <summary>
-        /// Keeps preapprovals whose user group still exists in usergroups_tracking.
+        /// Keeps preapprovals whose user group still exists.
         /// </summary>
         public string GenerateUserGeneratedContentSyncQuery(string selectStatement)
         {
-            // Both branches read usergroups_tracking, so this method returns the same SQL for
-            // every site version.
+            // Shadow-table sites read usergroups_tracking; older sites read the live usergroups
+            // table.
             if (EWSCompatibilityHelper.IsCompatible(EWSFunctionality.ShadowTable, Version.SiteVersion))
             {
                 return selectStatement + @" where exists (select 'x' from usergroups_tracking ug
@@ -74,8 +74,8 @@ namespace Jallavik.DbSync.Core
                                         and " + TimestampFilterClause.Generate("t");
             }
 
-            return selectStatement + @" where exists (select 'x' from usergroups_tracking ug
-					                                          where t.usergroup_id = ug.usergroup_id)
+            return selectStatement + @" where exists (select 'x' from usergroups ug
+					                                          where c.usergroup_id = ug.usergroup_id)
                                         and " + TimestampFilterClause.Generate("t");
         }
 
