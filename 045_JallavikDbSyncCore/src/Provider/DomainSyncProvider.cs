@@ -402,7 +402,7 @@ namespace Jallavik.DbSync.Core.Provider
                     {
                         
                         var script = new FilterScript(ti);
-                        cmdQuery = script.ActualQuery + @"  where t.sync_row_timestamp > @sync_min_timestamp and c.taxonomy_item_type<>0 or (c.taxonomy_item_type=0 and c.taxonomy_item_id in (select content_id from content c2 join syncfolder s2 on (c2.folder_id=s2.folder_id)))
+                        cmdQuery = script.ActualQuery + @"  where t.sync_row_timestamp > @sync_min_timestamp and (c.taxonomy_item_type<>0 or (c.taxonomy_item_type=0 and c.taxonomy_item_id in (select content_id from content c2 join syncfolder s2 on (c2.folder_id=s2.folder_id))))
                         " + script.Union + script.TombstoneQuery + script.OrderBy;
                         break;
                     }
