@@ -15,8 +15,7 @@ namespace Jallavik.DbSync.Core.Provider
         {
             this.sessionData = syncSessionData;
             this.configData = syncConfigData;
-            // The scopeTables argument is ignored. Index i below therefore always points at the
-            // first entry of scopeDescription.
+            // The scopeTables argument is ignored.
             this.scopeTables = new string[]{"content"};
             this.scopeDescription = scopeDescription;
         }
@@ -106,9 +105,9 @@ namespace Jallavik.DbSync.Core.Provider
                     syncAdapter.InsertMetadataCommand = this.CreateInsertMetaCommand(tableInfo);
                     syncAdapter.UpdateMetadataCommand = this.CreateUpdateMetaCommand(tableInfo);
                     syncAdapter.DeleteMetadataCommand = this.CreateDeleteMetaCommand(tableInfo);
-                    // The procedure name comes from scopeDescription[i], not tableInfo.Name, so it
-                    // relies on the two lists sharing the same order.
-                    SqlCommand selectMetaCommand = this.SqlProcCommand("sync_" + this.scopeDescription[i].Name + "_selecttombstones");
+                    // The procedure name comes from tableInfo.Name, like the other commands for
+                    // this table.
+                    SqlCommand selectMetaCommand = this.SqlProcCommand("sync_" + tableInfo.Name + "_selecttombstones");
                     // The tombstone retention is converted into hours from the configured period
                     // and unit before cleanup runs.
                     selectMetaCommand.Parameters.Add("@tombstone_aging_in_hours", SqlDbType.Int).Value = Runtime.TombstoneHours(this.configData.TombstonePeriod, this.configData.TombstoneUnit);
