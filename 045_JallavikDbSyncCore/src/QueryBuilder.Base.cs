@@ -637,22 +637,22 @@ namespace Jallavik.DbSync.Core
         {
             if (EWSCompatibilityHelper.IsCompatible(EWSFunctionality.TrackingTables, Version.SiteVersion))
             {
-                return selectStatement + @" where exists (select 'x' from dbo.content_tracking con 
+                return selectStatement + @" where (exists (select 'x' from dbo.content_tracking con 
                                                       where con.content_id = t.objectid and t.objecttype = 0)
                                         or exists (select 'x' from dbo.users_tracking usr 
                                                    where usr.user_id = t.objectid and t.objecttype = 1)
                                         or exists (select 'x' from dbo.community_group_tbl_tracking cg 
-                                                   where cg.group_id = t.objectid and t.objecttype = 2)
+                                                   where cg.group_id = t.objectid and t.objecttype = 2))
                                         and " + TimestampFilterClause.Generate("t");
             }
             else
             { 
-                return selectStatement + @" where exists (select 'x' from dbo.content con 
+                return selectStatement + @" where (exists (select 'x' from dbo.content con 
                                                       where con.content_id = t.objectid and t.objecttype = 0)
                                         or exists (select 'x' from dbo.users usr 
                                                    where usr.user_id = t.objectid and t.objecttype = 1)
                                         or exists (select 'x' from dbo.community_group_tbl cg 
-                                                   where cg.group_id = t.objectid and t.objecttype = 2)
+                                                   where cg.group_id = t.objectid and t.objecttype = 2))
                                         and " + TimestampFilterClause.Generate("t");
             }
         }
