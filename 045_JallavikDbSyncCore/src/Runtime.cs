@@ -35,9 +35,9 @@ namespace Jallavik.DbSync.Core
 
         /// <summary>
         /// Matches a GO at the start of any line, in any case, so a script can be split into
-        /// batches. It also matches lines that only begin with "go", such as "gother".
+        /// batches. A line that only begins with a longer word, such as "goto", is not matched.
         /// </summary>
-        private static readonly Regex regex = new Regex("^GO", RegexOptions.Multiline | RegexOptions.IgnoreCase);
+        private static readonly Regex regex = new Regex(@"^GO\b", RegexOptions.Multiline | RegexOptions.IgnoreCase);
 
         static Runtime()
         {
@@ -85,7 +85,7 @@ namespace Jallavik.DbSync.Core
                 _logPath = _workLocation;
             }
             // Custom key columns for workflow tables, keyed by lower-case table name. Split does
-            // not trim, so the eventannotation entry holds " eventtypeid" with a leading space.
+            // not trim, so the entries are written without spaces.
             _wfTableCutomPk.Add("instancestate", "uidinstanceid".Split(','));
             _wfTableCutomPk.Add("completedscope", "completedscopeid,uidinstanceid".Split(','));
 
@@ -94,7 +94,7 @@ namespace Jallavik.DbSync.Core
             _wfTableCutomPk.Add("trackingprofile", "workflowtypeid,version".Split(','));
             _wfTableCutomPk.Add("activityexecutionstatusevent", "activityexecutionstatuseventid,workflowinstanceinternalid,activityinstanceid".Split(','));
             _wfTableCutomPk.Add("trackingdataitemannotation", "trackingdataitemid,workflowinstanceinternalid".Split(','));
-            _wfTableCutomPk.Add("eventannotation", "workflowinstanceinternalid,eventid, eventtypeid".Split(','));
+            _wfTableCutomPk.Add("eventannotation", "workflowinstanceinternalid,eventid,eventtypeid".Split(','));
             _wfTableCutomPk.Add("addedactivity", "workflowinstanceeventid,workflowinstanceinternalid,activitytypeid".Split(','));
             _wfTableCutomPk.Add("removedactivity", "workflowinstanceinternalid,workflowinstanceeventid,qualifiedname,parentqualifiedname".Split(','));
             _wfTableCutomPk.Add("trackingpartitionsetname", "partitionid".Split(','));
@@ -327,7 +327,7 @@ namespace Jallavik.DbSync.Core
             }
             catch (Exception)
             {
-
+                throw;
             }
         }
         static Dictionary<string, string[]> _wfTableCutomPk = new Dictionary<string, string[]>();
