@@ -18,15 +18,15 @@ namespace Jallavik.DbSync.Core
 		{
             if (EWSCompatibilityHelper.IsCompatible(EWSFunctionality.VER820, this.Version.SiteVersion))
             {
-                // This join compares con.content_id with tag.id and tag.languageid, not with
-                // tgo.objectid as TagTblQueryBuilder does; t is matched on its tagid column.
+                // This join compares con.content_id with tgo.objectid and con.content_language with
+                // tag.languageid, as TagTblQueryBuilder does; t is matched on its tagid column.
                 return selectStatement + @"  where exists (select 'x' from tag_tbl_tracking tag
                                                            inner join tagged_object_tbl_tracking tgo on tag.id = tgo.tagid and 
                                                                                                tgo.objecttype = 0  /* APP RI w/objecttype */
                                                            where exists (select 'x' from content_tracking con 
                                                                             inner join content_folder_tbl_tracking cf on cf.folder_id = con.folder_id and
                                                                                                                 cf.folder_id in (" + folderIdFilter + @")
-                                                                            where con.content_id = tag.id and 
+                                                                            where con.content_id = tgo.objectid and 
                                                                                   con.content_language = tag.languageid
                                                                         )
                                                            and t.tagid = tag.id
@@ -41,7 +41,7 @@ namespace Jallavik.DbSync.Core
                                                            where exists (select 'x' from content con 
                                                                             inner join content_folder_tbl cf on cf.folder_id = con.folder_id and
                                                                                                                 cf.folder_id in (" + folderIdFilter + @")
-                                                                            where con.content_id = tag.id and 
+                                                                            where con.content_id = tgo.objectid and 
                                                                                   con.content_language = tag.languageid
                                                                         )
                                                            and t.tagid = tag.id
