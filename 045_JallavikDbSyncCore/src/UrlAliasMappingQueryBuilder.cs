@@ -41,7 +41,7 @@ namespace Jallavik.DbSync.Core
                 // Only the id clause is used here and no language clause is passed, so every
                 // language of a selected id matches.
                 return selectStatement + $@" where t.AliasTypeId = 3 and
-                                        " + BaseSyncFilter<ContentSyncFilter>.GetInstance().Generate("c", template.GetIdClause(), "targetid") + @" 
+                                        " + BaseSyncFilter<ContentSyncFilter>.GetInstance().Generate("t", template.GetIdClause(), "targetid") + @" 
                                         and " + TimestampFilterClause.Generate("t");
 
             }
