@@ -85,23 +85,23 @@ namespace Jallavik.DbSync.Core
 		{
 			if (EWSCompatibilityHelper.IsCompatible(EWSFunctionality.Approval, Version.SiteVersion))
 			{
-                return selectStatement + @" where exists (select 'x' from user_to_group_tbl_tracking utg
+                return selectStatement + @" where (exists (select 'x' from user_to_group_tbl_tracking utg
                                                       inner join users_tracking usr on usr.user_id = utg.user_id
                                                       where t.usergroup_id = utg.usergroup_id and
                                                       usr.user_id in (" + userIdFilter + @") 
                                                      )
                                         /* Defect: 69832 Start- User_id Filter */
-                                        or t.user_id in (" + userIdFilter + @") 
+                                        or t.user_id in (" + userIdFilter + @")) 
                                         /* Defect: 69832 End- User_id Filter */
                                         and " + TimestampFilterClause.Generate("t");
 			}
-            return selectStatement + @" where exists (select 'x' from user_to_group_tbl utg
+            return selectStatement + @" where (exists (select 'x' from user_to_group_tbl utg
                                                       inner join users usr on usr.user_id = utg.user_id
                                                       where t.usergroup_id = utg.usergroup_id and
                                                       usr.user_id in (" + userIdFilter + @") 
                                                      )
                                         /* Defect: 69832 Start- User_id Filter */
-                                        or c.user_id in (" + userIdFilter + @") 
+                                        or c.user_id in (" + userIdFilter + @")) 
                                         /* Defect: 69832 End- User_id Filter */
                                         and " + TimestampFilterClause.Generate("t");
 		}
