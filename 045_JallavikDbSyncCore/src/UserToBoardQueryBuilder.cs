@@ -106,7 +106,7 @@ namespace Jallavik.DbSync.Core
                                                      )
                                         and " + TimestampFilterClause.Generate("t");
             }
-            return selectStatement + @" where exists (select 'x' from user_to_board_tracking bt
+            return selectStatement + @" where exists (select 'x' from user_to_board bt
                                                         inner join users usr on bt.user_id = usr.user_id
                                                         inner join board_tbl b on b.board_tbl_id = t.board_id
                                                         where bt.user_id = t.user_id and bt.board_id = t.board_id and
