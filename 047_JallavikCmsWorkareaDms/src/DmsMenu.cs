@@ -1627,19 +1627,19 @@ namespace Jallavik.Cms.Workarea.Dms
                             myMenuItem.href = "#Sync";
                             // The values are pasted into an object literal. isMultisite and
                             // folderId are unquoted, so they must be valid script literals.
-                            myMenuItem.onclick = "Jallavik.DMSMenu.Sync({contentLanguage: '" + ContentLanguage + "',contentId: '" + ContentId + "', contentAssetId: '" + m_ContentData.AssetData.Id + "', contentAssetVersion: '" + m_ContentData.AssetData.Version + "', folderId: " + FolderId + ", isMultisite: " + isDomainFolder + ", dmsSyncPath: '" + dmsSyncPath + "'});Jallavik.DMSMenu.DestroyMenu();return false";
+                            myMenuItem.onclick = "Jallavik.DMSMenu.Sync({contentLanguage: '" + ContentLanguage + "',contentId: '" + ContentId + "', contentAssetId: '" + m_ContentData.AssetData.Id + "', contentAssetVersion: '" + HttpUtility.JavaScriptStringEncode(m_ContentData.AssetData.Version) + "', folderId: " + FolderId + ", isMultisite: " + isDomainFolder + ", dmsSyncPath: '" + dmsSyncPath + "'});Jallavik.DMSMenu.DestroyMenu();return false";
                             break;
                         case jallavikDmsMenuMenuType.CommunityGroup:
                             myMenuItem.href = "#Sync";
-                            myMenuItem.onclick = "Jallavik.DMSMenu.Sync({contentLanguage: '" + ContentLanguage + "',contentId: '" + ContentId + "', contentAssetId: '" + m_ContentData.AssetData.Id + "', contentAssetVersion: '" + m_ContentData.AssetData.Version + "', folderId: " + FolderId + ", isMultisite: " + isDomainFolder + ", dmsSyncPath: '" + dmsSyncPath + "'});Jallavik.DMSMenu.DestroyMenu();return false";
+                            myMenuItem.onclick = "Jallavik.DMSMenu.Sync({contentLanguage: '" + ContentLanguage + "',contentId: '" + ContentId + "', contentAssetId: '" + m_ContentData.AssetData.Id + "', contentAssetVersion: '" + HttpUtility.JavaScriptStringEncode(m_ContentData.AssetData.Version) + "', folderId: " + FolderId + ", isMultisite: " + isDomainFolder + ", dmsSyncPath: '" + dmsSyncPath + "'});Jallavik.DMSMenu.DestroyMenu();return false";
                             break;
                         case jallavikDmsMenuMenuType.CommunityUser:
                             myMenuItem.href = "#Sync";
-                            myMenuItem.onclick = "Jallavik.DMSMenu.Sync({contentLanguage: '" + ContentLanguage + "',contentId: '" + ContentId + "', contentAssetId: '" + m_ContentData.AssetData.Id + "', contentAssetVersion: '" + m_ContentData.AssetData.Version + "', folderId: " + FolderId + ", isMultisite: " + isDomainFolder + ", dmsSyncPath: '" + dmsSyncPath + "'});Jallavik.DMSMenu.DestroyMenu();return false";
+                            myMenuItem.onclick = "Jallavik.DMSMenu.Sync({contentLanguage: '" + ContentLanguage + "',contentId: '" + ContentId + "', contentAssetId: '" + m_ContentData.AssetData.Id + "', contentAssetVersion: '" + HttpUtility.JavaScriptStringEncode(m_ContentData.AssetData.Version) + "', folderId: " + FolderId + ", isMultisite: " + isDomainFolder + ", dmsSyncPath: '" + dmsSyncPath + "'});Jallavik.DMSMenu.DestroyMenu();return false";
                             break;
                         case jallavikDmsMenuMenuType.Taxonomy:
                             myMenuItem.href = "#Sync";
-                            myMenuItem.onclick = "Jallavik.DMSMenu.Sync({contentLanguage: '" + ContentLanguage + "',contentId: '" + ContentId + "', contentAssetId: '" + m_ContentData.AssetData.Id + "', contentAssetVersion: '" + m_ContentData.AssetData.Version + "', folderId: " + FolderId + ", isMultisite: " + isDomainFolder + ", dmsSyncPath: '" + dmsSyncPath + "'});Jallavik.DMSMenu.DestroyMenu();return false";
+                            myMenuItem.onclick = "Jallavik.DMSMenu.Sync({contentLanguage: '" + ContentLanguage + "',contentId: '" + ContentId + "', contentAssetId: '" + m_ContentData.AssetData.Id + "', contentAssetVersion: '" + HttpUtility.JavaScriptStringEncode(m_ContentData.AssetData.Version) + "', folderId: " + FolderId + ", isMultisite: " + isDomainFolder + ", dmsSyncPath: '" + dmsSyncPath + "'});Jallavik.DMSMenu.DestroyMenu();return false";
                             break;
                     }
                     myMenuItems.Add(myMenuItem);
@@ -1649,19 +1649,19 @@ namespace Jallavik.Cms.Workarea.Dms
                     {
                         case jallavikDmsMenuMenuType.Workarea:
                             myMenuItem.href = "#Sync";
-                            myMenuItem.onclick = "Jallavik.DMSMenu.Sync({contentLanguage: '" + ContentLanguage + "',contentId: '" + ContentId + "', contentAssetId: '" + m_ContentData.AssetData.Id + "', contentAssetVersion: '" + m_ContentData.AssetData.Version + "', folderId: " + FolderId + ", isMultisite: " + isDomainFolder + ", dmsSyncPath: '" + dmsSyncPath + "'});return false;";
+                            myMenuItem.onclick = "Jallavik.DMSMenu.Sync({contentLanguage: '" + ContentLanguage + "',contentId: '" + ContentId + "', contentAssetId: '" + m_ContentData.AssetData.Id + "', contentAssetVersion: '" + HttpUtility.JavaScriptStringEncode(m_ContentData.AssetData.Version) + "', folderId: " + FolderId + ", isMultisite: " + isDomainFolder + ", dmsSyncPath: '" + dmsSyncPath + "'});return false;";
                             break;
                         case jallavikDmsMenuMenuType.CommunityGroup:
                             myMenuItem.href = "#Sync";
-                            myMenuItem.onclick = "Jallavik.DMSMenu.Sync({contentLanguage: '" + ContentLanguage + "',contentId: '" + ContentId + "', contentAssetId: '" + m_ContentData.AssetData.Id + "', contentAssetVersion: '" + m_ContentData.AssetData.Version + "', folderId: " + FolderId + ", isMultisite: " + isDomainFolder + ", dmsSyncPath: '" + dmsSyncPath + "'});return false;";
+                            myMenuItem.onclick = "Jallavik.DMSMenu.Sync({contentLanguage: '" + ContentLanguage + "',contentId: '" + ContentId + "', contentAssetId: '" + m_ContentData.AssetData.Id + "', contentAssetVersion: '" + HttpUtility.JavaScriptStringEncode(m_ContentData.AssetData.Version) + "', folderId: " + FolderId + ", isMultisite: " + isDomainFolder + ", dmsSyncPath: '" + dmsSyncPath + "'});return false;";
                             break;
                         case jallavikDmsMenuMenuType.CommunityUser:
                             myMenuItem.href = "#Sync";
-                            myMenuItem.onclick = "Jallavik.DMSMenu.Sync({contentLanguage: '" + ContentLanguage + "',contentId: '" + ContentId + "', contentAssetId: '" + m_ContentData.AssetData.Id + "', contentAssetVersion: '" + m_ContentData.AssetData.Version + "', folderId: " + FolderId + ", isMultisite: " + isDomainFolder + ", dmsSyncPath: '" + dmsSyncPath + "'});return false;";
+                            myMenuItem.onclick = "Jallavik.DMSMenu.Sync({contentLanguage: '" + ContentLanguage + "',contentId: '" + ContentId + "', contentAssetId: '" + m_ContentData.AssetData.Id + "', contentAssetVersion: '" + HttpUtility.JavaScriptStringEncode(m_ContentData.AssetData.Version) + "', folderId: " + FolderId + ", isMultisite: " + isDomainFolder + ", dmsSyncPath: '" + dmsSyncPath + "'});return false;";
                             break;
                         case jallavikDmsMenuMenuType.Taxonomy:
                             myMenuItem.href = "#Sync";
-                            myMenuItem.onclick = "Jallavik.DMSMenu.Sync({contentLanguage: '" + ContentLanguage + "',contentId: '" + ContentId + "', contentAssetId: '" + m_ContentData.AssetData.Id + "', contentAssetVersion: '" + m_ContentData.AssetData.Version + "', folderId: " + FolderId + ", isMultisite: " + isDomainFolder + ", dmsSyncPath: '" + dmsSyncPath + "'});return false;";
+                            myMenuItem.onclick = "Jallavik.DMSMenu.Sync({contentLanguage: '" + ContentLanguage + "',contentId: '" + ContentId + "', contentAssetId: '" + m_ContentData.AssetData.Id + "', contentAssetVersion: '" + HttpUtility.JavaScriptStringEncode(m_ContentData.AssetData.Version) + "', folderId: " + FolderId + ", isMultisite: " + isDomainFolder + ", dmsSyncPath: '" + dmsSyncPath + "'});return false;";
                             break;
                     }
                     myMenuItems.Add(myMenuItem);
