@@ -104,8 +104,8 @@ namespace Jallavik.Cms.UX.Dashboard.Web.Utility
             string prefixSeperator = string.IsNullOrEmpty(prefix)? "?" : "&";
             if (string.IsNullOrEmpty(parameterValue) == false)
             {
-                // Names and values are inserted without URL encoding.
-                return string.Format("{0}{1}{2}[{3}]={4}", prefix, prefixSeperator, modelName, parameterName, parameterValue);
+                // Values are URL encoded; names are inserted as given.
+                return string.Format("{0}{1}{2}[{3}]={4}", prefix, prefixSeperator, modelName, parameterName, HttpUtility.UrlEncode(parameterValue));
             }
             return prefix;
         }
