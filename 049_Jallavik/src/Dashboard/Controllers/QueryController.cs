@@ -104,8 +104,7 @@ namespace Jallavik.Dashboard.Controllers
         /// <summary>
         /// Turns the filters into indexed query-string pairs, such as
         /// "&amp;query[filters][0][FilterName]=a&amp;query[filters][0][FilterValue]=b". An empty
-        /// string is returned when there are no filters. The values are inserted as they are,
-        /// without encoding.
+        /// string is returned when there are no filters. The names and values are URL-encoded.
         /// </summary>
         private string GetAllFilters(Query query)
         {
@@ -116,7 +115,7 @@ namespace Jallavik.Dashboard.Controllers
                 foreach (var filter in query.Filters)
                 {
                     allFilters += string.Format("&query[filters][{0}][FilterName]={1}&query[filters][{0}][FilterValue]={2}",
-                        index++, filter.FilterName, filter.FilterValue);
+                        index++, System.Net.WebUtility.UrlEncode(filter.FilterName), System.Net.WebUtility.UrlEncode(filter.FilterValue));
                 }
             }
 
