@@ -625,6 +625,7 @@ namespace Jallavik.Sync.SyncServices
                         HashModeFileSyncProcessChangeBatchHelper.CreateProviderEventHandlers(_internalFileSyncProvider, _service);
                         if (_service.SyncProfile.PreviewMode)
                         {
+                            _internalFileSyncProvider.Provider.ApplyingChange -= _service.HashModeEventHandler.OnApplyingChange;
                             _internalFileSyncProvider.Provider.ApplyingChange += _service.HashModeEventHandler.OnApplyingChange;
                         }
                         _internalFileSyncProvider.Provider.PreviewMode = _service.SyncProfile.PreviewMode;
