@@ -156,7 +156,7 @@ namespace Jallavik.Sync.SyncServices.Forums
                     reader = null;
                 }
             }
-            return msgData;
+            return msgData ?? new NotifyMessageData();
         }
 
         //@appTopicTitle@ - Subject of forum thread
