@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Data;
 using System.Data.Common;
+using System.Text.RegularExpressions;
 using Jallavik.FileSync.Common;
 using Jallavik.FileSync.Common.DataConfiguration;
 using Microsoft.Practices.EnterpriseLibrary.Data;
@@ -55,7 +56,7 @@ namespace Jallavik.Sync.SyncServices
             try
             {
                 DbCommand cmd = db.GetSqlStringCommand(sql);
-                if (sql.IndexOf("insert") > -1 || sql.IndexOf("update") > -1 || sql.IndexOf("delete") > -1)
+                if (Regex.IsMatch(sql, @"^\s*(?:insert|update|delete)\b", RegexOptions.IgnoreCase))
                 {
                     int recordsAffected = db.ExecuteNonQuery(cmd);
                     returnData = new DataSet();
