@@ -95,7 +95,7 @@ namespace Jallavik.Sync.SyncServices
         {
             lock (_loadBalanceSyncCompletedLookUpSyncLock)
             {
-                if (_loadBalanceSyncStatusLookUp.ContainsKey(requestId))
+                if (requestId.HasValue && _loadBalanceSyncStatusLookUp.ContainsKey(requestId))
                 {
                     return _loadBalanceSyncStatusLookUp[requestId];
                 }
