@@ -13,8 +13,9 @@ using Jallavik.FileSync.Common.DataConfiguration;
 namespace Jallavik.Sync.SyncServices.PdfFileManagerRead
 {
     /// <summary>
-    /// Downloads the generated PDF in chunks into a .tmp file. After the hashes match, the file is
-    /// moved into place and publish is started.
+    /// Downloads the generated PDF in chunks into a .tmp file. After the hashes match, or once the
+    /// whole file is read when no hash check is configured, the file is moved into place and
+    /// publish is started.
     /// </summary>
     public class FileTransferDownload : FileTransferBase
     {
@@ -160,6 +161,10 @@ namespace Jallavik.Sync.SyncServices.PdfFileManagerRead
                     e.Result = string.Format("Hashes are different!\nLocal hash:  {0}\nServer hash: {1}", LocalFileHash, RemoteFileHash);
                     throw new Exception(e.Result.ToString());
                 }
+            }
+            else if (position >= remoteFileLength)
+            {
+                CopyPdfFile(fileManagerData);
             }
         }
 
