@@ -194,12 +194,19 @@ namespace Jallavik.Sync.SyncServices.PdfFileManagerWrite
 
                 try
                 {
-                    // If the remote hash call fails, the method returns with no action result and
-                    // no progress update.
+                    // If the remote hash call fails, the method records a failed action and returns
+                    // with no progress update.
                     RemoteFileHash = WebService.CheckFileHash(_fileStream.assetFileName, false);
                 }
-                catch
+                catch (Exception ex)
                 {
+                    ActionResultData arg = new ActionResultData();
+                    arg.actionID = _contentData.ActionID;
+                    arg.database = _database;
+                    arg.failed = 1;
+                    arg.message = ex.Message;
+                    Caller.UpdateAction(arg);
+
                     return;
                 }
                 finally
