@@ -77,9 +77,19 @@ namespace Jallavik.Sync.SyncServices.Publish {
         public uint ulKind;
         
         /// <remarks/>
+        public Jallavik.Sync.SyncServices.Publish.PROPSPEC_UNION union;
+    }
+    
+    /// <remarks/>
+    [System.Runtime.InteropServices.StructLayoutAttribute(System.Runtime.InteropServices.LayoutKind.Explicit)]
+    public partial struct PROPSPEC_UNION {
+        
+        /// <remarks/>
+        [System.Runtime.InteropServices.FieldOffsetAttribute(0)]
         public uint propid;
         
         /// <remarks/>
+        [System.Runtime.InteropServices.FieldOffsetAttribute(0)]
         public System.IntPtr lpwstr;
     }
     
