@@ -184,15 +184,14 @@ namespace Jallavik.Sync.SyncServices.RemoveContent
 
                             if (Directory.Exists(sPathLibrary))
                             {
-                                // Directory.Delete without recursion fails on a non-empty folder.
-                                // All files are therefore removed first, but any subfolders left
-                                // behind make it throw, and the action is then recorded as failed.
+                                // All files are removed first, then the folder is deleted together
+                                // with any subfolders left behind.
                                 foreach (var sFile in Directory.GetFiles(sPathLibrary, "*.*", SearchOption.AllDirectories))
                                 {
                                     File.Delete(sFile);
                                 }
 
-                                Directory.Delete(sPathLibrary);
+                                Directory.Delete(sPathLibrary, true);
                             }
                         }
                     }
@@ -298,7 +297,7 @@ namespace Jallavik.Sync.SyncServices.RemoveContent
                                     File.Delete(sFile);
                                 }
 
-                                Directory.Delete(sPathLibrary);
+                                Directory.Delete(sPathLibrary, true);
                             }
                         }
                     }
