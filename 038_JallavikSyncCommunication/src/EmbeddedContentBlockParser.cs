@@ -251,8 +251,9 @@ namespace Jallavik.Sync.Communication
         {
             DebugWriter.WriteLine("contentdp", string.Format("Entered"));
 
-            // A failed result leaves the link with an empty detail and no sync criteria.
-            if (!result.IsSuccessful())
+            // A failed result, or one with no records, leaves the link with an empty detail and no
+            // sync criteria.
+            if (!result.IsSuccessful() || result.Records.Count == 0)
             {
                 DebugWriter.WriteLine("contentdp", string.Format("Cannot proceed further as DB operations failed."));
                 return;
