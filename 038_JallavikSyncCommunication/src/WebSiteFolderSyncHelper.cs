@@ -356,11 +356,11 @@ namespace Jallavik.Sync.Communication
             }
 
             string toBeRemoved = Path.GetFileName(optimizedLocalPath);
-            // Replace removes every occurrence of the segment name, not only the last one.
-            // Example: "C:\a\x\a" becomes "C:\x\" after the "\\" collapse.
-            optimizedLocalPath = FilePathAdjuster.CollapseSeparators(optimizedLocalPath.Replace(toBeRemoved, string.Empty));
+            // Only the last segment is cut from the end of the path.
+            // Example: "C:\a\x\a" becomes "C:\a\x\".
+            optimizedLocalPath = FilePathAdjuster.CollapseSeparators(optimizedLocalPath.Substring(0, optimizedLocalPath.Length - toBeRemoved.Length));
             toBeRemoved = Path.GetFileName(optimizedRemotePath);
-            optimizedRemotePath = FilePathAdjuster.CollapseSeparators(optimizedRemotePath.Replace(toBeRemoved, string.Empty));
+            optimizedRemotePath = FilePathAdjuster.CollapseSeparators(optimizedRemotePath.Substring(0, optimizedRemotePath.Length - toBeRemoved.Length));
 
             DebugWriter.WriteLine("contentdp", $"optimizedLocalPath={optimizedLocalPath}, optimizedRemotePath={optimizedRemotePath}");
         }
