@@ -190,6 +190,19 @@ namespace Jallavik.Telerik.WebControls.Tests
         }
 
         [Fact]
+        public void EachLanguageGetsTheTextsOfItsOwnLocalizationFile()
+        {
+            Directory.CreateDirectory(Site.RadControls + "Editor/Localization/sv-SE");
+            File.WriteAllText(Site.RadControls + "Editor/Localization/sv-SE/Main.xml",
+                "<localization><string id=\"Bold\">Fet stil</string></localization>");
+            Assert.Contains("title=\"Bold text (CTRL+B)\"", Site.Page().Run(Site.Firefox));
+
+            var swedish = Site.Page();
+            swedish.Editor.Language = "sv-SE";
+            Assert.Contains("title=\"Fet stil (CTRL+B)\"", swedish.Run(Site.Firefox));
+        }
+
+        [Fact]
         public void ToolsButtonWithAChildThatIsNoButtonFailsTheLoad()
         {
             var page = Site.Page();
