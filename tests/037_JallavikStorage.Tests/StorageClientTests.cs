@@ -78,6 +78,19 @@ namespace Jallavik.Storage.Tests
         }
 
         [Fact]
+        public void UploadFileCopiesTheSourceToTheDestination()
+        {
+            var source = PathOf("source.txt");
+            var dest = PathOf("dest.txt");
+            File.WriteAllText(source, "uploaded text");
+
+            StorageClient.Context.File.UploadFile(source, dest);
+
+            Assert.Equal("uploaded text", File.ReadAllText(dest));
+            Assert.Equal("uploaded text", File.ReadAllText(source));
+        }
+
+        [Fact]
         public void ThumbnailFitsTheLongerSideTo128()
         {
             var source = PathOf("wide.png");
