@@ -1,4 +1,5 @@
 using System;
+using System.Collections.Generic;
 using System.IO;
 using System.Net;
 using System.Reflection;
@@ -44,6 +45,24 @@ namespace Jallavik.Sync.Communication.Tests
             Assert.True(WatcherMatches("assets", "assets" + Path.DirectorySeparatorChar));
             Assert.True(WatcherMatches("assets", Path.Combine("assets", "12")));
             Assert.False(WatcherMatches("img", "img2"));
+        }
+
+        [Fact]
+        public void Cleaning_up_after_a_sync_leaves_the_file_names_another_sync_added_to_the_shared_filter()
+        {
+            var profile = new SyncProfileActions();
+            profile.ScopeFilter = new EkFileSyncScopeFilter();
+            // Both syncs added report.pdf, lower-cased.
+            profile.ScopeFilter.FileNameIncludes.AddRange(new[] { "report.pdf", "report.pdf" });
+            var inclusion = new DetectChangesHelper.ChangeResponse { ChangeType = DetectChangesHelper.ResponseType.IncludedFiles, IncludedFiles = new List<string> { "Report.pdf" } };
+            var exclusion = new DetectChangesHelper.ChangeResponse { ChangeType = DetectChangesHelper.ResponseType.ExcludedFolders, IncludedFiles = new List<string> { "Report.pdf" }, ExcludedFolders = new List<string> { "archive" } };
+            profile.ScopeFilter.SubdirectoryExcludes.Add("archive");
+
+            CallInternal("FileSyncChangeDetectionHelper", "CleanupAfterSynchronize", profile, inclusion);
+            CallInternal("FileSyncChangeDetectionHelper", "CleanupAfterSynchronize", profile, exclusion);
+
+            Assert.Equal(new[] { "report.pdf" }, profile.ScopeFilter.FileNameIncludes);
+            Assert.Empty(profile.ScopeFilter.SubdirectoryExcludes);
         }
     }
 }
