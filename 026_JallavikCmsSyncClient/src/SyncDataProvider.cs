@@ -1482,12 +1482,10 @@ namespace Jallavik.Cms.Sync.Client
                     profile.SynchronizeUploadedImages = true;
                     profile.SynchronizeUploadedFiles = true;
                 }
-                else if (syncDatabase)
+                else if (syncDatabase && triggerAction.ExtendedSyncItems != null)
                 {
-                    // This branch is reached only with syncDatabase true, and when database sync
-                    // is on it is reached only if ExtendedSyncItems is not null. With database
-                    // sync off and HasExtendedValue "True", a null ExtendedSyncItems makes this
-                    // loop throw.
+                    // This branch is reached only with syncDatabase true and ExtendedSyncItems
+                    // not null.
                     foreach (ScheduleInfoItem item in triggerAction.ExtendedSyncItems)
                     {
                         if (!string.IsNullOrEmpty(item.Value))
