@@ -129,6 +129,24 @@ namespace Jallavik.Cms.Sync.Client.Tests
         }
 
         [Fact]
+        public void A_profile_syncing_only_templates_reads_back_from_a_trigger_action_without_extended_items()
+        {
+            var triggerAction = new ScheduleInfo { HasExtendedValue = bool.TrueString, SyncItems = new[] { new ScheduleInfoItem { Value = "templates" } } };
+            var row = new DataTable();
+            row.Columns.Add("triggeraction");
+            row.Rows.Add(DBNull.Value);
+            Profile read;
+            using (IDataReader reader = row.CreateDataReader())
+            {
+                reader.Read();
+                read = new SyncDataProvider().GetProfile(reader, new SyncDataProvider.SchedulerTableOrdinals(), triggerAction);
+            }
+
+            Assert.True(read.SynchronizeTemplates);
+            Assert.False(read.SynchronizeDatabase || read.SynchronizeAssets);
+        }
+
+        [Fact]
         public void What_the_client_sends_the_service_follows_the_profiles_direction_policy_and_sites()
         {
             Relationship relationship = NewRelationship();
