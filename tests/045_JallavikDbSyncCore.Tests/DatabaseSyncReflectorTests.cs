@@ -41,5 +41,15 @@ namespace Jallavik.DbSync.Core.Tests
             Assert.StartsWith("select t.* from content t where t.nav_id IN (3,5)", sql);
             Assert.EndsWith("t.sync_row_timestamp > @sync_min_timestamp ", sql);
         }
+
+        [Fact]
+        public void AnApprovalFolderQueryTiesTheContentToTheApprovalRow()
+        {
+            var builder = new ApprovalTblQueryBuilder(VersionParser.ParseVersionString("9.1.0.15", CmsVersion.Phoenix));
+
+            string sql = builder.GenerateFolderSyncQuery("select t.* from approval_tbl c right join approval_tbl_tracking t on (c.[id]=t.[id])", "12");
+
+            Assert.Matches(@"where con\.content_id = c\.content_id and\s+con\.content_language = c\.content_language", sql);
+        }
     }
 }
