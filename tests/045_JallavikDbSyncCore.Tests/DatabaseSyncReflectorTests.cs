@@ -51,5 +51,15 @@ namespace Jallavik.DbSync.Core.Tests
 
             Assert.Matches(@"where con\.content_id = c\.content_id and\s+con\.content_language = c\.content_language", sql);
         }
+
+        [Fact]
+        public void AnActionRequestUsersQueryLimitsBothUsersToTheChosenIds()
+        {
+            var builder = new ActionRequestTblQueryBuilder(VersionParser.ParseVersionString("9.1.0.15", CmsVersion.Phoenix));
+
+            string sql = builder.GenerateUsersSyncQuery("select t.* from action_request_tbl c right join action_request_tbl_tracking t on (c.[id]=t.[id])", "7");
+
+            Assert.Contains("(c.RequesterUserId = usr.user_id or c.RequesteeUserId = usr.user_id) and", sql);
+        }
     }
 }
