@@ -61,5 +61,16 @@ namespace Jallavik.DbSync.Core.Tests
 
             Assert.Contains("(c.RequesterUserId = usr.user_id or c.RequesteeUserId = usr.user_id) and", sql);
         }
+
+        [Fact]
+        public void AFlagObjectFolderQueryAppliesTheChangeTimestampToBothBranches()
+        {
+            var builder = new FlagObjectTblQueryBuilder(VersionParser.ParseVersionString("9.1.0.15", CmsVersion.Phoenix));
+
+            string sql = builder.GenerateFolderSyncQuery("select t.* from flag_object_tbl c right join flag_object_tbl_tracking t on (c.[id]=t.[id])", "12");
+
+            Assert.Contains(" where (exists ", sql);
+            Assert.Matches(@"\)\)\s+and\s+t\.sync_row_timestamp > @sync_min_timestamp\s*$", sql);
+        }
     }
 }
