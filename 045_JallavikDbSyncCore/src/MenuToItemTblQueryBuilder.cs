@@ -6,7 +6,7 @@ namespace Jallavik.DbSync.Core
 
     /// <summary>
     /// Builds the row filters for menu entries. An entry of item_type 1 points at content through
-    /// its id and content_language.
+    /// its item_id and content_language.
     /// </summary>
     [Serializable]
     [CodeOrigin(CodeOriginAttribute.OriginVersion.Post86RTMForJalvavia)]
@@ -16,7 +16,7 @@ namespace Jallavik.DbSync.Core
         public MenuToItemTblQueryBuilder(VersionDetail siteVersion) : base(siteVersion) { }
 
         /// <summary>
-        /// Keeps an entry of item_type 1 whose id and language name content in one of the chosen
+        /// Keeps an entry of item_type 1 whose item_id and language name content in one of the chosen
         /// folders. Entries of other types are never returned by this filter.
         /// </summary>
         public string GenerateFolderSyncQuery(string selectStatement, string folderIdFilter)
@@ -27,7 +27,7 @@ namespace Jallavik.DbSync.Core
                                        @" where exists (select 'x' from content_tracking con
                                                         inner join content_folder_tbl_tracking cf on cf.folder_id = con.folder_id and
                                                                                             cf.folder_id in (" + folderIdFilter + @")
-                                                        where t.id = con.content_id and 
+                                                        where t.item_id = con.content_id and 
                                                               t.content_language = con.content_language and 
                                                               t.item_type = 1 --APP RI w/type
                                                      )
@@ -38,7 +38,7 @@ namespace Jallavik.DbSync.Core
                                 @" where exists (select 'x' from content con
                                                         inner join content_folder_tbl cf on cf.folder_id = con.folder_id and
                                                                                             cf.folder_id in (" + folderIdFilter + @")
-                                                        where t.id = con.content_id and 
+                                                        where c.item_id = con.content_id and 
                                                               t.content_language = con.content_language and 
                                                               c.item_type = 1 --APP RI w/type
                                                      )
@@ -55,7 +55,7 @@ namespace Jallavik.DbSync.Core
             {
                 return selectStatement +
                                 @" where exists (select 'x' from content_tracking con
-                                                        where t.id = con.content_id and 
+                                                        where t.item_id = con.content_id and 
                                                               t.content_language = con.content_language and 
                                                               t.item_type = 1 and --APP RI w/type
                                                               " + BaseSyncFilter<ContentSyncFilter>.GetInstance().Generate("con", template.GetIdAndLangClause(), null, null, null) + @" 
@@ -65,7 +65,7 @@ namespace Jallavik.DbSync.Core
 
             return selectStatement +
                            @" where exists (select 'x' from content con
-                                                        where t.id = con.content_id and 
+                                                        where c.item_id = con.content_id and 
                                                               t.content_language = con.content_language and 
                                                               c.item_type = 1 and --APP RI w/type
                                                               " + BaseSyncFilter<ContentSyncFilter>.GetInstance().Generate("con", template.GetIdAndLangClause(), null, null, null) + @" 
