@@ -51,7 +51,7 @@ namespace Jallavik.DbSync.Core
         }
 
         /// <summary>
-        /// Here the id and language clause is applied to the menu entry's "id" column. Entries of
+        /// Here the id and language clause is applied to the menu entry's "item_id" column. Entries of
         /// any item_type other than 1 never match.
         /// </summary>
         public string GenerateContentSyncQuery(string selectStatement, ContentSyncFilterTemplate template)
@@ -63,7 +63,7 @@ namespace Jallavik.DbSync.Core
                                                       where t.mnu_id = mi.mnu_id and 
                                                             t.content_language = mi.content_language and 
                                                             mi.item_type = 1 and
-                                                            " + BaseSyncFilter<ContentSyncFilter>.GetInstance().Generate("mi", template.GetIdAndLangClause(), "id", null, null) + @"
+                                                            " + BaseSyncFilter<ContentSyncFilter>.GetInstance().Generate("mi", template.GetIdAndLangClause(), "item_id", null, null) + @"
                                                      )
                                         and " + TimestampFilterClause.Generate("t");
             }
@@ -73,7 +73,7 @@ namespace Jallavik.DbSync.Core
                                                       where t.mnu_id = mi.mnu_id and 
                                                             t.content_language = mi.content_language and 
                                                             mi.item_type = 1 and
-                                                            " + BaseSyncFilter<ContentSyncFilter>.GetInstance().Generate("mi", template.GetIdAndLangClause(), "id", null, null) + @"
+                                                            " + BaseSyncFilter<ContentSyncFilter>.GetInstance().Generate("mi", template.GetIdAndLangClause(), "item_id", null, null) + @"
                                                      )
                                         and " + TimestampFilterClause.Generate("t");
         }
