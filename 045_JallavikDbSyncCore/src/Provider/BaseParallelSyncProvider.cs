@@ -115,15 +115,14 @@ namespace Jallavik.DbSync.Core.Provider
         }
 
         /// <summary>
-        /// Pairs scopeTables[i] with scopeDescription[i] by index, so both collections must be in
-        /// the same order and scopeDescription needs at least as many entries.
+        /// Finds each of scopeTables in scopeDescription by name, so the two need not share an
+        /// order.
         /// </summary>
         private void ConfigureScopeTables(DbSyncProvider provider)
         {
             for (Int32 i = 0; i < this.scopeTables.Length; i++)
             {
                 string tableName = this.scopeTables[i];
-                ScopeTable ti = this.scopeDescription[i];
                 var tableInfo = this.GetTable(tableName);
 
                 if (tableInfo == null)
@@ -194,7 +193,7 @@ namespace Jallavik.DbSync.Core.Provider
                 DebugWriter.WriteLine("dbsync", String.Format("DeleteMetadataCommand={0}", adapter.DeleteMetadataCommand.CommandText), 4);
 
                 // Creating select metadata cleanup command
-                SqlCommand tombstoneCommand = this.SqlProcCommand("sync_" + ti.Name + "_selecttombstones");
+                SqlCommand tombstoneCommand = this.SqlProcCommand("sync_" + tableInfo.Name + "_selecttombstones");
                 SqlParameter selectTombstonesLifetimeParameter = tombstoneCommand.Parameters.Add("@tombstone_aging_in_hours", SqlDbType.Int);
                 // Times are configured in hours
                 selectTombstonesLifetimeParameter.Value = Runtime.TombstoneHours(this.configData.TombstonePeriod, this.configData.TombstoneUnit);
