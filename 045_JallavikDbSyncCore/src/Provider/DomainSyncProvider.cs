@@ -65,9 +65,7 @@ namespace Jallavik.DbSync.Core.Provider
             // for each table in the scope
             for (int i = 0; i < scopeTables.Length; i++)
             {
-                // Tables that GetTable cannot resolve are skipped without an adapter. The
-                // tombstone procedure name still uses scopeDescription[i], so scopeTables and
-                // scopeDescription must list the same tables in the same order.
+                // Tables that GetTable cannot resolve are skipped without an adapter.
                 ScopeTable ti = GetTable(scopeTables[i]);
                 if (ti != null)
                 {
@@ -116,7 +114,7 @@ namespace Jallavik.DbSync.Core.Provider
                     syncAdapter.UpdateMetadataCommand = CreateUpdateMetaCommand(ti);
                     syncAdapter.DeleteMetadataCommand = CreateDeleteMetaCommand(ti);
                     SqlCommand selectTombCmd = SqlProcCommand("sync_" +
-                        scopeDescription[i].Name + "_selecttombstones");
+                        ti.Name + "_selecttombstones");
 
                     // Tombstone age is converted to hours from the configured period and unit
                     // before cleanup selects rows to purge.
