@@ -44,5 +44,21 @@ namespace Jallavik.DbSync.Core.Tests
             Assert.Contains("(12)", changes);
             Assert.Equal("sync_content_folder_tbl_byupdate", adapter.UpdateCommand.CommandText);
         }
+
+        [Fact]
+        public void FolderSyncOfMenusMatchesTheEntrysItemIdToContent()
+        {
+            var session = new SyncSessionData { ScopeName = "jallavik", ConnectionString = "Data Source=127.0.0.1;Initial Catalog=cms", LocalSiteVersion = CmsVersion.Cms901 };
+            session.OptionalScopeFilters["folderids"] = new List<string> { "12" };
+            var table = new ScopeTable { Name = Tables.MenuTbl.TableName };
+            table.Columns.Add(new ScopeColumn { Name = "mnu_id", Type = EkSqlDbType.BigInt, Primary = true });
+            table.Columns.Add(new ScopeColumn { Name = "content_language", Type = EkSqlDbType.Int, Primary = true });
+            var scope = new ScopeTableCollection { table };
+
+            string changes = new FolderVirtualSyncScopeProvider(session, new ConfigurationData(), new[] { "menu_tbl" }, scope, "10.0", CmsVersion.Cms901).GetProvider()
+                .SyncAdapters.Single().SelectIncrementalChangesCommand.CommandText;
+
+            Assert.Contains("con.content_id = mi.item_id", changes);
+        }
     }
 }
