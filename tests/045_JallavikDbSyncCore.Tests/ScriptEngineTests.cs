@@ -60,5 +60,18 @@ namespace Jallavik.DbSync.Core.Tests
 
             Assert.Contains("con.content_id = mi.item_id", changes);
         }
+
+        [Fact]
+        public void PreviewTombstoneCleanupUsesTheContentTablesProcedure()
+        {
+            var session = new SyncSessionData { ScopeName = "jallavik", ConnectionString = "Data Source=127.0.0.1;Initial Catalog=cms", LocalSiteVersion = CmsVersion.Cms901 };
+            var content = new ScopeTable { Name = "content" };
+            content.Columns.Add(new ScopeColumn { Name = "content_id", Type = EkSqlDbType.BigInt, Primary = true });
+            var scope = new ScopeTableCollection { FolderTable().Single(), content };
+
+            DbSyncAdapter adapter = new PreviewProvider(session, new ConfigurationData(), new[] { "content_folder_tbl", "content" }, scope).GetProvider().SyncAdapters.Single();
+
+            Assert.Equal("sync_content_selecttombstones", adapter.SelectMetadataForCleanupCommand.CommandText);
+        }
     }
 }
