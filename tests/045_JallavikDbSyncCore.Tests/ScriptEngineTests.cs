@@ -45,18 +45,24 @@ namespace Jallavik.DbSync.Core.Tests
             Assert.Equal("sync_content_folder_tbl_byupdate", adapter.UpdateCommand.CommandText);
         }
 
+        private static string ChangeQuery(string tableName, string key, string column, string filter, string id)
+        {
+            var session = new SyncSessionData { ScopeName = "jallavik", ConnectionString = "Data Source=127.0.0.1;Initial Catalog=cms", LocalSiteVersion = CmsVersion.Cms901 };
+            session.OptionalScopeFilters[filter] = new List<string> { id };
+            var table = new ScopeTable { Name = tableName };
+            table.Columns.Add(new ScopeColumn { Name = key, Type = EkSqlDbType.BigInt, Primary = true });
+            table.Columns.Add(new ScopeColumn { Name = column, Type = EkSqlDbType.BigInt });
+            var scope = new ScopeTableCollection { table };
+            BaseVirtualSyncScopeProvider provider = filter == "userids"
+                ? (BaseVirtualSyncScopeProvider)new UsersVirtualSyncScopeProvider(session, new ConfigurationData(), new[] { tableName }, scope, "10.0", CmsVersion.Cms901)
+                : new FolderVirtualSyncScopeProvider(session, new ConfigurationData(), new[] { tableName }, scope, "10.0", CmsVersion.Cms901);
+            return provider.GetProvider().SyncAdapters.Single().SelectIncrementalChangesCommand.CommandText;
+        }
+
         [Fact]
         public void FolderSyncOfMenusMatchesTheEntrysItemIdToContent()
         {
-            var session = new SyncSessionData { ScopeName = "jallavik", ConnectionString = "Data Source=127.0.0.1;Initial Catalog=cms", LocalSiteVersion = CmsVersion.Cms901 };
-            session.OptionalScopeFilters["folderids"] = new List<string> { "12" };
-            var table = new ScopeTable { Name = Tables.MenuTbl.TableName };
-            table.Columns.Add(new ScopeColumn { Name = "mnu_id", Type = EkSqlDbType.BigInt, Primary = true });
-            table.Columns.Add(new ScopeColumn { Name = "content_language", Type = EkSqlDbType.Int, Primary = true });
-            var scope = new ScopeTableCollection { table };
-
-            string changes = new FolderVirtualSyncScopeProvider(session, new ConfigurationData(), new[] { "menu_tbl" }, scope, "10.0", CmsVersion.Cms901).GetProvider()
-                .SyncAdapters.Single().SelectIncrementalChangesCommand.CommandText;
+            string changes = ChangeQuery(Tables.MenuTbl.TableName, "mnu_id", "content_language", "folderids", "12");
 
             Assert.Contains("con.content_id = mi.item_id", changes);
         }
@@ -72,6 +78,14 @@ namespace Jallavik.DbSync.Core.Tests
             DbSyncAdapter adapter = new PreviewProvider(session, new ConfigurationData(), new[] { "content_folder_tbl", "content" }, scope).GetProvider().SyncAdapters.Single();
 
             Assert.Equal("sync_content_selecttombstones", adapter.SelectMetadataForCleanupCommand.CommandText);
+        }
+
+        [Fact]
+        public void FolderSyncOfTagStatisticsFindsContentThroughTheTaggedObject()
+        {
+            string changes = ChangeQuery(Tables.TagStatisticsTbl.TableName, "tagid", "hits", "folderids", "12");
+
+            Assert.Contains("con.content_id = tgo.objectid", changes);
         }
     }
 }
