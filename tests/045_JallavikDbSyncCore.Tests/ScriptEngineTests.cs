@@ -87,5 +87,16 @@ namespace Jallavik.DbSync.Core.Tests
 
             Assert.Contains("con.content_id = tgo.objectid", changes);
         }
+
+        [Fact]
+        public void UsersSyncOfUserGroupsAppliesTheTimestampToEveryUserTest()
+        {
+            string changes = ChangeQuery(Tables.UserGroups.TableName, "usergroup_id", "user_id", "userids", "7");
+
+            // The "or" of the two user tests sits inside parentheses, so the timestamp test after
+            // them holds for both.
+            Assert.Contains(" where (exists ", changes);
+            Assert.Contains("user_id in (7))", changes);
+        }
     }
 }
