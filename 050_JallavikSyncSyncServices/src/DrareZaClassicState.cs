@@ -625,6 +625,7 @@ namespace Jallavik.Sync.SyncServices
                         ClassicFileSyncProcessChangeBatchHelper.CreateProviderEventHandlers(_internalFileSyncProvider, _service);
                         if (_service.SyncProfile.PreviewMode)
                         {
+                            _internalFileSyncProvider.Provider.ApplyingChange -= _service.ClassicEventHandler.OnApplyingChange;
                             _internalFileSyncProvider.Provider.ApplyingChange += _service.ClassicEventHandler.OnApplyingChange;
                         }
                         _internalFileSyncProvider.Provider.PreviewMode = _service.SyncProfile.PreviewMode;
