@@ -92,6 +92,15 @@ namespace Jallavik.Dashboard.Tests
         }
 
         [Fact]
+        public void SearchTextWithAnAmpersandIsKeptByThePagingLinks()
+        {
+            var page = app.Get("api/ux/dashboard/query?query[text]=" + Uri.EscapeDataString("news & views"));
+            var next = app.Get(((string)page["NextPageLink"]).TrimStart('/'));
+
+            Assert.Equal((string)page["FirstPageLink"], (string)next["FirstPageLink"]);
+        }
+
+        [Fact]
         public void TopicsCanBeAddedReadListedAndDeleted()
         {
             var topic = new Topic { Title = "Drafts", Query = new Query { Text = "draft", PageSize = 20 } };
