@@ -101,6 +101,15 @@ namespace Jallavik.Dashboard.Tests
         }
 
         [Fact]
+        public void AFilterValueWithAnAmpersandIsKeptByThePagingLinks()
+        {
+            var page = app.Get("api/ux/dashboard/query?query[filters][0][FilterName]=taxonomy&query[filters][0][FilterValue]=" + Uri.EscapeDataString(@"\News & Events"));
+            var next = app.Get(((string)page["NextPageLink"]).TrimStart('/'));
+
+            Assert.Equal((string)page["FirstPageLink"], (string)next["FirstPageLink"]);
+        }
+
+        [Fact]
         public void TopicsCanBeAddedReadListedAndDeleted()
         {
             var topic = new Topic { Title = "Drafts", Query = new Query { Text = "draft", PageSize = 20 } };
