@@ -104,6 +104,12 @@ namespace Jallavik.Sync.SyncServices.Tests
         }
 
         [Fact]
+        public void A_load_balanced_sync_without_a_request_id_has_no_information()
+        {
+            Assert.Equal(LoadBalanceSyncStatus.NoInformation, new SiteCommunicationService().GetLoadBalanceSyncStatus(null));
+        }
+
+        [Fact]
         public void The_licence_checks_refuse_as_no_licence_can_be_read_here()
         {
             var service = new SiteCommunicationService();
