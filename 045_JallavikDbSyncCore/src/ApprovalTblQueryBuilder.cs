@@ -86,23 +86,21 @@ namespace Jallavik.DbSync.Core
             {
                 // The inner clause is generated against alias "con" so that it applies to the
                 // content rows in the subquery. The clause after OR uses a different alias.
-                return selectStatement + @" where exists (select 'x' from content_folder_tbl_tracking cf where cf.folder_id = t.folder_id and exists
+                return selectStatement + @" where (exists (select 'x' from content_folder_tbl_tracking cf where cf.folder_id = t.folder_id and exists
                                                 (select 'x' from content_tracking con where con.folder_id = cf.folder_id and
                                                     " + ContentSyncFilter.GetInstance().Generate("con", template.GetIdAndLangClause()) + @" 
                                                 )
-                                            ) OR " + ContentSyncFilter.GetInstance().Generate("c", template.GetIdAndLangClause()) + @"
+                                            ) OR " + ContentSyncFilter.GetInstance().Generate("c", template.GetIdAndLangClause()) + @")
                                                 and "
                        + TimestampFilterClause.Generate("t");
             }
             else
             {
-                // Here the OR is not parenthesised, so SQL precedence applies: AND binds tighter
-                // than OR, and the timestamp filter joins only the clause that follows OR.
-                return selectStatement + @" where exists (select 'x' from content_folder_tbl cf where cf.folder_id = c.folder_id and exists
+                return selectStatement + @" where (exists (select 'x' from content_folder_tbl cf where cf.folder_id = c.folder_id and exists
                                                 (select 'x' from content con where con.folder_id = cf.folder_id and
                                                     " + ContentSyncFilter.GetInstance().Generate("con", template.GetIdAndLangClause()) + @" 
                                                 )
-                                            ) OR " + ContentSyncFilter.GetInstance().Generate("c", template.GetIdAndLangClause()) + @"
+                                            ) OR " + ContentSyncFilter.GetInstance().Generate("c", template.GetIdAndLangClause()) + @")
                                                 and "
                        + TimestampFilterClause.Generate("t");
             }
