@@ -1351,7 +1351,7 @@ namespace Jallavik.Cms.Workarea.Dms
                         myMenuItem.label = MessageHelper.GetMessage(Enum.GetName(typeof(dmsMenuItemMenuItemType), dmsMenuItemMenuItemType.DmsMenuEditInMicrosoftOffice));
                         myMenuItem.group = "100";
                         myMenuItem.order = "2";
-                        myMenuItem.onclick = "return Jallavik.DMSMenu.EditMSOfficeFile('" + editOfficeAssetUrl + "&executeActiveX=false','" + EkFunctions.GetOfficeLink(officeFileURI, false) + "');";
+                        myMenuItem.onclick = "return Jallavik.DMSMenu.EditMSOfficeFile('" + editOfficeAssetUrl + "&executeActiveX=false','" + HttpUtility.JavaScriptStringEncode(EkFunctions.GetOfficeLink(officeFileURI, false)) + "');";
                         myMenuItems.Add(myMenuItem);
 
                         myMenuItem = new dmsMenuItem();
