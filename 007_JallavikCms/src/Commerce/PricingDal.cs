@@ -361,37 +361,33 @@ namespace Jallavik.Cms.Commerce
                                     this.Delete(tierPrice.Id, transaction);
                                     break;
                             }
-                            // Price-book entries are written once per currency, following the
-                            // state of the last tier and against that tier's Id. Removed tiers
-                            // sort first, so that tier is one that stays whenever any does.
-                            if (currencyData.PricebookPriceList.Count > 0 && object.ReferenceEquals(tierPrice, currencyData.TierPrices[currencyData.TierPrices.Count - 1]))
+                        }
+                        // Price-book entries are written once per currency, after the tiers,
+                        // following the state of the last tier and against that tier's Id.
+                        // Removed tiers sort first, so that tier is one that stays whenever any
+                        // does.
+                        if (currencyData.TierPrices.Count > 0 && currencyData.PricebookPriceList.Count > 0)
+                        {
+                            TierPriceData lastTier = currencyData.TierPrices[currencyData.TierPrices.Count - 1];
+                            foreach (EntryPricebookData price in currencyData.PricebookPriceList)
                             {
-                                foreach (EntryPricebookData price in currencyData.PricebookPriceList)
+                                switch (lastTier.DataState)
                                 {
-                                    switch (tierPrice.DataState)
-                                    {
-                                        case Common.EkEnumeration.DataState.Added:
-                                            // The tier's Id is only known here because
-                                            // AddEntryTierPrice above writes the new key back into
-                                            // tierPrice.Id. The two calls must stay in this order.
-                                            this.AddEntryPricebookprice(tierPrice.Id, price.PricebookId, price.PricebookPrice, transaction);
-                                            break;
-                                        case Common.EkEnumeration.DataState.Changed:
-                                           
-                                            this.UpdateEntryPricebookPrice(price.Id, tierPrice.Id, price.PricebookId, price.PricebookPrice, transaction);
-                                            break;
-                                        case Common.EkEnumeration.DataState.Removed:
-                                          
-                                            this.DeleteEntryPricebookPrice(price.Id, transaction);
-                                            break;
-                                    }
+                                    case Common.EkEnumeration.DataState.Added:
+                                        // The tier's Id is only known here because
+                                        // AddEntryTierPrice above writes the new key back into
+                                        // lastTier.Id. The two calls must stay in this order.
+                                        this.AddEntryPricebookprice(lastTier.Id, price.PricebookId, price.PricebookPrice, transaction);
+                                        break;
+                                    case Common.EkEnumeration.DataState.Changed:
+                                        this.UpdateEntryPricebookPrice(price.Id, lastTier.Id, price.PricebookId, price.PricebookPrice, transaction);
+                                        break;
+                                    case Common.EkEnumeration.DataState.Removed:
+                                        this.DeleteEntryPricebookPrice(price.Id, transaction);
+                                        break;
                                 }
                             }
-
-                           
-
                         }
-                      
                     }
                     // Commit the transaction since we started it.
                     if (useNewConnection)
