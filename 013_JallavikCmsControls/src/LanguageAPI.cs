@@ -353,15 +353,8 @@ namespace Jallavik.Cms.Controls
         public bool IsValid(int LanguageID)
         {
             // IDArray holds whatever the source returned (strings at design time, possibly boxed
-            // ints at run time), so each entry is converted to an int before comparing.
-            foreach (object id in IDArray)
-            {
-                if (Convert.ToInt32(id.ToString().Trim()) == LanguageID)
-                {
-                    return true;
-                }
-            }
-            return false;
+            // ints at run time), so the ids are compared as the ints GetLanguageIDsAry makes.
+            return Array.IndexOf(GetLanguageIDsAry(), LanguageID) >= 0;
         }
         public bool IsValid(string Language)
         {
