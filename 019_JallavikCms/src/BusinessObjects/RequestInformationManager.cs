@@ -232,8 +232,7 @@ namespace Jallavik.Cms.BusinessObjects
             long UserId = 0;
             int SessionCurrency;
             bool IsASPNetControlLogin = false;
-            bool usingSSL = false;
-            bool complianceRequired = false;
+            bool secureRequest = false;
             try
             {
                 string cTimeZone;
@@ -253,15 +252,7 @@ namespace Jallavik.Cms.BusinessObjects
                     EkRequestInformation state = null;
                     if (HttpContext.Current != null)
                     {
-                        if (HttpContext.Current.Request != null)
-                        {
-                            usingSSL = (HttpContext.Current.Request.Url.Scheme == "https");
-                        }
-
-                        if (HttpContext.Current.Session != null && HttpContext.Current.Session["ecmComplianceRequired"] != null)
-                        {
-                            complianceRequired = EkFunctions.GetBoolFromYesNo(HttpContext.Current.Session["ecmComplianceRequired"].ToString());
-                        }
+                        secureRequest = IsSecureRequestOrComplianceUser();
 
                         if (HttpContext.Current.Session != null && HttpContext.Current.Session.Mode == SessionStateMode.InProc && HttpContext.Current.Session != null) 
                         {
@@ -399,7 +390,7 @@ namespace Jallavik.Cms.BusinessObjects
 					}
 
 					HttpCookie cookObj = GetEcmCookie();
-					if (cookObj != null || !_complianceMode || !(complianceRequired || usingSSL) || GetEcmCookie(false) == null)
+					if (cookObj != null || !_complianceMode || !secureRequest || GetEcmCookie(false) == null)
 					{
 						if (cookObj != null && cookObj.HasKeys && !isLogout && GetCookieValue(cookObj, "new_site").ToLower() == this._requestInformation.SitePath.ToLower())
 						{
@@ -741,7 +732,7 @@ namespace Jallavik.Cms.BusinessObjects
 						}
 					}
 
-					if (_complianceMode && (complianceRequired || usingSSL))
+					if (_complianceMode && secureRequest)
 					{
 						HttpCookie plainCookObj = GetEcmCookie(false);
 
@@ -1274,6 +1265,14 @@ namespace Jallavik.Cms.BusinessObjects
 
         private static bool IsSecureCookieRequired()
         {
+            return _complianceMode && IsSecureRequestOrComplianceUser();
+        }
+
+        /// <summary>
+        /// Whether the current request is over https or its session marks a compliance user.
+        /// </summary>
+        private static bool IsSecureRequestOrComplianceUser()
+        {
             bool usingSSL = false;
             bool complianceRequired = false;
             if (HttpContext.Current != null)
@@ -1287,7 +1286,7 @@ namespace Jallavik.Cms.BusinessObjects
                     complianceRequired = EkFunctions.GetBoolFromYesNo(HttpContext.Current.Session["ecmComplianceRequired"].ToString());
                 }
             }
-            return _complianceMode && (complianceRequired || usingSSL);
+            return complianceRequired || usingSSL;
         }
 
         public static HttpCookie GetEcmCookie(bool secure)
