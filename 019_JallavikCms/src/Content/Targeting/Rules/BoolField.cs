@@ -43,8 +43,7 @@ namespace Jallavik.Cms.Content.Targeting.Rules
         /// <summary>
         /// Captions are read from the request information of the request in progress.
         /// </summary>
-        static EkRequestInformation _reqInfo { get { return ObjectFactory.GetRequestInfoProvider().GetRequestInformation(); } }
-        static EkMessageHelper ekmsg { get { return new EkMessageHelper(_reqInfo); } }
+        static EkMessageHelper CreateMessageHelper() { return new EkMessageHelper(ObjectFactory.GetRequestInfoProvider().GetRequestInformation()); }
         /// <summary />
         public BoolOperatorField() : this("operator", "operator", "")
         {
@@ -52,6 +51,7 @@ namespace Jallavik.Cms.Content.Targeting.Rules
         /// <summary />
         public BoolOperatorField(string value, string caption, string localeRef) : base(new LocalizableValue(value, caption, localeRef))
         {
+            EkMessageHelper ekmsg = CreateMessageHelper();
             AddOperator("EQ", ekmsg.GetMessage("generic is"), "is");
             AddOperator("NE", ekmsg.GetMessage("generic isnot"), "is not");
         }

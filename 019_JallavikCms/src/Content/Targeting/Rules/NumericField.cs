@@ -48,8 +48,7 @@ namespace Jallavik.Cms.Content.Targeting.Rules
     /// </summary>
     public class NumericOperatorField : OperatorField<double>
     {
-        static EkRequestInformation _reqInfo { get { return ObjectFactory.GetRequestInfoProvider().GetRequestInformation(); } }
-        static EkMessageHelper ekmsg { get { return new EkMessageHelper(_reqInfo); } }
+        static EkMessageHelper CreateMessageHelper() { return new EkMessageHelper(ObjectFactory.GetRequestInfoProvider().GetRequestInformation()); }
         /// <summary />
         public NumericOperatorField() : this("operator", "operator", "")
         {
@@ -57,6 +56,7 @@ namespace Jallavik.Cms.Content.Targeting.Rules
         /// <summary />
         public NumericOperatorField(string value, string caption, string localeRef = "") : base(new LocalizableValue(value, caption, localeRef))
         {
+            EkMessageHelper ekmsg = CreateMessageHelper();
             AddOperator("EQ", ekmsg.GetMessage("generic is"), "is");
             AddOperator("NE", ekmsg.GetMessage("generic isnot"), "is not");
             // The comparison operators use their symbols as captions and carry no locale

@@ -12,8 +12,7 @@ namespace Jallavik.Cms.Content.Targeting.Rules
         /// The message helper is built from the request information of the request in progress, so
         /// these captions are in that request's language.
         /// </summary>
-        static EkRequestInformation _reqInfo { get { return ObjectFactory.GetRequestInfoProvider().GetRequestInformation(); } }
-        static EkMessageHelper ekmsg { get { return new EkMessageHelper(_reqInfo); } }
+        static EkMessageHelper CreateMessageHelper() { return new EkMessageHelper(ObjectFactory.GetRequestInfoProvider().GetRequestInformation()); }
         /// <summary />
         public StringOperatorField() : this("operator", "operator", "")
         {
@@ -21,6 +20,7 @@ namespace Jallavik.Cms.Content.Targeting.Rules
         /// <summary />
         public StringOperatorField(string value, string caption, string localeRef) : base(new LocalizableValue(value, caption, localeRef))
         {
+            EkMessageHelper ekmsg = CreateMessageHelper();
             // Only these five operators are offered in the UI, although Evaluate also accepts LE,
             // GE, LT and GT.
             AddOperator("Equals", ekmsg.GetMessage("generic is"), "is");
