@@ -90,7 +90,8 @@ namespace Jallavik.Cms.UrlAliasing
         public string GetTarget(string urlAlias, string host, EkEnumeration.AutoAliasType autoAliasType, Tracing tracing, string queryString)
         {
             string target = string.Empty;
-            string cacheKey = (Utilities.GetSite(_RequestInfo, host) ?? string.Empty) + "|" + urlAlias;
+            string site = Utilities.GetSite(_RequestInfo, host);
+            string cacheKey = (site ?? string.Empty) + "|" + urlAlias;
             if (UrlAliasSettingsBL.EnableAutoCaching)
             {
                 target = GetCachedTarget(cacheKey);
@@ -100,7 +101,7 @@ namespace Jallavik.Cms.UrlAliasing
             // on every request.
             if (autoAliasType == EkEnumeration.AutoAliasType.Taxonomy && string.IsNullOrEmpty(target))
             {
-                target = GetTaxonomyItem(urlAlias, host, tracing);
+                target = GetTaxonomyItem(urlAlias, site, tracing);
                 if (!string.IsNullOrEmpty(target))
                 {
                     AddToCache(cacheKey, target);
@@ -108,7 +109,7 @@ namespace Jallavik.Cms.UrlAliasing
             }
             if (autoAliasType == EkEnumeration.AutoAliasType.Collection && string.IsNullOrEmpty(target))
             {
-                target = GetFolderItem(urlAlias, host, tracing);
+                target = GetFolderItem(urlAlias, site, tracing);
                 if (!string.IsNullOrEmpty(target))
                 {
                     AddToCache(cacheKey, target);
@@ -193,13 +194,11 @@ namespace Jallavik.Cms.UrlAliasing
             return items;
         }
         //Returns the target of the first item that matches the alias
-        private string GetFolderItem(string urlAlias, string host, Tracing tracing)
+        private string GetFolderItem(string urlAlias, string site, Tracing tracing)
         {
             List<UrlAliasAutoData> items;
             string whereClause;
             string target = string.Empty;
-            string site = string.Empty;
-            site = Utilities.GetSite(_RequestInfo, host);
             string pattern = "[']";
             // Single quotes are doubled because the alias and site are pasted into a SQL where
             // clause as string literals.
@@ -260,13 +259,11 @@ namespace Jallavik.Cms.UrlAliasing
         }
 
         //Returns the target of the first item that matches the alias
-        private string GetTaxonomyItem(string urlAlias, string host, Tracing tracing)
+        private string GetTaxonomyItem(string urlAlias, string site, Tracing tracing)
         {
             string whereClause;
             string target = string.Empty;
             List<UrlAliasAutoData> items;
-            string site = string.Empty;
-            site = Utilities.GetSite(_RequestInfo, host);
             string pattern = "[']";
             urlAlias = Regex.Replace(urlAlias, pattern, "''");
             site = Regex.Replace(site ?? string.Empty, pattern, "''");
