@@ -36,13 +36,11 @@ namespace Jallavik.FileSync.Common
 
         static object _xmlFileItemLookUpSyncLock = new object();
 
-        static object _saveLock = new object();
-        
         /// <summary>
-        /// This flag is read and written only while _saveLock is held, so overlapping Save
-        /// calls wait for each other and each one writes.
+        /// Save holds this lock for the whole write, so overlapping Save calls wait for each other
+        /// and each one writes. The loads take it too, so a read cannot interleave with a write.
         /// </summary>
-        static bool _saving = false;
+        static object _saveLock = new object();
 
         /// <summary>
         /// This lock is shared by all instances, not one per list. SyncLock hands it out so callers
@@ -274,21 +272,7 @@ namespace Jallavik.FileSync.Common
         {
             lock (_saveLock)
             {
-                if (_saving)
-                {
-                    return;
-                }
-                try
-                {
-                    _saving = true;
-
-                    SyncStatusInfoListPersister.Save(sitePath, syncId, this);
-
-                }
-                finally
-                {
-                    _saving = false;
-                }
+                SyncStatusInfoListPersister.Save(sitePath, syncId, this);
             }
         }
 
