@@ -102,32 +102,19 @@ namespace Jallavik.Sync.Communication
 		/// <param name="end"></param>
 		public static void LogServerCall(string serverName, DateTime start, DateTime end)
 		{
-			ServerCallDetail detail = null;
-
+			// The lookup and the update of the found or added entry are made under one lock.
 			lock (_serverCallDetailsSyncLock)
 			{
-				// The lookup is locked; durations are later added to the found entry under the
-				// same lock.
-				detail = _serverCallDetails.Where(p => p.ServerName == serverName).FirstOrDefault();
-			}
+				ServerCallDetail detail = _serverCallDetails.Where(p => p.ServerName == serverName).FirstOrDefault();
 
-			// A server that was never reconciled is added here with its first duration, so logging
-			// alone can grow the cache.
-			if (detail == null)
-			{
-				var newDetail = new ServerCallDetail { ServerName = serverName };
-				newDetail.RemoteCallDurations.Add(end - start);
-				lock (_serverCallDetailsSyncLock)
+				// A server that was never reconciled is added here with its first duration, so
+				// logging alone can grow the cache.
+				if (detail == null)
 				{
-					_serverCallDetails.Add(newDetail);
+					detail = new ServerCallDetail { ServerName = serverName };
+					_serverCallDetails.Add(detail);
 				}
-			}
-			else
-			{
-				lock (_serverCallDetailsSyncLock)
-				{
-					detail.RemoteCallDurations.Add(end - start);
-				}
+				detail.RemoteCallDurations.Add(end - start);
 			}
 		}
 
