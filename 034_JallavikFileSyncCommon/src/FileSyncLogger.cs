@@ -15,7 +15,7 @@ namespace Jallavik.FileSync.Common
     {        
         /// <summary>
         /// Turns forward slashes into backslashes, then halves doubled backslashes in one pass, so
-        /// a/b//c.txt becomes a\b\c.txt. A leading network share prefix on CurrentFilePath is kept.
+        /// a/b//c.txt becomes a\b\c.txt. A leading network share prefix on either path is kept.
         /// A null instance or empty paths are left alone.
         /// </summary>
         public static void FixPathsForSyncRetry(FileSyncStatusInfo instance) 
@@ -34,7 +34,7 @@ namespace Jallavik.FileSync.Common
             if (!string.IsNullOrEmpty(instance.NewFilePath))
             {
                 instance.NewFilePath = instance.NewFilePath.Replace("/", @"\");
-                instance.NewFilePath = instance.NewFilePath.Replace("\\\\", @"\");
+                instance.NewFilePath = FilePathAdjuster.CollapseSeparators(instance.NewFilePath);
             }
         }
     }
