@@ -114,6 +114,7 @@ namespace Jallavik.Cms.Content.Targeting.Rules
         public EnumOperatorField (string value, string caption, string localeRef)
             : base (new LocalizableValue (value, caption, localeRef))
         {
+            Jallavik.Cms.Common.EkMessageHelper ekmsg = CreateMessageHelper ();
             // The operator codes "Equals" and "NE" must match the cases in Evaluate; any other
             // code evaluates to false.
             AddOperator ("Equals", ekmsg.GetMessage ("generic is"), "is");
@@ -121,11 +122,9 @@ namespace Jallavik.Cms.Content.Targeting.Rules
         }
 
         /// <summary>
-        /// Static initializers run once per process, so the message lookup uses the request
-        /// information from the first time this type is used.
+        /// Captions are read from the request information of the request in progress.
         /// </summary>
-        static Jallavik.Cms.Common.EkRequestInformation _reqInfo = Jallavik.Cms.ObjectFactory.GetRequestInfoProvider().GetRequestInformation();
-        static Jallavik.Cms.Common.EkMessageHelper ekmsg = new Jallavik.Cms.Common.EkMessageHelper(_reqInfo);
+        static Jallavik.Cms.Common.EkMessageHelper CreateMessageHelper () { return new Jallavik.Cms.Common.EkMessageHelper (Jallavik.Cms.ObjectFactory.GetRequestInfoProvider ().GetRequestInformation ()); }
 
         /// <summary>
         /// Exact, case-sensitive string comparison; an unknown op evaluates to false.
