@@ -19,10 +19,15 @@ namespace Jallavik.DbSync.Core.Tests
             return new ScopeTableCollection { table };
         }
 
+        private static SyncSessionData Session()
+        {
+            return new SyncSessionData { ScopeName = "jallavik", ConnectionString = "Data Source=127.0.0.1;Initial Catalog=cms", LocalSiteVersion = CmsVersion.Cms901 };
+        }
+
         [Fact]
         public void ProvisioningSqlAndChangeQueryOfATableComeFromItsScopeAndQueryBuilder()
         {
-            var session = new SyncSessionData { ScopeName = "jallavik", ConnectionString = "Data Source=127.0.0.1;Initial Catalog=cms", LocalSiteVersion = CmsVersion.Cms901 };
+            var session = Session();
             session.OptionalScopeFilters["folderids"] = new List<string> { "12", "x", "12" };
             ScopeTableCollection scope = FolderTable();
 
@@ -47,7 +52,7 @@ namespace Jallavik.DbSync.Core.Tests
 
         private static string ChangeQuery(string tableName, string key, string column, string filter, string id)
         {
-            var session = new SyncSessionData { ScopeName = "jallavik", ConnectionString = "Data Source=127.0.0.1;Initial Catalog=cms", LocalSiteVersion = CmsVersion.Cms901 };
+            var session = Session();
             session.OptionalScopeFilters[filter] = new List<string> { id };
             var table = new ScopeTable { Name = tableName };
             table.Columns.Add(new ScopeColumn { Name = key, Type = EkSqlDbType.BigInt, Primary = true });
@@ -70,7 +75,7 @@ namespace Jallavik.DbSync.Core.Tests
         [Fact]
         public void PreviewTombstoneCleanupUsesTheContentTablesProcedure()
         {
-            var session = new SyncSessionData { ScopeName = "jallavik", ConnectionString = "Data Source=127.0.0.1;Initial Catalog=cms", LocalSiteVersion = CmsVersion.Cms901 };
+            var session = Session();
             var content = new ScopeTable { Name = "content" };
             content.Columns.Add(new ScopeColumn { Name = "content_id", Type = EkSqlDbType.BigInt, Primary = true });
             var scope = new ScopeTableCollection { FolderTable().Single(), content };
