@@ -205,7 +205,7 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Tests
         /// <summary>Stores whether the user may edit a content or folder in a language.</summary>
         public void StorePermission(string kind, long userId, long id, int languageId, bool canEdit)
         {
-            InMemoryPermissions.Stored[kind + " " + userId + " " + id + " " + languageId] = canEdit;
+            InMemoryPermissions.Stored[InMemoryPermissions.Key(kind, userId, id, languageId)] = canEdit;
         }
 
         public bool CanEditContent(long userId, long contentId, int languageId)
@@ -220,7 +220,7 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Tests
 
         public void StoreWidgetSetting(long widgetId, string key, string value)
         {
-            InMemoryWidgetSettings.Settings[widgetId + " " + key] = value;
+            new InMemoryWidgetSettings().Set(widgetId, key, value);
         }
 
         /// <summary>The settings of a widget, read through the factory's widget settings.</summary>
@@ -395,10 +395,16 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Tests
         public bool IsAllowed(PermissionRequest request) { throw new NotSupportedException(); }
         public bool IsLoggedInUserAdmin() { throw new NotSupportedException(); }
 
+        /// <summary>The key of a stored edit right: "content" or "folder", the user, the id, the language.</summary>
+        public static string Key(string kind, long userId, long id, int languageId)
+        {
+            return kind + " " + userId + " " + id + " " + languageId;
+        }
+
         private static UserPermissionData Read(string kind, long userId, long id, int languageId)
         {
             bool canEdit;
-            Stored.TryGetValue(kind + " " + userId + " " + id + " " + languageId, out canEdit);
+            Stored.TryGetValue(Key(kind, userId, id, languageId), out canEdit);
             return new UserPermissionData { UserId = userId, CanEdit = canEdit };
         }
     }
