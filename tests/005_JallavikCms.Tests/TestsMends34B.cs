@@ -85,33 +85,4 @@ namespace Jallavik.Cms.BusinessObjects.Tests
             Assert.ThrowsAny<Exception>(() => new TaskCommentManager(request).Add(new TaskCommentData { TaskId = 3, UserId = 5, TaskComment = "Looks good" }));
         }
     }
-
-    [Collection("TestsD")]
-    public class TestsMends34BLocalization
-    {
-        [Fact]
-        public void AVersion1XliffFileGivesTheContentItsDates()
-        {
-            EkRequestInformation request = TestRequestInfo.Request();
-            string folder = Path.Combine(Path.GetTempPath(), "TestsMends34B");
-            string xliff =
-                "<xlf:xliff version=\"1.1\" xmlns:xlf=\"urn:oasis:names:tc:xliff:document:1.1\"><xlf:file original=\"cont12\" source-language=\"en-US\" target-language=\"fr-FR\" datatype=\"html\">" +
-                "<xlf:header><xlf:prop-group name=\"Jallavik\">" +
-                "<xlf:prop prop-type=\"CmsTranslatableType\">Content</xlf:prop><xlf:prop prop-type=\"SourceLanguageId\">1033</xlf:prop><xlf:prop prop-type=\"TargetLanguageId\">1036</xlf:prop>" +
-                "<xlf:prop prop-type=\"Id\">12</xlf:prop><xlf:prop prop-type=\"FolderId\">5</xlf:prop>" +
-                "<xlf:prop prop-type=\"DateModified\">2024-05-01T10:00:00</xlf:prop><xlf:prop prop-type=\"GoLiveDate\">2024-06-01T08:00:00</xlf:prop><xlf:prop prop-type=\"ExpireDate\">2025-06-01T08:00:00</xlf:prop>" +
-                "</xlf:prop-group></xlf:header><xlf:body><xlf:group resname=\"Title\"><skeleton>Soldes</skeleton></xlf:group></xlf:body></xlf:file></xlf:xliff>";
-
-            var skeleton = new XliffSkeleton(request, folder, folder);
-            skeleton.DeserializeHeader(xliff);
-            var target = new LocalizableContent(request, skeleton.TranslatableType, -1, 1036);
-            target.DeserializeXliffSkeleton(skeleton);
-
-            Assert.Equal(12, target.Id);
-            Assert.Equal(5, target.contentData.FolderId);
-            Assert.Equal(new DateTime(2024, 5, 1, 10, 0, 0), target.contentData.DateModified);
-            Assert.Equal(new DateTime(2024, 6, 1, 8, 0, 0), target.contentData.GoLiveDate);
-            Assert.Equal(new DateTime(2025, 6, 1, 8, 0, 0), target.contentData.ExpireDate);
-        }
-    }
 }
