@@ -41,7 +41,7 @@ Partial Public Class EkLibraryRW
     End Function
 
     Public Function GetFolderType(ByVal FolderId As Long) As EkEnumeration.FolderType
-        Return CType(CInt(EkFunctions.ReadDbLong(ExecLibraryScalar("SELECT folder_type FROM content_folder_tbl WHERE folder_id = @folder_id", "@folder_id", FolderId))), EkEnumeration.FolderType)
+        Return CType(EkFunctions.ReadDbLong(ExecLibraryScalar("SELECT folder_type FROM content_folder_tbl WHERE folder_id = @folder_id", "@folder_id", FolderId)), EkEnumeration.FolderType)
     End Function
 
     ''' <summary>The ids from the root down to the folder, "0/12/34/" for folder 34 in 12.</summary>
@@ -531,7 +531,7 @@ Partial Public Class EkLibraryRW
                                    row.Add(Not IsDBNull(dr("content_type")), "ContentExist")
                                    row.Add(CInt(EkFunctions.ReadDbLong(dr("private_content"))), "Private")
                                    Return row
-                               End Function, sql, "@term", term, "@libtype_id", CLng(EkFunctions.ReadDbLong(SearchParams("LibTypeID"))), "@owner_id", OwnerId,
+                               End Function, sql, "@term", term, "@libtype_id", EkFunctions.ReadDbLong(SearchParams("LibTypeID")), "@owner_id", OwnerId,
                                "@content_language", language, "@folder_ids", GetValididatedLongIntList(If(FolderIds, "")), "@last_edit_lname", ValueOrEmpty(SearchParams, "LastEditorsLastName"),
                                "@content_ids", contentIdList)
     End Function

@@ -383,7 +383,7 @@ Partial Public Class EkLibraryRW
         Dim rows As Integer = ExecLibrarySql("INSERT INTO library (lib_id, libtype_id, lib_title, filename, content_id, content_language, parent_id, user_id, last_edit_fname, last_edit_lname, date_created, last_edit_date) " &
                        "SELECT @lib_id, libtype_id, @lib_title, @filename, @content_id, @content_language, @parent_id, @user_id, @last_edit_fname, @last_edit_lname, GETUTCDATE(), GETUTCDATE() FROM libtype WHERE lib_type = @lib_type",
                        "@lib_id", libraryId, "@lib_title", CStr(LibObj("LibraryTitle")), "@filename", CStr(LibObj("LibraryFilename")), "@content_id", contentId,
-                       "@content_language", GetValidLanguage(language), "@parent_id", CLng(LibObj("ParentID")), "@user_id", CLng(EkFunctions.ReadDbLong(LibObj("UserID"))),
+                       "@content_language", GetValidLanguage(language), "@parent_id", CLng(LibObj("ParentID")), "@user_id", EkFunctions.ReadDbLong(LibObj("UserID")),
                        "@last_edit_fname", ValueOrEmpty(LibObj, "EditorFname"), "@last_edit_lname", ValueOrEmpty(LibObj, "EditorLname"), "@lib_type", LCase(CStr(LibObj("LibraryType"))))
         Return rows > 0
     End Function
@@ -396,7 +396,7 @@ Partial Public Class EkLibraryRW
         End If
         Return ExecLibrarySql("UPDATE library SET lib_title = @lib_title, filename = @filename, content_id = @content_id, parent_id = @parent_id, user_id = @user_id, last_edit_fname = @last_edit_fname, last_edit_lname = @last_edit_lname, last_edit_date = GETUTCDATE() WHERE lib_id = @lib_id",
                               "@lib_title", CStr(LibObj("LibraryTitle")), "@filename", CStr(LibObj("LibraryFilename")), "@content_id", contentId, "@parent_id", CLng(LibObj("ParentID")),
-                              "@user_id", CLng(EkFunctions.ReadDbLong(If(EkFunctions.DoesKeyExist(LibObj, "UserID"), LibObj("UserID"), m_objRI.UserId))),
+                              "@user_id", EkFunctions.ReadDbLong(If(EkFunctions.DoesKeyExist(LibObj, "UserID"), LibObj("UserID"), m_objRI.UserId)),
                               "@last_edit_fname", ValueOrEmpty(LibObj, "EditorFname"), "@last_edit_lname", ValueOrEmpty(LibObj, "EditorLname"), "@lib_id", CLng(LibObj("LibraryID"))) > 0
     End Function
 
