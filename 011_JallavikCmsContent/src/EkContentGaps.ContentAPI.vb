@@ -190,7 +190,7 @@ Partial Public Class EkContent
     Public Function AddItemPermission(ByVal permission As Collection) As Boolean
         Dim contentId As Long = If(EkFunctions.IsNumeric(permission("ContentID")), CLng(permission("ContentID")), 0)
         Dim itemId As Long = If(contentId > 0, contentId, CLng(permission("FolderID")))
-        Dim allowed As Boolean = IsAllowed(0, 0, "users", "IsAdmin", 0) OrElse If(contentId > 0, IsARoleMemberForContent(8, itemId, m_RequestInfo.CallerId, False), IsARoleMemberForFolder(8, itemId, m_RequestInfo.CallerId, False))
+        Dim allowed As Boolean = IsAllowed(0, 0, "users", "IsAdmin", 0) OrElse If(contentId > 0, IsARoleMemberForContent(EkEnumeration.CmsRoleIds.AdminFolderUsers, itemId, m_RequestInfo.CallerId, False), IsARoleMemberForFolder(EkEnumeration.CmsRoleIds.AdminFolderUsers, itemId, m_RequestInfo.CallerId, False))
         If Not allowed Then Throw New Exception(GetMessage("com: user does not have permission"))
         If contentId > 0 AndAlso permission.Contains("FolderID") Then permission.Remove("FolderID")
         Return New EkContentRW(m_RequestInfo).AddItemPermission(permission)

@@ -66,13 +66,13 @@ Partial Public Class EkContent
 
     ''' <summary>
     ''' True when the caller holds PermissionType (a key of EkSite.GetPermissions, any case, e.g.
-    ''' "ReadOnly", "Edit", "IsLoggedIn") on the object. The built-in CMS user is always allowed.
+    ''' "ReadOnly", "Edit", "IsLoggedIn") on the object. The internal admin account is always allowed.
     ''' </summary>
     Public Function IsAllowed(ByVal ObjectId As Long, ByVal ObjectLanguage As Integer, ByVal RequestType As String, ByVal PermissionType As String, Optional ByVal CallerId As Long = 0) As Boolean Implements Jallavik.Cms.DataIO.IPermission.IsAllowed
         If CallerId = 0 Then
             CallerId = m_RequestInfo.CallerId
         End If
-        If CallerId = 18611864 Then
+        If CallerId = EkEnumeration.UserGroups.InternalAdmin Then
             Return True
         End If
         Dim perms As Hashtable = New Site.EkSite(m_RequestInfo).GetPermissions(CallerId, ObjectId, ObjectLanguage, RequestType, Nothing)
