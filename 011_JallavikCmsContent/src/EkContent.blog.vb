@@ -185,7 +185,7 @@ Partial Public Class EkContent
             _task.ContentLanguage = Me.m_RequestInfo.ContentLanguage
             _task.ContentID = bcComment.PostID
             _task.DateCreated = CType(bcComment.DateCreated, String)
-            _task.TaskTypeID = 12 'Blog comment
+            _task.TaskTypeID = EkEnumeration.TaskType.BlogPostComment 'Blog comment
             _task.HostURL = m_RequestInfo.HostUrl
 
             'TFS 29259: Set the comment title as the content title (Subject) otherwise, no subject in the workarea.

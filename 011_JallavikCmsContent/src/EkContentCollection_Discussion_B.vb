@@ -132,7 +132,7 @@ Partial Public Class EkContent
                 myTask.CommentURI = CType(Reply(8), String)
                 myTask.CommentEmail = CType(Reply(9), String)
                 myTask.CommentDisplayName = CType(Reply(10), String)
-                myTask.TaskTypeID = 13
+                myTask.TaskTypeID = EkEnumeration.TaskType.TopicReply
                 myTask.ContentID = CLng(CType(Reply(12), String))
                 myTask.TaskID = CLng(Reply(0))
                 mytasks.Add(myTask)

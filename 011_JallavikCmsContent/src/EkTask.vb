@@ -221,11 +221,11 @@ Public Class EkTask
             End If
             objDA.AddSerializeData(Me)
 
-            If (MyBase.TaskTypeID = 13 AndAlso MyBase.State = TaskState.Pending AndAlso MyBase.ContentTitle <> "") Then
+            If (MyBase.TaskTypeID = EkEnumeration.TaskType.TopicReply AndAlso MyBase.State = TaskState.Pending AndAlso MyBase.ContentTitle <> "") Then
                 oSContent = New EkContent(m_RequestInfo)
                 oSContent.UpdateFileAttachments(Me)
                 oSContent.NotifyModerators(Me, "add")
-            ElseIf (MyBase.TaskTypeID = 13 AndAlso MyBase.State = TaskState.Comment) Then
+            ElseIf (MyBase.TaskTypeID = EkEnumeration.TaskType.TopicReply AndAlso MyBase.State = TaskState.Comment) Then
                 oSContent = New EkContent(m_RequestInfo)
                 oSContent.UpdateFileAttachments(Me)
                 If (MyBase.CommentDisplayName.ToLower() <> "anonymous") Then
@@ -237,7 +237,7 @@ Public Class EkTask
                 If ((MyBase.ParentID <> -2)) Then
                     OnAfterAddTopicReply(Me)
                 End If
-            ElseIf (MyBase.TaskTypeID = 12) Then
+            ElseIf (MyBase.TaskTypeID = EkEnumeration.TaskType.BlogPostComment) Then
                 oSContent = New EkContent(m_RequestInfo)
                 Dim strSContentTitle As String = oSContent.GetContentTitle(MyBase.ContentID)
                 If (Me.URLpath = "" Or Me.HostURL = "") Then
@@ -316,7 +316,7 @@ Public Class EkTask
             objTaskHistory.MakeHistoryObject(MyBase.TaskID, objRequestCallerId, TaskHistoryType.ChangedTaskType, MyBase.TaskTypeID, strTaskTypeName)
             AddTask = objTaskHistory.AddTaskHistory()
 
-            If MyBase.TaskTypeID <> 12 And MyBase.TaskTypeID <> 13 AndAlso MyBase.State <> TaskState.Pending Then
+            If MyBase.TaskTypeID <> EkEnumeration.TaskType.BlogPostComment And MyBase.TaskTypeID <> EkEnumeration.TaskType.TopicReply AndAlso MyBase.State <> TaskState.Pending Then
                 AddTask = SendEmailOnOperateTask(MyBase.TaskID, False, -1)
             End If
             Return AddTask
@@ -375,7 +375,7 @@ Public Class EkTask
             End If
 
             currenttask = Me.GetTaskByID(MyBase.TaskID)
-            If MyBase.TaskTypeID = 12 AndAlso MyBase.State = TaskState.Comment Then
+            If MyBase.TaskTypeID = EkEnumeration.TaskType.BlogPostComment AndAlso MyBase.State = TaskState.Comment Then
                 OnBeforeUpdateBlogComment(Me, Nothing)
             End If
 
@@ -393,7 +393,7 @@ Public Class EkTask
             Dim AssignToUserGroupID As Long = currenttask.AssignToUserGroupID
             Dim objDA As EkModuleRW = New EkModuleRW(m_RequestInfo)
             'Add a forum start Reaction Notification 
-            If MyBase.TaskTypeID = 13 AndAlso MyBase.ParentID < 0 Then
+            If MyBase.TaskTypeID = EkEnumeration.TaskType.TopicReply AndAlso MyBase.ParentID < 0 Then
                 If MyBase.State = TaskState.Comment Then
                     blnAddReactionNotification = True
                 End If
@@ -409,11 +409,11 @@ Public Class EkTask
 
             objDA.UpdateSerializeData(Me)
 
-            If (MyBase.TaskTypeID = 13) AndAlso (Not ((currenttask.State = TaskState.Pending) And (MyBase.State = TaskState.Comment))) Then
+            If (MyBase.TaskTypeID = EkEnumeration.TaskType.TopicReply) AndAlso (Not ((currenttask.State = TaskState.Pending) And (MyBase.State = TaskState.Comment))) Then
                 Dim siteapi As EkContent = New EkContent(m_RequestInfo)
                 siteapi.UpdateFileAttachments(Me)
             End If
-            If (MyBase.TaskTypeID = 13) Then
+            If (MyBase.TaskTypeID = EkEnumeration.TaskType.TopicReply) Then
                 Dim content As New EkContent(m_RequestInfo)
                 content.RecalculateRank(MyBase.CreatedByUserID, MyBase.ContentID)
                 content.UpdateBoardStats(MyBase.ContentID)
@@ -424,7 +424,7 @@ Public Class EkTask
                     content.UpdateFileAttachments(Me)
                     content.NotifyModerators(Me, "update")
                 End If
-            ElseIf (MyBase.TaskTypeID = 12 AndAlso MyBase.State = TaskState.Comment) AndAlso (currenttask.State <> MyBase.State) Then
+            ElseIf (MyBase.TaskTypeID = EkEnumeration.TaskType.BlogPostComment AndAlso MyBase.State = TaskState.Comment) AndAlso (currenttask.State <> MyBase.State) Then
                 Dim content As New EkContent(m_RequestInfo)
                 If (Me.URLpath = "" Or Me.HostURL = "") Then
                     Dim objFolderData As FolderData = Nothing
@@ -503,11 +503,11 @@ Public Class EkTask
                 UpdateTask = objTaskHistory.AddTaskHistory()
             End If
 
-            If MyBase.TaskTypeID <> 12 And MyBase.TaskTypeID <> 13 AndAlso MyBase.State <> TaskState.Pending Then
+            If MyBase.TaskTypeID <> EkEnumeration.TaskType.BlogPostComment And MyBase.TaskTypeID <> EkEnumeration.TaskType.TopicReply AndAlso MyBase.State <> TaskState.Pending Then
                 UpdateTask = SendEmailOnOperateTask(MyBase.TaskID, True, AssignToUserGroupID)
             End If
             OnAfterUpdateTask(Me)
-            If MyBase.TaskTypeID = 12 AndAlso MyBase.State = TaskState.Comment Then
+            If MyBase.TaskTypeID = EkEnumeration.TaskType.BlogPostComment AndAlso MyBase.State = TaskState.Comment Then
                 OnAfterUpdateBlogComment(Me, Nothing)
             End If
         Catch ex As Exception
@@ -684,7 +684,7 @@ Public Class EkTask
         Try
             post = Me.GetTaskByID(postID)
 
-            If post.TaskTypeID = 13 Then
+            If post.TaskTypeID = EkEnumeration.TaskType.TopicReply Then
                 Dim content As New EkContent(m_RequestInfo)
                 post.FileAttachments = content.GetFileAttachments(postID)
             End If
@@ -1051,7 +1051,7 @@ Public Class EkTask
 
             sqlPart1 += m_cstrTblTasks_ColTaskTypeID
             sqlPart2 += "@task_type_id"
-            If (MyBase.TaskTypeID = 13) Then
+            If (MyBase.TaskTypeID = EkEnumeration.TaskType.TopicReply) Then
                 sqlPart1 += ",current_reply_count "
                 sqlPart2 += ",@current_reply_count "
             End If
@@ -1065,7 +1065,7 @@ Public Class EkTask
                 cmd.Parameters.Add("@assigned_to_usergroup_id", SqlDbType.BigInt).Value = MyBase.AssignToUserGroupID
             End If
 
-            If MyBase.TaskTypeID = 13 And MyBase.AssignedByUserID = 0 Then
+            If MyBase.TaskTypeID = EkEnumeration.TaskType.TopicReply And MyBase.AssignedByUserID = 0 Then
                 MyBase.AssignedByUserID = 999999999 'adding internal admin as default
             End If
             cmd.Parameters.Add("@assigned_by_user_id", SqlDbType.BigInt).Value = MyBase.AssignedByUserID
@@ -1077,7 +1077,7 @@ Public Class EkTask
             cmd.Parameters.Add("@priority", SqlDbType.NVarChar, 1).Value = MyBase.Priority
             cmd.Parameters.Add("@status", SqlDbType.NVarChar, 1).Value = CStr(MyBase.Status)
 
-            If (MyBase.TaskTypeID = 13) And (MyBase.CommentDisplayName = "") Then
+            If (MyBase.TaskTypeID = EkEnumeration.TaskType.TopicReply) And (MyBase.CommentDisplayName = "") Then
                 Dim controlUserDA As EkUserRW = New EkUserRW(m_RequestInfo)
                 Dim poster As Collection = New Collection()
                 Dim tempSig As String = ""
@@ -1128,7 +1128,7 @@ Public Class EkTask
                 cmd.Parameters.Add("@content_language", SqlDbType.Int).Value = DBNull.Value
             End If
 
-            If (MyBase.TaskTypeID = 13) And (MyBase.CommentDisplayName = "") Then
+            If (MyBase.TaskTypeID = EkEnumeration.TaskType.TopicReply) And (MyBase.CommentDisplayName = "") Then
                 Dim controlUserDA As EkUserRW = New EkUserRW(m_RequestInfo)
                 Dim poster As Collection = New Collection()
 
@@ -1164,7 +1164,7 @@ Public Class EkTask
             End If
 
 
-            If MyBase.ParentID = -2 And MyBase.TaskTypeID = 13 Then
+            If MyBase.ParentID = -2 And MyBase.TaskTypeID = EkEnumeration.TaskType.TopicReply Then
                 cmd.Parameters.Add("@parentid", SqlDbType.BigInt).Value = 0
             Else
                 cmd.Parameters.Add("@parentid", SqlDbType.BigInt).Value = MyBase.ParentID
@@ -1182,7 +1182,7 @@ Public Class EkTask
             Else
                 cmd.Parameters.Add("@task_type_id", SqlDbType.BigInt).Value = MyBase.TaskTypeID
 
-                If MyBase.TaskTypeID = 13 Then
+                If MyBase.TaskTypeID = EkEnumeration.TaskType.TopicReply Then
                     cmd.Parameters.Add("@current_reply_count", SqlDbType.BigInt).Value = CurrentReplyCount
                 End If
             End If
@@ -1254,7 +1254,7 @@ Public Class EkTask
             fields2 = fields2 & fields2 & m_cstrTblTasks_ColTaskTypeID
 
             fields = fields & "task_type_id= @task_type_id"
-            If (MyBase.TaskTypeID = 12) Then
+            If (MyBase.TaskTypeID = EkEnumeration.TaskType.BlogPostComment) Then
                 'Only want to update these Team fields, for the Question TaskType.
                 'Don't WANT/NEED these for Discussions or Blogs.
                 fields2 = fields2 & ",display_name"
@@ -1263,7 +1263,7 @@ Public Class EkTask
                 fields = fields & ", email= @email"
                 fields2 = fields2 & ",uri"
                 fields = fields & ", uri= @uri"
-            ElseIf (MyBase.TaskTypeID = 13) Then
+            ElseIf (MyBase.TaskTypeID = EkEnumeration.TaskType.TopicReply) Then
                 fields2 = fields2 & ",parentid"
                 fields = fields & ", parentid= @parentid"
             End If
@@ -1319,7 +1319,7 @@ Public Class EkTask
             Else
                 cmd.Parameters.Add("@task_type_id", SqlDbType.BigInt).Value = MyBase.TaskTypeID
             End If
-            If (MyBase.TaskTypeID = 12) Then
+            If (MyBase.TaskTypeID = EkEnumeration.TaskType.BlogPostComment) Then
                 If MyBase.CommentDisplayName <> "" Then
                     cmd.Parameters.Add("@display_name", SqlDbType.NVarChar, 50).Value = EkFunctions.GetDbString(MyBase.CommentDisplayName, -1, False)
                 Else
@@ -1335,7 +1335,7 @@ Public Class EkTask
                 Else
                     cmd.Parameters.Add("@uri", SqlDbType.NVarChar, 500).Value = DBNull.Value
                 End If
-            ElseIf (MyBase.TaskTypeID = 13) Then
+            ElseIf (MyBase.TaskTypeID = EkEnumeration.TaskType.TopicReply) Then
                 cmd.Parameters.Add("@parentid", SqlDbType.BigInt).Value = MyBase.ParentID
             End If
             fields = fields & " where task_id = @task_id"
