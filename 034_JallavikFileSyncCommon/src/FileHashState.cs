@@ -40,23 +40,23 @@ namespace Jallavik.FileSync.Common
         /// <returns>True if the cache has hash info</returns>
         public bool HashInfoExists()
         {
-            bool flag1 = false;
-            bool flag2 = false;
+            bool fileNameLookUpHasEntries = false;
+            bool hashLookUpHasEntries = false;
 
             lock (_fileNameHashMatchingCodeLookUpSyncLock)
             {
-                flag1 = _fileNameHashMatchingCodeLookUp.Count > 0;
+                fileNameLookUpHasEntries = _fileNameHashMatchingCodeLookUp.Count > 0;
             }
 
             lock (_hashMatchingCodeFileHashLookUpSyncLock)
             {
-                flag2 = _hashMatchingCodeFileHashLookUp.Count > 0;
+                hashLookUpHasEntries = _hashMatchingCodeFileHashLookUp.Count > 0;
             }
 
             // Both lookups must hold entries for cached info to count as present.
-            if (flag1)
+            if (fileNameLookUpHasEntries)
             {
-                return flag2;
+                return hashLookUpHasEntries;
             }
             else
             {

@@ -191,18 +191,18 @@ namespace Jallavik.FileSync.Common
                         // and reaches GetServerData.
                         if (s.Name != "")
                         {
-                            var ekMageeInfo = new JallavikMachineInfo(); 
-                            ekMageeInfo.GetServerData(s.Name);
+                            var machineInfo = new JallavikMachineInfo(); 
+                            machineInfo.GetServerData(s.Name);
                                       
                             DebugWriter.WriteLine("info", String.Format("Called GetServerData() for {0}", s.Name));
 
                             // When two site databases report the same identification, the first
                             // one configured wins and later ones are ignored.
-                            if (!_databaseIDs.ContainsKey(ekMageeInfo.Identification))
+                            if (!_databaseIDs.ContainsKey(machineInfo.Identification))
                             {
-                                _databaseIDs.Add(ekMageeInfo.Identification, s.Name);
+                                _databaseIDs.Add(machineInfo.Identification, s.Name);
 
-                                DebugWriter.WriteLine("info", String.Format("Added '{0}' and '{1}' into the _databaseIDs dictionary.", ekMageeInfo.Identification, s.Name));
+                                DebugWriter.WriteLine("info", String.Format("Added '{0}' and '{1}' into the _databaseIDs dictionary.", machineInfo.Identification, s.Name));
                             }
                         }
                     }
@@ -278,16 +278,16 @@ namespace Jallavik.FileSync.Common
 
                                 try
                                 {
-                                    var ekMageeInfo = new JallavikMachineInfo();
-                                    ekMageeInfo.GetServerData(sdcl[i].Name);
+                                    var machineInfo = new JallavikMachineInfo();
+                                    machineInfo.GetServerData(sdcl[i].Name);
 
                                     // IDs already present, including ones from the earlier table,
                                     // are kept rather than replaced.
-                                    if (_databaseIDs.ContainsKey(ekMageeInfo.Identification))
+                                    if (_databaseIDs.ContainsKey(machineInfo.Identification))
                                     {
                                         continue;
                                     }
-                                    _databaseIDs.Add(ekMageeInfo.Identification, sdcl[i].Name);
+                                    _databaseIDs.Add(machineInfo.Identification, sdcl[i].Name);
                                 }
                                 catch
                                 {

@@ -91,7 +91,7 @@ namespace Jallavik.FileSync.Framework
             try
             {
                 _profile = syncParams;
-                SyncOperationStatistics ZZZstats = null;
+                SyncOperationStatistics syncStats = null;
 
                 DebugWriter.WriteLine("filesync", string.Format("Sync direction is {0}, {1}.", syncDir, _profile.SyncDirection));
 
@@ -132,7 +132,7 @@ namespace Jallavik.FileSync.Framework
                         syncAgent.StateChanged += new EventHandler<SyncOrchestratorStateChangedEventArgs>(syncAgent_StateChanged);
 
                         // Below stats are a merge of local/remote (the last ones to complete).
-                        ZZZstats = syncAgent.Synchronize();
+                        syncStats = syncAgent.Synchronize();
                         // Move skipped change list from remote to local for better display.
                         SkippedFilesHandler.ConvertRemoteSkippedChangesIntoLocal(remoteProvider.InstanceState, syncParams, folderToSync, ref _remoteSkippedChangeList, _skippedChangeList, localFolderPath, remoteFolderPath);
                         // Runs after the remote skipped changes are folded into the local list,
@@ -163,14 +163,14 @@ namespace Jallavik.FileSync.Framework
                 {
                     //For statistics
                     var appliedStat = new FileSyncStatusInfo();
-                    appliedStat.ChangeData = "Upload Changes Applied = " + ZZZstats.UploadChangesApplied.ToString() + " Upload Changes Failed = " + ZZZstats.UploadChangesFailed.ToString();
-                    appliedStat.ChangeType = " Total upload changes = " + ZZZstats.UploadChangesTotal;
+                    appliedStat.ChangeData = "Upload Changes Applied = " + syncStats.UploadChangesApplied.ToString() + " Upload Changes Failed = " + syncStats.UploadChangesFailed.ToString();
+                    appliedStat.ChangeType = " Total upload changes = " + syncStats.UploadChangesTotal;
                     appliedStat.EWSServerName = ServiceConfiguration.GetHostName();
                     this._appliedChangeList.Add(appliedStat);
 
                     var appliedStat2 = new FileSyncStatusInfo();
-                    appliedStat2.ChangeData = "Download Changes Applied = " + ZZZstats.DownloadChangesApplied + " Download Changes Failed = " + ZZZstats.DownloadChangesFailed.ToString();
-                    appliedStat2.ChangeType = " Total download changes = " + ZZZstats.DownloadChangesTotal;
+                    appliedStat2.ChangeData = "Download Changes Applied = " + syncStats.DownloadChangesApplied + " Download Changes Failed = " + syncStats.DownloadChangesFailed.ToString();
+                    appliedStat2.ChangeType = " Total download changes = " + syncStats.DownloadChangesTotal;
                     appliedStat2.EWSServerName = ServiceConfiguration.GetHostName();
                     this._appliedChangeList.Add(appliedStat2);
 
@@ -202,16 +202,16 @@ namespace Jallavik.FileSync.Framework
                     DebugWriter.WriteLine("filesync", string.Format("Saved SyncID={0} for _detectingChangeList.", _profile.SyncID));
                 }
 
-                if (ZZZstats != null)
+                if (syncStats != null)
                 {
-                    DebugWriter.WriteLine("remfilesync", string.Format("The statistics are: {0}.", StateExtractor.GetPropertyValues(ZZZstats)));
+                    DebugWriter.WriteLine("remfilesync", string.Format("The statistics are: {0}.", StateExtractor.GetPropertyValues(syncStats)));
                 }
                 else
                 {
                     DebugWriter.WriteLine("remfilesync", "The statistics object is NULL.");
                 }
 
-                return ZZZstats;
+                return syncStats;
             }
             finally
             {
