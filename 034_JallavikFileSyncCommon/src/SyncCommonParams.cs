@@ -329,8 +329,7 @@ namespace Jallavik.FileSync.Common
         /// </summary>
         public virtual Object Clone()
         {
-            Object returnValue = MemberwiseClone();
-            return returnValue;
+            return MemberwiseClone();
         }
 
         #endregion

@@ -216,8 +216,7 @@ namespace Jallavik.FileSync.Common
                     if (_loadBalancerWorkQueue == null)
                         return new List<LoadBalanceQueuedFile>();
                     
-                    List<LoadBalanceQueuedFile> list = _loadBalancerWorkQueue.ToList();
-                    return list;
+                    return _loadBalancerWorkQueue.ToList();
                 }
             }
 

@@ -105,8 +105,7 @@ namespace Jallavik.Storage
         public static Stream DownloadStream(string path)
         {
             // Opened read-only and returned open; the caller must dispose it.
-            FileStream fs = File.OpenRead(path);
-            return fs;
+            return File.OpenRead(path);
         }
 
         public static ObjectProperties GetObjectProperties(string path)
