@@ -5,7 +5,7 @@ Imports Jallavik.Cms
 Imports Xunit
 
 ''' <summary>
-''' Helper C's jobs of 004: the facades of src/API (Jallavik.Cms.Api). Each facade hands its calls to a
+''' The facades of src/API (Jallavik.Cms.Api). Each facade hands its calls to a
 ''' helper of 004's main project that it creates once, under the service caller, with its own
 ''' language, preview and site path copied on every fetch; what of them runs without SQL Server is the
 ''' date selector's markup, the user form's custom properties read back and the file facade (form

@@ -29,7 +29,7 @@ Friend Module ApiSite
 End Module
 
 ''' <summary>
-''' Helper A's jobs of 004: the date selector, CommonApi's URL helpers and the membership provider. The
+''' The date selector, CommonApi's URL helpers and the membership provider. The
 ''' personalization provider derives from System.Web's PersonalizationProvider, which Mono's System.Web
 ''' lacks, so it cannot be loaded (or tested) under Mono.
 ''' </summary>

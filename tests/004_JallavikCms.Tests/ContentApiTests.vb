@@ -5,7 +5,7 @@ Imports Jallavik.Cms
 Imports Jallavik.Cms.Common
 Imports Xunit
 
-''' <summary>Helper B's jobs of 004: ContentAPI's helpers, the content search condition and the blog editors' XML-RPC answers.</summary>
+''' <summary>ContentAPI's helpers, the content search condition and the blog editors' XML-RPC answers.</summary>
 Public Class ContentApiTests
 
     ''' <summary>A ContentAPI over the site that ObjectFactory's container gives, as CommonApi's tests make theirs.</summary>
