@@ -754,15 +754,15 @@ Public Class SearchManager
                                     End If
                                 End If
                                 If catFound = True Then
-                                    Dim i1 As Integer
-                                    i1 = _SearchResponseDataList.BinarySearch(Str)
-                                    If i1 < 0 Then
+                                    Dim position As Integer
+                                    position = _SearchResponseDataList.BinarySearch(Str)
+                                    If position < 0 Then
                                         ' When the item is missing, BinarySearch returns the
                                         ' bitwise complement of its insertion point, and Xor -1
                                         ' undoes that: -3 becomes 2. Names already present give a
                                         ' non-negative index and are not added again.
-                                        i1 = i1 Xor -1
-                                        _SearchResponseDataList.Insert(i1, Str)
+                                        position = position Xor -1
+                                        _SearchResponseDataList.Insert(position, Str)
                                     End If
                                 End If
                             End If

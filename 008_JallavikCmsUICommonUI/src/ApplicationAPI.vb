@@ -146,8 +146,8 @@ Partial Public Class ApplicationAPI
                 Dim xmlSearchData As New XmlDocument
                 Dim xmlRoot As XmlNode
                 Dim xmlItem As XmlNode
-                Dim i1 As String = ""
-                Dim i2 As String = ""
+                Dim fieldName As String = ""
+                Dim fieldValue As String = ""
                 xmlSearchData.XmlResolver = Nothing
                 xmlSearchData.LoadXml(SearchParms)
                 xmlRoot = xmlSearchData.FirstChild
@@ -179,13 +179,13 @@ Partial Public Class ApplicationAPI
                                 allowFragmentSearch = True
                             End If
                         Else
-                            i1 = ""
-                            i2 = ""
-                            i1 = xmlItem.InnerText.ToString()
+                            fieldName = ""
+                            fieldValue = ""
+                            fieldName = xmlItem.InnerText.ToString()
                             xmlItem = xmlItem.NextSibling
-                            i2 = xmlItem.InnerText
-                            If i1 <> "" Then
-                                collData.Add(i1, i2)
+                            fieldValue = xmlItem.InnerText
+                            If fieldName <> "" Then
+                                collData.Add(fieldName, fieldValue)
                             End If
                         End If
                     End If

@@ -99,19 +99,19 @@ namespace Jallavik.ASM.BrameRia {
         public static string NormalizeData(string value) {
             for (int count = 0; count <= value.Length - 1; count++) {
                 if (value[count] == char.Parse("&")) {
-                    string str6 = "";
-                    string str7 = "";
-                    string str8 = "";
+                    string sixChars = "";
+                    string fiveChars = "";
+                    string fourChars = "";
                     if ((count + 6) <= value.Length) {
-                        str6 = value.Substring(count, 6);
+                        sixChars = value.Substring(count, 6);
                     }
                     if ((count + 5) <= value.Length) {
-                        str7 = value.Substring(count, 5);
+                        fiveChars = value.Substring(count, 5);
                     }
                     if ((count + 4) <= value.Length) {
-                        str8 = value.Substring(count, 4);
+                        fourChars = value.Substring(count, 4);
                     }
-                    if ((str7 != "&amp;") && (str7 != "&#39;") && (str6 != "&quot;") && (str6 != "&apos;") && (str6 != "&#160;") && (str8 != "&lt;") && (str8 != "&gt;")) {
+                    if ((fiveChars != "&amp;") && (fiveChars != "&#39;") && (sixChars != "&quot;") && (sixChars != "&apos;") && (sixChars != "&#160;") && (fourChars != "&lt;") && (fourChars != "&gt;")) {
                         value = value.Insert(count + 1, "amp;");
                         count += 4;
                     }
