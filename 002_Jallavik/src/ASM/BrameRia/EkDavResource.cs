@@ -41,7 +41,7 @@ namespace Jallavik.ASM.BrameRia
         {
             get
             {
-                string m = "";
+                string mimeType = "";
 
                 SqlConnection conn = new SqlConnection(ConnectionString);
                 SqlCommand cmd;
@@ -61,7 +61,7 @@ namespace Jallavik.ASM.BrameRia
 
                     if ( r.Read() && ! r.IsDBNull( r.GetOrdinal( "mimetype" ) ) )
                     {
-                        m = r.GetString( r.GetOrdinal( "mimetype" ) );
+                        mimeType = r.GetString( r.GetOrdinal( "mimetype" ) );
                     }
                 }
                 finally
@@ -71,9 +71,9 @@ namespace Jallavik.ASM.BrameRia
                     conn.Close();
                 }
 
-                if ( m == "" ) m = "application/octet-stream";
+                if ( mimeType == "" ) mimeType = "application/octet-stream";
 
-                return m;
+                return mimeType;
             }
         }
 
@@ -430,8 +430,8 @@ namespace Jallavik.ASM.BrameRia
                 {
                     // An existing resource at the destination is deleted first, and a failed
                     // delete is returned unchanged.
-                    EkDAVResponse r1 = destItem.Delete();
-                    if ( ! r1.IsSuccess ) { return r1; }
+                    EkDAVResponse deleteResponse = destItem.Delete();
+                    if ( ! deleteResponse.IsSuccess ) { return deleteResponse; }
 
                     this.MoveThisItem( destFolder, destName, srcFolder );
                     return new NoContentResponse();
