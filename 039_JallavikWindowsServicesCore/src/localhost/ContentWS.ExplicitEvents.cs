@@ -6,7 +6,7 @@ namespace Jallavik.WindowsServices.Core.localhost {
 	
 	public partial class ContentWS : System.Web.Services.Protocols.SoapHttpClientProtocol {
 		
-#if EXPLICIT_EVENT_ACCESSORS // the field-like events of ContentWS.Messages.cs stand in their place: the raising code (ContentWS.4.cs, .5.cs, .6.cs) names the events
+#if EXPLICIT_EVENT_ACCESSORS // the field-like events of ContentWS.Messages.cs stand in their place: the raising code (ContentWS.SummariesAndAdd.cs, .JobsAndEcmBlocks.cs, .EcmSearchAndMenus.cs) names the events
 		/// <summary>
 		/// Each event adds and removes handlers on its own separate member. Keep both accessors of
 		/// a pair on the same name; if two events shared one, completions would reach the other
