@@ -1,7 +1,7 @@
 namespace Jallavik.WindowsServices.Core.localhost {
     public partial class ContentWS : System.Web.Services.Protocols.SoapHttpClientProtocol {
         
-#if EXPLICIT_EVENT_ACCESSORS // the field-like events of ContentWS.Messages.cs stand in their place: the raising code names the events (ContentWS.EcmSearchAndMenus.cs) or gd ... gl (Reference.cs)
+#if EXPLICIT_EVENT_ACCESSORS // the field-like events of ContentWS.Messages.cs stand in their place: the raising code (ContentWS.EcmSearchAndMenus.cs, Reference.cs) names the events
         /// <summary>
         /// Add and remove are written by hand so that subscribing from several threads never loses
         /// a handler. Every event below repeats this pattern, and only the delegate type and

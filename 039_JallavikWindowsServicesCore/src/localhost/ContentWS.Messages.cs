@@ -132,69 +132,6 @@ namespace Jallavik.WindowsServices.Core.localhost {
         
         /// <remarks/>
         public event ecmIndexSearchDisplayCompletedEventHandler ecmIndexSearchDisplayCompleted;
-        
-        /// <summary>The name the raising code of Reference.cs gives the ecmBusinessRulesByIDCompleted event.</summary>
-        private ecmBusinessRulesByIDCompletedEventHandler gd {
-            get {
-                return this.ecmBusinessRulesByIDCompleted;
-            }
-        }
-        
-        /// <summary>The name the raising code of Reference.cs gives the ecmBusinessRulesByIdentifierCompleted event.</summary>
-        private ecmBusinessRulesByIdentifierCompletedEventHandler ge {
-            get {
-                return this.ecmBusinessRulesByIdentifierCompleted;
-            }
-        }
-        
-        /// <summary>The name the raising code of Reference.cs gives the ecmTrackVisitCompleted event.</summary>
-        private ecmTrackVisitCompletedEventHandler gf {
-            get {
-                return this.ecmTrackVisitCompleted;
-            }
-        }
-        
-        /// <summary>The name the raising code of Reference.cs gives the ecmContentRatingDialogCompleted event.</summary>
-        private ecmContentRatingDialogCompletedEventHandler gg {
-            get {
-                return this.ecmContentRatingDialogCompleted;
-            }
-        }
-        
-        /// <summary>The name the raising code of Reference.cs gives the ecmContentRatingResultCompleted event.</summary>
-        private ecmContentRatingResultCompletedEventHandler gh {
-            get {
-                return this.ecmContentRatingResultCompleted;
-            }
-        }
-        
-        /// <summary>The name the raising code of Reference.cs gives the ecmGetFolderBreadcrumbCompleted event.</summary>
-        private ecmGetFolderBreadcrumbCompletedEventHandler gi {
-            get {
-                return this.ecmGetFolderBreadcrumbCompleted;
-            }
-        }
-        
-        /// <summary>The name the raising code of Reference.cs gives the ecmMetadataListCompleted event.</summary>
-        private ecmMetadataListCompletedEventHandler gj {
-            get {
-                return this.ecmMetadataListCompleted;
-            }
-        }
-        
-        /// <summary>The name the raising code of Reference.cs gives the ecmRssAggregatorCompleted event.</summary>
-        private ecmRssAggregatorCompletedEventHandler gk {
-            get {
-                return this.ecmRssAggregatorCompleted;
-            }
-        }
-        
-        /// <summary>The name the raising code of Reference.cs gives the GetGUIDCompleted event.</summary>
-        private GetGUIDCompletedEventHandler gl {
-            get {
-                return this.GetGUIDCompleted;
-            }
-        }
     }
     
     /// <remarks/>

@@ -51,9 +51,9 @@ namespace Jallavik.WindowsServices.Core.localhost {
         }
         
         private void OnecmBusinessRulesByIDOperationCompleted(object arg) {
-            if ((this.gd != null)) {
+            if ((this.ecmBusinessRulesByIDCompleted != null)) {
                 System.Web.Services.Protocols.InvokeCompletedEventArgs invokeArgs = ((System.Web.Services.Protocols.InvokeCompletedEventArgs)(arg));
-                this.gd(this, new ecmBusinessRulesByIDCompletedEventArgs(invokeArgs.Results, invokeArgs.Error, invokeArgs.Cancelled, invokeArgs.UserState));
+                this.ecmBusinessRulesByIDCompleted(this, new ecmBusinessRulesByIDCompletedEventArgs(invokeArgs.Results, invokeArgs.Error, invokeArgs.Cancelled, invokeArgs.UserState));
             }
         }
         
@@ -102,9 +102,9 @@ namespace Jallavik.WindowsServices.Core.localhost {
         }
         
         private void OnecmBusinessRulesByIdentifierOperationCompleted(object arg) {
-            if ((this.ge != null)) {
+            if ((this.ecmBusinessRulesByIdentifierCompleted != null)) {
                 System.Web.Services.Protocols.InvokeCompletedEventArgs invokeArgs = ((System.Web.Services.Protocols.InvokeCompletedEventArgs)(arg));
-                this.ge(this, new ecmBusinessRulesByIdentifierCompletedEventArgs(invokeArgs.Results, invokeArgs.Error, invokeArgs.Cancelled, invokeArgs.UserState));
+                this.ecmBusinessRulesByIdentifierCompleted(this, new ecmBusinessRulesByIdentifierCompletedEventArgs(invokeArgs.Results, invokeArgs.Error, invokeArgs.Cancelled, invokeArgs.UserState));
             }
         }
         
@@ -147,9 +147,9 @@ namespace Jallavik.WindowsServices.Core.localhost {
         }
         
         private void OnecmTrackVisitOperationCompleted(object arg) {
-            if ((this.gf != null)) {
+            if ((this.ecmTrackVisitCompleted != null)) {
                 System.Web.Services.Protocols.InvokeCompletedEventArgs invokeArgs = ((System.Web.Services.Protocols.InvokeCompletedEventArgs)(arg));
-                this.gf(this, new ecmTrackVisitCompletedEventArgs(invokeArgs.Results, invokeArgs.Error, invokeArgs.Cancelled, invokeArgs.UserState));
+                this.ecmTrackVisitCompleted(this, new ecmTrackVisitCompletedEventArgs(invokeArgs.Results, invokeArgs.Error, invokeArgs.Cancelled, invokeArgs.UserState));
             }
         }
         
@@ -218,9 +218,9 @@ namespace Jallavik.WindowsServices.Core.localhost {
         }
         
         private void OnecmContentRatingDialogOperationCompleted(object arg) {
-            if ((this.gg != null)) {
+            if ((this.ecmContentRatingDialogCompleted != null)) {
                 System.Web.Services.Protocols.InvokeCompletedEventArgs invokeArgs = ((System.Web.Services.Protocols.InvokeCompletedEventArgs)(arg));
-                this.gg(this, new ecmContentRatingDialogCompletedEventArgs(invokeArgs.Results, invokeArgs.Error, invokeArgs.Cancelled, invokeArgs.UserState));
+                this.ecmContentRatingDialogCompleted(this, new ecmContentRatingDialogCompletedEventArgs(invokeArgs.Results, invokeArgs.Error, invokeArgs.Cancelled, invokeArgs.UserState));
             }
         }
         
@@ -279,9 +279,9 @@ namespace Jallavik.WindowsServices.Core.localhost {
         }
         
         private void OnecmContentRatingResultOperationCompleted(object arg) {
-            if ((this.gh != null)) {
+            if ((this.ecmContentRatingResultCompleted != null)) {
                 System.Web.Services.Protocols.InvokeCompletedEventArgs invokeArgs = ((System.Web.Services.Protocols.InvokeCompletedEventArgs)(arg));
-                this.gh(this, new ecmContentRatingResultCompletedEventArgs(invokeArgs.Results, invokeArgs.Error, invokeArgs.Cancelled, invokeArgs.UserState));
+                this.ecmContentRatingResultCompleted(this, new ecmContentRatingResultCompletedEventArgs(invokeArgs.Results, invokeArgs.Error, invokeArgs.Cancelled, invokeArgs.UserState));
             }
         }
         
@@ -330,9 +330,9 @@ namespace Jallavik.WindowsServices.Core.localhost {
         }
         
         private void OnecmGetFolderBreadcrumbOperationCompleted(object arg) {
-            if ((this.gi != null)) {
+            if ((this.ecmGetFolderBreadcrumbCompleted != null)) {
                 System.Web.Services.Protocols.InvokeCompletedEventArgs invokeArgs = ((System.Web.Services.Protocols.InvokeCompletedEventArgs)(arg));
-                this.gi(this, new ecmGetFolderBreadcrumbCompletedEventArgs(invokeArgs.Results, invokeArgs.Error, invokeArgs.Cancelled, invokeArgs.UserState));
+                this.ecmGetFolderBreadcrumbCompleted(this, new ecmGetFolderBreadcrumbCompletedEventArgs(invokeArgs.Results, invokeArgs.Error, invokeArgs.Cancelled, invokeArgs.UserState));
             }
         }
         
@@ -393,9 +393,9 @@ namespace Jallavik.WindowsServices.Core.localhost {
         }
         
         private void OnecmMetadataListOperationCompleted(object arg) {
-            if ((this.gj != null)) {
+            if ((this.ecmMetadataListCompleted != null)) {
                 System.Web.Services.Protocols.InvokeCompletedEventArgs invokeArgs = ((System.Web.Services.Protocols.InvokeCompletedEventArgs)(arg));
-                this.gj(this, new ecmMetadataListCompletedEventArgs(invokeArgs.Results, invokeArgs.Error, invokeArgs.Cancelled, invokeArgs.UserState));
+                this.ecmMetadataListCompleted(this, new ecmMetadataListCompletedEventArgs(invokeArgs.Results, invokeArgs.Error, invokeArgs.Cancelled, invokeArgs.UserState));
             }
         }
         
@@ -436,9 +436,9 @@ namespace Jallavik.WindowsServices.Core.localhost {
         }
         
         private void OnecmRssAggregatorOperationCompleted(object arg) {
-            if ((this.gk != null)) {
+            if ((this.ecmRssAggregatorCompleted != null)) {
                 System.Web.Services.Protocols.InvokeCompletedEventArgs invokeArgs = ((System.Web.Services.Protocols.InvokeCompletedEventArgs)(arg));
-                this.gk(this, new ecmRssAggregatorCompletedEventArgs(invokeArgs.Results, invokeArgs.Error, invokeArgs.Cancelled, invokeArgs.UserState));
+                this.ecmRssAggregatorCompleted(this, new ecmRssAggregatorCompletedEventArgs(invokeArgs.Results, invokeArgs.Error, invokeArgs.Cancelled, invokeArgs.UserState));
             }
         }
         
@@ -463,9 +463,9 @@ namespace Jallavik.WindowsServices.Core.localhost {
         }
         
         private void OnGetGUIDOperationCompleted(object arg) {
-            if ((this.gl != null)) {
+            if ((this.GetGUIDCompleted != null)) {
                 System.Web.Services.Protocols.InvokeCompletedEventArgs invokeArgs = ((System.Web.Services.Protocols.InvokeCompletedEventArgs)(arg));
-                this.gl(this, new GetGUIDCompletedEventArgs(invokeArgs.Results, invokeArgs.Error, invokeArgs.Cancelled, invokeArgs.UserState));
+                this.GetGUIDCompleted(this, new GetGUIDCompletedEventArgs(invokeArgs.Results, invokeArgs.Error, invokeArgs.Cancelled, invokeArgs.UserState));
             }
         }
         
