@@ -32,9 +32,9 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
         /// discarded.
         /// </summary>
         private void OnUndoCheckOutCompleted(object state) {
-            if ((this.py != null)) {
+            if ((this.undoCheckOutCompleted != null)) {
                 System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs)(state));
-                this.py(this, new UndoCheckOutCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.undoCheckOutCompleted(this, new UndoCheckOutCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         
@@ -148,9 +148,9 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
         /// result and any error are dropped without notice.
         /// </summary>
         private void OnPublishContentCompleted(object state) {
-            if ((this.pz != null)) {
+            if ((this.publishContentCompleted != null)) {
                 System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs)(state));
-                this.pz(this, new PublishContentCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.publishContentCompleted(this, new PublishContentCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         
@@ -259,9 +259,9 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
         }
         
         private void OnGetChildContentCompleted(object state) {
-            if ((this.qa != null)) {
+            if ((this.getChildContentCompleted != null)) {
                 System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs)(state));
-                this.qa(this, new GetChildContentCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.getChildContentCompleted(this, new GetChildContentCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         
@@ -357,9 +357,9 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
         /// subscribed, it is lost.
         /// </summary>
         private void OnDoLoginForUploadCompleted(object state) {
-            if ((this.qb != null)) {
+            if ((this.doLoginForUploadCompleted != null)) {
                 System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs)(state));
-                this.qb(this, new DoLoginForUploadCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.doLoginForUploadCompleted(this, new DoLoginForUploadCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         
@@ -455,9 +455,9 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
         /// any error are dropped.
         /// </summary>
         private void OnGetForumChildContentCompleted(object state) {
-            if ((this.qc != null)) {
+            if ((this.getForumChildContentCompleted != null)) {
                 System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs)(state));
-                this.qc(this, new GetForumChildContentCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.getForumChildContentCompleted(this, new GetForumChildContentCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         
@@ -539,9 +539,9 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
         }
         
         private void OnRemoveTaskCompleted(object state) {
-            if ((this.qd != null)) {
+            if ((this.removeTaskCompleted != null)) {
                 System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs)(state));
-                this.qd(this, new RemoveTaskCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.removeTaskCompleted(this, new RemoveTaskCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         
@@ -626,9 +626,9 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
         /// Without subscribers, the favorites result and any error from the call are discarded.
         /// </summary>
         private void OnGetFavoritesContentCompleted(object state) {
-            if ((this.qe != null)) {
+            if ((this.getFavoritesContentCompleted != null)) {
                 System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs)(state));
-                this.qe(this, new GetFavoritesContentCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.getFavoritesContentCompleted(this, new GetFavoritesContentCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         
@@ -710,9 +710,9 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
         /// Handlers get the LanguageData array as Results[0], or an exception in Error.
         /// </summary>
         private void OnGetAllLanguagesCompleted(object state) {
-            if ((this.qf != null)) {
+            if ((this.getAllLanguagesCompleted != null)) {
                 System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs)(state));
-                this.qf(this, new GetAllLanguagesCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.getAllLanguagesCompleted(this, new GetAllLanguagesCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         

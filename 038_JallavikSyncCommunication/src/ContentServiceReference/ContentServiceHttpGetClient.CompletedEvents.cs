@@ -49,78 +49,78 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
         /// one would raise each other's handlers.
         /// </summary>
         public event System.EventHandler<DeleteContentCompletedEventArgs1> DeleteContentCompleted {
-            add { CombineEventHandler(ref this.pm, value); }
-            remove { RemoveEventHandler(ref this.pm, value); }
+            add { CombineEventHandler(ref this.deleteContentCompleted, value); }
+            remove { RemoveEventHandler(ref this.deleteContentCompleted, value); }
         }
         
         public event System.EventHandler<DeleteFolderCompletedEventArgs1> DeleteFolderCompleted {
-            add { CombineEventHandler(ref this.pn, value); }
-            remove { RemoveEventHandler(ref this.pn, value); }
+            add { CombineEventHandler(ref this.deleteFolderCompleted, value); }
+            remove { RemoveEventHandler(ref this.deleteFolderCompleted, value); }
         }
         
         public event System.EventHandler<RenameContentCompletedEventArgs1> RenameContentCompleted {
-            add { CombineEventHandler(ref this.po, value); }
-            remove { RemoveEventHandler(ref this.po, value); }
+            add { CombineEventHandler(ref this.renameContentCompleted, value); }
+            remove { RemoveEventHandler(ref this.renameContentCompleted, value); }
         }
         
         public event System.EventHandler<ApproveContentCompletedEventArgs1> ApproveContentCompleted {
-            add { CombineEventHandler(ref this.pp, value); }
-            remove { RemoveEventHandler(ref this.pp, value); }
+            add { CombineEventHandler(ref this.approveContentCompleted, value); }
+            remove { RemoveEventHandler(ref this.approveContentCompleted, value); }
         }
         
         public event System.EventHandler<RestoreHistroyCompletedEventArgs1> RestoreHistroyCompleted {
-            add { CombineEventHandler(ref this.pq, value); }
-            remove { RemoveEventHandler(ref this.pq, value); }
+            add { CombineEventHandler(ref this.restoreHistroyCompleted, value); }
+            remove { RemoveEventHandler(ref this.restoreHistroyCompleted, value); }
         }
         
         public event System.EventHandler<DeclineContentCompletedEventArgs1> DeclineContentCompleted {
-            add { CombineEventHandler(ref this.pr, value); }
-            remove { RemoveEventHandler(ref this.pr, value); }
+            add { CombineEventHandler(ref this.declineContentCompleted, value); }
+            remove { RemoveEventHandler(ref this.declineContentCompleted, value); }
         }
         
         public event System.EventHandler<RenameFolderCompletedEventArgs1> RenameFolderCompleted {
-            add { CombineEventHandler(ref this.ps, value); }
-            remove { RemoveEventHandler(ref this.ps, value); }
+            add { CombineEventHandler(ref this.renameFolderCompleted, value); }
+            remove { RemoveEventHandler(ref this.renameFolderCompleted, value); }
         }
 
         public event System.EventHandler<MoveContentCompletedEventArgs1> MoveContentCompleted {
-            add { CombineEventHandler(ref this.pt, value); }
-            remove { RemoveEventHandler(ref this.pt, value); }
+            add { CombineEventHandler(ref this.moveContentCompleted, value); }
+            remove { RemoveEventHandler(ref this.moveContentCompleted, value); }
         }
         
         public event System.EventHandler<CopyContentCompletedEventArgs1> CopyContentCompleted {
-            add { CombineEventHandler(ref this.pu, value); }
-            remove { RemoveEventHandler(ref this.pu, value); }
+            add { CombineEventHandler(ref this.copyContentCompleted, value); }
+            remove { RemoveEventHandler(ref this.copyContentCompleted, value); }
         }
         
         public event System.EventHandler<CheckContentOutCompletedEventArgs1> CheckContentOutCompleted {
-            add { CombineEventHandler(ref this.pv, value); }
-            remove { RemoveEventHandler(ref this.pv, value); }
+            add { CombineEventHandler(ref this.checkContentOutCompleted, value); }
+            remove { RemoveEventHandler(ref this.checkContentOutCompleted, value); }
         }
         
         public event System.EventHandler<IsContentCheckedOutCompletedEventArgs1> IsContentCheckedOutCompleted {
-            add { CombineEventHandler(ref this.pw, value); }
-            remove { RemoveEventHandler(ref this.pw, value); }
+            add { CombineEventHandler(ref this.isContentCheckedOutCompleted, value); }
+            remove { RemoveEventHandler(ref this.isContentCheckedOutCompleted, value); }
         }
         
         public event System.EventHandler<CanAddToFolderCompletedEventArgs1> CanAddToFolderCompleted {
-            add { CombineEventHandler(ref this.px, value); }
-            remove { RemoveEventHandler(ref this.px, value); }
+            add { CombineEventHandler(ref this.canAddToFolderCompleted, value); }
+            remove { RemoveEventHandler(ref this.canAddToFolderCompleted, value); }
         }
         
         public event System.EventHandler<UndoCheckOutCompletedEventArgs1> UndoCheckOutCompleted {
-            add { CombineEventHandler(ref this.py, value); }
-            remove { RemoveEventHandler(ref this.py, value); }
+            add { CombineEventHandler(ref this.undoCheckOutCompleted, value); }
+            remove { RemoveEventHandler(ref this.undoCheckOutCompleted, value); }
         }
         
         public event System.EventHandler<PublishContentCompletedEventArgs1> PublishContentCompleted {
-            add { CombineEventHandler(ref this.pz, value); }
-            remove { RemoveEventHandler(ref this.pz, value); }
+            add { CombineEventHandler(ref this.publishContentCompleted, value); }
+            remove { RemoveEventHandler(ref this.publishContentCompleted, value); }
         }
         
         public event System.EventHandler<GetChildContentCompletedEventArgs1> GetChildContentCompleted {
-            add { CombineEventHandler(ref this.qa, value); }
-            remove { RemoveEventHandler(ref this.qa, value); }
+            add { CombineEventHandler(ref this.getChildContentCompleted, value); }
+            remove { RemoveEventHandler(ref this.getChildContentCompleted, value); }
         }
         
         /// <summary>
@@ -128,43 +128,43 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
         /// operation completes is not called for that operation.
         /// </summary>
         public event System.EventHandler<DoLoginForUploadCompletedEventArgs1> DoLoginForUploadCompleted {
-            add { CombineEventHandler(ref this.qb, value); }
-            remove { RemoveEventHandler(ref this.qb, value); }
+            add { CombineEventHandler(ref this.doLoginForUploadCompleted, value); }
+            remove { RemoveEventHandler(ref this.doLoginForUploadCompleted, value); }
         }
         
         public event System.EventHandler<GetForumChildContentCompletedEventArgs1> GetForumChildContentCompleted {
-            add { CombineEventHandler(ref this.qc, value); }
-            remove { RemoveEventHandler(ref this.qc, value); }
+            add { CombineEventHandler(ref this.getForumChildContentCompleted, value); }
+            remove { RemoveEventHandler(ref this.getForumChildContentCompleted, value); }
         }
         
         public event System.EventHandler<RemoveTaskCompletedEventArgs1> RemoveTaskCompleted {
-            add { CombineEventHandler(ref this.qd, value); }
-            remove { RemoveEventHandler(ref this.qd, value); }
+            add { CombineEventHandler(ref this.removeTaskCompleted, value); }
+            remove { RemoveEventHandler(ref this.removeTaskCompleted, value); }
         }
         
         public event System.EventHandler<GetFavoritesContentCompletedEventArgs1> GetFavoritesContentCompleted {
-            add { CombineEventHandler(ref this.qe, value); }
-            remove { RemoveEventHandler(ref this.qe, value); }
+            add { CombineEventHandler(ref this.getFavoritesContentCompleted, value); }
+            remove { RemoveEventHandler(ref this.getFavoritesContentCompleted, value); }
         }
         
         public event System.EventHandler<GetAllLanguagesCompletedEventArgs1> GetAllLanguagesCompleted {
-            add { CombineEventHandler(ref this.qf, value); }
-            remove { RemoveEventHandler(ref this.qf, value); }
+            add { CombineEventHandler(ref this.getAllLanguagesCompleted, value); }
+            remove { RemoveEventHandler(ref this.getAllLanguagesCompleted, value); }
         }
         
         public event System.EventHandler<SolraRexGetAllLanguagesCompletedEventArgs1> SolraRexGetAllLanguagesCompleted {
-            add { CombineEventHandler(ref this.qg, value); }
-            remove { RemoveEventHandler(ref this.qg, value); }
+            add { CombineEventHandler(ref this.solraRexGetAllLanguagesCompleted, value); }
+            remove { RemoveEventHandler(ref this.solraRexGetAllLanguagesCompleted, value); }
         }
 
         public event System.EventHandler<QuickDeployContentCompletedEventArgs1> QuickDeployContentCompleted {
-            add { CombineEventHandler(ref this.qh, value); }
-            remove { RemoveEventHandler(ref this.qh, value); }
+            add { CombineEventHandler(ref this.quickDeployContentCompleted, value); }
+            remove { RemoveEventHandler(ref this.quickDeployContentCompleted, value); }
         }
 
         public event System.EventHandler<SolraRexGetChildFoldersCompletedEventArgs1> SolraRexGetChildFoldersCompleted {
-            add { CombineEventHandler(ref this.qi, value); }
-            remove { RemoveEventHandler(ref this.qi, value); }
+            add { CombineEventHandler(ref this.solraRexGetChildFoldersCompleted, value); }
+            remove { RemoveEventHandler(ref this.solraRexGetChildFoldersCompleted, value); }
         }
     }
 }

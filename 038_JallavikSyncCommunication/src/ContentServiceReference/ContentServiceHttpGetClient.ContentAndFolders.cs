@@ -635,10 +635,10 @@ namespace Jallavik.Sync.Communication.ContentServiceReference
         private void OnDeleteContentCompleted(object state)
         {
             // Without a subscriber, the delete result and any error are dropped.
-            if ((this.pm != null))
+            if ((this.deleteContentCompleted != null))
             {
                 System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs)(state));
-                this.pm(this, new DeleteContentCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.deleteContentCompleted(this, new DeleteContentCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
 
@@ -750,10 +750,10 @@ namespace Jallavik.Sync.Communication.ContentServiceReference
         private void OnDeleteFolderCompleted(object state)
         {
             // Without a subscriber, the result of the folder delete is lost.
-            if ((this.pn != null))
+            if ((this.deleteFolderCompleted != null))
             {
                 System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs)(state));
-                this.pn(this, new DeleteFolderCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.deleteFolderCompleted(this, new DeleteFolderCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
 
@@ -870,10 +870,10 @@ namespace Jallavik.Sync.Communication.ContentServiceReference
 
         private void OnRenameContentCompleted(object state)
         {
-            if ((this.po != null))
+            if ((this.renameContentCompleted != null))
             {
                 System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs)(state));
-                this.po(this, new RenameContentCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.renameContentCompleted(this, new RenameContentCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
 
@@ -990,10 +990,10 @@ namespace Jallavik.Sync.Communication.ContentServiceReference
         private void OnApproveContentCompleted(object state)
         {
             // Without a subscriber, the approval result and any error are discarded.
-            if ((this.pp != null))
+            if ((this.approveContentCompleted != null))
             {
                 System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs)(state));
-                this.pp(this, new ApproveContentCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.approveContentCompleted(this, new ApproveContentCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
 

@@ -80,13 +80,13 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
         private void OnRestoreHistroyCompleted(object state) {
             // If no handler is attached, the outcome is dropped, and so is any error in e.Error. A
             // fire-and-forget call then gives no sign that it failed.
-            if ((this.pq != null)) {
+            if ((this.restoreHistroyCompleted != null)) {
                 // ClientBase passes its InvokeAsyncCompletedEventArgs as the state object. Any
                 // other state would make this cast throw.
                 System.ServiceModel.ClientBase<Jallavik.Sync.Communication.ContentServiceReference.ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<Jallavik.Sync.Communication.ContentServiceReference.ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs)(state));
                 // Error and Cancelled are passed through unchanged, so a handler has to check them
                 // before it trusts the result taken from e.Results.
-                this.pq(this, new Jallavik.Sync.Communication.ContentServiceReference.RestoreHistroyCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.restoreHistroyCompleted(this, new Jallavik.Sync.Communication.ContentServiceReference.RestoreHistroyCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         
@@ -193,9 +193,9 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
         
         private void OnDeclineContentCompleted(object state) {
             // Without a handler, the result and any error are discarded.
-            if ((this.pr != null)) {
+            if ((this.declineContentCompleted != null)) {
                 System.ServiceModel.ClientBase<Jallavik.Sync.Communication.ContentServiceReference.ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<Jallavik.Sync.Communication.ContentServiceReference.ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs)(state));
-                this.pr(this, new Jallavik.Sync.Communication.ContentServiceReference.DeclineContentCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.declineContentCompleted(this, new Jallavik.Sync.Communication.ContentServiceReference.DeclineContentCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         
@@ -287,9 +287,9 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
         
         private void OnRenameFolderCompleted(object state) {
             // If no handler is attached, the outcome and any error are dropped.
-            if ((this.ps != null)) {
+            if ((this.renameFolderCompleted != null)) {
                 System.ServiceModel.ClientBase<Jallavik.Sync.Communication.ContentServiceReference.ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<Jallavik.Sync.Communication.ContentServiceReference.ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs)(state));
-                this.ps(this, new Jallavik.Sync.Communication.ContentServiceReference.RenameFolderCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.renameFolderCompleted(this, new Jallavik.Sync.Communication.ContentServiceReference.RenameFolderCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         
@@ -385,9 +385,9 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
         
         private void OnMoveContentCompleted(object state) {
             // If no handler is attached, the moved content's data and any error are discarded.
-            if ((this.pt != null)) {
+            if ((this.moveContentCompleted != null)) {
                 System.ServiceModel.ClientBase<Jallavik.Sync.Communication.ContentServiceReference.ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<Jallavik.Sync.Communication.ContentServiceReference.ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs)(state));
-                this.pt(this, new Jallavik.Sync.Communication.ContentServiceReference.MoveContentCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.moveContentCompleted(this, new Jallavik.Sync.Communication.ContentServiceReference.MoveContentCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         
@@ -481,9 +481,9 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
         
         private void OnCopyContentCompleted(object state) {
             // If no handler is attached, the result and any error are dropped.
-            if ((this.pu != null)) {
+            if ((this.copyContentCompleted != null)) {
                 System.ServiceModel.ClientBase<Jallavik.Sync.Communication.ContentServiceReference.ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<Jallavik.Sync.Communication.ContentServiceReference.ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs)(state));
-                this.pu(this, new Jallavik.Sync.Communication.ContentServiceReference.CopyContentCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.copyContentCompleted(this, new Jallavik.Sync.Communication.ContentServiceReference.CopyContentCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         
@@ -572,9 +572,9 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
         
         private void OnCheckContentOutCompleted(object state) {
             // If no handler is attached, the result and any error are discarded.
-            if ((this.pv != null)) {
+            if ((this.checkContentOutCompleted != null)) {
                 System.ServiceModel.ClientBase<Jallavik.Sync.Communication.ContentServiceReference.ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<Jallavik.Sync.Communication.ContentServiceReference.ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs)(state));
-                this.pv(this, new Jallavik.Sync.Communication.ContentServiceReference.CheckContentOutCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.checkContentOutCompleted(this, new Jallavik.Sync.Communication.ContentServiceReference.CheckContentOutCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         
@@ -661,9 +661,9 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
         
         private void OnIsContentCheckedOutCompleted(object state) {
             // If no handler is attached, the answer and any error are dropped.
-            if ((this.pw != null)) {
+            if ((this.isContentCheckedOutCompleted != null)) {
                 System.ServiceModel.ClientBase<Jallavik.Sync.Communication.ContentServiceReference.ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<Jallavik.Sync.Communication.ContentServiceReference.ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs)(state));
-                this.pw(this, new Jallavik.Sync.Communication.ContentServiceReference.IsContentCheckedOutCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.isContentCheckedOutCompleted(this, new Jallavik.Sync.Communication.ContentServiceReference.IsContentCheckedOutCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         
@@ -748,9 +748,9 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
         
         private void OnCanAddToFolderCompleted(object state) {
             // If no handler is attached, the answer and any error are discarded.
-            if ((this.px != null)) {
+            if ((this.canAddToFolderCompleted != null)) {
                 System.ServiceModel.ClientBase<Jallavik.Sync.Communication.ContentServiceReference.ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<Jallavik.Sync.Communication.ContentServiceReference.ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs)(state));
-                this.px(this, new Jallavik.Sync.Communication.ContentServiceReference.CanAddToFolderCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.canAddToFolderCompleted(this, new Jallavik.Sync.Communication.ContentServiceReference.CanAddToFolderCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         

@@ -22,9 +22,9 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
         }
         
         private void OnSolraRexGetAllLanguagesCompleted(object state) {
-            if ((this.qg != null)) {
+            if ((this.solraRexGetAllLanguagesCompleted != null)) {
                 System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs)(state));
-                this.qg(this, new SolraRexGetAllLanguagesCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.solraRexGetAllLanguagesCompleted(this, new SolraRexGetAllLanguagesCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         
@@ -92,9 +92,9 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
         }
         
         private void OnQuickDeployContentCompleted(object state) {
-            if ((this.qh != null)) {
+            if ((this.quickDeployContentCompleted != null)) {
                 System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs)(state));
-                this.qh(this, new QuickDeployContentCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.quickDeployContentCompleted(this, new QuickDeployContentCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         
@@ -163,9 +163,9 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
         }
         
         private void OnSolraRexGetChildFoldersCompleted(object state) {
-            if ((this.qi != null)) {
+            if ((this.solraRexGetChildFoldersCompleted != null)) {
                 System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs e = ((System.ServiceModel.ClientBase<ContentServiceHttpGet>.InvokeAsyncCompletedEventArgs)(state));
-                this.qi(this, new SolraRexGetChildFoldersCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.solraRexGetChildFoldersCompleted(this, new SolraRexGetChildFoldersCompletedEventArgs1(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         

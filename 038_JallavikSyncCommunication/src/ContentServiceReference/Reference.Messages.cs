@@ -5254,51 +5254,51 @@ namespace Jallavik.Sync.Communication.ContentServiceReference {
     public partial class ContentServiceHttpGetClient {
         // The backing fields of the completion events whose add and remove accessors the
         // generated files write out.        
-        private System.EventHandler<DeleteContentCompletedEventArgs1> pm;
+        private System.EventHandler<DeleteContentCompletedEventArgs1> deleteContentCompleted;
         
-        private System.EventHandler<DeleteFolderCompletedEventArgs1> pn;
+        private System.EventHandler<DeleteFolderCompletedEventArgs1> deleteFolderCompleted;
         
-        private System.EventHandler<RenameContentCompletedEventArgs1> po;
+        private System.EventHandler<RenameContentCompletedEventArgs1> renameContentCompleted;
         
-        private System.EventHandler<ApproveContentCompletedEventArgs1> pp;
+        private System.EventHandler<ApproveContentCompletedEventArgs1> approveContentCompleted;
         
-        private System.EventHandler<RestoreHistroyCompletedEventArgs1> pq;
+        private System.EventHandler<RestoreHistroyCompletedEventArgs1> restoreHistroyCompleted;
         
-        private System.EventHandler<DeclineContentCompletedEventArgs1> pr;
+        private System.EventHandler<DeclineContentCompletedEventArgs1> declineContentCompleted;
         
-        private System.EventHandler<RenameFolderCompletedEventArgs1> ps;
+        private System.EventHandler<RenameFolderCompletedEventArgs1> renameFolderCompleted;
         
-        private System.EventHandler<MoveContentCompletedEventArgs1> pt;
+        private System.EventHandler<MoveContentCompletedEventArgs1> moveContentCompleted;
         
-        private System.EventHandler<CopyContentCompletedEventArgs1> pu;
+        private System.EventHandler<CopyContentCompletedEventArgs1> copyContentCompleted;
         
-        private System.EventHandler<CheckContentOutCompletedEventArgs1> pv;
+        private System.EventHandler<CheckContentOutCompletedEventArgs1> checkContentOutCompleted;
         
-        private System.EventHandler<IsContentCheckedOutCompletedEventArgs1> pw;
+        private System.EventHandler<IsContentCheckedOutCompletedEventArgs1> isContentCheckedOutCompleted;
         
-        private System.EventHandler<CanAddToFolderCompletedEventArgs1> px;
+        private System.EventHandler<CanAddToFolderCompletedEventArgs1> canAddToFolderCompleted;
         
-        private System.EventHandler<UndoCheckOutCompletedEventArgs1> py;
+        private System.EventHandler<UndoCheckOutCompletedEventArgs1> undoCheckOutCompleted;
         
-        private System.EventHandler<PublishContentCompletedEventArgs1> pz;
+        private System.EventHandler<PublishContentCompletedEventArgs1> publishContentCompleted;
         
-        private System.EventHandler<GetChildContentCompletedEventArgs1> qa;
+        private System.EventHandler<GetChildContentCompletedEventArgs1> getChildContentCompleted;
         
-        private System.EventHandler<DoLoginForUploadCompletedEventArgs1> qb;
+        private System.EventHandler<DoLoginForUploadCompletedEventArgs1> doLoginForUploadCompleted;
         
-        private System.EventHandler<GetForumChildContentCompletedEventArgs1> qc;
+        private System.EventHandler<GetForumChildContentCompletedEventArgs1> getForumChildContentCompleted;
         
-        private System.EventHandler<RemoveTaskCompletedEventArgs1> qd;
+        private System.EventHandler<RemoveTaskCompletedEventArgs1> removeTaskCompleted;
         
-        private System.EventHandler<GetFavoritesContentCompletedEventArgs1> qe;
+        private System.EventHandler<GetFavoritesContentCompletedEventArgs1> getFavoritesContentCompleted;
         
-        private System.EventHandler<GetAllLanguagesCompletedEventArgs1> qf;
+        private System.EventHandler<GetAllLanguagesCompletedEventArgs1> getAllLanguagesCompleted;
         
-        private System.EventHandler<SolraRexGetAllLanguagesCompletedEventArgs1> qg;
+        private System.EventHandler<SolraRexGetAllLanguagesCompletedEventArgs1> solraRexGetAllLanguagesCompleted;
         
-        private System.EventHandler<QuickDeployContentCompletedEventArgs1> qh;
+        private System.EventHandler<QuickDeployContentCompletedEventArgs1> quickDeployContentCompleted;
         
-        private System.EventHandler<SolraRexGetChildFoldersCompletedEventArgs1> qi;
+        private System.EventHandler<SolraRexGetChildFoldersCompletedEventArgs1> solraRexGetChildFoldersCompleted;
         
         private System.EventHandler<SolraRexGetChildDocumentsCompletedEventArgs1> solraRexGetChildDocumentsCompleted;
         
