@@ -16,7 +16,7 @@ namespace Jallavik.DbSync.Framework.ContentWebService {
         /// </summary>
         public event System.EventHandler<GetAllUnassignedItemApprovalsCompletedEventArgs> GetAllUnassignedItemApprovalsCompleted {
             add {
-                System.EventHandler<GetAllUnassignedItemApprovalsCompletedEventArgs> inValue = this.az;
+                System.EventHandler<GetAllUnassignedItemApprovalsCompletedEventArgs> inValue = this.GetAllUnassignedItemApprovalsCompletedEvent;
                 System.EventHandler<GetAllUnassignedItemApprovalsCompletedEventArgs> comparand;
                 do {
                     comparand = inValue;
@@ -27,7 +27,7 @@ namespace Jallavik.DbSync.Framework.ContentWebService {
                     // CompareExchange returns what was in the field before the call. If that
                     // equals comparand, the swap happened and the loop ends. Otherwise inValue now
                     // holds the current value and the next pass combines onto it.
-                    inValue = System.Threading.Interlocked.CompareExchange(ref this.az, replacement, comparand);
+                    inValue = System.Threading.Interlocked.CompareExchange(ref this.GetAllUnassignedItemApprovalsCompletedEvent, replacement, comparand);
                 }
                     while ((inValue != comparand));
             }
@@ -35,14 +35,14 @@ namespace Jallavik.DbSync.Framework.ContentWebService {
             // unchanged when value is not subscribed, so removing an unknown or null handler is
             // harmless. Removing the last handler leaves the field null.
             remove {
-                System.EventHandler<GetAllUnassignedItemApprovalsCompletedEventArgs> inValue = this.az;
+                System.EventHandler<GetAllUnassignedItemApprovalsCompletedEventArgs> inValue = this.GetAllUnassignedItemApprovalsCompletedEvent;
                 System.EventHandler<GetAllUnassignedItemApprovalsCompletedEventArgs> comparand;
                 do {
                     comparand = inValue;
                     // Delegate.Remove takes out the last occurrence of value. A handler added
                     // twice stays subscribed once after one removal.
                     System.EventHandler<GetAllUnassignedItemApprovalsCompletedEventArgs> replacement = ((System.EventHandler<GetAllUnassignedItemApprovalsCompletedEventArgs>)(System.Delegate.Remove(comparand, value)));
-                    inValue = System.Threading.Interlocked.CompareExchange(ref this.az, replacement, comparand);
+                    inValue = System.Threading.Interlocked.CompareExchange(ref this.GetAllUnassignedItemApprovalsCompletedEvent, replacement, comparand);
                 }
                     while ((inValue != comparand));
             }
@@ -50,22 +50,22 @@ namespace Jallavik.DbSync.Framework.ContentWebService {
         
         public event System.EventHandler<GetChildContentCompletedEventArgs> GetChildContentCompleted {
             add {
-                System.EventHandler<GetChildContentCompletedEventArgs> inValue = this.ba;
+                System.EventHandler<GetChildContentCompletedEventArgs> inValue = this.GetChildContentCompletedEvent;
                 System.EventHandler<GetChildContentCompletedEventArgs> comparand;
                 do {
                     comparand = inValue;
                     System.EventHandler<GetChildContentCompletedEventArgs> replacement = ((System.EventHandler<GetChildContentCompletedEventArgs>)(System.Delegate.Combine(comparand, value)));
-                    inValue = System.Threading.Interlocked.CompareExchange(ref this.ba, replacement, comparand);
+                    inValue = System.Threading.Interlocked.CompareExchange(ref this.GetChildContentCompletedEvent, replacement, comparand);
                 }
                     while ((inValue != comparand));
             }
             remove {
-                System.EventHandler<GetChildContentCompletedEventArgs> inValue = this.ba;
+                System.EventHandler<GetChildContentCompletedEventArgs> inValue = this.GetChildContentCompletedEvent;
                 System.EventHandler<GetChildContentCompletedEventArgs> comparand;
                 do {
                     comparand = inValue;
                     System.EventHandler<GetChildContentCompletedEventArgs> replacement = ((System.EventHandler<GetChildContentCompletedEventArgs>)(System.Delegate.Remove(comparand, value)));
-                    inValue = System.Threading.Interlocked.CompareExchange(ref this.ba, replacement, comparand);
+                    inValue = System.Threading.Interlocked.CompareExchange(ref this.GetChildContentCompletedEvent, replacement, comparand);
                 }
                     while ((inValue != comparand));
             }
@@ -73,22 +73,22 @@ namespace Jallavik.DbSync.Framework.ContentWebService {
         
         public event System.EventHandler<GetChildContent1CompletedEventArgs> GetChildContent1Completed {
             add {
-                System.EventHandler<GetChildContent1CompletedEventArgs> inValue = this.bb;
+                System.EventHandler<GetChildContent1CompletedEventArgs> inValue = this.GetChildContent1CompletedEvent;
                 System.EventHandler<GetChildContent1CompletedEventArgs> comparand;
                 do {
                     comparand = inValue;
                     System.EventHandler<GetChildContent1CompletedEventArgs> replacement = ((System.EventHandler<GetChildContent1CompletedEventArgs>)(System.Delegate.Combine(comparand, value)));
-                    inValue = System.Threading.Interlocked.CompareExchange(ref this.bb, replacement, comparand);
+                    inValue = System.Threading.Interlocked.CompareExchange(ref this.GetChildContent1CompletedEvent, replacement, comparand);
                 }
                     while ((inValue != comparand));
             }
             remove {
-                System.EventHandler<GetChildContent1CompletedEventArgs> inValue = this.bb;
+                System.EventHandler<GetChildContent1CompletedEventArgs> inValue = this.GetChildContent1CompletedEvent;
                 System.EventHandler<GetChildContent1CompletedEventArgs> comparand;
                 do {
                     comparand = inValue;
                     System.EventHandler<GetChildContent1CompletedEventArgs> replacement = ((System.EventHandler<GetChildContent1CompletedEventArgs>)(System.Delegate.Remove(comparand, value)));
-                    inValue = System.Threading.Interlocked.CompareExchange(ref this.bb, replacement, comparand);
+                    inValue = System.Threading.Interlocked.CompareExchange(ref this.GetChildContent1CompletedEvent, replacement, comparand);
                 }
                     while ((inValue != comparand));
             }
@@ -96,22 +96,22 @@ namespace Jallavik.DbSync.Framework.ContentWebService {
         
         public event System.EventHandler<GetContentCompletedEventArgs> GetContentCompleted {
             add {
-                System.EventHandler<GetContentCompletedEventArgs> inValue = this.bc;
+                System.EventHandler<GetContentCompletedEventArgs> inValue = this.GetContentCompletedEvent;
                 System.EventHandler<GetContentCompletedEventArgs> comparand;
                 do {
                     comparand = inValue;
                     System.EventHandler<GetContentCompletedEventArgs> replacement = ((System.EventHandler<GetContentCompletedEventArgs>)(System.Delegate.Combine(comparand, value)));
-                    inValue = System.Threading.Interlocked.CompareExchange(ref this.bc, replacement, comparand);
+                    inValue = System.Threading.Interlocked.CompareExchange(ref this.GetContentCompletedEvent, replacement, comparand);
                 }
                     while ((inValue != comparand));
             }
             remove {
-                System.EventHandler<GetContentCompletedEventArgs> inValue = this.bc;
+                System.EventHandler<GetContentCompletedEventArgs> inValue = this.GetContentCompletedEvent;
                 System.EventHandler<GetContentCompletedEventArgs> comparand;
                 do {
                     comparand = inValue;
                     System.EventHandler<GetContentCompletedEventArgs> replacement = ((System.EventHandler<GetContentCompletedEventArgs>)(System.Delegate.Remove(comparand, value)));
-                    inValue = System.Threading.Interlocked.CompareExchange(ref this.bc, replacement, comparand);
+                    inValue = System.Threading.Interlocked.CompareExchange(ref this.GetContentCompletedEvent, replacement, comparand);
                 }
                     while ((inValue != comparand));
             }
@@ -119,22 +119,22 @@ namespace Jallavik.DbSync.Framework.ContentWebService {
         
         public event System.EventHandler<GetContentByHistoryCompletedEventArgs> GetContentByHistoryCompleted {
             add {
-                System.EventHandler<GetContentByHistoryCompletedEventArgs> inValue = this.bd;
+                System.EventHandler<GetContentByHistoryCompletedEventArgs> inValue = this.GetContentByHistoryCompletedEvent;
                 System.EventHandler<GetContentByHistoryCompletedEventArgs> comparand;
                 do {
                     comparand = inValue;
                     System.EventHandler<GetContentByHistoryCompletedEventArgs> replacement = ((System.EventHandler<GetContentByHistoryCompletedEventArgs>)(System.Delegate.Combine(comparand, value)));
-                    inValue = System.Threading.Interlocked.CompareExchange(ref this.bd, replacement, comparand);
+                    inValue = System.Threading.Interlocked.CompareExchange(ref this.GetContentByHistoryCompletedEvent, replacement, comparand);
                 }
                     while ((inValue != comparand));
             }
             remove {
-                System.EventHandler<GetContentByHistoryCompletedEventArgs> inValue = this.bd;
+                System.EventHandler<GetContentByHistoryCompletedEventArgs> inValue = this.GetContentByHistoryCompletedEvent;
                 System.EventHandler<GetContentByHistoryCompletedEventArgs> comparand;
                 do {
                     comparand = inValue;
                     System.EventHandler<GetContentByHistoryCompletedEventArgs> replacement = ((System.EventHandler<GetContentByHistoryCompletedEventArgs>)(System.Delegate.Remove(comparand, value)));
-                    inValue = System.Threading.Interlocked.CompareExchange(ref this.bd, replacement, comparand);
+                    inValue = System.Threading.Interlocked.CompareExchange(ref this.GetContentByHistoryCompletedEvent, replacement, comparand);
                 }
                     while ((inValue != comparand));
             }
@@ -142,22 +142,22 @@ namespace Jallavik.DbSync.Framework.ContentWebService {
         
         public event System.EventHandler<GetContentStateCompletedEventArgs> GetContentStateCompleted {
             add {
-                System.EventHandler<GetContentStateCompletedEventArgs> inValue = this.be;
+                System.EventHandler<GetContentStateCompletedEventArgs> inValue = this.GetContentStateCompletedEvent;
                 System.EventHandler<GetContentStateCompletedEventArgs> comparand;
                 do {
                     comparand = inValue;
                     System.EventHandler<GetContentStateCompletedEventArgs> replacement = ((System.EventHandler<GetContentStateCompletedEventArgs>)(System.Delegate.Combine(comparand, value)));
-                    inValue = System.Threading.Interlocked.CompareExchange(ref this.be, replacement, comparand);
+                    inValue = System.Threading.Interlocked.CompareExchange(ref this.GetContentStateCompletedEvent, replacement, comparand);
                 }
                     while ((inValue != comparand));
             }
             remove {
-                System.EventHandler<GetContentStateCompletedEventArgs> inValue = this.be;
+                System.EventHandler<GetContentStateCompletedEventArgs> inValue = this.GetContentStateCompletedEvent;
                 System.EventHandler<GetContentStateCompletedEventArgs> comparand;
                 do {
                     comparand = inValue;
                     System.EventHandler<GetContentStateCompletedEventArgs> replacement = ((System.EventHandler<GetContentStateCompletedEventArgs>)(System.Delegate.Remove(comparand, value)));
-                    inValue = System.Threading.Interlocked.CompareExchange(ref this.be, replacement, comparand);
+                    inValue = System.Threading.Interlocked.CompareExchange(ref this.GetContentStateCompletedEvent, replacement, comparand);
                 }
                     while ((inValue != comparand));
             }
@@ -165,22 +165,22 @@ namespace Jallavik.DbSync.Framework.ContentWebService {
         
         public event System.EventHandler<GetContentStatusCompletedEventArgs> GetContentStatusCompleted {
             add {
-                System.EventHandler<GetContentStatusCompletedEventArgs> inValue = this.bf;
+                System.EventHandler<GetContentStatusCompletedEventArgs> inValue = this.GetContentStatusCompletedEvent;
                 System.EventHandler<GetContentStatusCompletedEventArgs> comparand;
                 do {
                     comparand = inValue;
                     System.EventHandler<GetContentStatusCompletedEventArgs> replacement = ((System.EventHandler<GetContentStatusCompletedEventArgs>)(System.Delegate.Combine(comparand, value)));
-                    inValue = System.Threading.Interlocked.CompareExchange(ref this.bf, replacement, comparand);
+                    inValue = System.Threading.Interlocked.CompareExchange(ref this.GetContentStatusCompletedEvent, replacement, comparand);
                 }
                     while ((inValue != comparand));
             }
             remove {
-                System.EventHandler<GetContentStatusCompletedEventArgs> inValue = this.bf;
+                System.EventHandler<GetContentStatusCompletedEventArgs> inValue = this.GetContentStatusCompletedEvent;
                 System.EventHandler<GetContentStatusCompletedEventArgs> comparand;
                 do {
                     comparand = inValue;
                     System.EventHandler<GetContentStatusCompletedEventArgs> replacement = ((System.EventHandler<GetContentStatusCompletedEventArgs>)(System.Delegate.Remove(comparand, value)));
-                    inValue = System.Threading.Interlocked.CompareExchange(ref this.bf, replacement, comparand);
+                    inValue = System.Threading.Interlocked.CompareExchange(ref this.GetContentStatusCompletedEvent, replacement, comparand);
                 }
                     while ((inValue != comparand));
             }
@@ -188,22 +188,22 @@ namespace Jallavik.DbSync.Framework.ContentWebService {
         
         public event System.EventHandler<GetDomainCompletedEventArgs> GetDomainCompleted {
             add {
-                System.EventHandler<GetDomainCompletedEventArgs> inValue = this.bg;
+                System.EventHandler<GetDomainCompletedEventArgs> inValue = this.GetDomainCompletedEvent;
                 System.EventHandler<GetDomainCompletedEventArgs> comparand;
                 do {
                     comparand = inValue;
                     System.EventHandler<GetDomainCompletedEventArgs> replacement = ((System.EventHandler<GetDomainCompletedEventArgs>)(System.Delegate.Combine(comparand, value)));
-                    inValue = System.Threading.Interlocked.CompareExchange(ref this.bg, replacement, comparand);
+                    inValue = System.Threading.Interlocked.CompareExchange(ref this.GetDomainCompletedEvent, replacement, comparand);
                 }
                     while ((inValue != comparand));
             }
             remove {
-                System.EventHandler<GetDomainCompletedEventArgs> inValue = this.bg;
+                System.EventHandler<GetDomainCompletedEventArgs> inValue = this.GetDomainCompletedEvent;
                 System.EventHandler<GetDomainCompletedEventArgs> comparand;
                 do {
                     comparand = inValue;
                     System.EventHandler<GetDomainCompletedEventArgs> replacement = ((System.EventHandler<GetDomainCompletedEventArgs>)(System.Delegate.Remove(comparand, value)));
-                    inValue = System.Threading.Interlocked.CompareExchange(ref this.bg, replacement, comparand);
+                    inValue = System.Threading.Interlocked.CompareExchange(ref this.GetDomainCompletedEvent, replacement, comparand);
                 }
                     while ((inValue != comparand));
             }
@@ -211,22 +211,22 @@ namespace Jallavik.DbSync.Framework.ContentWebService {
         
         public event System.EventHandler<MoveContentToFolderCompletedEventArgs> MoveContentToFolderCompleted {
             add {
-                System.EventHandler<MoveContentToFolderCompletedEventArgs> inValue = this.bh;
+                System.EventHandler<MoveContentToFolderCompletedEventArgs> inValue = this.MoveContentToFolderCompletedEvent;
                 System.EventHandler<MoveContentToFolderCompletedEventArgs> comparand;
                 do {
                     comparand = inValue;
                     System.EventHandler<MoveContentToFolderCompletedEventArgs> replacement = ((System.EventHandler<MoveContentToFolderCompletedEventArgs>)(System.Delegate.Combine(comparand, value)));
-                    inValue = System.Threading.Interlocked.CompareExchange(ref this.bh, replacement, comparand);
+                    inValue = System.Threading.Interlocked.CompareExchange(ref this.MoveContentToFolderCompletedEvent, replacement, comparand);
                 }
                     while ((inValue != comparand));
             }
             remove {
-                System.EventHandler<MoveContentToFolderCompletedEventArgs> inValue = this.bh;
+                System.EventHandler<MoveContentToFolderCompletedEventArgs> inValue = this.MoveContentToFolderCompletedEvent;
                 System.EventHandler<MoveContentToFolderCompletedEventArgs> comparand;
                 do {
                     comparand = inValue;
                     System.EventHandler<MoveContentToFolderCompletedEventArgs> replacement = ((System.EventHandler<MoveContentToFolderCompletedEventArgs>)(System.Delegate.Remove(comparand, value)));
-                    inValue = System.Threading.Interlocked.CompareExchange(ref this.bh, replacement, comparand);
+                    inValue = System.Threading.Interlocked.CompareExchange(ref this.MoveContentToFolderCompletedEvent, replacement, comparand);
                 }
                     while ((inValue != comparand));
             }
@@ -234,22 +234,22 @@ namespace Jallavik.DbSync.Framework.ContentWebService {
         
         public event System.EventHandler<PublishContentCompletedEventArgs> PublishContentCompleted {
             add {
-                System.EventHandler<PublishContentCompletedEventArgs> inValue = this.bi;
+                System.EventHandler<PublishContentCompletedEventArgs> inValue = this.PublishContentCompletedEvent;
                 System.EventHandler<PublishContentCompletedEventArgs> comparand;
                 do {
                     comparand = inValue;
                     System.EventHandler<PublishContentCompletedEventArgs> replacement = ((System.EventHandler<PublishContentCompletedEventArgs>)(System.Delegate.Combine(comparand, value)));
-                    inValue = System.Threading.Interlocked.CompareExchange(ref this.bi, replacement, comparand);
+                    inValue = System.Threading.Interlocked.CompareExchange(ref this.PublishContentCompletedEvent, replacement, comparand);
                 }
                     while ((inValue != comparand));
             }
             remove {
-                System.EventHandler<PublishContentCompletedEventArgs> inValue = this.bi;
+                System.EventHandler<PublishContentCompletedEventArgs> inValue = this.PublishContentCompletedEvent;
                 System.EventHandler<PublishContentCompletedEventArgs> comparand;
                 do {
                     comparand = inValue;
                     System.EventHandler<PublishContentCompletedEventArgs> replacement = ((System.EventHandler<PublishContentCompletedEventArgs>)(System.Delegate.Remove(comparand, value)));
-                    inValue = System.Threading.Interlocked.CompareExchange(ref this.bi, replacement, comparand);
+                    inValue = System.Threading.Interlocked.CompareExchange(ref this.PublishContentCompletedEvent, replacement, comparand);
                 }
                     while ((inValue != comparand));
             }
@@ -257,22 +257,22 @@ namespace Jallavik.DbSync.Framework.ContentWebService {
         
         public event System.EventHandler<RenameContentCompletedEventArgs> RenameContentCompleted {
             add {
-                System.EventHandler<RenameContentCompletedEventArgs> inValue = this.bj;
+                System.EventHandler<RenameContentCompletedEventArgs> inValue = this.RenameContentCompletedEvent;
                 System.EventHandler<RenameContentCompletedEventArgs> comparand;
                 do {
                     comparand = inValue;
                     System.EventHandler<RenameContentCompletedEventArgs> replacement = ((System.EventHandler<RenameContentCompletedEventArgs>)(System.Delegate.Combine(comparand, value)));
-                    inValue = System.Threading.Interlocked.CompareExchange(ref this.bj, replacement, comparand);
+                    inValue = System.Threading.Interlocked.CompareExchange(ref this.RenameContentCompletedEvent, replacement, comparand);
                 }
                     while ((inValue != comparand));
             }
             remove {
-                System.EventHandler<RenameContentCompletedEventArgs> inValue = this.bj;
+                System.EventHandler<RenameContentCompletedEventArgs> inValue = this.RenameContentCompletedEvent;
                 System.EventHandler<RenameContentCompletedEventArgs> comparand;
                 do {
                     comparand = inValue;
                     System.EventHandler<RenameContentCompletedEventArgs> replacement = ((System.EventHandler<RenameContentCompletedEventArgs>)(System.Delegate.Remove(comparand, value)));
-                    inValue = System.Threading.Interlocked.CompareExchange(ref this.bj, replacement, comparand);
+                    inValue = System.Threading.Interlocked.CompareExchange(ref this.RenameContentCompletedEvent, replacement, comparand);
                 }
                     while ((inValue != comparand));
             }
@@ -280,22 +280,22 @@ namespace Jallavik.DbSync.Framework.ContentWebService {
         
         public event System.EventHandler<SubmitForDeleteCompletedEventArgs> SubmitForDeleteCompleted {
             add {
-                System.EventHandler<SubmitForDeleteCompletedEventArgs> inValue = this.bk;
+                System.EventHandler<SubmitForDeleteCompletedEventArgs> inValue = this.SubmitForDeleteCompletedEvent;
                 System.EventHandler<SubmitForDeleteCompletedEventArgs> comparand;
                 do {
                     comparand = inValue;
                     System.EventHandler<SubmitForDeleteCompletedEventArgs> replacement = ((System.EventHandler<SubmitForDeleteCompletedEventArgs>)(System.Delegate.Combine(comparand, value)));
-                    inValue = System.Threading.Interlocked.CompareExchange(ref this.bk, replacement, comparand);
+                    inValue = System.Threading.Interlocked.CompareExchange(ref this.SubmitForDeleteCompletedEvent, replacement, comparand);
                 }
                     while ((inValue != comparand));
             }
             remove {
-                System.EventHandler<SubmitForDeleteCompletedEventArgs> inValue = this.bk;
+                System.EventHandler<SubmitForDeleteCompletedEventArgs> inValue = this.SubmitForDeleteCompletedEvent;
                 System.EventHandler<SubmitForDeleteCompletedEventArgs> comparand;
                 do {
                     comparand = inValue;
                     System.EventHandler<SubmitForDeleteCompletedEventArgs> replacement = ((System.EventHandler<SubmitForDeleteCompletedEventArgs>)(System.Delegate.Remove(comparand, value)));
-                    inValue = System.Threading.Interlocked.CompareExchange(ref this.bk, replacement, comparand);
+                    inValue = System.Threading.Interlocked.CompareExchange(ref this.SubmitForDeleteCompletedEvent, replacement, comparand);
                 }
                     while ((inValue != comparand));
             }
@@ -303,22 +303,22 @@ namespace Jallavik.DbSync.Framework.ContentWebService {
         
         public event System.EventHandler<UndoCheckoutCompletedEventArgs> UndoCheckoutCompleted {
             add {
-                System.EventHandler<UndoCheckoutCompletedEventArgs> inValue = this.bl;
+                System.EventHandler<UndoCheckoutCompletedEventArgs> inValue = this.UndoCheckoutCompletedEvent;
                 System.EventHandler<UndoCheckoutCompletedEventArgs> comparand;
                 do {
                     comparand = inValue;
                     System.EventHandler<UndoCheckoutCompletedEventArgs> replacement = ((System.EventHandler<UndoCheckoutCompletedEventArgs>)(System.Delegate.Combine(comparand, value)));
-                    inValue = System.Threading.Interlocked.CompareExchange(ref this.bl, replacement, comparand);
+                    inValue = System.Threading.Interlocked.CompareExchange(ref this.UndoCheckoutCompletedEvent, replacement, comparand);
                 }
                     while ((inValue != comparand));
             }
             remove {
-                System.EventHandler<UndoCheckoutCompletedEventArgs> inValue = this.bl;
+                System.EventHandler<UndoCheckoutCompletedEventArgs> inValue = this.UndoCheckoutCompletedEvent;
                 System.EventHandler<UndoCheckoutCompletedEventArgs> comparand;
                 do {
                     comparand = inValue;
                     System.EventHandler<UndoCheckoutCompletedEventArgs> replacement = ((System.EventHandler<UndoCheckoutCompletedEventArgs>)(System.Delegate.Remove(comparand, value)));
-                    inValue = System.Threading.Interlocked.CompareExchange(ref this.bl, replacement, comparand);
+                    inValue = System.Threading.Interlocked.CompareExchange(ref this.UndoCheckoutCompletedEvent, replacement, comparand);
                 }
                     while ((inValue != comparand));
             }
@@ -330,22 +330,22 @@ namespace Jallavik.DbSync.Framework.ContentWebService {
         /// </summary>
         public event System.EventHandler<System.ComponentModel.AsyncCompletedEventArgs> NotifySubscriptionForSynchronizedContentCompleted {
             add {
-                System.EventHandler<System.ComponentModel.AsyncCompletedEventArgs> inValue = this.bm;
+                System.EventHandler<System.ComponentModel.AsyncCompletedEventArgs> inValue = this.NotifySubscriptionForSynchronizedContentCompletedEvent;
                 System.EventHandler<System.ComponentModel.AsyncCompletedEventArgs> comparand;
                 do {
                     comparand = inValue;
                     System.EventHandler<System.ComponentModel.AsyncCompletedEventArgs> replacement = ((System.EventHandler<System.ComponentModel.AsyncCompletedEventArgs>)(System.Delegate.Combine(comparand, value)));
-                    inValue = System.Threading.Interlocked.CompareExchange(ref this.bm, replacement, comparand);
+                    inValue = System.Threading.Interlocked.CompareExchange(ref this.NotifySubscriptionForSynchronizedContentCompletedEvent, replacement, comparand);
                 }
                     while ((inValue != comparand));
             }
             remove {
-                System.EventHandler<System.ComponentModel.AsyncCompletedEventArgs> inValue = this.bm;
+                System.EventHandler<System.ComponentModel.AsyncCompletedEventArgs> inValue = this.NotifySubscriptionForSynchronizedContentCompletedEvent;
                 System.EventHandler<System.ComponentModel.AsyncCompletedEventArgs> comparand;
                 do {
                     comparand = inValue;
                     System.EventHandler<System.ComponentModel.AsyncCompletedEventArgs> replacement = ((System.EventHandler<System.ComponentModel.AsyncCompletedEventArgs>)(System.Delegate.Remove(comparand, value)));
-                    inValue = System.Threading.Interlocked.CompareExchange(ref this.bm, replacement, comparand);
+                    inValue = System.Threading.Interlocked.CompareExchange(ref this.NotifySubscriptionForSynchronizedContentCompletedEvent, replacement, comparand);
                 }
                     while ((inValue != comparand));
             }
@@ -353,22 +353,22 @@ namespace Jallavik.DbSync.Framework.ContentWebService {
         
         public event System.EventHandler<System.ComponentModel.AsyncCompletedEventArgs> NotifySubscriptionForSynchronizedContentByTypeCompleted {
             add {
-                System.EventHandler<System.ComponentModel.AsyncCompletedEventArgs> inValue = this.bn;
+                System.EventHandler<System.ComponentModel.AsyncCompletedEventArgs> inValue = this.NotifySubscriptionForSynchronizedContentByTypeCompletedEvent;
                 System.EventHandler<System.ComponentModel.AsyncCompletedEventArgs> comparand;
                 do {
                     comparand = inValue;
                     System.EventHandler<System.ComponentModel.AsyncCompletedEventArgs> replacement = ((System.EventHandler<System.ComponentModel.AsyncCompletedEventArgs>)(System.Delegate.Combine(comparand, value)));
-                    inValue = System.Threading.Interlocked.CompareExchange(ref this.bn, replacement, comparand);
+                    inValue = System.Threading.Interlocked.CompareExchange(ref this.NotifySubscriptionForSynchronizedContentByTypeCompletedEvent, replacement, comparand);
                 }
                     while ((inValue != comparand));
             }
             remove {
-                System.EventHandler<System.ComponentModel.AsyncCompletedEventArgs> inValue = this.bn;
+                System.EventHandler<System.ComponentModel.AsyncCompletedEventArgs> inValue = this.NotifySubscriptionForSynchronizedContentByTypeCompletedEvent;
                 System.EventHandler<System.ComponentModel.AsyncCompletedEventArgs> comparand;
                 do {
                     comparand = inValue;
                     System.EventHandler<System.ComponentModel.AsyncCompletedEventArgs> replacement = ((System.EventHandler<System.ComponentModel.AsyncCompletedEventArgs>)(System.Delegate.Remove(comparand, value)));
-                    inValue = System.Threading.Interlocked.CompareExchange(ref this.bn, replacement, comparand);
+                    inValue = System.Threading.Interlocked.CompareExchange(ref this.NotifySubscriptionForSynchronizedContentByTypeCompletedEvent, replacement, comparand);
                 }
                     while ((inValue != comparand));
             }

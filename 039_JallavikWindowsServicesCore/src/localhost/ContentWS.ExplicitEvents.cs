@@ -15,30 +15,30 @@ namespace Jallavik.WindowsServices.Core.localhost {
 		public event GetFormBlockCompletedEventHandler GetFormBlockCompleted {
 			// Adding the same handler twice subscribes it twice, so it runs twice per completion.
 			// Adding null leaves the handler list unchanged.
-			add { eu += value; }
+			add { GetFormBlockCompletedEvent += value; }
 			// Removing takes off only the last matching subscription. Removing a handler that was
 			// never added does nothing and does not throw.
-			remove { eu -= value; }
+			remove { GetFormBlockCompletedEvent -= value; }
 		}
 		
 		public event GetEventsByCalendarCompletedEventHandler GetEventsByCalendarCompleted {
-			add { ev += value; }
-			remove { ev -= value; }
+			add { GetEventsByCalendarCompletedEvent += value; }
+			remove { GetEventsByCalendarCompletedEvent -= value; }
 		}
 		
 		public event ecmCalendarCompletedEventHandler ecmCalendarCompleted {
-			add { ew += value; }
-			remove { ew -= value; }
+			add { ecmCalendarCompletedEvent += value; }
+			remove { ecmCalendarCompletedEvent -= value; }
 		}
 		
 		public event GenerateHTMLMenuCompletedEventHandler GenerateHTMLMenuCompleted {
-			add { ey += value; }
-			remove { ey -= value; }
+			add { GenerateHTMLMenuCompletedEvent += value; }
+			remove { GenerateHTMLMenuCompletedEvent -= value; }
 		}
 		
 		public event DropHTMLMenuCompletedEventHandler DropHTMLMenuCompleted {
-			add { ez += value; }
-			remove { ez -= value; }
+			add { DropHTMLMenuCompletedEvent += value; }
+			remove { DropHTMLMenuCompletedEvent -= value; }
 		}
 		
 		/// <summary>
@@ -46,118 +46,118 @@ namespace Jallavik.WindowsServices.Core.localhost {
 		/// stays referenced by this client for as long as the client lives.
 		/// </summary>
 		public event DoScheduledContentCompletedEventHandler DoScheduledContentCompleted {
-			add { fa += value; }
-			remove { fa -= value; }
+			add { DoScheduledContentCompletedEvent += value; }
+			remove { DoScheduledContentCompletedEvent -= value; }
 		}
 		
 		public event DoRunJobCompletedEventHandler DoRunJobCompleted {
-			add { fb += value; }
-			remove { fb -= value; }
+			add { DoRunJobCompletedEvent += value; }
+			remove { DoRunJobCompletedEvent -= value; }
 		}
 		
 		public event IndexContentCompletedEventHandler IndexContentCompleted {
-			add { fc += value; }
-			remove { fc -= value; }
+			add { IndexContentCompletedEvent += value; }
+			remove { IndexContentCompletedEvent -= value; }
 		}
 		
 		public event DoEndDateActionCompletedEventHandler DoEndDateActionCompleted {
-			add { fd += value; }
-			remove { fd -= value; }
+			add { DoEndDateActionCompletedEvent += value; }
+			remove { DoEndDateActionCompletedEvent -= value; }
 		}
 		
 		public event ecmGetContentBlockCompletedEventHandler ecmGetContentBlockCompleted {
-			add { fe += value; }
-			remove { fe -= value; }
+			add { ecmGetContentBlockCompletedEvent += value; }
+			remove { ecmGetContentBlockCompletedEvent -= value; }
 		}
 		
 		public event ecmContentBlockExCompletedEventHandler ecmContentBlockExCompleted {
-			add { ff += value; }
-			remove { ff -= value; }
+			add { ecmContentBlockExCompletedEvent += value; }
+			remove { ecmContentBlockExCompletedEvent -= value; }
 		}
 		
 		public event ecmFormBlockCompletedEventHandler ecmFormBlockCompleted {
-			add { fg += value; }
-			remove { fg -= value; }
+			add { ecmFormBlockCompletedEvent += value; }
+			remove { ecmFormBlockCompletedEvent -= value; }
 		}
 		
 		public event ecmListSummaryCompletedEventHandler ecmListSummaryCompleted {
-			add { fh += value; }
-			remove { fh -= value; }
+			add { ecmListSummaryCompletedEvent += value; }
+			remove { ecmListSummaryCompletedEvent -= value; }
 		}
 		
 		public event ecmSingleSummaryCompletedEventHandler ecmSingleSummaryCompleted {
-			add { fi += value; }
-			remove { fi -= value; }
+			add { ecmSingleSummaryCompletedEvent += value; }
+			remove { ecmSingleSummaryCompletedEvent -= value; }
 		}
 		
 		public event ecmListSummaryXMLCompletedEventHandler ecmListSummaryXMLCompleted {
-			add { fj += value; }
-			remove { fj -= value; }
+			add { ecmListSummaryXMLCompletedEvent += value; }
+			remove { ecmListSummaryXMLCompletedEvent -= value; }
 		}
 		
 		public event ecmListSummaryXMLWithHtmlCompletedEventHandler ecmListSummaryXMLWithHtmlCompleted {
-			add { fk += value; }
-			remove { fk -= value; }
+			add { ecmListSummaryXMLWithHtmlCompletedEvent += value; }
+			remove { ecmListSummaryXMLWithHtmlCompletedEvent -= value; }
 		}
 		
 		public event ecmMetadataCompletedEventHandler ecmMetadataCompleted {
-			add { fl += value; }
-			remove { fl -= value; }
+			add { ecmMetadataCompletedEvent += value; }
+			remove { ecmMetadataCompletedEvent -= value; }
 		}
 		
 		public event ecmCollectionXMLCompletedEventHandler ecmCollectionXMLCompleted {
-			add { fm += value; }
-			remove { fm -= value; }
+			add { ecmCollectionXMLCompletedEvent += value; }
+			remove { ecmCollectionXMLCompletedEvent -= value; }
 		}
 		
 		public event ecmCollectionCompletedEventHandler ecmCollectionCompleted {
-			add { fn += value; }
-			remove { fn -= value; }
+			add { ecmCollectionCompletedEvent += value; }
+			remove { ecmCollectionCompletedEvent -= value; }
 		}
 		
 		public event ecmShowRandomContentCompletedEventHandler ecmShowRandomContentCompleted {
-			add { fo += value; }
-			remove { fo -= value; }
+			add { ecmShowRandomContentCompletedEvent += value; }
+			remove { ecmShowRandomContentCompletedEvent -= value; }
 		}
 		
 		public event ecmShowRandomSummaryCompletedEventHandler ecmShowRandomSummaryCompleted {
-			add { fp += value; }
-			remove { fp -= value; }
+			add { ecmShowRandomSummaryCompletedEvent += value; }
+			remove { ecmShowRandomSummaryCompletedEvent -= value; }
 		}
 		
 		public event ecmRssCollectionCompletedEventHandler ecmRssCollectionCompleted {
-			add { fq += value; }
-			remove { fq -= value; }
+			add { ecmRssCollectionCompletedEvent += value; }
+			remove { ecmRssCollectionCompletedEvent -= value; }
 		}
 		
 		public event ecmRssSummaryCompletedEventHandler ecmRssSummaryCompleted {
-			add { fr += value; }
-			remove { fr -= value; }
+			add { ecmRssSummaryCompletedEvent += value; }
+			remove { ecmRssSummaryCompletedEvent -= value; }
 		}
 		
 		public event ecmEvtCalendarCompletedEventHandler ecmEvtCalendarCompleted {
-			add { fs += value; }
-			remove { fs -= value; }
+			add { ecmEvtCalendarCompletedEvent += value; }
+			remove { ecmEvtCalendarCompletedEvent -= value; }
 		}
 		
 		public event ecmSearchCompletedEventHandler ecmSearchCompleted {
-			add { ft += value; }
-			remove { ft -= value; }
+			add { ecmSearchCompletedEvent += value; }
+			remove { ecmSearchCompletedEvent -= value; }
 		}
 		
 		public event ecmSearchDisplayCompletedEventHandler ecmSearchDisplayCompleted {
-			add { fu += value; }
-			remove { fu -= value; }
+			add { ecmSearchDisplayCompletedEvent += value; }
+			remove { ecmSearchDisplayCompletedEvent -= value; }
 		}
 		
 		public event ecmSearchDisplayXMLCompletedEventHandler ecmSearchDisplayXMLCompleted {
-			add { fv += value; }
-			remove { fv -= value; }
+			add { ecmSearchDisplayXMLCompletedEvent += value; }
+			remove { ecmSearchDisplayXMLCompletedEvent -= value; }
 		}
 		
 		public event ecmIndexSearchDisplayCompletedEventHandler ecmIndexSearchDisplayCompleted {
-			add { fw += value; }
-			remove { fw -= value; }
+			add { ecmIndexSearchDisplayCompletedEvent += value; }
+			remove { ecmIndexSearchDisplayCompletedEvent -= value; }
 		}
 #endif
 	}
