@@ -46,9 +46,9 @@ namespace Jallavik.Sync.SyncServices
                     SyncOrchestratorStateChangedEvent(remoteServerName, args, time);
 
                 }
-                catch (Exception ex2)
+                catch (Exception ex)
                 {
-                    ConsoleWriter.WriteLine("Error in SyncOrchestratorStateChangedEvent().", ex2);
+                    ConsoleWriter.WriteLine("Error in SyncOrchestratorStateChangedEvent().", ex);
                 }
             }
         }
@@ -62,9 +62,9 @@ namespace Jallavik.Sync.SyncServices
                 {
                     SyncStagedProgressEvent(remoteServerName, args, time);
                 }
-                catch (Exception ex2)
+                catch (Exception ex)
                 {
-                    ConsoleWriter.WriteLine("Error in SyncStagedProgressEvent().", ex2);
+                    ConsoleWriter.WriteLine("Error in SyncStagedProgressEvent().", ex);
                 }
             }
         }
