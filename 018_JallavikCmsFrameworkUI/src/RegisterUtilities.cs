@@ -248,8 +248,8 @@ namespace Jallavik.Cms.Framework.UI
                 }
             }
             // Form field fallback for partial postbacks that do not send the header.
-            string s2 = request.Form["__ASYNCPOST"];
-            if (!string.IsNullOrEmpty(s2) && (s2.Trim() == "true"))
+            string asyncPost = request.Form["__ASYNCPOST"];
+            if (!string.IsNullOrEmpty(asyncPost) && (asyncPost.Trim() == "true"))
             {
                 return true;
             }

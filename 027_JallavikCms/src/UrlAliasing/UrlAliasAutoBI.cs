@@ -164,17 +164,17 @@ namespace Jallavik.Cms.UrlAliasing
             grp.AddFilter(AliasRuleProperty.Type, CriteriaFilterOperator.EqualTo, EkEnumeration.AliasRuleType.Taxonomy);
             Criteria.FilterGroups.Add(grp);
 
-            CriteriaFilterGroup<AliasRuleProperty> grp2 = new CriteriaFilterGroup<AliasRuleProperty>();
-            grp2.Condition = LogicalOperation.Or;
-            // The search value is applied only when field is Source. For any other field grp2 is
+            CriteriaFilterGroup<AliasRuleProperty> searchGroup = new CriteriaFilterGroup<AliasRuleProperty>();
+            searchGroup.Condition = LogicalOperation.Or;
+            // The search value is applied only when field is Source. For any other field searchGroup is
             // added with no filters.
             if (field == EkEnumeration.AutoAliasSearchField.Source) {
-                grp2.AddFilter(AliasRuleProperty.SourceId, CriteriaFilterOperator.Contains, value);
-                grp2.AddFilter(AliasRuleProperty.SourceParamName, CriteriaFilterOperator.Contains, value);
-                grp2.AddFilter(AliasRuleProperty.SourceId, CriteriaFilterOperator.Contains, value);
-                grp2.AddFilter(AliasRuleProperty.SortOrder, CriteriaFilterOperator.Contains, value);
+                searchGroup.AddFilter(AliasRuleProperty.SourceId, CriteriaFilterOperator.Contains, value);
+                searchGroup.AddFilter(AliasRuleProperty.SourceParamName, CriteriaFilterOperator.Contains, value);
+                searchGroup.AddFilter(AliasRuleProperty.SourceId, CriteriaFilterOperator.Contains, value);
+                searchGroup.AddFilter(AliasRuleProperty.SortOrder, CriteriaFilterOperator.Contains, value);
             }
-            Criteria.FilterGroups.Add(grp2);
+            Criteria.FilterGroups.Add(searchGroup);
             Criteria.PagingInfo = paging;
             switch (orderBy)
             {

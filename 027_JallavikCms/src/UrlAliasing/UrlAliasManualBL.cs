@@ -334,7 +334,7 @@
             }
             else
             {
-                return this.ReadData1(paging, orderBy, SiteId: siteId, ContentLanguage: languageId, SearchText:value);
+                return this.ReadDataBySearchText(paging, orderBy, SiteId: siteId, ContentLanguage: languageId, SearchText:value);
             }
         }
 
@@ -465,7 +465,7 @@
         /// <param name="ContentLanguage">The content language.</param>
         /// <param name="SearchText">The search text.</param>
         /// <returns></returns>
-        private List<UrlAliasManualData> ReadData1(PagingInfo paging,
+        private List<UrlAliasManualData> ReadDataBySearchText(PagingInfo paging,
                                             EkEnumeration.UrlAliasingOrderBy orderBy = 0,
                                             long? AliasId = null,
                                             string FileExtension = null,

@@ -14,7 +14,7 @@ namespace Jallavik.Cms.UrlAliasing
     /// </summary>
     internal class UrlAliasSettingsBL
     {
-        private static readonly object _PadLock1 = new object();
+        private static readonly object _PadLock = new object();
         private static List<UrlAliasingStrategy> _strategies = null;
 
         /// <summary>
@@ -485,7 +485,7 @@ namespace Jallavik.Cms.UrlAliasing
                 {
                     // Double-checked lock, so the list is built only once under concurrent first
                     // reads.
-                    lock (_PadLock1)
+                    lock (_PadLock)
                     {
                         if (_PageExtensionList == null)
                         {

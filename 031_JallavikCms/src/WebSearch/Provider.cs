@@ -1194,13 +1194,13 @@ namespace Jallavik.Cms.WebSearch
                 TraceSwitch LogLevelTraceSwitch = new TraceSwitch("LogLevel", "Logging Level");
                 if (LogLevelTraceSwitch.Level != TraceLevel.Off && LogLevelTraceSwitch.Level != TraceLevel.Error)
                 {
-                    EventLog EventLog1 = new EventLog(sLog);
-                    EventLog1.Source = sSource;
+                    EventLog eventLog = new EventLog(sLog);
+                    eventLog.Source = sSource;
                     if (!EventLog.SourceExists(sSource, "."))
                     {
                         EventLog.CreateEventSource(sSource, sLog);
                     }
-                    EventLog1.WriteEntry(errmsg, EventLogEntryType.Warning);
+                    eventLog.WriteEntry(errmsg, EventLogEntryType.Warning);
                 }
             }
             catch (System.Security.SecurityException)

@@ -782,27 +782,27 @@ namespace Jallavik.Cms.WebSearch
                         string[] cats = s.Split(split_chars);
                         string path = "";
                         XmlElement el = docTree.DocumentElement;
-                        foreach (string cats1 in cats)
+                        foreach (string category in cats)
                         {
-                            if (cats1.Trim().Length > 0)
+                            if (category.Trim().Length > 0)
                             {
                                 // Path segments are reused by matching text, so shared prefixes
                                 // share nodes. Ids count up in order of creation.
-                                if ((((XmlElement)el.SelectSingleNode("item[@text=\"" + cats1.Trim() + "\"]")) == null))
+                                if ((((XmlElement)el.SelectSingleNode("item[@text=\"" + category.Trim() + "\"]")) == null))
                                 {
-                                    XmlElement test = docTree.CreateElement("item");
-                                    test.SetAttribute("text", cats1.Trim());
-                                    test.SetAttribute("id", id.ToString());
+                                    XmlElement item = docTree.CreateElement("item");
+                                    item.SetAttribute("text", category.Trim());
+                                    item.SetAttribute("id", id.ToString());
                                     id++;
-                                    test.SetAttribute("child", "0");
-                                    test.SetAttribute("call", "true");
-                                    test.SetAttribute("path", path + "\\" + cats1.Trim());
-                                    el.AppendChild(test);
+                                    item.SetAttribute("child", "0");
+                                    item.SetAttribute("call", "true");
+                                    item.SetAttribute("path", path + "\\" + category.Trim());
+                                    el.AppendChild(item);
                                     // Marks the parent as having children. The root keeps no child
                                     // flag.
                                     if (el.GetAttribute("id") != "0") el.SetAttribute("child", "1");
                                 }
-                                el = (XmlElement)el.SelectSingleNode("item[@text=\"" + cats1.Trim() + "\"]");
+                                el = (XmlElement)el.SelectSingleNode("item[@text=\"" + category.Trim() + "\"]");
                                 // path holds the backslash prefix down to the current node and
                                 // becomes the path attribute of new children.
                                 if (el.Attributes["text"] != null && el.Attributes["text"].Value.Length > 0) path = path + "\\" + el.Attributes["text"].Value;

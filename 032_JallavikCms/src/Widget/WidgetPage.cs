@@ -30,10 +30,10 @@ namespace Jallavik.Cms.Widget
             // each widget must have a "UserControls" child with at least one control; otherwise
             // this throws.
             System.Web.UI.Control control = (page as System.Web.UI.Control).FindControl("pnlWidgetLists");
-            foreach (System.Web.UI.Control list1 in control.Controls)
+            foreach (System.Web.UI.Control widgetList in control.Controls)
             {
-                System.Web.UI.Control control3 = list1.FindControl("pnlWidgets");
-                foreach (System.Web.UI.Control item in control3.Controls)
+                System.Web.UI.Control widgetsPanel = widgetList.FindControl("pnlWidgets");
+                foreach (System.Web.UI.Control item in widgetsPanel.Controls)
                 {
                     // Only the first child of "UserControls" is checked against T.
                     object userControl = item.FindControl("UserControls").Controls[0];

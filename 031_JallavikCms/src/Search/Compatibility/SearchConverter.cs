@@ -1169,10 +1169,10 @@ namespace Jallavik.Cms.Search.Compatibility
             bool _bProperty = false;
             bool _iProperty = false;
 
-            string str1 = null;
+            string valueText = null;
             if (metaData.MetaDataValue != null)
             {
-                str1 = metaData.MetaDataValue.ToString();
+                valueText = metaData.MetaDataValue.ToString();
                 if (type == SearchData.SearchForType.User && metaData.MetaName.Trim().ToLower() == "expirytype")
                 {
                     _bProperty = true;
@@ -1183,14 +1183,14 @@ namespace Jallavik.Cms.Search.Compatibility
                 }
                 // Type names are compared as lowercase CLR names: "boolean" contains "bool", and
                 // "int16", "int32" and "int64" all contain "int".
-                if (metaData.MetaDataValue.GetType().Name.ToLower().Contains(SmartFormTypeBool) && bool.TryParse(str1, out boolValue))
+                if (metaData.MetaDataValue.GetType().Name.ToLower().Contains(SmartFormTypeBool) && bool.TryParse(valueText, out boolValue))
                 {
                     metaData.MetaDataValue = boolValue;
                 }
                 else if (metaData.MetaDataValue.GetType().Name.ToLower() == "long" || metaData.MetaDataValue.GetType().Name.ToLower().Contains("int"))
                 {
                     // A failed parse leaves longValue at 0, so an unparsable integer becomes 0.
-                    Int64.TryParse(str1.ToString(), out longValue);
+                    Int64.TryParse(valueText.ToString(), out longValue);
                     metaData.MetaDataValue = longValue;
                     // For a user search on expirytype, 1 becomes 201 and 0 becomes 202.
                     // ConvertDataTable maps these content types back to ExpiryType 1 and 0.
@@ -1216,7 +1216,7 @@ namespace Jallavik.Cms.Search.Compatibility
                         }
                     }
                 }
-                else if (metaData.MetaDataValue.GetType().Name.ToLower() == "double" && Double.TryParse(str1, out doubleValue))
+                else if (metaData.MetaDataValue.GetType().Name.ToLower() == "double" && Double.TryParse(valueText, out doubleValue))
                 {
                     metaData.MetaDataValue = doubleValue;
                     // The double branch applies the same expirytype mapping: 1 becomes 201 and 0
@@ -1230,31 +1230,31 @@ namespace Jallavik.Cms.Search.Compatibility
                         metaData.MetaDataValue = 202d;
                     }
                 }
-                else if (metaData.MetaDataValue.GetType().Name.ToLower() == "datetime" && DateTime.TryParse(str1, out dateValue))
+                else if (metaData.MetaDataValue.GetType().Name.ToLower() == "datetime" && DateTime.TryParse(valueText, out dateValue))
                 {
                     metaData.MetaDataValue = dateValue;
                 }
             }
-            string str2 = null;
+            string value2Text = null;
             // The second value is only used by range comparisons. It gets the same type
             // normalisation, without the user-field mappings.
             if (metaData.MetaDataValue2 != null)
             {
-                str2 = metaData.MetaDataValue2.ToString();
-                if (metaData.MetaDataValue2.GetType().Name.ToLower().Contains(SmartFormTypeBool) && bool.TryParse(str2, out boolValue))
+                value2Text = metaData.MetaDataValue2.ToString();
+                if (metaData.MetaDataValue2.GetType().Name.ToLower().Contains(SmartFormTypeBool) && bool.TryParse(value2Text, out boolValue))
                 {
                     metaData.MetaDataValue2 = boolValue;
                 }
                 else if (metaData.MetaDataValue2.GetType().Name.ToLower() == "long" || metaData.MetaDataValue2.GetType().Name.ToLower().Contains("int"))
                 {
-                    Int64.TryParse(str2.ToString(), out longValue);
+                    Int64.TryParse(value2Text.ToString(), out longValue);
                     metaData.MetaDataValue2 = longValue;
                 }
-                else if (metaData.MetaDataValue2.GetType().Name.ToLower() == "double" && Double.TryParse(str2, out doubleValue))
+                else if (metaData.MetaDataValue2.GetType().Name.ToLower() == "double" && Double.TryParse(value2Text, out doubleValue))
                 {
                     metaData.MetaDataValue2 = doubleValue;
                 }
-                else if (metaData.MetaDataValue2.GetType().Name.ToLower() == "datetime" && DateTime.TryParse(str2, out dateValue))
+                else if (metaData.MetaDataValue2.GetType().Name.ToLower() == "datetime" && DateTime.TryParse(value2Text, out dateValue))
                 {
                     metaData.MetaDataValue2 = dateValue;
                 }

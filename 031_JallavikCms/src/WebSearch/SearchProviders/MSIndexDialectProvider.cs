@@ -142,10 +142,10 @@ namespace Jallavik.Cms.WebSearch.SearchProviders
                             {
 
                                 case "HitCount":
-                                    int n32;
-                                    if (int.TryParse(col[colIdx], out n32))
+                                    int hitCount;
+                                    if (int.TryParse(col[colIdx], out hitCount))
                                     {
-                                        dr[colIdx] = n32;
+                                        dr[colIdx] = hitCount;
                                     }
                                     else
                                     {
@@ -154,10 +154,10 @@ namespace Jallavik.Cms.WebSearch.SearchProviders
                                     break;
 
                                 case "Rank":
-                                    int n33;
-                                    if (int.TryParse(col[colIdx], out n33))
+                                    int rank;
+                                    if (int.TryParse(col[colIdx], out rank))
                                     {
-                                        dr[colIdx] = n33;
+                                        dr[colIdx] = rank;
                                     }
                                     else
                                     {
@@ -166,10 +166,10 @@ namespace Jallavik.Cms.WebSearch.SearchProviders
                                     break;
 
                                 case "ContentID64":
-                                    long n64;
-                                    if (long.TryParse(col[colIdx], out n64))
+                                    long contentId;
+                                    if (long.TryParse(col[colIdx], out contentId))
                                     {
-                                        dr[colIdx] = n64;
+                                        dr[colIdx] = contentId;
                                     }
                                     else
                                     {
@@ -178,10 +178,10 @@ namespace Jallavik.Cms.WebSearch.SearchProviders
                                     break;
 
                                 case "FolderID64":
-                                    long n641;
-                                    if (long.TryParse(col[colIdx], out n641))
+                                    long folderId;
+                                    if (long.TryParse(col[colIdx], out folderId))
                                     {
-                                        dr[colIdx] = n641;
+                                        dr[colIdx] = folderId;
                                     }
                                     else
                                     {
@@ -190,10 +190,10 @@ namespace Jallavik.Cms.WebSearch.SearchProviders
                                     break;
 
                                 case "CMSSize":
-                                    int n34;
-                                    if (int.TryParse(col[colIdx], out n34))
+                                    int size;
+                                    if (int.TryParse(col[colIdx], out size))
                                     {
-                                        dr[colIdx] = n34;
+                                        dr[colIdx] = size;
                                     }
                                     else
                                     {
@@ -202,25 +202,25 @@ namespace Jallavik.Cms.WebSearch.SearchProviders
                                     break;
 
                                 case "DateCreated":
-                                    DateTime dt5;
-                                    if (!DateTime.TryParse(col[colIdx], out dt5))
+                                    DateTime dateCreated;
+                                    if (!DateTime.TryParse(col[colIdx], out dateCreated))
                                     {
                                         System.Globalization.CultureInfo forceCltI = new System.Globalization.CultureInfo(languageId, true);
-                                        if (DateTime.TryParse(col[colIdx], forceCltI, System.Globalization.DateTimeStyles.None, out dt5))
+                                        if (DateTime.TryParse(col[colIdx], forceCltI, System.Globalization.DateTimeStyles.None, out dateCreated))
                                         {
-                                            dr[colIdx] = dt5;
+                                            dr[colIdx] = dateCreated;
                                         }
-                                        else if (DateTime.TryParse(col[colIdx], System.Globalization.CultureInfo.CurrentCulture, System.Globalization.DateTimeStyles.None, out dt5))
+                                        else if (DateTime.TryParse(col[colIdx], System.Globalization.CultureInfo.CurrentCulture, System.Globalization.DateTimeStyles.None, out dateCreated))
                                         {
-                                            dr[colIdx] = dt5;
+                                            dr[colIdx] = dateCreated;
                                         }
-                                        else if (DateTime.TryParse(col[colIdx], System.Globalization.CultureInfo.InstalledUICulture, System.Globalization.DateTimeStyles.None, out dt5))
+                                        else if (DateTime.TryParse(col[colIdx], System.Globalization.CultureInfo.InstalledUICulture, System.Globalization.DateTimeStyles.None, out dateCreated))
                                         {
-                                            dr[colIdx] = dt5;
+                                            dr[colIdx] = dateCreated;
                                         }
-                                        else if (DateTime.TryParse(col[colIdx], System.Globalization.CultureInfo.InvariantCulture, System.Globalization.DateTimeStyles.None, out dt5))
+                                        else if (DateTime.TryParse(col[colIdx], System.Globalization.CultureInfo.InvariantCulture, System.Globalization.DateTimeStyles.None, out dateCreated))
                                         {
-                                            dr[colIdx] = dt5;
+                                            dr[colIdx] = dateCreated;
                                         }
                                         else
                                         {
@@ -229,30 +229,30 @@ namespace Jallavik.Cms.WebSearch.SearchProviders
                                     }
                                     else
                                     {
-                                        dr[colIdx] = dt5;
+                                        dr[colIdx] = dateCreated;
                                     }
                                     break;
 
                                 case "DateModified":
-                                    DateTime dt4;
-                                    if (!DateTime.TryParse(col[colIdx], out dt4))
+                                    DateTime dateModified;
+                                    if (!DateTime.TryParse(col[colIdx], out dateModified))
                                     {
                                         System.Globalization.CultureInfo forceCltI = new System.Globalization.CultureInfo(languageId, true);
-                                        if (DateTime.TryParse(col[colIdx], forceCltI, System.Globalization.DateTimeStyles.None, out dt4))
+                                        if (DateTime.TryParse(col[colIdx], forceCltI, System.Globalization.DateTimeStyles.None, out dateModified))
                                         {
-                                            dr[colIdx] = dt4;
+                                            dr[colIdx] = dateModified;
                                         }
-                                        else if (DateTime.TryParse(col[colIdx], System.Globalization.CultureInfo.CurrentCulture, System.Globalization.DateTimeStyles.None, out dt4))
+                                        else if (DateTime.TryParse(col[colIdx], System.Globalization.CultureInfo.CurrentCulture, System.Globalization.DateTimeStyles.None, out dateModified))
                                         {
-                                            dr[colIdx] = dt4;
+                                            dr[colIdx] = dateModified;
                                         }
-                                        else if (DateTime.TryParse(col[colIdx], System.Globalization.CultureInfo.InstalledUICulture, System.Globalization.DateTimeStyles.None, out dt4))
+                                        else if (DateTime.TryParse(col[colIdx], System.Globalization.CultureInfo.InstalledUICulture, System.Globalization.DateTimeStyles.None, out dateModified))
                                         {
-                                            dr[colIdx] = dt4;
+                                            dr[colIdx] = dateModified;
                                         }
-                                        else if (DateTime.TryParse(col[colIdx], System.Globalization.CultureInfo.InvariantCulture, System.Globalization.DateTimeStyles.None, out dt4))
+                                        else if (DateTime.TryParse(col[colIdx], System.Globalization.CultureInfo.InvariantCulture, System.Globalization.DateTimeStyles.None, out dateModified))
                                         {
-                                            dr[colIdx] = dt4;
+                                            dr[colIdx] = dateModified;
                                         }
                                         else
                                         {
@@ -261,15 +261,15 @@ namespace Jallavik.Cms.WebSearch.SearchProviders
                                     }
                                     else
                                     {
-                                        dr[colIdx] = dt4;
+                                        dr[colIdx] = dateModified;
                                     }
                                     break;
 
                                 case "ContentLanguage":
-                                    int n35;
-                                    if (int.TryParse(col[colIdx], out n35))
+                                    int contentLanguage;
+                                    if (int.TryParse(col[colIdx], out contentLanguage))
                                     {
-                                        dr[colIdx] = n35;
+                                        dr[colIdx] = contentLanguage;
                                     }
                                     else
                                     {
@@ -278,10 +278,10 @@ namespace Jallavik.Cms.WebSearch.SearchProviders
                                     break;
                                 
                                 case "ContentType":
-                                    int n36;
-                                    if (int.TryParse(col[colIdx], out n36))
+                                    int contentType;
+                                    if (int.TryParse(col[colIdx], out contentType))
                                     {
-                                        dr[colIdx] = n36;
+                                        dr[colIdx] = contentType;
                                     }
                                     else
                                     {

@@ -405,20 +405,20 @@ namespace Jallavik.Cms.Widget.Multivariate
             ((_view as System.Web.UI.UserControl).Page as PageBuilder.PageBuilder).View(((_view as System.Web.UI.UserControl).Page as PageBuilder.PageBuilder).Pagedata);
 
             // Refreshes the nearest drop zone above the view, then every registered zone.
-            System.Web.UI.Control p1 = _view as System.Web.UI.Control;
-            while (p1 != null)
+            System.Web.UI.Control control = _view as System.Web.UI.Control;
+            while (control != null)
             {
-                if (p1.TemplateControl is DropZone)
+                if (control.TemplateControl is DropZone)
                 {
                     {
-                        DropZone dropZone = (PageBuilder.DropZone)p1.TemplateControl;
+                        DropZone dropZone = (PageBuilder.DropZone)control.TemplateControl;
                         dropZone.UpdatePanel.Update();
                         break;
                     }
                 }
                 else
                 {
-                    p1 = p1.Parent;
+                    control = control.Parent;
                 }
             }
             foreach (DropZone zone in Shared.DropZones)
