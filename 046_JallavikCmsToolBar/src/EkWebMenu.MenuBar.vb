@@ -204,23 +204,23 @@ Partial Public Class EkWebMenu
     End Function
 
     Private Function EkTbCreateButton(ByVal EventCommand As String, ByVal AltText As String, ByVal Icon As String, Optional ByVal bUseTable As Boolean = True) As String
-        Dim sHappyCgi As String
+        Dim sAnchor As String
 
-        sHappyCgi = ""
+        sAnchor = ""
         Dim styleCss As String = "A:link, A:visited, A:active { text-decoration: none }"
 
-        sHappyCgi = "<a style=""color: black;text-decoration: none;"" href=""Javascript://"" onclick=""" & EventCommand & """><img src=""" & Icon & """ alt=""" & AltText & """ title=""" & AltText & """ border=""0""/></a>"
+        sAnchor = "<a style=""color: black;text-decoration: none;"" href=""Javascript://"" onclick=""" & EventCommand & """><img src=""" & Icon & """ alt=""" & AltText & """ title=""" & AltText & """ border=""0""/></a>"
         ' The bare anchor with a trailing space has no cell of its own. The Case Else path and
         ' both membership paths pass False, so they always take this branch.
         If ((MenuType.MenuType = MenuType.LegacyTableMenu) Or (bUseTable = False)) Then
-            EkTbCreateButton = sHappyCgi & " "
+            EkTbCreateButton = sAnchor & " "
         ElseIf (m_RequestInfo.MenuDisplay = 0) Then
-            EkTbCreateButton = "<td style=""color: black;text-decoration: none;"" onmouseover=""this.style.backgroundColor='" & OverColor & "';"" onmouseout=""this.style.backgroundColor='" & OutColor & "';"">" & sHappyCgi & "</td>"
+            EkTbCreateButton = "<td style=""color: black;text-decoration: none;"" onmouseover=""this.style.backgroundColor='" & OverColor & "';"" onmouseout=""this.style.backgroundColor='" & OutColor & "';"">" & sAnchor & "</td>"
         Else
             ' The anchor is rebuilt without "</a>" so the label text below sits inside the link.
             ' The closing tag is in the next line.
-            sHappyCgi = "<a style=""color: black;text-decoration: none;"" href=""Javascript://"" onclick=""" & EventCommand & """><img src=""" & Icon & """ alt=""" & AltText & """ title=""" & AltText & """ border=""0""/>"
-            EkTbCreateButton = "<tr><td onmouseover=""this.style.backgroundColor='" & OverColor & "';"" onmouseout=""this.style.backgroundColor='" & OutColor & "';"" style=""white-space: nowrap"">" & sHappyCgi & "&nbsp;&nbsp;" & AltText & "</a></td></tr>"
+            sAnchor = "<a style=""color: black;text-decoration: none;"" href=""Javascript://"" onclick=""" & EventCommand & """><img src=""" & Icon & """ alt=""" & AltText & """ title=""" & AltText & """ border=""0""/>"
+            EkTbCreateButton = "<tr><td onmouseover=""this.style.backgroundColor='" & OverColor & "';"" onmouseout=""this.style.backgroundColor='" & OutColor & "';"" style=""white-space: nowrap"">" & sAnchor & "&nbsp;&nbsp;" & AltText & "</a></td></tr>"
         End If
         Return EkTbCreateButton
     End Function

@@ -60,22 +60,22 @@ Public Class ToolBarManager
             Dim CMSToolbar As EkWebMenu = CreateEkWebMenu()
             ' Settings are copied onto the menu's own info object because the menu renders
             ' from that object, not from webInfo.
-            Dim WebInfo2 As EkWebMenuObjInfo = DirectCast(CMSToolbar.ObjectInformation, EkWebMenuObjInfo)
-            WebInfo2.ControlId = webInfo.ControlId
-            WebInfo2.ObjectUniqueId = webInfo.ObjectUniqueId
-            WebInfo2.FolderId = webInfo.FolderId
-            WebInfo2.ObjectType = webInfo.ObjectType
-            WebInfo2.ObjectId = webInfo.ObjectId
-            WebInfo2.ObjectStatus = webInfo.ObjectStatus
-            WebInfo2.ObjectLanguage = webInfo.ObjectLanguage
-            WebInfo2.ObjectTitle = webInfo.ObjectTitle
-            WebInfo2.AddText = webInfo.AddText
-            WebInfo2.SelTaxonomyId = webInfo.SelTaxonomyId
-            WebInfo2.EnableEditInContext = False
+            Dim menuInfo As EkWebMenuObjInfo = DirectCast(CMSToolbar.ObjectInformation, EkWebMenuObjInfo)
+            menuInfo.ControlId = webInfo.ControlId
+            menuInfo.ObjectUniqueId = webInfo.ObjectUniqueId
+            menuInfo.FolderId = webInfo.FolderId
+            menuInfo.ObjectType = webInfo.ObjectType
+            menuInfo.ObjectId = webInfo.ObjectId
+            menuInfo.ObjectStatus = webInfo.ObjectStatus
+            menuInfo.ObjectLanguage = webInfo.ObjectLanguage
+            menuInfo.ObjectTitle = webInfo.ObjectTitle
+            menuInfo.AddText = webInfo.AddText
+            menuInfo.SelTaxonomyId = webInfo.SelTaxonomyId
+            menuInfo.EnableEditInContext = False
 
             ' This is the setting that differs from GetToolbarData, together with the render
             ' call used.
-            WebInfo2.DataOnly = False
+            menuInfo.DataOnly = False
 
             DirectCast(CMSToolbar.DisplayType, EkWebMenuDisplays).DisplayType = webInfo.DisplayType.DisplayType
             CMSToolbar.MenuType = "2"
@@ -97,20 +97,20 @@ Public Class ToolBarManager
         ' of throwing.
         Try
             Dim CMSToolbar As EkWebMenu = CreateEkWebMenu()
-            Dim WebInfo2 As EkWebMenuObjInfo = DirectCast(CMSToolbar.ObjectInformation, EkWebMenuObjInfo)
-            WebInfo2.ControlId = webInfo.ControlId
-            WebInfo2.ObjectUniqueId = webInfo.ObjectUniqueId
-            WebInfo2.FolderId = webInfo.FolderId
-            WebInfo2.ObjectType = webInfo.ObjectType
-            WebInfo2.ObjectId = webInfo.ObjectId
-            WebInfo2.ObjectStatus = webInfo.ObjectStatus
-            WebInfo2.ObjectLanguage = webInfo.ObjectLanguage
-            WebInfo2.ObjectTitle = webInfo.ObjectTitle
-            WebInfo2.AddText = webInfo.AddText
-            WebInfo2.SelTaxonomyId = webInfo.SelTaxonomyId
-            WebInfo2.EnableEditInContext = False
+            Dim menuInfo As EkWebMenuObjInfo = DirectCast(CMSToolbar.ObjectInformation, EkWebMenuObjInfo)
+            menuInfo.ControlId = webInfo.ControlId
+            menuInfo.ObjectUniqueId = webInfo.ObjectUniqueId
+            menuInfo.FolderId = webInfo.FolderId
+            menuInfo.ObjectType = webInfo.ObjectType
+            menuInfo.ObjectId = webInfo.ObjectId
+            menuInfo.ObjectStatus = webInfo.ObjectStatus
+            menuInfo.ObjectLanguage = webInfo.ObjectLanguage
+            menuInfo.ObjectTitle = webInfo.ObjectTitle
+            menuInfo.AddText = webInfo.AddText
+            menuInfo.SelTaxonomyId = webInfo.SelTaxonomyId
+            menuInfo.EnableEditInContext = False
 
-            WebInfo2.DataOnly = True
+            menuInfo.DataOnly = True
 
             DirectCast(CMSToolbar.DisplayType, EkWebMenuDisplays).DisplayType = webInfo.DisplayType.DisplayType
             CMSToolbar.MenuType = "2"
