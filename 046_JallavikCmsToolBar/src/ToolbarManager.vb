@@ -60,7 +60,7 @@ Public Class ToolBarManager
             Dim CMSToolbar As EkWebMenu = CreateEkWebMenu()
             ' Settings are copied onto the menu's own info object because the menu renders
             ' from that object, not from webInfo.
-            Dim menuInfo As EkWebMenuObjInfo = DirectCast(CMSToolbar.ObjectInformation, EkWebMenuObjInfo)
+            Dim menuInfo As EkWebMenuObjInfo = CMSToolbar.ObjectInformation
             menuInfo.ControlId = webInfo.ControlId
             menuInfo.ObjectUniqueId = webInfo.ObjectUniqueId
             menuInfo.FolderId = webInfo.FolderId
@@ -77,7 +77,7 @@ Public Class ToolBarManager
             ' call used.
             menuInfo.DataOnly = False
 
-            DirectCast(CMSToolbar.DisplayType, EkWebMenuDisplays).DisplayType = webInfo.DisplayType.DisplayType
+            CMSToolbar.DisplayType.DisplayType = webInfo.DisplayType.DisplayType
             CMSToolbar.MenuType = "2"
             CMSToolbar.SelectedContentType = webInfo.ContentType
             Return CMSToolbar.RenderLegacy().ToString()
@@ -97,7 +97,7 @@ Public Class ToolBarManager
         ' of throwing.
         Try
             Dim CMSToolbar As EkWebMenu = CreateEkWebMenu()
-            Dim menuInfo As EkWebMenuObjInfo = DirectCast(CMSToolbar.ObjectInformation, EkWebMenuObjInfo)
+            Dim menuInfo As EkWebMenuObjInfo = CMSToolbar.ObjectInformation
             menuInfo.ControlId = webInfo.ControlId
             menuInfo.ObjectUniqueId = webInfo.ObjectUniqueId
             menuInfo.FolderId = webInfo.FolderId
@@ -112,7 +112,7 @@ Public Class ToolBarManager
 
             menuInfo.DataOnly = True
 
-            DirectCast(CMSToolbar.DisplayType, EkWebMenuDisplays).DisplayType = webInfo.DisplayType.DisplayType
+            CMSToolbar.DisplayType.DisplayType = webInfo.DisplayType.DisplayType
             CMSToolbar.MenuType = "2"
             CMSToolbar.SelectedContentType = webInfo.ContentType
             ' The menu renders to a JSON string, and Json.NET then maps it onto ToolbarData.

@@ -775,7 +775,7 @@ namespace Jallavik.Cms.WebSearch
                     string s = "";
                     for (int x = 0; x < TaxCategories.Length; x++)
                     {
-                        s = TaxCategories[x].ToString();
+                        s = TaxCategories[x];
                         char[] split_chars = {
 												   '\\'
 											   };

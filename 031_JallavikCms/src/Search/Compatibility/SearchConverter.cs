@@ -1190,7 +1190,7 @@ namespace Jallavik.Cms.Search.Compatibility
                 else if (metaData.MetaDataValue.GetType().Name.ToLower() == "long" || metaData.MetaDataValue.GetType().Name.ToLower().Contains("int"))
                 {
                     // A failed parse leaves longValue at 0, so an unparsable integer becomes 0.
-                    Int64.TryParse(valueText.ToString(), out longValue);
+                    Int64.TryParse(valueText, out longValue);
                     metaData.MetaDataValue = longValue;
                     // For a user search on expirytype, 1 becomes 201 and 0 becomes 202.
                     // ConvertDataTable maps these content types back to ExpiryType 1 and 0.
@@ -1247,7 +1247,7 @@ namespace Jallavik.Cms.Search.Compatibility
                 }
                 else if (metaData.MetaDataValue2.GetType().Name.ToLower() == "long" || metaData.MetaDataValue2.GetType().Name.ToLower().Contains("int"))
                 {
-                    Int64.TryParse(value2Text.ToString(), out longValue);
+                    Int64.TryParse(value2Text, out longValue);
                     metaData.MetaDataValue2 = longValue;
                 }
                 else if (metaData.MetaDataValue2.GetType().Name.ToLower() == "double" && Double.TryParse(value2Text, out doubleValue))
