@@ -651,10 +651,10 @@ namespace Jallavik.Cms.WebSearch
         /// <returns>Search rule text</returns>
         private string BackTrackToNearestWord(string searchRuleText)
         {
-            int g = searchRuleText.LastIndexOf("((@docTitle");
-            if (g >= 0)
+            int titleIndex = searchRuleText.LastIndexOf("((@docTitle");
+            if (titleIndex >= 0)
             {
-                searchRuleText = searchRuleText.Remove(g);
+                searchRuleText = searchRuleText.Remove(titleIndex);
             }
 
             return searchRuleText;
