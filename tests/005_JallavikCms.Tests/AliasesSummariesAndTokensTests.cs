@@ -13,8 +13,8 @@ namespace Jallavik.Cms.BusinessObjects.Tests
     using SearchResultData = Jallavik.Cms.Search.SearchResultData;
     using Utilities = Jallavik.Cms.Settings.UrlAliasing.Utilities;
 
-    /// <summary>Issue 34: the URL aliases, search summaries and message tokens of 005 on plain input.</summary>
-    public class TestsMends34C
+    /// <summary>The URL aliases, search summaries and message tokens of 005 on plain input.</summary>
+    public class AliasesSummariesAndTokensTests
     {
         [Fact]
         public void ASiteAtTheRootKeepsTheFoldersOfTheRequestedPath()

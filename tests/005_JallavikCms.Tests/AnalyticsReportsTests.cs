@@ -7,17 +7,17 @@ using Xunit;
 
 namespace Jallavik.Cms.BusinessObjects.Tests
 {
-    /// <summary>Issue 34: reports that the analytics providers build from plain answers.</summary>
-    public class TestsMends34A
+    /// <summary>Reports that the analytics providers build from plain answers.</summary>
+    public class AnalyticsReportsTests
     {
         [Fact]
         public void TopLandingPagesShowEachPagesViewsAndTheReportsTotalPageViews()
         {
             var report = "{\"report\":{\"metrics\":[{\"id\":\"pageViews\"},{\"id\":\"visits\"}],\"totals\":[30,9]," +
                          "\"data\":[{\"name\":\"/home\",\"counts\":[30,9]}]}}";
-            using (var service = new TestsBAnalytics.AnalyticsService("{\"status\":\"done\"}", report))
+            using (var service = new SiteCatalystTests.AnalyticsService("{\"status\":\"done\"}", report))
             {
-                var data = TestsBAnalytics.CreateProvider(service.Endpoint).GetTopLandingPages(DateTime.Today.AddDays(-7), DateTime.Today, new AnalyticsCriteria());
+                var data = SiteCatalystTests.CreateProvider(service.Endpoint).GetTopLandingPages(DateTime.Today.AddDays(-7), DateTime.Today, new AnalyticsCriteria());
 
                 var item = Assert.Single(data.ReportItems);
                 Assert.Equal("/home", item.Name);

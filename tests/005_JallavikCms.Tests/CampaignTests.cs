@@ -7,8 +7,8 @@ using Xunit;
 
 namespace Jallavik.Cms.BusinessObjects.Tests
 {
-    [Collection("TestsD")]
-    public class TestsDCampaign
+    [Collection("ObjectFactory container")]
+    public class CampaignTests
     {
         private static CallToActionData ButtonCallToAction()
         {
@@ -39,7 +39,7 @@ namespace Jallavik.Cms.BusinessObjects.Tests
         [Fact]
         public void TheRawHtmlLinksTheDestinationWithTheCampaignOnlyForTheFirstVersion()
         {
-            AppDomain domain = AppDomain.CreateDomain("TestsDCampaign", null, AppDomain.CurrentDomain.SetupInformation);
+            AppDomain domain = AppDomain.CreateDomain("CampaignTests", null, AppDomain.CurrentDomain.SetupInformation);
             try
             {
                 var renderer = (RawHtmlRenderer)domain.CreateInstanceAndUnwrap(typeof(RawHtmlRenderer).Assembly.FullName, typeof(RawHtmlRenderer).FullName);

@@ -17,8 +17,8 @@ using MenuItemData = Jallavik.Cms.Organization.MenuItemData;
 
 namespace Jallavik.Cms.BusinessObjects.Tests
 {
-    [Collection("TestsC settings")]
-    public class TestsAJobs
+    [Collection("Settings")]
+    public class ContentHelpersTests
     {
         internal static Rule RuleOf(params string[] keysAndValues)
         {
@@ -39,7 +39,7 @@ namespace Jallavik.Cms.BusinessObjects.Tests
         public void TargetingRulesAreEvaluatedAgainstTheRequestAndTheServersUtcClock()
         {
             var setup = new AppDomainSetup { ApplicationBase = AppDomain.CurrentDomain.BaseDirectory, ConfigurationFile = AppDomain.CurrentDomain.SetupInformation.ConfigurationFile };
-            // The domain stays until the process ends, like the site's in TestsARegistrations.
+            // The domain stays until the process ends, like the site's in RegistrationsTests.
             AppDomain requestDomain = AppDomain.CreateDomain("request", null, setup);
             var probe = (RequestRuleProbe)requestDomain.CreateInstanceAndUnwrap(typeof(RequestRuleProbe).Assembly.FullName, typeof(RequestRuleProbe).FullName);
             Assert.Equal(new[] { true, false, true, true, false, true, false, true, false }, probe.Evaluate());
@@ -112,17 +112,17 @@ namespace Jallavik.Cms.BusinessObjects.Tests
             string today = ((int)DateTime.UtcNow.DayOfWeek).ToString();
             return new[]
             {
-                query.Evaluate(TestsAJobs.RuleOf("key", "campaign", "operator", "Equals", "value", "spring")),
-                query.Evaluate(TestsAJobs.RuleOf("key", "campaign", "operator", "NE", "value", "spring")),
+                query.Evaluate(ContentHelpersTests.RuleOf("key", "campaign", "operator", "Equals", "value", "spring")),
+                query.Evaluate(ContentHelpersTests.RuleOf("key", "campaign", "operator", "NE", "value", "spring")),
                 // A parameter the request lacks counts as empty text.
-                query.Evaluate(TestsAJobs.RuleOf("key", "missing", "operator", "Equals", "value", "")),
-                cookie.Evaluate(TestsAJobs.RuleOf("name", "segment", "operator", "StartsWith", "value", "returning")),
+                query.Evaluate(ContentHelpersTests.RuleOf("key", "missing", "operator", "Equals", "value", "")),
+                cookie.Evaluate(ContentHelpersTests.RuleOf("name", "segment", "operator", "StartsWith", "value", "returning")),
                 // Without the cookie the rule fails whatever the operator.
-                cookie.Evaluate(TestsAJobs.RuleOf("name", "other", "operator", "NE", "value", "x")),
-                dayOfWeek.Evaluate(TestsAJobs.RuleOf("operator", "Equals", "dayofweek", today)),
-                dayOfWeek.Evaluate(TestsAJobs.RuleOf("operator", "NE", "dayofweek", today)),
-                hourOfDay.Evaluate(TestsAJobs.RuleOf("operator", "LT", "hour", "24")),
-                hourOfDay.Evaluate(TestsAJobs.RuleOf("operator", "GT", "hour", "23"))
+                cookie.Evaluate(ContentHelpersTests.RuleOf("name", "other", "operator", "NE", "value", "x")),
+                dayOfWeek.Evaluate(ContentHelpersTests.RuleOf("operator", "Equals", "dayofweek", today)),
+                dayOfWeek.Evaluate(ContentHelpersTests.RuleOf("operator", "NE", "dayofweek", today)),
+                hourOfDay.Evaluate(ContentHelpersTests.RuleOf("operator", "LT", "hour", "24")),
+                hourOfDay.Evaluate(ContentHelpersTests.RuleOf("operator", "GT", "hour", "23"))
             };
         }
     }

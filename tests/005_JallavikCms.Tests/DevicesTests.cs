@@ -4,7 +4,7 @@ using Xunit;
 
 namespace Jallavik.Cms.BusinessObjects.Tests
 {
-    public class TestsCDevices
+    public class DevicesTests
     {
         [Fact]
         public void AnUnknownDeviceGetsNoDeviceTemplate()

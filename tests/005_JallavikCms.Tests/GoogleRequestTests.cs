@@ -6,7 +6,7 @@ using Xunit;
 
 namespace Jallavik.Cms.BusinessObjects.Tests
 {
-    public class TestsBGoogleRequest
+    public class GoogleRequestTests
     {
         /// <summary>
         /// A Google Analytics v3 report's request, as the site's container hands it out, signs its
@@ -15,7 +15,7 @@ namespace Jallavik.Cms.BusinessObjects.Tests
         [Fact]
         public void AReportRequestStopsAtGooglesUnreachableEndpoint()
         {
-            string stop = TestsARegistrations.InSite<GaRequestProbe>().Fetch();
+            string stop = RegistrationsTests.InSite<GaRequestProbe>().Fetch();
 
             // The service account's sign-in (Google.Apis.Auth's token request) finds no host.
             Assert.StartsWith(typeof(System.Net.Http.HttpRequestException).FullName + ": ", stop);

@@ -15,9 +15,9 @@ namespace Jallavik.Cms.BusinessObjects.Tests
     /// store, SQL Server, which is not here (the tests' request points at a closed port); a
     /// template is stored in the tests' own LoopbackSqlServer.
     /// </summary>
-    public class TestsEGroupsTemplatesStyles
+    public class GroupsTemplatesStylesTests
     {
-        private static readonly Lazy<GroupsTemplatesStylesProbe> Site = new Lazy<GroupsTemplatesStylesProbe>(TestsARegistrations.InSite<GroupsTemplatesStylesProbe>);
+        private static readonly Lazy<GroupsTemplatesStylesProbe> Site = new Lazy<GroupsTemplatesStylesProbe>(RegistrationsTests.InSite<GroupsTemplatesStylesProbe>);
 
         [Fact]
         public void TheSiteAsksForTheGroupsOfAUserWithThatUsersFilter()

@@ -10,7 +10,7 @@ using Xunit;
 
 namespace Jallavik.Cms.BusinessObjects.Tests
 {
-    public class TestsAJson
+    public class JsonTests
     {
         [Fact]
         public void ReportRequestCarriesItsDefaultsAndTheResponseReadsBackNested()

@@ -35,16 +35,16 @@ namespace Jallavik.Cms.BusinessObjects.Tests
     }
 
     /// <summary>
-    /// Part D's tests reach ObjectFactory's container, which is built once for the process: they
+    /// These tests reach ObjectFactory's container, which is built once for the process: they
     /// run apart from the tests of other collections.
     /// </summary>
-    [CollectionDefinition("TestsD", DisableParallelization = true)]
-    public class TestsDCollection { }
+    [CollectionDefinition("ObjectFactory container", DisableParallelization = true)]
+    public class ObjectFactoryContainerCollection { }
 
-    [Collection("TestsD")]
-    public class TestsDLocalization
+    [Collection("ObjectFactory container")]
+    public class LocalizationTests
     {
-        static TestsDLocalization()
+        static LocalizationTests()
         {
             // Mono's System.Web reads its encoder from the web configuration the first time it
             // encodes markup, and so takes over the configuration of the whole process, which
@@ -56,7 +56,7 @@ namespace Jallavik.Cms.BusinessObjects.Tests
         public void AContentItemExportedToXliffIsImportedInTheTargetLanguage()
         {
             EkRequestInformation request = TestRequestInfo.Request();
-            string folder = Path.Combine(Path.GetTempPath(), "TestsDLocalization");
+            string folder = Path.Combine(Path.GetTempPath(), "LocalizationTests");
             var source = new LocalizableContent(request, LocalizableCmsObjectType.Content, 12, 1033);
             source.contentData = new ContentData
             {
@@ -95,7 +95,7 @@ namespace Jallavik.Cms.BusinessObjects.Tests
         public void AVersion1XliffFileGivesTheContentItsDates()
         {
             EkRequestInformation request = TestRequestInfo.Request();
-            string folder = Path.Combine(Path.GetTempPath(), "TestsDLocalization");
+            string folder = Path.Combine(Path.GetTempPath(), "LocalizationTests");
             string xliff =
                 "<xlf:xliff version=\"1.1\" xmlns:xlf=\"urn:oasis:names:tc:xliff:document:1.1\"><xlf:file original=\"cont12\" source-language=\"en-US\" target-language=\"fr-FR\" datatype=\"html\">" +
                 "<xlf:header><xlf:prop-group name=\"Jallavik\">" +
@@ -140,7 +140,7 @@ namespace Jallavik.Cms.BusinessObjects.Tests
         [Fact]
         public void LocalizationJobsStayBehindTheTranslationLicence()
         {
-            AppDomain domain = AppDomain.CreateDomain("TestsDLocalization", null, AppDomain.CurrentDomain.SetupInformation);
+            AppDomain domain = AppDomain.CreateDomain("LocalizationTests", null, AppDomain.CurrentDomain.SetupInformation);
             try
             {
                 var reader = (JobReader)domain.CreateInstanceAndUnwrap(typeof(JobReader).Assembly.FullName, typeof(JobReader).FullName);

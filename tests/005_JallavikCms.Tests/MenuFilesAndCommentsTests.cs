@@ -14,7 +14,7 @@ using MenuItemData = Jallavik.Cms.Organization.MenuItemData;
 
 namespace Jallavik.Cms.BusinessObjects.Tests
 {
-    public class TestsMends34B
+    public class MenuFilesAndCommentsTests
     {
         [Fact]
         public void AMenuItemMovedIntoAGapBetweenOrdinalsKeepsItsPlace()
@@ -36,7 +36,7 @@ namespace Jallavik.Cms.BusinessObjects.Tests
         [Fact]
         public void MovingAFileThatIsMissingLeavesTheFileAtTheDestination()
         {
-            string folder = Path.Combine(Path.GetTempPath(), "TestsMends34B-" + Guid.NewGuid().ToString("N"));
+            string folder = Path.Combine(Path.GetTempPath(), "MenuFilesAndCommentsTests-" + Guid.NewGuid().ToString("N"));
             Directory.CreateDirectory(folder);
             try
             {
@@ -55,7 +55,7 @@ namespace Jallavik.Cms.BusinessObjects.Tests
         [Fact]
         public void CopyingAFileThatIsMissingIsAnError()
         {
-            string folder = Path.Combine(Path.GetTempPath(), "TestsMends34B-" + Guid.NewGuid().ToString("N"));
+            string folder = Path.Combine(Path.GetTempPath(), "MenuFilesAndCommentsTests-" + Guid.NewGuid().ToString("N"));
             try
             {
                 Task<string> copy = Task.Run(() => LocalizationCommon.CopyFile(Path.Combine(folder, "missing", "a.pdf"), folder, "a.pdf", LocalizationCommon.CopyExistingFileBehavior.Overwrite));

@@ -24,7 +24,7 @@ namespace Jallavik.Cms.BusinessObjects.Tests
         }
     }
 
-    public class TestsBMessaging
+    public class MessagingTests
     {
         [Fact]
         public void AMessageTypeOffersTheTokensOfItsTemplateDataAndTheSystemOnesUnlessItIsSystemOnly()

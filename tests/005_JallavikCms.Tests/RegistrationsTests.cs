@@ -7,7 +7,7 @@ using Xunit;
 
 namespace Jallavik.Cms.BusinessObjects.Tests
 {
-    public class TestsARegistrations
+    public class RegistrationsTests
     {
         /// <summary>
         /// The site's ObjectFactory, configured from 029's Web.config (the application configuration

@@ -9,7 +9,7 @@ namespace Jallavik.Cms.BusinessObjects.Tests
 {
     using SearchResultData = Jallavik.Cms.Search.SearchResultData;
 
-    public class TestsCSearchRules
+    public class SearchRulesTests
     {
         private static SearchResultData Result(long contentType, string title, string summary)
         {

@@ -19,7 +19,7 @@ using Xunit;
 namespace Jallavik.Cms.BusinessObjects.Tests
 {
     /// <summary>The SiteCatalyst provider asks a loopback stand-in of the analytics web services for its reports.</summary>
-    public class TestsBAnalytics
+    public class SiteCatalystTests
     {
         private const string Secret = "s3cret";
 

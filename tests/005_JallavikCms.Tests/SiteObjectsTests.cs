@@ -60,11 +60,11 @@ namespace Jallavik.Cms.BusinessObjects.Tests
     /// The Facebook categories, integrated search mappings and search property rules that the
     /// site's ObjectFactory hands out, and the DxH strategies of its strategy lists.
     /// </summary>
-    public class TestsESiteObjects : IClassFixture<HostedSiteFixture>
+    public class SiteObjectsTests : IClassFixture<HostedSiteFixture>
     {
         private readonly SiteObjectsProbe site;
 
-        public TestsESiteObjects(HostedSiteFixture fixture)
+        public SiteObjectsTests(HostedSiteFixture fixture)
         {
             site = fixture.Site;
         }

@@ -55,7 +55,7 @@ namespace Jallavik.Cms.BusinessObjects.Tests
                     }
                     File.WriteAllText(configFile, webConfig);
                     var setup = new AppDomainSetup { ApplicationBase = AppDomain.CurrentDomain.BaseDirectory, ConfigurationFile = configFile };
-                    // The domain stays until the process ends, like the site's in TestsARegistrations.
+                    // The domain stays until the process ends, like the site's in RegistrationsTests.
                     AppDomain site = AppDomain.CreateDomain("search site", null, setup);
                     var probe = (SearchSiteProbe)site.CreateInstanceAndUnwrap(typeof(SearchSiteProbe).Assembly.FullName, typeof(SearchSiteProbe).FullName);
 

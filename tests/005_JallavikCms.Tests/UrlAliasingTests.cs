@@ -46,11 +46,11 @@ namespace Jallavik.Cms.BusinessObjects.Tests
         public EkRequestInformation GetRequestInformation() { return Request(); }
     }
 
-    [CollectionDefinition("TestsC settings", DisableParallelization = true)]
-    public class TestsCSettingsCollection { }
+    [CollectionDefinition("Settings", DisableParallelization = true)]
+    public class SettingsCollection { }
 
-    [Collection("TestsC settings")]
-    public class TestsCUrlAliasing
+    [Collection("Settings")]
+    public class UrlAliasingTests
     {
         private static UrlAliasRegExBL RegExAliases(bool enabled)
         {

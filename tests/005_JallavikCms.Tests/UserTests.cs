@@ -6,7 +6,7 @@ using Xunit;
 
 namespace Jallavik.Cms.BusinessObjects.Tests
 {
-    public class TestsAUser
+    public class UserTests
     {
         /// <summary>
         /// The site's ObjectFactory (029's Web.config) hands out 005's user, and whether someone is
@@ -16,7 +16,7 @@ namespace Jallavik.Cms.BusinessObjects.Tests
         [Fact]
         public void TheSiteUserAnswersWhoIsLoggedInFromTheRequest()
         {
-            var probe = TestsARegistrations.InSite<SiteUserProbe>();
+            var probe = RegistrationsTests.InSite<SiteUserProbe>();
             Assert.Equal("Jallavik.Cms.BusinessObjects.User.UserManager False", probe.Default());
             Assert.Equal("False False False False", probe.Answers(0, 0));
             Assert.Equal("True True False", probe.Answers(42, 0));
