@@ -49,20 +49,20 @@ namespace Jallavik.Cms.BusinessObjects.Content
             }
             // First pass counts the filled fields so the array can be sized exactly before the
             // second pass fills it.
-            int num = 0;
+            int filledCount = 0;
             for (int i = 0; i < fields.Count; i++)
             {
                 if (fields[i].Value != null)
                 {
-                    num++;
+                    filledCount++;
                 }
             }
-            if (num == 0)
+            if (filledCount == 0)
             {
                 Log.WriteMessage("CreateDataItems field values null.", LogLevel.Trace);
                 return null;
             }
-            FormFieldDataItem[] itemArray = new FormFieldDataItem[num];
+            FormFieldDataItem[] itemArray = new FormFieldDataItem[filledCount];
             int index = 0;
             for (int j = 0; j < fields.Count; j++)
             {
@@ -91,7 +91,7 @@ namespace Jallavik.Cms.BusinessObjects.Content
                 return null;
             }
             int length = 0;
-            bool flag = false;
+            bool changed = false;
             for (int i = 0; i < fields.Count; i++)
             {
                 FormFieldItem item = fields[i];
@@ -100,78 +100,78 @@ namespace Jallavik.Cms.BusinessObjects.Content
                 if (item.OriginalDatalist != null)
                 {
                     length++;
-                    List<FormFieldItemDatalistItem> list2;
+                    List<FormFieldItemDatalistItem> storedItems;
                     try
                     {
                         // Rebuilds the items from the stored list so they can be compared one by
                         // one with the edited items.
-                        list2 = new List<FormFieldItemDatalistItem>(Array.ConvertAll<FormFieldDatalistItem, FormFieldItemDatalistItem>(item.OriginalDatalist.DatalistItems, new Converter<FormFieldDatalistItem, FormFieldItemDatalistItem>(FormFieldItemDatalistItem.Create)));
+                        storedItems = new List<FormFieldItemDatalistItem>(Array.ConvertAll<FormFieldDatalistItem, FormFieldItemDatalistItem>(item.OriginalDatalist.DatalistItems, new Converter<FormFieldDatalistItem, FormFieldItemDatalistItem>(FormFieldItemDatalistItem.Create)));
                     }
                     catch
                     {
-                        list2 = new List<FormFieldItemDatalistItem>();
+                        storedItems = new List<FormFieldItemDatalistItem>();
                     }
                     // A different count is a change; with equal counts the items are compared
                     // pairwise in order, so reordering also counts as a change.
-                    if (list2.Count == item.DatalistItems.Count)
+                    if (storedItems.Count == item.DatalistItems.Count)
                     {
-                        for (int j = 0; j < list2.Count; j++)
+                        for (int j = 0; j < storedItems.Count; j++)
                         {
-                            if (!list2[j].Equals(item.DatalistItems[j]))
+                            if (!storedItems[j].Equals(item.DatalistItems[j]))
                             {
-                                flag = true;
+                                changed = true;
                                 break;
                             }
                         }
                     }
                     else
                     {
-                        flag = true;
+                        changed = true;
                     }
                 }
             }
-            if (!flag)
+            if (!changed)
             {
                 return null;
             }
-            FormFieldList list3 = new FormFieldList();
+            FormFieldList fieldList = new FormFieldList();
             // Every field is written back, but only fields with a datalist get an entry in
             // Datalists, so index runs separately from k.
-            list3.Fields = new FormFieldDefinition[fields.Count];
-            list3.Datalists = new FormFieldDatalist[length];
+            fieldList.Fields = new FormFieldDefinition[fields.Count];
+            fieldList.Datalists = new FormFieldDatalist[length];
             int index = 0;
             for (int k = 0; k < fields.Count; k++)
             {
-                FormFieldItem item2 = fields[k];
-                list3.Fields[k] = (FormFieldDefinition)new FormFieldItemConverter().ConvertTo(item2, typeof(FormFieldDefinition));
-                if (item2.OriginalDatalist != null)
+                FormFieldItem field = fields[k];
+                fieldList.Fields[k] = (FormFieldDefinition)new FormFieldItemConverter().ConvertTo(field, typeof(FormFieldDefinition));
+                if (field.OriginalDatalist != null)
                 {
                     // The field index is appended so that two fields sharing one source list get
                     // distinct copies, e.g. list "Colors" on field 3 becomes "Colors3".
-                    string str = string.Format("{0}{1}", item2.OriginalDatalist.Name, k);
-                    list3.Datalists[index] = new FormFieldDatalist();
-                    FormFieldDatalist list4 = list3.Datalists[index];
+                    string datalistName = string.Format("{0}{1}", field.OriginalDatalist.Name, k);
+                    fieldList.Datalists[index] = new FormFieldDatalist();
+                    FormFieldDatalist datalist = fieldList.Datalists[index];
                     // Overrides the name the converter copied from the original list so the field
                     // points at its own copy.
-                    list3.Fields[k].DatalistName = str;
-                    list4.Name = str;
-                    list4.Language = item2.Language;
+                    fieldList.Fields[k].DatalistName = datalistName;
+                    datalist.Name = datalistName;
+                    datalist.Language = field.Language;
                     try
                     {
-                        list4.DatalistItems = Array.ConvertAll<FormFieldItemDatalistItem, FormFieldDatalistItem>(item2.DatalistItems.ToArray(), new Converter<FormFieldItemDatalistItem, FormFieldDatalistItem>(FormFieldItemDatalistItem.ConvertTo));
+                        datalist.DatalistItems = Array.ConvertAll<FormFieldItemDatalistItem, FormFieldDatalistItem>(field.DatalistItems.ToArray(), new Converter<FormFieldItemDatalistItem, FormFieldDatalistItem>(FormFieldItemDatalistItem.ConvertTo));
                     }
                     catch (Exception exception)
                     {
                         Log.WriteMessage(string.Format("CreateFormFieldListFailed: {0}.", exception.Message), LogLevel.Trace);
                         // On a failed conversion the list is saved empty rather than aborting the
                         // whole field list.
-                        list4.DatalistItems = new FormFieldDatalistItem[0];
+                        datalist.DatalistItems = new FormFieldDatalistItem[0];
                     }
                     index++;
                 }
             }
             Log.WriteMessage("Finish CreateFormFieldList.", LogLevel.Trace);
-            return list3;
+            return fieldList;
         }
     }
 }

@@ -94,8 +94,8 @@ namespace Jallavik.Cms.BusinessObjects.Content
             }
             if (obj is FormFieldDatalistItem)
             {
-                FormFieldDatalistItem item2 = obj as FormFieldDatalistItem;
-                return ((this.m_DisplayValue == item2.DisplayValue) && (this.m_DataValue == item2.DataValue));
+                FormFieldDatalistItem datalistItem = obj as FormFieldDatalistItem;
+                return ((this.m_DisplayValue == datalistItem.DisplayValue) && (this.m_DataValue == datalistItem.DataValue));
             }
             // Any other type falls back to reference equality, which cannot be true for an item of
             // a different type.
