@@ -39,7 +39,7 @@ namespace Jallavik.Cms.Analytics
         {
             EkUser eku = new EkUser(RequestInfo); 
             // Admins pass without holding the analytics-viewer role.
-            return ((EkUser)eku).IsARoleMember((long)EkEnumeration.CmsRoleIds.IsAnalyticsViewer, RequestInfo.UserId, false) || ((EkUser)eku).IsAllowed(RequestInfo.UserId, 0, "users", "IsAdmin", RequestInfo.UserId);
+            return eku.IsARoleMember((long)EkEnumeration.CmsRoleIds.IsAnalyticsViewer, RequestInfo.UserId, false) || eku.IsAllowed(RequestInfo.UserId, 0, "users", "IsAdmin", RequestInfo.UserId);
         }
 
         protected static bool IsLicenseValid(EkRequestInformation requestInfo)

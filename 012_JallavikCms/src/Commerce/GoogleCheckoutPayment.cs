@@ -51,8 +51,7 @@ namespace Jallavik.Cms.Commerce
             if (msg != null)
                 payerId = msg;
 
-            GoogleCheckoutPayment googleCheckoutPayment = new GoogleCheckoutPayment(token, payerId);
-            return googleCheckoutPayment;
+            return new GoogleCheckoutPayment(token, payerId);
         }
     }
 }
