@@ -59,6 +59,17 @@ namespace Jallavik.Cms.BusinessObjects.Tests
 
     public class GroupsTemplatesStylesProbe : SiteFactoryProbe
     {
+        /// <summary>
+        /// The caches read their business objects from a child container that is read from the
+        /// configuration once per domain: it is read here, before a test touches System.Web's
+        /// HttpRuntime (after that Mono's ConfigurationManager returns none of the sections), so
+        /// the tests pass in any order.
+        /// </summary>
+        public GroupsTemplatesStylesProbe()
+        {
+            HandedOut(ObjectFactory.GetUserGroup(TestRequestInfo.Request()));
+        }
+
         /// <summary>The groups of the user, asked through the site's user group object.</summary>
         public string UserGroups(long userId, out string filter)
         {
