@@ -512,7 +512,7 @@ namespace Jallavik.Cms.Activity.DataIO
                     command.CommandType = CommandType.StoredProcedure;
                     // The serialized activity parameter is declared with a size of at least 4000
                     // characters, growing to the length of the serialized activity.
-                    command.Parameters.Add(SqlDbParameter.SqlInParameter("message", serializedActivity, DbType.String, Math.Max(4000, serializedActivity.Length)));
+                    command.Parameters.Add(SqlDbParameter.SqlInParameter("message", serializedActivity, DbType.String, Math.Max(SqlDbParameter.s_Size_String_4000, serializedActivity.Length)));
                     connection.Open();
                     command.ExecuteNonQuery();
                 }
