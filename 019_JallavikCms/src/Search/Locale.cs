@@ -33,8 +33,8 @@ namespace Jallavik.Cms.Search
             get
             {
                 // Each call builds the default from the current request's content language.
-                var rig = ObjectFactory.GetRequestInfoProvider().GetRequestInformation();
-                var contentLanguage = rig.ContentLanguage;
+                var requestInfo = ObjectFactory.GetRequestInfoProvider().GetRequestInformation();
+                var contentLanguage = requestInfo.ContentLanguage;
 
                 // A content language of zero or less is treated as unset and falls back to the
                 // default content language.
@@ -42,7 +42,7 @@ namespace Jallavik.Cms.Search
                 {
                     return Locale.Create( contentLanguage );
                 }
-                return Locale.Create(rig.DefaultContentLanguage); // e.g. en-us
+                return Locale.Create(requestInfo.DefaultContentLanguage); // e.g. en-us
             }
         }
 
