@@ -95,8 +95,8 @@ namespace Jallavik.Cms
                     System.Text.UTF8Encoding encoding = new System.Text.UTF8Encoding();
 
                     // The serializer is created for the runtime type of this instance.
-                    System.Xml.Serialization.XmlSerializer xs2 = new System.Xml.Serialization.XmlSerializer(this.GetType());
-                    xs2.Serialize(stream, this);
+                    System.Xml.Serialization.XmlSerializer serializer = new System.Xml.Serialization.XmlSerializer(this.GetType());
+                    serializer.Serialize(stream, this);
                     bytes = stream.ToArray();
 
                     // The bytes go through Base64 and straight back, so the result is the same as
