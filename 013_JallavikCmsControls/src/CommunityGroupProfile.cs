@@ -188,15 +188,15 @@ namespace Jallavik.Cms.Controls
         {
             get
             {
-                return af;
+                return _displayXsltValue;
             }
             set
             {
-                if (af != value)
+                if (_displayXsltValue != value)
                 {
                     this.SetDirty();
                     DisplayXsltDirty = true;
-                    af = value;
+                    _displayXsltValue = value;
                     DesignTimeFill();
                 }
             }

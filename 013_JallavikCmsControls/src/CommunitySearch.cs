@@ -298,16 +298,16 @@ namespace Jallavik.Cms.Controls
         {
             set
             {
-                if (ah != value)
+                if (_cacheIntervalValue != value)
                 {
-                    ah = value;
+                    _cacheIntervalValue = value;
                     SetDirty();
                     DesignTimeFill();
                 }
             }
             get
             {
-                return (ah);
+                return (_cacheIntervalValue);
             }
         }
         /// <summary>

@@ -69,15 +69,15 @@ namespace Jallavik.Cms.Controls
         {
             get
             {
-                return (af);
+                return (_displayXsltValue);
             }
             set
             {
-                if (af != value)
+                if (_displayXsltValue != value)
                 {
                     SetDirty();
                     DisplayXsltDirty = true;
-                    af = value;
+                    _displayXsltValue = value;
                     DesignTimeFill();
                 }
             }

@@ -395,13 +395,13 @@ namespace Jallavik.Cms.Controls
         {
             get
             {
-                return ah;
+                return _cacheIntervalValue;
             }
             set
             {
-                if (ah != value)
+                if (_cacheIntervalValue != value)
                 {
-                    ah = value;
+                    _cacheIntervalValue = value;
                 }
             }
         }

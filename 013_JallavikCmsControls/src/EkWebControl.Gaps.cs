@@ -7,7 +7,7 @@ namespace Jallavik.Cms.Controls
     public abstract partial class EkWebControl
     {
         protected double _CacheInterval;
-        protected double ah;
+        protected double _cacheIntervalValue;
         private ControlCache _cache;
 
         /// <summary>The controls' cache (Cache) as the control reaches it (Cache.X, this.Cache.X).</summary>

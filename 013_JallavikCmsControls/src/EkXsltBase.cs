@@ -20,7 +20,7 @@ namespace Jallavik.Cms.Controls
         protected XmlDocument _Doc = new XmlDocument();
         protected XmlDocument _XsltDoc = new XmlDocument();
         protected StringBuilder _DisplayText = new StringBuilder();
-        protected string af = string.Empty;
+        protected string _displayXsltValue = string.Empty;
         protected string _displayXslt = string.Empty;
         protected bool DisplayXsltDirty = true;
         protected bool HasCalledCreateXml;
@@ -104,12 +104,12 @@ namespace Jallavik.Cms.Controls
         [Description("The Xslt to use to render the control (optional)")]
         public virtual string DisplayXslt
         {
-            get { return af; }
+            get { return _displayXsltValue; }
             set
             {
-                if (af != value)
+                if (_displayXsltValue != value)
                 {
-                    af = value;
+                    _displayXsltValue = value;
                     DisplayXsltDirty = true;
                     SetDirty();
                     DesignTimeFill();

@@ -22,7 +22,7 @@ namespace Jallavik.Cms.Controls
     ]
     public class FacebookLogin : EkWebControl, INamingContainer, ICallbackEventHandler
     {
-        private CmsConnection ae;
+        private CmsConnection _cmsConnection;
         #region Constants
         private const string FacebookReceiverPage = "xd_receiver.htm";
         private const string FacebookReceiverPageSsl = "xd_receiver_ssl.htm";
@@ -285,7 +285,7 @@ namespace Jallavik.Cms.Controls
 
             _loginTemplate = null;
             _fbLoginData = null;
-            ae = new CmsConnection();
+            _cmsConnection = new CmsConnection();
             _autologin = false;
 
             SuppressWrapperTags = true;
@@ -397,7 +397,7 @@ namespace Jallavik.Cms.Controls
                 Jallavik.Cms.API.Css.RegisterCss(this, Jallavik.Cms.API.Css.ManagedStyleSheet.JallavikMastercontentCss);
                 if (IncludeCss)
                 {
-                    Jallavik.Cms.Framework.UI.Css.Register(this, ae.GetApplicationPath() + "csslib/jallavik.FacebookLogin.css", Jallavik.Cms.Framework.UI.BrowserTarget.All, true, "");
+                    Jallavik.Cms.Framework.UI.Css.Register(this, _cmsConnection.GetApplicationPath() + "csslib/jallavik.FacebookLogin.css", Jallavik.Cms.Framework.UI.BrowserTarget.All, true, "");
                 }
             }
         }
@@ -455,7 +455,7 @@ namespace Jallavik.Cms.Controls
                 }
                 else
                 {
-                    enteredTemplate = new DefaultFacebookLogoutTemplate(this, ae);
+                    enteredTemplate = new DefaultFacebookLogoutTemplate(this, _cmsConnection);
                 }
             }
             else
@@ -466,7 +466,7 @@ namespace Jallavik.Cms.Controls
                 }
                 else
                 {
-                    enteredTemplate = new DefaultFacebookLoginTemplate(this, ae);
+                    enteredTemplate = new DefaultFacebookLoginTemplate(this, _cmsConnection);
                 }
             }
             return enteredTemplate;

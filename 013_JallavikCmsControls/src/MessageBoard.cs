@@ -151,7 +151,7 @@ namespace Jallavik.Cms.Controls
         /// </summary>
         public MessageBoard()
         {
-            af = "Builtin";
+            _displayXsltValue = "Builtin";
             m_Css = "Use Default";
         }
 
@@ -283,13 +283,13 @@ namespace Jallavik.Cms.Controls
         {
             get
             {
-                return ah;
+                return _cacheIntervalValue;
             }
             set
             {
-                if (ah != value)
+                if (_cacheIntervalValue != value)
                 {
-                    ah = value;
+                    _cacheIntervalValue = value;
                     SetDirty();
                     DesignTimeFill();
                 }
@@ -334,14 +334,14 @@ namespace Jallavik.Cms.Controls
         {
             get
             {
-                return af;
+                return _displayXsltValue;
             }
             set
             {
-                if (af != value)
+                if (_displayXsltValue != value)
                 {
                     SetDirty();
-                    af = value;
+                    _displayXsltValue = value;
                     DesignTimeFill();
                 }
             }

@@ -59,7 +59,7 @@ namespace Jallavik.Cms.Controls
         public Product()
         {
             ControlName = "Product";
-            af = this.CommerceXslPath() + "product.xsl";
+            _displayXsltValue = this.CommerceXslPath() + "product.xsl";
             _stylesheet = EkWebControl.GetFilenameFromPath(EkWebControl.GetEnumDescription(Css.ManagedStyleSheet.JallavikProductCss));
             if (DesignTime == false)
             {
@@ -212,16 +212,16 @@ namespace Jallavik.Cms.Controls
         {
             get
             {
-                return af;
+                return _displayXsltValue;
             }
             set
             {
-                if (af != value)
+                if (_displayXsltValue != value)
                 {
-                    af = value;
-                    if ("product.xsl" == af.ToLower().Trim())
+                    _displayXsltValue = value;
+                    if ("product.xsl" == _displayXsltValue.ToLower().Trim())
                     {
-                        af = this.CommerceXslPath() + af;
+                        _displayXsltValue = this.CommerceXslPath() + _displayXsltValue;
                     }
                     SetDirty();
                     DesignTimeFill();

@@ -174,13 +174,13 @@ namespace Jallavik.Cms.Controls
         ]
         public override string DisplayXslt
         {
-            get { return af; }
+            get { return _displayXsltValue; }
             set
             {
-                if (af != value)
+                if (_displayXsltValue != value)
                 {
                     SetDirty();
-                    af = value;
+                    _displayXsltValue = value;
                     DesignTimeFill();
                 }
             }
@@ -1004,7 +1004,7 @@ namespace Jallavik.Cms.Controls
         public WebSearch()
         {
             WrapTag = "Div";
-            af = "None - Databind Only";
+            _displayXsltValue = "None - Databind Only";
             m_ShowSuggestedResults = true;
             m_BasicSearchType = BasicSearchTypes.Site;
             
