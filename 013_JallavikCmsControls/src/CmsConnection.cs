@@ -141,7 +141,7 @@ namespace Jallavik.Cms.Controls
         {
             string icons = GetApplicationPath() + "images/ui/icons/";
             long type = Convert.ToInt64(content.ContentType);
-            if (type == 2)
+            if (type == (long)EkEnumeration.CMSContentType.Forms)
             {
                 return icons + "contentForm.png";
             }

@@ -425,7 +425,7 @@ namespace Jallavik.Cms.Workarea.Dms
                                     }
                                     // Rotation entries appear only for ContentType 106 in a photo
                                     // gallery. In this branch they also require the write flag.
-                                    if (((UserPermissions & ContentAPI.userPermissions.Edit) == ContentAPI.userPermissions.Edit) && Convert.ToInt32(ContentType) == 106 && IsPhotoGallery)
+                                    if (((UserPermissions & ContentAPI.userPermissions.Edit) == ContentAPI.userPermissions.Edit) && Convert.ToInt32(ContentType) == EkConstants.ImageContent && IsPhotoGallery)
                                     {
                                         myDmsMenuItems.Add(GetMenuItemRotateCW());
                                         myDmsMenuItems.Add(GetMenuItemRotateCCW());
@@ -525,7 +525,7 @@ namespace Jallavik.Cms.Workarea.Dms
                                     }
                                 }
                                 // Admins get the rotation entries without a write check.
-                                if (Convert.ToInt32(ContentType) == 106 && IsPhotoGallery)
+                                if (Convert.ToInt32(ContentType) == EkConstants.ImageContent && IsPhotoGallery)
                                 {
                                     myDmsMenuItems.Add(GetMenuItemRotateCW());
                                     myDmsMenuItems.Add(GetMenuItemRotateCCW());
