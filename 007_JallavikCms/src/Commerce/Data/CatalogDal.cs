@@ -3851,7 +3851,7 @@ namespace Jallavik.Cms.Commerce.Data
             OptionGroupItemData optionData = new OptionGroupItemData();
 
             optionData.Id = EkFunctions.ReadDbLong(reader["item_id"], 0);
-            optionData.GroupId = (long)EkFunctions.ReadDbLong(reader["group_id"], 0);
+            optionData.GroupId = EkFunctions.ReadDbLong(reader["group_id"], 0);
             optionData.Name = EkFunctions.ReadDbString(reader["item_name"]);
             optionData.ExtraText = EkFunctions.ReadDbString(reader["extra_text"]);
             if (!String.IsNullOrEmpty(EkFunctions.ReadDbString(reader["price_mod_type"])))

@@ -441,8 +441,7 @@ namespace Jallavik.Cms.Commerce.Data
                     {
                         connection.Open();
                     }
-                    object result = run(command);
-                    return result;
+                    return run(command);
                 }
             }
             catch (Exception ex)

@@ -299,11 +299,11 @@ namespace Jallavik.Cms.Commerce.Data
                         // figures.
                         if (filteringByNewCustomer)
                         {
-                            report.WithCoupons = (long)EkFunctions.ReadDbLong(command.ExecuteScalar(), 0);
+                            report.WithCoupons = EkFunctions.ReadDbLong(command.ExecuteScalar(), 0);
                         }
                         else
                         {
-                            report.WithoutCoupons = (long)EkFunctions.ReadDbLong(command.ExecuteScalar(), 0);
+                            report.WithoutCoupons = EkFunctions.ReadDbLong(command.ExecuteScalar(), 0);
                         }
                         if (tempCouponFilterAdded)
                         {
@@ -341,11 +341,11 @@ namespace Jallavik.Cms.Commerce.Data
                         Connection.Open();
                         if (filteringByReturningCustomer)
                         {
-                            report.ByReturningCustomers = (long)EkFunctions.ReadDbLong(command.ExecuteScalar(), 0);
+                            report.ByReturningCustomers = EkFunctions.ReadDbLong(command.ExecuteScalar(), 0);
                         }
                         else
                         {
-                            report.ByNewCustomers = (long)EkFunctions.ReadDbLong(command.ExecuteScalar(), 0);
+                            report.ByNewCustomers = EkFunctions.ReadDbLong(command.ExecuteScalar(), 0);
                         }
                         if (tempCouponFilterAdded)
                         {
@@ -477,7 +477,7 @@ namespace Jallavik.Cms.Commerce.Data
                     // GetHashCode on an enum returns its underlying integer, which is the value
                     // stored in customer_type.
                     Command.Parameters.Add(base.InParameter("customerType", orderData.CustomerType.GetHashCode(), DbType.Int32, 4));
-                    result = (long)EkFunctions.ReadDbLong(Command.ExecuteScalar(), 0);
+                    result = EkFunctions.ReadDbLong(Command.ExecuteScalar(), 0);
                 }
                 // The procedure is expected to return the id it inserted; any other value is
                 // treated as a failed insert.
@@ -580,7 +580,7 @@ namespace Jallavik.Cms.Commerce.Data
                     {
                         Command.Parameters.Add(base.InParameter("variantid", lineData.VariantId, DbType.Int64, 8));
                     }
-                    result = (long)EkFunctions.ReadDbLong(Command.ExecuteScalar(), 0);
+                    result = EkFunctions.ReadDbLong(Command.ExecuteScalar(), 0);
                     // The procedure must echo the line item id; a mismatch or null (read as 0)
                     // fails the call.
                     if (result != lineData.LineItemId)
@@ -818,7 +818,7 @@ namespace Jallavik.Cms.Commerce.Data
                         {
                             dbConnection.Open();
                         }
-                        logCode = (long)EkFunctions.ReadDbLong(Command.ExecuteScalar(), -1);
+                        logCode = EkFunctions.ReadDbLong(Command.ExecuteScalar(), -1);
                         if (logCode == -1L)
                         {
                             throw new Exception(new EkMessageHelper(this.m_objRI).GetMessage("err order not found"));
@@ -1060,7 +1060,7 @@ namespace Jallavik.Cms.Commerce.Data
                             dbConnection.Open();
                         }
                         Command.ExecuteNonQuery();
-                        payment.Id = (long)EkFunctions.ReadDbLong(Command.Parameters["paymentId"].Value, 0);
+                        payment.Id = EkFunctions.ReadDbLong(Command.Parameters["paymentId"].Value, 0);
                     }
                 }
             }
@@ -1371,7 +1371,7 @@ namespace Jallavik.Cms.Commerce.Data
         private OrderData GetOrderFromReader(DbDataReader reader, bool fullCustomer)
         {
             OrderData order = new OrderData();
-            order.Id = (long)EkFunctions.ReadDbLong(reader["order_id"], 0);
+            order.Id = EkFunctions.ReadDbLong(reader["order_id"], 0);
             order.Customer = new CustomerData();
             if (fullCustomer)
             {
@@ -1379,9 +1379,9 @@ namespace Jallavik.Cms.Commerce.Data
             }
             else
             {
-                order.Customer.Id = (long)EkFunctions.ReadDbLong(reader["customer_id"], 0);
+                order.Customer.Id = EkFunctions.ReadDbLong(reader["customer_id"], 0);
             }
-            order.BillingAddressId = (long)EkFunctions.ReadDbLong(reader["billing_id"], 0);
+            order.BillingAddressId = EkFunctions.ReadDbLong(reader["billing_id"], 0);
             order.DateCreated = (DateTime)EkFunctions.ReadDbDate(reader["created_date"]);
             order.DateRequired = (DateTime)EkFunctions.ReadDbDate(reader["required_date"]);
             order.DateCompleted = (DateTime)EkFunctions.ReadDbDate(reader["completed_date"]);
@@ -1423,20 +1423,20 @@ namespace Jallavik.Cms.Commerce.Data
         {
             return new OrderPartData
             {
-                PartId = (long)EkFunctions.ReadDbLong(reader["part_id"], 0),
-                OrderId = (long)EkFunctions.ReadDbLong(reader["order_id"], 0),
-                SupplierId = (long)EkFunctions.ReadDbLong(reader["supplier_id"], 0),
+                PartId = EkFunctions.ReadDbLong(reader["part_id"], 0),
+                OrderId = EkFunctions.ReadDbLong(reader["order_id"], 0),
+                SupplierId = EkFunctions.ReadDbLong(reader["supplier_id"], 0),
                 ShippingMethod = EkFunctions.ReadDbString(reader["shipping_method"]),
                 Subtotal = (reader["subtotal"] != DBNull.Value ? Convert.ToDecimal(reader["subtotal"]) : 0.00M),
                 ShippingTotal = (reader["shipping_charge"] != DBNull.Value ? Convert.ToDecimal(reader["shipping_charge"]) : 0.00M),
-                HandlingTotal = (decimal)EkFunctions.ReadDbDecimal(reader["handling_charge"], 0.00M),
-                TaxTotal = (decimal)EkFunctions.ReadDbDecimal(reader["tax_charge"], 0.00M),
+                HandlingTotal = EkFunctions.ReadDbDecimal(reader["handling_charge"], 0.00M),
+                TaxTotal = EkFunctions.ReadDbDecimal(reader["tax_charge"], 0.00M),
                 PartTotal = (reader["part_total"] != DBNull.Value ? Convert.ToDecimal(reader["part_total"]) : 0.00M),
-                Status = (int)EkFunctions.ReadDbWholeNumber(reader["part_status"]),
-                ShippingAddressId = (long)EkFunctions.ReadDbLong(reader["shipping_address_id"]),
+                Status = EkFunctions.ReadDbWholeNumber(reader["part_status"]),
+                ShippingAddressId = EkFunctions.ReadDbLong(reader["shipping_address_id"]),
                 DateShipped = Convert.ToDateTime(EkFunctions.ReadDbDate(reader["date_shipped"])),
-                TrackingNumber = (string)EkFunctions.ReadDbString(reader["tracking_number"]),
-                ShippingTaxTotal = (decimal)EkFunctions.ReadDbDecimal(reader["shippingtax_charge"], 0.00M)
+                TrackingNumber = EkFunctions.ReadDbString(reader["tracking_number"]),
+                ShippingTaxTotal = EkFunctions.ReadDbDecimal(reader["shippingtax_charge"], 0.00M)
             };
         }
 
@@ -1448,10 +1448,10 @@ namespace Jallavik.Cms.Commerce.Data
         {
             return new OrderLineData
             {
-                LineItemId = (long)EkFunctions.ReadDbLong(reader["lineitem_id"], 0),
-                OrderPartId = (long)EkFunctions.ReadDbLong(reader["part_id"], 0),
-                ProductId = (long)EkFunctions.ReadDbLong(reader["product_id"], 0),
-                ProductLanguage = (long)EkFunctions.ReadDbLong(reader["product_language"], 0),
+                LineItemId = EkFunctions.ReadDbLong(reader["lineitem_id"], 0),
+                OrderPartId = EkFunctions.ReadDbLong(reader["part_id"], 0),
+                ProductId = EkFunctions.ReadDbLong(reader["product_id"], 0),
+                ProductLanguage = EkFunctions.ReadDbLong(reader["product_language"], 0),
                 ProductTitle = EkFunctions.ReadDbString(reader["product_title"]),
                 Quantity = EkFunctions.ReadDbWholeNumber(reader["quantity"], 0),
                 PriceEach = EkFunctions.ReadDbDecimal(reader["price_each"], 0.00M),
@@ -1469,10 +1469,10 @@ namespace Jallavik.Cms.Commerce.Data
             return new OrderKitOptionData
             {
                 GroupName = EkFunctions.ReadDbString(reader["group_name"]),
-                GroupOptionName = (string)EkFunctions.ReadDbString(reader["item_name"]),
-                KitGroupId = (long)EkFunctions.ReadDbLong(reader["kit_group"], 0),
-                KitItemId = (long)EkFunctions.ReadDbLong(reader["kit_option"], 0),
-                PriceModification = (decimal)EkFunctions.ReadDbDecimal(reader["price_mod_val"], 0.00M)
+                GroupOptionName = EkFunctions.ReadDbString(reader["item_name"]),
+                KitGroupId = EkFunctions.ReadDbLong(reader["kit_group"], 0),
+                KitItemId = EkFunctions.ReadDbLong(reader["kit_option"], 0),
+                PriceModification = EkFunctions.ReadDbDecimal(reader["price_mod_val"], 0.00M)
             };
         }
 
@@ -1485,9 +1485,9 @@ namespace Jallavik.Cms.Commerce.Data
             orderPayment.Currency = new CurrencyData();
             orderPayment.Currency.Id = EkFunctions.ReadDbWholeNumber(reader["currency_id"], 0);
             orderPayment.Gateway = EkFunctions.ReadDbString(reader["payment_gateway"]);
-            orderPayment.Id = (long)EkFunctions.ReadDbLong(reader["paymentId"], 0);
+            orderPayment.Id = EkFunctions.ReadDbLong(reader["paymentId"], 0);
             orderPayment.Last4Digits = EkFunctions.ReadDbString(reader["last_4_digits"]);
-            orderPayment.OrderId = (long)EkFunctions.ReadDbLong(reader["orderId"], 0);
+            orderPayment.OrderId = EkFunctions.ReadDbLong(reader["orderId"], 0);
             orderPayment.PaymentDate = EkFunctions.ReadDbDate(reader["payment_date"]);
             orderPayment.PaymentTotal = EkFunctions.ReadDbDecimal(reader["payment_total"], 0.00M);
             orderPayment.PaymentType = EkFunctions.ReadDbString(reader["payment_type"]);
@@ -1506,9 +1506,9 @@ namespace Jallavik.Cms.Commerce.Data
         {
             return new OrderTopProductData
             {
-                ProductId = (long)EkFunctions.ReadDbLong(reader["product_id"], 0),
+                ProductId = EkFunctions.ReadDbLong(reader["product_id"], 0),
                 Title = EkFunctions.ReadDbString(reader["product_title"]),
-                TotalSold = (int)EkFunctions.ReadDbWholeNumber(reader["totalsold"], 0),
+                TotalSold = EkFunctions.ReadDbWholeNumber(reader["totalsold"], 0),
                 TotalValue = EkFunctions.ReadDecimalValue(reader["totalvalue"], 0.00M)
             };
         }
