@@ -101,7 +101,7 @@ namespace Jallavik.Cms.Controls {
             _DisplayText.Append("</p>").Append(System.Environment.NewLine);
         }
        
-        private string FixMe(string stext, string allowedhtml) {
+        private string FilterPostedHtml(string stext, string allowedhtml) {
             stext = stext.Replace("~~**~~", "<");
             string EditorType = GetEditorType();
             if (EditorType == "aloha" || Context.Request.Form["content_html_Action"] != null || Context.Request.Form["ekjseditor"] != null) {

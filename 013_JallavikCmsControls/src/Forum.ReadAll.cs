@@ -487,7 +487,7 @@ namespace Jallavik.Cms.Controls
 								if (((_Board.RequireAuthentication && (Connection.api.UserId > 0) && security_data.IsReadOnlyLib) || !_Board.RequireAuthentication) && GetBoardID > 0 && !(!bacceptterms && (_Board.TermsAndConditions.Trim().Length > 0 || bacceptterms))
 									&& (Connection.api.IsAdmin() || (!ForumLocked && security_data.CanAddToImageLib) || emsg.CreatedByUserID == loggedInUserID))
 								{
-                                    emsg.Description = FixMe(Context.Request.Form[GetEditorFieldName()], _Board.AcceptedHTML);
+                                    emsg.Description = FilterPostedHtml(Context.Request.Form[GetEditorFieldName()], _Board.AcceptedHTML);
 
 									if (_Board.Forums[0].ModerateComments && (!security_data.IsAdmin) && (!security_data.CanAddToImageLib))
 									{
@@ -579,7 +579,7 @@ namespace Jallavik.Cms.Controls
 									emsg.URLpath = _urlpath;
 									// to add host url in MSG
 									emsg.HostURL = Context.Request.ServerVariables["HTTP_HOST"];
-									emsg.Description = FixMe(Context.Request.Form[GetEditorFieldName()], _Board.AcceptedHTML);
+									emsg.Description = FilterPostedHtml(Context.Request.Form[GetEditorFieldName()], _Board.AcceptedHTML);
 									emsg.TaskTitle = "TopicReply";
 									emsg.ImpersonateUser = true;
 									if (Context.Request.Form["ekanon"] != null) 
@@ -665,22 +665,22 @@ namespace Jallavik.Cms.Controls
 												{
 													if (_BoardType == EkEnumeration.CMSForumTypes.Groups)
 													{
-														_topicID = Connection.AddTopic(csubj, curapp, FixMe(Context.Request.Form[GetEditorFieldName()], _Board.AcceptedHTML), _forumID, (EkEnumeration.DiscussionObjPriority)Enum.ToObject(typeof(EkEnumeration.DiscussionObjPriority), Convert.ToInt32(Context.Request.Form["ektopicgrp"])), Context.Request.Form["ekcategoryselection"], GetBoardID, iLanguage, EkEnumeration.CMSForumTypes.Groups, attachedObjectId);
+														_topicID = Connection.AddTopic(csubj, curapp, FilterPostedHtml(Context.Request.Form[GetEditorFieldName()], _Board.AcceptedHTML), _forumID, (EkEnumeration.DiscussionObjPriority)Enum.ToObject(typeof(EkEnumeration.DiscussionObjPriority), Convert.ToInt32(Context.Request.Form["ektopicgrp"])), Context.Request.Form["ekcategoryselection"], GetBoardID, iLanguage, EkEnumeration.CMSForumTypes.Groups, attachedObjectId);
 													}
 													else
 													{
-														_topicID = Connection.AddTopic(csubj, curapp, FixMe(Context.Request.Form[GetEditorFieldName()], _Board.AcceptedHTML), _forumID, (EkEnumeration.DiscussionObjPriority)Enum.ToObject(typeof(EkEnumeration.DiscussionObjPriority), Convert.ToInt32(Context.Request.Form["ektopicgrp"])), Context.Request.Form["ekcategoryselection"], GetBoardID, iLanguage);
+														_topicID = Connection.AddTopic(csubj, curapp, FilterPostedHtml(Context.Request.Form[GetEditorFieldName()], _Board.AcceptedHTML), _forumID, (EkEnumeration.DiscussionObjPriority)Enum.ToObject(typeof(EkEnumeration.DiscussionObjPriority), Convert.ToInt32(Context.Request.Form["ektopicgrp"])), Context.Request.Form["ekcategoryselection"], GetBoardID, iLanguage);
 													}
 												}
 												else
 												{
 													if (_BoardType == EkEnumeration.CMSForumTypes.Groups)
 													{
-														_topicID = Connection.AddTopic(csubj, curapp, FixMe(Context.Request.Form[GetEditorFieldName()], _Board.AcceptedHTML), _forumID, 0, Context.Request.Form["ekcategoryselection"], GetBoardID, iLanguage, EkEnumeration.CMSForumTypes.Groups, attachedObjectId);
+														_topicID = Connection.AddTopic(csubj, curapp, FilterPostedHtml(Context.Request.Form[GetEditorFieldName()], _Board.AcceptedHTML), _forumID, 0, Context.Request.Form["ekcategoryselection"], GetBoardID, iLanguage, EkEnumeration.CMSForumTypes.Groups, attachedObjectId);
 													}
 													else
 													{
-														_topicID = Connection.AddTopic(csubj, curapp, FixMe(Context.Request.Form[GetEditorFieldName()], _Board.AcceptedHTML), _forumID, 0, Context.Request.Form["ekcategoryselection"], GetBoardID, iLanguage);
+														_topicID = Connection.AddTopic(csubj, curapp, FilterPostedHtml(Context.Request.Form[GetEditorFieldName()], _Board.AcceptedHTML), _forumID, 0, Context.Request.Form["ekcategoryselection"], GetBoardID, iLanguage);
 													}
 												}
 											}
@@ -688,11 +688,11 @@ namespace Jallavik.Cms.Controls
 											{
 												if (_BoardType == EkEnumeration.CMSForumTypes.Groups)
 												{
-													_topicID = Connection.AddTopic(csubj, curapp, FixMe(Context.Request.Form[GetEditorFieldName()], _Board.AcceptedHTML), _forumID, 0, Context.Request.Form["ekcategoryselection"], GetBoardID, iLanguage, EkEnumeration.CMSForumTypes.Groups, attachedObjectId);
+													_topicID = Connection.AddTopic(csubj, curapp, FilterPostedHtml(Context.Request.Form[GetEditorFieldName()], _Board.AcceptedHTML), _forumID, 0, Context.Request.Form["ekcategoryselection"], GetBoardID, iLanguage, EkEnumeration.CMSForumTypes.Groups, attachedObjectId);
 												}
 												else
 												{
-													_topicID = Connection.AddTopic(csubj, curapp, FixMe(Context.Request.Form[GetEditorFieldName()], _Board.AcceptedHTML), _forumID, 0, Context.Request.Form["ekcategoryselection"], GetBoardID, iLanguage);
+													_topicID = Connection.AddTopic(csubj, curapp, FilterPostedHtml(Context.Request.Form[GetEditorFieldName()], _Board.AcceptedHTML), _forumID, 0, Context.Request.Form["ekcategoryselection"], GetBoardID, iLanguage);
 												}
 											}
 										}
@@ -700,11 +700,11 @@ namespace Jallavik.Cms.Controls
 										{
 											if (_BoardType == EkEnumeration.CMSForumTypes.Groups)
 											{
-												_topicID = Connection.AddTopic(csubj, curapp, FixMe(Context.Request.Form[GetEditorFieldName()], _Board.AcceptedHTML), _forumID, 0, Context.Request.Form["ekcategoryselection"], GetBoardID, iLanguage, EkEnumeration.CMSForumTypes.Groups, attachedObjectId);
+												_topicID = Connection.AddTopic(csubj, curapp, FilterPostedHtml(Context.Request.Form[GetEditorFieldName()], _Board.AcceptedHTML), _forumID, 0, Context.Request.Form["ekcategoryselection"], GetBoardID, iLanguage, EkEnumeration.CMSForumTypes.Groups, attachedObjectId);
 											}
 											else
 											{
-												_topicID = Connection.AddTopic(csubj, curapp, FixMe(Context.Request.Form[GetEditorFieldName()], _Board.AcceptedHTML), _forumID, 0, Context.Request.Form["ekcategoryselection"], GetBoardID, iLanguage);
+												_topicID = Connection.AddTopic(csubj, curapp, FilterPostedHtml(Context.Request.Form[GetEditorFieldName()], _Board.AcceptedHTML), _forumID, 0, Context.Request.Form["ekcategoryselection"], GetBoardID, iLanguage);
 											}
 										}
 										emsg = Connection.GetMessageRef();
@@ -729,7 +729,7 @@ namespace Jallavik.Cms.Controls
 										emsg.URLpath = _urlpath;
 										// to add host url in MSG
 										emsg.HostURL = Context.Request.ServerVariables["HTTP_HOST"];
-										emsg.Description = FixMe(Context.Request.Form[GetEditorFieldName()], _Board.AcceptedHTML);
+										emsg.Description = FilterPostedHtml(Context.Request.Form[GetEditorFieldName()], _Board.AcceptedHTML);
 										emsg.TaskTitle = "TopicReply";
 										emsg.ImpersonateUser = true;
 										emsg.CommentDisplayName = "";

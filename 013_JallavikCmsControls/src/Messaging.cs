@@ -678,7 +678,7 @@ namespace Jallavik.Cms.Controls
                                         _calCustom.Add("subject");
                                         _calCustom["subject"].Value = Context.Request.Form["ekpmsgsubject" + ClientID];
                                         _calCustom.Add("message");
-                                        _calCustom["message"].Value = this.FixMe(this.FixMe(Context.Request.Form[GetEditorFieldName()]));
+                                        _calCustom["message"].Value = this.DecodePostedHtml(this.DecodePostedHtml(Context.Request.Form[GetEditorFieldName()]));
                                     }
                                     break;
                                 case "messages":
@@ -1105,7 +1105,7 @@ namespace Jallavik.Cms.Controls
             return ret_val;
         }
 
-        private string FixMe(string stext)
+        private string DecodePostedHtml(string stext)
         {
             // turn <my special symbol> into <
             stext = stext.Replace("~~**~~", "<");
