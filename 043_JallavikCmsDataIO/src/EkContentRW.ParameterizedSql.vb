@@ -1,9 +1,8 @@
 Imports System.Data.SqlClient
 
 ''' <summary>
-''' Helpers of the EkContentRW members that EkContent calls and the first commit lacks (the
-''' EkContentRW.Gaps.* partials): every value goes into the SQL as a parameter, given as
-''' name/value pairs.
+''' Helpers of the EkContentRW members that EkContent calls and the first commit lacks: every
+''' value goes into the SQL as a parameter, given as name/value pairs.
 ''' </summary>
 Partial Public Class EkContentRW
 
