@@ -262,7 +262,7 @@ namespace Jallavik.Cms.Settings.UrlAliasing.Validation
         /// <returns>Boolean Value.</returns>
         private bool IsValidExcludePathId(AliasRuleData config)
         {
-            bool flag = true;
+            bool isValid = true;
             var taxonomyManager = ObjectFactory.GetTaxonomyManager(this.ekRequestInformation);
             // Rules of any other type always pass.
             if (config.Type == EkEnumeration.AliasRuleType.Taxonomy)
@@ -299,11 +299,11 @@ namespace Jallavik.Cms.Settings.UrlAliasing.Validation
                 if (sourceId != null && excludePath != null
                     && !string.IsNullOrEmpty(sourceId.Path) && !string.IsNullOrEmpty(excludePath.Path) && !excludePath.Path.ToString().ToLower().Contains(sourceId.Path.ToString().ToLower()))
                 {
-                    flag = false;
+                    isValid = false;
                 }
             }
 
-            return flag;
+            return isValid;
         }
 
         /// <summary>
@@ -313,7 +313,7 @@ namespace Jallavik.Cms.Settings.UrlAliasing.Validation
         /// <returns>Boolean Value.</returns>
         private bool CheckForDuplicateTaxonomyRule(AliasRuleData config)
         {
-            bool flag = false;
+            bool isDuplicate = false;
             var aliasRuleManager = ObjectFactory.GetAliasRuleManager(this.ekRequestInformation);
             var criteria = new AliasRuleCriteria();
             var criteriaFilterGroup = new CriteriaFilterGroup<AliasRuleProperty>();
@@ -345,10 +345,10 @@ namespace Jallavik.Cms.Settings.UrlAliasing.Validation
             // A null result counts as no duplicate.
             if (rules != null && rules.Any())
             {
-                flag = true;
+                isDuplicate = true;
             }
 
-            return flag;
+            return isDuplicate;
         }
 
         /// <summary>
@@ -358,7 +358,7 @@ namespace Jallavik.Cms.Settings.UrlAliasing.Validation
         /// <returns>Boolean Value.</returns>
         private bool CheckForDuplicateTaxonomyRuleName(AliasRuleData config)
         {
-            bool flag = false;
+            bool isDuplicate = false;
             var aliasRuleManager = ObjectFactory.GetAliasRuleManager(this.ekRequestInformation);
             var criteria = new AliasRuleCriteria();
             var criteriaFilterGroup = new CriteriaFilterGroup<AliasRuleProperty>();
@@ -385,10 +385,10 @@ namespace Jallavik.Cms.Settings.UrlAliasing.Validation
             var rules = aliasRuleManager.GetList(criteria);
             if (rules != null && rules.Any())
             {
-                flag = true;
+                isDuplicate = true;
             }
 
-            return flag;
+            return isDuplicate;
         }
     }
 }
