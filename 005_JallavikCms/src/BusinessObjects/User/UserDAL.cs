@@ -365,15 +365,15 @@ namespace Jallavik.Cms.BusinessObjects.User
             userData.Address = EkFunctions.ReadDbString(reader["address"]);
             userData.Latitude = (double)EkFunctions.ReadDbDecimal(reader["latitude"], 0);
             userData.Longitude = (double)EkFunctions.ReadDbDecimal(reader["longitude"]);
-            userData.AuthenticationTypeId = (long)EkFunctions.ReadDbLong(reader["authentication_type_id"]);
-            userData.AuthenticationUserId = (string)EkFunctions.ReadDbString(reader["authentication_user_id"]);
+            userData.AuthenticationTypeId = EkFunctions.ReadDbLong(reader["authentication_type_id"]);
+            userData.AuthenticationUserId = EkFunctions.ReadDbString(reader["authentication_user_id"]);
             userData.IsDisableMessage = (bool)EkFunctions.ReadDbBool(reader["disable_messaging"]);
             userData.LastPasswordChangeDate = (DateTime)EkFunctions.ReadDbDate(reader["last_password_change"]);
             userData.DateModified = (DateTime)EkFunctions.ReadDbDate(reader["last_edit_date"]);
-            userData.AuthGuid = (string)EkFunctions.ReadDbString(reader["VerifyGuid"]);
+            userData.AuthGuid = EkFunctions.ReadDbString(reader["VerifyGuid"]);
             // The description column is reused to carry a session id; SessionId is set only when
             // the text parses as a Guid, otherwise it keeps its default.
-            string sessionId = (string)EkFunctions.ReadDbString(reader["description"]);
+            string sessionId = EkFunctions.ReadDbString(reader["description"]);
             Guid testGuid;
             if (!(String.IsNullOrEmpty(sessionId)) && Guid.TryParse(sessionId, out testGuid))
             {
@@ -384,7 +384,7 @@ namespace Jallavik.Cms.BusinessObjects.User
             if (this.RequestInformation.UserId == userData.Id)
             {
                 //only do this to self
-                userData.AuthenticationToken = (string)EkFunctions.ReadDbString(reader["authentication_token"]);
+                userData.AuthenticationToken = EkFunctions.ReadDbString(reader["authentication_token"]);
             }
             userData.AuthenticationTokenExpires = (DateTime)EkFunctions.ReadDbDate(reader["authentication_token_expire"]);
             
