@@ -1748,24 +1748,24 @@ namespace Jallavik.Cms.Controls
                     // We will want to skip over the exceptions that we KNOW are good.
                     // Don't encode them if they are in the string!
 
-                    string str6 = ""; // Used to hold &quot; and &apos;
-                    string str5 = ""; // Used to hold &amp; and &#39;
-                    string str4 = ""; // Used to hold &lt; and &gt;
+                    string sixChars = ""; // Used to hold &quot; and &apos;
+                    string fiveChars = ""; // Used to hold &amp; and &#39;
+                    string fourChars = ""; // Used to hold &lt; and &gt;
 
                     if (x + 6 <= input.Length)
                     {
-                        str6 = input.Substring(x, 6);
+                        sixChars = input.Substring(x, 6);
                     }
                     if (x + 5 <= input.Length)
                     {
-                        str5 = input.Substring(x, 5);
+                        fiveChars = input.Substring(x, 5);
                     }
                     if (x + 4 <= input.Length)
                     {
-                        str4 = input.Substring(x, 4);
+                        fourChars = input.Substring(x, 4);
                     }
 
-                    if (!(str5 == "&amp;" || str6 == "&quot;" || str6 == "&apos;" || str4 == "&lt;" || str4 == "&gt;" || str5 == "&#39;"))
+                    if (!(fiveChars == "&amp;" || sixChars == "&quot;" || sixChars == "&apos;" || fourChars == "&lt;" || fourChars == "&gt;" || fiveChars == "&#39;"))
                     {
                         // They aren't exceptions - turn them into amps.
                         input = input.Insert(x + 1, "amp;");
