@@ -348,8 +348,12 @@ Namespace API.Community
 
         Public Function GetList(ByVal criteria As Jallavik.Cms.Common.Criteria(Of CommunityGroupProperty)) As System.Collections.Generic.List(Of CommunityGroupData)
 
-            communityGroupAPI = CommunityGroupAPIInstance
-            Return communityGroupAPI.GetList(criteria)
+            Try
+                communityGroupAPI = CommunityGroupAPIInstance
+                Return communityGroupAPI.GetList(criteria)
+            Finally
+                restoreActualUserID(CmsApi.InstanceType.CommunityGroup)
+            End Try
         End Function
 
     End Class
