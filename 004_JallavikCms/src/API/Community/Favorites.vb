@@ -145,6 +145,8 @@ Namespace API.Community
                 favoritesAPI.UpdateFavoriteLink(favoriteId, userId, uriName, Uri, uriDescription)
             Catch ex As Exception
                 EkException.ThrowException(ex)
+            Finally
+                restoreActualUserID(CmsApi.InstanceType.Favorites)
             End Try
         End Sub
         Public Sub DeleteFavoriteLink(ByVal favoriteId As Long)
