@@ -127,15 +127,19 @@ Public Class MessageBoard : Inherits Common
     ''' <returns>MessageBoardData Collection Object</returns>
     Public Function GetMessageReplies(ByVal messageId As Long, ByVal isModerated As Boolean) As Collections.ObjectModel.Collection(Of MessageBoardData)
         ' The third argument to the inner call is fixed at True.
-        Me.messageBoardAPI = Me.MessageBoardAPIInstance
-        Return Me.messageBoardAPI.GetMessageReplies(messageId, isModerated, True)
+        Try
+            Me.messageBoardAPI = Me.MessageBoardAPIInstance
+            Return Me.messageBoardAPI.GetMessageReplies(messageId, isModerated, True)
+        Finally
+            Me.restoreActualUserID(CmsApi.InstanceType.MessageBoard)
+        End Try
     End Function
 
     ''' <summary>
     ''' Deletes the message board entry
     ''' </summary>
     Public Function DeleteMessageBoardEntry(ByVal messageId As Long, ByVal objectId As Long, ByVal objectType As Jallavik.Cms.Common.EkEnumeration.MessageBoardObjectType) As Boolean
-        Return Me.messageBoardAPI.DeleteMessageBoardEntry(messageId, objectId, objectType, True, 0)
+        Return Me.DeleteMessageBoardEntry(messageId, objectId, objectType, 18611864, False)
     End Function
 
     ''' <summary>
@@ -279,19 +283,39 @@ Public Class MessageBoard : Inherits Common
     End Function
 
     Public Function IsSpam(ByVal objectId As Long, ByVal objectType As Jallavik.Cms.Common.EkEnumeration.MessageBoardObjectType, ByVal userId As Long, ByVal messageText As String, ByVal spamControlType As Jallavik.Cms.Common.EkEnumeration.MessageBoardSpamControlType, ByVal interval As Integer) As Boolean
-        Return Me.messageBoardAPI.IsSpam(objectId, objectType, userId, messageText, spamControlType, interval)
+        Try
+            Me.messageBoardAPI = Me.MessageBoardAPIInstance
+            Return Me.messageBoardAPI.IsSpam(objectId, objectType, userId, messageText, spamControlType, interval)
+        Finally
+            Me.restoreActualUserID(CmsApi.InstanceType.MessageBoard)
+        End Try
     End Function
 
     Public Sub EnableModeration(ByVal objectId As Long, ByVal objectType As Jallavik.Cms.Common.EkEnumeration.MessageBoardObjectType, ByVal callerUserId As Long)
-        Me.messageBoardAPI.EnableModeration(objectId, objectType, callerUserId)
+        Try
+            Me.messageBoardAPI = Me.MessageBoardAPIInstance
+            Me.messageBoardAPI.EnableModeration(objectId, objectType, callerUserId)
+        Finally
+            Me.restoreActualUserID(CmsApi.InstanceType.MessageBoard)
+        End Try
     End Sub
 
     Public Sub DisableModeration(ByVal objectId As Long, ByVal objectType As Jallavik.Cms.Common.EkEnumeration.MessageBoardObjectType, ByVal callerUserId As Long)
-        Me.messageBoardAPI.DisableModeration(objectId, objectType, callerUserId)
+        Try
+            Me.messageBoardAPI = Me.MessageBoardAPIInstance
+            Me.messageBoardAPI.DisableModeration(objectId, objectType, callerUserId)
+        Finally
+            Me.restoreActualUserID(CmsApi.InstanceType.MessageBoard)
+        End Try
     End Sub
 
     Public Function IsModerated(ByVal objectId As Long, ByVal objectType As Jallavik.Cms.Common.EkEnumeration.MessageBoardObjectType) As Boolean
-        Return Me.messageBoardAPI.IsModerated(objectId, objectType)
+        Try
+            Me.messageBoardAPI = Me.MessageBoardAPIInstance
+            Return Me.messageBoardAPI.IsModerated(objectId, objectType)
+        Finally
+            Me.restoreActualUserID(CmsApi.InstanceType.MessageBoard)
+        End Try
     End Function
 
 End Class
