@@ -298,6 +298,8 @@ Namespace API.Content
                 ' Any exception is swallowed and turned into -1, so callers must treat -1 as a
                 ' failed lookup rather than a blog id.
                 result = -1
+            Finally
+                restoreActualUserID(CmsApi.InstanceType.Content)
             End Try
             Return (result)
         End Function
