@@ -55,7 +55,7 @@ Namespace API
         End Function
 
         Public Shared Function WriteFilteredMetadataForEdit(ByVal cMetadataTypes As ContentMetaData(), ByVal bSearchableOnly As Boolean, ByVal ty As String, ByVal FolderId As Long, Optional ByRef Count As Integer = 0, Optional ByVal metaPermsObj As Hashtable = Nothing) As Text.StringBuilder
-            Return Jallavik.Cms.CustomFields.WriteFilteredMetadataForEdit(cMetadataTypes, bSearchableOnly, ty, FolderId, Count, Nothing)
+            Return Jallavik.Cms.CustomFields.WriteFilteredMetadataForEdit(cMetadataTypes, bSearchableOnly, ty, FolderId, Count, metaPermsObj)
         End Function
 
         Public Shared Function WriteFilteredMetadataForView(ByVal cMetadataTypes As ContentMetaData(), ByVal FolderId As Long, ByVal bSearchableOnly As Boolean) As String
@@ -81,12 +81,13 @@ Namespace API
             End Try
         End Function
 
-        ''' <summary>
-        ''' Unlike the other instance methods, this one neither reassigns customFieldAPI nor
-        ''' restores the acting user. It relies on an earlier call having set the field.
-        ''' </summary>
         Overloads Function ProcessCustomFields(ByVal folderID As Long)
-            Return customFieldAPI.ProcessCustomFields(folderID)
+            Try
+                customFieldAPI = CustomFieldsAPIInstance
+                Return customFieldAPI.ProcessCustomFields(folderID)
+            Finally
+                restoreActualUserID(CmsApi.InstanceType.CustomField)
+            End Try
         End Function
         Public Shared Function BoolToYesNo(ByVal bValue As Boolean) As String
             Return Jallavik.Cms.CustomFields.BoolToYesNo(bValue)
