@@ -77,12 +77,13 @@ Namespace API
 				If File.Exists(Path) Then
 					File.Delete(Path)
 				End If
-				Dim fs As FileStream = File.Create(Path)
+				Using fs As FileStream = File.Create(Path)
 				' The True flag only affects GetPreamble. GetBytes emits no byte order mark, so
 				' the file is written without one.
 				Dim info As Byte() = New System.Text.UTF8Encoding(True).GetBytes(value)
 				fs.Write(info, 0, info.Length)
 				fs.Close()
+				End Using
 			Catch ex As Exception
 				' False is set before rethrowing, so a caller only ever sees True or an exception.
 				WriteFile = False
