@@ -251,7 +251,7 @@ Namespace API
 				If Directory.Exists(Path) Then
 					GetFolderInfo = Directory.GetFiles(Path)
 				Else
-					GetFolderInfo = Split("", ",")
+					GetFolderInfo = New String() {}
 				End If
 			Catch ex As Exception
 				' The fallback value is assigned, but the rethrow below means the caller never
@@ -325,7 +325,7 @@ Namespace API
 			Try
 				contentAPI = ContentApiInstance
 				contentAPI.UpdateFolderApprovalMethod(request)
-			Catch ex As Exception
+			Finally
 				restoreActualUserID(CmsApi.InstanceType.Content)
 			End Try
 		End Sub
