@@ -49,6 +49,8 @@ Public Class User
             userAPI.UnLockUserAccount(UserId)
         Catch ex As Exception
             Throw New Exception((ex.Message.ToString & " [UserAPI->UnLockUserAccount]"))
+        Finally
+            restoreActualUserID(CmsApi.InstanceType.User)
         End Try
     End Sub
 
@@ -377,7 +379,7 @@ Public Class User
             userAPI = UserApiInstance
             Return userAPI.GetNonVerifyUser(username, Preference)
         Catch ex As Exception
-
+            Throw
         Finally
             restoreActualUserID(CmsApi.InstanceType.User)
         End Try
@@ -526,7 +528,7 @@ Public Class User
 
     Public Function LogInUser(ByVal username As String, ByVal ServerName As String, ByVal Domain As String, ByVal Protocol As String, ByVal AutoAddType As EkEnumeration.AutoAddUserTypes) As UserData
         Dim userAPIoo As New UserAPI
-        Return userAPIoo.logInUser(username, ServerName, Domain, "", AutoAddType)
+        Return userAPIoo.logInUser(username, ServerName, Domain, Protocol, AutoAddType)
     End Function
 
     ''' <summary>
@@ -702,6 +704,8 @@ Public Class User
             ' the original exception and stack trace.
             EkException.LogException(ex)
             Throw
+        Finally
+            restoreActualUserID(CmsApi.InstanceType.User)
         End Try
     End Function
 
