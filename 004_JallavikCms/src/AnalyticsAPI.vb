@@ -49,8 +49,8 @@ Public Class AnalyticsAPI
             For an_int = 0 To 9
                 ' Columns are mapped by position, so the first ten columns of the in-memory table
                 ' must line up one-to-one with the first ten columns of content_hits_tbl.
-                ' Reordering either side misplaces or rejects data, and the Catch below hides the
-                ' error.
+                ' Reordering either side misplaces or rejects data, and the Catch below only logs
+                ' the error.
                 dumpDataAdapter.ColumnMappings.Add(New SqlBulkCopyColumnMapping(an_int, an_int))
             Next
             ' If the write fails, these rows are gone: the caller swapped in a fresh buffer before
@@ -60,7 +60,8 @@ Public Class AnalyticsAPI
                 dumpDataAdapter.WriteToServer(m_processData)
                 dumpDataAdapter.Close()
 
-            Catch
+            Catch ex As Exception
+                EkException.LogException(ex.ToString())
 
                 ' Errors should never be brought up to the presentation layer since errors
                 ' here are not why the user called from the UI. There is nothing they could
@@ -472,7 +473,9 @@ Public Class AnalyticsAPI
     Public Shared Function GetSessionRank(ByVal pageRequest As HttpRequest, ByVal pageResponse As HttpResponse, ByVal pageSession As HttpSessionState) As Integer
         Dim sessionRankKey As String = "EkAnalyticsRank"
         If CommonApi.IsNewVisitor(pageRequest, pageResponse) Then
-            pageSession.Add(sessionRankKey, 0)
+            If pageSession IsNot Nothing Then
+                pageSession.Add(sessionRankKey, 0)
+            End If
             Return 0
         Else
             Try
