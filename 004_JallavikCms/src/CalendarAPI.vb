@@ -178,6 +178,7 @@ Public Class CalendarAPI
                 ret = EkModuleRef.DeleteCalendarByID(id)
             End If
         Catch ex As Exception
+            ret = False
         End Try
         Return ret
     End Function
@@ -264,6 +265,7 @@ Public Class CalendarAPI
             ' Reset so a folder with no subfolders gets Nothing for ChildFolders instead of
             ' another folder's children.
             targFold = Nothing
+            i = 0
         Next
         Return (newFold)
     End Function
