@@ -112,6 +112,13 @@ Partial Public Class CommonApi
 					If ((httpRes Is Nothing) OrElse (httpRes.StatusCode = Net.HttpStatusCode.NotFound)) Then
 						_helpPath = _helpPath.Replace(sLanguage & ".xml", ".xml")
 					End If
+					If httpRes IsNot Nothing Then
+						httpRes.Close()
+					End If
+				Catch ioE As IO.IOException
+					'keep the existing collection file when it can't be written
+				Catch accessE As UnauthorizedAccessException
+					'keep the existing collection file when it can't be written
 				End Try
 			End If
 		End If
@@ -197,7 +204,7 @@ Partial Public Class CommonApi
 			If IO.Directory.Exists(Path) Then
 				AspFiles = IO.Directory.GetFiles(Path)
 			Else
-				AspFiles = Split("", ",")
+				AspFiles = New String() {}
 			End If
 
 		Catch ex As Exception
@@ -247,11 +254,12 @@ Partial Public Class CommonApi
 				IO.File.Delete(Path)
 			End If
 
-			Dim fs As IO.FileStream = IO.File.Create(Path)
+			Using fs As IO.FileStream = IO.File.Create(Path)
 			Dim info As Byte() = (New System.Text.UTF8Encoding(True)).GetBytes(value)
 			fs.Write(info, 0, info.Length)
 
 			fs.Close()
+			End Using
 
 		Catch ex As Exception
 			RetVal = False
@@ -437,10 +445,10 @@ Partial Public Class CommonApi
 					End If
 					If ImageEk2.IndexOf(m_RequestInformation.AppImgPath) > -1 AndAlso EkFunctions.IsContextValid() Then
 						'This section is for times when altenate ImagePath is provided and it has the login button
-						strRtrn.Append("<a href=""" & System.Web.HttpContext.Current.Request.Url.PathAndQuery + "#"" onclick=" & Chr(39) & "ecmPopUpWindow(""https://" & System.Web.HttpContext.Current.Request.ServerVariables("Server_name") & serverport & AppPath & sUrl & "?ssl=true" & result & autologinstring & autoaddtype & "&page=" & EkFunctions.HtmlEncode(myLogin) & """, ""Login"", " & LoginScreenWidth & ", 290, 0, 0);return false;" & Chr(39) & "><img src='" & ImageEk2 & "' alt='" & messageHelper.GetMessage("Click here to log in") & "' title='" & messageHelper.GetMessage("Click here to log in") & "' border='0' /></a><br />")
+						strRtrn.Append("<a href=""" & System.Web.HttpContext.Current.Request.Url.PathAndQuery + "#"" onclick=" & Chr(39) & "ecmPopUpWindow(""https://" & System.Web.HttpContext.Current.Request.ServerVariables("Server_name") & serverport & AppPath & sUrl & "?ssl=true" & result & autologinstring & autoaddtype & "&page=" & EkFunctions.HtmlEncode(Uri.EscapeDataString(myLogin)) & """, ""Login"", " & LoginScreenWidth & ", 290, 0, 0);return false;" & Chr(39) & "><img src='" & ImageEk2 & "' alt='" & messageHelper.GetMessage("Click here to log in") & "' title='" & messageHelper.GetMessage("Click here to log in") & "' border='0' /></a><br />")
 					Else
 						'This section is for the standard setup where alternate image path is not provided
-						strRtrn.Append("<a href=""" & System.Web.HttpContext.Current.Request.Url.PathAndQuery + "#"" onclick=" & Chr(39) & "ecmPopUpWindow(""https://" & System.Web.HttpContext.Current.Request.ServerVariables("Server_name") & serverport & AppPath & sUrl & "?ssl=true" & result & autologinstring & autoaddtype & "&page=" & EkFunctions.HtmlEncode(myLogin) & """, ""Login"", " & LoginScreenWidth & ", 290, 0, 0);return false;" & Chr(39) & "><img src='" & m_RequestInformation.AppImgPath & ImageEk2 & "' alt='" & messageHelper.GetMessage("Click here to log in") & "' title='" & messageHelper.GetMessage("Click here to log in") & "' border='0' /></a><br />")
+						strRtrn.Append("<a href=""" & System.Web.HttpContext.Current.Request.Url.PathAndQuery + "#"" onclick=" & Chr(39) & "ecmPopUpWindow(""https://" & System.Web.HttpContext.Current.Request.ServerVariables("Server_name") & serverport & AppPath & sUrl & "?ssl=true" & result & autologinstring & autoaddtype & "&page=" & EkFunctions.HtmlEncode(Uri.EscapeDataString(myLogin)) & """, ""Login"", " & LoginScreenWidth & ", 290, 0, 0);return false;" & Chr(39) & "><img src='" & m_RequestInformation.AppImgPath & ImageEk2 & "' alt='" & messageHelper.GetMessage("Click here to log in") & "' title='" & messageHelper.GetMessage("Click here to log in") & "' border='0' /></a><br />")
 					End If
 
 					If (Not (SuppressLogin)) Then
@@ -557,9 +565,9 @@ Partial Public Class CommonApi
 				If Not (_Blog Is Nothing) Then
 					_Blog.CurrentDate = d
 
+					Dim visible As Integer = 0
 					For i As Integer = 0 To _Blog.Content.Length - 1
 						Dim insert As Boolean = False
-						Dim visible As Integer = 0
 						If MaxEntries = 0 Then
 							'Show the entries for the day
 							If (_Blog.CurrentDate.Subtract(_Blog.Content(i).DateCreated).Days >= 0) Then
