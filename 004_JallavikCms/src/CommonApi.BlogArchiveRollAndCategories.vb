@@ -11,6 +11,7 @@ Imports Jallavik.Cms.Personalization
 Imports Jallavik.Cms.PromoAPI
 Imports System.Globalization
 Imports System.Text
+Imports System.Text.RegularExpressions
 Imports System.Web.HttpContext
 
 
@@ -182,7 +183,7 @@ Partial Public Class CommonApi
         Try
             Dim cultureinfo As CultureInfo
             Try
-                cultureinfo = New CultureInfo(ContentLanguage, False)
+                cultureinfo = New CultureInfo(If(LangID > 0, LangID, ContentLanguage), False)
             Catch ex As Exception
                 cultureinfo = New CultureInfo(1033, False)
             End Try
@@ -256,7 +257,7 @@ Partial Public Class CommonApi
     ''' Returns a string of <div class="blogRoll"><ul><li><a href="URL" REL=RELATIONSHIP>TITLE</a></li></ul></div>
     ''' </summary>
     Protected Function GetBlogRoll(ByVal _BlogRoll As BlogRoll, ByVal BlogID As Long, ByRef CustomParams As Hashtable) As String
-        Dim ExternalQs As String = GetCustomValue("ExternalQuerystringValues", "", CustomParams).Trim("&amp;".ToCharArray()).Trim(Microsoft.VisualBasic.ChrW(38))
+        Dim ExternalQs As String = Regex.Replace(GetCustomValue("ExternalQuerystringValues", "", CustomParams), "^(?:&amp;|&)+|(?:&amp;|&)+$", "")
 
         If ExternalQs.Length > 0 Then
             ExternalQs = "?" & ExternalQs
