@@ -57,7 +57,7 @@ Partial Public Class CommonApi
             sResult.Append(vbTab & vbTab & vbTab & vbTab & vbTab & vbTab & vbTab & "<table>").Append(System.Environment.NewLine)
             sResult.Append(vbTab & vbTab & vbTab & vbTab & vbTab & vbTab & vbTab & vbTab & "<tr>").Append(System.Environment.NewLine)
             sResult.Append(vbTab & vbTab & vbTab & vbTab & vbTab & vbTab & vbTab & vbTab & vbTab & "<td class=""prevMonth"">")
-            If _Blog.PostDates.Count > 0 AndAlso (_Blog.PostDates(_Blog.PostDates.Count - 1).Year = CalendarDate.Date.Year And _Blog.PostDates(_Blog.PostDates.Count - 1).Month < CalendarDate.Date.Month Or _Blog.PostDates(_Blog.PostDates.Count - 1).Year < CalendarDate.Date.Year) Then
+            If Not _Blog Is Nothing AndAlso _Blog.PostDates.Count > 0 AndAlso (_Blog.PostDates(_Blog.PostDates.Count - 1).Year = CalendarDate.Date.Year And _Blog.PostDates(_Blog.PostDates.Count - 1).Month < CalendarDate.Date.Month Or _Blog.PostDates(_Blog.PostDates.Count - 1).Year < CalendarDate.Date.Year) Then
                 sResult.Append("<a href=""").Append(URLpath).Append("?").Append(SubtractOneMonth(CalendarDate, CustomParams)).Append("&amp;" & GetCustomValue("dynamicparameter", "blogid", CustomParams) & "=" & BlogID & ExternalQuerystringValues & """ title=""Go to the previous month"">&lt;&lt;</a>")
             Else
                 sResult.Append("&lt;&lt;")
@@ -191,7 +191,7 @@ Partial Public Class CommonApi
                     Dim numrecentposts As Integer = _Blog.Content.Length
                     ' The list shows the smaller of the loaded post count and NumberRecent.
                     ' With 12 posts loaded and NumberRecent 5, five links are rendered.
-                    If numrecentposts > NumberRecent Then
+                    If NumberRecent > 0 AndAlso numrecentposts > NumberRecent Then
                         numrecentposts = NumberRecent
                     End If
                     ResultValue = "<div class=""blogRecentPosts""><ul>"
