@@ -342,7 +342,7 @@ Partial Public Class CommonApi
                                     If blogpostid > 0 Then
                                         blogPostTaxonomies = myContent.ReadAllAssignedCategory(blogpostid, CType(0, Common.EkEnumeration.TaxonomyType))
                                     End If
-                                    fReturnValue &= "<br /><div>" & Me.EkMsgRef.GetMessage("generic title label") & " <input type=""text"" id=""ekposttitle_" & scUniqueID & """ name=""ekposttitle_" & scUniqueID & """ size=""50"" maxlength=""200"" value=""" & contentTitle & """ /></div>" & Environment.NewLine
+                                    fReturnValue &= "<br /><div>" & Me.EkMsgRef.GetMessage("generic title label") & " <input type=""text"" id=""ekposttitle_" & scUniqueID & """ name=""ekposttitle_" & scUniqueID & """ size=""50"" maxlength=""200"" value=""" & Common.EkFunctions.HtmlEncode(contentTitle) & """ /></div>" & Environment.NewLine
                                     fReturnValue &= vbTab & vbTab & vbTab & "<br />"
 
                                     fReturnValue &= "<!-- editor -->" & Environment.NewLine
@@ -378,7 +378,7 @@ Partial Public Class CommonApi
                                     If (Not blogTaxonomies Is Nothing) AndAlso (blogTaxonomies.Count > 0) Then
 
                                         Dim blogpostTaxonomyIds As String = ""
-                                        Dim taxonomyWebdavFileName As String = String.Format(ApplicationPath & "Blogs/postcategories.aspx?blogid={0}&postid={1}&uniqueId={2}", bRet.Id, postindex, scUniqueID)
+                                        Dim taxonomyWebdavFileName As String = String.Format(ApplicationPath & "Blogs/postcategories.aspx?blogid={0}&postid={1}&uniqueId={2}", bRet.Id, blogpostid, scUniqueID)
 
                                         fReturnValue &= "<script type=""text/javascript"" language=""Javascript"">" & Environment.NewLine
                                         fReturnValue &= "   function EditBlogPostTaxonomy" & scUniqueID & "(editBtn){window.open (""" & taxonomyWebdavFileName & "&SelTaxonomyId="" + $jallavik('#blogposttaxid_" & scUniqueID & "').val(), """",""menubar=0,resizable=0,width=600,height=450,status=0,toolbar=0"");} " & Environment.NewLine
@@ -403,7 +403,7 @@ Partial Public Class CommonApi
 
                                     fReturnValue &= "<input type=""hidden"" name=""postupdate_notify"" id=""postupdate_notify"" value=""" & Common.EkFunctions.HtmlEncode("") & """/><input type=""hidden"" name=""blogposttrackbackid"" id=""blogposttrackbackid"" value="""" /><input type=""hidden"" id=""isblogpost"" name=""isblogpost"" value=""true""/><br/>" & Me.EkMsgRef.GetMessage("lbl trackback url") & "<br/>" & Environment.NewLine
                                     fReturnValue &= "<input type=""text"" name=""trackback_" & scUniqueID & """ id=""trackback_" & scUniqueID & """ size=""77"" value="""
-                                    fReturnValue &= trackback & """ />" & Environment.NewLine
+                                    fReturnValue &= Common.EkFunctions.HtmlEncode(trackback) & """ />" & Environment.NewLine
 
                                     fReturnValue &= "<br /><br />" & Environment.NewLine
 
