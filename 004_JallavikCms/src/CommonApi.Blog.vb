@@ -440,6 +440,7 @@ Partial Public Class CommonApi
                                             End If
                                         ElseIf (True = _Blog.RequiresAuthentication) Then
                                             login = False
+                                            postback = False
                                         Else
                                             login = True
                                         End If
