@@ -740,6 +740,7 @@ Partial Public Class CommonApi
             Return m_WorkareaSearchResultMode
         End Get
         Set(ByVal Value As String)
+            m_WorkareaSearchResultMode = Value
             m_RequestInformation.WorkareaSearchResultMode = Value
         End Set
     End Property
@@ -837,6 +838,7 @@ Partial Public Class CommonApi
                 Else
                     updateMessage = ex.Message
                 End If
+                ex.Response.Close()
             Else
                 updateMessage = ex.Message
             End If
@@ -885,6 +887,7 @@ Partial Public Class CommonApi
                     ' 2.
                     retVal = 1
                 End If
+                ex.Response.Close()
             End If
         End Try
 
