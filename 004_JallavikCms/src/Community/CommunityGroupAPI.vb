@@ -115,7 +115,7 @@ Public Class CommunityGroupAPI
                         Dim aliasAPI = ObjectFactory.GetAliasManager(Me.RequestInformationRef)
                         Dim adminAlias = aliasAPI.GetAlias(group.Admins(0).Id, 0, EkEnumeration.TargetType.User)
                         If (adminAlias IsNot Nothing AndAlso adminAlias.Alias <> String.Empty) Then
-                            myLink = Me.SitePath + adminAlias.Alias
+                            myLink = adminAlias.Alias
                         End If
                     End If
                 End If
@@ -133,7 +133,7 @@ Public Class CommunityGroupAPI
                     If Not isGroupAdmin Then
                         isSiteAdmin = IsAdmin()
                     End If
-                    If Not isGroupAdmin Then
+                    If Not isGroupAdmin AndAlso Not isSiteAdmin Then
                         isSiteAdmin = Me.IsARoleMember(EkEnumeration.CmsRoleIds.AdministratorsGroup, UserId, False)
                     End If
                 End If
@@ -1328,8 +1328,10 @@ Public Class CommunityGroupAPI
                 EkException.ThrowException(New Exception("No message found for Group Invite. Have an administrator add one in Community Messages."))
             End If
 
-            request.UserMessage = ReplaceInviteTokens(message.Text, invitationData, senderName, groupData.GroupName)
-            request.UserSubject = ReplaceInviteTokens(message.Subject, invitationData, senderName, groupData.GroupName)
+            If message IsNot Nothing Then
+                request.UserMessage = ReplaceInviteTokens(message.Text, invitationData, senderName, groupData.GroupName)
+                request.UserSubject = ReplaceInviteTokens(message.Subject, invitationData, senderName, groupData.GroupName)
+            End If
             message = Nothing
 
             'Site Invite
@@ -1347,8 +1349,10 @@ Public Class CommunityGroupAPI
                 EkException.ThrowException(New Exception("No message found for Site Invite. Have an administrator add one in Community Messages."))
             End If
 
-            request.NonuserMessage = ReplaceInviteTokens(message.Text, invitationData, senderName, groupData.GroupName)
-            request.NonuserSubject = ReplaceInviteTokens(message.Subject, invitationData, senderName, groupData.GroupName)
+            If message IsNot Nothing Then
+                request.NonuserMessage = ReplaceInviteTokens(message.Text, invitationData, senderName, groupData.GroupName)
+                request.NonuserSubject = ReplaceInviteTokens(message.Subject, invitationData, senderName, groupData.GroupName)
+            End If
             'Populate Recipients
             'Existing Users
             For Each recipientUserId As Long In invitationData.UserIds
