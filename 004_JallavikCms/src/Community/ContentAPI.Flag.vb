@@ -181,10 +181,10 @@ Namespace Community
         ''' <param name="ObjectType">Type of the object on which the message board is attached</param>
         ''' <returns>BOolean indicating success (true) or otherwise (false)</returns>
         Public Function DeleteMessageBoardEntries(ByVal ObjectId As Int64, ByVal ObjectType As EkEnumeration.MessageBoardObjectType, ByVal isModerated As Boolean, ByVal callerUserId As Int64) As Boolean
-            ' The caller's id fills both the user argument and the caller argument of
-            ' DeleteMessageBoardRecords. DeleteMessageBoardEntriesByUser uses the same call with a
+            ' The overload without a user argument deletes every user's entries; the caller's id
+            ' fills only the caller argument. DeleteMessageBoardEntriesByUser uses the other overload with a
             ' separate userId in the user position.
-            Return EkMessageBoardRef.DeleteMessageBoardRecords(ObjectId, ObjectType, callerUserId, isModerated, callerUserId)
+            Return EkMessageBoardRef.DeleteMessageBoardRecords(ObjectId, ObjectType, isModerated, callerUserId)
         End Function
 
         ''' <summary>
