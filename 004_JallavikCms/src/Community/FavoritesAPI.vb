@@ -115,7 +115,7 @@ Namespace Community
         End Function
 
         Public Function GetMyContentFavorites(ByVal request As DirectoryBaseRequest) As DirectoryContentData()
-            Return GetContentFavoritesForUser(UserId)
+            Return GetContentFavoritesForUser(UserId, request.DirectoryId)
         End Function
 
         Public Function GetMyContentFavorites(ByVal PageIndex As Integer, ByVal PageSize As Integer, ByRef TotalPages As Integer) As DirectoryContentData()
