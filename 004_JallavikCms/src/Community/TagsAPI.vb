@@ -188,10 +188,10 @@ Public Class TagsAPI
             End If
         Catch ex As Exception
             EkException.LogException(ex)
-            SaveTagAsDefault = Nothing
+            result = Nothing
         Finally
-            ' This Finally runs after the Catch as well, so a failure hands back result as it
-            ' stood: the fetched tag, the newly built one, or Nothing.
+            ' This Finally runs after the Catch as well, so a failure hands back result as the
+            ' Catch left it: Nothing.
             SaveTagAsDefault = result
         End Try
     End Function
