@@ -176,6 +176,7 @@ Partial Public Class ContentAPI
             req.ContentType = -1 'regardless of type, get the content
             output = EkContentRef.GetRssForContentList(req, TemplateName, server_name, queryString)
         Catch ex As Exception
+            EkException.ThrowException(ex)
         End Try
         Return (output)
     End Function
@@ -195,6 +196,7 @@ Partial Public Class ContentAPI
             End If
             output = EkContentRef.GenerateRssForContents(Content, TemplateName, server_name, queryString)
         Catch ex As Exception
+            EkException.ThrowException(ex)
         End Try
         Return (output)
     End Function
@@ -657,6 +659,7 @@ Partial Public Class ContentAPI
             ' This is the count of image load-balance paths from GetAllLBPaths("images"). It is 0
             ' when there are none.
             params.Add(FileCount, "LoadBalanceImageCount")
+            FileCount = 0
             flags = EkLibraryRef.GetAllLBPaths("files")
             If (flags.Count <> 0) Then
                 ' loop thru collection of lb paths
