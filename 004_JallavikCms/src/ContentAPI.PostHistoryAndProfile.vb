@@ -146,6 +146,7 @@ Partial Public Class ContentAPI
                 End If
 
             End If
+            If boardData Is Nothing Then boardData = New DiscussionBoard
             If Not (CustomParams.GetItemByName("stylesheet").DoesAtrributeExist) Then CustomParams.Add("stylesheet")
             CustomParams.GetItemByName("stylesheet").Value = boardData.StyleSheet
 
@@ -187,7 +188,7 @@ Partial Public Class ContentAPI
                 End If
                 connection = Nothing
             Catch
-                userInfo = New Jallavik.Cms.UserData
+                If userInfo Is Nothing Then userInfo = New Jallavik.Cms.UserData
             End Try
             msg = ContentObj.GetPostsForUser(userid, boardid, showposts)
             If Not (userInfo.AttributeList Is Nothing) Then
