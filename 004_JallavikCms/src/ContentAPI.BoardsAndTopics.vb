@@ -232,7 +232,7 @@ Partial Public Class ContentAPI
 
             ' LanguageID is read only when the attribute exists. Otherwise it stays 0, and it
             ' is used only by the topic lookup.
-            If (CustomParams.GetItemByName("LanguageID").DoesAtrributeExist) Then
+            If (CustomParams IsNot Nothing AndAlso CustomParams.GetItemByName("LanguageID").DoesAtrributeExist) Then
                 languageID = CustomParams.GetItemByName("LanguageID").Value
             End If
 
@@ -278,7 +278,7 @@ Partial Public Class ContentAPI
                 If Not (CustomParams Is Nothing) Then
                     ' The breadcrumb link back to the board is written only when CustomParams
                     ' is supplied.
-                    strhtml.Append("   <a href=""").Append(Jallavik.Cms.Common.EkFunctions.HtmlEncode(URLpath)).Append(geturlstring(New String() {CustomParams.GetItemByName("DynamicGroupParam").Value, CustomParams.GetItemByName("DynamicForumParam").Value, "objectid", "objecttype", "page", "u", "m", CustomParams.GetItemByName("DynamicThreadParam").Value, "tellara"}, New String() {}, urlparams)).Append("""" & ">" & board.Name & "</a>").Append(Environment.NewLine)
+                    strhtml.Append("   <a href=""").Append(Jallavik.Cms.Common.EkFunctions.HtmlEncode(URLpath)).Append(geturlstring(New String() {CustomParams.GetItemByName("DynamicGroupParam").Value, CustomParams.GetItemByName("DynamicForumParam").Value, "objectid", "objecttype", "page", "u", "m", CustomParams.GetItemByName("DynamicThreadParam").Value, "tellara"}, New String() {}, urlparams)).Append("""" & ">" & Jallavik.Cms.Common.EkFunctions.HtmlEncode(board.Name) & "</a>").Append(Environment.NewLine)
                 End If
 
                 ' A » separator sits between the board link and the inert
@@ -304,18 +304,18 @@ Partial Public Class ContentAPI
                     Select Case objecttype
                         Case EkEnumeration.CMSObjectTypes.DiscussionBoard
                             strhtml.Append("   <td class=""postformheader ekPostFormHeader"">Board:</td>").Append(Environment.NewLine)
-                            strhtml.Append("   <td class=""post ekPostSubscribe"">").Append(board.Name).Append("</td>").Append(Environment.NewLine)
+                            strhtml.Append("   <td class=""post ekPostSubscribe"">").Append(Jallavik.Cms.Common.EkFunctions.HtmlEncode(board.Name)).Append("</td>").Append(Environment.NewLine)
                             forumnotifyFormAction &= geturlstring(New String() {CustomParams.GetItemByName("DynamicGroupParam").Value, CustomParams.GetItemByName("DynamicForumParam").Value, "objectid", "objecttype", "page", "u", "m", CustomParams.GetItemByName("DynamicThreadParam").Value, "tellara"}, New String() {}, urlparams)
                         Case EkEnumeration.CMSObjectTypes.Forum
                             strhtml.Append("   <td class=""postformheader ekPostFormHeader"">Forum:</td>").Append(Environment.NewLine)
-                            strhtml.Append("   <td class=""post ekPostSubscribe"">").Append(board.Name).Append(" &#187; ").Append(board.Forums(0).Name).Append("</td>").Append(Environment.NewLine)
+                            strhtml.Append("   <td class=""post ekPostSubscribe"">").Append(Jallavik.Cms.Common.EkFunctions.HtmlEncode(board.Name)).Append(" &#187; ").Append(Jallavik.Cms.Common.EkFunctions.HtmlEncode(board.Forums(0).Name)).Append("</td>").Append(Environment.NewLine)
                             ' Forum links pass the "topics" group value with the forum. The
                             ' topic case passes "posts" with the topic id, the same group
                             ' value the topic list links use.
-                            forumnotifyFormAction &= geturlstring(New String() {CustomParams.GetItemByName("DynamicGroupParam").Value, CustomParams.GetItemByName("DynamicForumParam").Value, "objectid", "objecttype", "page", "u", "m", CustomParams.GetItemByName("DynamicThreadParam").Value, "tellara"}, New String() {"topics", board.Forums(0).ToString()}, urlparams)
+                            forumnotifyFormAction &= geturlstring(New String() {CustomParams.GetItemByName("DynamicGroupParam").Value, CustomParams.GetItemByName("DynamicForumParam").Value, "objectid", "objecttype", "page", "u", "m", CustomParams.GetItemByName("DynamicThreadParam").Value, "tellara"}, New String() {"topics", board.Forums(0).Id.ToString()}, urlparams)
                         Case EkEnumeration.CMSObjectTypes.Topic
                             strhtml.Append("   <td class=""postformheader ekPostFormHeader"">Topic:</td>").Append(Environment.NewLine)
-                            strhtml.Append("   <td class=""post ekPostSubscribe"">").Append(board.Name).Append(" &#187; ").Append(board.Forums(0).Name).Append(" &#187; ").Append(Jallavik.Cms.Common.EkFunctions.HtmlEncode(board.Forums(0).Topics(0).Title)).Append("</td>").Append(Environment.NewLine)
+                            strhtml.Append("   <td class=""post ekPostSubscribe"">").Append(Jallavik.Cms.Common.EkFunctions.HtmlEncode(board.Name)).Append(" &#187; ").Append(Jallavik.Cms.Common.EkFunctions.HtmlEncode(board.Forums(0).Name)).Append(" &#187; ").Append(Jallavik.Cms.Common.EkFunctions.HtmlEncode(board.Forums(0).Topics(0).Title)).Append("</td>").Append(Environment.NewLine)
                             forumnotifyFormAction &= geturlstring(New String() {CustomParams.GetItemByName("DynamicGroupParam").Value, CustomParams.GetItemByName("DynamicThreadParam").Value, "objectid", "objecttype", "page", "u", "m", CustomParams.GetItemByName("DynamicForumParam").Value, "tellara"}, New String() {"posts", board.Forums(0).Topics(0).Id.ToString()}, urlparams)
                     End Select
                     strhtml.Append("</tr>").Append(Environment.NewLine)
