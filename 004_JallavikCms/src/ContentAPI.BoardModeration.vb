@@ -47,7 +47,7 @@ Partial Public Class ContentAPI
             theme = ""
             If CBool(CustomParams.GetItemByName("theme").DoesAtrributeExist) Then
                 theme = CStr(CustomParams.GetItemByName("theme").Value)
-                db.StyleSheet = CStr(theme)
+                If Not (db Is Nothing) Then db.StyleSheet = CStr(theme)
             End If
             If CBool(CustomParams.GetItemByName("addlinktag").DoesAtrributeExist) Then
                 AddLinkTag = Convert.ToBoolean(CustomParams.GetItemByName("addlinktag").Value)
@@ -56,7 +56,7 @@ Partial Public Class ContentAPI
                 ' Special--If the permision data doesn't return, it means that there is NO ACCESS!
                 If Me.UserId > 0 Then
                     permdata = LoadPermissions(boardID, "folder", ContentAPI.PermissionResultType.Common)
-                    If permdata.CanAddToImageLib Then
+                    If Not (permdata Is Nothing) AndAlso permdata.CanAddToImageLib Then
                         boolResult = True
                         resultArray = cref.GetModeratedTotals(boardID, False)
                     End If
@@ -274,7 +274,7 @@ Partial Public Class ContentAPI
     Private Function StripUnwantedHTMLFromText(ByVal stext As String, ByVal allowedhtml As String) As String
         Dim AllowedTags As String() = Split(allowedhtml, ",")
         Dim matchstring As String = "<.*?>"
-        Dim tagoptions As System.Text.RegularExpressions.RegexOptions = System.Text.RegularExpressions.RegexOptions.IgnoreCase
+        Dim tagoptions As System.Text.RegularExpressions.RegexOptions = System.Text.RegularExpressions.RegexOptions.IgnoreCase Or System.Text.RegularExpressions.RegexOptions.Singleline
         Dim matches As System.Text.RegularExpressions.MatchCollection = System.Text.RegularExpressions.Regex.Matches(stext, matchstring, tagoptions)
         Dim thistag As Text.RegularExpressions.Match
         Dim i As Integer
