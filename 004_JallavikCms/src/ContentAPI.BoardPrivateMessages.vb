@@ -173,18 +173,18 @@ Partial Public Class ContentAPI
                                 sError = ex.Message
                             End Try
                             Dim sMessage As String = ""
-                            message2 = 1
+                            If sError = "" Then message2 = 1
                             htmOut.Append(vbTab & "<tr>").Append(System.Environment.NewLine)
                             htmOut.Append(vbTab & "    <td class=""postformheader"" colspan=""2"">Message Sent</td>").Append(System.Environment.NewLine)
                             htmOut.Append("   </tr>").Append(System.Environment.NewLine)
                             htmOut.Append(vbTab & "<tr>").Append(System.Environment.NewLine)
                             htmOut.Append("   <td class=""post ekPostPrivateMessage"">")
                             If message2 = 1 Then
-                                sMessageLink = urlpath & geturlstring(New String() {CustomParams.GetItemByName("DynamicGroupParam").Value, "folder", "u", "page", CustomParams.GetItemByName("DynamicForumParam").Value, "objectid", "objecttype", "page", "pm"}, New String() {"messages"}, urlparams)
+                                sMessageLink = [Common].EkFunctions.HtmlEncode(urlpath) & geturlstring(New String() {CustomParams.GetItemByName("DynamicGroupParam").Value, "folder", "u", "page", CustomParams.GetItemByName("DynamicForumParam").Value, "objectid", "objecttype", "page", "pm"}, New String() {"messages"}, urlparams)
                                 htmOut.Append("<div class=""ek_subaddtop"">" & Me.EkMsgRef.GetMessageForLanguage("msg this private message has been sent", Me.RequestInformationRef.ContentLanguage) & "</div><br/>")
                                 htmOut.Append("<div class=""ek_subaddlink""><a href=""" & sMessageLink & """>" & Me.EkMsgRef.GetMessageForLanguage("lbl click proceed", Me.RequestInformationRef.ContentLanguage) & "</a></div>")
                                 htmOut.Append("<script type=""text/javascript"" language=""Javascript"">").Append(System.Environment.NewLine)
-                                htmOut.Append("   setTimeout(""location.href='" & [Common].EkFunctions.HtmlDecode(sMessageLink) & "'"",5000); ").Append(System.Environment.NewLine)
+                                htmOut.Append("   setTimeout(""location.href='" & HttpUtility.JavaScriptStringEncode(HttpUtility.JavaScriptStringEncode([Common].EkFunctions.HtmlDecode(sMessageLink))) & "'"",5000); ").Append(System.Environment.NewLine)
                                 htmOut.Append("</script>").Append(System.Environment.NewLine)
                             Else
                                 htmOut.Append("<div class=""ek_subaddtop"">" & sError & "</div><br/>")
@@ -209,7 +209,7 @@ Partial Public Class ContentAPI
                                     Else
                                         subject = Me.EkMsgRef.GetMessageForLanguage("lbl msg re", Me.RequestInformationRef.ContentLanguage) & ": " & oTempPM.Subject
                                     End If
-                                    from = IIf(pm.FromUserDeleted, "", oTempPM.FromUserDisplayName)
+                                    from = IIf(oTempPM.FromUserDeleted, "", oTempPM.FromUserDisplayName)
 
                                     message3 = "<br /><br /><hr/>"
                                     message3 += Me.EkMsgRef.GetMessageForLanguage("lbl generic from", Me.RequestInformationRef.ContentLanguage) & ": " & from & "<br />"
@@ -231,7 +231,7 @@ Partial Public Class ContentAPI
                                     Catch ex As Exception
                                         userFromApi.RequestInformationRef.CallerId = callerid
                                     End Try
-                                    from = IIf(touser.DisplayName.Length > 0, touser.DisplayName, touser.FirstName)
+                                    from = If(touser Is Nothing, "", If(touser.DisplayName.Length > 0, touser.DisplayName, touser.FirstName))
 
                                 End If
                             Else
@@ -243,7 +243,7 @@ Partial Public Class ContentAPI
                                 Catch ex As Exception
                                     userFromApi.RequestInformationRef.CallerId = callerid
                                 End Try
-                                from = IIf(touser.DisplayName.Length > 0, touser.DisplayName, touser.FirstName)
+                                from = If(touser Is Nothing, "", If(touser.DisplayName.Length > 0, touser.DisplayName, touser.FirstName))
 
                             End If
 
