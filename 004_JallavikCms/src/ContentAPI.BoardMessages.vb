@@ -194,11 +194,11 @@ Partial Public Class ContentAPI
 
                             Dim deleteRedirectURL As String = ""
                             If (newmsg.IsARecipient(RequestInformationRef.CallerId)) Then
-                                deleteRedirectURL = urlpath & geturlstring(New String() {CustomParams.GetItemByName("DynamicGroupParam").Value, CustomParams.GetItemByName("DynamicForumParam").Value, "objectid", "objecttype", "page", "pm", "folder"}, New String() {"messages"}, urlparams)
+                                deleteRedirectURL = Jallavik.Cms.Common.EkFunctions.HtmlEncode(urlpath) & geturlstring(New String() {CustomParams.GetItemByName("DynamicGroupParam").Value, CustomParams.GetItemByName("DynamicForumParam").Value, "objectid", "objecttype", "page", "pm", "folder"}, New String() {"messages"}, urlparams)
                             ElseIf (newmsg.FromUserID = RequestInformationRef.CallerId) Then
-                                deleteRedirectURL = urlpath & geturlstring(New String() {CustomParams.GetItemByName("DynamicGroupParam").Value, "folder", CustomParams.GetItemByName("DynamicForumParam").Value, "objectid", "objecttype", "page", "pm"}, New String() {"messages", "1"}, urlparams)
+                                deleteRedirectURL = Jallavik.Cms.Common.EkFunctions.HtmlEncode(urlpath) & geturlstring(New String() {CustomParams.GetItemByName("DynamicGroupParam").Value, "folder", CustomParams.GetItemByName("DynamicForumParam").Value, "objectid", "objecttype", "page", "pm"}, New String() {"messages", "1"}, urlparams)
                             Else
-                                deleteRedirectURL = urlpath & geturlstring(New String() {CustomParams.GetItemByName("DynamicGroupParam").Value, CustomParams.GetItemByName("DynamicForumParam").Value, "objectid", "objecttype", "page", "pm", "folder"}, New String() {"messages"}, urlparams)
+                                deleteRedirectURL = Jallavik.Cms.Common.EkFunctions.HtmlEncode(urlpath) & geturlstring(New String() {CustomParams.GetItemByName("DynamicGroupParam").Value, CustomParams.GetItemByName("DynamicForumParam").Value, "objectid", "objecttype", "page", "pm", "folder"}, New String() {"messages"}, urlparams)
                             End If
                             htmString.Append("<table class=""content ekContent"" cellspacing=""0"" cellpadding=""0"">").Append(Environment.NewLine)
                             htmString.Append("<tr>").Append(Environment.NewLine)
@@ -210,12 +210,12 @@ Partial Public Class ContentAPI
                             htmString.Append("<div class=""ek_subaddtop"">").Append(Me.EkMsgRef.GetMessageForLanguage("lbl msg deleted", RequestInformationRef.ContentLanguage)).Append("</div><br/>")
                             htmString.Append("<div class=""ek_subaddlink""><a href=""" & deleteRedirectURL & """>").Append(Me.EkMsgRef.GetMessageForLanguage("lbl click proceed", RequestInformationRef.ContentLanguage)).Append("</a></div>")
                             htmString.Append("<script type=""text/javascript"" language=""Javascript"">").Append(Environment.NewLine)
-                            htmString.Append("   setTimeout(""location.href='").Append(Jallavik.Cms.Common.EkFunctions.HtmlDecode(deleteRedirectURL)).Append("'"",5000); ").Append(Environment.NewLine)
+                            htmString.Append("   setTimeout(""location.href='").Append(System.Web.HttpUtility.JavaScriptStringEncode(System.Web.HttpUtility.JavaScriptStringEncode(Jallavik.Cms.Common.EkFunctions.HtmlDecode(deleteRedirectURL)))).Append("'"",5000); ").Append(Environment.NewLine)
                             htmString.Append("</script>").Append(Environment.NewLine)
                             htmString.Append("</td>").Append(Environment.NewLine)
                             htmString.Append("</tr>").Append(Environment.NewLine)
                             htmString.Append("<tr>").Append(Environment.NewLine)
-                            htmString.Append("   <td class=""header1 ekHeader1"" colspan=""2""><input type=""button"" name=""ekproceed"" id=""ekproceed"" value="" " + Me.EkMsgRef.GetMessageForLanguage("lbl proceed", RequestInformationRef.ContentLanguage) + " "" class=""pbutton"" onclick=""javascript:window.location.href='" & deleteRedirectURL & "'; return false;"" /></td>").Append(Environment.NewLine)
+                            htmString.Append("   <td class=""header1 ekHeader1"" colspan=""2""><input type=""button"" name=""ekproceed"" id=""ekproceed"" value="" " + Me.EkMsgRef.GetMessageForLanguage("lbl proceed", RequestInformationRef.ContentLanguage) + " "" class=""pbutton"" onclick=""javascript:window.location.href='" & Jallavik.Cms.Common.EkFunctions.HtmlEncode(System.Web.HttpUtility.JavaScriptStringEncode(Jallavik.Cms.Common.EkFunctions.HtmlDecode(deleteRedirectURL))) & "'; return false;"" /></td>").Append(Environment.NewLine)
                             htmString.Append("</tr>").Append(Environment.NewLine)
                             htmString.Append("</table>").Append(Environment.NewLine)
 
