@@ -30,7 +30,7 @@ Partial Public Class ContentAPI
             Dim theme As String = ""
             If CustomParams.GetItemByName("theme").DoesAtrributeExist Then
                 theme = CType(CustomParams.GetItemByName("theme").Value, String)
-                board.StyleSheet = theme
+                If Not board Is Nothing Then board.StyleSheet = theme
             End If
             If CustomParams.GetItemByName("addlinktag").DoesAtrributeExist Then
                 DoAddLinkTag = Convert.ToBoolean(CustomParams.GetItemByName("addlinktag").Value)
@@ -120,11 +120,11 @@ Partial Public Class ContentAPI
                 sb.Append("   <td class=""postformheader ekPostFormHeader"">&nbsp;</td>").Append(Environment.NewLine)
                 sb.Append("   <td class=""post ekPostApprove"">")
                 If bApproved = True Then
-                    RedirectLink = urlpath & geturlstring(New String() {CType(CustomParams.GetItemByName("DynamicGroupParam").Value, String), CType(CustomParams.GetItemByName("DynamicForumParam").Value, String), CType(CustomParams.GetItemByName("DynamicThreadParam").Value, String), "m", "u", "objectid", "objecttype", "page", "tellara", "pm"}, New String() {"posts", "", taskId.ToString, "", "", "", "", CType(IIf(CurrentPageNo > 0, CurrentPageNo.ToString, ""), String)}, urlparams)
+                    RedirectLink = EkFunctions.HtmlEncode(urlpath) & geturlstring(New String() {CType(CustomParams.GetItemByName("DynamicGroupParam").Value, String), CType(CustomParams.GetItemByName("DynamicForumParam").Value, String), CType(CustomParams.GetItemByName("DynamicThreadParam").Value, String), "m", "u", "objectid", "objecttype", "page", "tellara", "pm"}, New String() {"posts", "", taskId.ToString, "", "", "", "", CType(IIf(CurrentPageNo > 0, CurrentPageNo.ToString, ""), String)}, urlparams)
                     sb.Append("<div class=""ek_subaddtop"">").Append(Me.EkMsgRef.GetMessageForLanguage("msg forum approved post", Me.RequestInformationRef.ContentLanguage)).Append("</div><br/>")
                     sb.Append("<div class=""ek_subaddlink""><a href=""" & RedirectLink & """>").Append(Me.EkMsgRef.GetMessageForLanguage("lbl click proceed", Me.RequestInformationRef.ContentLanguage)).Append("</a></div>")
                     sb.Append("<script type=""text/javascript"" language=""Javascript"">").Append(Environment.NewLine)
-                    sb.Append("   setTimeout(""location.href='" & Jallavik.Cms.Common.EkFunctions.HtmlDecode(RedirectLink) & "'"",5000); ").Append(Environment.NewLine)
+                    sb.Append("   setTimeout(""location.href='" & System.Web.HttpUtility.JavaScriptStringEncode(System.Web.HttpUtility.JavaScriptStringEncode(Jallavik.Cms.Common.EkFunctions.HtmlDecode(RedirectLink))) & "'"",5000); ").Append(Environment.NewLine)
                     sb.Append("</script>").Append(Environment.NewLine)
                 Else
                     sb.Append("<div class=""ek_subaddtop"">" & PostErr & "</div><br/>")
@@ -132,7 +132,7 @@ Partial Public Class ContentAPI
                 sb.Append("</td>").Append(Environment.NewLine)
                 sb.Append("</tr>").Append(Environment.NewLine)
                 sb.Append("<tr>").Append(Environment.NewLine)
-                sb.Append("   <td class=""header1 ekHeader1"" colspan=""2""><input type=""button"" name=""ekproceed"" id=""ekproceed"" value="" Proceed "" class=""pbutton"" onclick=""javascript:window.location.href='" & RedirectLink & "'; return false;"" /></td>").Append(Environment.NewLine)
+                sb.Append("   <td class=""header1 ekHeader1"" colspan=""2""><input type=""button"" name=""ekproceed"" id=""ekproceed"" value="" Proceed "" class=""pbutton"" onclick=""javascript:window.location.href='" & EkFunctions.HtmlEncode(System.Web.HttpUtility.JavaScriptStringEncode(Jallavik.Cms.Common.EkFunctions.HtmlDecode(RedirectLink))) & "'; return false;"" /></td>").Append(Environment.NewLine)
                 sb.Append("</tr>").Append(Environment.NewLine)
                 sb.Append("</table>").Append(Environment.NewLine)
             Else
@@ -173,7 +173,7 @@ Partial Public Class ContentAPI
             Dim theme As String = ""
             If CustomParams.GetItemByName("theme").DoesAtrributeExist Then
                 theme = CType(CustomParams.GetItemByName("theme").Value, String)
-                board.StyleSheet = theme
+                If Not board Is Nothing Then board.StyleSheet = theme
             End If
             If CustomParams.GetItemByName("addlinktag").DoesAtrributeExist Then
                 DoAddLinkTag = Convert.ToBoolean(CustomParams.GetItemByName("addlinktag").Value)
@@ -280,11 +280,11 @@ Partial Public Class ContentAPI
                 sb.Append("   <td class=""postformheader ekPostFormHeader"">&nbsp;</td>").Append(Environment.NewLine)
                 sb.Append("   <td class=""post ekPostReport"">")
                 If bReported = True Then
-                    RedirectLink = urlpath & geturlstring(New String() {CType(CustomParams.GetItemByName("DynamicGroupParam").Value, String), CType(CustomParams.GetItemByName("DynamicForumParam").Value, String), CType(CustomParams.GetItemByName("DynamicThreadParam").Value, String), "m", "u", "objectid", "objecttype", "page", "tellara", "pm"}, New String() {"posts", "", TopicID.ToString, "", "", "", "", CType(IIf(CurrentPageNo > 1, CurrentPageNo.ToString, ""), String)}, urlparams)
+                    RedirectLink = EkFunctions.HtmlEncode(urlpath) & geturlstring(New String() {CType(CustomParams.GetItemByName("DynamicGroupParam").Value, String), CType(CustomParams.GetItemByName("DynamicForumParam").Value, String), CType(CustomParams.GetItemByName("DynamicThreadParam").Value, String), "m", "u", "objectid", "objecttype", "page", "tellara", "pm"}, New String() {"posts", "", TopicID.ToString, "", "", "", "", CType(IIf(CurrentPageNo > 1, CurrentPageNo.ToString, ""), String)}, urlparams)
                     sb.Append("<div class=""ek_subaddtop"">").Append(Me.EkMsgRef.GetMessageForLanguage("msg post reported", ContentLanguage)).Append("</div><br/>")
                     sb.Append("<div class=""ek_subaddlink""><a href=""" & RedirectLink & """>").Append(Me.EkMsgRef.GetMessageForLanguage("lbl click proceed", ContentLanguage)).Append("</a></div>")
                     sb.Append("<script type=""text/javascript"" language=""Javascript"">").Append(Environment.NewLine)
-                    sb.Append("   setTimeout(""location.href='" & Jallavik.Cms.Common.EkFunctions.HtmlDecode(RedirectLink) & "'"",5000); ").Append(Environment.NewLine)
+                    sb.Append("   setTimeout(""location.href='" & System.Web.HttpUtility.JavaScriptStringEncode(System.Web.HttpUtility.JavaScriptStringEncode(Jallavik.Cms.Common.EkFunctions.HtmlDecode(RedirectLink))) & "'"",5000); ").Append(Environment.NewLine)
                     sb.Append("</script>").Append(Environment.NewLine)
                 Else
                     sb.Append("<div class=""ek_subaddtop"">" & PostErr & "</div><br/>")
@@ -334,7 +334,7 @@ Partial Public Class ContentAPI
                 If (Fm.Id = ForumID) Then
                     frmListCode.Append(" selected")
                 End If
-                frmListCode.Append(">" & Fm.Name & "</option>")
+                frmListCode.Append(">" & Jallavik.Cms.Common.EkFunctions.HtmlEncode(Fm.Name) & "</option>")
             Next
             frmListCode.Append("</select>")
             Return (frmListCode.ToString)
@@ -400,7 +400,7 @@ Partial Public Class ContentAPI
             'If user is moderator
             perms = LoadPermissions(topicId, "content", PermissionResultType.Common)
             If (Me.UserId > 0) Then
-                If ((Not perms Is Nothing) AndAlso (perms.CanAddToImageLib = True)) Or (perms.IsAdmin = True) Then
+                If (Not perms Is Nothing) AndAlso ((perms.CanAddToImageLib = True) Or (perms.IsAdmin = True)) Then
                     IsModerator = True
                 End If
             End If
@@ -408,7 +408,7 @@ Partial Public Class ContentAPI
 
             If CustomParams.GetItemByName("theme").DoesAtrributeExist Then
                 themeName = CType(CustomParams.GetItemByName("theme").Value, String)
-                topic.StyleSheet = themeName
+                If Not topic Is Nothing Then topic.StyleSheet = themeName
             End If
 
             Dim sitepath As String = Me.SitePath
@@ -426,14 +426,14 @@ Partial Public Class ContentAPI
                     CustomParams.Add("stylesheet")
                 End If
                 CustomParams.GetItemByName("stylesheet").Value = CType(topic.StyleSheet, Object)
-                sb.Append("<a href=""").Append(urlpath).Append("?" & geturlstring(New String() {CType(CustomParams.GetItemByName("DynamicGroupParam").Value, String), CType(CustomParams.GetItemByName("DynamicForumParam").Value, String), CType(CustomParams.GetItemByName("DynamicThreadParam").Value, String), "objectid", "objecttype", "page", "m", "u"}, New String() {}, urlparams).TrimStart(New Char() {"?"c})).Append(""">" & topic.Name & "</a>").Append(Environment.NewLine)
+                sb.Append("<a href=""").Append(urlpath).Append("?" & geturlstring(New String() {CType(CustomParams.GetItemByName("DynamicGroupParam").Value, String), CType(CustomParams.GetItemByName("DynamicForumParam").Value, String), CType(CustomParams.GetItemByName("DynamicThreadParam").Value, String), "objectid", "objecttype", "page", "m", "u"}, New String() {}, urlparams).TrimStart(New Char() {"?"c})).Append(""">" & Jallavik.Cms.Common.EkFunctions.HtmlEncode(topic.Name) & "</a>").Append(Environment.NewLine)
 
                 'populating forum link
 
                 If (Not (topic.Forums Is Nothing)) Then
                     If (Not (topic.Forums(0) Is Nothing)) Then
                         sb.Append("&#187;").Append(Environment.NewLine)
-                        sb.Append("<a href=""").Append(urlpath).Append("?" & geturlstring(New String() {CType(CustomParams.GetItemByName("DynamicGroupParam").Value, String), CType(CustomParams.GetItemByName("DynamicForumParam").Value, String), CType(CustomParams.GetItemByName("DynamicThreadParam").Value, String), "objectid", "objecttype", "page", "m", "u"}, New String() {"topics", topic.Forums(0).Id.ToString}, urlparams).TrimStart(New Char() {"?"c})).Append(""">" & topic.Forums(0).Name & "</a>").Append(Environment.NewLine)
+                        sb.Append("<a href=""").Append(urlpath).Append("?" & geturlstring(New String() {CType(CustomParams.GetItemByName("DynamicGroupParam").Value, String), CType(CustomParams.GetItemByName("DynamicForumParam").Value, String), CType(CustomParams.GetItemByName("DynamicThreadParam").Value, String), "objectid", "objecttype", "page", "m", "u"}, New String() {"topics", topic.Forums(0).Id.ToString}, urlparams).TrimStart(New Char() {"?"c})).Append(""">" & Jallavik.Cms.Common.EkFunctions.HtmlEncode(topic.Forums(0).Name) & "</a>").Append(Environment.NewLine)
 
                         'populating topic link
                         If (Not (topic.Forums(0).Topics Is Nothing)) Then
