@@ -244,7 +244,8 @@ Partial Public Class ContentAPI
 
                     Dim currentPage As Integer = 1
                     Dim recordsPerPage As Integer = 5
-                    currentPage = CInt(IIf((ipage Mod recordsPerPage > 0), (ipage \ recordsPerPage + 1), (ipage \ recordsPerPage)))
+                    Dim rangePage As Integer = CInt(IIf(ipage = -1, iTotalPages, ipage))
+                    currentPage = CInt(IIf((rangePage Mod recordsPerPage > 0), (rangePage \ recordsPerPage + 1), (rangePage \ recordsPerPage)))
                     Dim pageMathLower As Integer
                     Dim pageMathHigher As Integer
                     pageMathLower = (recordsPerPage * (currentPage - 1)) + 1
@@ -365,7 +366,7 @@ Partial Public Class ContentAPI
                     End If
                     Result.Append("<tr class=""").Append(statusRowClass)
                     Dim highLightRole As New UserAPI
-                    If Me.EkContentRef.IsARoleMember(CType(CustomParams.GetItemByName("HighlightedRoles").Value, Integer())(0), m_Replies.Item(i).CreatedByUserID, False) Then
+                    If CType(CustomParams.GetItemByName("HighlightedRoles").Value, Integer()).Any(Function(r) Me.EkContentRef.IsARoleMember(r, m_Replies.Item(i).CreatedByUserID, False)) Then
                         Result.Append(" highlight")
                     End If
                     Result.Append(""">").Append(Environment.NewLine)
@@ -389,7 +390,7 @@ Partial Public Class ContentAPI
                         Result.Append(vbTab & vbTab & "<b><a")
                         Dim isRoleMember As Boolean = False
                         For Each roleId As Int32 In CType(CustomParams.GetItemByName("HighlightedRoles").Value, Integer())
-                            If (highLightRole.IsARoleMember(roleId, Me.UserId, False)) Then
+                            If (highLightRole.IsARoleMember(roleId, m_Replies.Item(i).CreatedByUserID, False)) Then
                                 isRoleMember = True
                                 Exit For
                             End If
@@ -473,7 +474,7 @@ Partial Public Class ContentAPI
                     If (type <> "results") Then
                         If (Not (m_Replies.Item(i).UserInfo Is Nothing) AndAlso (m_Replies.Item(i).UserInfo.Id > 0) And (m_Replies.Item(i).CommentDisplayName.ToLower() <> "anonymous")) Then
                             Result.Append("		")
-                            If (Not (m_Replies.Item(i).UserInfo.Rank Is Nothing) And m_Replies.Item(i).UserInfo.Rank.Name.Trim.Length > 0) Then
+                            If (Not (m_Replies.Item(i).UserInfo.Rank Is Nothing) AndAlso m_Replies.Item(i).UserInfo.Rank.Name.Trim.Length > 0) Then
                                 Result.Append("").Append(EkMsgRef.GetMessageForLanguage("lbl user rank", Me.RequestInformationRef.ContentLanguage)).Append(": ").Append(m_Replies.Item(i).UserInfo.Rank.Name & "<br/>")
                             End If
                             If m_Replies.Item(i).UserInfo.DateCreated.Trim.Length > 0 Then
@@ -484,16 +485,16 @@ Partial Public Class ContentAPI
                                     Result.Append(EkMsgRef.GetMessageForLanguage("lbl joined", Me.RequestInformationRef.ContentLanguage)).Append(": ").Append(GetDatePattern(EkFunctions.ConvertDateTime(m_Replies.Item(i).UserInfo.DateCreated, Me.RequestInformationRef.ContentLanguage), False) & "<br/>")
                                 End If
                             End If
-                            If (Not (m_Replies.Item(i).UserInfo.Rank Is Nothing) And m_Replies.Item(i).UserInfo.Rank.Posts > -1) Then
+                            If (Not (m_Replies.Item(i).UserInfo.Rank Is Nothing) AndAlso m_Replies.Item(i).UserInfo.Rank.Posts > -1) Then
                                 Result.Append(EkMsgRef.GetMessageForLanguage("lbl posts", Me.RequestInformationRef.ContentLanguage)).Append(": " & m_Replies.Item(i).UserInfo.Rank.Posts.ToString() & "<br/>")
                             End If
-                            If m_Replies.Item(i).UserInfo.Rank.IconImage.Length > 0 Then
+                            If m_Replies.Item(i).UserInfo.Rank IsNot Nothing AndAlso m_Replies.Item(i).UserInfo.Rank.IconImage.Length > 0 Then
                                 Result.Append("<img src=""" & m_Replies.Item(i).UserInfo.Rank.IconImage & """ border=""0"" />").Append(Environment.NewLine & "<br/><br/>")
                             Else
                                 Result.Append("<br/>").Append(Environment.NewLine)
                             End If
                             If m_Replies.Item(i).UserInfo.Avatar.Length > 0 Then
-                                Result.Append("<img src=""" & m_Replies.Item(i).UserInfo.Avatar & """ border=""0"" />").Append(Environment.NewLine & "<br/>")
+                                Result.Append("<img src=""" & EkFunctions.HtmlEncode(m_Replies.Item(i).UserInfo.Avatar) & """ border=""0"" />").Append(Environment.NewLine & "<br/>")
                             Else
                                 Result.Append("<br/>").Append(Environment.NewLine)
                             End If
@@ -511,7 +512,7 @@ Partial Public Class ContentAPI
 
                         For fa As Integer = 0 To (m_Replies.Item(i).FileAttachments.Length - 1)
                             If (m_Replies.Item(i).FileAttachments(fa).DoesExist = True) Then
-                                strAttachment += "		<img border='0' src='" & skinpath & "icon_file.gif'> <a href=""" & m_Replies.Item(i).FileAttachments(fa).Filepath & """ target=""_blank"" class=""ekattachment"">" & m_Replies.Item(i).FileAttachments(fa).Filename & "</a> <span class='attachinfo'>(" & m_Replies.Item(i).FileAttachments(fa).FileSize.ToString() & " bytes)</span><br/>" & Environment.NewLine
+                                strAttachment += "		<img border='0' src='" & skinpath & "icon_file.gif'> <a href=""" & EkFunctions.HtmlEncode(m_Replies.Item(i).FileAttachments(fa).Filepath) & """ target=""_blank"" class=""ekattachment"">" & EkFunctions.HtmlEncode(m_Replies.Item(i).FileAttachments(fa).Filename) & "</a> <span class='attachinfo'>(" & m_Replies.Item(i).FileAttachments(fa).FileSize.ToString() & " bytes)</span><br/>" & Environment.NewLine
                             End If
                         Next
                         If (strAttachment.Length > 0) Then
