@@ -88,7 +88,7 @@ Partial Public Class ContentAPI
             db = eContent.GetTopicbyID(TopicID, bDenied, langID)
             If CustomParams.GetItemByName("theme").DoesAtrributeExist Then
                 sTheme = CustomParams.GetItemByName("theme").Value
-                db.StyleSheet = sTheme
+                If db IsNot Nothing Then db.StyleSheet = sTheme
             End If
 
             If langID = -1 Then
@@ -181,7 +181,7 @@ Partial Public Class ContentAPI
                     sAddPost.Append("<div class=""ek_subaddtop"">").Append(EkMsgRef.GetMessageForLanguage("lbl topic deleted", RequestInformationRef.ContentLanguage)).Append("</div><br/>")
                     sAddPost.Append("<div class=""ek_subaddlink""><a href=""" & redirectUrl & """>").Append(EkMsgRef.GetMessageForLanguage("lbl click proceed", RequestInformationRef.ContentLanguage)).Append("</a></div>")
                     sAddPost.Append("<script type=""text/javascript"" language=""Javascript"">").Append(System.Environment.NewLine)
-                    sAddPost.Append("   setTimeout(""location.href='" & EkFunctions.HtmlDecode(redirectUrl) & "'"",5000); ").Append(System.Environment.NewLine)
+                    sAddPost.Append("   setTimeout(""location.href='" & HttpUtility.JavaScriptStringEncode(HttpUtility.JavaScriptStringEncode(EkFunctions.HtmlDecode(redirectUrl))) & "'"",5000); ").Append(System.Environment.NewLine)
                     sAddPost.Append("</script>").Append(System.Environment.NewLine)
                 Else
                     sAddPost.Append("<div class=""ek_subaddtop"">" & message & "</div><br/>")
@@ -190,7 +190,7 @@ Partial Public Class ContentAPI
                 sAddPost.Append("</td>").Append(System.Environment.NewLine)
                 sAddPost.Append("</tr>").Append(System.Environment.NewLine)
                 sAddPost.Append("<tr>").Append(System.Environment.NewLine)
-                sAddPost.Append("   <td class=""header1"" align=""middle"" colspan=""2""><input type=""button"" name=""ekproceed"" id=""ekproceed"" value=""" & EkMsgRef.GetMessageForLanguage("lbl proceed", RequestInformationRef.ContentLanguage) & """ class=""pbutton"" onclick=""javascript:window.location.href='" & redirectUrl & "'; return false;"" /></td>").Append(System.Environment.NewLine)
+                sAddPost.Append("   <td class=""header1"" align=""middle"" colspan=""2""><input type=""button"" name=""ekproceed"" id=""ekproceed"" value=""" & EkMsgRef.GetMessageForLanguage("lbl proceed", RequestInformationRef.ContentLanguage) & """ class=""pbutton"" onclick=""javascript:window.location.href='" & EkFunctions.HtmlEncode(HttpUtility.JavaScriptStringEncode(EkFunctions.HtmlDecode(redirectUrl))) & "'; return false;"" /></td>").Append(System.Environment.NewLine)
                 sAddPost.Append("</tr>").Append(System.Environment.NewLine)
                 sAddPost.Append("</table>").Append(System.Environment.NewLine)
             Else
@@ -238,7 +238,7 @@ Partial Public Class ContentAPI
             db = eContent.GetTopicbyIDForEdit(TopicID, langID)
             If CustomParams.GetItemByName("theme").DoesAtrributeExist Then
                 sTheme = CustomParams.GetItemByName("theme").Value
-                db.StyleSheet = sTheme
+                If db IsNot Nothing Then db.StyleSheet = sTheme
             End If
             Dim languageId As Integer
             If langID = -1 Then
@@ -330,7 +330,7 @@ Partial Public Class ContentAPI
                     sAddPost.Append("<div class=""ek_subaddtop"">").Append(EkMsgRef.GetMessageForLanguage("lbl topic approved", RequestInformationRef.ContentLanguage)).Append("</div><br/>")
                     sAddPost.Append("<div class=""ek_subaddlink""><a href=""" & redirectUrl & """>").Append(EkMsgRef.GetMessageForLanguage("lbl click proceed", RequestInformationRef.ContentLanguage)).Append("</a></div>")
                     sAddPost.Append("<script type=""text/javascript"" language=""Javascript"">").Append(System.Environment.NewLine)
-                    sAddPost.Append("   setTimeout(""location.href='" & EkFunctions.HtmlDecode(redirectUrl) & "'"",5000); ").Append(System.Environment.NewLine)
+                    sAddPost.Append("   setTimeout(""location.href='" & HttpUtility.JavaScriptStringEncode(HttpUtility.JavaScriptStringEncode(EkFunctions.HtmlDecode(redirectUrl))) & "'"",5000); ").Append(System.Environment.NewLine)
                     sAddPost.Append("</script>").Append(System.Environment.NewLine)
                 Else
                     sAddPost.Append("<div class=""ek_subaddtop"">" & message & "</div><br/>")
@@ -339,7 +339,7 @@ Partial Public Class ContentAPI
                 sAddPost.Append("</td>").Append(System.Environment.NewLine)
                 sAddPost.Append("</tr>").Append(System.Environment.NewLine)
                 sAddPost.Append("<tr>").Append(System.Environment.NewLine)
-                sAddPost.Append("   <td class=""header1 ekHeader1"" colspan=""2""><input type=""button"" name=""ekproceed"" id=""ekproceed"" value=""" & EkMsgRef.GetMessageForLanguage("lbl proceed", RequestInformationRef.ContentLanguage) & """ class=""pbutton"" onclick=""javascript:window.location.href='" & redirectUrl & "'; return false;"" /></td>").Append(System.Environment.NewLine)
+                sAddPost.Append("   <td class=""header1 ekHeader1"" colspan=""2""><input type=""button"" name=""ekproceed"" id=""ekproceed"" value=""" & EkMsgRef.GetMessageForLanguage("lbl proceed", RequestInformationRef.ContentLanguage) & """ class=""pbutton"" onclick=""javascript:window.location.href='" & EkFunctions.HtmlEncode(HttpUtility.JavaScriptStringEncode(EkFunctions.HtmlDecode(redirectUrl))) & "'; return false;"" /></td>").Append(System.Environment.NewLine)
                 sAddPost.Append("</tr>").Append(System.Environment.NewLine)
                 sAddPost.Append("</table>").Append(System.Environment.NewLine)
             Else
