@@ -151,7 +151,7 @@ Partial Public Class ContentAPI
                     newCollection.EditorLastName = CStr(collectionData.Item(X).Item("EditorLName"))
                     newCollection.PhysicalPath = CStr(collectionData.Item(X).Item("PhysicalPath"))
                     newCollection.LogicalPath = CStr(collectionData.Item(X).Item("LogicalPath"))
-                    newCollection.DefaultXslt = CStr(collectionData.Item(X).Item("UserId"))
+                    newCollection.DefaultXslt = CStr(collectionData.Item(X).Item("DefaultXslt"))
                     xmlConfig.Add(newCollection)
                 Next
 

@@ -248,7 +248,7 @@ Partial Public Class EkContentRW
             cSQL = "SELECT xml_collection_id, collection_title, collection_description, edit_xslt, save_xslt, "
             cSQL = cSQL & "display_xslt1, display_xslt2, display_xslt3, display_xslt4, display_xslt5, "
             cSQL = cSQL & "xml_schema, xml_namespace, xml_adv_config, date_created, last_edit_date, "
-            cSQL = cSQL & "user_id, last_edit_fname, last_edit_lname, physical_path, logical_path, config_type "
+            cSQL = cSQL & "user_id, last_edit_fname, last_edit_lname, physical_path, logical_path, config_type, default_xslt "
             cSQL = cSQL & "FROM xml_collection_tbl "
             ' With no type given, only rows with config_type 0 or null are returned.
             If Type.HasValue Then
@@ -290,6 +290,7 @@ Partial Public Class EkContentRW
                             ColVal.Add(EkFunctions.ReadDbString(reader.Item("last_edit_lname")), "EditorLName")
                             ColVal.Add(EkFunctions.ReadDbString(reader.Item("physical_path")), "PhysicalPath")
                             ColVal.Add(EkFunctions.ReadDbString(reader.Item("logical_path")), "LogicalPath")
+                            ColVal.Add(EkFunctions.ReadDbString(reader.Item("default_xslt")), "DefaultXslt")
                             ColVal.Add(EkFunctions.ReadDbWholeNumber(reader.Item("config_type")), "Type")
                             ' Entries are keyed by the id as a string, so ColRet.Item("12")
                             ' returns the entry for collection 12.
