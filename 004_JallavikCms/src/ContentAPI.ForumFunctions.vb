@@ -53,7 +53,7 @@ Partial Public Class ContentAPI
             DB = EkContentRef.GetBoardbyID(boardID)
 
             'if space is empty then forum doesn't exists(board/forum id removed but still active in old settings)
-            If Not (DB.Forums Is Nothing) Then
+            If Not (DB Is Nothing) AndAlso Not (DB.Forums Is Nothing) Then
                 If DB.Forums.Length = 0 Then
                     Return (EkMsgRef.GetMessageForLanguage("error board doesnt exists", LanguageID))
                 End If
@@ -65,7 +65,7 @@ Partial Public Class ContentAPI
 
             If CustomParams.GetItemByName("theme").DoesAtrributeExist Then
                 customTheme = CustomParams.GetItemByName("theme").Value
-                DB.StyleSheet = customTheme
+                If Not (DB Is Nothing) Then DB.StyleSheet = customTheme
             End If
             If CustomParams.GetItemByName("addlinktag").DoesAtrributeExist Then
                 addLink = Convert.ToBoolean(CustomParams.GetItemByName("addlinktag").Value)
@@ -147,7 +147,7 @@ Partial Public Class ContentAPI
                         outstr.Append(displayAtom)
                     End If
                     If bIsCommunityGroupForum Then
-                        If (bIsMemberOrAssociatedUser Or (Not (boardPermissions Is Nothing) AndAlso boardPermissions.IsAdmin)) AndAlso Not boardPermissions.IsInMemberShip Then
+                        If (bIsMemberOrAssociatedUser Or (Not (boardPermissions Is Nothing) AndAlso boardPermissions.IsAdmin)) AndAlso Not (boardPermissions Is Nothing) AndAlso Not boardPermissions.IsInMemberShip Then
                             outstr.Append("<a class=""ekForumButton ekForumButtonProperties"" title=""" & EkMsgRef.GetMessageForLanguage("alt edit board", LanguageID) & """ href=""#"" onclick=""ektb_show('','" & Me.RequestInformationRef.ApplicationPath & "threadeddisc/addeditboard.aspx?LangType=" & Me.RequestInformationRef.ContentLanguage & "&action=editprop&groupId=" & intGroupId & "&id=" & boardID & "&thickbox=true&EkTB_iframe=true&height=550&width=750&modal=true', null); return false;"" >" & EkMsgRef.GetMessageForLanguage("caption edit board", LanguageID) & "</a>").Append(Environment.NewLine)
                         End If
                     End If
