@@ -52,7 +52,7 @@ Partial Public Class ContentAPI
                             ' expected to hold items named DynamicGroupParam, DynamicForumParam
                             ' and DynamicThreadParam.
                             If (Not CustomParams Is Nothing) Then
-                                data.Append("  <link>" & p & HOST & URLpath & "?").Append(CustomParams.GetItemByName("DynamicGroupParam").Value).Append("=topics&").Append(CustomParams.GetItemByName("DynamicForumParam").Value).Append("=" & fm(i).Id.ToString() & "</link>" & Environment.NewLine)
+                                data.Append("  <link>" & p & HOST & URLpath & "?").Append(CustomParams.GetItemByName("DynamicGroupParam").Value).Append("=topics&amp;").Append(CustomParams.GetItemByName("DynamicForumParam").Value).Append("=" & fm(i).Id.ToString() & "</link>" & Environment.NewLine)
                             End If
                             data.Append("  <description><![CDATA[" & CDataText(fm(i).Description) & "<br />Topics: " & fm(i).NumberofTopics.ToString & "<br />Posts: " & fm(i).NumberofPosts.ToString)
                             ' LastPosted is converted from UTC to the user's time zone. The same
@@ -157,8 +157,8 @@ Partial Public Class ContentAPI
                 Case "topic"
                     bd = Me.GetTopic(objectID)
                     Dim topic As DiscussionTopic
-                    Dim et As Jallavik.Cms.Content.EkTasks = Me.EkTaskRef.GetTopicReplies(objectID, bd.Id)
                     If Not bd Is Nothing Then
+                        Dim et As Jallavik.Cms.Content.EkTasks = Me.EkTaskRef.GetTopicReplies(objectID, bd.Id)
                         data.Append(" <channel>" & Environment.NewLine)
                         ' The topic feed needs the first forum and its first topic. Otherwise it
                         ' falls back to the board's own title, link and description.
@@ -197,9 +197,9 @@ Partial Public Class ContentAPI
                             Next
 
                         Else
-                            data.Append("  <title>" & bd.Name & "</title>" & Environment.NewLine)
+                            data.Append("  <title>" & HttpUtility.HtmlEncode(bd.Name) & "</title>" & Environment.NewLine)
                             data.Append("  <link>" & p & HOST & URLpath & "</link>" & Environment.NewLine)
-                            data.Append("  <description>" & bd.Description & "</description>" & Environment.NewLine)
+                            data.Append("  <description>" & HttpUtility.HtmlEncode(bd.Description) & "</description>" & Environment.NewLine)
                         End If
                         data.Append(" </channel>" & Environment.NewLine)
                     End If
@@ -324,6 +324,6 @@ Partial Public Class ContentAPI
     End Function
 
     Public Function GetForumStringbyID(ByVal forumid As Long, ByVal urlpath As String, ByVal urlparams As System.Collections.Specialized.NameValueCollection, ByVal CurrentPage As Integer, ByVal orderby As String, ByVal ipagesize As Integer, ByRef CustomParams As CustomAttributeList, ByVal EnableThreadRating As Boolean, ByVal header As System.Web.UI.HtmlControls.HtmlHead) As String
-        Return GetForumStringbyID(forumid, urlpath, urlparams, CurrentPage, orderby, ipagesize, CustomParams, False, header, m_RequestInformation.ContentLanguage)
+        Return GetForumStringbyID(forumid, urlpath, urlparams, CurrentPage, orderby, ipagesize, CustomParams, EnableThreadRating, header, m_RequestInformation.ContentLanguage)
     End Function
 End Class
