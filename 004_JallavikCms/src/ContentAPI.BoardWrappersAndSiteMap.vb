@@ -325,6 +325,7 @@ Private Function CreateSitemapNode(ByVal node As Jallavik.Cms.Common.SitemapPath
             node_url = Jallavik.Cms.Common.EkFunctions.FixExternalHyperlink(urlValue)
         Else
             node_url = ""
+            isNotFormatted = True
         End If
 
         ' A URL left unchanged by FixExternalHyperlink, with no "://" and no leading "/", is
