@@ -143,7 +143,7 @@ Partial Public Class ContentAPI
         Else
             If (viewurl <> "") Then
                 html.Append("<a href=""")
-                html.Append(viewurl)
+                html.Append(HttpUtility.HtmlEncode(viewurl))
                 html.Append(""">")
             End If
         End If
@@ -168,27 +168,27 @@ Partial Public Class ContentAPI
         ElseIf (contenttype = 1111) Then
             html.Append(Me.AppPath)
             html.Append("images/ui/icons/asteriskOrange.png"" border=""0""  alt=""")
-            html.Append(assetfilename)
+            html.Append(HttpUtility.HtmlEncode(assetfilename))
         ElseIf (contenttype = 1112) Then
             html.Append(Me.AppPath)
             html.Append("images/ui/icons/tree/folderBlog.png"" border=""0""  alt=""")
-            html.Append(assetfilename)
+            html.Append(HttpUtility.HtmlEncode(assetfilename))
         ElseIf (contenttype = 3333) Then
             html.Append(Me.AppPath)
             html.Append("images/ui/icons/brick.png"" border=""0"" alt=""")
-            html.Append(assetfilename)
+            html.Append(HttpUtility.HtmlEncode(assetfilename))
         ElseIf (contenttype = 3) OrElse (contenttype = 4) OrElse (contenttype = 12) OrElse ((contenttype >= 1100) AndAlso (contenttype < 2099) AndAlso (contenttype <> 3333) AndAlso (contenttype <> 1111) AndAlso (contenttype <> 1112)) Then
             html.Append(Me.AppPath)
             html.Append("images/ui/icons/contentArchived.png"" border=""0"" alt=""")
-            html.Append(assetfilename)
+            html.Append(HttpUtility.HtmlEncode(assetfilename))
         ElseIf (assetimageurl = "") And (contenttype <> 1) And (contenttype <> 2) And (contenttype <> 1111) And (contenttype <> 1112) And (contenttype <> 3333) Then
             html.Append(Me.AppPath)
             html.Append("images/ui/icons/image.png"" border=""0""  alt=""")
-            html.Append(assetfilename)
+            html.Append(HttpUtility.HtmlEncode(assetfilename))
         Else
-            html.Append(assetimageurl)
+            html.Append(HttpUtility.HtmlEncode(assetimageurl))
             html.Append(""" border=""0""  alt=""")
-            html.Append(assetfilename)
+            html.Append(HttpUtility.HtmlEncode(assetfilename))
         End If
 
         html.Append("""></img>")
@@ -200,15 +200,15 @@ Partial Public Class ContentAPI
             html.Append(contentlang)
             html.Append(guid)
             html.Append(""" class=""dmsViewItemAnchor"" onclick=""event.cancelBubble=true;"" href=""")
-            html.Append(viewurl)
+            html.Append(HttpUtility.HtmlEncode(viewurl))
             html.Append(""" title=""")
-            html.Append(contentalt)
+            html.Append(HttpUtility.HtmlEncode(contentalt))
             html.Append(""">")
         Else
             If (viewurl <> "") Then
                 ' Closes the icon link opened above and starts a separate link for the title.
                 html.Append("</a>&nbsp;<a href=""")
-                html.Append(viewurl)
+                html.Append(HttpUtility.HtmlEncode(viewurl))
                 html.Append(""">")
             Else
                 html.Append("&nbsp;")
@@ -216,7 +216,7 @@ Partial Public Class ContentAPI
         End If
 
         'dmsItemName
-        html.Append(contenttitle)
+        html.Append(HttpUtility.HtmlEncode(contenttitle))
 
         ' Closing tags mirror what was opened: the anchor, paragraph and wrapper div for other
         ' types, and only the title link for type 7 with a URL.
@@ -434,7 +434,8 @@ Partial Public Class ContentAPI
             If bookmark.IndexOf("<" & prefix & "Path>\" & userID.ToString & "<") > -1 Then
                 'special case where the path accidently went to the user's temporary folder
                 bookmark = bookmark.Replace("<" & prefix & "Path>\" & userID.ToString & "<", "<" & prefix & "Path>\<")
-            ElseIf bookmark.IndexOf("<" & prefix & "Path>\" & userID.ToString) > -1 Then
+            End If
+            If bookmark.IndexOf("<" & prefix & "Path>\" & userID.ToString) > -1 Then
                 ' Strips the user's root from the path element. With userID 42,
                 ' "<TaxonomyPath>\42\Favorites" becomes "<TaxonomyPath>\Favorites". Replace
                 ' changes every occurrence.
