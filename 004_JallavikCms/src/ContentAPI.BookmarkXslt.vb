@@ -184,7 +184,7 @@ Partial Public Class ContentAPI
                 strXslt.Append("       </td> ").Append(Environment.NewLine)
                 strXslt.Append("       <td valign=""top"" class=""ListName""> ").Append(Environment.NewLine)
                 strXslt.Append(
-                    "         <a><xsl:attribute name=""href"">profiles.aspx?user=<xsl:value-of select=""TaxonomyItemId""/></xsl:attribute><span class=""TextBold""><xsl:call-template name=""GetTitle""/></span></a>&#160;<br /> ").Append(
+                    "         <a><xsl:attribute name=""href""><xsl:choose><xsl:when test=""$Class='User'"">profiles.aspx?user=<xsl:value-of select=""TaxonomyItemId""/></xsl:when><xsl:otherwise>#</xsl:otherwise></xsl:choose></xsl:attribute><span class=""TextBold""><xsl:call-template name=""GetTitle""/></span></a>&#160;<br /> ").Append(
                     Environment.NewLine)
                 strXslt.Append("       </td> ").Append(Environment.NewLine)
                 strXslt.Append("     </tr> ").Append(Environment.NewLine)
