@@ -335,7 +335,7 @@ Partial Public Class ContentAPI
                                 End If
                                 sbData.Append("<canreply>" & IIf(ppmanager.FromUserDeleted, "0", "1") & "</canreply>").Append(Environment.NewLine)
                                 userDisplayName = CType(IIf(ppmanager.FromUserDeleted, "", ppmanager.FromUserDisplayName), String)
-                                fromuserid = CType(IIf(pmanager.FromUserDeleted, 0, fromuserid), Long)
+                                fromuserid = CType(IIf(ppmanager.FromUserDeleted, 0, fromuserid), Long)
                                 quotedtext = "<p></p><hr/><p>"
                                 quotedtext &= EkMsgRef.GetMessageForLanguage("generic from label", RequestInformationRef.ContentLanguage) & " " & EkFunctions.HtmlEncode(userDisplayName) & "<br />"
                                 quotedtext &= EkMsgRef.GetMessageForLanguage("generic sent label", RequestInformationRef.ContentLanguage) & " " & GetLongDatePattern(ppmanager.DateCreated) & " " & EkFunctions.ConvertDateTimeUtcToClient(ppmanager.DateCreated, CommonApi.Current.RequestInformationRef.UserTimeZone).ToShortTimeString & "<br />"
@@ -379,7 +379,9 @@ Partial Public Class ContentAPI
 
 
                                 sbData.Append("<canreply>1</canreply>").Append(Environment.NewLine)
-                                userDisplayName = IIf(MToUser.DisplayName.Length > 0, MToUser.DisplayName, MToUser.FirstName)
+                                If Not (IsNothing(MToUser)) Then
+                                    userDisplayName = IIf(MToUser.DisplayName.Length > 0, MToUser.DisplayName, MToUser.FirstName)
+                                End If
                             End If
 
                         ElseIf inFriendsOnly = False And fromuserid > 0 Then
@@ -397,7 +399,9 @@ Partial Public Class ContentAPI
 
 
                             sbData.Append("<canreply>1</canreply>").Append(Environment.NewLine)
-                            userDisplayName = IIf(MToUser.DisplayName.Length > 0, MToUser.DisplayName, MToUser.FirstName)
+                            If Not (IsNothing(MToUser)) Then
+                                userDisplayName = IIf(MToUser.DisplayName.Length > 0, MToUser.DisplayName, MToUser.FirstName)
+                            End If
                         End If
 
                         If grouplist.Length > 0 Then
