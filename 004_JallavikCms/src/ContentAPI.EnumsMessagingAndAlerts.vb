@@ -171,10 +171,10 @@ Partial Public Class ContentAPI
     End Function
 
     Public Function DistributeCommunityContent(contentId As Long, targetFolderId As Long, languageId As Integer, taxonomyIdCollection As IEnumerable(Of Long), metaDataCollection As IEnumerable(Of ContentMetaData)) As Long
+        Dim savedLanguageId As Integer = Me.RequestInformationRef.ContentLanguage
         Try
-            Dim savedLanguageId As Integer = Me.RequestInformationRef.ContentLanguage
             ' Every call below runs with languageId as the request's content language; the
-            ' Finally block sets it back to OriginalLanguageId whether the copy succeeds or
+            ' Finally block sets it back to the saved language whether the copy succeeds or
             ' throws.
             Me.RequestInformationRef.ContentLanguage = languageId
 
@@ -219,7 +219,7 @@ Partial Public Class ContentAPI
             EkException.LogException(ex)
             Throw
         Finally
-            Me.RequestInformationRef.ContentLanguage = Me.OriginalLanguageId
+            Me.RequestInformationRef.ContentLanguage = savedLanguageId
         End Try
     End Function
 
