@@ -63,6 +63,9 @@ Partial Public Class ContentAPI
                 fD.DisplayGoLive = form_content("DisplayGoLive")
                 fD.EndDateAction = form_content("EndDateAction")
             End If
+            If fD Is Nothing Then
+                Return Nothing
+            End If
             Dim fMdl = Me.EkModuleRef
             form_content = New Collection
             ' The second lookup is keyed by the content id read from the history entry, not by
