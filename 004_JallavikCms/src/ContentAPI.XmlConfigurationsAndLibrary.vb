@@ -334,6 +334,7 @@ Partial Public Class ContentAPI
                 End If
                 libItem.FolderName = CStr(GetValue(tempCol, "FolderName", ""))
                 libItem.Type = CStr(tempCol("LibraryType"))
+                libItem.ParentId = CType(tempCol("ParentID"), Long)
 
             End If
         Catch ex As Exception
@@ -413,8 +414,8 @@ Partial Public Class ContentAPI
             End If
             libItem.FolderName = CStr(GetValue(tempCol, "FolderName", ""))
             libItem.Type = CStr(tempCol("LibraryType"))
-            ' ParentId is filled only in this builder; GetLibraryItemByID and GetLibraryItemByUrl
-            ' build their items without it.
+            ' ParentId is filled here and in GetLibraryItemByUrl; GetLibraryItemByID builds its
+            ' item without it.
             libItem.ParentId = CType(tempCol("ParentID"), Long)
         End If
         Return libItem
