@@ -461,13 +461,13 @@ Partial Public Class ContentAPI
     Private Function GetLongDatePattern(ByVal d As String) As String
         ' The string is parsed by Convert.ToDateTime with the current thread culture, and text
         ' it cannot parse throws FormatException.
-        Return GetLongDatePattern(ConvertDateTimeUtcToClient(Convert.ToDateTime(d), CommonApi.Current.RequestInformationRef.UserTimeZone))
+        Return GetLongDatePattern(Convert.ToDateTime(d))
     End Function
     Private Function GetShortDatePattern(ByVal d As DateTime) As String
         Return GetDatePattern(ConvertDateTimeUtcToClient(d, CommonApi.Current.RequestInformationRef.UserTimeZone), False)
     End Function
     Private Function GetShortDatePattern(ByVal d As String) As String
-        Return GetShortDatePattern(ConvertDateTimeUtcToClient(Convert.ToDateTime(d), CommonApi.Current.RequestInformationRef.UserTimeZone))
+        Return GetShortDatePattern(Convert.ToDateTime(d))
     End Function
 
     Private Function GetValue(ByRef obj As Object, ByVal key As String, ByVal value As Object) As Object
