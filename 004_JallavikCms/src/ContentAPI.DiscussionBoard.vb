@@ -62,14 +62,14 @@ Partial Public Class ContentAPI
                 End If
 
                 If (CustomParams.GetItemByName("LanguageID").DoesAtrributeExist) Then
-                    LanguageID = CInt(Convert.ToBoolean(CustomParams.GetItemByName("LanguageID").Value))
+                    LanguageID = Convert.ToInt32(CustomParams.GetItemByName("LanguageID").Value)
                 End If
 
                 discBoard = .GetTopicbyIDForEdit(CStr(TopicID), LanguageID)
 
                 If (CustomParams.GetItemByName("theme").DoesAtrributeExist) Then
                     Tstr = CStr(CustomParams.GetItemByName("theme").Value)
-                    discBoard.StyleSheet = Tstr
+                    If discBoard IsNot Nothing Then discBoard.StyleSheet = Tstr
                 End If
 
 
@@ -112,14 +112,14 @@ Partial Public Class ContentAPI
                     sbContent.Append("<div class=""ek_subaddtop"">").Append(EkMsgRef.GetMessageForLanguage("lbl forum post pending", RequestInformationRef.ContentLanguage)).Append("</div><br/>")
                     sbContent.Append("<div class=""ek_subaddlink""><a href=""" + RepostURL + """>").Append(EkMsgRef.GetMessageForLanguage("lbl click proceed", RequestInformationRef.ContentLanguage)).Append("</a></div>")
                     sbContent.Append("<script type=""text/javascript"" language=""Javascript"">").Append(Environment.NewLine)
-                    sbContent.Append("   setTimeout(""location.href='" + EkFunctions.HtmlDecode(RepostURL) + "'"",5000); ").Append(Environment.NewLine)
+                    sbContent.Append("   setTimeout(""location.href='" + HttpUtility.JavaScriptStringEncode(HttpUtility.JavaScriptStringEncode(EkFunctions.HtmlDecode(RepostURL))) + "'"",5000); ").Append(Environment.NewLine)
                     sbContent.Append("</script>").Append(Environment.NewLine)
                     sbContent.Append("</td>").Append(Environment.NewLine)
                     sbContent.Append("</tr>").Append(Environment.NewLine)
 
 
                     sbContent.Append("<tr>").Append(Environment.NewLine)
-                    sbContent.Append("   <td class=""header1 ekHeader1"" colspan=""2""><input type=""button"" name=""ekproceed"" id=""ekproceed"" value="" ").Append(EkMsgRef.GetMessageForLanguage("lbl proceed", RequestInformationRef.ContentLanguage)).Append(" "" class=""pbutton"" onclick=""javascript:window.location.href='" + RepostURL + "'; return false;"" /></td>").Append(Environment.NewLine)
+                    sbContent.Append("   <td class=""header1 ekHeader1"" colspan=""2""><input type=""button"" name=""ekproceed"" id=""ekproceed"" value="" ").Append(EkMsgRef.GetMessageForLanguage("lbl proceed", RequestInformationRef.ContentLanguage)).Append(" "" class=""pbutton"" onclick=""javascript:window.location.href='" + EkFunctions.HtmlEncode(HttpUtility.JavaScriptStringEncode(EkFunctions.HtmlDecode(RepostURL))) + "'; return false;"" /></td>").Append(Environment.NewLine)
                     sbContent.Append("</tr>").Append(Environment.NewLine)
 
                     sbContent.Append("</table>").Append(Environment.NewLine)
