@@ -108,16 +108,16 @@ Partial Public Class ContentAPI
                         sTemp.Append(("  <canreply>") & IIf(cmsMessage.FromUserDeleted, "0", "1") & "</canreply>").Append(System.Environment.NewLine)
                         sTemp.Append("  <messageread>" & Convert.ToInt32(cmsMessage.IsReadByMe(RequestInformationRef.CallerId)) & "</messageread>").Append(System.Environment.NewLine)
                         sTemp.Append("  <subject>" & EkFunctions.NormalizeData(cmsMessage.Subject) & "</subject>").Append(System.Environment.NewLine)
-                        sTemp.Append("  <message><![CDATA[" & Replace(Replace(System.Web.HttpUtility.UrlDecode(cmsMessage.Message), "<br>", "<br/>", 1, -1, CompareMethod.Text), "<hr>", "<hr/>", 1, -1, CompareMethod.Text) & "]]></message>").Append(System.Environment.NewLine)
+                        sTemp.Append("  <message><![CDATA[" & Replace(Replace(Replace(System.Web.HttpUtility.UrlDecode(cmsMessage.Message), "<br>", "<br/>", 1, -1, CompareMethod.Text), "<hr>", "<hr/>", 1, -1, CompareMethod.Text), "]]>", "]]]]><![CDATA[>") & "]]></message>").Append(System.Environment.NewLine)
                         sTemp.Append("  <folderid>" & folderid & "</folderid>").Append(System.Environment.NewLine)
                         sTemp.Append("  <apppath>" & appPath & "</apppath>").Append(System.Environment.NewLine)
                         sTemp.Append("  <appImgPath>" & Me.AppImgPath & "</appImgPath>").Append(System.Environment.NewLine)
                         sTemp.Append("  <fromuserid>" & cmsMessage.FromUserID & "</fromuserid>").Append(System.Environment.NewLine)
-                        sTemp.Append("  <fromuser>" & EkFunctions.NormalizeData(cmsMessage.FromUserDisplayName) & "</fromuser>").Append(System.Environment.NewLine)
+                        sTemp.Append("  <fromuser>" & EkFunctions.HtmlEncode(EkFunctions.NormalizeData(cmsMessage.FromUserDisplayName)) & "</fromuser>").Append(System.Environment.NewLine)
                         sTemp.Append("  <recipients>").Append(System.Environment.NewLine)
                         For i As Int32 = 0 To cmsMessage.Recipients.Length - 1
                             sTemp.Append("      <touserid>" & cmsMessage.Recipients(i).ToUserID & "</touserid>").Append(System.Environment.NewLine)
-                            sTemp.Append("      <touser>" & EkFunctions.NormalizeData(cmsMessage.Recipients(i).ToUserDisplayName) & "</touser>").Append(System.Environment.NewLine)
+                            sTemp.Append("      <touser>" & EkFunctions.HtmlEncode(EkFunctions.NormalizeData(cmsMessage.Recipients(i).ToUserDisplayName)) & "</touser>").Append(System.Environment.NewLine)
                         Next
                         sTemp.Append("  </recipients>").Append(System.Environment.NewLine)
                         Dim replyusers As Hashtable = New Hashtable
@@ -141,7 +141,7 @@ Partial Public Class ContentAPI
                             For Each key As String In replyusers.Keys
                                 sTemp.Append("  <replyuser>").Append(Environment.NewLine)
                                 sTemp.Append("  " & AddTag("id", key)).Append(Environment.NewLine)
-                                sTemp.Append("  " & AddTag("name", replyusers(key))).Append(Environment.NewLine)
+                                sTemp.Append("  " & AddTag("name", EkFunctions.HtmlEncode(EkFunctions.NormalizeData(CStr(replyusers(key)))))).Append(Environment.NewLine)
                                 sTemp.Append("  </replyuser>").Append(Environment.NewLine)
                             Next
                             sTemp.Append("  </replyusers>").Append(System.Environment.NewLine)
@@ -194,16 +194,16 @@ Partial Public Class ContentAPI
                             sTemp.Append(("  <canreply>") & IIf(kmsgsForUser(i).FromUserDeleted, "0", "1") & "</canreply>").Append(System.Environment.NewLine)
                             sTemp.Append("  <messageread>" & Convert.ToInt32(kmsgsForUser(i).IsReadByMe(RequestInformationRef.CallerId)) & "</messageread>").Append(System.Environment.NewLine)
                             sTemp.Append("  <subject>" & EkFunctions.NormalizeData(kmsgsForUser(i).Subject) & "</subject>").Append(System.Environment.NewLine)
-                            sTemp.Append("  <message><![CDATA[" & Replace(Replace(kmsgsForUser(i).Message, "<br>", "<br/>", 1, -1, CompareMethod.Text), "<hr>", "<hr/>", 1, -1, CompareMethod.Text) & "]]></message>").Append(System.Environment.NewLine)
+                            sTemp.Append("  <message><![CDATA[" & Replace(Replace(Replace(kmsgsForUser(i).Message, "<br>", "<br/>", 1, -1, CompareMethod.Text), "<hr>", "<hr/>", 1, -1, CompareMethod.Text), "]]>", "]]]]><![CDATA[>") & "]]></message>").Append(System.Environment.NewLine)
                             sTemp.Append("  <folderid>" & folderid & "</folderid>").Append(System.Environment.NewLine)
                             sTemp.Append("  <apppath>" & appPath & "</apppath>").Append(System.Environment.NewLine)
                             sTemp.Append("  <appImgPath>" & Me.AppImgPath & "</appImgPath>").Append(System.Environment.NewLine)
                             sTemp.Append("  <fromuserid>" & kmsgsForUser(i).FromUserID & "</fromuserid>").Append(System.Environment.NewLine)
-                            sTemp.Append("  <fromuser>" & EkFunctions.NormalizeData(kmsgsForUser(i).FromUserDisplayName) & "</fromuser>").Append(System.Environment.NewLine)
+                            sTemp.Append("  <fromuser>" & EkFunctions.HtmlEncode(EkFunctions.NormalizeData(kmsgsForUser(i).FromUserDisplayName)) & "</fromuser>").Append(System.Environment.NewLine)
                             sTemp.Append("  <recipients>").Append(System.Environment.NewLine)
                             For j As Int32 = 0 To kmsgsForUser(i).Recipients.Length - 1
                                 sTemp.Append("      <touserid>" & kmsgsForUser(i).Recipients(j).ToUserID & "</touserid>").Append(System.Environment.NewLine)
-                                sTemp.Append("      <touser>" & EkFunctions.NormalizeData(kmsgsForUser(i).Recipients(j).ToUserDisplayName) & "</touser>").Append(System.Environment.NewLine)
+                                sTemp.Append("      <touser>" & EkFunctions.HtmlEncode(EkFunctions.NormalizeData(kmsgsForUser(i).Recipients(j).ToUserDisplayName)) & "</touser>").Append(System.Environment.NewLine)
                             Next
                             sTemp.Append("  </recipients>").Append(System.Environment.NewLine)
                             sTemp.Append("  <privatemessageid>" & kmsgsForUser(i).Id & "</privatemessageid>").Append(System.Environment.NewLine)
