@@ -134,7 +134,7 @@ Partial Public Class ContentAPI
                 End If
 
                 output.Append("<p class='navlinks'>").Append(Environment.NewLine)
-                output.Append("   <a href=""" & Jallavik.Cms.Common.EkFunctions.HtmlEncode(urlpath) & Me.geturlstring(New String() {CType(CustomParams.GetItemByName("DynamicGroupParam").Value, String), CType(CustomParams.GetItemByName("DynamicForumParam").Value, String), CType(CustomParams.GetItemByName("DynamicThreadParam").Value, String), "m", "u", "objectid", "objecttype", "page", "tellara", "pm"}, New String() {}, urlparams) & """>" & CType(board, FolderData).Name & "</a>")
+                output.Append("   <a href=""" & Jallavik.Cms.Common.EkFunctions.HtmlEncode(urlpath) & Me.geturlstring(New String() {CType(CustomParams.GetItemByName("DynamicGroupParam").Value, String), CType(CustomParams.GetItemByName("DynamicForumParam").Value, String), CType(CustomParams.GetItemByName("DynamicThreadParam").Value, String), "m", "u", "objectid", "objecttype", "page", "tellara", "pm"}, New String() {}, urlparams) & """>" & Jallavik.Cms.Common.EkFunctions.HtmlEncode(CType(board, FolderData).Name) & "</a>")
                 output.Append(Environment.NewLine)
                 output.Append("</p>").Append(Environment.NewLine)
 
@@ -350,15 +350,17 @@ Partial Public Class ContentAPI
         End If
 
         ' The first viewed topic creates the session array with that id as its only element.
-        If EkFunctions.IsContextValid AndAlso HttpContext.Current.Session("ek_topicsViewed") Is Nothing Then
+        If Not EkFunctions.IsContextValid Then
+            Return
+        ElseIf HttpContext.Current.Session("ek_topicsViewed") Is Nothing Then
             HttpContext.Current.Session.Add("ek_topicsViewed", New Long() {TopicID})
         Else
             Dim CurrentArray As Long() = CType(HttpContext.Current.Session("ek_topicsViewed"), Long())
             Dim newArray As Long()
             ' ReDim takes the upper bound, not the length, so the new array has
-            ' CurrentArray.Length + 2 slots. With 3 stored ids the upper bound is 4, giving 5
+            ' CurrentArray.Length + 1 slots. With 3 stored ids the upper bound is 3, giving 4
             ' slots: indices 0 to 2 hold the copies and the new id goes at index 3.
-            ReDim newArray(CurrentArray.Length + 1)
+            ReDim newArray(CurrentArray.Length)
             Dim i As Integer = 0
             For Each item As Long In CurrentArray
                 newArray(i) = item
