@@ -282,7 +282,7 @@ Partial Public Class CustomFields
                 colHtml.Append("     <li class=""floatLeft"">" & ControlChars.NewLine)
                 ' The "none selected" label is passed so the clear script can show the
                 ' empty-state text.
-                colHtml.Append("         <a href=""#"" class=""button buttonLeft redHover buttonClear"" onclick=""ek_ma_ClearSelection('" + lValidCounter.ToString() + "', '" + CLICKHERETOADDMETANAME + "');return false;"">" & m_refMsg.GetMessage("lbl clear") & "</a>" & ControlChars.NewLine)
+                colHtml.Append("         <a href=""#"" class=""button buttonLeft redHover buttonClear"" onclick=""ek_ma_ClearSelection('" + lValidCounter.ToString() + "', '" + HttpUtility.HtmlEncode(CLICKHERETOADDMETANAME.Replace("\", "\\").Replace("'", "\'")) + "');return false;"">" & m_refMsg.GetMessage("lbl clear") & "</a>" & ControlChars.NewLine)
                 colHtml.Append("     </li>" & ControlChars.NewLine)
                 colHtml.Append(" </ul>" & ControlChars.NewLine)
             End If
