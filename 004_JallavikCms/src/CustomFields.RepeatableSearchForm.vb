@@ -254,7 +254,7 @@ Partial Public Class CustomFields
                 sReturnHTML.Append("</tbody>" & vbCrLf)
                 sReturnHTML.Append("</table>" & vbCrLf)
             Else
-                sReturnHTML.Append("<table width=""100%"" id=""advanced_group_panel"" name=""advanced_group_panel"" class=""jallavikMetadataForm"" style=""display:block" & IIf(showAdvancedSearchPanel, "block", "none") & ";"">")
+                sReturnHTML.Append("<table width=""100%"" id=""advanced_group_panel"" name=""advanced_group_panel"" class=""jallavikMetadataForm"" style=""display:" & IIf(showAdvancedSearchPanel, "block", "none") & ";"">")
                 sReturnHTML.Append("<tbody>" & vbCrLf)
                 '-----------------------------------------------------------------------------------------
                 '----- show the checkbox doc type selector group to select asset type and Content.-------
