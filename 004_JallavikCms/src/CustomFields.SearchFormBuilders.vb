@@ -111,6 +111,9 @@ Partial Public Class CustomFields
                             oCustomSearchItem.SearchStringMax = metadataValue
                             If IsDate(metadataValue) Then
                                 oCustomSearchItem.SearchDateMax = Convert.ToDateTime(metadataValue)
+                                If oCustomSearchItem.SearchDateMin = DateTime.MaxValue.Date Then
+                                    oCustomSearchItem.SearchDateMin = DateTime.MinValue
+                                End If
                             Else
                                 ' DateTime.MaxValue.Date marks a low value that is not a date. If
                                 ' the high value is not a date either, both ends become MinValue
@@ -504,7 +507,7 @@ Partial Public Class CustomFields
 
             If (PoastBackData.Item("ecmCMSTeaser") <> "") Then
                 searchAssetRequest.Teaser_SearchText = PoastBackData.Item("ecmCMSTeaser")
-                searchAssetRequest.Title_SearchType = SearchTypesCompare.Or
+                searchAssetRequest.Teaser_SearchType = SearchTypesCompare.Or
             Else
                 searchAssetRequest.Teaser_SearchType = SearchTypesCompare.Exact
             End If
