@@ -81,7 +81,7 @@ Partial Public Class CustomFields
             Case "short"
                 OkToPrintValue = True
             Case "date"
-                sb.Append("<input type=""text"" name=""" & Name & """ value=""" & Value & """>")
+                sb.Append("<input type=""text"" name=""" & Name & """ value=""" & System.Web.HttpContext.Current.Server.HtmlEncode(Value) & """>")
             Case "select", "select1"
                 sb.Append("<select name=""" & Name & """ " & IIf("select1" = DataType, " size=1", " size=5") & " " & IIf("select1" = DataType, "", " multiple") & ">")
                 sb.Append("<option value="""">(No selection)</option>")
@@ -95,7 +95,7 @@ Partial Public Class CustomFields
                 sb.Append("<input type=""checkbox"" name=""" & Name & """>")
         End Select
         If OkToPrintValue Then
-            sb.Append("<input type=""text"" name=""" & Name & """ value=""" & Value & """>")
+            sb.Append("<input type=""text"" name=""" & Name & """ value=""" & System.Web.HttpContext.Current.Server.HtmlEncode(Value) & """>")
         End If
         Return sb.ToString
     End Function
@@ -158,7 +158,7 @@ Partial Public Class CustomFields
         Dim nFolderId As Long = -1
         Try
             If (strMetaValue.Length <> 0 AndAlso EkFunctions.IsNumeric(strMetaValue)) Then
-                nFolderId = CInt(strMetaValue)
+                nFolderId = CLng(strMetaValue)
             End If
         Catch ex As Exception
             Throw New Exception("[CustomFields->GetMetaIdFromString] : " & ex.Message)
