@@ -37,8 +37,7 @@ Partial Public Class CustomFields
     Private Shared Sub SetContentLanguage()
         Dim LanguageId As Integer
         If m_Lang = 0 Then
-            If EkFunctions.IsContextValid AndAlso HttpContext.Current.Request.QueryString("LangType") <> "" Then
-                LanguageId = HttpContext.Current.Request.QueryString("LangType")
+            If EkFunctions.IsContextValid AndAlso Integer.TryParse(HttpContext.Current.Request.QueryString("LangType"), LanguageId) Then
                 m_siteRef.SetCookieValue("LastValidLanguageID", LanguageId)
             ElseIf (m_siteRef.GetCookieValue("LastValidLanguageID") <> "") Then
                 LanguageId = m_siteRef.GetCookieValue("LastValidLanguageID")
@@ -51,8 +50,7 @@ Partial Public Class CustomFields
 
     Private Shared Function GetContentLanguage() As Integer
         Dim LanguageId As Integer
-        If EkFunctions.IsContextValid AndAlso HttpContext.Current.Request.QueryString("LangType") <> "" Then
-            LanguageId = HttpContext.Current.Request.QueryString("LangType")
+        If EkFunctions.IsContextValid AndAlso Integer.TryParse(HttpContext.Current.Request.QueryString("LangType"), LanguageId) Then
             m_siteRef.SetCookieValue("LastValidLanguageID", LanguageId)
         ElseIf (m_siteRef.GetCookieValue("LastValidLanguageID") <> "") Then
             LanguageId = m_siteRef.GetCookieValue("LastValidLanguageID")
