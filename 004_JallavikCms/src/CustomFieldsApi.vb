@@ -146,7 +146,7 @@ Public Class CustomFieldsApi
                 assignedStr.Append("<input type=""hidden"" name=""assignedMetadata"" id=""assignedMetadata"" value=""").Append(assignedMetadataSb.ToString()).Append(""" />")
                 selectStr.Append(assignedStr)
             Else
-                selectStr.Append("<tr><td>" & GetMessage("msg nothing available") & "</td></tr>")
+                selectStr.Append("<table class=""jallavikGrid"" width=""100%""><tr><td>" & GetMessage("msg nothing available") & "</td></tr>")
             End If
             selectStr.Append("</table>")
             If editMode Then
@@ -725,7 +725,7 @@ Public Class CustomFieldsApi
                             resultsTitle = Replace(resultsTitle, " ", "&nbsp;")
 
                             resultText = result("ContentTeaser")
-                            resultText = Replace(resultText, " ", "&nbsp;")
+                            resultText = System.Text.RegularExpressions.Regex.Replace(resultText, " (?=[^>]*(<|$))", "&nbsp;")
                             If (addDivider) Then
                                 searchtabletag.Append(MakeSpacedLine(1, 2))
                             End If
