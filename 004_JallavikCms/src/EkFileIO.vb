@@ -62,7 +62,7 @@ Public Class EkFileIO
         Dim strHandleConflict As String, strErrorString As String
         Dim lErrorCode As Object = 0
         Dim arrPath As Object
-        Dim encoder As New System.Text.UTF8Encoding()
+        Dim encoder As System.Text.Encoding = System.Text.Encoding.GetEncoding(28591)
         Dim objOriginalData As Object = BinaryFormData
 
         pEkFileSave2 = Nothing
@@ -87,13 +87,16 @@ Public Class EkFileIO
             If lPosition = 0 Then
                 ErrorCode = 103
                 pEkFileSave2 = "Error: Can not locate filename in form field."
+                Exit Function
             End If
             strFilename = GetUploadFilename(BinaryFormData, lPosition)
             If Len(strFilename) = 0 Then
                 ErrorCode = 104
                 pEkFileSave2 = "Error: Bad Form Filename."
+                Exit Function
             End If
             lPosition = lPosition + Len(strFilename)
+            strFilename = New System.Text.UTF8Encoding().GetString(encoder.GetBytes(strFilename))
             If Len(NewFilename) > 0 Then
                 strFilename = NewFilename
             End If
@@ -106,6 +109,7 @@ Public Class EkFileIO
                 If lPosition = 0 Then
                     ErrorCode = 105
                     pEkFileSave2 = "Error: Can not locate binary file data."
+                    Exit Function
                 End If
                 lEndPosition = LocateHttpHeader(BinaryFormData, strHttpHeader, lPosition)
                 If lEndPosition = 0 Then
@@ -263,7 +267,6 @@ Public Class EkFileIO
 
     Private Function WriteBinaryFile(ByRef Data As Object, ByVal lStartLocation As Integer, ByVal lEndLocation As Integer, ByRef Filename As String, ByRef ErrorString As String) As Integer
         Dim buffer(1023) As Byte
-        lEndLocation = Data.length - 4
         If Not (New System.IO.FileInfo(Filename)).Exists Then
             Try
                 FileOpen(1, Filename, OpenMode.Binary)
@@ -298,6 +301,7 @@ Public Class EkFileIO
             Catch ex As Exception
                 ErrorString = Err.Description
                 WriteBinaryFile = Err.Number
+                FileClose(1)
             End Try
         Else
             ErrorString = "Error: File Already Exists."
