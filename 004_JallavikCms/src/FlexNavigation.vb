@@ -545,7 +545,7 @@ Public Class FlexNavigation
             EkException.LogException(ex, EventLogEntryType.Error)
             result = New MenuDataResult()
             result.Count = 0
-            result.ErrorCode = CType(ex.Message, Integer)
+            Integer.TryParse(ex.Message, result.ErrorCode)
         End Try
 
         Return (result)
@@ -567,7 +567,7 @@ Public Class FlexNavigation
             EkException.LogException(ex, EventLogEntryType.Error)
             result = New MenuDataResult()
             result.Count = 0
-            result.ErrorCode = CType(ex.Message, Integer)
+            Integer.TryParse(ex.Message, result.ErrorCode)
         End Try
 
         Return (result)
@@ -1708,6 +1708,7 @@ Public Class FlexNavigation
                         Dim isSmartSubmenuIdentifier As Boolean = False
                         Dim nodeText As String = ""
                         Dim nodeQueryString As System.Collections.Specialized.NameValueCollection
+                        Dim linkItemId As Long = 0
 
                         ' Update the explicit ID to be smart-select based only if Explicit ID is invalid.
                         If (ParameterFormId >= 0) Then
@@ -1734,7 +1735,7 @@ Public Class FlexNavigation
                                         nodeText = selectedMenuNodes.Item(0).Value
                                         If (nodeText.ToLowerInvariant.Contains("linkit.aspx")) Then
                                             nodeQueryString = HttpUtility.ParseQueryString(nodeText.ToLowerInvariant)
-                                            If Not (IsNothing(nodeQueryString)) AndAlso Long.TryParse(nodeQueryString("itemid"), selectedMenuId) AndAlso (explicitId = selectedMenuId) Then
+                                            If Not (IsNothing(nodeQueryString)) AndAlso Long.TryParse(nodeQueryString("itemid"), linkItemId) AndAlso (explicitId = linkItemId) Then
                                                 If (isSmartSubmenuIdentifier) Then
                                                     If (nodeText.ToLowerInvariant.Contains("linkidentifier=ekfrm")) Then
                                                         ' LinkIT smart ID # = form id (ekfrm) look for a menuid in MenuLink
@@ -2061,7 +2062,7 @@ Public Class FlexNavigation
                 cssFileName = cssFileName.Substring(currentIndex + 1)
             End If
             'custom.css 
-            currentIndex = cssFileName.LastIndexOf("\\")
+            currentIndex = cssFileName.LastIndexOf("\")
             If (currentIndex >= 0) AndAlso (currentIndex < cssFileName.Length) Then
                 cssFileName = cssFileName.Substring(currentIndex + 1)
             End If
@@ -2162,7 +2163,7 @@ Public Class FlexNavigation
     End Function
     Private Function GetXmlCacheId() As String
         'unique, raw Xml identified by everything that might affect the pre-processed state of a FlexNav Instance.
-        Return "FlexMenu_Xml_" & m_ServerControlIdHashCode & "_" & GetMenuId().ToString() & "_" & LanguageID & "_" & UserCacheKey() & "_" & FixRelativePath(Me.Stylesheet) & "_" & FixRelativePath(Me.DisplayXslt) & "_" & GetBoolString(Me.EnableAjax) & "_" & GetBoolString(Me.AutoCollapseBranches) & "_" & GetBoolString(Me.StartCollapsed) & "_" & GetBoolString(Me.EnableSmartOpen) & "_" & GetBoolString(m_enableMouseOverPopUp) & "_" & GetBoolString(m_isSlaveControl) & "_" & Me.StartLevel.ToString() & "_" & Me.MenuDepth.ToString() & "_" & Me.StartMenuId.ToString()
+        Return "FlexMenu_Xml_" & m_ServerControlIdHashCode & "_" & GetMenuId().ToString() & "_" & LanguageID & "_" & UserCacheKey() & "_" & FixRelativePath(Me.Stylesheet) & "_" & FixRelativePath(Me.DisplayXslt) & "_" & GetBoolString(Me.EnableAjax) & "_" & GetBoolString(Me.AutoCollapseBranches) & "_" & GetBoolString(Me.StartCollapsed) & "_" & GetBoolString(Me.EnableSmartOpen) & "_" & GetBoolString(m_enableMouseOverPopUp) & "_" & GetBoolString(m_isSlaveControl) & "_" & Me.StartLevel.ToString() & "_" & Me.MenuDepth.ToString() & "_" & Me.StartMenuId.ToString() & "_" & GetButtonNoScriptLink()
     End Function
     Private Function GetMenuDataCacheId() As String
         'unique menu data identified by everything that might affect the pre-processed state of a FlexNav Instance.
