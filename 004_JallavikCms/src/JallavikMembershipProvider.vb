@@ -65,6 +65,10 @@ Public Class JallavikMembershipProvider
                 Else
                     parameters.Add(username, "Displayname")
                 End If
+            Else
+                parameters.Add(username, "FirstName")
+                parameters.Add(username, "LastName")
+                parameters.Add(username, "Displayname")
             End If
         Else
             parameters.Add(username, "FirstName")
@@ -72,8 +76,18 @@ Public Class JallavikMembershipProvider
             parameters.Add(username, "Displayname")
         End If
 
+        If Not (GetUser(username, False) Is Nothing) Then
+            status = MembershipCreateStatus.DuplicateUserName
+            Return Nothing
+        End If
         m_refUserApi.EkUserRef.AddMemberShipUserV4(parameters)
-        Return GetUser(username, False)
+        Dim newUser As MembershipUser = GetUser(username, False)
+        If newUser Is Nothing Then
+            status = MembershipCreateStatus.ProviderError
+        Else
+            status = MembershipCreateStatus.Success
+        End If
+        Return newUser
 
     End Function
 
@@ -81,14 +95,18 @@ Public Class JallavikMembershipProvider
         Dim CurrentUserID As Long, bRet As New Boolean
         Dim UserInfo As UserGroupData() = Nothing
         CurrentUserID = m_refUserApi.RequestInformationRef.CallerId
-        m_refUserApi.RequestInformationRef.CallerId = 18611864
-        UserInfo = m_refUserApi.GetUsersByUserName(username, "")
-        If Not (UserInfo Is Nothing) Then
-            If (UserInfo(0).UserName.ToString.ToLower = username.ToLower) Then
-                m_refUserApi.DeleteUserByID(UserInfo(0).UserId)
+        Try
+            m_refUserApi.RequestInformationRef.CallerId = 18611864
+            UserInfo = m_refUserApi.GetUsersByUserName(username, "")
+            If Not (UserInfo Is Nothing) Then
+                If (UserInfo(0).UserName.ToString.ToLower = username.ToLower) Then
+                    m_refUserApi.DeleteUserByID(UserInfo(0).UserId)
+                    bRet = True
+                End If
             End If
-        End If
-        m_refUserApi.RequestInformationRef.CallerId = CurrentUserID
+        Finally
+            m_refUserApi.RequestInformationRef.CallerId = CurrentUserID
+        End Try
 
         Return bRet
     End Function
@@ -132,9 +150,16 @@ Public Class JallavikMembershipProvider
         Dim dtLastLoginDate As Date = Nothing
         CurrentUserID = m_refUserApi.RequestInformationRef.CallerId
         m_refUserApi.RequestInformationRef.CallerId = 18611864
-        Dim ekUserData As Jallavik.Cms.UserData = m_refUserApi.GetUserById(CLng(providerUserKey), False, False)
-        m_refUserApi.RequestInformationRef.CallerId = CurrentUserID
+        Dim ekUserData As Jallavik.Cms.UserData = Nothing
+        Try
+            ekUserData = m_refUserApi.GetUserById(CLng(providerUserKey), False, False)
+        Finally
+            m_refUserApi.RequestInformationRef.CallerId = CurrentUserID
+        End Try
         If Not ekUserData Is Nothing Then
+            If ekUserData.LastLoginDate.ToString <> "" Then
+                dtLastLoginDate = CDate(ekUserData.LastLoginDate)
+            End If
             Return New System.Web.Security.MembershipUser(m_ProviderName, ekUserData.Username, _
                 "", ekUserData.Email, "", "", True, IIf(ekUserData.LoginAttempts >= m_refUserApi.RequestInformationRef.LoginAttempts, True, False), CDate(ekUserData.DateCreated), _
                 dtLastLoginDate, dtLastLoginDate, Nothing, Nothing)
@@ -150,7 +175,7 @@ Public Class JallavikMembershipProvider
         Dim intTotalRecords, intTotalPages As Integer
         intTotalPages = 0
         intTotalRecords = 0
-        foundUsers = FindUsers("user_name like '%" & Replace(username, "'", "''") & "'", 1, 1, intTotalRecords, intTotalPages)
+        foundUsers = FindUsers("user_name = '" & Replace(username, "'", "''") & "'", 1, 1, intTotalRecords, intTotalPages)
         If Not foundUsers Is Nothing Then
             If foundUsers.Count > 0 Then
                 Return foundUsers(username)
@@ -168,7 +193,7 @@ Public Class JallavikMembershipProvider
         Dim intTotalRecords, intTotalPages As Integer
         intTotalPages = 0
         intTotalRecords = 0
-        foundUsers = FindUsers("email_address1 like '%" & Replace(email, "'", "''") & "'", 1, 1, intTotalRecords, intTotalPages)
+        foundUsers = FindUsers("email_address1 = '" & Replace(email, "'", "''") & "'", 1, 1, intTotalRecords, intTotalPages)
         If Not foundUsers Is Nothing Then
             If foundUsers.Count > 0 Then
                 For Each member In foundUsers
@@ -239,6 +264,7 @@ Public Class JallavikMembershipProvider
         If Not (ekUserData Is Nothing) Then
             ekUserData.LoginAttempts = 0
             m_refUserApi.UpdateUser(ekUserData)
+            bRet = True
         End If
         Return bRet
     End Function
@@ -364,18 +390,20 @@ Public Class JallavikMembershipProvider
         userRequest.SearchText = searchText
         userRequest.PageSize = pageSize
         userRequest.CurrentPage = pageIndex
-        Dim userList As Jallavik.Cms.UserData() = m_refUserApi.GetAllUsers(userRequest)
-        m_refUserApi.RequestInformationRef.CallerId = CurrentUserID
+        Dim userList As Jallavik.Cms.UserData() = Nothing
+        Try
+            userList = m_refUserApi.GetAllUsers(userRequest)
+        Finally
+            m_refUserApi.RequestInformationRef.CallerId = CurrentUserID
+        End Try
         If (userRequest.RecordsAffected > 0) AndAlso (userRequest.PageSize > 0) Then
-            totalPages = CInt(userRequest.RecordsAffected / userRequest.PageSize)
+            totalPages = CInt(userRequest.RecordsAffected \ userRequest.PageSize)
             If (userRequest.RecordsAffected <> (totalPages * userRequest.PageSize)) Then
-                If (userRequest.RecordsAffected > userRequest.PageSize) Then
-                    totalPages = totalPages + 1
-                End If
+                totalPages = totalPages + 1
             End If
         End If
         If Not userList Is Nothing Then
-            totalRecords = userList.Length
+            totalRecords = CInt(userRequest.RecordsAffected)
         End If
         If Not userList Is Nothing Then
             For Each ekUserData As Jallavik.Cms.UserData In userList
