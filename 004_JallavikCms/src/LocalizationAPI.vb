@@ -126,7 +126,7 @@ Public Class LocalizationAPI
             translation = svc.translate("YOUR_WORLDLINGO_ACCOUNT", "YOUR_WORLDLINGO_PASSWORD", Data, mineType, srclang, trglang, "utf8", "utf8", Nothing, Glossary)
             TranslateUsingWorldLingo = New String(encoding.GetChars(encoding.GetBytes(translation.data)))
         Catch
-            TranslateUsingWorldLingo = Data
+            Throw
         End Try
 
     End Function
