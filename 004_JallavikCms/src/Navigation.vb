@@ -91,7 +91,7 @@ Public Class Navigation
         If (m_SelectedMenuItem.Length > 0) AndAlso (m_SelectedMenuItem.IndexOf(GetHashPrefix()) >= 0) Then
             returnValue = m_SelectedMenuItem
             Dim idArray() As String = returnValue.Split("_")
-            If idArray.Rank Then
+            If idArray.Length >= 3 Then
                 returnValue = idArray(0).ToString & "_" & idArray(1).ToString & "_" & idArray(2).ToString
             End If
         Else
@@ -448,7 +448,7 @@ Public Class Navigation
             returnMenuLevel = m_startCollapsed
         End If
         ' if the menu has anything to print
-        If (miDataArray.Rank > 0) Then
+        If (miDataArray.Length > 0) Then
             ' ***** SUBMENU_ITEMS BEGIN ***** 
             sb.Append("<div ")
             sb.Append(GetElementIdString("submenu_items" & menuSuffix))
@@ -845,7 +845,7 @@ Public Class Navigation
             sb.AppendLine("  <a ")
             sb.Append(GetElementIdString("accessible_menu_endlink"))
             sb.Append(GetClassString("ekmenu_accessible_menu_endlink"))
-            sb.AppendLine(GetElementNameString("menu" & GetMenuId().ToString & "_end") & ">Menu " & GetMenuId().ToString & " Ends</a>")
+            sb.AppendLine(" name=""menu" & GetMenuId().ToString & "_end"" >Menu " & GetMenuId().ToString & " Ends</a>")
 
             sb.AppendLine("</div>")
         End If
@@ -914,7 +914,7 @@ Public Class Navigation
         If startIndex >= 0 Then
             startIndex += startFlag.Length
             tempString = tempString.Substring(startIndex)
-            If (Common.EkFunctions.IsNumeric(tempString) AndAlso (itemId = Convert.ToInt64(tempString))) Then
+            If (itemId >= 0) AndAlso (itemId = GetLongValue(tempString)) Then
                 returnValue = True
             End If
         End If
@@ -1392,7 +1392,7 @@ Public Class Navigation
             Dim err As New MenuDataResult()
 
             err.Count = 0
-            err.ErrorCode = ex.Message
+            Integer.TryParse(ex.Message, err.ErrorCode)
             Return err
         End Try
     End Function
