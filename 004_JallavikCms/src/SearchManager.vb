@@ -542,9 +542,9 @@ Public Class SearchManager
                             If (_eXmlResponseData.Characterization Is Nothing OrElse (Not _eXmlResponseData.Characterization Is Nothing AndAlso _eXmlResponseData.Characterization.Length <= 0)) Then
                                 If Not (Convert.IsDBNull(table.Rows(_rowIndex)("EDescription"))) Then
                                     _eXmlResponseData.Characterization = HttpUtility.HtmlDecode(table.Rows(_rowIndex)("EDescription"))
-                                    If Not (table.Rows(_rowIndex)("Characterization") Is Nothing) AndAlso (table.Rows(_rowIndex)("Characterization").Length > 0) AndAlso (table.Rows(_rowIndex)("Characterization").Trim.ToLower.StartsWith("summary")) Then
-                                        _index = table.Rows(_rowIndex)("Characterization").ToLower.IndexOf("summary")
-                                        table.Rows(_rowIndex)("Characterization") = table.Rows(_rowIndex)("Characterization").Remove(_index, 7)
+                                    If Not (_eXmlResponseData.Characterization Is Nothing) AndAlso (_eXmlResponseData.Characterization.Length > 0) AndAlso (_eXmlResponseData.Characterization.Trim.ToLower.StartsWith("summary")) Then
+                                        _index = _eXmlResponseData.Characterization.ToLower.IndexOf("summary")
+                                        _eXmlResponseData.Characterization = _eXmlResponseData.Characterization.Remove(_index, 7)
                                     End If
                                 Else
                                     _eXmlResponseData.Characterization = _eXmlResponseData.Title
@@ -602,6 +602,10 @@ Public Class SearchManager
                     For rowIndex As Integer = 0 To table.Rows.Count - 1
                         If Not (Convert.IsDBNull(table.Rows(rowIndex)("QuickLink"))) Then
 
+                            contentId = 0
+                            folderId = 0
+                            contentType = 0
+                            contentLanguage = 0
                             If Not (Convert.IsDBNull(table.Rows(rowIndex)("ContentID64"))) Then
                                 Long.TryParse(table.Rows(rowIndex)("ContentID64").ToString(), contentId)
                             End If
@@ -662,10 +666,12 @@ Public Class SearchManager
                                     End If
                                 End If
                             End If
+                            If Not (Convert.IsDBNull(table.Rows(rowIndex)("EDescription"))) Then
                             table.Rows(rowIndex)("EDescription") = HttpUtility.HtmlDecode(table.Rows(rowIndex)("EDescription"))
                             If Not (table.Rows(rowIndex)("EDescription") Is Nothing) AndAlso (table.Rows(rowIndex)("EDescription").Length > 0) AndAlso (table.Rows(rowIndex)("EDescription").Trim.ToLower.StartsWith("summary")) Then
                                 _index = table.Rows(rowIndex)("EDescription").ToLower.IndexOf("summary")
                                 table.Rows(rowIndex)("EDescription") = table.Rows(rowIndex)("EDescription").Remove(_index, 7)
+                            End If
                             End If
 
                             If table.Rows(rowIndex)("QuickLink").IndexOf("://") < 0 Then
@@ -801,6 +807,10 @@ Public Class SearchManager
                 For rowIndex As Integer = 0 To table.Rows.Count - 1
                     If Not (Convert.IsDBNull(table.Rows(rowIndex)("QuickLink"))) Then
                         eMapResponse = New SearchData.MapResponseData
+                        contentId = 0
+                        folderId = 0
+                        contentType = 0
+                        contentLanguage = 0
 
                         If Not (Convert.IsDBNull(table.Rows(rowIndex)("ContentID64"))) Then
                             Long.TryParse(table.Rows(rowIndex)("ContentID64").ToString(), contentId)
@@ -837,7 +847,7 @@ Public Class SearchManager
                             eMapResponse.Summary = HttpUtility.HtmlDecode(table.Rows(rowIndex)("EDescription"))
                             If eMapResponse.Summary.Length > 0 Then
                                 If eMapResponse.Summary.Trim.ToLower.StartsWith("summary") Then
-                                    eMapResponse.Summary = eMapResponse.Summary.Remove(0, 7)
+                                    eMapResponse.Summary = eMapResponse.Summary.Remove(eMapResponse.Summary.ToLower().IndexOf("summary"), 7)
                                 End If
                             End If
                         End If
@@ -950,11 +960,18 @@ Public Class SearchManager
 
                         End If
 
+                        contentType = 0
+                        If Not (Convert.IsDBNull(table.Rows(rowIndex)("ContentType"))) Then
+                            Int32.TryParse(table.Rows(rowIndex)("ContentType").ToString(), contentType)
+                        End If
+
                         'EDescription
+                        If Not (Convert.IsDBNull(table.Rows(rowIndex)("EDescription"))) Then
                         table.Rows(rowIndex)("EDescription") = HttpUtility.HtmlDecode(table.Rows(rowIndex)("EDescription"))
                         If Not (table.Rows(rowIndex)("EDescription") Is Nothing) AndAlso (table.Rows(rowIndex)("EDescription").Length > 0) AndAlso (table.Rows(rowIndex)("EDescription").Trim.ToLower.StartsWith("summary")) Then
                             _i = table.Rows(rowIndex)("EDescription").ToLower.IndexOf("summary")
                             table.Rows(rowIndex)("EDescription") = table.Rows(rowIndex)("EDescription").Remove(_i, 7)
+                        End If
                         End If
 
 
@@ -1379,7 +1396,7 @@ Public Class SearchManager
     Public Function Search(ByVal indexSearchReqData As SearchData.IndexSearchRequestData, ByVal context As HttpContext, ByRef resultCount As Integer, ByRef suggestedResultTable As DataTable) As SearchData.SearchResponseData()
         Try
             indexSearchReqData.UserId = RequestInformationRef.UserId
-            Dim t As DataTable = Manager.Provider.Search(indexSearchReqData, context, resultCount, Nothing)
+            Dim t As DataTable = Manager.Provider.Search(indexSearchReqData, context, resultCount, suggestedResultTable)
             Return Me.MakeSearchResponseData(t, indexSearchReqData.SearchText)
         Catch ex As Exception
             Throw ex
