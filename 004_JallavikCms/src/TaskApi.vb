@@ -104,7 +104,7 @@ Public Class TaskAPI
             Else
                 bTempRet = oEkTask.DeleteTasks(CStr(taskId), 0)
             End If
-            bRet = (Not bTempRet)
+            bRet = bTempRet
         Catch ex As Exception
             EkException.ThrowException(ex)
         End Try
@@ -225,7 +225,7 @@ Public Class TaskAPI
             oTasks = oEkTask.GetTasks(-1, -1, -1, 12, "", 0, Nothing, strFolderId.ToString().TrimStart(","))
             If (oTasks IsNot Nothing AndAlso oTasks.Count > 0) Then
                 ReDim oRet(oTasks.Count)
-                For count = 0 To oTasks.Count
+                For count = 1 To oTasks.Count
                     oRet(count) = oTasks(count)
                 Next
 
@@ -452,7 +452,7 @@ Public Class TaskAPI
 
         Try
             oEkTask = New Jallavik.Cms.Content.EkTask(Me.RequestInformationRef)
-            oTasks = oEkTask.GetTasks(-1, 0, 0, 14, "", groupId, Nothing, "")
+            oTasks = oEkTask.GetTasks(-1, 0, CInt(taskState), 14, "", groupId, Nothing, "")
             If (oTasks IsNot Nothing AndAlso oTasks.Count > 0) Then
                 ReDim oRet(oTasks.Count)
                 For indx = 1 To oTasks.Count
@@ -498,7 +498,7 @@ Public Class TaskAPI
 
         Try
             oEkTask = New Jallavik.Cms.Content.EkTask(Me.RequestInformationRef)
-            oTasks = oEkTask.GetTasks(-1, -1, -1, 7, "", 0, Nothing, "")
+            oTasks = oEkTask.GetTasks(-1, userId, CInt(taskState), 7, "", 0, Nothing, "")
             If (oTasks IsNot Nothing AndAlso oTasks.Count > 0) Then
                 ReDim oRet(oTasks.Count)
                 For indx = 1 To oTasks.Count
@@ -790,7 +790,7 @@ Public Class TaskAPI
             ' call has returned.
             EkTaskTypeRef.AddTaskType(title, description, categoryId, active, retValue)
             If Not retValue Is Nothing Then
-                retValue = CInt(retValue)
+                retValue = CLng(retValue)
             End If
 
         Catch ex As Exception
@@ -811,7 +811,7 @@ Public Class TaskAPI
     Private Function ConvertArrayToString(ByVal items() As Long) As String
         Dim retItem As String = ""
         If (items.Length > 0) Then
-            For Each i As Integer In items
+            For Each i As Long In items
                 retItem = retItem & "," & i.ToString()
             Next
 
