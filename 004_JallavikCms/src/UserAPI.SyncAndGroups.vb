@@ -356,10 +356,10 @@ Partial Public Class UserAPI
         Dim users As UserData() = Nothing
 
         Try
-            ' Every exception is swallowed here, so Nothing means either no users or a failure.
-            ' Unlike the other methods, nothing is rethrown.
+            ' As in the other methods, an exception is wrapped with a method tag and rethrown.
             users = EkUserRef.GetAllUsers(userRequest)
         Catch ex As Exception
+            Throw (New Exception(ex.Message & "[UserApi->GetAllUsers]"))
         End Try
 
         Return users
