@@ -4,6 +4,8 @@ Imports Jallavik.Cms.User
 Partial Public Class UserAPI
     Inherits CommonApi
 
+    Private _commerceAdminUserId As Long = 0
+
 #Region "Functions"
 
     ''' <summary>
@@ -128,12 +130,13 @@ Partial Public Class UserAPI
     End Function
 
     ''' <summary>
-    ''' The first answer is cached for the life of this UserAPI instance. A later call with a
-    ''' different userId returns that first cached result without querying again.
+    ''' The last answer is cached for the life of this UserAPI instance. A later call with a
+    ''' different userId queries again and replaces the cached result.
     ''' </summary>
     Public Function IsCommerceAdmin(ByVal userId As Long) As Boolean
-        If _checkedCommerceAdmin = False Then
+        If _checkedCommerceAdmin = False OrElse _commerceAdminUserId <> userId Then
             _commerceAdmin = EkUserRef.IsUserIdCommerceAdmin(userId)
+            _commerceAdminUserId = userId
             _checkedCommerceAdmin = True
         End If
         Return _commerceAdmin
