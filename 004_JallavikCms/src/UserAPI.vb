@@ -85,7 +85,7 @@ Partial Public Class UserAPI
         ' This overload takes no password and passes ForceLogin True, so the user is logged in
         ' without any password check. Only expose it to callers that have already
         ' authenticated the user another way, such as a domain login.
-        Return logInUser(username, "", ServerName, Domain, "", AutoAddType, True)
+        Return logInUser(username, "", ServerName, Domain, Protocol, AutoAddType, True)
 
     End Function
 
@@ -409,7 +409,7 @@ Partial Public Class UserAPI
                 objUser = EkUser.ConvertUserData(UserCollection)
             End If
 
-            If (Preference = True) Then
+            If (Preference = True AndAlso UserCollection.Count > 0) Then
 
                 If (UserCollection("Preferences").count > 0) Then
                     objPreference = New UserPreferenceData()
