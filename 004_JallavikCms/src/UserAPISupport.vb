@@ -54,10 +54,10 @@ Partial Public Class UserAPI
             rowdata = oUserApi.GetCustomPropertyData(UserId)
         End If
 
-        ' When no properties are defined, an empty string is returned and the feature rows
-        ' built above are not included.
+        ' When no properties are defined, the feature rows built above are still returned,
+        ' followed by empty hidden lists.
         If allProperties Is Nothing Then
-            Return String.Empty
+            allProperties = New UserCustomPropertyData() {}
         End If
         For Each prop In allProperties
             ' Each property is fetched again by ID. Entries with no data or no name are
@@ -155,10 +155,10 @@ Partial Public Class UserAPI
                                 If (propValue.ToString = (objSub.ID).ToString) Then propertyHTML &= " checked=""checked"" "
                                 If bReadOnly Then propertyHTML &= " disabled=""disabled"" "
                                 propertyHTML &= "/>" & objSub.Name & "<br/>"
-                                ' This validation-type field is written once for each
-                                ' subscription, inside the loop.
-                                propertyHTML &= "<input type=""hidden"" id=""__" & .ID & "__ekv"" name=""__" & .ID & "__ekv"" value=""" & prop.PropertyValidationType & """ />"
                             Next
+                            ' This validation-type field is written once, after all
+                            ' subscriptions.
+                            propertyHTML &= "<input type=""hidden"" id=""__" & .ID & "__ekv"" name=""__" & .ID & "__ekv"" value=""" & prop.PropertyValidationType & """ />"
                         End If
 
                         ' The notification caption is shown only when active subscriptions
