@@ -110,9 +110,11 @@ Partial Public Class ContentAPI
                     End If
                     CustomParams.GetItemByName("stylesheet").Value = CType(board, Jallavik.Cms.FolderData).StyleSheet
                     sb.Append("<p class='navlinks'>").Append(System.Environment.NewLine)
-                    sb.Append("<a href=""").Append(EkFunctions.HtmlEncode(urlpath)).Append(Me.GetUrlString(New String() {CustomParams.GetItemByName("DynamicGroupParam").Value, CustomParams.GetItemByName("DynamicForumParam").Value, "objectid", "objecttype", CustomParams.GetItemByName("DynamicThreadParam").Value, "sortby", "u", "folder", "page"}, New String() {"", "", "", "", ""}, urlparams)).Append(""">" & CType(board, Jallavik.Cms.FolderData).Name & "</a>").Append(System.Environment.NewLine)
-                    sb.Append("&#187;").Append(System.Environment.NewLine)
-                    sb.Append("<a href=""").Append(EkFunctions.HtmlEncode(urlpath)).Append(GetUrlString(New String() {CustomParams.GetItemByName("DynamicGroupParam").Value, CustomParams.GetItemByName("DynamicForumParam").Value, "objectid", "objecttype", CustomParams.GetItemByName("DynamicThreadParam").Value, "sortby", "u", "folder", "page"}, New String() {"topics", board.Forums(0).Id.ToString(), "", "", ""}, urlparams)).Append(""">" & CType(board.Forums(0), Jallavik.Cms.FolderData).Name & "</a>").Append(System.Environment.NewLine)
+                    sb.Append("<a href=""").Append(EkFunctions.HtmlEncode(urlpath)).Append(Me.GetUrlString(New String() {CustomParams.GetItemByName("DynamicGroupParam").Value, CustomParams.GetItemByName("DynamicForumParam").Value, "objectid", "objecttype", CustomParams.GetItemByName("DynamicThreadParam").Value, "sortby", "u", "folder", "page"}, New String() {"", "", "", "", ""}, urlparams)).Append(""">" & EkFunctions.HtmlEncode(CType(board, Jallavik.Cms.FolderData).Name) & "</a>").Append(System.Environment.NewLine)
+                    If forums.Length > 0 Then
+                        sb.Append("&#187;").Append(System.Environment.NewLine)
+                        sb.Append("<a href=""").Append(EkFunctions.HtmlEncode(urlpath)).Append(GetUrlString(New String() {CustomParams.GetItemByName("DynamicGroupParam").Value, CustomParams.GetItemByName("DynamicForumParam").Value, "objectid", "objecttype", CustomParams.GetItemByName("DynamicThreadParam").Value, "sortby", "u", "folder", "page"}, New String() {"topics", board.Forums(0).Id.ToString(), "", "", ""}, urlparams)).Append(""">" & EkFunctions.HtmlEncode(CType(board.Forums(0), Jallavik.Cms.FolderData).Name) & "</a>").Append(System.Environment.NewLine)
+                    End If
                     sb.Append("</p>").Append(System.Environment.NewLine)
                     Dim reps As Integer = 0
                     Dim last_post_date_client As DateTime = Date.UtcNow
@@ -134,7 +136,7 @@ Partial Public Class ContentAPI
                     End If
                     sb.Append("<a title=""" & EkMsgRef.GetMessageForLanguage("alt rss img", LanguageId) & """ class=""imagelink ekForumIcon"" href=""").Append(urlparam).Append("""><img alt=""" & EkMsgRef.GetMessageForLanguage("alt rss img", LanguageId) & """ align=""middle"" src='" + AppImgPath + "feed-icon16x16.gif'/></a>").Append(System.Environment.NewLine)
                     Dim sbControlHdContents As New StringBuilder
-                    sbControlHdContents.Append("<link rel=""alternate"" type=""application/atom+xml"" title=""" & strTopicTitle & """ href=""").Append(urlparam).Append(""" />")
+                    sbControlHdContents.Append("<link rel=""alternate"" type=""application/atom+xml"" title=""" & EkFunctions.HtmlEncode(strTopicTitle) & """ href=""").Append(urlparam).Append(""" />")
                     Dim opts As New Web.UI.LiteralControl(sbControlHdContents.ToString())
                     If Not header Is Nothing AndAlso Not header.Controls Is Nothing Then
                         sb.Append("<script type=""text/javascript"">").Append(System.Environment.NewLine)
@@ -143,7 +145,7 @@ Partial Public Class ContentAPI
                         sb.Append("linkNode.type = 'application/atom+xml';").Append(System.Environment.NewLine)
                         sb.Append("linkNode.rel = 'alternate';").Append(System.Environment.NewLine)
                         sb.Append("linkNode.href = '").Append(urlparam.ToString().Replace("&amp;", "&")).Append("';").Append(System.Environment.NewLine)
-                        sb.Append("linkNode.title = '").Append(strTopicTitle).Append("';").Append(System.Environment.NewLine)
+                        sb.Append("linkNode.title = '").Append(System.Web.HttpUtility.JavaScriptStringEncode(strTopicTitle)).Append("';").Append(System.Environment.NewLine)
                         sb.Append("headNode.appendChild(linkNode);").Append(System.Environment.NewLine)
                         sb.Append("</script>").Append(System.Environment.NewLine)
                     Else
@@ -153,7 +155,7 @@ Partial Public Class ContentAPI
                         sb.Append("<a class=""ekForumButton ekForumButtonProperties"" title=""" & EkMsgRef.GetMessageForLanguage("alt edit forum", LanguageId) & """ href=""#"" onclick=""ektb_show('','" & RequestInformationRef.ApplicationPath & "threadeddisc/addeditforum.aspx?LangType=" & RequestInformationRef.ContentLanguage & "&action=Edit&groupId=" & eventID & "&id=" & forumid & "&thickbox=true&EkTB_iframe=true&height=400&width=650&modal=true', null); return false;"" >" & EkMsgRef.GetMessageForLanguage("caption edit forum", LanguageId) & "</a>").Append(System.Environment.NewLine)
                     End If
                     If permissions.Item("IsAdmin") = True Or
-                       (forums(0).LockForum = False AndAlso board.LockBoard = False AndAlso permissions.Item("Add") = True) Then
+                       (forums.Length > 0 AndAlso forums(0).LockForum = False AndAlso board.LockBoard = False AndAlso permissions.Item("Add") = True) Then
                         sb.Append("<a class=""ekForumButton ekForumButtonNewTopic"" title=""" & EkMsgRef.GetMessageForLanguage("add topic msg", LanguageId) & """ href=""").Append(EkFunctions.HtmlEncode(urlpath)).Append(GetUrlString(New String() {CustomParams.GetItemByName("DynamicGroupParam").Value, CustomParams.GetItemByName("DynamicForumParam").Value, "objectid", "objecttype", "page", "sortby"}, New String() {"postmessage", forumid.ToString(), "", ""}, urlparams)).Append(""">" & EkMsgRef.GetMessageForLanguage("btn add forumpost", LanguageId) & "</a>").Append(System.Environment.NewLine)
                     End If
                     sb.Append("<a class=""ekForumButton ekForumButtonSearch"" title=""" & EkMsgRef.GetMessageForLanguage("alt search forum", LanguageId) & """ class=""imagelink ekForumIcon"" href=""").Append(EkFunctions.HtmlEncode(urlpath)).Append(GetUrlString(New String() {CustomParams.GetItemByName("DynamicGroupParam").Value, CustomParams.GetItemByName("DynamicForumParam").Value, "objectid", "objecttype", "page", "sortby"}, New String() {"search", forumid.ToString(), "", ""}, urlparams)).Append(""">" & EkMsgRef.GetMessageForLanguage("caption search forum", LanguageId) & "</a>").Append(System.Environment.NewLine)
@@ -181,7 +183,7 @@ Partial Public Class ContentAPI
                     If EnableThreadRating = True Then
                         ColCount = 7
                     End If
-                    sb.Append("<td class=""header1"" colspan=""" & ColCount & """>" & "<span>" & strTopicTitle & "</span></td>").Append(System.Environment.NewLine)
+                    sb.Append("<td class=""header1"" colspan=""" & ColCount & """>" & "<span>" & EkFunctions.HtmlEncode(strTopicTitle) & "</span></td>").Append(System.Environment.NewLine)
                     sb.Append("</tr>").Append(System.Environment.NewLine)
                     sb.Append("<tr>").Append(System.Environment.NewLine)
                     sb.Append("<td class=""header2 ekHeader2Forum"">&nbsp;</td>").Append(System.Environment.NewLine)
@@ -197,7 +199,7 @@ Partial Public Class ContentAPI
 
                     Dim nCurrentLanguage As Integer = CInt(CustomParams.GetItemByName("LanguageID").Value)
 
-                    If Not forums(0) Is Nothing Then
+                    If forums.Length > 0 AndAlso Not forums(0) Is Nothing Then
                         For j As Integer = 0 To forums(0).Topics.Length - 1
                             If ((nCurrentLanguage = -1) OrElse (nCurrentLanguage = forums(0).Topics(j).LanguageId)) Then
                                 If forums(0).Topics(j).Status = "I" Then
@@ -251,7 +253,7 @@ Partial Public Class ContentAPI
                                 If (EnableThreadRating = True) Then
                                     sb.Append("<td align=""center"">").Append(Me.GetRatingDisplay(forums(0).Topics(j).AverageRating)).Append("</td>").Append(System.Environment.NewLine)
                                 End If
-                                sb.Append("<td align=""center"" class=""smallfont"">").Append(Me.GetLongDatePattern(last_post_date_client))
+                                sb.Append("<td align=""center"" class=""smallfont"">").Append(Me.GetDatePattern(last_post_date_client, True))
                                 sb.Append("&nbsp;<a title=""" & EkMsgRef.GetMessageForLanguage("alt go to last post", LanguageId) & """ href=""").Append(EkFunctions.HtmlEncode(urlpath)).Append(GetUrlString(New String() {CustomParams.GetItemByName("DynamicGroupParam").Value, "page", CustomParams.GetItemByName("DynamicThreadParam").Value, CustomParams.GetItemByName("DynamicForumParam").Value, "objectid", "objecttype", "sortby", "u", "folder"}, New String() {"posts", "-1", CType(forums(0).Topics(j), ContentBaseData).Id.ToString()}, urlparams)).Append("#ekbottomfooter""><img alt="""" src=""" & strTopicIconPath & "icon_latest_reply.gif"" border=""0"" /></a>")
                                 sb.Append("</td>").Append(System.Environment.NewLine)
                                 sb.Append("</tr>")
