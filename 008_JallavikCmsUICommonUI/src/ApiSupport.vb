@@ -252,7 +252,7 @@ End Class
             ' Item
             XmlNode.Append("<Item>")
             ' If ShowContentv2_0 returns Nothing, this first Item access throws and the catch
-            ' block appends its error elements.
+            ' block replaces the output with its error elements.
             XmlNode.Append("<ContentID>" & ShowConentResult.Item.ContentID & "</ContentID>")
             XmlNode.Append("<ContentLanguage>" & ShowConentResult.Item.ContentLanguage & "</ContentLanguage>")
             XmlNode.Append("<ContentStatus>" & ShowConentResult.Item.ContentStatus & "</ContentStatus>")
@@ -284,9 +284,10 @@ End Class
             ShowConentResult = New ApiSupport.ShowContentResult()
             ShowConentResult.ErrorMessage = ex.Message
 
+            XmlNode = New System.Text.StringBuilder
             XmlNode.Append("<ShowConentResult>")
             XmlNode.Append("<ErrorCode>" & ShowConentResult.ErrorCode & "</ErrorCode>")
-            XmlNode.Append("<ErrorMessage>" & ShowConentResult.ErrorMessage & "</ErrorMessage>")
+            XmlNode.Append("<ErrorMessage>" & System.Security.SecurityElement.Escape(ShowConentResult.ErrorMessage) & "</ErrorMessage>")
             XmlNode.Append("<InfoMessage>" & ShowConentResult.InfoMessage & "</InfoMessage>")
             XmlNode.Append("<Item>")
             XmlNode.Append("</Item>")
