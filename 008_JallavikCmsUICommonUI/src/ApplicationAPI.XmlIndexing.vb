@@ -3,6 +3,7 @@ Imports System.Xml.Xsl
 Imports System.Xml.XPath
 Imports System.IO
 Imports System.Text
+Imports System.Collections.Generic
 Imports System.Runtime.CompilerServices
 Imports System.Web
 Imports Jallavik.Cms
@@ -91,6 +92,7 @@ Partial Public Class ApplicationAPI
     Public Function SetXmlIndexConfig(ByVal XmlConfigID As Int64, ByVal Items As Collection, ByRef ErrorString As String) As Boolean
         Try
             Me.EkXmlIndexingRef.SetXmlIndexConfig(XmlConfigID, Items)
+            Return True
         Catch ex As Exception
             ErrorString = ex.Message & " [AppUI SetXMLConfigIndexes]"
             Throw ex
@@ -246,6 +248,7 @@ Partial Public Class ApplicationAPI
         Dim config As Collection
         Dim irow As Collection
         Dim output As String = ""
+        Dim values As New List(Of String)
         Try
             config = Me.EkXmlIndexingRef.IndexGetDropDownList(XPath, XmlConfigID, FolderID, Recursive)
             For Each irow In config
@@ -254,12 +257,16 @@ Partial Public Class ApplicationAPI
                 Else
                     If output = "" Then
                         output = Trim(irow(1))
+                        values.Clear()
+                        values.Add(output)
                     Else
                         output = output & "," & Trim(irow(1))
+                        values.Add(Trim(irow(1)))
                     End If
                 End If
             Next
-            Return Split(output, ",")
+            If values.Count = 0 Then values.Add("")
+            Return values.ToArray()
         Catch ex As Exception
             Throw ex
         End Try
