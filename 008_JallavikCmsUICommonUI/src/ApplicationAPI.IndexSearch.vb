@@ -422,7 +422,11 @@ Partial Public Class ApplicationAPI
                                                 ' external resources referenced by the data file.
                                                 reader.XmlResolver = Nothing
                                                 Dim docD As XmlDocument = New XmlDocument()
-                                                docD.Load(reader)
+                                                Try
+                                                    docD.Load(reader)
+                                                Finally
+                                                    reader.Close()
+                                                End Try
                                                 Dim xNavD As XPath.XPathNavigator = docD.CreateNavigator()
                                                 Dim xnsmng As XmlNamespaceManager = New XmlNamespaceManager(xNavD.NameTable)
                                                 ' Namespaces are comma-separated "prefix=uri"
