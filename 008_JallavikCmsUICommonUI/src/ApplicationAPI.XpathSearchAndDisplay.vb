@@ -154,7 +154,7 @@ Partial Public Class ApplicationAPI
                             DisplayContent = strContent
                             Exit Function
                         End If
-                        allow = EkSiteRef.GetPermissions(UserId, fId, 0, "folder")
+                        allow = EkSiteRef.GetPermissions(UserId, cInfo("FolderID"), 0, "folder")
                         canIAdd = allow("Add")
                         allow = Nothing
                         If strContent <> "" Then
@@ -237,7 +237,7 @@ Partial Public Class ApplicationAPI
                     DisplayContent &= toolbarHtml ' editable, so add toolbar
                     DisplayContent &= "<td style=""background-color: #ffffff;"">"
                     DisplayContent &= AddButton
-                    DisplayContent &= "<a href=""#"" OnClick=""javascript:ecmPopUpWindow('" & AppPath & "workarea.aspx', 'Admin400', 900, 600, 1, 1);return false;""><img src=""" & AppImgPath & "icon_workarea.gif?id=" & RandomNumber(2001) & """ alt=""" & m_refMsg.GetMessage("alt workarea icon text") & " " & GetCookieValue("UserName") & """ title=""" & m_refMsg.GetMessage("alt workarea icon text") & " " & GetCookieValue("UserName") & """ border=""0""></a> "
+                    DisplayContent &= "<a href=""#"" OnClick=""javascript:ecmPopUpWindow('" & AppPath & "workarea.aspx', 'Admin400', 900, 600, 1, 1);return false;""><img src=""" & AppImgPath & "icon_workarea.gif?id=" & RandomNumber(2001) & """ alt=""" & m_refMsg.GetMessage("alt workarea icon text") & " " & HttpUtility.HtmlAttributeEncode(Convert.ToString(GetCookieValue("UserName"))) & """ title=""" & m_refMsg.GetMessage("alt workarea icon text") & " " & HttpUtility.HtmlAttributeEncode(Convert.ToString(GetCookieValue("UserName"))) & """ border=""0""></a> "
                     DisplayContent &= "<a href=""#"" OnClick=""javascript:ecmPopUpWindow('" & AppPath & "login.aspx', 'Login', " & LoginScreenWidth & ", 190, 0, 0);return false;""><img src=""" & AppImgPath & "icon_logout.gif?id=" & RandomNumber(2000) & """ alt=""" & m_refMsg.GetMessage("generic logout msg") & """ title=""" & m_refMsg.GetMessage("generic logout msg") & """ border=""0""></a> "
                     DisplayContent &= "</td></tr></table>"
                     DisplayContent &= toolbarHtml & "<tr><td>"
@@ -251,8 +251,8 @@ Partial Public Class ApplicationAPI
                 DisplayContent &= html
             End If ' show any borders
         Catch ex As Exception
-            ' throw ex so the remaining code will not render
-            Throw New Exception(ex.Message)
+            ' rethrow so the remaining code will not render
+            Throw
         End Try
     End Function
 
