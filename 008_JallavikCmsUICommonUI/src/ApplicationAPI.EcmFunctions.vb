@@ -179,7 +179,7 @@ Partial Public Class ApplicationAPI
             End If
             myReturn = sPopupScript & BurrowsResult.Item.CalendarHtml
         Catch ex As Exception
-            myReturn = sPopupScript & ex.Message
+            myReturn = sPopupScript & System.Web.HttpUtility.HtmlEncode(ex.Message)
         Finally
             BasicRequest = Nothing
 
@@ -343,6 +343,11 @@ Partial Public Class ApplicationAPI
                                 If (IsContextValid() AndAlso Not System.Web.HttpContext.Current.Request.Cookies.Get(CookieName) Is Nothing) Then
                                     myCookie = System.Web.HttpContext.Current.Request.Cookies.Item(CookieName)
                                     myCookie.Values("NumberSubmissions") = Convert.ToString(submissionCount + 1)
+                                    If data.EndDate.ToString <> "" Then
+                                        myCookie.Expires = CDate(data.EndDate.ToString)
+                                    Else
+                                        myCookie.Expires = DateTime.UtcNow.AddYears(1)
+                                    End If
                                     System.Web.HttpContext.Current.Response.Cookies.Add(myCookie)
                                 Else
                                     myCookie = New System.Web.HttpCookie(CookieName)
