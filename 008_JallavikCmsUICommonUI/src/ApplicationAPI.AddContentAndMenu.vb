@@ -274,17 +274,17 @@ Partial Public Class ApplicationAPI
                contentId_ = Me.EkContentRef.AddContent(UserName, Password, Domain, Me.AuthProtocol, _
                    content_title, content_comment, ContentHtml, ContentTeaser, SummaryHTML, ContentLanguage, _
                    CLng(FolderID), GoLive, EndDate, MetaInfo, ContentID, XmlID, TemplateID)
+           Catch ex As Exception
+               ' Only the message is kept, with the method name appended. The original exception
+               ' type and stack are not kept.
+               Throw New Exception(ex.Message & "[ApplicationAPI->AddContent]")
+           Finally
                'cleanup
                If bLoginUser Then
                    Me.UserId = 0
                    Me.CookieSite = ""
                    Me.RequestInformationRef.UserId = 0
                End If
-           Catch ex As Exception
-               ' Only the message is kept, with the method name appended. The original exception
-               ' type and stack are not kept.
-               Throw New Exception(ex.Message & "[ApplicationAPI->AddContent]")
-           Finally
            End Try
            Return (contentId_)
        End Function
@@ -359,6 +359,7 @@ Partial Public Class ApplicationAPI
                            strReturn = strReturn & "Menu" & Menu_ID & ".addMenuItem(""" & HttpUtility.JavaScriptStringEncode(CStr(cDataItem("ItemTitle"))) & """,""" & HttpUtility.JavaScriptStringEncode("window.open('" & HttpUtility.JavaScriptStringEncode(strLink) & "')") & """);" & vbCrLf
                        Else
                            If (cDataItem("ItemTarget") = "parent") Then
+                               strReturn = strReturn & "Menu" & Menu_ID & ".addMenuItem(""" & HttpUtility.JavaScriptStringEncode(CStr(cDataItem("ItemTitle"))) & """,""" & HttpUtility.JavaScriptStringEncode("parent.window.location='" & HttpUtility.JavaScriptStringEncode(strLink) & "'") & """);" & vbCrLf
                            ElseIf (cDataItem("ItemTarget") = "top") Then
                                strReturn = strReturn & "Menu" & Menu_ID & ".addMenuItem(""" & HttpUtility.JavaScriptStringEncode(CStr(cDataItem("ItemTitle"))) & """,""" & HttpUtility.JavaScriptStringEncode("top.window.location='" & HttpUtility.JavaScriptStringEncode(strLink) & "'") & """);" & vbCrLf
                            Else
