@@ -64,6 +64,7 @@ Partial Public Class ApplicationAPI
                         If Err <> "" Then
                             Throw New System.Exception(Err)
                         End If
+                        ApplyPerm = False
                         If menuPerms.count Then
                             ApplyPerm = menuPerms.Item("IsAllowed")
                         End If
@@ -99,6 +100,7 @@ Partial Public Class ApplicationAPI
                                     If subMenu.Item("ItemTarget") = "popup" Then
                                         result = result & "Menu" & currentMenuId & ".addMenuItem(""" & JsString(subMenu.Item("ItemTitle")) & """,""" & JsString("window.open('" & JsString(url) & "')") & """);" & vbCrLf
                                     ElseIf subMenu.Item("ItemTarget") = "parent" Then
+                                        result = result & "Menu" & currentMenuId & ".addMenuItem(""" & JsString(subMenu.Item("ItemTitle")) & """,""" & JsString("parent.window.location='" & JsString(url) & "'") & """);" & vbCrLf
                                     ElseIf subMenu.Item("ItemTarget") = "top" Then
                                         result = result & "Menu" & currentMenuId & ".addMenuItem(""" & JsString(subMenu.Item("ItemTitle")) & """,""" & JsString("top.window.location='" & JsString(url) & "'") & """);" & vbCrLf
                                     Else
@@ -205,8 +207,6 @@ Partial Public Class ApplicationAPI
         Finally
             If Html.Length = 0 Then
                 Html = "<a href=""Javascript://"" onMouseOver=""window.showMenu(" & MenuRef(Id) & ");"">" & Title & "</a>"
-            Else
-                Html = "<a href=#>" & Title & "</a>"
             End If
         End Try
         Return (Html)
