@@ -24,14 +24,14 @@ Partial Public Class ApplicationAPI
             Dim menuXML As String = p_MenuXML(result)
             retXMLDoc.LoadXml(menuXML)
         Catch ex As Exception
-            retXMLDoc.LoadXml("<item type=""error"" title=""" & ex.Message & """ />")
+            retXMLDoc.LoadXml("<item type=""error"" title=""" & System.Security.SecurityElement.Escape(ex.Message) & """ />")
         End Try
         Return retXMLDoc
     End Function
 
     ''' <summary>
-    ''' Turns a menu collection into concatenated Item elements. Values are inserted as they
-    ''' are, and the text only has to parse later in LoadXml.
+    ''' Turns a menu collection into concatenated Item elements. Content titles and links are
+    ''' escaped, other values are inserted as they are, and the text only has to parse later in LoadXml.
     ''' </summary>
     Private Function p_MenuXML(ByVal inCol As Object) As String
         Dim itemData As Object
@@ -45,12 +45,14 @@ Partial Public Class ApplicationAPI
                     Case EkEnumeration.g_CMSMenuItemType.content
                         itemLink = SitePath & itemData("QuickLink")
                         itemTarget = p_ItemTarget(itemData("ItemTarget"))
-                        retStr = retStr & "<Item><ItemType>content</ItemType><ItemID>" & itemData("ItemID") & "</ItemID><ItemTitle>" & itemData("ContentTitle") & "</ItemTitle>"
+                        retStr = retStr & "<Item><ItemType>content</ItemType><ItemID>" & itemData("ItemID") & "</ItemID><ItemTitle>" & System.Security.SecurityElement.Escape(CStr(itemData("ContentTitle"))) & "</ItemTitle>"
                         retStr = retStr & "<ItemImage>" & itemData("ItemImage") & "</ItemImage>"
                         retStr = retStr & "<ItemImageOverride>" & itemData("ImageOverride") & "</ItemImageOverride>"
-                        retStr = retStr & "<ItemLink>" & itemLink & "</ItemLink><ItemTarget>" & itemTarget & "</ItemTarget>"
+                        retStr = retStr & "<ItemLink>" & System.Security.SecurityElement.Escape(itemLink) & "</ItemLink><ItemTarget>" & itemTarget & "</ItemTarget>"
                         retStr = retStr & "</Item>"
                     Case EkEnumeration.g_CMSMenuItemType.submenu
+                        itemLink = ""
+                        itemTarget = ""
                         retStr = retStr & "<Item><ItemType>submenu</ItemType><ItemID>" & itemData("ItemID") & "</ItemID><ItemTitle>" & itemData("ContentTitle") & "</ItemTitle>"
                         retStr = retStr & "<ItemLink>" & itemLink & "</ItemLink><ItemTarget>" & itemTarget & "</ItemTarget>"
                         retStr = retStr & "<Menu><ID>" & itemData("MenuID") & "</ID><Title>" & itemData("MenuName") & "</Title><Template>" & itemData("MenuTemplate") & "</Template>"
