@@ -196,7 +196,7 @@ Partial Public Class ApplicationAPI
                 xmlItem = Nothing
             Else
                 ' Populate the parameters based on the form
-                If EkFunctions.IsContextValid() AndAlso HttpContext.Current.Request.Form.Count = 0 Then  ' if we don't have data, don't do any work.
+                If EkFunctions.IsContextValid() AndAlso (HttpContext.Current.Request.Form.Count = 0 OrElse HttpContext.Current.Request.Form.GetValues("ecmstartingfolder") Is Nothing) Then  ' if we don't have data, don't do any work.
                     Return ""
                 Else
                     If EkFunctions.IsContextValid() Then
@@ -405,7 +405,7 @@ Partial Public Class ApplicationAPI
                 webMenu.MenuContent.Append("<!--Jallavik CMS Summary Block-->")
                 webMenu.MenuContent.Append(strHTML.ToString())
                 webMenu.MenuContent.Append("<!--/Jallavik CMS Summary Block-->")
-                If (ObjType = "content") Then
+                If (ObjType.ToLower() = "content") Then
                     webMenu.DisplayType.DisplayType = webMenu.DisplayType.SingleSummary
                     webMenu.ObjectInformation.ObjectId = Folder
                 Else
