@@ -41,9 +41,8 @@ Public Class Notification
 
                     Dim sArray As String() = xnode.InnerText.Split(" ".ToCharArray(0, 1), StringSplitOptions.RemoveEmptyEntries)
 
-                    ' Numbers are compared as strings, not numerically, so "9" ranks above
-                    ' "12".
-                    If sArray.Length >= 3 AndAlso (String.IsNullOrEmpty(updateSecurityNumber) Or sArray(2) > updateSecurityNumber) Then
+                    ' Numbers are compared numerically, so "12" ranks above "9".
+                    If sArray.Length >= 3 AndAlso (String.IsNullOrEmpty(updateSecurityNumber) Or Val(sArray(2)) > Val(updateSecurityNumber)) Then
 
                         updateSecurityNumber = sArray(2)
                         updateSecurityString = xnode.InnerText
@@ -92,8 +91,8 @@ Public Class Notification
                     Dim sArray As String() = xnode.InnerText.Split(" ".ToCharArray(0, 1), StringSplitOptions.RemoveEmptyEntries)
 
                     ' Only two-word titles count, e.g. "8.5 SP2" gives the number "8.5" and
-                    ' the pack "SP2". Packs are compared as strings, so "SP9" outranks "SP10".
-                    If sArray.Length = 2 AndAlso (String.IsNullOrEmpty(updateServicePackString) Or sArray(1) > updateServicePackString) Then
+                    ' the pack "SP2". Packs are compared by number, so "SP10" outranks "SP9".
+                    If sArray.Length = 2 AndAlso (String.IsNullOrEmpty(updateServicePackString) Or ServicePackNumber(sArray(1)) > ServicePackNumber(updateServicePackString)) Then
 
                         updateServicePackNumber = sArray(0)
                         updateServicePackString = sArray(1)
@@ -110,6 +109,11 @@ Public Class Notification
         ' A number of up to three characters gets a "0" appended, e.g. "8.5" becomes "8.50".
         Return New KeyValuePair(Of String, String)(IIf(Not String.IsNullOrEmpty(updateServicePackNumber) And updateServicePackNumber.Length <= 3, updateServicePackNumber & "0", updateServicePackNumber), updateServicePackString)
 
+    End Function
+
+    Private Shared Function ServicePackNumber(ByVal pack As String) As Double
+        If pack.StartsWith("SP", StringComparison.OrdinalIgnoreCase) Then pack = pack.Substring(2)
+        Return Val(pack)
     End Function
 
     ''' <summary>
@@ -201,9 +205,9 @@ Public Class Notification
 
                 Dim api As New CommonApi
 
-                ' Ordinal string comparison of pack names, with the same ordering as the feed
+                ' Numeric comparison of pack numbers, with the same ordering as the feed
                 ' reader.
-                If String.IsNullOrEmpty(updateServicePack) Or rss.Value > updateServicePack Then
+                If String.IsNullOrEmpty(updateServicePack) OrElse ServicePackNumber(rss.Value) > ServicePackNumber(updateServicePack) Then
                     Return String.Format(api.EkMsgRef.GetMessage("msg service pack update"), rss.Key, rss.Value)
                 End If
 
