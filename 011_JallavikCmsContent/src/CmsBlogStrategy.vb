@@ -321,11 +321,20 @@ Public Class CmsBlogStrategy
 	Private Function GetBlogCommentActivity(comment As BlogComment, requestInfo As Common.EkRequestInformation) As Activity.ActivityData
 		Dim cmntActivityData As New ActivityData(8, comment.ID, comment.UserID)
 		Dim cUserId As Long = requestInfo.UserId
+		Dim origUserId As Long = Content.RequestInformation.UserId
+		Dim origCallerId As Long = Content.RequestInformation.CallerId
 		' The folder lookups below run with these ids instead of the commenter's.
 		Content.RequestInformation.UserId = 18611864
 		Content.RequestInformation.CallerId = 18611864
-		Dim blogFolderId As Long = Content.GetFolderIdForContentId(comment.PostID)
-		Dim blogFolder As FolderData = Content.GetFolderById(blogFolderId)
+		Dim blogFolderId As Long
+		Dim blogFolder As FolderData
+		Try
+			blogFolderId = Content.GetFolderIdForContentId(comment.PostID)
+			blogFolder = Content.GetFolderById(blogFolderId)
+		Finally
+			Content.RequestInformation.UserId = origUserId
+			Content.RequestInformation.CallerId = origCallerId
+		End Try
 		' The folder must exist, because NameWithPath is read without a null check.
 		If blogFolder.NameWithPath.Contains("_g/Blog/") Then
 			Dim indexBlog As Integer = blogFolder.NameWithPath.IndexOf("_g/Blog/")
