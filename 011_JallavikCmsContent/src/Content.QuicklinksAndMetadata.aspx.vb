@@ -61,7 +61,7 @@ Partial Public Class EkContent
                 aliasPath = UrlAliasManager.GetAlias(CType(cCont("ContentID"), Long), CInt(cCont("Language")), EkEnumeration.TargetType.Content).Alias
             End If
 
-            If (aliasPath <> String.Empty) Then
+            If (aliasPath <> String.Empty AndAlso Not tCont Is Nothing AndAlso tCont.Count > 0) Then
                 ' The alias replaces the library filename by removing and re-adding the key,
                 ' because Collection items are read-only and duplicate keys throw.
                 tCont.Remove("LibraryFilename")
@@ -162,9 +162,9 @@ Partial Public Class EkContent
             If sQL = "" Then
                 sQL = "LinkIt.aspx?ItemID=" & cCont.Item("ContentID")
                 If (cCont.Item("ContentType") = EkEnumeration.CMSContentType.Forms) Then
-                    sQL = sQL & "&LinkIdentifier=ekfrm"
+                    sQL = m_RequestInfo.ApplicationPath & sQL & "&LinkIdentifier=ekfrm"
                 Else
-                    If (cCont.Item("ContentSubtype") = EkEnumeration.CMSContentSubtype.PageBuilderData Or cCont.Item("ContentSubtype") = EkEnumeration.CMSContentSubtype.PageBuilderMasterData) Then
+                    If (EkFunctions.DoesKeyExist(cCont, "ContentSubtype") AndAlso (cCont.Item("ContentSubtype") = EkEnumeration.CMSContentSubtype.PageBuilderData Or cCont.Item("ContentSubtype") = EkEnumeration.CMSContentSubtype.PageBuilderMasterData)) Then
                         sQL = sQL & "&LinkIdentifier=pageid"
                     Else
                         sQL = sQL & "&LinkIdentifier=id"
