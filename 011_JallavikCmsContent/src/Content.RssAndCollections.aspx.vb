@@ -26,7 +26,7 @@ Partial Public Class EkContent
 			sb.Append("<rss xmlns:xsd=""http://www.w3.org/2001/XMLSchema"" xmlns:xsi=""http://www.w3.org/2001/XMLSchema-instance"" version=""2.0"">")
 			sb.Append("<channel>")
 			sb.Append("<title></title>")
-			sb.Append("<link>" & FullUrl & "</link>")
+			sb.Append("<link>" & pEscapeChar(FullUrl) & "</link>")
 			sb.Append("<description></description>")
 
 			' Build News Items
@@ -357,7 +357,7 @@ Partial Public Class EkContent
                cContentCollection.Add(navObj("ApprovalRequired"), "ApprovalRequired")
                cContentCollection.Add(navObj("EnableReplication"), "EnableReplication")
 			EcmDA.UpdateEcmCollectionItem(cContentCollection)
-			Return False
+			Return True
 		Catch ex As Exception
 			EkException.ThrowException(ex)
 		Finally
