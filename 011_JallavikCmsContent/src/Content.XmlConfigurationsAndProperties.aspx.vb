@@ -179,7 +179,7 @@ Partial Public Class EkContent
 
             colAddXmlConfig.Add(PhysicalPath, "PhysicalPath")
             colAddXmlConfig.Add(Trim(m_strXmlPath), "LogicalPath")
-            If XmlData("DefaultXslt") > 0 Then
+            If Len(XmlData("DefaultXslt")) > 0 AndAlso CLng(XmlData("DefaultXslt")) > 0 Then
                 If Len(XmlData("Xslt" & XmlData("DefaultXslt"))) = 0 Then
                     colAddXmlConfig.Add(0, "DefaultXslt")
                 Else
@@ -267,6 +267,9 @@ Partial Public Class EkContent
         Dim contentD As New Collection
 
         Try
+            If Not (IsAllowed(0, 0, "users", "IsAdmin", 0) OrElse IsARoleMemberForContent(EkEnumeration.CmsRoleIds.EditContent, cId, m_RequestInfo.CallerId, False) OrElse IsARoleMember(EkEnumeration.CmsRoleIds.CatalogManagement, m_RequestInfo.CallerId, False) OrElse (GetContentType(cId) = EkEnumeration.CMSContentType.CatalogEntry AndAlso IsARoleMember(EkEnumeration.CmsRoleIds.AddEditCatalogDefinitions, m_RequestInfo.CallerId, False))) Then
+                Throw (New Exception(GetMessage("com: user does not have permission")))
+            End If
             Dim conRW As New DataIO.EkContentRW(m_RequestInfo)
             contentD = conRW.GetContentByID(cId, True, True, True)
             contentD.Remove("ContentTitle")
@@ -296,7 +299,7 @@ Partial Public Class EkContent
             Else
                 Dim _ContentRW As New DataIO.EkContentRW(m_RequestInfo)
 
-                If (Not CLng(Properties("XmlInherited"))) AndAlso CLng(Properties("CollectionID")) <> 0 AndAlso pGetXmlConfiguration(CLng(Properties("CollectionID"))).Count = 0 Then
+                If CLng(Properties("XmlInherited")) = 0 AndAlso CLng(Properties("CollectionID")) <> 0 AndAlso pGetXmlConfiguration(CLng(Properties("CollectionID"))).Count = 0 Then
                     Throw (New Exception(GetMessage("com: xml config does not exist")))
                 End If
 
