@@ -56,6 +56,7 @@ Partial Public Class EkContent
                     ' libFn1 is captured before the alias overwrite below, so ItemQuickLink
                     ' keeps the stored library filename while ItemLink may use the alias.
                     ' lib_filename takes precedence over lib_filename2.
+                    libFn1 = String.Empty
                     If Not (IsDBNull(row.Row("lib_filename"))) Then
                         libFn1 = row.Row("lib_filename")
                     ElseIf Not (IsDBNull(row.Row("lib_filename2"))) Then
