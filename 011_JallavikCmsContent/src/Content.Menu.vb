@@ -72,6 +72,7 @@ Partial Public Class EkContent
     End Function
     Public Function GetMenusForAncestor(MenuId As Long, MenuLanguage As Integer) As Collection
         Dim coll As Collection
+        Dim savedLanguageId As Integer = m_RequestInfo.ContentLanguage
         Try
 
             ' The request language is changed only for the read below, and the Finally block
@@ -84,9 +85,9 @@ Partial Public Class EkContent
             EkException.ThrowException(ex)
             Return New Collection
         Finally
-            ' This resets the language to OriginalLanguageId rather than to the value it had
-            ' before the call. It runs on both success and failure.
-            m_RequestInfo.ContentLanguage = m_RequestInfo.OriginalLanguageId
+            ' This resets the language to the value it had before the call. It runs on both
+            ' success and failure.
+            m_RequestInfo.ContentLanguage = savedLanguageId
         End Try
         Return coll
     End Function
@@ -117,10 +118,9 @@ Partial Public Class EkContent
                     m_rtCol.Add(Counter.Item("MenuImage"), "MenuImage")
                     m_rtCol.Add(Counter.Item("ImageOverride"), "ImageOverride")
                     m_rtCol.Add(Counter.Item("AssociatedFolders"), "AssociatedFolders")
-                    ' AssociatedTemplates is read from the last entry of inCurCol, not from
-                    ' the menu record.
-                    If (EkFunctions.DoesKeyExist(subcol, "AssociatedTemplates")) Then
-                        m_rtCol.Add(subcol.Item("AssociatedTemplates"), "AssociatedTemplates")
+                    ' AssociatedTemplates is read from the menu record.
+                    If (EkFunctions.DoesKeyExist(Counter, "AssociatedTemplates")) Then
+                        m_rtCol.Add(Counter.Item("AssociatedTemplates"), "AssociatedTemplates")
                     Else
                         m_rtCol.Add("", "AssociatedTemplates")
                     End If
@@ -188,8 +188,8 @@ Partial Public Class EkContent
                                             inCurCol.Add(MenuCounter("MenuImage"), "MenuImage")
                                             inCurCol.Add(MenuCounter("ImageOverride"), "ImageOverride")
                                             inCurCol.Add(MenuCounter("AssociatedFolders"), "AssociatedFolders")
-                                            If (EkFunctions.DoesKeyExist(ItemCounter, "AssociatedTemplates")) Then
-                                                inCurCol.Add(ItemCounter("AssociatedTemplates"), "AssociatedTemplates")
+                                            If (EkFunctions.DoesKeyExist(MenuCounter, "AssociatedTemplates")) Then
+                                                inCurCol.Add(MenuCounter("AssociatedTemplates"), "AssociatedTemplates")
                                             Else
                                                 inCurCol.Add("", "AssociatedTemplates")
                                             End If
@@ -267,14 +267,14 @@ Partial Public Class EkContent
             Select Case CInt(inItem("Itemtype"))
                 Case 1 ' a content item
                     If CLng(inItem("ContentLanguage")) <> CLng(inLangID) Then bIsValid = False
-                    If Not IsDBNull(Trim(inItem("ContentStartDate"))) Then
+                    If Not IsDBNull(inItem("ContentStartDate")) Then
                         If Trim(inItem("ContentStartDate")) <> "" Then
                             ' A future start date hides the item only while ContentPublished
                             ' is 0.
                             If Date.Compare(Date.UtcNow, EkFunctions.ReadDbDate(inItem("ContentStartDate"))) < 0 AndAlso inItem("ContentPublished") = 0 Then bIsValid = False
                         End If
                     End If
-                    If Not IsDBNull(Trim(inItem("ContentEndDate"))) Then
+                    If Not IsDBNull(inItem("ContentEndDate")) Then
                         If Trim(inItem("ContentEndDate")) <> "" Then
                             ' A past end date hides the item unless ContentEndDateAction is 3.
                             If Date.Compare(Date.UtcNow, EkFunctions.ReadDbDate(inItem("ContentEndDate"))) > 0 AndAlso CLng(inItem("ContentEndDateAction")) <> 3 Then bIsValid = False
@@ -291,11 +291,11 @@ Partial Public Class EkContent
                         Else : bIsValid = False
                         End If
                     End If
-                    ' Private content replaces the earlier result with the permission check. A
+                    ' Private content must also pass the permission check. A
                     ' caller id of 0 always hides it, whatever the dates or status said.
                     If inItem("ContentIsPrivate") = 1 Then
                         If m_iCallerId <> 0 Then
-                            bIsValid = IsAllowed(inItem("ItemID"), 0, "content", "ReadOnly", 0)
+                            bIsValid = bIsValid AndAlso IsAllowed(inItem("ItemID"), 0, "content", "ReadOnly", 0)
                         Else : bIsValid = False
                         End If
                     End If
