@@ -326,7 +326,7 @@ Partial Public Class EkContent
 
 #Region "Publish Content 2.0 throws exceptions"
     Public Function PublishContentv2_0(ByVal cId As Long) As Boolean
-        PublishContentv2_0(cId, False)
+        Return PublishContentv2_0(cId, False)
     End Function
     Public Function PublishContentv2_0(ByVal cId As Long, ByVal doforcePublish As Boolean) As Boolean
         Dim cTemp As New Collection
