@@ -518,7 +518,7 @@ Partial Public Class EkContent
                             ' contains ";". For example, "Bob&#39;s;News" becomes "Bob's;News" and
                             ' splits into "Bob's" and "News". Splitting first would give
                             ' "Bob&#39", "s" and "News".
-                            category = CStr(metaInfo("MetaValue")).Replace("&#39;", "'").Replace("&quot", """").Replace("&gt;", ">").Replace("&lt;", "<")
+                            category = CStr(metaInfo("MetaValue")).Replace("&#39;", "'").Replace("&quot;", """").Replace("&gt;", ">").Replace("&lt;", "<")
                             categories = Split(category, ";")
                             postData.Categories = categories
                             postData.CategoryID = CType(metaInfo("MetaTypeID"), Long)
