@@ -307,7 +307,7 @@ Partial Public Class EkContent
 								Dim destToLib As String = col("LibraryFilename")
 								' For example, "report.doc" with a new file "upload.pdf"
 								' becomes "report.pdf".
-								destToLib = destToLib.Replace(System.IO.Path.GetExtension(destToLib), System.IO.Path.GetExtension(strFileExt))
+								destToLib = destToLib.Substring(0, destToLib.Length - System.IO.Path.GetExtension(destToLib).Length) & System.IO.Path.GetExtension(strFileExt)
 								col.Remove("LibraryFilename")
 								col.Add(destToLib, "LibraryFilename")
 							End If
@@ -328,7 +328,7 @@ Partial Public Class EkContent
 				If (ContObj("ContentType") = "1") Or (ContObj("ContentType") = "2") Or (ContObj("ContentType") = 3333) Or (ContObj("ContentType") = "104") Then
 					If DoesKeyExist(ContObj, "MultiTemplateID") Then ' new content or htmlassets add new data entry
 						If Not MultiConfigExists(id, m_RequestInfo.ContentLanguage) Then
-							CreateMulticonfigEntry(id, CLng(ContObj("FolderID")), m_RequestInfo.ContentLanguage, CLng(ContObj("MultiTemplateID")), CLng(ContObj("MultiXmlID")))
+							CreateMulticonfigEntry(id, CLng(ContObj("FolderID")), m_RequestInfo.ContentLanguage, CLng(ContObj("MultiTemplateID")), If(DoesKeyExist(ContObj, "MultiXmlID"), CLng(ContObj("MultiXmlID")), 0))
 						Else
 							UpdateTemplate(id, m_RequestInfo.ContentLanguage, CLng(ContObj("MultiTemplateID")))
 						End If
