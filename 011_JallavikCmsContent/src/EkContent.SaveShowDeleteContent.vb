@@ -89,7 +89,7 @@ Partial Public Class EkContent
             ' The Collection overload does the permission check and the save.
             Return SaveContentv2_0(cContent)
         Catch ex As Exception
-
+            EkException.ThrowException(ex)
         End Try
 
     End Function
@@ -152,7 +152,7 @@ Partial Public Class EkContent
 
 		Dim myValue As Collection
 		Dim userIDLocal As Long = m_RequestInfo.CallerId
-		Dim bIsReadOnly As Boolean = False
+		Dim bIsReadOnly As Long = 0
 		Dim bHasAccess As Boolean = False
 		Dim data As DataIO.EkContentRW = New DataIO.EkContentRW(m_RequestInfo)
 		Dim original_languageid As Long = m_RequestInfo.ContentLanguage
@@ -188,9 +188,9 @@ Partial Public Class EkContent
                             If cCont.Count > 0 Then
                                 bHasAccess = True
                             End If
-                            bIsReadOnly = True 'Prevent content from being edited
+                            bIsReadOnly = 2 'Prevent content from being edited
                         Else
-                            bIsReadOnly = True 'Prevent content from being edited
+                            bIsReadOnly = 1 'Prevent content from being edited
                         End If
                     End If
                 End If
@@ -356,6 +356,7 @@ Partial Public Class EkContent
                         Throw New Exception(strError)
                     End If
                     If bGoLive Then
+                        bHasAccess = False
                         cContent = data.GetContentToShow(ID)
                     End If
                     If cContent.Count > 0 Then
