@@ -444,7 +444,7 @@ Partial Public Class EkContent
                     newid = AddNewContentv2_0(reqData)
                     ' Every mode except "save", including the "checkin" downgrade, checks the
                     ' new item in.
-                    If reqData("Mode") <> "save" Then
+                    If reqData("Mode").ToString.ToLower <> "save" Then
                         CheckIn(newid, "")
                     End If
                     ' resData is passed ByVal, but an array is a reference, so this ContentId
