@@ -297,7 +297,7 @@ Partial Public Class EkContent
                     cm.SetItemSitemapInheritance(cFolder("FolderID"), 0, iID)
                     SitemapInheritanceRecursion(cFolder("FolderID"), iID, 1, Nothing)
                 End If
-            ElseIf (bPrevSitemapInheritance Or Not bNewSitemapInheritance) Then
+            ElseIf (Not bPrevSitemapInheritance And Not bNewSitemapInheritance) Then
                 AddFolderSitemapPath(cFolder("FolderID"), cFolder("SitemapPath"))
                 SitemapInheritanceRecursion(cFolder("FolderID"), iID, 1, cFolder("SitemapPath"))
             ElseIf (cCurrentData("FolderID") = 0) Then
