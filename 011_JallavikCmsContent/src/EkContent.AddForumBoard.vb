@@ -100,18 +100,18 @@ Partial Public Class EkContent
 
 
             ''Fetching folder type to be assigned to the new folder ...
-            If (tempPath.LastIndexOf("_g") <> -1) Then
+            If (tempPath.EndsWith("_g")) Then
                 templateFolderType = 2
-            ElseIf (tempPath.LastIndexOf("_u") <> -1) Then
+            ElseIf (tempPath.EndsWith("_u")) Then
                 templateFolderType = 1
             Else
                 ''Fetching the path of the folders above the current folder path
                 parentId = GetParentIdByFolderId(pathInfo)
                 ''Fetching the foldername corresponding to the aboce path id
                 tempPath = ReadFolder(parentId).Name
-                If (tempPath.LastIndexOf("_g") <> -1) Then
+                If (tempPath.EndsWith("_g")) Then
                     templateFolderType = 2
-                ElseIf (tempPath.LastIndexOf("_u") <> -1) Then
+                ElseIf (tempPath.EndsWith("_u")) Then
                     templateFolderType = 1
                 Else
                     templateFolderType = 0
@@ -264,18 +264,18 @@ Partial Public Class EkContent
             addedFolder = Nothing
             addedFolder = New Collection
 
-            ' IsDiscussionBoard is checked before IsDiscussionForum. If that key is present
-            ' but False, no FolderType entry is added at all.
+            ' IsDiscussionBoard is checked before IsDiscussionForum. A folder that is neither
+            ' gets the plain folder type.
             If (EkFunctions.DoesKeyExist(FolderObj, "IsDiscussionBoard")) Then
                 IsDiscussionBoard = FolderObj("IsDiscussionBoard")
-                If IsDiscussionBoard = True Then
-                    addedFolder.Add("discussionboard", "FolderType")
-                End If
-            ElseIf (EkFunctions.DoesKeyExist(FolderObj, "IsDiscussionForum")) Then
+            End If
+            If (EkFunctions.DoesKeyExist(FolderObj, "IsDiscussionForum")) Then
                 IsDiscussionForum = FolderObj("IsDiscussionForum")
-                If IsDiscussionForum = True Then
-                    addedFolder.Add("discussionforum", "FolderType")
-                End If
+            End If
+            If IsDiscussionBoard = True Then
+                addedFolder.Add("discussionboard", "FolderType")
+            ElseIf IsDiscussionForum = True Then
+                addedFolder.Add("discussionforum", "FolderType")
             Else
                 addedFolder.Add("folder", "FolderType")
             End If
@@ -384,7 +384,7 @@ Partial Public Class EkContent
             folderdataRw.UpdateTemplateInheritance(addedFolder("FolderID"), UpdateTemplateInherit) ' Update inherit flag
 
             ' Update folder xml
-            If (Not FolderObj("XmlInherited")) Then
+            If (Not CBool(FolderObj("XmlInherited"))) Then
                 boardFolderXmlList = New Collection
                 If (Not IsNothing(FolderObj("XmlConfiguration"))) Then
                     folderXML = FolderObj("XmlConfiguration").ToString()
@@ -525,11 +525,11 @@ Partial Public Class EkContent
                     strSubFolders = strFolderPath + strfoldername
                 End If
 
-                ' Spaces become underscores and dots are removed before HTML decoding. For
+                ' After HTML decoding, spaces become underscores and dots are removed. For
                 ' example, "My Docs.v2" becomes "My_Docsv2".
+                strSubFolders = EkFunctions.HtmlDecode(strSubFolders)
                 strSubFolders = Replace(strSubFolders, " ", "_")
                 strSubFolders = Replace(strSubFolders, ".", "")
-                strSubFolders = EkFunctions.HtmlDecode(strSubFolders)
                 SubFolders.Add(strSubFolders, "SubFolder")
                 SubFolders.Add(strfoldername, "FolderName")
                 SubFolders.Add(addedFolder("FolderID"), "FolderID")
@@ -569,17 +569,17 @@ Partial Public Class EkContent
                             End If
                         Next
                     End If
+                End If
 
-                    ' The database folder already exists at this point. It is found again by
-                    ' name under the parent and deleted before the error is thrown.
-                    If (moreSubFolder) Then
-                        addedFolder = Nothing
-                        absFilePath = "An error occurred will trying to create the subfolders on the file system. The most common source of the error is that the IIS user does not have read/write access to that part of the file system. The operation is canceled."
-                        addedFolder = folderdataRw.GetChildContentFolderByNamev2_0(FolderObj("ParentID"), strfoldername)
-                        moreSubFolder = Me.DeleteContentFolderv2_0(addedFolder)
+                ' The database folder already exists at this point. It is found again by
+                ' name under the parent and deleted before the error is thrown.
+                If (moreSubFolder) Then
+                    addedFolder = Nothing
+                    absFilePath = "An error occurred will trying to create the subfolders on the file system. The most common source of the error is that the IIS user does not have read/write access to that part of the file system. The operation is canceled."
+                    addedFolder = folderdataRw.GetChildContentFolderByNamev2_0(FolderObj("ParentID"), strfoldername)
+                    moreSubFolder = Me.DeleteContentFolderv2_0(addedFolder)
 
-                        Throw New Exception(absFilePath)
-                    End If
+                    Throw New Exception(absFilePath)
                 End If
             End If
 
