@@ -58,7 +58,7 @@ Partial Public Class EkContent
         Dim lFoldId As Int64
         Dim lParentID As Int64
         Dim lUserID As Int64
-        Dim iLanguageId As Int64
+        Dim iLanguageId As Int64 = m_RequestInfo.ContentLanguage
         Dim iFolderType As Jallavik.Cms.Common.EkEnumeration.FolderType
         Try
             lFoldId = FolderObj.Item("FolderID")
@@ -73,7 +73,7 @@ Partial Public Class EkContent
             End If
 
             ' The current content language is saved and replaced by -1 while the folder is
-            ' read and deleted. It is put back only after the recursive delete returns.
+            ' read and deleted. It is put back when the call ends, whether or not the delete succeeds.
             iLanguageId = m_RequestInfo.ContentLanguage
             m_RequestInfo.ContentLanguage = -1
             obj = New EkContentRW(m_RequestInfo).GetFolderInfov2_0(lFoldId, True, False, False)
@@ -115,6 +115,7 @@ Partial Public Class EkContent
         Catch ex As Exception
             EkException.ThrowException(ex)
         Finally
+            m_RequestInfo.ContentLanguage = iLanguageId
         End Try
     End Function
 
@@ -189,6 +190,7 @@ Partial Public Class EkContent
                 dataIO.DeleteContentFolderv2_0(folderID)
             End If
 
+            DeleteContentFolderRecursionv2_0 = True
             Exit Function
         Catch ex As Exception
             EkException.ThrowException(ex)
