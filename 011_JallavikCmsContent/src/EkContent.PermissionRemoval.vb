@@ -646,6 +646,7 @@ Partial Public Class EkContent
                     InheritanceRecursionv2_0(FolderInfo("ID"), InheritedFrom, Level + 1)
                 End If
             Next
+            Return True
         Catch ex As Exception
             Me.m_RequestInfo.ContentLanguage = PreviousApprovalLanguage
         Finally
