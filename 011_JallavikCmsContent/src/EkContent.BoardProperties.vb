@@ -230,10 +230,10 @@ Partial Public Class EkContent
                 permRequest.Add("true", "ByPass", Nothing, Nothing)
                 If visibility = EkEnumeration.BlogVisibility.PostAuthors Then
                     pDisableItemInheritancev2_0(permRequest)
-                    EnableItemPrivateSettingv2_0(permRequest)
+                    EnableItemPrivateSettingv2_0(permRequest, True)
                 Else
                     pDisableItemInheritancev2_0(permRequest)
-                    DisableItemPrivateSettingv2_0(permRequest)
+                    DisableItemPrivateSettingv2_0(permRequest, True)
                 End If
                 permRequest = Nothing
             End If

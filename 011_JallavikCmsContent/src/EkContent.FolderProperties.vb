@@ -253,10 +253,10 @@ Partial Public Class EkContent
         ' switched on or off.
         If e_blog_Visibility = EkEnumeration.BlogVisibility.Private Then
           pDisableItemInheritancev2_0(bypass)
-          EnableItemPrivateSettingv2_0(bypass)
+          EnableItemPrivateSettingv2_0(bypass, True)
         Else
           pDisableItemInheritancev2_0(bypass)
-          DisableItemPrivateSettingv2_0(bypass)
+          DisableItemPrivateSettingv2_0(bypass, True)
         End If
         bypass = Nothing
       End If

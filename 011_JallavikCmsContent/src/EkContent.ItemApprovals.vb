@@ -260,6 +260,11 @@ Partial Public Class EkContent
     End Function
 
     Public Function EnableItemPrivateSettingv2_0(ByVal ItemObj As Collection) As Boolean
+        Return EnableItemPrivateSettingv2_0(ItemObj, False)
+    End Function
+
+    ' bypass skips the permission check, for internal callers that made their own.
+    Private Function EnableItemPrivateSettingv2_0(ByVal ItemObj As Collection, ByVal bypass As Boolean) As Boolean
 
         Dim ContentDB As EkContentRW
         Dim retval As Boolean
@@ -271,14 +276,12 @@ Partial Public Class EkContent
         Try
             ItemID = CType(ItemObj.Item("ItemID"), Long)
             RequestType = ItemObj.Item("RequestType")
-            If EkFunctions.DoesKeyExist(ItemObj, "Bypass") Then
+            If bypass Then
                 bAllowed = True
+            ElseIf "folder" = RequestType.ToLower() Then
+                bAllowed = (IsAllowed(ItemID, 0, "users", "IsAdmin", 0) OrElse IsAllowed(ItemID, 0, "folder", "EditFolders", 0) OrElse IsARoleMemberForFolder(8, ItemID, m_RequestInfo.CallerId, False))
             Else
-                If "folder" = RequestType.ToLower() Then
-                    bAllowed = (IsAllowed(ItemID, 0, "users", "IsAdmin", 0) OrElse IsAllowed(ItemID, 0, "folder", "EditFolders", 0) OrElse IsARoleMemberForFolder(8, ItemID, m_RequestInfo.CallerId, False))
-                Else
-                    bAllowed = (IsAllowed(ItemID, 0, "users", "IsAdmin", 0) OrElse IsARoleMemberForContent(8, ItemID, m_RequestInfo.CallerId, False))
-                End If
+                bAllowed = (IsAllowed(ItemID, 0, "users", "IsAdmin", 0) OrElse IsARoleMemberForContent(8, ItemID, m_RequestInfo.CallerId, False))
             End If
 
 
@@ -312,6 +315,11 @@ Partial Public Class EkContent
     End Function
 
     Public Function DisableItemPrivateSettingv2_0(ByVal ItemObj As Collection) As Boolean
+        Return DisableItemPrivateSettingv2_0(ItemObj, False)
+    End Function
+
+    ' bypass skips the permission check, for internal callers that made their own.
+    Private Function DisableItemPrivateSettingv2_0(ByVal ItemObj As Collection, ByVal bypass As Boolean) As Boolean
 
         Dim ContentDB As EkContentRW
         Dim retval As Boolean
@@ -323,14 +331,12 @@ Partial Public Class EkContent
         Try
             ItemID = CType(ItemObj.Item("ItemID"), Long)
             RequestType = ItemObj.Item("RequestType")
-            If EkFunctions.DoesKeyExist(ItemObj, "Bypass") Then
+            If bypass Then
                 bAllowed = True
+            ElseIf "folder" = RequestType.ToLower() Then
+                bAllowed = (IsAllowed(ItemID, 0, "users", "IsAdmin", 0) OrElse IsAllowed(ItemID, 0, "folder", "EditFolders", 0) OrElse IsARoleMemberForFolder(8, ItemID, m_RequestInfo.CallerId, False))
             Else
-                If "folder" = RequestType.ToLower() Then
-                    bAllowed = (IsAllowed(ItemID, 0, "users", "IsAdmin", 0) OrElse IsAllowed(ItemID, 0, "folder", "EditFolders", 0) OrElse IsARoleMemberForFolder(8, ItemID, m_RequestInfo.CallerId, False))
-                Else
-                    bAllowed = (IsAllowed(ItemID, 0, "users", "IsAdmin", 0) OrElse IsARoleMemberForContent(8, ItemID, m_RequestInfo.CallerId, False))
-                End If
+                bAllowed = (IsAllowed(ItemID, 0, "users", "IsAdmin", 0) OrElse IsARoleMemberForContent(8, ItemID, m_RequestInfo.CallerId, False))
             End If
 
             If (bAllowed = False) Then
