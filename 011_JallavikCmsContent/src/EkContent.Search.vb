@@ -456,11 +456,11 @@ Partial Public Class EkContent : Implements DataIO.IPermission
         x = InStr(1, sNew, "%")
         While x <> 0
             c1 = Mid(sNew, x, 3)
-            c2 = Mid(c1, 2, 1)
-            ' Only digits and uppercase A to F are read; "%2F" gives 2*16+15 = 47.
+            c2 = UCase(Mid(c1, 2, 1))
+            ' Digits and A to F in either case are read; "%2F" gives 2*16+15 = 47.
             If (c2 >= "0" And c2 <= "9") Then digit1 = Asc(c2) - Asc("0")
             If (c2 >= "A" And c2 <= "F") Then digit1 = Asc(c2) - Asc("A") + 10
-            c2 = Mid(c1, 3, 1)
+            c2 = UCase(Mid(c1, 3, 1))
             If (c2 >= "0" And c2 <= "9") Then digit2 = Asc(c2) - Asc("0")
             If (c2 >= "A" And c2 <= "F") Then digit2 = Asc(c2) - Asc("A") + 10
             Digit = (digit1 * 16) + digit2
