@@ -43,12 +43,12 @@ Partial Public Class EkContent
             ' A blank or whitespace GoLive counts as no date, so ReadDbDate receives Nothing
             ' rather than an empty string.
             Dim goLive As Object = fldr("GoLive")
-            If Not IsNothing(goLive) AndAlso CType(goLive, String).Trim().Length = 0 Then goLive = Nothing
+            If Not IsNothing(goLive) AndAlso Not IsDBNull(goLive) AndAlso CType(goLive, String).Trim().Length = 0 Then goLive = Nothing
 
             If (fldr("ContentStatus") <> "A") And (fldr("ContentStatus") <> "P") Then
                 ' A GoLive date in the future means the deletion is scheduled, so the mail
                 ' names that date. Otherwise the immediate "has been deleted" text is used.
-                If Not IsDBNull(fldr("GoLive")) And Len(fldr("GoLive")) > 0 And ekFunc.ReadDbDate(goLive) > Date.UtcNow Then
+                If Not IsDBNull(fldr("GoLive")) AndAlso Len(fldr("GoLive")) > 0 And ekFunc.ReadDbDate(goLive) > Date.UtcNow Then
                     cSubject = GetMessage("email subject: content deletion approved")
                     cMailContent = Replace(Replace(GetMessage("email body: content deletion approved"), "@appContentTitle@", fldr("ContentTitle")), "@appDeletionDateTime@", Format(ekFunc.ReadDbDate(fldr("GoLive")), "dd-MMM-yyyy HH:mm:ss tt"))
                 Else
@@ -60,7 +60,7 @@ Partial Public Class EkContent
                 ' submitter placeholders.
                 peMailUserMessage(m_iCallerId, cMailContent, cSubject)
             Else
-                If Not IsDBNull(fldr("GoLive")) And Len(fldr("GoLive")) > 0 And ekFunc.ReadDbDate(goLive) > Date.UtcNow Then
+                If Not IsDBNull(fldr("GoLive")) AndAlso Len(fldr("GoLive")) > 0 And ekFunc.ReadDbDate(goLive) > Date.UtcNow Then
                     cSubject = GetMessage("email subject: content changes approved")
                     cMailContent = Replace(Replace(GetMessage("email body: content changes approved"), "@appContentTitle@", fldr("ContentTitle")), "@appChangeDateTime@", Format(ekFunc.ReadDbDate(fldr("GoLive")), "dd-MMM-yyyy HH:mm:ss tt"))
                 Else
