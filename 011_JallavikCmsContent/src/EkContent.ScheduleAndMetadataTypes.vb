@@ -105,10 +105,11 @@ Partial Public Class EkContent
         bStorePreview = m_RequestInfo.PreviewMode
         ' For the whole loop the request runs under this fixed caller and user id with preview
         ' mode on. The original language, caller, user and preview values are saved just above
-        ' and restored only after the loop ends.
+        ' and restored when the loop ends, also when it fails.
         m_RequestInfo.CallerId = 18611864
         m_RequestInfo.UserId = 18611864
         m_RequestInfo.PreviewMode = True
+        Try
         For i = 0 To IDs.Length - 1
             ' IDs and Langs are parallel arrays. Langs must have at least as many entries as
             ' IDs, and each item is read and processed in its own language.
@@ -126,17 +127,19 @@ Partial Public Class EkContent
                         ' in the day counts as reached from midnight of that day. The item
                         ' must also be past its go-live time, and a go-live equal to now does
                         ' not pass.
-                        If GetTime.Date >= Convert.ToDateTime(contInfo("EndDate")).Date And GetTime > Convert.ToDateTime(contInfo("GoLive")) Then
+                        If GetTime.Date >= Convert.ToDateTime(contInfo("EndDate")).Date And (Information.IsDBNull(contInfo("GoLive")) OrElse GetTime > Convert.ToDateTime(contInfo("GoLive"))) Then
                             RefreshSchedule("Expired")
                         End If
                     End If
                 End If
             End If
         Next
+        Finally
         m_RequestInfo.ContentLanguage = intStoreLang
         m_RequestInfo.CallerId = lngStoreCallerId
         m_RequestInfo.UserId = lngStoreUserId
         m_RequestInfo.PreviewMode = bStorePreview
+        End Try
     End Sub
 
 
@@ -431,7 +434,7 @@ End Function
                 ' The name is checked case-insensitively against existing types of the same
                 ' resolved language before anything is written. A match in another language
                 ' does not count as a duplicate.
-                If LCase(metaType("MetaTypeName")) = LCase(cType1("MetaTypeName")) Then
+                If LCase(Trim(metaType("MetaTypeName"))) = LCase(Trim(cType1("MetaTypeName"))) Then
                     Throw New Exception(GetMessage("com: metadata type already exists"))
                 End If
             Next
