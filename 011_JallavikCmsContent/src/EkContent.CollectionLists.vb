@@ -1,4 +1,5 @@
 Imports System.Web
+Imports System.Text.RegularExpressions
 Imports Jallavik.Cms.Common
 Imports Jallavik.Cms.Content.EkContent
 Imports Jallavik.Cms.Common.EkConstants
@@ -123,13 +124,14 @@ Partial Public Class EkContent
             ' single-quoted script string on one line.
             output = Replace(output, "'", "\'")
             output = Replace(output, vbLf, " ")
+            output = Replace(output, vbCr, " ")
 
             If InStr(1, jsObj("Browser"), "MSIE") = 0 Then
                 If InStr(1, jsObj("Browser"), "Mozilla/4", CompareMethod.Text) Then
                     ' Mozillas wants to suppress pre-formatted Block Quotes -- unless the style is attached in
                     ' the Html. If its style attached then leave intact. Mozilla browsers will handle
                     ' these pre-formatted html content.
-                    output = Replace(output, "<BLOCKQUOTE.*>", "<BLOCKQUOTE>") ' if the style is attached then do not replace.
+                    output = Regex.Replace(CStr(output), "<BLOCKQUOTE[^>]*>", "<BLOCKQUOTE>") ' if the style is attached then do not replace.
                 End If
             End If
 
