@@ -319,8 +319,8 @@ Partial Public Class EkContent
                                     cSubInfo.Add(sSubLink, "FileName")
                                 End If
 
-                                ' Copied from ContentLinks as it is at this point, before any
-                                ' private condensing below.
+                                ' Copied from ContentLinks as it is at this point. Private
+                                ' condensing below replaces it.
                                 cSubInfo.Add(cSubInfo("ContentLinks"), "TemplateLink")
                                 If (GetHTML) Then
                                     If (theContentdata("ContentType") = 104) Then
@@ -372,6 +372,9 @@ Partial Public Class EkContent
                                             cSubInfo.Remove("FolderID")
                                             cSubInfo.Remove("DisplayDateCreated")
                                             cSubInfo.Remove("ContentStatus")
+                                            cSubInfo.Remove("ContentText")
+                                            cSubInfo.Remove("TemplateLink")
+                                            cSubInfo.Remove("FileName")
                                             cSubInfo.Add("--Private Content", "ContentTitle")
                                             cSubInfo.Add("--Private Content", "ContentTeaser")
                                             cSubInfo.Add(Date.UtcNow, "DateModified")
@@ -387,6 +390,7 @@ Partial Public Class EkContent
                                             cSubInfo.Add("--Private Content", "FolderID")
                                             cSubInfo.Add("--Private Content", "DisplayDateCreated")
                                             cSubInfo.Add("", "ContentStatus")
+                                            cSubInfo.Add("--Private Content", "ContentText")
                                             ' id=0 keeps the placeholder link from pointing at
                                             ' the private item.
                                             If InStr(sTemplatePath, "?") Then
@@ -394,6 +398,8 @@ Partial Public Class EkContent
                                             Else
                                                 cSubInfo.Add(sTemplatePath & "?id=0", "ContentLinks")
                                             End If
+                                            cSubInfo.Add(cSubInfo("ContentLinks"), "TemplateLink")
+                                            cSubInfo.Add(cSubInfo("ContentLinks"), "FileName")
                                             cDisplayContent.Add(cSubInfo)
                                         End If
                                     End If
