@@ -71,7 +71,7 @@ Partial Public Class EkContent
             ' added the CollectionID key. It is not added here, and Item throws on a missing
             ' key.
             navObj.Add(collNewGuy.Item("CollectionID"), "CollectionID")
-            Return False
+            Return True
         Catch ex As Exception
             EkException.ThrowException(ex)
         Finally
