@@ -107,8 +107,9 @@ Partial Public Class EkContent
                         originalDomainName = HttpContext.Current.Request.ServerVariables("HTTP_HOST")
                     End If
 
-                    ' ContType is passed here before it is set further down, so this call
-                    ' receives whatever ContType holds at this point.
+                    ' ContType is set from the ContentType value before this call, so the
+                    ' quick link is built with the content's own type.
+                    result.ContType = myContentCollection("ContentType")
                     result.Quicklink = GetQuicklink(myContentCollection("QuickLink"), result.Id, result.LanguageId, result.ContType, originalDomainName, CStr(myContentCollection("StagingDomain")), myContentCollection("ProductionDomain"), False)
                 Else
                     result.Quicklink = myContentCollection("Quicklink")
@@ -286,10 +287,10 @@ Partial Public Class EkContent
                 result.CurrentEditorLastName = myContentCollection("CurrentEditorLname")
                 result.CurrentComment = myContentCollection("CurrentComment")
                 result.PreviousStatus = myContentCollection("PreviousContentStatus")
-                ' The CurrentUserID value is handed to GetLong as its first argument, with 0
+                ' The CurrentUserID key is handed to GetLong as its first argument, with 0
                 ' as the fallback.
-                result.CurrentUserId = content.GetLong(myContentCollection("CurrentUserID"), 0)
-                result.CurrentFolderId = content.GetLong(myContentCollection("CurrentFolderID"), 0)
+                result.CurrentUserId = content.GetLong("CurrentUserID", 0)
+                result.CurrentFolderId = content.GetLong("CurrentFolderID", 0)
                 result.CurrentGoLive = myContentCollection("CurrentGoLive")
                 result.CurrentDisplayEndDate = myContentCollection("DisplayCurrentEndDate")
                 result.CurrentDisplayGoLive = myContentCollection("DisplayCurrentGoLive")
