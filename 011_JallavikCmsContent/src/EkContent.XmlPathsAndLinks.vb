@@ -277,6 +277,7 @@ Partial Public Class EkContent
             ' collection therefore fails on the duplicate key.
             XmlData.Add(cPhysList, "PhysPathComplete")
             XmlData.Add(cList, "LogicalPathComplete")
+            pCompleteXmlPaths = True
         Catch ex As Exception
             EkException.ThrowException(ex)
             Exit Function
