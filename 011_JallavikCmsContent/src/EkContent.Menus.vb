@@ -54,11 +54,9 @@ Partial Public Class EkContent
                         End If
                     End If
                 Next
-                ' "Items" is replaced only when at least one entry survives resolving.
-                If items.Count <> 0 Then
-                    coll.Remove("Items")
-                    coll.Add(items, "Items")
-                End If
+                ' "Items" is replaced by the entries that survive resolving.
+                coll.Remove("Items")
+                coll.Add(items, "Items")
             End If
             GetMenuByID = coll
             items = Nothing
@@ -118,18 +116,19 @@ Partial Public Class EkContent
                     Path = ObjContent.FolderID
                     sTitle = ObjContent.Title
                 Else
-                    If Jallavik.Cms.Common.EkFunctions.DoesKeyExist(Item, "ContentLanguage") Then
-                        Item.Remove("ContentLanguage")
-                        Item.Add(m_RequestInfo.ContentLanguage, "ContentLanguage")
+                    If Jallavik.Cms.Common.EkFunctions.DoesKeyExist(Item, "ContentLanguage") AndAlso Jallavik.Cms.Common.EkFunctions.IsNumeric(Item("ContentLanguage")) Then
                         m_RequestInfo.ContentLanguage = Item("ContentLanguage")
                     End If
 
                     Try
                         ObjContent = Me.GetContentByIDv2_0(Item("ItemID"))
                     Catch ex As Exception
+                        m_RequestInfo.ContentLanguage = RequestLang
+                        Item = Nothing
                         Exit Sub
                     End Try
                     If ObjContent.Count = 0 Then
+                        m_RequestInfo.ContentLanguage = RequestLang
                         Item = Nothing
                         Exit Sub
                     Else
