@@ -229,7 +229,7 @@ Partial Public Class EkContent
                         ' if this content is part of the menu, remove it from the col
                         colItemCount = colMenuNCMenuContents.Count - 1
                         For iCount = 0 To colItemCount Step 1
-                            If (entry("ItemID") = CMSMenuItemType.Content) Then
+                            If (entry("ItemType") = CMSMenuItemType.Content) Then
                                 If (entry("ItemID") = colMenuNCMenuContents(iCount).Id) Then
                                     colMenuNCMenuContents.Remove(iCount)
                                     Exit For
