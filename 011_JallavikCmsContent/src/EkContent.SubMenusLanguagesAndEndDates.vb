@@ -350,9 +350,8 @@ Partial Public Class EkContent
             ContentRW = New DataIO.EkContentRW(m_RequestInfo)
             output = ContentRW.DisplayAddViewLanguage(ContentId)
         Catch ex As Exception
-            ' Any failure returns an empty collection instead of raising, so callers cannot
-            ' tell an error from no data.
-            output = New Collection
+            ' Any failure is passed on to the exception handler, the same as the other calls.
+            EkException.ThrowException(ex)
         Finally
         End Try
         Return output
