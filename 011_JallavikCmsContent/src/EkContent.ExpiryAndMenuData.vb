@@ -346,7 +346,7 @@ Partial Public Class EkContent
             ElseIf FileParts(0).ToString().Length = 36 Then 'this only accounts for hivelet guid 
                 FileParts = FileParts(0).Split(CChar("-"))
                 If FileParts.Length = 5 Then
-                    If Not (FileParts(0).ToString().Length = 8 And FileParts(2).ToString().Length = 4 And FileParts(4).ToString().Length = 12) Then
+                    If (FileParts(0).ToString().Length = 8 And FileParts(2).ToString().Length = 4 And FileParts(4).ToString().Length = 12) Then
                         IsImageAsset = True
                     End If
                 End If
