@@ -146,8 +146,8 @@ Partial Public Class EkContent
                 ' Cache.Add keeps an entry already stored under the key, so a concurrent load
                 ' does not replace it.
                 If Not menuData Is Nothing AndAlso cacheInterval > 0 AndAlso Not (Preview) AndAlso Not (PrivateExists) Then
-                    HttpRuntime.Cache.Add("menu_" + CStr(menuId) + CStr(m_RequestInfo.ContentLanguage) + "_p", PrivateExists, Nothing, DateTime.UtcNow.AddSeconds(cacheInterval), System.Web.Caching.Cache.NoSlidingExpiration, System.Web.Caching.CacheItemPriority.Normal, Nothing)
-                    HttpRuntime.Cache.Add("menu_" + CStr(menuId) + CStr(m_RequestInfo.ContentLanguage) + "_mnu", menuData, Nothing, DateTime.UtcNow.AddSeconds(cacheInterval), System.Web.Caching.Cache.NoSlidingExpiration, System.Web.Caching.CacheItemPriority.Normal, Nothing)
+                    HttpRuntime.Cache.Add("menu_" + CStr(menuId) + CStr(languageId) + "_p", PrivateExists, Nothing, DateTime.UtcNow.AddSeconds(cacheInterval), System.Web.Caching.Cache.NoSlidingExpiration, System.Web.Caching.CacheItemPriority.Normal, Nothing)
+                    HttpRuntime.Cache.Add("menu_" + CStr(menuId) + CStr(languageId) + "_mnu", menuData, Nothing, DateTime.UtcNow.AddSeconds(cacheInterval), System.Web.Caching.Cache.NoSlidingExpiration, System.Web.Caching.CacheItemPriority.Normal, Nothing)
                 End If
             End If
         Catch ex As Exception
