@@ -108,7 +108,7 @@ Partial Public Class EkContent
                 cItem = oReq.GetContentByID(lItemId, False, False, True)
             End If
 
-            If CBool(cItem("Inherited")) Then
+            If cItem.Count > 0 AndAlso CBool(cItem("Inherited")) Then
                 If EkFunctions.DoesKeyExist(cPermission, "IsInherited") AndAlso Not cPermission("IsInherited") Then
                     oReq.DisableItemInheritancev2_0(lItemId, sItemType)
                 Else
@@ -127,7 +127,7 @@ Partial Public Class EkContent
             oReq.OnBeforeUpdatePermission(cPerms)
             oReq.UpdateItemPermissionv2_0(cPerms)
             oReq.OnAfterUpdatePermission(cPerms)
-            UpdateItemPermissionv2_0 = False
+            UpdateItemPermissionv2_0 = True
 
         Catch ex As Exception
             Jallavik.Cms.EkException.ThrowException(ex)
@@ -231,7 +231,7 @@ Partial Public Class EkContent
 
             oReq = New Jallavik.Cms.DataIO.EkContentRW(m_RequestInfo)
 
-            If Not EkFunctions.IsNumeric(lFilterId) Then
+            If Not EkFunctions.IsNumeric(ReportObj("FilterID")) Then
                 Throw New Exception(GetMessage("com: generic bad parameter value"))
             End If
 
@@ -262,7 +262,7 @@ Partial Public Class EkContent
                 For i = cReport.Count To 1 Step -1
                     Dim cRow As New Collection
                     cRow = CType(cReport(i), Collection)
-                    If (cRow("ContentStatus") = "P" Or (cRow("ContentStatus") = "D" And (LCase(sStateWanted) = "pendingcontent" And LCase(sStateWanted) = "expiredcontent"))) AndAlso pCheckGoLive(CStr(cRow("ContentStatus")), CLng(cRow("ContentID")), cRow("GoLive")) <> 0 Then
+                    If (cRow("ContentStatus") = "P" Or (cRow("ContentStatus") = "D" And (LCase(sStateWanted) = "pendingcontent" Or LCase(sStateWanted) = "expiredcontent"))) AndAlso pCheckGoLive(CStr(cRow("ContentStatus")), CLng(cRow("ContentID")), cRow("GoLive")) <> 0 Then
                         If cRow("ContentStatus") = "D" Then
                             cReport.Remove(i)
                         ElseIf LCase(sStateWanted) = "expiredcontent" Then
