@@ -247,9 +247,7 @@ Partial Public Class EkContent
                     If state Then
                         cCont = m_rw.GetContentToShow(TempId)
                     End If
-                    If cCont.Count > 0 Then
-                        IsOk = True
-                    End If
+                    IsOk = cCont.Count > 0
                     If IsOk Then
                         ' When the end-date action check returns True, the content is withheld.
                         If pCheckEndDate_action(cCont, False) Then
