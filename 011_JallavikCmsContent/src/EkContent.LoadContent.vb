@@ -119,9 +119,7 @@ Partial Public Class EkContent
                         ' This call also omits the GetAnalyticsData argument.
                         pagedata = p_dbDataProvider.GetContentToShow(ID, subType)
                     End If
-                    If pagedata.Count > 0 Then
-                        retrieved_data = True
-                    End If
+                    retrieved_data = pagedata.Count > 0
                     ' VB's And does not short-circuit, so pCheckEndDate_action is called even
                     ' in preview. Its result only hides the item when Preview is False.
                     If retrieved_data AndAlso (Not (Preview) And pCheckEndDate_action(pagedata, False)) Then
@@ -470,7 +468,7 @@ Partial Public Class EkContent
                     returnContent.AssetInfo.Icon = row.Item("Icon")
                     If Not String.IsNullOrEmpty(returnContent.AssetInfo.Id) Then
                         'File click through url
-                        If m_RequestInfo.PreviewMode Then
+                        If PreviewMode OrElse m_RequestInfo.PreviewMode Then
                             returnContent.AssetInfo.FileName = p_dbDataProvider.GetViewUrlForPreview(0, returnContent.AssetInfo.Id, returnContent.AssetInfo.Version)
                         Else
                             returnContent.AssetInfo.FileName = p_dbDataProvider.GetViewUrl(0, returnContent.AssetInfo.Id)
