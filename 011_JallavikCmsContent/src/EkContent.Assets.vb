@@ -66,7 +66,7 @@ Partial Public Class EkContent
                         If (checklive = True And rContents(i).ContentStatus <> "D") Then
                             tmpCollection = cRW.GetContentByID(rContents(i).Id, False, False, True)
                             rContents(i).LastEditorLname = tmpCollection("EditorLName")
-                            rContents(i).LastEditorLname = tmpCollection("EditorFName")
+                            rContents(i).LastEditorFname = tmpCollection("EditorFName")
                             rContents(i).Title = tmpCollection("ContentTitle")
                             bValid = True
                         ElseIf (checklive = True And rContents(i).ContentStatus = "D") Then
@@ -403,7 +403,7 @@ Partial Public Class EkContent
             If assetdata.TaxonomyTreeIds IsNot Nothing Then
                 Dim taxonomyIds As String = assetdata.TaxonomyTreeIds
                 If taxonomyIds.Trim().EndsWith(",") Then
-                    taxonomyIds = taxonomyIds.Substring(0, taxonomyIds.Length - 1)
+                    taxonomyIds = taxonomyIds.Trim().Substring(0, taxonomyIds.Trim().Length - 1)
                 End If
                 contentCollection.Add(taxonomyIds, "Taxonomy", Nothing, Nothing)
             Else
@@ -513,6 +513,9 @@ Partial Public Class EkContent
                     End If
                 End If
             Next
+            If errorCode <> 0 Then
+                Throw New Exception("Error occured while adding asset.")
+            End If
             If responses IsNot Nothing AndAlso responses.Length = 1 Then
                 contentId = CLng(responses(0).ContentId.ToString())
             End If
