@@ -85,7 +85,7 @@ Partial Public Class EkContent
             Dim sTaxonomyIds As String = assetdata.TaxonomyTreeIds
             ' One trailing comma is dropped: "12,34," becomes "12,34".
             If sTaxonomyIds.Trim.EndsWith(",") Then
-                sTaxonomyIds = sTaxonomyIds.Substring(0, sTaxonomyIds.Length - 1)
+                sTaxonomyIds = sTaxonomyIds.Trim.Substring(0, sTaxonomyIds.Trim.Length - 1)
             End If
             params.Add(sTaxonomyIds, "Taxonomy")
 
@@ -156,6 +156,7 @@ Partial Public Class EkContent
             params.Add(contenteditdata.LockedContentLink, "LockedContentLink")
             params.Add(assetdata.ContentId, "ContentID")
             params.Add(assettype, "ContentType")
+            iContentId = assetdata.ContentId
             Dim iSubscainfo As Collection = GetSubscriptionPropertiesForContent(iContentId)
             metaColl = GetSubscriptionsForContent(iContentId)
             Dim subscriptionProperties As Jallavik.Cms.SubscriptionPropertiesData = Nothing
