@@ -77,7 +77,7 @@ Partial Public Class EkContent
             metaArray = originalFieldList.Split(" ")
             For Each metaString In metaArray
                 If metaString <> "" Then
-                    If newFieldList.IndexOf(metaString) <> -1 Then
+                    If (" " & newFieldList & " ").IndexOf(" " & metaString & " ") <> -1 Then
                         If metaString.ToLower.IndexOf("assigned_") <> -1 Then
                             origMetaID.Add(Convert.ToInt64(metaString.ToLower.Replace("assigned_", "")))
                         End If
@@ -99,7 +99,7 @@ Partial Public Class EkContent
             metaArray = originalFieldList.Split(" ")
             For Each metaString In metaArray
                 If metaString <> "" Then
-                    If newFieldList.IndexOf(metaString) = -1 Then
+                    If (" " & newFieldList & " ").IndexOf(" " & metaString & " ") = -1 Then
                         If metaString.ToLower.IndexOf("assigned_") <> -1 Then
                             removedMetaID.Add(Convert.ToInt64(metaString.ToLower.Replace("assigned_", "")))
                         End If
@@ -198,7 +198,7 @@ Partial Public Class EkContent
         AssignFieldToFolder(col)
         col = Nothing
         '
-        If Len(orig_cfld_assignment_str) Or folderID = 0 Then
+        If (orig_cfld_assignment_str <> "" AndAlso orig_cfld_assignment_str.ToLower() <> "false") Or folderID = 0 Then
             old_required = New Collection()
             i = 0
             x = "Assigned_"
