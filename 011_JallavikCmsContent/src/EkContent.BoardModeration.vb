@@ -26,7 +26,7 @@ Partial Public Class EkContent
                         ' already bans it.
                         If riRestrict.RestrictedID = 0 Then
                             For fIndex As Integer = 0 To riRestrict.AppliesTo.Length - 1
-                                If (Not IsIPBanned(riRestrict.AppliesTo(fIndex).Id, riRestrict.IPMask)) Then
+                                If (Not IsIPBanned(riRestrict.AppliesTo(fIndex).Id, riRestrict.IPMask.Replace("*", "0"))) Then
                                     bBoardAccess = True
                                 End If
                             Next
@@ -34,7 +34,7 @@ Partial Public Class EkContent
                                 Throw (New Exception("IP already restricted."))
                             Else
                                 For fIndex As Integer = 0 To riRestrict.AppliesTo.Length - 1
-                                    If (Not IsIPBanned(riRestrict.AppliesTo(fIndex).Id, riRestrict.IPMask)) Then
+                                    If (Not IsIPBanned(riRestrict.AppliesTo(fIndex).Id, riRestrict.IPMask.Replace("*", "0"))) Then
                                         dataIO.AddAppliesTo(riRestrict.AppliesTo(fIndex).Id, EkEnumeration.CMSObjectTypes.DiscussionBoard, lRestrictID, EkEnumeration.CMSObjectTypes.RestrictedIP)
                                     End If
                                 Next
@@ -52,7 +52,7 @@ Partial Public Class EkContent
                             Next
 
                             For fIndex As Integer = 0 To riRestrict.AppliesTo.Length - 1
-                                If (Not IsIPBanned(riRestrict.AppliesTo(fIndex).Id, riRestrict.IPMask)) Then
+                                If (Not IsIPBanned(riRestrict.AppliesTo(fIndex).Id, riRestrict.IPMask.Replace("*", "0"))) Then
                                     dataIO.AddAppliesTo(riRestrict.AppliesTo(fIndex).Id, EkEnumeration.CMSObjectTypes.DiscussionBoard, lRestrictID, EkEnumeration.CMSObjectTypes.RestrictedIP)
                                 End If
                             Next
@@ -266,7 +266,7 @@ Partial Public Class EkContent
         Return (rwReturn)
     End Function
     Public Function SelectReplaceWordByBoard(ByVal Boardid As Long, Optional ByVal LanguageID As Integer = 0) As ReplaceWord()
-        Dim rwReturn As ReplaceWord() = Array.CreateInstance(GetType(ReplaceWord), LanguageID)
+        Dim rwReturn As ReplaceWord() = Array.CreateInstance(GetType(ReplaceWord), 0)
         Try
             Dim dataIO As New EkContentRW(m_RequestInfo)
             rwReturn = dataIO.SelectReplaceWordByBoard(Boardid, LanguageID)
