@@ -350,7 +350,7 @@ Partial Public Class EkContent
                 Next
             End If
 
-            If webSitemap.Title <> "" Then
+            If webSitemap.Title <> "" AndAlso startLevel < index Then
                 result += "</li>"
                 result += "</ul>"
             End If
@@ -405,7 +405,7 @@ Partial Public Class EkContent
 
             If (maxLevel > 0 Or maxLevel = -1 Or bRoot) AndAlso webSitemap.childrenNodes IsNot Nothing Then
                 For Each localWebSiteMap In webSitemap.childrenNodes
-                    result += GetWebsiteMapRawXML(localWebSiteMap, bSummary, maxLevel, startLevel, index, className, bRoot)
+                    result += GetWebsiteMapRawXML(localWebSiteMap, bSummary, maxLevel, startLevel, index, className, bRoot, pageUrl)
                 Next
             End If
 
@@ -495,19 +495,20 @@ Partial Public Class EkContent
             Dim dataObj As EkContentRW = New EkContentRW(m_RequestInfo)
             result = CType(dataObj.GetFolderSitemapPath(folderId, m_RequestInfo.ContentLanguage), SitemapPath())
             If Not (result Is Nothing) Then
-                ReDim updatedResult(result.Length - 2)
+                ReDim updatedResult(result.Length - 1)
                 For index = 1 To result.Length - 1
                     ' A stored node is dropped when both its Title and Url equal the given
                     ' node's. Every matching entry is dropped, not only the first one.
                     If Not (result(index).Title = sitemapPath.Title And result(index).Url = sitemapPath.Url) Then
-                        updatedResult(index) = result(index)
-                        updatedResult(index).Language = m_RequestInfo.ContentLanguage
+                        updatedResult(arrIndex + 1) = result(index)
+                        updatedResult(arrIndex + 1).Language = m_RequestInfo.ContentLanguage
                         ' Order is renumbered from 0 across the kept entries only, so the
                         ' saved order has no gaps.
-                        updatedResult(index).Order = arrIndex
+                        updatedResult(arrIndex + 1).Order = arrIndex
                         arrIndex += 1
                     End If
                 Next
+                ReDim Preserve updatedResult(arrIndex)
                 AddFolderSitemapPath(folderId, updatedResult)
             End If
         Catch ex As Exception
