@@ -289,7 +289,7 @@ Partial Public Class EkContent
 
         Try
             ' The two-argument overload returns -1 unless the import succeeds. If it throws,
-            ' the catch below leaves RetVal at 0 and the config update is never attempted.
+            ' the catch below passes the exception on and the config update is never attempted.
             RetVal = ImportTaxonomy(TaxonomyXml, Title)
             If (Not Config Is Nothing AndAlso Config.Count > 0) Then
                 For icnt As Integer = 0 To Config.Count - 1
@@ -307,6 +307,7 @@ Partial Public Class EkContent
                 UpdateTaxonomyConfig(RetVal, configidlist)
             End If
         Catch ex As System.Exception
+            EkException.ThrowException(ex)
         End Try
         Return RetVal
 
@@ -330,6 +331,7 @@ Partial Public Class EkContent
                 UpdateTaxonomyConfig(RetVal, configidlist)
             End If
         Catch ex As System.Exception
+            EkException.ThrowException(ex)
         End Try
         Return RetVal
 
