@@ -573,8 +573,9 @@ Partial Public Class EkContent
                 Jallavik.Storage.StorageClient.Context.File.Copy(oldimagefilepath, newimagefilepath, True)
             Catch ex As Exception
                 EkException.WriteToEventLog("Thumbnail not generated since content awaiting Approval", EventLogEntryType.Warning)
+                Return
             End Try
-            ' These deletes sit outside the Try, so they run whether or not the copies above
+            ' These deletes sit outside the Try and run only when the copies above
             ' succeeded.
             If Jallavik.Storage.StorageClient.Context.File.Exists(oldimagefilepath) Then
                 Jallavik.Storage.StorageClient.Context.File.Delete(oldimagefilepath)
