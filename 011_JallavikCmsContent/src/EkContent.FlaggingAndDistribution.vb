@@ -586,7 +586,7 @@ Partial Public Class EkContent
                 ' as is.
                 Dim indexOfQuoteBefore As Integer = theTag.IndexOf("""", attributeIndex)
                 ' allow href="#___" or href='#'
-                If (((attribute.ToLower() = "href")) OrElse ((((attribute.ToLower() = "src") AndAlso (theTag.ToLower().IndexOf("http://") < 0)) AndAlso (theTag.ToLower().IndexOf("https://") < 0)) AndAlso (theTag.ToLower().IndexOf("javascript:") < 0)) AndAlso (theTag.ToLower().IndexOf("mailto:") < 0) AndAlso (theTag.ToLower().IndexOf("ftp://") < 0) AndAlso (theTag.ToLower().IndexOf("#") < 0)) Then
+                If ((attribute.ToLower() = "href") OrElse (attribute.ToLower() = "src")) AndAlso (theTag.ToLower().IndexOf("http://") < 0) AndAlso (theTag.ToLower().IndexOf("https://") < 0) AndAlso (theTag.ToLower().IndexOf("javascript:") < 0) AndAlso (theTag.ToLower().IndexOf("mailto:") < 0) AndAlso (theTag.ToLower().IndexOf("ftp://") < 0) AndAlso (theTag.ToLower().IndexOf("#") < 0) Then
                     If (indexOfQuoteBefore >= 0) Then
                         theTag = theTag.Insert(indexOfQuoteBefore + 1, insertionString)
                         Dim indexOfQuoteAfter As Integer = theTag.IndexOf("""", indexOfQuoteBefore + 1)
