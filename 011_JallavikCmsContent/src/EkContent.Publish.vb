@@ -194,11 +194,12 @@ Partial Public Class EkContent
                         Dim tmpContentInfo As ContentEditData = GetContentForEditing(cId)
                         ' The order matters: save the rewritten HTML, check the item in, then
                         ' submit it again from its original folder. Any failure in these steps
-                        ' is swallowed and publishing continues.
+                        ' is logged and publishing continues.
                         SaveContentv2_0(contentInfo)
                         CheckIn(cId, "")
                         SubmitForPublicationv2_0(cId, origFolderId, "")
                     Catch ex As Exception
+                        EkException.WriteToEventLog(ex.Message, EventLogEntryType.Error)
                     Finally
                     End Try
                 Else
