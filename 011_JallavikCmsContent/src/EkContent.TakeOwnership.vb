@@ -173,6 +173,7 @@ Partial Public Class EkContent
 
     Public Function TakeOwnershipForAdminCheckIn(ByVal cId As Long) As Boolean
 takeOwnershipBehavior.TakeOwnershipForAdmin(cId, m_iCallerId, Nothing)
+Return True
 End Function
 
 ''' <summary>
