@@ -233,6 +233,7 @@ Partial Public Class EkContent
             ' The asset is written only when a different name was chosen.
             If bHasBeenModified = True Then
                 DB.UpdateAssetHandle(assetId, AssertHandle & AssertHandlePostfix)
+                pMakeAssetHandleUnique = True
             End If
 
         Catch ex As Exception
