@@ -71,20 +71,20 @@ Partial Public Class EkContent
 
             strFolderType = ReadFolder(parentFolder).Name
 
-            ' A "_g" or "_u" in the parent's name marks a community group or member area. When
+            ' A parent name ending in "_g" or "_u" marks a community group or member area. When
             ' the parent has neither, its own parent is checked, so only two levels are looked
             ' at.
-            If strFolderType.LastIndexOf("_g") <> -1 Then
+            If strFolderType.EndsWith("_g") Then
                 folderType = EkEnumeration.TemplateType.Group
-            ElseIf strFolderType.LastIndexOf("_u") <> -1 Then
+            ElseIf strFolderType.EndsWith("_u") Then
                 folderType = EkEnumeration.TemplateType.User
             Else
                 inheritFromId = GetParentIdByFolderId(parentFolder)
                 strFolderType = ReadFolder(inheritFromId).Name
 
-                If strFolderType.LastIndexOf("_g") <> -1 Then
+                If strFolderType.EndsWith("_g") Then
                     folderType = EkEnumeration.TemplateType.Group
-                ElseIf strFolderType.LastIndexOf("_u") <> -1 Then
+                ElseIf strFolderType.EndsWith("_u") Then
                     folderType = EkEnumeration.TemplateType.User
                 Else
                     folderType = EkEnumeration.TemplateType.Default
@@ -498,7 +498,7 @@ Partial Public Class EkContent
             Dim tempName As String
 
 
-            If CType(TInfo.Item("TemplateFileName"), String) = "" Then
+            If Not EkFunctions.DoesKeyExist(TInfo, "TemplateFileName") OrElse CType(TInfo.Item("TemplateFileName"), String) = "" Then
                 'cannot update the template info on the folder level.
             Else
 
@@ -545,7 +545,7 @@ Partial Public Class EkContent
             cdw.UpdateTemplateInheritance(CType(TInfo.Item("FolderID"), Long), do_inherit_template)
 
 
-            If (Not TInfo.Item("XmlInherited") AndAlso Not IsNothing(TInfo.Item("XmlConfiguration"))) Then
+            If (Not CType(TInfo.Item("XmlInherited"), Boolean) AndAlso EkFunctions.DoesKeyExist(TInfo, "XmlConfiguration") AndAlso Not IsNothing(TInfo.Item("XmlConfiguration"))) Then
                 Dim config As Collection = New Collection()
                 If (TypeOf TInfo.Item("XmlConfiguration") Is XmlConfigData()) Then
                     ' Null entries in the array are skipped.
@@ -769,12 +769,11 @@ Partial Public Class EkContent
                     FolderDir = strfolder & FolderName
                 End If
 
-                ' Spaces become underscores and dots are dropped, e.g. "\My Docs.v2" becomes
-                ' "\My_Docsv2". HTML decoding runs after these replacements, so a space or dot
-                ' produced by an entity is kept.
+                ' After HTML decoding, spaces become underscores and dots are dropped, e.g.
+                ' "\My Docs.v2" becomes "\My_Docsv2".
+                FolderDir = EkFunctions.HtmlDecode(FolderDir)
                 FolderDir = Replace(FolderDir, " ", "_")
                 FolderDir = Replace(FolderDir, ".", "")
-                FolderDir = EkFunctions.HtmlDecode(FolderDir)
                 ColVals.Add(FolderDir, "SubFolder")
                 ColVals.Add(FolderName, "FolderName")
                 ColVals.Add(TInfo.Item("FolderID"), "FolderID")
@@ -833,7 +832,7 @@ Partial Public Class EkContent
 
                         End If
 
-                        If (validFS = True) Then
+                        If (validFS = False) Then
 
 
                             TInfo = Nothing
