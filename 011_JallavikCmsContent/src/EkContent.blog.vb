@@ -233,6 +233,19 @@ Partial Public Class EkContent
         End Try
     End Function
 
+    Private Function GetPingbackServer(ByVal pageURL As String) As String
+        Dim pageReq As Net.WebRequest = Net.WebRequest.Create(pageURL)
+        Using pageResp As Net.WebResponse = pageReq.GetResponse
+            Dim server As String = pageResp.Headers("X-Pingback")
+            If Not String.IsNullOrEmpty(server) Then Return server.Trim
+            Using pageRead As New IO.StreamReader(pageResp.GetResponseStream)
+                Dim m As Match = Regex.Match(pageRead.ReadToEnd(), "<link\s[^>]*rel\s*=\s*[""']pingback[""'][^>]*href\s*=\s*[""']([^""']+)[""']", RegexOptions.IgnoreCase)
+                If m.Success Then Return m.Groups(1).Value.Replace("&amp;", "&")
+            End Using
+        End Using
+        Return ""
+    End Function
+
     Private Sub PingBack(ByVal pingURL As String, ByVal blogURL As String, ByVal BlogName As String)
         Try
             Dim objReq As System.Net.HttpWebRequest
@@ -241,7 +254,9 @@ Partial Public Class EkContent
             Dim objRead As IO.StreamReader
             Dim objXML As Xml.XmlTextWriter
 
-            objReq = Net.WebRequest.Create(pingURL)
+            Dim serverURL As String = GetPingbackServer(pingURL)
+            If serverURL = "" Then Exit Sub
+            objReq = Net.WebRequest.Create(serverURL)
             objReq.Method = "POST"
             objReq.ContentType = "text/xml"
             objSP = objReq.GetRequestStream
@@ -252,20 +267,25 @@ Partial Public Class EkContent
             objXML.WriteElementString("methodName", "pingback.ping")
             objXML.WriteStartElement("params")
             objXML.WriteStartElement("param")
-            objXML.WriteElementString("value", BlogName)
+            objXML.WriteElementString("value", blogURL)
             objXML.WriteEndElement()
             objXML.WriteStartElement("param")
-            objXML.WriteElementString("value", blogURL)
+            objXML.WriteElementString("value", pingURL)
             objXML.WriteEndElement()
             objXML.WriteEndElement()
             objXML.WriteEndElement()
             objXML.Close()
 
             objResp = objReq.GetResponse
-            objRead = New IO.StreamReader(objResp.GetResponseStream)
-            objRead.ReadToEnd()
-            objRead.Close()
-            objResp.Close()
+            Try
+                objRead = New IO.StreamReader(objResp.GetResponseStream)
+                objRead.ReadToEnd()
+                objRead.Close()
+            Finally
+                objResp.Close()
+            End Try
+        Catch ex As Net.WebException
+            If ex.Response IsNot Nothing Then ex.Response.Close()
         Catch
         End Try
 
@@ -283,8 +303,8 @@ Partial Public Class EkContent
             Dim postLength As Integer
 
             objEncoder = New ASCIIEncoding
-            postData = "title=" & BlogName
-            postData += "&url=" & blogURL
+            postData = "title=" & Uri.EscapeDataString(BlogName)
+            postData += "&url=" & Uri.EscapeDataString(blogURL)
             byteArray = objEncoder.GetBytes(postData)
             postLength = byteArray.Length()
 
@@ -302,6 +322,8 @@ Partial Public Class EkContent
             Dim returnData As String = objRead.ReadToEnd()
             objRead.Close()
             objResp.Close()
+        Catch ex As Net.WebException
+            If ex.Response IsNot Nothing Then ex.Response.Close()
         Catch
         End Try
 
@@ -341,6 +363,8 @@ Partial Public Class EkContent
             objRead.ReadToEnd()
             objRead.Close()
             objResp.Close()
+        Catch ex As Net.WebException
+            If ex.Response IsNot Nothing Then ex.Response.Close()
         Catch
         End Try
 
@@ -364,8 +388,8 @@ Partial Public Class EkContent
     Public Sub TrackLinks(ByVal TrackURLs As String, ByVal blogURL As String, ByVal BlogName As String)
         Dim links As Array = TrackURLs.Split(",")
         For i As Integer = 0 To links.Length - 1
-            If links(i).ToLower.IndexOf("http") = 0 Then
-                TrackBack(links(i), blogURL, BlogName)
+            If links(i).Trim.ToLower.IndexOf("http") = 0 Then
+                TrackBack(links(i).Trim, blogURL, BlogName)
             End If
         Next
     End Sub
@@ -373,8 +397,8 @@ Partial Public Class EkContent
     Public Sub NotifyLinks(ByVal NotifyURLs As String, ByVal blogURL As String, ByVal BlogName As String)
         Dim links As Array = NotifyURLs.Split(",")
         For i As Integer = 0 To links.Length - 1
-            If links(i).ToLower.IndexOf("http") = 0 Then
-                UpdateBlogSearchEngines(links(i), blogURL, BlogName)
+            If links(i).Trim.ToLower.IndexOf("http") = 0 Then
+                UpdateBlogSearchEngines(links(i).Trim, blogURL, BlogName)
             End If
         Next
     End Sub
@@ -468,7 +492,7 @@ Partial Public Class EkContent
     Public Function RemoveDisallowedTagsFromDiscussionReply(ByVal stext As String, ByVal allowedhtml As String) As String
         Dim strAllowedTags() As String = allowedhtml.Split(",")
         'strip tags not in comma delimited string (allowed)
-        Dim rop As RegexOptions = RegexOptions.IgnoreCase
+        Dim rop As RegexOptions = RegexOptions.IgnoreCase Or RegexOptions.Singleline
         Dim mc As MatchCollection = Regex.Matches(stext, "<.*?>", rop)
         Dim tag As String
         For i As Integer = mc.Count - 1 To 0 Step -1
