@@ -102,6 +102,9 @@ Partial Public Class EkContent
                 If (strDomainStaging Is Nothing) Then
                     strDomainStaging = ""
                 End If
+                If (strDomainProduction Is Nothing) Then
+                    strDomainProduction = ""
+                End If
                 ' Only one trailing slash is trimmed, so "example.org/" becomes "example.org".
                 If strDomainStaging.EndsWith("/") Then
                     strDomainStaging = strDomainStaging.Substring(0, strDomainStaging.Length - 1)
