@@ -27,7 +27,7 @@ Partial Public Class EkContent
 
                         Dim i As Integer
                         If board Is Nothing Then
-                            board = GetTopicbyID(Reply.ContentID)
+                            board = contentDdata.GetTopic(Reply.ContentID, False, Nothing)
                         End If
                         If Reply.CreatedByUserID > 0 Then
                             Dim AddedByUser As UserData = contentDdata.GetCommunityUserByID(Reply.CreatedByUserID)
@@ -284,7 +284,7 @@ Partial Public Class EkContent
     End Function
 
     Public Function GetForumbyID(ByVal forumid As String, ByVal bMod As Boolean, ByVal CurrentPage As Integer, ByRef totalpages As Integer, ByVal orderby As String, ByVal ipagesize As Integer) As DiscussionBoard
-        Return GetForumbyID(forumid, False, CurrentPage, totalpages, "", ipagesize, m_RequestInfo.ContentLanguage)
+        Return GetForumbyID(forumid, bMod, CurrentPage, totalpages, orderby, ipagesize, m_RequestInfo.ContentLanguage)
     End Function
 
     Public Function GetForumbyID(ByVal forumid As String, ByVal bMod As Boolean, ByVal CurrentPage As Integer, ByRef totalpages As Integer, ByVal orderby As String, ByVal ipagesize As Integer, ByVal LanguageId As Integer) As DiscussionBoard
