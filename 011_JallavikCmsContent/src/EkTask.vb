@@ -549,7 +549,7 @@ Public Class EkTask
             If TaskIDs <> "" Then
                 If InStr(1, TaskIDs, ",") = 0 And Not bUserIsAdmin Then
                     objDA.GetTaskCollection(-1, CLng(TaskIDs), -1, "", ObjTasks, EkEnumeration.ReturnType.Tasks, "", Nothing, "")
-                    Interrogate(ObjTasks.Item(1))
+                    If ObjTasks.Count > 0 Then Interrogate(ObjTasks.Item(1))
                     If ObjTasks.Count > 0 AndAlso Not bTaskPermission() Then
                         EkException.ThrowException(New Exception(m_refMsg.GetMessage("com: user does not have permission")))
                     End If
@@ -616,7 +616,10 @@ Public Class EkTask
             If m_RequestInfo.EnableReplication Then
                 TaskArray = TaskIDs.Split(","c)
                 For Each Task In TaskArray
-                    TaskContentID = (objDA.GetTaskByID(CLng(Task)).Item("ContentID"))
+                    Dim replTask As Collection = objDA.GetTaskByID(CLng(Task))
+                    If replTask IsNot Nothing AndAlso replTask.Count > 0 Then
+                        TaskContentID = (replTask.Item("ContentID"))
+                    End If
 
                 Next
             End If
@@ -633,7 +636,7 @@ Public Class EkTask
         Finally
             objDA = Nothing
             ObjTasks = Nothing
-            DeleteTasks = True
+            DeleteTasks = blnReturn
         End Try
 
     End Function
@@ -1509,7 +1512,7 @@ Public Class EkTask
                 iAssignedByUserId = AssignByUserID
             End If
             content = New EkContent(m_RequestInfo)
-            If Not content.IsAllowed(0, 0, "users", "IsAdmin", 0) AndAlso Not content.IsARoleMember(EkEnumeration.CmsRoleIds.TaskView, iAssignedByUserId, False) Then
+            If Not content.IsAllowed(0, 0, "users", "IsAdmin", 0) AndAlso Not content.IsARoleMember(EkEnumeration.CmsRoleIds.TaskView, m_iCallerId, False) Then
                 If (m_refMsg Is Nothing) Then
                     m_refMsg = New EkMessageHelper(m_RequestInfo)
                 End If
@@ -1552,6 +1555,7 @@ Public Class EkTask
         Dim objTaskHistory As EkTaskHistory
         Dim objDA As EkModuleRW
         Try
+            UnAssignContentForTasks = True
             objDA = New EkModuleRW(m_RequestInfo)
             If Not TaskIDs = "" Then
                 If objDA.UnAssignContentForTasks(TaskIDs) = 0 Then
@@ -1568,7 +1572,6 @@ Public Class EkTask
         Catch ex As Exception
             EkException.ThrowException(ex)
         Finally
-            UnAssignContentForTasks = True
             objTaskHistory = Nothing
             objDA = Nothing
             If TaskArray IsNot Nothing Then
@@ -1865,9 +1868,11 @@ Public Class EkTask
     Public Sub AddFile(ByVal Attachment As FileAttachment)
         Try
             Dim aFiles As Collections.ArrayList = New Collections.ArrayList
-            For i = 0 To m_aFiles.Length - 1
-                aFiles.Add(m_aFiles(i))
-            Next
+            If m_aFiles IsNot Nothing Then
+                For i = 0 To m_aFiles.Length - 1
+                    aFiles.Add(m_aFiles(i))
+                Next
+            End If
             aFiles.Add(Attachment)
             m_aFiles = aFiles.ToArray(GetType(Jallavik.Cms.FileAttachment))
 
