@@ -364,6 +364,7 @@ Public Class EkTaskHistory
             cmd.Parameters.Add("@change_date", SqlDbType.DateTime).Value = System.DateTime.UtcNow
             cmd.Parameters.Add("@change_note_id", SqlDbType.BigInt).Value = m_nChangeNoteID
             cmd.Parameters.Add("@entry_id", SqlDbType.BigInt).Value = m_nEntryID
+            cmd.CommandText = strSQL
         Catch ex As Exception
             Throw New Exception(ex.Message & "[EkTaskHistory->SerializeUpdateSqlData]")
         Finally
