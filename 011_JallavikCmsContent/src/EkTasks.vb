@@ -421,7 +421,7 @@ Public Class EkTasks
                     '*** 
                     '*** Assign UserInfo
                     '*** 
-                    If (Not (IsDBNull("user_id"))) Then
+                    If (Not (IsDBNull(dr("user_id")))) Then
                         task.UserInfo = New Jallavik.Cms.UserData()
                         ' The Id is taken from created_by, the author of the row, not from
                         ' user_id.
