@@ -337,6 +337,9 @@ Public Class EkThreads
                         m_badLinkResponse.DebugInfo.Add(String.Format("{0}:{1}-{2}", DateTime.UtcNow.ToString(), (Convert.ToString(CInt(res.StatusCode)) & " " & res.StatusDescription), url))
                     End If
                 End If
+                If Not ex.Response Is Nothing Then
+                    ex.Response.Close()
+                End If
                 Throw ex
             End Try
         End Function
@@ -487,7 +490,6 @@ Public Class EkThreads
  New String() {"iframe", "src", "longdesc"}, _
  New String() {"ilayer", "src"}, _
  New String() {"layer", "src"}, _
- New String() {"iframe", "src", "longdesc"}, _
  New String() {"fig", "src", "imagemap"}, _
  New String() {"overlay", "src", "imagemap"}, _
  New String() {"meta", "url"}, _
@@ -605,6 +607,7 @@ Public Class EkThreads
                     Else
                         Cancel = False
                         SpinupRequested = False
+                        m_badLinkResponse = New BadLinkResponse()
                         ThreadRunning = True
                         ThreadStatus = "Running..."
 
@@ -814,8 +817,10 @@ Public Class EkThreads
                             WriteToDisk()
                         End If
                         ThreadRunning = False
-                        CheckURL = Nothing
-                        SpinupRequested = False
+                        If Not SpinupRequested Then
+                            CheckURL = Nothing
+                            SpinupRequested = False
+                        End If
                         GC.Collect()
                     End If
 
