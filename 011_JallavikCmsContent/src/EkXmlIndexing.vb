@@ -450,7 +450,7 @@ Public Class EkXmlIndexing
                 ' caller.
                 rht.Add(prefix & "xpath", XmlNode.ChildNodes(0).InnerText)
                 rht.Add(prefix & "type", XmlNode.ChildNodes(1).InnerText)
-                rht.Add(prefix & "valueType", XmlNode.ChildNodes(2).InnerText)
+                rht.Add(prefix & "valuetype", XmlNode.ChildNodes(2).InnerText)
                 rht.Add(prefix & "rangevalue1", XmlNode.ChildNodes(3).InnerText)
                 rht.Add(prefix & "rangevalue2", XmlNode.ChildNodes(4).InnerText)
             ElseIf ("tellara_list" = XmlNode.Name.ToString.ToLower()) Then
@@ -825,9 +825,10 @@ Public Class EkXmlIndexing
                 m_RequestInfo.ContentLanguage = y("ContentLanguage")
                 RemoveIndexDoc(CInt(y("ContentID")))
             Next
-        Catch
+        Catch ex As Exception
+            EkException.ThrowException(ex)
         Finally
-            ' Any failure ends the loop without raising an error. The Finally block still restores
+            ' Any failure ends the loop and is raised to the caller. The Finally block still restores
             ' the caller's language.
             m_RequestInfo.ContentLanguage = curlang
         End Try

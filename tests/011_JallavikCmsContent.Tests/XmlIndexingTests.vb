@@ -29,7 +29,7 @@ Public Class XmlIndexingTests
         Assert.Equal("/root/Price", fields("tellara_1_xpath"))
         Assert.Equal("20", fields("tellara_1_rangevalue2"))
         Assert.Equal("/root/Title", fields("tellara_2_xpath"))
-        Assert.Equal("contains", fields("tellara_2_valueType"))
+        Assert.Equal("contains", fields("tellara_2_valuetype"))
         Assert.Equal("fish", fields("tellara_2_rangevalue1"))
     End Sub
 
