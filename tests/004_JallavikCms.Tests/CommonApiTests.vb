@@ -124,4 +124,34 @@ Public Class CommonApiTests
         Next
     End Sub
 
+    ''' <summary>A blog page's API, which hands its own values to the blog roll as a blog control does.</summary>
+    Private Class BlogPageApi
+        Inherits CommonApi
+
+        Public Function BlogRollWith(ByVal roll As BlogRoll, ByVal externalValues As String) As String
+            Return GetBlogRoll(roll, 1, New Hashtable From {{"ExternalQuerystringValues", externalValues}})
+        End Function
+    End Class
+
+    <Fact>
+    Public Sub RecentPostsWithNoCountLinkEveryPostLoaded()
+        Dim api As CommonApi = NewApi()
+        Dim blog As New BlogData()
+        blog.Content = {New BlogPostData With {.Title = "First", .QuickLink = "blog.aspx?id=1"}, New BlogPostData With {.Title = "Second", .QuickLink = "blog.aspx?id=2"}}
+        Dim all As String = api.GetBlogRecentPosts(blog, 5, 0)
+        Assert.Contains("<a href=""blog.aspx?id=1"" class=""blogrecentlink"">First</a>", all)
+        Assert.Contains("<a href=""blog.aspx?id=2"" class=""blogrecentlink"">Second</a>", all)
+        Dim one As String = api.GetBlogRecentPosts(blog, 5, 1)
+        Assert.Contains(">First</a>", one)
+        Assert.DoesNotContain(">Second</a>", one)
+    End Sub
+
+    <Fact>
+    Public Sub BlogRollLinksKeepTheLettersAtTheEndsOfTheExtraValues()
+        NewApi()
+        Dim roll As New BlogRoll()
+        roll.Items = {New BlogRollItem With {.URL = "http://example.com/", .LinkName = "Example"}}
+        Assert.Contains("href=""http://example.com/?sort=name&amp;view=map""", New BlogPageApi().BlogRollWith(roll, "&amp;sort=name&amp;view=map"))
+    End Sub
+
 End Class
