@@ -1,6 +1,8 @@
 Imports System.Collections.Specialized
 Imports System.Configuration
+Imports System.Reflection
 Imports System.Xml
+Imports System.Xml.Xsl
 Imports Jallavik.Cms
 Imports Jallavik.Cms.Common
 Imports Xunit
@@ -88,6 +90,13 @@ Public Class ContentApiTests
         Assert.Null(answer.SelectSingleNode("/methodResponse/params"))
         Assert.Equal("4", answer.SelectSingleNode("/methodResponse/fault/value/struct/member[name='faultCode']/value/int").InnerText)
         Assert.NotEmpty(answer.SelectSingleNode("/methodResponse/fault/value/struct/member[name='faultString']/value/string").InnerText)
+    End Sub
+
+    <Fact>
+    Public Sub MessageTextLosesDisallowedTagsThatSpanLines()
+        Dim api As ContentAPI = NewContentApi()
+        Dim strip As MethodInfo = GetType(ContentAPI).GetMethod("StripUnwantedHTMLFromText", BindingFlags.NonPublic Or BindingFlags.Instance)
+        Assert.Equal("Hello <b>all</b>", strip.Invoke(api, New Object() {"<div" & vbLf & "class=""note"">Hello <b>all</b></div>", "b"}))
     End Sub
 
 End Class
