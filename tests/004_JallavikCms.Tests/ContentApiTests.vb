@@ -99,4 +99,25 @@ Public Class ContentApiTests
         Assert.Equal("Hello <b>all</b>", strip.Invoke(api, New Object() {"<div" & vbLf & "class=""note"">Hello <b>all</b></div>", "b"}))
     End Sub
 
+    <Fact>
+    Public Sub FriendsListLinksOnlyUsersToAProfile()
+        Dim api As ContentAPI = NewContentApi()
+        Dim make As MethodInfo = GetType(ContentAPI).GetMethod("BookmarkXSLT", BindingFlags.NonPublic Or BindingFlags.Instance)
+        Dim xsl As New XslCompiledTransform()
+        xsl.Load(New XmlTextReader(New System.IO.StringReader(CStr(make.Invoke(api, New Object() {5L, "uid", "flat list", "Taxonomy"})))))
+        Dim data As New XmlDocument()
+        data.LoadXml("<result><TaxonomyData><TaxonomyItems>" &
+                     "<TaxonomyItemData><TaxonomyItemId>5</TaxonomyItemId><TaxonomyItemType>2</TaxonomyItemType><TaxonomyItemTitle>Ann</TaxonomyItemTitle></TaxonomyItemData>" &
+                     "<TaxonomyItemData><TaxonomyItemId>9</TaxonomyItemId><TaxonomyItemType>7</TaxonomyItemType><TaxonomyItemTitle>Hikers</TaxonomyItemTitle></TaxonomyItemData>" &
+                     "<TaxonomyItemData><TaxonomyItemId>12</TaxonomyItemId><TaxonomyItemType>1</TaxonomyItemType><TaxonomyItemTitle>News</TaxonomyItemTitle></TaxonomyItemData>" &
+                     "</TaxonomyItems></TaxonomyData></result>")
+        Dim output As New System.IO.StringWriter()
+        xsl.Transform(data, Nothing, output)
+        Dim page As New XmlDocument()
+        page.LoadXml("<page>" & output.ToString() & "</page>")
+        Assert.Equal("profiles.aspx?user=5", page.SelectSingleNode("//a[normalize-space(span)='Ann']/@href").Value)
+        Assert.Equal("#", page.SelectSingleNode("//a[normalize-space(span)='Hikers']/@href").Value)
+        Assert.Equal("#", page.SelectSingleNode("//a[normalize-space(span)='News']/@href").Value)
+    End Sub
+
 End Class
