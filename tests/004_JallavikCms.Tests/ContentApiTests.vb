@@ -120,4 +120,20 @@ Public Class ContentApiTests
         Assert.Equal("#", page.SelectSingleNode("//a[normalize-space(span)='News']/@href").Value)
     End Sub
 
+    <Fact>
+    Public Sub TopicViewedOutsideARequestDoesNothing()
+        Dim api As ContentAPI = NewContentApi()
+        api.TopicViewed(5)
+        Assert.False(api.HasViewedTopic(5))
+    End Sub
+
+    <Fact>
+    Public Sub CommunityContentCopyPutsBackTheLanguageTheRequestHad()
+        Dim api As ContentAPI = NewContentApi()
+        api.RequestInformationRef.OriginalLanguageId = 1033
+        api.RequestInformationRef.ContentLanguage = 1036
+        Assert.ThrowsAny(Of Exception)(Function() api.DistributeCommunityContent(5, 10, 2057))
+        Assert.Equal(1036, api.RequestInformationRef.ContentLanguage)
+    End Sub
+
 End Class
