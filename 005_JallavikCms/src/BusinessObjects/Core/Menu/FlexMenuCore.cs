@@ -2411,7 +2411,7 @@ namespace Jallavik.Cms.BusinessObjects.Core.Menu
                 {
                     retVal = retVal.Substring(nPos + 1);
                 }
-                nPos = retVal.LastIndexOf(@"\\");
+                nPos = retVal.LastIndexOf(@"\");
                 if ((nPos >= 0) && (nPos < retVal.Length))
                 {
                     retVal = retVal.Substring(nPos + 1);
@@ -2547,7 +2547,7 @@ namespace Jallavik.Cms.BusinessObjects.Core.Menu
                                           + this.GetBoolString(EnableAjax) + "_" + this.GetBoolString(AutoCollapseBranches) + "_"
                                           + this.GetBoolString(StartCollapsed) + "_" + this.GetBoolString(EnableSmartOpen) + "_"
                                           + this.GetBoolString(m_enableMouseOverPopUp) + "_" + this.GetBoolString(m_isSlaveControl) + "_"
-                                          + this.StartLevel.ToString() + "_" + this.MenuDepth.ToString();
+                                          + this.StartLevel.ToString() + "_" + this.MenuDepth.ToString() + "_" + this.GetButtonNoScriptLink();
         }
 
         private string GetMenuDataCacheId()
