@@ -104,6 +104,28 @@ Public Class ApiFacadeTests
     End Sub
 
     <Fact>
+    Public Sub TheFileFacadeSavesExactlyTheUploadedBytesUnderTheirName()
+        ApiSite.NewApi()
+        Dim facade As New API.FileIO()
+        Dim body As Byte() = {&H89, &H50, &H4E, &H47, &HD, &HA, &H1A, &HA, &H0, &HFF, &HC3, &HA9}
+        Dim posted As Byte() = Encoding.UTF8.GetBytes("--XyZ" & vbCrLf & "Content-Disposition: form-data; name=""upload""; filename=""C:\docs\Größe.png""" & vbCrLf & "Content-Type: image/png" & vbCrLf & vbCrLf).
+            Concat(body).Concat(Encoding.UTF8.GetBytes(vbCrLf & "--XyZ" & vbCrLf & "Content-Disposition: form-data; name=""title""" & vbCrLf & vbCrLf & "Minutes" & vbCrLf & "--XyZ--" & vbCrLf)).ToArray()
+        Dim folder As String = IO.Path.Combine(IO.Path.GetTempPath(), "ekfileio-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(folder)
+        Try
+            Dim errorCode As Object = Nothing
+            Dim data As Object = posted.Clone()
+            Assert.Equal(body.Length, CInt(facade.GetFileSize(data, "upload", errorCode)))
+            data = posted.Clone()
+            Assert.Equal("Größe.png", facade.SaveFile(data, "upload", folder, errorCode))
+            Assert.Equal(0, CInt(errorCode))
+            Assert.Equal(body, File.ReadAllBytes(IO.Path.Combine(folder, "Größe.png")))
+        Finally
+            Directory.Delete(folder, True)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub TheFileFacadeWritesAFileOverAndReadsItBack()
         ApiSite.NewApi()
         Dim facade As New API.FileIO()
