@@ -77,7 +77,7 @@ namespace Jallavik.Cms.Controls {
         private void NavLinks() {
             _DisplayText.Append("<p class='navlinks'>").Append(System.Environment.NewLine);
             if (this._Board != null) {
-                _DisplayText.Append("<a href=\"").Append(EkFunctions.HtmlEncode(_urlpath)).Append(getencodedurlstring(new string [] {_dynamicGroupParam, _dynamicForumParam, _dynamicThreadParam, "m", "u", "objectid", "objecttype", "tellara", "pm", "topicstarter"}, new string [] {}, _urlparams)).Append("\">" + _Board.Name + "</a>").Append(System.Environment.NewLine);
+                _DisplayText.Append("<a href=\"").Append(EkFunctions.HtmlEncode(_urlpath)).Append(getencodedurlstring(new string [] {_dynamicGroupParam, _dynamicForumParam, _dynamicThreadParam, "m", "u", "objectid", "objecttype", "tellara", "pm", "topicstarter"}, new string [] {}, _urlparams)).Append("\">" + EkFunctions.HtmlEncode(_Board.Name) + "</a>").Append(System.Environment.NewLine);
                 if (_displaymode == "search") {
                     _DisplayText.Append("&#187;").Append(System.Environment.NewLine);
                     _DisplayText.Append("<a href=\"").Append(EkFunctions.HtmlEncode(_urlpath)).Append(getencodedurlstring(new string[] { _dynamicGroupParam, _dynamicForumParam, _dynamicThreadParam, "m", "u", "objectid", "objecttype", "tellara", "pm", "topicstarter" }, new string[] { "search" }, _urlparams)).Append("\">").Append(Connection.api.EkMsgRef.GetMessageForLanguage("generic search", LanguageID)).Append("</a>").Append(System.Environment.NewLine);
@@ -85,7 +85,7 @@ namespace Jallavik.Cms.Controls {
                     if (_Board.Forums != null) {
                         if (_Board.Forums[0] != null) {
                             _DisplayText.Append("&#187;").Append(System.Environment.NewLine);
-                            _DisplayText.Append("<a href=\"").Append(EkFunctions.HtmlEncode(_urlpath)).Append(getencodedurlstring(new string[] { _dynamicGroupParam, _dynamicForumParam, _dynamicThreadParam, "m", "u", "objectid", "objecttype", "page", "tellara", "pm", "topicstarter" }, new string[] { "topics", _Board.Forums[0].Id.ToString() }, _urlparams)).Append("\">" + _Board.Forums[0].Name + "</a>").Append(System.Environment.NewLine);
+                            _DisplayText.Append("<a href=\"").Append(EkFunctions.HtmlEncode(_urlpath)).Append(getencodedurlstring(new string[] { _dynamicGroupParam, _dynamicForumParam, _dynamicThreadParam, "m", "u", "objectid", "objecttype", "page", "tellara", "pm", "topicstarter" }, new string[] { "topics", _Board.Forums[0].Id.ToString() }, _urlparams)).Append("\">" + EkFunctions.HtmlEncode(_Board.Forums[0].Name) + "</a>").Append(System.Environment.NewLine);
                             if (_displaymode != "forum" && _displaymode != "postnewtopic") {
                                 if (_Board.Forums[0].Topics != null) {
                                     if (_Board.Forums[0].Topics[0] != null) {
