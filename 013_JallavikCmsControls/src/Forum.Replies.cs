@@ -52,7 +52,7 @@ namespace Jallavik.Cms.Controls
 				_DisplayText.Append("<a title=\"" + this.Connection.api.EkMsgRef.GetMessageForLanguage("alt rss img", LanguageID) + "\" class=\"imagelink\" href=\"").Append(RSSurlpath).Append("\"><img align=\"middle\" alt = \"\" src='" + Connection.api.AppImgPath + "feed-icon16x16.gif'/></a>&nbsp;").Append(Environment.NewLine);
 
 				StringBuilder tempRlink = new StringBuilder();
-				tempRlink.Append("<link rel=\"alternate\" type=\"application/atom+xml\" title=\"").Append(_Board.Name).Append("\" href=\"").Append(RSSurlpath).Append("\" />");
+				tempRlink.Append("<link rel=\"alternate\" type=\"application/atom+xml\" title=\"").Append(EkFunctions.HtmlEncode(_Board.Name)).Append("\" href=\"").Append(RSSurlpath).Append("\" />");
 				LiteralControl tempRSSControl = new LiteralControl(tempRlink.ToString());
 				Page.Header.Controls.Add(tempRSSControl);
 			}
