@@ -100,6 +100,20 @@ Public Class CommonApiTests
     End Sub
 
     <Fact>
+    Public Sub MembershipLookupsThatTheUserStoreRefusesGiveTheCallerBack()
+        NewApi()
+        Dim provider As New JallavikMembershipProvider()
+        Dim request As EkRequestInformation = RequestOf(provider, "m_refUserApi")
+        request.CallerId = 42
+        Assert.ThrowsAny(Of Exception)(Function() provider.DeleteUser("someone", False))
+        Assert.Equal(42L, request.CallerId)
+        Assert.ThrowsAny(Of Exception)(Function() provider.GetUser("someone", False))
+        Assert.Equal(42L, request.CallerId)
+        Assert.ThrowsAny(Of Exception)(Function() provider.GetUser(CObj(7L), False))
+        Assert.Equal(42L, request.CallerId)
+    End Sub
+
+    <Fact>
     Public Sub TheSiteNamesTheProvidersAndTheObjectsCommonApiResolves()
         Dim webConfig As String = IO.Path.GetFullPath(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../../029_JallavikCmsUXSiteWeb/Web.config"))
         Dim configuration As Configuration = ConfigurationManager.OpenMappedExeConfiguration(New ExeConfigurationFileMap With {.ExeConfigFilename = webConfig}, ConfigurationUserLevel.None)
