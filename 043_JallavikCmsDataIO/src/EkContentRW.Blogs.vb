@@ -111,7 +111,7 @@ Partial Public Class EkContentRW
                     ' Entities are replaced before the split on ";". An empty value gives a
                     ' one-element array holding "", not an empty array, e.g. "a&#39;b;c"
                     ' becomes {"a'b", "c"}.
-                    strCatsArray = Split(ReadDbString(ds.Tables(0).Rows(i + 1).Item("meta_value")).Replace("&#39;", "'").Replace("&quot", """").Replace("&gt;", ">").Replace("&lt;", "<"), ";")
+                    strCatsArray = Split(ReadDbString(ds.Tables(0).Rows(i + 1).Item("meta_value")).Replace("&#39;", "'").Replace("&quot;", """").Replace("&gt;", ">").Replace("&lt;", "<"), ";")
                     objBPD.Categories = strCatsArray
                 End If
                 metaobjecttype = ReadDbWholeNumber(ds.Tables(0).Rows(i + 2).Item("object_type"))
