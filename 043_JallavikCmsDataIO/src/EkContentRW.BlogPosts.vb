@@ -267,7 +267,7 @@ Partial Public Class EkContentRW
                 ' Entities are decoded before the split because the encoded forms end in the
                 ' same ';' that separates categories. For example, "A&gt;B;C" becomes "A>B;C"
                 ' and then {"A>B", "C"}. Splitting first would give {"A&gt", "B", "C"}.
-                strResult = strResult.Replace("&#39;", "'").Replace("&quot", """").Replace("&gt;", ">").Replace("&lt;", "<")
+                strResult = strResult.Replace("&#39;", "'").Replace("&quot;", """").Replace("&gt;", ">").Replace("&lt;", "<")
             End Using
         End Using
 
@@ -419,7 +419,7 @@ Partial Public Class EkContentRW
                         ' Entities are decoded before splitting on ';' for the same reason as
                         ' in GetBlogPostCategoryForContent, so an encoded '>' or '<' does not
                         ' start a new category.
-                        arrCategories = Split(EkFunctions.ReadDbString(ds.Tables(0).Rows(i + 1).Item("meta_value")).Replace("&#39;", "'").Replace("&quot", """").Replace("&gt;", ">").Replace("&lt;", "<"), Chr(59))
+                        arrCategories = Split(EkFunctions.ReadDbString(ds.Tables(0).Rows(i + 1).Item("meta_value")).Replace("&#39;", "'").Replace("&quot;", """").Replace("&gt;", ">").Replace("&lt;", "<"), Chr(59))
                         ek_blogdata.Categories = arrCategories
                     End If
 
