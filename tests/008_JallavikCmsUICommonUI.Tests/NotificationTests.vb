@@ -34,6 +34,28 @@ Public Class NotificationTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub UpdatesAndServicePacksAreRankedByNumberSoTwelveAndSP10AreTheNewest()
+        Dim folder As String = Path.Combine(Path.GetTempPath(), "008-notices-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(folder)
+        Dim feed As String = Path.Combine(folder, "updates.xml")
+        File.WriteAllText(feed, "<rss><channel>" &
+            "<item><title>Security Update 9 for all versions</title></item>" &
+            "<item><title>Security Update 12 for all versions</title></item>" &
+            "<item><title>8.5 SP9</title></item><item><title>8.5 SP10</title></item>" &
+            "</channel></rss>")
+        Dim domain As AppDomain = AppDomain.CreateDomain("notices", Nothing, AppDomain.CurrentDomain.SetupInformation)
+        Try
+            Dim probe As NoticeProbe = CType(domain.CreateInstanceAndUnwrap(GetType(NoticeProbe).Assembly.FullName, GetType(NoticeProbe).FullName), NoticeProbe)
+            Assert.Empty(probe.Messages(
+                "WSPath", "http://www.example.com/WorkArea/ServerControlWS.asmx", "ek_siteBindings", "http://www.example.com;https://www.example.com",
+                "EkUpdateRssFeed", feed, "ek_securityupdate", "12", "ek_cmsversion", "8.50", "ek_ServicePack", "SP10"))
+        Finally
+            AppDomain.Unload(domain)
+            Directory.Delete(folder, True)
+        End Try
+    End Sub
+
 End Class
 
 ''' <summary>The calls the test makes in the notices' domain.</summary>
