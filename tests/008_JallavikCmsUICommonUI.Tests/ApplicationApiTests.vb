@@ -102,4 +102,25 @@ Public Class ApplicationApiTests
                      items.Split({vbCrLf}, StringSplitOptions.RemoveEmptyEntries))
     End Sub
 
+    ''' <summary>An API whose menu titles and links are already loaded, as after ecmDHTML_GenerateMenu.</summary>
+    Private Class LoadedMenuApi
+        Inherits ApplicationAPI
+        Public Sub New(ByVal id As String, ByVal title As String, ByVal link As String)
+            ecmCMenuTitle = New Collection
+            ecmCMenuTitle.Add(title, id)
+            ecmcMenuLinks = New Collection
+            ecmcMenuLinks.Add(link, id)
+        End Sub
+    End Class
+
+    <Fact>
+    Public Sub ADropMenuWithALinkKeepsItsLinkAndOpensItsMenuOnHover()
+        ObjectFactory.Container.UnityContainer.RegisterType(Of Jallavik.Cms.Settings.ISite, Jallavik.Cms.Site.EkSite)()
+
+        Dim html As String = New LoadedMenuApi("5", "Products", "/products.aspx").ecmWSDHTML_DropMenu("5", "5", "")
+
+        Assert.StartsWith("<a href=""/products.aspx"" onMouseOver=""window.showMenu(", html)
+        Assert.EndsWith(");return true;"">Products</a>", html)
+    End Sub
+
 End Class
