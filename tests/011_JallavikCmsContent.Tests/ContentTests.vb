@@ -29,6 +29,14 @@ Public Class ContentTests
         Assert.Equal("<img src=""site/a_b.gif""><img src=""http://x.org/y.gif""><img alt=""none"">", result)
     End Sub
 
+    <Fact>
+    Public Sub AFeedLinkWithSeveralQueryParametersStaysWellFormedXml()
+        Dim rss As String = NewContent().GenerateRssForContents(Nothing, "/news/feed.aspx", "www.example.com", "id=5&LangType=1033")
+        Dim doc As New XmlDocument()
+        doc.LoadXml(rss)
+        Assert.Equal("http://www.example.com/news/feed.aspx?id=5&LangType=1033", doc.SelectSingleNode("rss/channel/link").InnerText)
+    End Sub
+
     ''' <summary>The names ObjectFactory loads the content, blog and forum strategies by resolve to 011's classes.</summary>
     <Theory>
     <InlineData("Jallavik.Cms.Content.CmsContentStrategy, Jallavik.Cms.Content", GetType(CmsContentStrategy))>
