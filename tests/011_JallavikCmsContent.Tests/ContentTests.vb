@@ -37,6 +37,11 @@ Public Class ContentTests
         Assert.Equal("http://www.example.com/news/feed.aspx?id=5&LangType=1033", doc.SelectSingleNode("rss/channel/link").InnerText)
     End Sub
 
+    <Fact>
+    Public Sub LowercaseHexEscapesDecodeLikeUppercase()
+        Assert.Equal("a/b/c", NewContent().ConvertEscapes("a%2fb%2Fc"))
+    End Sub
+
     ''' <summary>The names ObjectFactory loads the content, blog and forum strategies by resolve to 011's classes.</summary>
     <Theory>
     <InlineData("Jallavik.Cms.Content.CmsContentStrategy, Jallavik.Cms.Content", GetType(CmsContentStrategy))>
