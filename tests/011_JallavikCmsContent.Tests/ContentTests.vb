@@ -52,4 +52,10 @@ Public Class ContentTests
         Assert.IsType(expected, load.Invoke(Nothing, New Object() {typeName}))
     End Sub
 
+    <Fact>
+    Public Sub FieldRemovedFromTheListIsUnassignedEvenWhenAnotherIdStartsWithIt()
+        Dim removed As ArrayList = NewContent().UnAssignedFields("Assigned_1 Assigned_12", "Assigned_12")
+        Assert.Equal(New Object() {1L}, removed.ToArray())
+    End Sub
+
 End Class
