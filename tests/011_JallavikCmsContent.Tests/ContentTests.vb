@@ -58,4 +58,21 @@ Public Class ContentTests
         Assert.Equal(New Object() {1L}, removed.ToArray())
     End Sub
 
+    <Fact>
+    Public Sub SitemapListWritesNoClosingTagsForSkippedLevels()
+        Dim team As New WebsiteMap() With {.Title = "Team", .Url = "/team"}
+        Dim about As New WebsiteMap() With {.Title = "About", .Url = "/about", .childrenNodes = New WebsiteMap() {team}}
+        Dim home As New WebsiteMap() With {.Title = "Home", .Url = "/", .childrenNodes = New WebsiteMap() {about}}
+        Dim html As String = NewContent().GetWebsiteMapListHTML(home, False, 0, 1, 0)
+        Assert.Equal("<ul><li><a href=""/about"" title="""">About</a><ul><li><a href=""/team"" title="""">Team</a></li></ul></li></ul>", html)
+    End Sub
+
+    <Fact>
+    Public Sub RawSitemapMarksTheChildNodeOfThePageActive()
+        Dim about As New WebsiteMap() With {.Title = "About", .Url = "/about"}
+        Dim home As New WebsiteMap() With {.Title = "Home", .Url = "/", .childrenNodes = New WebsiteMap() {about}}
+        Dim xml As String = NewContent().GetWebsiteMapRawXML(home, False, 0, 0, 0, "", True, "http://x/about")
+        Assert.Contains("<node active=""true""><title>About</title>", xml)
+    End Sub
+
 End Class
