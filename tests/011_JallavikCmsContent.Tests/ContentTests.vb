@@ -42,6 +42,19 @@ Public Class ContentTests
         Assert.Equal("a/b/c", NewContent().ConvertEscapes("a%2fb%2Fc"))
     End Sub
 
+    <Fact>
+    Public Sub AbsoluteAndAnchorHrefsStayAsTheyAre()
+        Dim html As String = "<a href=""page.html"">p</a><a href=""http://x.org/a.html"">x</a><a href=""#top"">t</a>"
+        Dim result As String = NewContent().ModifyAttributeValue(html, "a", "href", "site/")
+        Assert.Equal("<a href=""site/page.html"">p</a><a href=""http://x.org/a.html"">x</a><a href=""#top"">t</a>", result)
+    End Sub
+
+    <Fact>
+    Public Sub ADisallowedTagSpanningLinesIsStrippedFromAReply()
+        Dim reply As String = "a<span" & vbLf & "class=""x"">b</span><b>c</b>"
+        Assert.Equal("ab<b>c</b>", NewContent().RemoveDisallowedTagsFromDiscussionReply(reply, "b,i"))
+    End Sub
+
     ''' <summary>The names ObjectFactory loads the content, blog and forum strategies by resolve to 011's classes.</summary>
     <Theory>
     <InlineData("Jallavik.Cms.Content.CmsContentStrategy, Jallavik.Cms.Content", GetType(CmsContentStrategy))>
