@@ -66,6 +66,15 @@ Public Class ContentTests
     End Sub
 
     <Fact>
+    Public Sub MenuAncestorReadPutsBackTheLanguageTheRequestHad()
+        Dim ri As New EkRequestInformation()
+        ri.OriginalLanguageId = 1033
+        ri.ContentLanguage = 1036
+        Assert.ThrowsAny(Of Exception)(Function() New EkContent(ri).GetMenusForAncestor(5, 2057))
+        Assert.Equal(1036, ri.ContentLanguage)
+    End Sub
+
+    <Fact>
     Public Sub FieldRemovedFromTheListIsUnassignedEvenWhenAnotherIdStartsWithIt()
         Dim removed As ArrayList = NewContent().UnAssignedFields("Assigned_1 Assigned_12", "Assigned_12")
         Assert.Equal(New Object() {1L}, removed.ToArray())
