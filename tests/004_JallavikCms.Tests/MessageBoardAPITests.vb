@@ -25,6 +25,15 @@ Public Class MessageBoardAPITests
             Deleted = "entries of every user"
             Return True
         End Function
+
+        Public Overloads Function DeleteMessageBoardRecord(ByVal messageId As Long, ByVal objectId As Long, ByVal objectType As EkEnumeration.MessageBoardObjectType, ByVal isModerated As Boolean, ByVal callerUserId As Long) As Boolean Implements IMessageBoard.DeleteMessageBoardRecord
+            Deleted = "entry " & messageId & " by caller " & callerUserId & ", moderated " & isModerated
+            Return True
+        End Function
+
+        Public Overloads Function IsModerated(ByVal objectId As Long, ByVal objectType As EkEnumeration.MessageBoardObjectType) As Boolean Implements IMessageBoard.IsModerated
+            Return True
+        End Function
     End Class
 
     <Fact>
@@ -37,6 +46,16 @@ Public Class MessageBoardAPITests
         Assert.Equal("entries of every user", RecordingBoard.Deleted)
         Assert.True(New MessageBoardAPI().DeleteMessageBoardEntriesByUser(7, EkEnumeration.MessageBoardObjectType.Content, 5, False, 42))
         Assert.Equal("entries of user 5", RecordingBoard.Deleted)
+    End Sub
+
+    <Fact>
+    Public Sub AFreshMessageBoardFacadeDeletesAnEntryAsTheServiceCallerAndReadsModeration()
+        ApiSite.NewApi()
+        ObjectFactory.Container.UnityContainer.RegisterType(Of IRequestInfoProvider, Jallavik.Cms.BusinessObjects.RequestInformationManager)()
+        ObjectFactory.Container.UnityContainer.RegisterType(Of IMessageBoard, RecordingBoard)()
+        Assert.True(New API.Community.MessageBoard().DeleteMessageBoardEntry(3, 7, EkEnumeration.MessageBoardObjectType.Content))
+        Assert.Equal("entry 3 by caller 18611864, moderated False", RecordingBoard.Deleted)
+        Assert.True(New API.Community.MessageBoard().IsModerated(7, EkEnumeration.MessageBoardObjectType.Content))
     End Sub
 
 End Class
