@@ -266,7 +266,7 @@ Public MustInherit Class AnalyticsBase
 
     Protected Sub Fill(ByVal startDateTime As DateTime, ByVal endDateTime As DateTime, ByVal url As String, ByVal contentID As Long)
         ' Defaults are yesterday, and "right now", respectively
-        _AnalyticsData = Analytics.QueryPageAnalytics(startDateTime.Date.AddSeconds(0), endDateTime.Date.AddSeconds(86399), url, contentID)
+        _AnalyticsData = Analytics.QueryPageAnalytics(startDateTime.Date, endDateTime.Date.AddSeconds(86399), url, contentID)
     End Sub
     Protected Sub QueryGetAnalyticsInfo(ByVal pageID As String)
         ' Uses the control's StartDateTime and EndDateTime, widened to whole days.
