@@ -247,7 +247,6 @@ Partial Public Class ApplicationAPI
     Public Function IndexGetDropDownList(ByVal XmlConfigID As Int64, ByVal XPath As String, ByVal FolderID As Long, ByVal Recursive As Boolean) As String()
         Dim config As Collection
         Dim irow As Collection
-        Dim output As String = ""
         Dim values As New List(Of String)
         Try
             config = Me.EkXmlIndexingRef.IndexGetDropDownList(XPath, XmlConfigID, FolderID, Recursive)
@@ -255,14 +254,9 @@ Partial Public Class ApplicationAPI
                 If irow.Count = 0 Then
                     Exit For
                 Else
-                    If output = "" Then
-                        output = Trim(irow(1))
-                        values.Clear()
-                        values.Add(output)
-                    Else
-                        output = output & "," & Trim(irow(1))
-                        values.Add(Trim(irow(1)))
-                    End If
+                    ' Empty values before the first non-empty one are dropped.
+                    If values.Count = 1 AndAlso values(0) = "" Then values.Clear()
+                    values.Add(Trim(irow(1)))
                 End If
             Next
             If values.Count = 0 Then values.Add("")
