@@ -107,10 +107,8 @@ Partial Public Class EkContent
                         originalDomainName = HttpContext.Current.Request.ServerVariables("HTTP_HOST")
                     End If
 
-                    ' ContType is set from the ContentType value before this call, so the
-                    ' quick link is built with the content's own type.
-                    result.ContType = myContentCollection("ContentType")
-                    result.Quicklink = GetQuicklink(myContentCollection("QuickLink"), result.Id, result.LanguageId, result.ContType, originalDomainName, CStr(myContentCollection("StagingDomain")), myContentCollection("ProductionDomain"), False)
+                    ' The quick link is built with the content's own type.
+                    result.Quicklink = GetQuicklink(myContentCollection("QuickLink"), result.Id, result.LanguageId, myContentCollection("ContentType"), originalDomainName, CStr(myContentCollection("StagingDomain")), myContentCollection("ProductionDomain"), False)
                 Else
                     result.Quicklink = myContentCollection("Quicklink")
                 End If
