@@ -819,7 +819,6 @@ Public Class EkThreads
                         ThreadRunning = False
                         If Not SpinupRequested Then
                             CheckURL = Nothing
-                            SpinupRequested = False
                         End If
                         GC.Collect()
                     End If
