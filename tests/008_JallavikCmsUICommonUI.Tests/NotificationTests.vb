@@ -13,43 +13,38 @@ Public Class NotificationTests
 
     <Fact>
     Public Sub TheNoticesHoldNoLicenceTermsWithoutAKeyAndReportAWrongServicesPathAndNewerUpdates()
-        Dim folder As String = Path.Combine(Path.GetTempPath(), "008-notices-" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(folder)
-        Dim feed As String = Path.Combine(folder, "updates.xml")
-        File.WriteAllText(feed, "<rss><channel>" &
-            "<item><title>Security Update 11 for all versions</title></item>" &
+        WithFeed("<item><title>Security Update 11 for all versions</title></item>" &
             "<item><title>Security Update 12 for all versions</title></item>" &
-            "<item><title>8.5 SP3</title></item><item><title>8.5 SP2</title></item><item><title>9.0 SP4</title></item>" &
-            "</channel></rss>")
-        Dim domain As AppDomain = AppDomain.CreateDomain("notices", Nothing, AppDomain.CurrentDomain.SetupInformation)
-        Try
-            Dim probe As NoticeProbe = CType(domain.CreateInstanceAndUnwrap(GetType(NoticeProbe).Assembly.FullName, GetType(NoticeProbe).FullName), NoticeProbe)
-            Assert.Equal({"Invalid WSPath=msg Invalid WSPath", "Security Update=msg security update", "Service Pack Update=msg service pack update"}, probe.Messages(
-                "WSPath", "http://cms.example.com/WorkArea/ServerControlWS.asmx", "ek_siteBindings", "http://www.example.com;https://www.example.com",
-                "EkUpdateRssFeed", feed, "ek_securityupdate", "11", "ek_cmsversion", "8.50", "ek_ServicePack", "SP2"))
-            Assert.Equal({Date.MinValue, Date.MinValue}, probe.LicenceExpiries("", "ABCD-1234-EFGH"))
-        Finally
-            AppDomain.Unload(domain)
-            Directory.Delete(folder, True)
-        End Try
+            "<item><title>8.5 SP3</title></item><item><title>8.5 SP2</title></item><item><title>9.0 SP4</title></item>",
+            Sub(probe, feed)
+                Assert.Equal({"Invalid WSPath=msg Invalid WSPath", "Security Update=msg security update", "Service Pack Update=msg service pack update"}, probe.Messages(
+                    "WSPath", "http://cms.example.com/WorkArea/ServerControlWS.asmx", "ek_siteBindings", "http://www.example.com;https://www.example.com",
+                    "EkUpdateRssFeed", feed, "ek_securityupdate", "11", "ek_cmsversion", "8.50", "ek_ServicePack", "SP2"))
+                Assert.Equal({Date.MinValue, Date.MinValue}, probe.LicenceExpiries("", "ABCD-1234-EFGH"))
+            End Sub)
     End Sub
 
     <Fact>
     Public Sub UpdatesAndServicePacksAreRankedByNumberSoTwelveAndSP10AreTheNewest()
+        WithFeed("<item><title>Security Update 9 for all versions</title></item>" &
+            "<item><title>Security Update 12 for all versions</title></item>" &
+            "<item><title>8.5 SP9</title></item><item><title>8.5 SP10</title></item>",
+            Sub(probe, feed)
+                Assert.Empty(probe.Messages(
+                    "WSPath", "http://www.example.com/WorkArea/ServerControlWS.asmx", "ek_siteBindings", "http://www.example.com;https://www.example.com",
+                    "EkUpdateRssFeed", feed, "ek_securityupdate", "12", "ek_cmsversion", "8.50", "ek_ServicePack", "SP10"))
+            End Sub)
+    End Sub
+
+    ''' <summary>Hands check a probe in an application domain of its own and the path of a feed holding items.</summary>
+    Private Shared Sub WithFeed(ByVal items As String, ByVal check As Action(Of NoticeProbe, String))
         Dim folder As String = Path.Combine(Path.GetTempPath(), "008-notices-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(folder)
         Dim feed As String = Path.Combine(folder, "updates.xml")
-        File.WriteAllText(feed, "<rss><channel>" &
-            "<item><title>Security Update 9 for all versions</title></item>" &
-            "<item><title>Security Update 12 for all versions</title></item>" &
-            "<item><title>8.5 SP9</title></item><item><title>8.5 SP10</title></item>" &
-            "</channel></rss>")
+        File.WriteAllText(feed, "<rss><channel>" & items & "</channel></rss>")
         Dim domain As AppDomain = AppDomain.CreateDomain("notices", Nothing, AppDomain.CurrentDomain.SetupInformation)
         Try
-            Dim probe As NoticeProbe = CType(domain.CreateInstanceAndUnwrap(GetType(NoticeProbe).Assembly.FullName, GetType(NoticeProbe).FullName), NoticeProbe)
-            Assert.Empty(probe.Messages(
-                "WSPath", "http://www.example.com/WorkArea/ServerControlWS.asmx", "ek_siteBindings", "http://www.example.com;https://www.example.com",
-                "EkUpdateRssFeed", feed, "ek_securityupdate", "12", "ek_cmsversion", "8.50", "ek_ServicePack", "SP10"))
+            check(CType(domain.CreateInstanceAndUnwrap(GetType(NoticeProbe).Assembly.FullName, GetType(NoticeProbe).FullName), NoticeProbe), feed)
         Finally
             AppDomain.Unload(domain)
             Directory.Delete(folder, True)
