@@ -41,20 +41,20 @@ Partial Public Class EkContent
                 Dim removeStatus As Boolean = True
                 If (CType(lstContentCollection("FolderID"), Long) = lSourceFolderID) Then
                     removeStatus = False
-                    Exit For
                 ElseIf (CType(lstContentCollection("Recursive"), Boolean) = True) Then
                     ' Walk up the parent folders looking for the collection's folder
-                    While (lSourceFolderID <> 0)
+                    Dim lFolderCursor As Long = lSourceFolderID
+                    While (lFolderCursor <> 0)
                         ' Each ancestor level costs one folder lookup, so deep trees mean more
                         ' reads per collection.
-                        lstFolderInfo = objData.GetFolderInfov2_0(lSourceFolderID, True, False, False)
+                        lstFolderInfo = objData.GetFolderInfov2_0(lFolderCursor, True, False, False)
                         If (CType(lstFolderInfo("ParentID"), Long) = CType(lstContentCollection("FolderID"), Long)) Then
                             removeStatus = False
-                            GoTo exitLoops
+                            Exit While
                         End If
-                        ' lSourceFolderID is reused as the cursor for the walk, so after this it
-                        ' no longer holds the item's own folder.
-                        lSourceFolderID = CType(lstFolderInfo("ParentID"), Long)
+                        ' lFolderCursor is the cursor for the walk, so lSourceFolderID still
+                        ' holds the item's own folder.
+                        lFolderCursor = CType(lstFolderInfo("ParentID"), Long)
                         lstFolderInfo = Nothing
                         ' A fresh collection for each level means a later lookup never sees values
                         ' from the level before.
@@ -214,7 +214,7 @@ ByVal SubType As Common.EkEnumeration.CMSContentSubtype, ByVal manualAlias As St
         ' Callers of this overload get CleanHtml set to True.
         Return AddContent(UserName, Password, Domain, Protocol, ContentTitle, ContentComment, ContentHtml, _
             SearchText, SummaryHTML, ContentLanguage, folderID, GoLive, EndDate, MetaInfoXML, ContentID, XmlID, TemplateID, _
-            Common.EkEnumeration.CMSContentType.Content, SubType, "", contentAddAction, True)
+            ContentType, SubType, manualAlias, contentAddAction, True)
 
     End Function
 
@@ -231,7 +231,7 @@ ByVal SubType As Common.EkEnumeration.CMSContentSubtype, ByVal manualAlias As St
         ' Callers of this overload get searchable content by default.
         Return AddContent(UserName, Password, Domain, Protocol, ContentTitle, ContentComment, ContentHtml, _
                    SearchText, SummaryHTML, ContentLanguage, folderID, GoLive, EndDate, MetaInfoXML, ContentID, XmlID, TemplateID, _
-                   Common.EkEnumeration.CMSContentType.Content, subType, manualAlias, contentAddAction, CleanHtml, True)
+                   ContentType, subType, manualAlias, contentAddAction, CleanHtml, True)
     End Function
 
 
@@ -251,11 +251,11 @@ ByVal SubType As Common.EkEnumeration.CMSContentSubtype, ByVal manualAlias As St
         If IsSearchable = False Then
             Return AddContent(UserName, Password, Domain, Protocol, ContentTitle, ContentComment, ContentHtml, _
                        SearchText, SummaryHTML, ContentLanguage, folderID, GoLive, EndDate, MetaInfoXML, ContentID, XmlID, TemplateID, _
-                       Common.EkEnumeration.CMSContentType.Content, SubType, manualAlias, contentAddAction, CleanHtml, IsSearchable, False, 0, "", 0)
+                       ContentType, SubType, manualAlias, contentAddAction, CleanHtml, IsSearchable, False, 0, "", 0)
         Else
             Return AddContent(UserName, Password, Domain, Protocol, ContentTitle, ContentComment, ContentHtml, _
                        SearchText, SummaryHTML, ContentLanguage, folderID, GoLive, EndDate, MetaInfoXML, ContentID, XmlID, TemplateID, _
-                       Common.EkEnumeration.CMSContentType.Content, SubType, manualAlias, contentAddAction, CleanHtml, True, False, 0, "", 0)
+                       ContentType, SubType, manualAlias, contentAddAction, CleanHtml, True, False, 0, "", 0)
         End If
     End Function
 
