@@ -362,7 +362,7 @@ Partial Public Class EkContent
                     NewApprover = CType(AppArray(LastIndex), Long)
                     tInfo66.Add(False, "BeginningOfChain")
                     If LastIndex > 0 Then
-                        tmpPrevApproverID = AppArray(LastIndex) - 1
+                        tmpPrevApproverID = CType(AppArray(LastIndex - 1), Long)
                     Else
                         tmpPrevApproverID = 0
                     End If
