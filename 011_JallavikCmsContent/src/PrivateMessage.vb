@@ -146,10 +146,12 @@ Public Class PrivateMessage
     End Function
 
     Public Function GetMessageForUser(ByVal user_id As Long, ByVal messageid As Long) As PrivateMessage
-        Return Me.GetMessagesForUser(user_id, -1, messageid)(0)
+        Dim msgs() As PrivateMessage = Me.GetMessagesForUser(user_id, -1, messageid)
+        If msgs.Length = 0 Then Return Nothing
+        Return msgs(0)
     End Function
     Public Function GetMessageForUser(ByVal messageid As Long) As PrivateMessage
-        Return Me.GetMessagesForUser(Me.m_RequestInfo.UserId, -1, messageid)(0)
+        Return Me.GetMessageForUser(Me.m_RequestInfo.UserId, messageid)
     End Function
 
     ''' <summary>
