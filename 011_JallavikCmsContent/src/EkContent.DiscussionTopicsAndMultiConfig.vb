@@ -37,7 +37,7 @@ Partial Public Class EkContent
 
         tellaraTasks = New EkTask(m_RequestInfo)
         Try
-            If (Not topic.Forums(0).ModerateComments() OrElse (topic.Forums(0).ModerateComments() AndAlso (bIsAdmin OrElse intArrayModIds.Contains(m_RequestInfo.UserId)))) Then
+            If (Not topic.Forums(0).ModerateComments() OrElse (topic.Forums(0).ModerateComments() AndAlso (bIsAdmin OrElse (m_RequestInfo.UserId > 0 AndAlso intArrayModIds.Contains(m_RequestInfo.UserId))))) Then
                 bIsApproved = True
             End If
 
@@ -406,7 +406,7 @@ Partial Public Class EkContent
                         Else
                             buidler.Append(" class=""TellaraTabPanelNotActive"" >")
                             scriptTabs &= "<a href=""#"" class=""TellaraTabNotActive"" id=""" & playerName & """ onclick=""_tabs" & id_.ToString & ".showPanel(this);loadObject('" & playerName & "')"" ><span>" & playerName & "</span></a>"
-                            javaFuncs &= " var " & playerName & "_object = '" & playerMedia.ToString.Replace("'", "\'") & "';" & vbNewLine
+                            javaFuncs &= " var " & playerName & "_object = '" & playerMedia.ToString.Replace("\", "\\").Replace("'", "\'").Replace(vbCr, "\r").Replace(vbLf, "\n") & "';" & vbNewLine
                         End If
                     Else
                         If (nodeList.Count > 2) Then
