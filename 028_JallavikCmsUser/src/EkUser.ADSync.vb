@@ -186,7 +186,7 @@ Partial Public NotInheritable Class EkUser
 
                 'retrieve the user membership Groups information before the for loop
                 index = 0
-                If Max > 1 Then
+                If Max = 0 OrElse Max > 1 Then
                     For Each CMSUserRow In CMSUsrCollection
                         If (CMSUserRow("Domain") <> "") Then
                             Try
