@@ -43,6 +43,7 @@ Partial Public NotInheritable Class EkUser
             End If
         Catch ex As Exception
         End Try
+        Return m_VerifyUsersBeforeAdding
     End Function
 
 #End Region
@@ -414,7 +415,7 @@ Partial Public NotInheritable Class EkUser
                 EkException.ThrowException(New Exception(GetMessage("lbl unrecognized user")))
             End If
             cUser = (New DataIO.EkUserRW(m_RequestInfo)).GetUserByID(userId, False, False)
-            If ((cUser Is Nothing) Or (cUser.Count = 0)) Then
+            If ((cUser Is Nothing) OrElse (cUser.Count = 0)) Then
                 EkException.ThrowException(New Exception(GetMessage("lbl unrecognized user")))
             End If
             RequestResetMembershipPassword(cUser)
