@@ -16,7 +16,7 @@ Partial Public NotInheritable Class EkUser
     ''' rules throw instead of returning.
     ''' </summary>
     Public Function logIn(ByVal username As String, ByVal Password As String, ByVal ServerName As String, Optional ByVal Domain As String = "", Optional ByVal Protocol As String = "", Optional ByVal autologin As Boolean = False, Optional ByVal AutoAddType As Jallavik.Cms.Common.EkEnumeration.AutoAddUserTypes = Jallavik.Cms.Common.EkEnumeration.AutoAddUserTypes.TypeUnknown, Optional ByVal ForceLogin As Boolean = False) As System.Collections.Hashtable
-        Dim cuser As Collection
+        Dim cuser As New Collection
         Dim ADUser As New System.Collections.Hashtable
         Dim result As System.Collections.Hashtable = Nothing
         Dim EkL As New Jallavik.Cms.License.EkLicenses
@@ -119,11 +119,9 @@ Partial Public NotInheritable Class EkUser
 
                             System.Web.HttpContext.Current.Session("ekuserid") = result("UserID")
                             System.Web.HttpContext.Current.Session("ekuniqueid") = result("LoginNumber")
-                            System.Web.HttpContext.Current.Session("ekismembershipuser") = result("MemberShipUser")
+                            System.Web.HttpContext.Current.Session("ekismembershipuser") = cuser("MemberShipUser")
 
                         End If
-                        ' Extra keys are added after the session values are written, so the
-                        ' session never sees them.
                         result.Add("Preferences", Me.pUserPreferences(cuser("Preferences")))
                         result.Add("MemberShipUser", cuser("MemberShipUser"))
                         result.Add("Language", cuser("Language"))
@@ -423,10 +421,10 @@ Partial Public NotInheritable Class EkUser
     End Sub
     ''' <summary>
     ''' Expires the "ecm" cookie a year in the past with path "/", so the browser drops it. Runs
-    ''' only when the HTTP context is valid.
+    ''' only when the HTTP context is valid and the request carries the cookie.
     ''' </summary>
     Public Sub DeleteCookie()
-        If (Common.EkFunctions.IsContextValid()) Then
+        If (Common.EkFunctions.IsContextValid()) AndAlso System.Web.HttpContext.Current.Request.Cookies("ecm") IsNot Nothing Then
             System.Web.HttpContext.Current.Request.Cookies("ecm").Path = "/"
             System.Web.HttpContext.Current.Request.Cookies("ecm").Expires = DateTime.UtcNow.AddYears(-1)
             System.Web.HttpContext.Current.Response.SetCookie(System.Web.HttpContext.Current.Request.Cookies("ecm"))
@@ -530,6 +528,7 @@ Partial Public NotInheritable Class EkUser
             End If
 
             uRW.AddUserToGroupv2_0(UserID, groupId)
+            ok = True
         Catch ex As Exception
             EkException.ThrowException(ex)
         End Try
