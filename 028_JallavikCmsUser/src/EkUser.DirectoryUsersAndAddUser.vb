@@ -168,11 +168,12 @@ Partial Public NotInheritable Class EkUser
         Dim start As Integer
         Dim terminal As Integer
 
-        ' Takes the text between the first "CN=" and the first comma. For
+        ' Takes the text between the first "CN=" and the first comma after it. For
         ' "CN=Editors,OU=Staff,DC=example,DC=com", start is 4 and terminal is 11, so Mid
         ' returns the 7 characters "Editors".
-        start = InStr(1, GroupPath, "CN=") + Len("CN=")
-        terminal = InStr(1, GroupPath, ",")
+        start = InStr(1, GroupPath, "CN=")
+        If start <> 0 Then start = start + Len("CN=")
+        terminal = If(start <> 0, InStr(start, GroupPath, ","), 0)
 
         If Not (IsDBNull(start)) And start <> 0 And Not (IsDBNull(terminal)) And terminal <> 0 Then
             Return Mid(GroupPath, start, terminal - start)
