@@ -173,7 +173,7 @@ Partial Public NotInheritable Class EkUser
             ADUser = New EkADUser(Me.m_RequestInfo)
             Dim site As String = m_strSite
 
-            ' autologin skips the directory password check. Otherwise a non-empty result from
+            ' ForceLogin and autologin skip the directory password check. Otherwise a non-empty result from
             ' Authenticate counts as success.
             If forceLogin = False Then
                 If autologin = True Then
@@ -181,6 +181,8 @@ Partial Public NotInheritable Class EkUser
                 Else
                     authenticated = (CStr(ADUser.Authenticate(username, Password, Domain, Protocol)) <> "")
                 End If
+            Else
+                authenticated = True
             End If
 
             If Not (authenticated) Then
