@@ -230,6 +230,7 @@ Partial Public NotInheritable Class EkUser
                         m_RequestInfo.ContentLanguage = CLng(altCol("ContentLanguage"))
                     End If
                     'delete user from tblContentApprovalData
+                    Dim permissionLanguage As Integer = Me.m_RequestInfo.ContentLanguage
                     Dim distinctAppLanguageResult As Collection = erw.GetDistinctApprovalLanguages(id)
 
                     If distinctAppLanguageResult.Count <> 0 Then
@@ -240,6 +241,7 @@ Partial Public NotInheritable Class EkUser
                             iResult = ecm.DeleteItemApprovalv2_0(PermissionCollection)
                         Next
                     End If
+                    Me.m_RequestInfo.ContentLanguage = permissionLanguage
                     iResult = ecm.DeleteItemPermissionv2_0(PermissionCollection)
                     PermissionCollection = Nothing
                     PermissionCollection = New Collection
@@ -531,7 +533,7 @@ Partial Public NotInheritable Class EkUser
 
                 rCollection = myUserAPI.GetUserGroupByIDv2_0(CStr(GroupObj("UserGroupID")))
 
-                If rCollection.Count > 0 AndAlso CLng(GroupObj("UserGroupID")) <> rCollection("UserGroupID") Then
+                If rCollection.Count = 0 OrElse CLng(GroupObj("UserGroupID")) <> rCollection("UserGroupID") Then
                     If Me.m_refMsg Is Nothing Then
                         Me.m_refMsg = New EkMessageHelper(m_RequestInfo)
                     End If
