@@ -300,7 +300,7 @@ Partial Public NotInheritable Class EkUser
             If Me.m_refMsg Is Nothing Then
                 Me.m_refMsg = New EkMessageHelper(Me.m_RequestInfo)
             End If
-            EkException.ThrowException(New Exception(Me.m_refMsg.GetMessage("com: user does not have permission")))
+            EkException.ThrowException(ex)
         End Try
 
 
@@ -458,21 +458,22 @@ Partial Public NotInheritable Class EkUser
             End If
 
             Dim myCookies As HttpCookie = HttpContext.Current.Request.Cookies("ecm")
+            If myCookies IsNot Nothing Then
+                If encryptionEnabled AndAlso myCookies("user_id") Is Nothing Then
+                    myCookies = SecureCookie.Decode(myCookies)
+                End If
 
-            If encryptionEnabled AndAlso myCookies("user_id") Is Nothing Then
-                myCookies = SecureCookie.Decode(myCookies)
-            End If
+                myCookies.Path = "/"
+                myCookies.Values("user_id") = "0"
+                myCookies.Expires = System.DateTime.UtcNow.AddYears(-1)
+                myCookies.Path += ";sameSite=Lax;"
+                HttpContext.Current.Response.Cookies.Remove("ecm")
 
-            myCookies.Path = "/"
-            myCookies.Values("user_id") = "0"
-            myCookies.Expires = System.DateTime.UtcNow.AddYears(-1)
-            myCookies.Path += ";sameSite=Lax;"
-            HttpContext.Current.Response.Cookies.Remove("ecm")
-
-            If encryptionEnabled Then
-                HttpContext.Current.Response.Cookies.Add(SecureCookie.Encode(myCookies))
-            Else
-                HttpContext.Current.Response.Cookies.Add(myCookies)
+                If encryptionEnabled Then
+                    HttpContext.Current.Response.Cookies.Add(SecureCookie.Encode(myCookies))
+                Else
+                    HttpContext.Current.Response.Cookies.Add(myCookies)
+                End If
             End If
 
             Dim myCookies2 As HttpCookie = HttpContext.Current.Request.Cookies("ecmSecure")
@@ -527,7 +528,8 @@ Partial Public NotInheritable Class EkUser
             Else
                 Return GetGroupsUserIsInv2_0(UserID, EkEnumeration.GroupOrderBy.GroupName)
             End If
-        Catch
+        Catch ex As Exception
+            EkException.ThrowException(ex)
         End Try
         Return New Collection
     End Function
