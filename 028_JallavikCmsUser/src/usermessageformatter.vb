@@ -89,7 +89,7 @@ Public Class UserMessageFormatter
             If (aliasSettings.IsAliasingEnabled) And (aliasSettings.IsUserAliasingEnabled) Then
                 Dim aliasData As AliasData = ObjectFactory.GetAliasManager(_requestInfo).GetAlias(user.Id, user.LanguageId, Jallavik.Cms.Common.EkEnumeration.TargetType.User)
 
-                If (aliasData IsNot Nothing) And (aliasData.Alias <> String.Empty) Then
+                If (aliasData IsNot Nothing) AndAlso (aliasData.Alias <> String.Empty) Then
                     userAlias = aliasData.Alias
                 End If
             End If
@@ -99,7 +99,10 @@ Public Class UserMessageFormatter
             If Not String.IsNullOrEmpty(userAlias) Then
                 userAlias = _requestInfo.SitePath & userAlias
             Else
-                userAlias = _requestInfo.SitePath & GetTemplate().FileName & "?id=" & user.Id
+                Dim template As TemplateData = GetTemplate()
+                If template IsNot Nothing Then
+                    userAlias = _requestInfo.SitePath & template.FileName & "?id=" & user.Id
+                End If
             End If
         End If
 
