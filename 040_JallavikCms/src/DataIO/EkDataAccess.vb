@@ -104,7 +104,7 @@ Public MustInherit Class EkDataAccess
             objDR = objCMD.ExecuteReader(CommandBehavior.CloseConnection)
 
         Catch ex As System.Exception
-            Connection.Close()
+            If objCMD IsNot Nothing Then objCMD.Connection.Close()
             EkException.WriteToEventLog(SQL, EventLogEntryType.Error)
             EkException.ThrowException(ex)
         End Try
@@ -143,7 +143,7 @@ Public MustInherit Class EkDataAccess
                 objDR = objCMD.ExecuteReader(CommandBehavior.CloseConnection)
 
             Catch ex As Exception
-                Connection.Close()
+                If objCMD IsNot Nothing Then objCMD.Connection.Close()
                 EkException.WriteToEventLog(SQL, EventLogEntryType.Error)
                 EkException.ThrowException(ex)
             End Try
@@ -173,8 +173,10 @@ Public MustInherit Class EkDataAccess
             Trace.WriteLine(ex.Message)
             EkException.ThrowException(ex)
         Finally
-            Connection.Close()
-            cmd.Dispose()
+            If cmd IsNot Nothing Then
+                cmd.Connection.Close()
+                cmd.Dispose()
+            End If
             cmd = Nothing
         End Try
     End Sub
@@ -201,8 +203,10 @@ Public MustInherit Class EkDataAccess
         Catch ex As Exception
             EkException.ThrowException(ex)
         Finally
-            Connection.Close()
-            cmd.Dispose()
+            If cmd IsNot Nothing Then
+                cmd.Connection.Close()
+                cmd.Dispose()
+            End If
             cmd = Nothing
         End Try
         Return rowsChanged
@@ -232,8 +236,10 @@ Public MustInherit Class EkDataAccess
         Catch ex As Exception
             EkException.ThrowException(ex)
         Finally
-            Connection.Close()
-            cmd.Dispose()
+            If cmd IsNot Nothing Then
+                cmd.Connection.Close()
+                cmd.Dispose()
+            End If
             cmd = Nothing
         End Try
         Return objResult
@@ -407,7 +413,7 @@ Public MustInherit Class EkDataAccess
                 cmd.CommandText = "SELECT " & tempfield & " FROM " & tablename & " " & condition & " FOR UPDATE"
                 ' Removes the LOC output parameter that CreateTempLob added while handling the
                 ' previous column.
-                cmd.Parameters.Clear()
+                If cmd.Parameters.Contains("LOC") Then cmd.Parameters.RemoveAt("LOC")
                 ' SELECT ... FOR UPDATE locks the row, and the lob locator is only writable inside
                 ' a transaction. The temporary lob below is created in the same transaction.
                 cmd.Transaction = cmd.Connection.BeginTransaction
@@ -430,7 +436,9 @@ Public MustInherit Class EkDataAccess
                     lob.Position = 0
                     Dim tmplob As OracleClient.OracleLob = CreateTempLob(cmd, lob.LobType)
                     lob.CopyTo(tmplob)
+                    tmplob.Dispose()
                 End If
+                dr.Close()
                 cmd.Transaction.Commit()
             Next p
             cmd.Dispose()
@@ -568,14 +576,14 @@ Public MustInherit Class EkDataAccess
         Dim siteId As Long = 0
         Dim host As String = GetHost(m_objRI.HostUrl, m_objRI.SitePath)
 
+        SyncLock padlock
         If SiteIds Is Nothing Then
             SiteIds = New Dictionary(Of String, Long)
         End If
 
-        ' Checked again inside the lock so two requests missing the same host run the lookup only
+        ' Checked inside the lock so two requests missing the same host run the lookup only
         ' once.
         If Not SiteIds.ContainsKey(host) Then
-            SyncLock padlock
                 If Not SiteIds.ContainsKey(host) Then
                     ' Always opens a SqlConnection from m_objRI.ConnectionString, whatever
                     ' Provider is configured. m_objRI must be set, so only instances built from
@@ -590,12 +598,12 @@ Public MustInherit Class EkDataAccess
                         End Using
                     End Using
                 End If
-            End SyncLock
         End If
 
         If SiteIds.ContainsKey(host) Then
             siteId = SiteIds(host)
         End If
+        End SyncLock
 
         Return siteId
     End Function
