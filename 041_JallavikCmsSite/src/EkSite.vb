@@ -382,8 +382,10 @@ Public Class EkSite
                             recState.Remove("UserObject")
                             recState.Add(htUserInfo, "UserObject", Nothing, Nothing)
                             recState.Remove("GroupObject")
+                            recState.Remove("GroupInit")
                             recState.Add(False, "GroupInit", Nothing, Nothing)
                             recState.Remove("PermsObject")
+                            recState.Remove("PermsInit")
                             recState.Add(False, "PermsInit", Nothing, Nothing)
                         End If
                     End If
@@ -748,17 +750,18 @@ Public Class EkSite
         Dim sites As Generic.List(Of FolderDomainData) = Nothing
 
         Try
-            sites = DirectCast(Cache.ApplicationCache.Get(Of Object)("JallavikMultiSiteListRevert"), Generic.List(Of FolderDomainData))
+            Dim cacheKey As String = If(RevertLinks, "JallavikMultiSiteListRevert", "JallavikMultiSiteList")
+            sites = DirectCast(Cache.ApplicationCache.Get(Of Object)(cacheKey), Generic.List(Of FolderDomainData))
             If (sites Is Nothing) Then
 
                 SyncLock domainRegEx
-                    sites = DirectCast(Cache.ApplicationCache.Get(Of Object)("JallavikMultiSiteListRevert"), Generic.List(Of FolderDomainData))
+                    sites = DirectCast(Cache.ApplicationCache.Get(Of Object)(cacheKey), Generic.List(Of FolderDomainData))
 
                     If (sites Is Nothing) Then
                         sites = (New EkSiteRW(m_RequestInfo)).GetMultiSiteList(RevertLinks)
 
 
-                        Jallavik.Cms.Common.Cache.ApplicationCache.Insert("JallavikMultiSiteListRevert", sites)
+                        Jallavik.Cms.Common.Cache.ApplicationCache.Insert(cacheKey, sites)
                     End If
                 End SyncLock
             End If
@@ -1423,6 +1426,13 @@ Public Class EkSite
         Try
             DataAccess = New EkContentRW(m_RequestInfo)
             Dim htSiteVariable As Hashtable = Me.GetPermissions(0, 0, "Site")
+
+            If htSiteVariable("IsAdmin") = False Then
+                If (m_refMsg Is Nothing) Then
+                    m_refMsg = New EkMessageHelper(m_RequestInfo)
+                End If
+                EkException.ThrowException(New Exception(m_refMsg.GetMessage("com: user does not have permission")))
+            End If
 
             Return DataAccess.BreakTaskPermissionInherit(ID)
 
