@@ -26,6 +26,7 @@ Public Class CollectionRequest
     ''' Holds the live ASP.NET Page for the current request. XmlIgnore keeps it out of XML
     ''' output, so after an XML round trip it is Nothing and has to be set again.
     ''' </summary>
+    <NonSerialized()>
     Private m_objPage As Page = Nothing
     Private m_bGetAnalyticsData As Boolean
 
