@@ -143,7 +143,9 @@ Public Class EkAssetMgtData
                 strPrefix = ", "
             End If
             strQuery = ""
-            strQuery = strQuery & strPrefix & "content_text"
+            If IncludeText Then
+                strQuery = strQuery & strPrefix & "content_text"
+            End If
             If IncludeHtml Then
                 strQuery = strQuery & strPrefix & "content_html"
             End If
