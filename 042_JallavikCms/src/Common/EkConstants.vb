@@ -1235,7 +1235,7 @@ Public Class EkConstants
         ss = Left$(szValue, 1)
         ' Quotes are stripped only when the first and last characters are the same quote: "'abc'"
         ' gives "abc", while "'abc" is returned unchanged.
-        If (ss = """" Or ss = "'") AndAlso (ss = Right$(szValue, 1)) Then
+        If (ss = """" Or ss = "'") AndAlso Len(szValue) >= 2 AndAlso (ss = Right$(szValue, 1)) Then
             Return Mid$(szValue, 2, Len(szValue) - 2)
         Else
             Return szValue
@@ -1378,7 +1378,7 @@ Public Class EkConstants
         ' 260 is the Windows MAX_PATH length. The API writes the path into this NUL-filled buffer.
         RetBuff = New String(ControlChars.NullChar, 260)
         If (GetTempPath(260, RetBuff) = 0) Then
-            RetBuff = "c:\"
+            RetBuff = "c:\" & vbNullChar
         End If
 
         ' Only the text before the first NUL is kept.
