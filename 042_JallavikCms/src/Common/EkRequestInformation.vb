@@ -1617,6 +1617,7 @@ Namespace Common
                 ' these are only getters so we should not cause the 
                 ' objects to be hydrated on our side
                 retVal.SetConnectionStringSettings(Me.ConnectionStringSettings)
+                retVal.ConnectionString = Me.ConnectionString
                 ' The multimedia collection is passed by reference, so both instances see any
                 ' change to its entries.
                 retVal.SetMultimediaSettings(Me.MultimediaSettings)
