@@ -280,6 +280,7 @@ Public Class EkXml
         ' Merges external entries into the shared static list, where they stay for the life of the
         ' process. The whiteList checks below therefore accept external entries in every path
         ' form.
+        SyncLock whiteList
         If externalList.Count > 0 Then
             For Each lstItem As String In externalList
                 If Not whiteList.Contains(lstItem) Then
@@ -296,7 +297,7 @@ Public Class EkXml
                 ' count are both 1 and extraPath is "site". physicalAppPath then becomes
                 ' physicalAppPath & "site\".
                 Dim extraPath = String.Join("\", pathParts, pathParts.Length - 2, pathParts.Length - 2)
-                physicalAppPath = physicalAppPath & extraPath & IIf(extraPath.EndsWith("\"), "", "\")
+                physicalAppPath = physicalAppPath & extraPath & IIf(extraPath.Length = 0 OrElse extraPath.EndsWith("\"), "", "\")
                 ' physicalAppPath now includes the application folder, while
                 ' parsinedPhysicalAppPath keeps the root as passed in.
                 returnValue = whiteList.FindAll(Function(whiteListFile) (xslPath = (physicalAppPath & whiteListFile.ToLower()))).Count > 0
@@ -316,6 +317,7 @@ Public Class EkXml
         ElseIf xslPath.StartsWith("/") Then
             returnValue = whiteList.FindAll(Function(whiteListFile) (xslPath = (applicationPath & whiteListFile.ToLower().Replace("\", "/")))).Count > 0
         End If
+        End SyncLock
 
         Return returnValue
     End Function
@@ -332,14 +334,15 @@ Public Class EkXml
 
         Dim returnValue As Boolean = False
         Dim externalList As List(Of String) = Nothing
-        ' Cached with no dependency and no expiry. A missing or unreadable file yields an empty
-        ' list, which is cached too.
+        ' Cached with no dependency and no expiry. A missing file yields an empty
+        ' list, which is cached too; an unreadable file throws and nothing is cached.
         externalList = CType(GetCache("externalBlackList"), List(Of String))
         If externalList Is Nothing Then
             externalList = GetBlackListFiles()
             PutCache("externalBlackList", externalList, "", -1.0)
         End If
 
+        SyncLock blackList
         If externalList.Count > 0 Then
             For Each lstItem As String In externalList
                 If Not blackList.Contains(lstItem) Then
@@ -362,6 +365,7 @@ Public Class EkXml
             ' The path must equal an entry exactly, backslashes included.
             returnValue = blackList.FindAll(Function(blackListFile) (filePath.Equals(blackListFile, StringComparison.OrdinalIgnoreCase))).Count > 0
         End If
+        End SyncLock
 
         Return returnValue
     End Function
@@ -394,9 +398,8 @@ Public Class EkXml
                 Next
             End If
         Catch
-            ' A read or parse failure returns what was collected so far, normally nothing, and
-            ' does not throw.
-            Return returnValue
+            ' A read or parse failure throws, so no partial list is returned or cached.
+            Throw
         End Try
 
         Return returnValue
@@ -647,7 +650,7 @@ Public Class EkXml
         ' when IsWhiteListFile accepts the stylesheet without those.
         Return XSLTransform1(XmlDoc, XsltDoc, XsltAsFile, _
             XmlAsFile, XsltArgs, ReturnExceptionMessage, _
-            DocumentResolver, -1.0, "", False)
+            DocumentResolver, cacheInterval, "", False)
     End Function
 
     ''' <summary>
@@ -1257,6 +1260,7 @@ Public Class EkXml
                     End If
 
                 End If
+                If XsltAsFile Then DirectCast(resolvedEntity, IDisposable).Dispose()
                 ' Default credentials go with every request this resolver makes.
                 resolver.Credentials = CredentialCache.DefaultCredentials
             Else
@@ -1957,7 +1961,7 @@ Public Class EkXml
                 ' A new Random, seeded from the clock, is created on each call, so calls close
                 ' together can return the same value.
                 Dim r = New Random
-                s = r.Next(1679616).ToString(New RadixFormatter(36))
+                s = String.Format(New RadixFormatter(36), "{0:36}", r.Next(1679616))
             Catch ex As Exception
                 EkException.ThrowException(ex)
                 s = "1234"
@@ -2029,6 +2033,7 @@ Public Class EkXml
             If response Is Nothing Then
                 Throw New XmlException("Could not resolve external entity")
             End If
+            Try
 
             'read the response and copy
 
@@ -2063,6 +2068,9 @@ Public Class EkXml
             responseCopy.Seek(0, SeekOrigin.Begin)
 
             Return responseCopy
+            Finally
+                response.Close()
+            End Try
         End Function
     End Class
 
