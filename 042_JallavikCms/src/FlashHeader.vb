@@ -26,10 +26,18 @@ Public Class FlashHeader
         Try
             Dim instream As System.IO.Stream
             instream = Jallavik.Storage.StorageClient.Context.File.DownloadStream(filename)
-            ' A single Read may return fewer bytes than asked for. Bytes that are not filled
-            ' stay zero.
-            instream.Read(sBytes, 0, 42)
-            instream.Close()
+            ' A single Read may return fewer bytes than asked for, so Read is repeated until 42
+            ' bytes arrive or the stream ends. Bytes that are not filled stay zero.
+            Try
+                Dim total As Integer = 0
+                Dim n As Integer
+                Do
+                    n = instream.Read(sBytes, total, 42 - total)
+                    total += n
+                Loop While n > 0 AndAlso total < 42
+            Finally
+                instream.Close()
+            End Try
         Catch ex As Exception
             Throw ex
         End Try
