@@ -197,9 +197,10 @@ Public Class SocialBarItem
         ' Nothing compares equal to "" in Visual Basic, so an unset PageLink also skips
         ' formatting.
         If (Me.PageLink <> "") Then
-            ' Link and title are URL-encoded here but inserted unencoded into NavOnClick.
+            ' Link and title are URL-encoded for both NavURL and NavOnClick. UrlEncode keeps "'",
+            ' which would end a quoted script string, so NavOnClick also gets it as %27.
             Me.NavURL = String.Format(Me.NavURL, EkFunctions.UrlEncode(Me.PageLink), EkFunctions.UrlEncode(Me.PageTitle), Me.ObjectID, Me.ObjectType.GetHashCode())
-            Me.NavOnClick = String.Format(Me.NavOnClick, Me.PageLink, Me.PageTitle, Me.ObjectID, Me.ObjectType.GetHashCode())
+            Me.NavOnClick = String.Format(Me.NavOnClick, EkFunctions.UrlEncode(Me.PageLink).Replace("'", "%27"), EkFunctions.UrlEncode(Me.PageTitle).Replace("'", "%27"), Me.ObjectID, Me.ObjectType.GetHashCode())
         End If
 
     End Sub
