@@ -17,9 +17,9 @@ Public Class SynonymsNotUsedComparer
             If y Is Nothing Then
                 retVal = 1
             Else
-                ' String.CompareTo uses culture-sensitive rules. It places any name after a
-                ' Nothing y.Name.
-                retVal = x.Name.CompareTo(y.Name)
+                ' String.Compare uses culture-sensitive rules. It places a Nothing name
+                ' before any other name.
+                retVal = String.Compare(x.Name, y.Name)
             End If
         End If
         Return retVal
