@@ -11,6 +11,14 @@ Namespace Xslt
         Inherits Dictionary(Of String, String)
         Implements IEnumerable(Of ResultDocument)
 
+        Public Sub New()
+            MyBase.New()
+        End Sub
+
+        Protected Sub New(ByVal info As System.Runtime.Serialization.SerializationInfo, ByVal context As System.Runtime.Serialization.StreamingContext)
+            MyBase.New(info, context)
+        End Sub
+
         ''' <summary>
         ''' Each item from this enumerator is a new ResultDocument copied from one pair. Setting Url
         ''' or Xml on it leaves the dictionary unchanged.
