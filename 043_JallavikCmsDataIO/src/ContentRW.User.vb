@@ -116,7 +116,7 @@ Partial Public Class EkContentRW
                                 AxParentMenuItemData.ItemImageOverride = False
                             End If
                             ContentType = EkFunctions.ReadDbWholeNumber(rsReader.Item("con_content_type"))
-                            If Not IsDBNull("lib_to_lib_type") Then
+                            If Not IsDBNull(rsReader.Item("lib_to_lib_type")) Then
                                 lcv = EkFunctions.ReadDbWholeNumber(rsReader.Item("lib_to_lib_type"))
                                 ' Content types from 100 to 2099 are reported as type 8 unless the
                                 ' library type is exactly 2, because lcv > 1 And lcv < 3 holds
@@ -125,7 +125,7 @@ Partial Public Class EkContentRW
                                 If (ContentType >= 100 And ContentType <= 1099) Or _
                                 (ContentType >= 1100 And ContentType <= 2099) Then
                                     If Not (lcv > 1 And lcv < 3) Then
-                                        If Not IsDBNull("lib_to_content_id") Then
+                                        If Not IsDBNull(rsReader.Item("lib_to_content_id")) Then
                                             ContentType = 8
                                         End If
                                     End If
