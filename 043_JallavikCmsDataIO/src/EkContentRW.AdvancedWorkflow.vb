@@ -448,10 +448,10 @@ Partial Public Class EkContentRW
                 ' UTC time. For example, type 1101 with tomorrow's EndDate is saved as 101.
                 ' With a past EndDate the type stays as it is.
                 If (Not (cCont.Item("EndDate") Is Nothing) AndAlso Convert.ToString(cCont.Item("EndDate")) <> "" AndAlso Convert.ToDateTime(cCont.Item("EndDate")) > DateTime.UtcNow) OrElse (cCont.Item("EndDate") Is Nothing) Then
-                    ' The switch reads the type from the collection, not from the local
-                    ' ContentType. Cases 1103 and 1105 have no body, so those types keep their
+                    ' The switch reads the local ContentType, which is 1 when the collection
+                    ' has no ContentType key. Cases 1103 and 1105 have no body, so those types keep their
                     ' value.
-                    Select Case Convert.ToInt32(cCont.Item("ContentType"))
+                    Select Case Convert.ToInt32(ContentType)
                         Case 1103
                         Case 1105
                         Case 3
