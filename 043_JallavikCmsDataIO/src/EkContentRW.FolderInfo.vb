@@ -258,6 +258,9 @@ Partial Public Class EkContentRW
             ' This covers exceptions thrown while the reader is still open; the normal paths
             ' have already closed it and set it to Nothing.
             CloseReader(_DR)
+            If Not IsNothing(_con) Then
+                _con.Close()
+            End If
         End Try
         Return _retFolderInfo
     End Function
@@ -484,6 +487,7 @@ Partial Public Class EkContentRW
         Finally
             _retVals = Nothing
             _Results = Nothing
+            CloseReader(_DR)
             _DR = Nothing
         End Try
         Return _RetValue
