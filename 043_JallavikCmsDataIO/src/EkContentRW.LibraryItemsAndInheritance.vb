@@ -155,7 +155,7 @@ Partial Public Class EkContentRW
         Dim cReturn As New Collection()
         Dim cLibShort As New Collection()
         Dim LoopCount, Loopcount2, LoopCount4 As Integer
-        Dim in_typeid_string, in_parentId_string, Key As String
+        Dim in_typeid_string, in_parentId_string, in_parentOnly_string, Key As String
         Dim RequestString As String
         Dim id_array() As String
         Dim u_string As String
@@ -225,6 +225,7 @@ Partial Public Class EkContentRW
                     End If
                     libraryTypePlaceholders = 0
                     in_parentId_string = ""
+                    in_parentOnly_string = ""
                     For Loopcount2 = 0 To LoopCount4 - 1
                         libraryTypePlaceholders += 1
                         ' Collection indexes are 1-based, so LoopCount + Loopcount2 counts
@@ -233,10 +234,12 @@ Partial Public Class EkContentRW
                         params.Add(Jallavik.Cms.SqlDbParameter.SqlInParameter("@parentId_" & libraryTypePlaceholders, cItems(LoopCount + Loopcount2)("ParentID"), DbType.Int64, 8))
                         params.Add(Jallavik.Cms.SqlDbParameter.SqlInParameter("@contentId_" & libraryTypePlaceholders, cItems(LoopCount + Loopcount2)("ContentID"), DbType.Int64, 8))
                         in_parentId_string = in_parentId_string & "((parent_id = @parentId_" & libraryTypePlaceholders & ") AND (library.content_id = @contentId_" & libraryTypePlaceholders & ") AND (library.content_language=@contentLanguage)) OR "
+                        in_parentOnly_string = in_parentOnly_string & "(parent_id = @parentId_" & libraryTypePlaceholders & ") OR "
                     Next
                     ' Strips the trailing " OR " (4 characters) left by the last item of the
                     ' batch.
                     in_parentId_string = Left(in_parentId_string, Len(in_parentId_string) - 4)
+                    in_parentOnly_string = Left(in_parentOnly_string, Len(in_parentOnly_string) - 4)
                     ' GetDateRequest must yield columns named date_created_date and
                     ' last_edit_date_date, which are the names read below.
                     RequestString = "SELECT library.lib_id, library.libtype_id, library.lib_title, filename = (Select Link FROM dbo.cms_GetUrlAliasLink(library.Content_id,library.content_language,library.filename)), library.content_id,library.content_language, library.parent_id, library.user_id, make_relative, library.last_edit_fname, library.last_edit_lname,content.content_type, " & EkFunctions.GetDateRequest("library.date_created", "", m_RequestInfo.ProviderInvariantName) & ", " & EkFunctions.GetDateRequest("library.last_edit_date", "", m_RequestInfo.ProviderInvariantName) & " FROM library as library, libtype,content WHERE (library.content_id =content.content_id and library.content_language=content.content_language) AND ((library.libtype_id in ( " & in_typeid_string & ")) AND (libtype.libtype_id = library.libtype_id) AND (" & in_parentId_string & ")) "
@@ -244,10 +247,12 @@ Partial Public Class EkContentRW
                     ' This second branch selects library rows whose content_id and
                     ' content_language are NULL and reports content_type 0. UNION also drops
                     ' duplicate rows.
-                    RequestString = RequestString & "SELECT library.lib_id, library.libtype_id, library.lib_title, filename = (Select Link FROM dbo.cms_GetUrlAliasLink(library.Content_id,library.content_language,library.filename)), library.content_id,library.content_language, library.parent_id, library.user_id, make_relative, library.last_edit_fname, library.last_edit_lname,0 as content_type, " & EkFunctions.GetDateRequest("library.date_created", "", m_RequestInfo.ProviderInvariantName) & ", " & EkFunctions.GetDateRequest("library.last_edit_date", "", m_RequestInfo.ProviderInvariantName) & " FROM library as library, libtype,content WHERE (library.content_id IS NULL and library.content_language IS NULL) AND ((library.libtype_id in ( " & in_typeid_string & ")) AND (libtype.libtype_id = library.libtype_id) AND (" & in_parentId_string & ")) "
+                    RequestString = RequestString & "SELECT library.lib_id, library.libtype_id, library.lib_title, filename = (Select Link FROM dbo.cms_GetUrlAliasLink(library.Content_id,library.content_language,library.filename)), library.content_id,library.content_language, library.parent_id, library.user_id, make_relative, library.last_edit_fname, library.last_edit_lname,0 as content_type, " & EkFunctions.GetDateRequest("library.date_created", "", m_RequestInfo.ProviderInvariantName) & ", " & EkFunctions.GetDateRequest("library.last_edit_date", "", m_RequestInfo.ProviderInvariantName) & " FROM library as library, libtype,content WHERE (library.content_id IS NULL and library.content_language IS NULL) AND ((library.libtype_id in ( " & in_typeid_string & ")) AND (libtype.libtype_id = library.libtype_id) AND (" & in_parentOnly_string & ")) "
                     params.Add(Jallavik.Cms.SqlDbParameter.SqlInParameter("@contentLanguage", m_RequestInfo.ContentLanguage, DbType.Int64, 8))
+                    ' A SqlParameter belongs to one command only, so each batch gets its own copy
+                    ' of the type parameters.
                     For Each parameter In sparams
-                        params.Add(parameter)
+                        params.Add(Jallavik.Cms.SqlDbParameter.SqlInParameter(parameter.ParameterName, parameter.Value, DbType.Int64, 8))
                     Next
                     dr = ExecSQLReturnDR(RequestString, params)
                     Do While dr.Read()
@@ -339,6 +344,8 @@ Partial Public Class EkContentRW
                         ' previous object now lives in cReturn.
                         cLibShort = New Collection()
                     Loop
+                    dr.Close()
+                    dr = Nothing
                 Next
             End If
         Catch ex As Exception
@@ -426,7 +433,7 @@ Partial Public Class EkContentRW
                     ' For a user approver the insert runs only when no row exists yet for this
                     ' content, language and chain index. The group branch inserts
                     ' unconditionally.
-                    Sql = "If not exists (Select Content_id from approval_status_tbl where content_id =" & CLng(cObj1("ContentID")) & "  AND content_language=" & m_RequestInfo.ContentLanguage & " AND chain_index = " & CInt(cObj1("ChainIndex")) & ""
+                    Sql = "If not exists (Select Content_id from approval_status_tbl where content_id =" & CLng(cObj1("ContentID")) & "  AND content_language=@content_language AND chain_index = " & CInt(cObj1("ChainIndex")) & ""
                     Sql = Sql & ")Begin "
                     Sql = Sql & "INSERT INTO approval_status_tbl(content_id, content_language,group_id, user_id, chain_index, last_edit_date) " & _
                     "VALUES(@content_id, @content_language, @group_id, @user_id, @chain_index, @last_edit_date) End"
