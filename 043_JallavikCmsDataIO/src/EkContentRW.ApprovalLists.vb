@@ -48,7 +48,7 @@ Partial Public Class EkContentRW : Inherits EkModuleRW
                                 retObjVal.Add(EkFunctions.ReadDbString(dr1("last_edit_fname")) & " " & EkFunctions.ReadDbString(dr1("last_edit_lname")), "SubmittedBy")
                                 ' A null or empty go-live date is stored as Nothing rather
                                 ' than a date.
-                                If (IsDBNull(dr1("go_live_date")) Or dr1("go_live_date") = "") Then
+                                If (IsDBNull(dr1("go_live_date")) OrElse dr1("go_live_date") = "") Then
                                     retObjVal.Add(Nothing, "GoLive")
                                 Else
                                     retObjVal.Add(EkFunctions.ReadDbDate(dr1("go_live_date")), "GoLive")
@@ -92,7 +92,7 @@ Partial Public Class EkContentRW : Inherits EkModuleRW
                                 ' The name is built as "first last" from users, unlike the
                                 ' last_edit names used in the first pass.
                                 retObjVal.Add(EkFunctions.ReadDbString(dr2.Item("first_name")) & " " & EkFunctions.ReadDbString(dr2.Item("last_name")), "SubmittedBy")
-                                If (IsDBNull(dr2.Item("go_live_date")) Or dr2.Item("go_live_date") = "") Then
+                                If (IsDBNull(dr2.Item("go_live_date")) OrElse dr2.Item("go_live_date") = "") Then
                                     retObjVal.Add(Nothing, "GoLive")
                                 Else
                                     retObjVal.Add(EkFunctions.ReadDbDate(dr2.Item("go_live_date")), "GoLive")
@@ -238,7 +238,7 @@ Partial Public Class EkContentRW : Inherits EkModuleRW
 
             ' This must stay the last clause added, because every WHERE condition has to come
             ' before ORDER BY.
-            strSQL = strSQL & "ORDER BY " & strOrderBy & " " & strDirection
+            strSQL = strSQL & " ORDER BY " & strOrderBy & " " & strDirection
 
             ' All six parameters are always added, even those the built SQL does not
             ' reference. Adding a new parameter reference here only needs a matching Add
