@@ -220,7 +220,7 @@ Partial Public Class EkContentRW
             ' index is shifted, or its content id goes back to the caller.
             Using con As DbConnection = GetDBConnection()
                 Using cmd As DbCommand = GetDBCommand(con, "cms_getapp_affected")
-                    Command.Parameters.Add(SqlDbParameter.SqlInParameter("groupid", groupId, DbType.Int64, 8))
+                    cmd.Parameters.Add(SqlDbParameter.SqlInParameter("groupid", groupId, DbType.Int64, 8))
                     con.Open()
                     Using reader As DbDataReader = cmd.ExecuteReader()
                         While (reader.Read)
@@ -491,9 +491,13 @@ Partial Public Class EkContentRW
                         ' order of 2 replaces the second entry.
                         Dim approvalOrder As Integer = Convert.ToInt32(escalationUserInfo.Item("ApprovalOrder"))
                         Result.Remove(approvalOrder)
-                        ' Inserting before the position just removed puts the escalation user at
-                        ' that same position, with no key.
-                        Result.Add(escalationUserInfo, Nothing, approvalOrder)
+                        ' Inserting before the position just removed, or appending when it was the
+                        ' last, puts the escalation user at that same position, with no key.
+                        If approvalOrder > Result.Count Then
+                            Result.Add(escalationUserInfo)
+                        Else
+                            Result.Add(escalationUserInfo, Nothing, approvalOrder)
+                        End If
                     End If
                 End If
             Catch ex As Exception
