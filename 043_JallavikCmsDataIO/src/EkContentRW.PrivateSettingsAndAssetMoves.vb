@@ -651,8 +651,8 @@ Partial Public Class EkContentRW
                 ' and stamps last_crawl_date in UTC. The result is False whenever no exception is
                 ' raised.
                 dbCommand.CommandText = "update content set private=dbo.IsPrivateContent(@contentid,@languageid),last_crawl_date = GETUTCDATE() where content_id=@contentid and content_language=@languageid"
-                Command.Parameters.Add(SqlDbParameter.SqlInParameter("contentid", contentId, DbType.Int64, 8))
-                Command.Parameters.Add(SqlDbParameter.SqlInParameter("languageid", m_RequestInfo.ContentLanguage, DbType.Int32, 4))
+                dbCommand.Parameters.Add(SqlDbParameter.SqlInParameter("contentid", contentId, DbType.Int64, 8))
+                dbCommand.Parameters.Add(SqlDbParameter.SqlInParameter("languageid", m_RequestInfo.ContentLanguage, DbType.Int32, 4))
                 connection.Open()
                 dbCommand.ExecuteNonQuery()
             End Using
