@@ -270,7 +270,7 @@ Partial Public Class EkContentRW
         Try
             Using connection As DbConnection = GetDBConnection()
                 Using dbCommand As DbCommand = GetDBCommand(connection, "sync_updatecontentasenumerable")
-                    With Command.Parameters
+                    With dbCommand.Parameters
                         .Add(Jallavik.Cms.SqlDbParameter.SqlInParameter("content_id", contentId, DbType.Int64, 8))
                         .Add(Jallavik.Cms.SqlDbParameter.SqlInParameter("content_language", contentLanguage, DbType.Int32, 4))
                     End With
@@ -290,7 +290,7 @@ Partial Public Class EkContentRW
         Try
             Using connection As DbConnection = GetDBConnection()
                 Using dbCommand As DbCommand = GetDBCommand(connection, "cms_UpdateContentDates")
-                    With Command.Parameters
+                    With dbCommand.Parameters
                         ' DateTime.MinValue means leave unchanged, so the parameter is
                         ' omitted. SQL datetime could not hold that value anyway, since its
                         ' range starts in 1753.
