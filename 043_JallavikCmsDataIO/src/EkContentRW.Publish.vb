@@ -117,7 +117,7 @@ Partial Public Class EkContentRW
                             ContentObj02.Add(contentHtml0, "ContentHtml")
                             If EkFunctions.DoesKeyExist(ContentObj03, "MediaText") AndAlso ContentObj03("MediaText") <> "" Then
                                 ContentObj03.Remove("ContentHtml")
-                                ContentObj03.Add(ContentObj02("MediaText"), "ContentHtml")
+                                ContentObj03.Add(ContentObj03("MediaText"), "ContentHtml")
                             End If
                         Else
                             ' Other staged assets publish an empty HTML body.
@@ -276,6 +276,7 @@ Partial Public Class EkContentRW
                     Dim iFolderID As Long = ContentObj02("FolderID")
                     ContentObj02.Remove("FolderID")
                     ContentObj02.Add(0, "FolderID")
+                    AddWorkToService(ContentObj02, actionList)
                     ContentObj02.Remove("FolderID")
                     ContentObj02.Add(iFolderID, "FolderID")
                 ElseIf ContentObj02("EndDate") Is Nothing OrElse ContentObj02("LastEditDate") Is Nothing OrElse (DateTime.TryParse(ContentObj02("EndDate").ToString(), endDate) AndAlso DateTime.TryParse(ContentObj02("LastEditDate").ToString(), lastEditDate) AndAlso DateTime.Compare(endDate, lastEditDate) >= 0) Then
