@@ -193,7 +193,7 @@ Partial Public Class EkContentRW
                     Using m_rdr As SqlDataReader = m_cmd.ExecuteReader()
                         maxID = 0
                         While m_rdr.Read()
-                            maxID = m_rdr("maxID")
+                            If Not IsDBNull(m_rdr("maxID")) Then maxID = m_rdr("maxID")
                         End While
                     End Using
                 End Using
