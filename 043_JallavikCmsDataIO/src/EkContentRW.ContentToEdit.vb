@@ -193,7 +193,7 @@ Partial Public Class EkContentRW
             If (m_RequestInfo.ContentLanguage <> -1) Then
                 sSql = sSql & "WHERE content_edit.content_id = @content_id AND content_edit.content_language=@content_language AND content.content_id =@content_id AND content.content_language=@content_language"
             Else
-                sSql = sSql & "WHERE content_edit.content_id = @content_id AND content.content_id =@content_id"
+                sSql = sSql & "WHERE content_edit.content_id = @content_id AND content.content_id =@content_id AND content.content_language = content_edit.content_language"
             End If
             ' The folder is joined through content.folder_id, not content_edit.folder_id.
             sSql = sSql & " AND (content_folder_tbl.folder_id = content.folder_id)"
