@@ -326,7 +326,7 @@ Partial Public Class EkContentRW
                 End If
             End If
 
-            Return False
+            Return retVal
         Catch ex As Exception
             EkException.ThrowException(ex)
         Finally
