@@ -144,7 +144,9 @@ Partial Public Class EkContentRW
                    blnFailed = DeleteEditFrmValidation(Id)
                    ' Metadata and the content_edit row are removed only when deleting the saved
                    ' draft does not report failure.
-                   blnFailed = DeleteSaveContent(Id, Nothing)
+                   If (Not blnFailed) Then
+                       blnFailed = DeleteSaveContent(Id, Nothing)
+                   End If
                    If (Not blnFailed) Then
                        blnFailed = DeleteEditContentMetaDataByID(Id)
                    End If
