@@ -52,7 +52,7 @@ Partial Public Class EkContentRW
 					End If
 					' A nonzero count becomes True. That means at least one listed folder has
 					' pending edits, and only then is the edit-table select added.
-					PreviewCount = Convert.ToBoolean(MyBase.ExecSQLReturnValue("select count(*) from content_edit where folder_id in (" & FolderString & ")", Nothing))
+					PreviewCount = Convert.ToBoolean(MyBase.ExecSQLReturnValue("select count(*) from content_edit where folder_id in (" & FolderString & ")", SQParams))
 				End If
 			End If
 
@@ -120,7 +120,7 @@ Partial Public Class EkContentRW
 							' Without fragments, the word must have a space on both sides. A
 							' word at the very start or end of content_html, or next to
 							' punctuation or markup, is not found.
-							SQParams.Add(SqlDbParameter.SqlInParameter("@searchString_" & RecordCount, "% " & SearchTextRaw(i) & " %", DbType.String, SearchTextRaw(i).Length + 2))
+							SQParams.Add(SqlDbParameter.SqlInParameter("@searchString_" & RecordCount, "% " & SearchTextRaw(i) & " %", DbType.String, SearchTextRaw(i).Length + 4))
 						End If
 					Next i
 				ElseIf SearchType = "OR" Then
@@ -128,12 +128,13 @@ Partial Public Class EkContentRW
 					SearchTextSQL = "AND ( "
 					RecordCount = 0
 					For i = LBound(SearchTextRaw) To UBound(SearchTextRaw)
+						If SearchTextRaw(i) = "" AndAlso Trim(SearchText) <> "" Then Continue For
 						RecordCount += 1
 						SearchTextSQL += "content.content_html LIKE @searchString_" & RecordCount & " OR "
 						If AllowFragments <> 0 Then
 							SQParams.Add(SqlDbParameter.SqlInParameter("@searchString_" & RecordCount, "%" & SearchTextRaw(i) & "%", DbType.String, SearchTextRaw(i).Length + 2))
 						Else
-							SQParams.Add(SqlDbParameter.SqlInParameter("@searchString_" & RecordCount, "% " & SearchTextRaw(i) & " %", DbType.String, SearchTextRaw(i).Length + 2))
+							SQParams.Add(SqlDbParameter.SqlInParameter("@searchString_" & RecordCount, "% " & SearchTextRaw(i) & " %", DbType.String, SearchTextRaw(i).Length + 4))
 						End If
 					Next i
 					' This cuts the trailing "OR " and closes the bracket. For example, "AND (
@@ -145,7 +146,7 @@ Partial Public Class EkContentRW
 					If AllowFragments <> 0 Then
 						SQParams.Add(SqlDbParameter.SqlInParameter("@searchString", "%" & SearchText & "%", DbType.String, SearchText.Length + 2))
 					Else
-						SQParams.Add(SqlDbParameter.SqlInParameter("@searchString", "% " & SearchText & " %", DbType.String, SearchText.Length + 2))
+						SQParams.Add(SqlDbParameter.SqlInParameter("@searchString", "% " & SearchText & " %", DbType.String, SearchText.Length + 4))
 					End If
 				End If
 			Else
@@ -200,10 +201,10 @@ Partial Public Class EkContentRW
 
 			If PreviewMode Then
 				If PreviewCount Then
-					' In preview, any item with a content_edit row is dropped from the live
-					' half and returned by the second select instead, so each item appears
-					' once.
-					sql += "AND (content.content_id NOT IN (SELECT " & " content_id FROM content_edit WHERE (folder_id IN (" & FolderString & ")))) " 'Close first block and weed out duplicate content rows
+					' In preview, any item with a content_edit row in the same language is
+					' dropped from the live half and returned by the second select instead,
+					' so each item appears once.
+					sql += "AND (content.content_id NOT IN (SELECT " & " content_id FROM content_edit WHERE (folder_id IN (" & FolderString & ")) AND (content_edit.content_language = content.content_language))) " 'Close first block and weed out duplicate content rows
 				End If
 			End If
 
@@ -230,7 +231,7 @@ Partial Public Class EkContentRW
 						" content.inherit_permissions_from, " & _
 						Common.EkFunctions.GetDateRequest("content_edit.go_live", "", m_RequestInfo.ProviderInvariantName) & ", " & _
 						Common.EkFunctions.GetDateRequest("content_edit.end_date", "", m_RequestInfo.ProviderInvariantName) & ",content_edit.end_date_action,content.content_type," & _
-						" content.published,content.private as private_content, content_edit.content_teaser" & _
+						" content.published,content.private as private_content, content_folder_tbl.private_content as folder_private_content, content_edit.content_teaser" & _
 						" FROM content, content_edit, content_folder_tbl" & _
 						" WHERE (content.searchable = 1) "
 
@@ -244,7 +245,7 @@ Partial Public Class EkContentRW
 									" OR ((content.inherit_permissions = 1) AND (content.inherit_permissions_from = content_folder_tbl.folder_id) )) " & _
 								Replace(SearchTextSQL, "content.content_html", "content_edit.content_html") & ") " & _
 									"AND ((content.published = 1) OR ((content.published = 0) AND (content.content_status = 'P'))) " & _
-									"AND (content.content_id = content_edit.content_id)) " '	Close AND parens for folder and Where
+									"AND (content.content_id = content_edit.content_id) AND (content.content_language = content_edit.content_language)) " '	Close AND parens for folder and Where
 				End If
 			End If
 
