@@ -11,6 +11,8 @@ Imports Jallavik.Cms.SqlDbParameter
 Partial Public Class EkContentRW
     Inherits EkModuleRW
 
+    Private Shared s_contentMetaListSerializer As XmlSerializer
+
     ''' <summary>
     ''' Inserts one row into integrated_search. The parameter sizes cap the stored lengths, for
     ''' example 256 characters for the directory.
@@ -314,11 +316,18 @@ Partial Public Class EkContentRW
                         folderMeta = New Global.FolderMetaData
                         ' The query compares folder_id with a single value, so every row
                         ' carries the same folder_id. If no rows are returned, oldFolderId
-                        ' stays 0.
+                        ' is read from the inherit source below.
                         oldFolderId = CType(dataReader("folder_id"), Long)
                         oldMetadataTypeIdList.Add(CType(dataReader("custom_field_set_id"), Long))
                     End While
                 End Using
+                If oldMetadataTypeIdList.Count = 0 Then
+                    cmd.CommandText = "select content_folder_tbl.inherit_metadata_from from content_folder_tbl where content_folder_tbl.folder_id = (select content_folder_tbl.parent_id from content_folder_tbl where folder_id = @folder_id )"
+                    Dim inheritSource As Object = cmd.ExecuteScalar()
+                    If inheritSource IsNot Nothing AndAlso Not IsDBNull(inheritSource) Then
+                        oldFolderId = CLng(inheritSource)
+                    End If
+                End If
             End Using
         End Using
 
@@ -602,7 +611,11 @@ Partial Public Class EkContentRW
             End If
         Next
 
-        Dim serializerMeta As XmlSerializer = New XmlSerializer(GetType(ContentMetaData()), xOver)
+        Dim serializerMeta As XmlSerializer = s_contentMetaListSerializer
+        If serializerMeta Is Nothing Then
+            serializerMeta = New XmlSerializer(GetType(ContentMetaData()), xOver)
+            s_contentMetaListSerializer = serializerMeta
+        End If
         Dim writerMeta As StringWriter = New StringWriter(System.Globalization.CultureInfo.InvariantCulture)
         serializerMeta.Serialize(writerMeta, metaList)
 
