@@ -67,7 +67,7 @@ Partial Public Class EkContentRW
             Using comm As New SqlClient.SqlCommand(sql, conn)
                 comm.Parameters.Add("@meta_type_id", SqlDbType.BigInt).Value = CLng(cMeta("MetaTypeID"))
                 comm.Parameters.Add("@save_id", SqlDbType.BigInt).Value = CLng(cMeta("SaveID"))
-                comm.Parameters.Add("@meta_value", SqlDbType.NVarChar, 255).Value = EkFunctions.GetDbString(CStr(cMeta("MetaText")), -1, True)
+                comm.Parameters.Add("@meta_value", SqlDbType.NVarChar).Value = EkFunctions.GetDbString(CStr(cMeta("MetaText")), -1, True)
                 conn.Open()
                 comm.ExecuteNonQuery()
             End Using
@@ -180,7 +180,9 @@ Partial Public Class EkContentRW
                                 cMeta.Add(_cMetaType("MetaRemoveDuplicates"), "MetaRemoveDuplicates")
                                 cMeta.Add(_cMetaType("MetaAllowSearch"), "MetaAllowSearch")
                                 cMeta.Add(_cMetaType("MetaDisplay"), "MetaDisplay")
-                                cMeta.Add(_cMetaType("MetaSelectableText"), "SelectableOnly")
+                                cMeta.Add(_cMetaType("SelectableOnly"), "SelectableOnly")
+                                cMeta.Add(_cMetaType("AllowMulti"), "AllowMulti")
+                                cMeta.Add(_cMetaType("MetaSelectableText"), "MetaSelectableText")
                                 cMeta.Add(_cMetaType("MetaLanguage"), "MetaLanguage")
                                 cMeta.Add(_cMetaType("ObjectType"), "ObjectType")
                                 cMeta.Add(_cMetaType("MetaDisplayEE"), "MetaDisplayEE")
@@ -270,9 +272,10 @@ Partial Public Class EkContentRW
                                 cMeta.Add(_cMetaType("MetaDisplayEE"), "MetaDisplayEE")
                             End If
                             ' Keyed by type ID. When the request language is -1, rows for
-                            ' several languages share a type ID, and the second one makes
-                            ' Collection.Add throw.
-                            cResult.Add(cMeta, CStr(cMeta("MetaTypeID")))
+                            ' several languages share a type ID; only the first is kept.
+                            If Not cResult.Contains(CStr(cMeta("MetaTypeID"))) Then
+                                cResult.Add(cMeta, CStr(cMeta("MetaTypeID")))
+                            End If
                         Loop While dr.Read
                     End If
                 End Using
