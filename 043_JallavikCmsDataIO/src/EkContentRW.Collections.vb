@@ -222,7 +222,7 @@ Partial Public Class EkContentRW
             .Template = CStr(NavObj("CollectionTemplate")),
             .Description = NavObj("CollectionDescription").ToString(),
             .FolderId = CLng(NavObj("FolderID")),
-            .Recursive = CLng(NavObj("FolderID")) <> 0,
+            .Recursive = CLng(NavObj("Recursive")) <> 0,
             .UserId = CLng(NavObj("UserID")),
             .EditorLName = NavObj("EditorLName").ToString(),
             .EditorFName = NavObj("EditorFName").ToString(),
@@ -389,9 +389,9 @@ Partial Public Class EkContentRW
                             ' the insert while the reader is open. The insert runs on a second
                             ' connection after this one closes.
                             insertValues = New Hashtable
-                            insertValues.Add("nav_name", EkFunctions.GetDbString(EkFunctions.HtmlEncode(CStr(reader("nav_name"))), -1, False))
-                            insertValues.Add("nav_template", EkFunctions.GetDbString(EkFunctions.HtmlEncode(CStr(reader("nav_template"))), -1, False))
-                            insertValues.Add("nav_description", EkFunctions.GetDbString(EkFunctions.HtmlEncode(CStr(reader("nav_description"))), -1, False))
+                            insertValues.Add("nav_name", EkFunctions.GetDbString(CStr(reader("nav_name")), -1, False))
+                            insertValues.Add("nav_template", EkFunctions.GetDbString(CStr(reader("nav_template")), -1, False))
+                            insertValues.Add("nav_description", EkFunctions.GetDbString(CStr(reader("nav_description")), -1, False))
                             insertValues.Add("folder_id", EkFunctions.ReadDbLongNumber(reader("folder_id"), 0))
                             insertValues.Add("recursive", EkFunctions.ReadDbWholeNumber(reader("recursive")))
                             insertValues.Add("user_id", EkFunctions.ReadDbLongNumber(reader("user_id"), 0))
@@ -445,14 +445,16 @@ Partial Public Class EkContentRW
                 command.Parameters.Add("@nav_id", SqlDbType.BigInt).Value = collectionId
                 command.ExecuteNonQuery()
 
-                ' Items are copied with their current order_loc, whatever the collection's status
-                ' was.
-                newNavToContentStageSqlStmt.Append("insert into nav_to_content_stage_tbl ")
-                newNavToContentStageSqlStmt.Append("select nav_id, content_id, content_language, order_loc from nav_to_content_tbl where nav_id = @nav_id")
-                command.Parameters.Clear()
-                command.CommandText = newNavToContentStageSqlStmt.ToString
-                command.Parameters.Add("@nav_id", SqlDbType.BigInt).Value = collectionId
-                command.ExecuteNonQuery()
+                ' Items are copied with their current order_loc only when a new stage row was
+                ' inserted. A submitted collection keeps its existing staged items.
+                If (newNavStageSqlStmt.Length > 0) Then
+                    newNavToContentStageSqlStmt.Append("insert into nav_to_content_stage_tbl ")
+                    newNavToContentStageSqlStmt.Append("select nav_id, content_id, content_language, order_loc from nav_to_content_tbl where nav_id = @nav_id")
+                    command.Parameters.Clear()
+                    command.CommandText = newNavToContentStageSqlStmt.ToString
+                    command.Parameters.Add("@nav_id", SqlDbType.BigInt).Value = collectionId
+                    command.ExecuteNonQuery()
+                End If
 
             End Using
         End Using
