@@ -134,13 +134,13 @@ Partial Public Class EkContentRW
                 If Len(sQuery) Then
                     sQuery = sQuery & "AND "
                 End If
-                sQuery = sQuery & "(usergroup_id IN(@usergroup_id)) "
+                sQuery = sQuery & "(usergroup_id IN(" & BuildConfigInList("@usergroup_id", UserGroups) & ")) "
             End If
             If Len(Folders) Then
                 If Len(sQuery) Then
                     sQuery = sQuery & "AND "
                 End If
-                sQuery = sQuery & "(folder_id IN(@folder_id)) "
+                sQuery = sQuery & "(folder_id IN(" & BuildConfigInList("@folder_id", Folders) & ")) "
             End If
             If ContentID <> 0 Then
                 If Len(sQuery) Then
@@ -153,16 +153,20 @@ Partial Public Class EkContentRW
                 End If
             End If
 
+            If Len(sQuery) = 0 Then
+                Return ColRet
+            End If
+
             cSQL = "SELECT config_id, user_id, usergroup_id, folder_id, content_id, site, config_xml " _
                 & "FROM config_tbl WHERE (" & sQuery & ") "
             Using connection As New SqlConnection(m_RequestInfo.ConnectionString)
                 Using command As New SqlCommand(cSQL, connection)
                     command.CommandType = CommandType.Text
                     If Len(UserGroups) Then
-                        command.Parameters.Add("@usergroup_id", SqlDbType.NVarChar).Value = UserGroups
+                        AddConfigInParams(command, "@usergroup_id", UserGroups)
                     End If
                     If Len(Folders) Then
-                        command.Parameters.Add("@folder_id", SqlDbType.NVarChar).Value = Folders
+                        AddConfigInParams(command, "@folder_id", Folders)
                     End If
                     If ContentID <> 0 Then
                         command.Parameters.Add("@content_id", SqlDbType.BigInt).Value = ContentID
@@ -422,5 +426,21 @@ Partial Public Class EkContentRW
         End Try
         Return New Collection
     End Function
+
+    Private Function BuildConfigInList(ByVal prefix As String, ByVal values As String) As String
+        Dim parts() As String = values.Split(","c)
+        Dim names(parts.Length - 1) As String
+        For i As Integer = 0 To parts.Length - 1
+            names(i) = prefix & i.ToString()
+        Next
+        Return String.Join(",", names)
+    End Function
+
+    Private Sub AddConfigInParams(ByVal command As SqlCommand, ByVal prefix As String, ByVal values As String)
+        Dim parts() As String = values.Split(","c)
+        For i As Integer = 0 To parts.Length - 1
+            command.Parameters.Add(prefix & i.ToString(), SqlDbType.NVarChar).Value = parts(i).Trim()
+        Next
+    End Sub
 
 End Class
