@@ -426,8 +426,9 @@ Partial Public Class EkContentRW
                         ' starting at parent 0. For "/Marketing/Events" the segments are "",
                         ' "Marketing" and "Events". The empty one is skipped, "Marketing" is
                         ' found under 0, and "Events" under that ID. A segment with no match
-                        ' yields 0, so the next segment is looked up under parent 0.
+                        ' yields 0, and the lookup stops there with 0 as the result.
                         RetValFolderId = GetFolderIdFromName(RetValFolderId, folderName)
+                        If RetValFolderId = 0 Then Exit For
                     End If
                 Next
 
