@@ -135,7 +135,7 @@ Partial Public Class EkContentRW
     ''' <summary>
     ''' Looks up folders by name and returns a collection of FolderID/ParentID pairs keyed by
     ''' folder id. Only non-blank names become parameters, and their conditions are joined with
-    ''' AND.
+    ''' OR.
     ''' </summary>
     Public Function GetAllFoldersWithNames(ByRef strFolderNames As String()) As Microsoft.VisualBasic.Collection
         Dim rsItem As New Microsoft.VisualBasic.Collection
@@ -155,11 +155,15 @@ Partial Public Class EkContentRW
                     ' Each name is passed as its own numbered parameter, sized to the length
                     ' of the prepared string.
                     parameters.Add(SqlDbParameter.SqlInParameter("@folderName_" & paramIdx, EkFunctions.GetDbString(Trim(strFolderNames(i)), -1, True), System.Data.DbType.String, EkFunctions.GetDbString(Trim(strFolderNames(i)), -1, True).Length))
-                    sCriteria += "(folder_name = @folderName_" & paramIdx & ") AND "
+                    sCriteria += "(folder_name = @folderName_" & paramIdx & ") OR "
                 End If
             Next i
-            ' This strips the final " AND " left by the loop.
-            sCriteria = Left(sCriteria, Len(sCriteria) - Len(" AND "))
+            ' This strips the final " OR " left by the loop.
+            If Len(sCriteria) > 0 Then
+                sCriteria = Left(sCriteria, Len(sCriteria) - Len(" OR "))
+            Else
+                sCriteria = "1 = 0"
+            End If
             sSql = sSql & sCriteria & ")"
 
             drItem = ExecSQLReturnDR(sSql, parameters)
@@ -246,8 +250,10 @@ Partial Public Class EkContentRW
                             Do While dr.Read()
                                 Dim _result As Boolean = False
                                 ReadAssetFields(dr, assetId, assetVersion, _result)
-                                If _result AndAlso assetVersion.Length > 0 AndAlso IsNothing(assetSvc) AndAlso Common.EkFunctions.IsContextValid() Then
-                                    assetSvc = New AssetManagement.AssetManagementService()
+                                If _result AndAlso assetVersion.Length > 0 AndAlso Common.EkFunctions.IsContextValid() Then
+                                    If IsNothing(assetSvc) Then
+                                        assetSvc = New AssetManagement.AssetManagementService()
+                                    End If
                                     ' Errors from the asset service are ignored, so the
                                     ' database purge still runs.
                                     Try
