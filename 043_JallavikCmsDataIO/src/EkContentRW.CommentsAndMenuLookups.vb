@@ -210,7 +210,6 @@ Partial Public Class EkContentRW
     Public Function IsSubmenuTitleExists(ByVal ParentMenuID As Int64, ByVal SubMenuTitle As String) As Boolean
         Dim ReturnValue As Boolean = False
         Try
-            SubMenuTitle = Replace(SubMenuTitle, "%", "\%")
             Const sSql As String = "SELECT mnu_id FROM menu_tbl WHERE " _
             & "mnu_type = 1 AND parent_id = @parent_id AND content_language = " _
             & "@content_language  AND mnu_name = @mnu_name "
@@ -434,7 +433,7 @@ Partial Public Class EkContentRW
             ' A non-zero count means a menu row was found, and items are loaded only in that case.
             If ReturnValue.Count Then
                 If GetItems Then
-                    MenuItems = Me.pGetMenuItem(nID, TemplateLink)
+                    MenuItems = Me.pGetMenuItem(CLng(ReturnValue("MenuID")), TemplateLink)
                     For Each foo As Collection In MenuItems
                         ' Items are de-duplicated on the key ID_ContentLanguage, for example
                         ' "42_1033", and the first occurrence wins. Adding a duplicate key to a
