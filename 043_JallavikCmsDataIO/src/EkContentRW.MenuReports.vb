@@ -335,7 +335,7 @@ Partial Public Class EkContentRW
                     aMenuInfo.Add(EkFunctions.FormatDisplayDate(aMenuInfo.Item("LastEditDate"), Me.GetValidContentLanguage(), Me.m_RequestInfo.UserTimeZone), "DisplayLastEditDate")
                     aMenuInfo.Add(CLng(dr("user_id")), "UserID")
                     aMenuInfo.Add(EkFunctions.ReadDbString(dr("last_edit_fname")), "EditorFName")
-                    aMenuInfo.Add(EkFunctions.ReadDbString(dr("last_edit_fname")), "EditorLName")
+                    aMenuInfo.Add(EkFunctions.ReadDbString(dr("last_edit_lname")), "EditorLName")
                     aMenuInfo.Add(EkFunctions.ReadDbString(dr("mnu_image")), "MenuImage")
                     If Not IsDBNull(dr("mnu_image_override")) Then
                         If CInt(dr("mnu_image_override")) = 1 Then
