@@ -180,7 +180,12 @@ Partial Public Class EkContentRW
             ' This finds out whether the menu already has a version in the current language.
             ' The first row found also supplies the parent, ancestor and type needed to create
             ' one.
-            strSql = "SELECT * from menu_tbl where mnu_id= @mnu_id AND content_language= @content_language"
+            strSql = "SELECT * from menu_tbl where mnu_id= @mnu_id"
+            If (GetValidLanguage(m_RequestInfo.ContentLanguage) <> m_RequestInfo.ContentLanguage) Then
+                ' All languages (-1) or none (0) is no language to add a version in, so only
+                ' its own rows are read, which finds none.
+                strSql = strSql & " AND content_language= @content_language"
+            End If
             Using connection As New SqlConnection(m_RequestInfo.ConnectionString)
                 Using command As New SqlCommand(strSql, connection)
                     command.CommandType = CommandType.Text
@@ -252,9 +257,9 @@ Partial Public Class EkContentRW
                         command.Parameters.Add("@mnu_id", SqlDbType.BigInt).Value = CLng(MenuObj("MenuID"))
                         command.Parameters.Add("@content_language", SqlDbType.Int).Value = m_RequestInfo.ContentLanguage
                         command.Parameters.Add("@folder_id", SqlDbType.BigInt).Value = CLng(MenuObj("FolderID"))
-                        ' This branch runs only when the query read no row, so MenuParentID,
-                        ' MenuAncestorID and MenuType were not added above and have to be
-                        ' supplied by the caller.
+                        ' This branch runs when no row for the current language was read, so
+                        ' MenuParentID, MenuAncestorID and MenuType come from another language
+                        ' version read above.
                         command.Parameters.Add("@parent_id", SqlDbType.BigInt).Value = CLng(MenuObj("MenuParentID"))
                         ' A NULL ancestor is passed through as NULL, because CLng would throw
                         ' on DBNull.
