@@ -266,8 +266,8 @@ Partial Public Class EkContentRW
 
                         ' Loop through the results
                         While dr.Read()
-                            ' Collection keys must be unique, so a second matching row makes Add
-                            ' throw. The query is expected to return at most one row.
+                            ' Collection keys must be unique, so only the first matching row is
+                            ' read. With no language set, several rows can match.
                             _MenuItem.Add(CStr(dr("id")), "ID")
                             _MenuItem.Add(CStr(dr("mnu_id")), "MenuID")
                             _MenuItem.Add(CStr(dr("item_id")), "ItemID")
@@ -291,6 +291,7 @@ Partial Public Class EkContentRW
                             Else
                                 _MenuItem.Add(False, "ImageOverride")
                             End If
+                            Exit While
                         End While
                     End Using
                 End Using
