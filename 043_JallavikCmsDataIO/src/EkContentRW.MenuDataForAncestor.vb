@@ -175,9 +175,9 @@ Partial Public Class EkContentRW
 							End If
 
 							If (EkFunctions.ReadDbString(dr("con_edit_content_title")).Length > 0) And (PreviewMode = True) Then
-								GoLive = dr("con_edit_go_live")
+								GoLive = EkFunctions.FormatDBDate(dr("con_edit_go_live"))
 							Else
-								GoLive = dr("go_live")
+								GoLive = EkFunctions.FormatDBDate(dr("go_live"))
 							End If
 							' ContentStartDate holds either a date or an empty string, so
 							' readers must handle both types.
