@@ -51,11 +51,11 @@ Partial Public Class EkContentRW
                         Using drFormVal As SqlDataReader = cmdExt.ExecuteReader()
                             If drFormVal.Read() Then
                                 Do
-                                    strEkv = "ekv=""" & drFormVal("validation_id") & ""
+                                    strEkv = "ekv=""" & drFormVal("validation_id") & """"
                                     ' Only the first occurrence of this rule's ekv marker is reset
                                     ' to 0 for each copied row, so each row renames one marker in
                                     ' the HTML.
-                                    strInputString = Replace(strInputString, strEkv, "ekv=""" & CStr(CLng(CStr("0"))) & "", 1)
+                                    strInputString = Replace(strInputString, strEkv, "ekv=""" & CStr(CLng(CStr("0"))) & """", 1)
                                     ' The following creates a new validation record using the current form validation content ID.
                                     Using connExtI As SqlConnection = New SqlConnection(m_RequestInfo.ConnectionString)
                                         Using cmdExtI As SqlCommand = New SqlCommand("cms_AddFormValidation", connExtI)
@@ -84,8 +84,8 @@ Partial Public Class EkContentRW
                                         connEdit.Open()
                                         Using drFormValEdit As SqlDataReader = cmdEdit.ExecuteReader()
                                             Do While drFormValEdit.Read
-                                                strEkv = "ekv=""" & drFormValEdit("validation_id") & ""
-                                                strInputString = Replace(strInputString, strEkv, "ekv=""" & CStr(CLng(CStr("0"))) & "", 1)
+                                                strEkv = "ekv=""" & drFormValEdit("validation_id") & """"
+                                                strInputString = Replace(strInputString, strEkv, "ekv=""" & CStr(CLng(CStr("0"))) & """", 1)
                                                 ' The following creates a new validation record using the current form validation content ID.
                                                 Using connExtI As SqlConnection = New SqlConnection(m_RequestInfo.ConnectionString)
                                                     Using cmdExtI As SqlCommand = New SqlCommand("cms_AddFormValidation", connExtI)
@@ -282,12 +282,12 @@ Partial Public Class EkContentRW
 
             If (RequestType = EkEnumeration.MaxSize.ContentGrid) Then
                 If (Jallavik.Cms.Common.EkFunctions.IsNumeric(sSize(LBound(sSize))) AndAlso (Convert.ToInt32(sSize(LBound(sSize))) > 0 And Convert.ToInt32(sSize(LBound(sSize))) <= 1000000)) Then
-                    iMaxVal = 1000000
+                    iMaxVal = Convert.ToInt32(sSize(LBound(sSize)))
                 End If
             ElseIf (RequestType = EkEnumeration.MaxSize.ContentDetails) Then
                 ' The second entry is used only when it is numeric and between 1 and 65000;
                 ' otherwise the default 65000 is returned.
-                If (sSize.Length > 0 AndAlso Jallavik.Cms.Common.EkFunctions.IsNumeric(sSize(LBound(sSize) + 1)) AndAlso (Convert.ToInt32(sSize(LBound(sSize) + 1)) > 0 And Convert.ToInt32(sSize(LBound(sSize) + 1)) <= 65000)) Then
+                If (sSize.Length > 1 AndAlso Jallavik.Cms.Common.EkFunctions.IsNumeric(sSize(LBound(sSize) + 1)) AndAlso (Convert.ToInt32(sSize(LBound(sSize) + 1)) > 0 And Convert.ToInt32(sSize(LBound(sSize) + 1)) <= 65000)) Then
                     iMaxVal = Convert.ToInt32(sSize(LBound(sSize) + 1))
                 End If
             End If
