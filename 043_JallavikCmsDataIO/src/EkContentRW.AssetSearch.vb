@@ -103,6 +103,9 @@ Partial Public Class EkContentRW
 					Return Nothing
 				End If
 			End If
+			If oSR.SearchResults Is Nothing Then
+				Return Nothing
+			End If
 			cnt = oSR.SearchResults.Length
 
 			If (oSR.SearchResults IsNot Nothing AndAlso oSR.SearchResults.Length > 0) Then
@@ -247,7 +250,7 @@ Partial Public Class EkContentRW
 											Dim assetId As String = CType(rdr("asset_id"), String)
 											For i = 0 To oSR.SearchResults.Length - 1
 												' Asset IDs are compared without regard to case.
-												If (oSR.SearchResults(i).ID.ToLowerInvariant = assetId.ToLowerInvariant) Then
+												If (oSR.SearchResults(i).ID IsNot Nothing AndAlso oSR.SearchResults(i).ID.ToLowerInvariant = assetId.ToLowerInvariant) Then
 													Dim data As SearchCacheData = oSR.SearchResults(i)
 													' Rank is scaled by 1000 and shown as a percent with
 													' one decimal, e.g. 875 gives 0.875, shown as "87.5
