@@ -167,6 +167,7 @@ Partial Public Class EkContentRW
                 End Using
             End Using
         Catch ex As Exception
+            EkException.ThrowException(ex)
 
         End Try
 
