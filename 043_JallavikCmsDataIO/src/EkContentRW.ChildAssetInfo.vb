@@ -21,7 +21,7 @@ Partial Public Class EkContentRW
     ''' </summary>
     Public Function FindAllChildAssetInfo(ByRef oSR As SearchAssetRequest) As SearchContentItem()
         Dim dr As System.Data.Common.DbDataReader = Nothing
-        Dim oConnection As System.Data.Common.DbConnection
+        Dim oConnection As System.Data.Common.DbConnection = Nothing
         Dim sXML As String = ""
         Dim bDMSFilter As Boolean = False
         Dim sVal As String = ""
@@ -244,6 +244,7 @@ Partial Public Class EkContentRW
                         Return scFinal
                     End If
                 Catch ex As Exception
+                    If (bDMSFilter = True) Then Throw
                 End Try
             End If
             If (oSR.CustomSearchItems IsNot Nothing) AndAlso (oSR.CustomSearchItems.Length >= 1) Then
@@ -299,10 +300,10 @@ Partial Public Class EkContentRW
             End If
 
             ' A date still at Date.MinValue means no bound, and it is sent as an empty string.
-            Command.Parameters.Add(SqlDbParameter.SqlCreateParameter("CreatedStartDate", IIf(oSR.DateCreated_MinSearchDate = Date.MinValue.Date, "", oSR.DateCreated_MinSearchDate.ToString("MM/dd/yyyy HH:mm:ss")), DbType.String, 50, ParameterDirection.Input))
-            Command.Parameters.Add(SqlDbParameter.SqlCreateParameter("CreatedEndDate", IIf(oSR.DateCreated_MaxSearchDate = Date.MinValue.Date, "", oSR.DateCreated_MaxSearchDate.ToString("MM/dd/yyyy HH:mm:ss")), DbType.String, 50, ParameterDirection.Input))
-            Command.Parameters.Add(SqlDbParameter.SqlCreateParameter("ModifiedStartDate", IIf(oSR.DateModified_MinSearchDate = Date.MinValue.Date, "", oSR.DateModified_MinSearchDate.ToString("MM/dd/yyyy HH:mm:ss")), DbType.String, 50, ParameterDirection.Input))
-            Command.Parameters.Add(SqlDbParameter.SqlCreateParameter("ModifiedEndDate", IIf(oSR.DateModified_MaxSearchDate = Date.MinValue.Date, "", oSR.DateModified_MaxSearchDate.ToString("MM/dd/yyyy HH:mm:ss")), DbType.String, 50, ParameterDirection.Input))
+            Command.Parameters.Add(SqlDbParameter.SqlCreateParameter("CreatedStartDate", IIf(oSR.DateCreated_MinSearchDate = Date.MinValue.Date, "", oSR.DateCreated_MinSearchDate.ToString("MM/dd/yyyy HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture)), DbType.String, 50, ParameterDirection.Input))
+            Command.Parameters.Add(SqlDbParameter.SqlCreateParameter("CreatedEndDate", IIf(oSR.DateCreated_MaxSearchDate = Date.MinValue.Date, "", oSR.DateCreated_MaxSearchDate.ToString("MM/dd/yyyy HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture)), DbType.String, 50, ParameterDirection.Input))
+            Command.Parameters.Add(SqlDbParameter.SqlCreateParameter("ModifiedStartDate", IIf(oSR.DateModified_MinSearchDate = Date.MinValue.Date, "", oSR.DateModified_MinSearchDate.ToString("MM/dd/yyyy HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture)), DbType.String, 50, ParameterDirection.Input))
+            Command.Parameters.Add(SqlDbParameter.SqlCreateParameter("ModifiedEndDate", IIf(oSR.DateModified_MaxSearchDate = Date.MinValue.Date, "", oSR.DateModified_MaxSearchDate.ToString("MM/dd/yyyy HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture)), DbType.String, 50, ParameterDirection.Input))
             ' Native and asset type lists are joined, for example "1,2" and "a,b" become
             ' "1,2,a,b". The parameter is sized at 100 characters.
             If (ids <> "" And sVal <> "") Then
@@ -458,7 +459,7 @@ Partial Public Class EkContentRW
 
                             sri = 0
                             For sri = 0 To oSR.SearchResults.Length - 1
-                                If oSR.SearchResults(sri).ID.ToLowerInvariant() = guid.ToLowerInvariant() Then
+                                If oSR.SearchResults(sri).ID IsNot Nothing AndAlso oSR.SearchResults(sri).ID.ToLowerInvariant() = guid.ToLowerInvariant() Then
                                     ' keep record of index for later paging purposes within here
                                     Dim dt As SearchCacheData = oSR.SearchResults(sri)
                                     ' A rank of 875 becomes 0.875, which "p01" shows as 87.5
@@ -496,6 +497,7 @@ Partial Public Class EkContentRW
             ' This advances by the highest matched index, not by the number of rows returned.
             oSR.DMSLastPageIndex = oSR.DMSLastPageIndex + numFilteredResult
 
+            dr.Close()
             oConnection.Close()
             oSR.RecordsAffected = CInt(Command.Parameters("RecordsAffected").Value)
         Catch ex As Exception
@@ -503,6 +505,7 @@ Partial Public Class EkContentRW
             EkException.ThrowException(ex)
         Finally
             CloseReader(dr)
+            If (Not oConnection Is Nothing) Then oConnection.Close()
             validStateTargetFolderList = Nothing
         End Try
 
