@@ -46,7 +46,7 @@ Public Function GetChildFolders(ByVal Id As Long, ByVal Recursive As Boolean, By
 Dim Data As FolderData() = Nothing
 Dim sp As String = "cms_LoadFolderList"
 Dim dr As DbDataReader = Nothing
-Dim db_readonly_conn As DbConnection
+Dim db_readonly_conn As DbConnection = Nothing
 
 Dim GrantTraverse As Boolean = False
 Dim GrantRead As Boolean = False
@@ -202,6 +202,7 @@ Dim OrderString As String = "Name"
 
             Command.Dispose()
         End If
+        If db_readonly_conn IsNot Nothing Then db_readonly_conn.Close()
 
     End Try
     Return Data
@@ -219,7 +220,7 @@ End Function
 Public Function GetAllChildFoldersIdsForFolderID(ByVal Id As Long, ByVal Recursive As Boolean, ByVal PermissionCheck As Integer, ByVal SkipHiddenFolders As Boolean) As String
     Dim sp As String = "cms_GetAllChildFolders"
     Dim dr As DbDataReader = Nothing
-    Dim db_readonly_conn As DbConnection
+    Dim db_readonly_conn As DbConnection = Nothing
     Dim strReturn As String = ""
 
     Try
@@ -261,6 +262,7 @@ Public Function GetAllChildFoldersIdsForFolderID(ByVal Id As Long, ByVal Recursi
         If dr IsNot Nothing Then
             dr.Dispose()
         End If
+        If db_readonly_conn IsNot Nothing Then db_readonly_conn.Close()
     End Try
 
     Return strReturn
@@ -273,6 +275,7 @@ Private Function LoadPermission(ByVal Id As Long) As PermissionData
 
     Dim f As New PermissionData
     Dim sp As String = "cms_LoadPermission"
+    Dim db_readonly_conn As DbConnection = Nothing
 
     Try
 
@@ -282,7 +285,6 @@ Private Function LoadPermission(ByVal Id As Long) As PermissionData
             f.IsReadOnlyLib = True
             f.CanTraverseFolders = True
         Else
-            Dim db_readonly_conn As DbConnection
             db_readonly_conn = Provider.CreateConnection
             db_readonly_conn.ConnectionString = m_RequestInfo.ConnectionString
             Command = Provider.CreateCommand()
@@ -308,6 +310,7 @@ Private Function LoadPermission(ByVal Id As Long) As PermissionData
     Catch ex As Exception
         EkException.ThrowException(ex)
     Finally
+        If db_readonly_conn IsNot Nothing Then db_readonly_conn.Close()
         Command.Dispose()
     End Try
     Return f
