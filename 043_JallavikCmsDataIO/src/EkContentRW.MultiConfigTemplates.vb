@@ -612,6 +612,7 @@ Partial Public Class EkContentRW
                 amgr.Delete(AssetID)
             End If
         Catch ex As Exception
+            EkException.ThrowException(ex)
         End Try
     End Sub
     Public Sub RestoreHistory(ByVal AssetID As String, ByVal AssetVersion As String)
