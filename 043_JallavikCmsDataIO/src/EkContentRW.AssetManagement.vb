@@ -307,8 +307,8 @@ Partial Public Class EkContentRW
 				End Using
 			End Using
 		Catch ex As Exception
-			' No match and any error both return Nothing.
-			foundAsset = Nothing
+			' No match returns Nothing. A query error is passed on to the caller.
+			Throw
 		End Try
 		Return foundAsset
 
@@ -344,8 +344,8 @@ Partial Public Class EkContentRW
 				End Using
 			End Using
 		Catch ex As Exception
-			' A query error reports the same False as no match.
-			exists = False
+			' A query error is passed on to the caller instead of reporting no match.
+			Throw
 		End Try
 		Return exists
 
