@@ -486,7 +486,11 @@ Partial Public Class EkContentRW
                     If retval Is Nothing Then
                         retval = New Collection
                     End If
-                    retval.Add(CLng(rsRead("folder_id")), "FolderID")
+                    If retval.Count = 0 Then
+                        retval.Add(CLng(rsRead("folder_id")), "FolderID")
+                    Else
+                        retval.Add(CLng(rsRead("folder_id")))
+                    End If
                 Loop
             End Using
         End Using
