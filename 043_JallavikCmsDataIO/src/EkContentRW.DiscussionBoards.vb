@@ -443,7 +443,7 @@ Partial Public Class EkContentRW
                         If (0 < Cats(i).SortOrder) Then
                             cmd.Parameters.Add("@sort_order", SqlDbType.SmallInt).Value = Cats(i).SortOrder.ToString
                             Cats(i).CategoryID = iID
-                            Cats(i).SetSortOrder(iSO)
+                            Cats(i).SetSortOrder(Cats(i).SortOrder)
                         Else
                             cmd.Parameters.Add("@sort_order", SqlDbType.SmallInt).Value = iSO
                             Cats(i).CategoryID = iID
