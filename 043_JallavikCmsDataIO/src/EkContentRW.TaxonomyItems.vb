@@ -41,6 +41,7 @@ Partial Public Class EkContentRW
         Using conn As DbConnection = Me.Provider.CreateConnection()
             conn.ConnectionString = m_RequestInfo.ConnectionString
             Command = Provider.CreateCommand()
+            Try
             Command.Connection = conn
             Command.CommandType = CommandType.StoredProcedure
             Command.Parameters.Clear()
@@ -58,8 +59,9 @@ Partial Public Class EkContentRW
             conn.Open()
             Using dr As DbDataReader = Command.ExecuteReader()
 
-                dr.Read()
-                retVal = GetTaxonomyDataFromReader(dr)
+                If dr.Read() Then
+                    retVal = GetTaxonomyDataFromReader(dr)
+                End If
 
                 ' The procedure returns the taxonomy row first and its items second. This step
                 ' relies on that order, and the loop below reads only the second set.
@@ -118,16 +120,18 @@ Partial Public Class EkContentRW
                 Else
                     items = CType(Array.CreateInstance(GetType(TaxonomyItemData), 0), TaxonomyItemData())
                 End If
-                retVal.TaxonomyItems = items
+                If retVal IsNot Nothing Then retVal.TaxonomyItems = items
                 dr.Close()
 
                 ' Output parameter values are only filled in once the reader is closed, so
                 ' this read has to stay after dr.Close(). Moving it earlier would give
                 ' RecordsAffected a stale or empty value.
                 request.RecordsAffected = CInt(Command.Parameters("recordsaffected").Value)
-                Command.Dispose()
 
             End Using
+            Finally
+                Command.Dispose()
+            End Try
 
         End Using
         Return retVal
@@ -359,9 +363,9 @@ Partial Public Class EkContentRW
                 dbCmd.Parameters.Add(SqlInParameter("taxonomyid", request.TaxonomyId, DbType.Int64, 8))
                 dbCmd.Parameters.Add(SqlInParameter("taxonomylanguageid", LangId, DbType.Int32, 4))
 
-                Command.Parameters.Add(SqlInParameter("pagesize", request.PageSize, DbType.Int32, 4))
-                Command.Parameters.Add(SqlInParameter("pageindex", request.CurrentPage, DbType.Int32, 4))
-                Command.Parameters.Add(SqlOutParameter("recordsaffected", 0, DbType.Int32, 4))
+                dbCmd.Parameters.Add(SqlInParameter("pagesize", request.PageSize, DbType.Int32, 4))
+                dbCmd.Parameters.Add(SqlInParameter("pageindex", request.CurrentPage, DbType.Int32, 4))
+                dbCmd.Parameters.Add(SqlOutParameter("recordsaffected", 0, DbType.Int32, 4))
 
                 conn.Open()
 
@@ -381,7 +385,7 @@ Partial Public Class EkContentRW
                     dr.Close()
 
                 End Using
-                request.RecordsAffected = CInt(Command.Parameters("recordsaffected").Value)
+                request.RecordsAffected = CInt(dbCmd.Parameters("recordsaffected").Value)
 #End Region '  dr As DbDataReader = dbCmd.ExecuteReader(CommandBehavior.CloseConnection)
             End Using
 #End Region '.DbCommand
@@ -614,7 +618,7 @@ Partial Public Class EkContentRW
                 End Using
             End Using
         Catch ex As Exception
-            Throw ex
+            Throw
         End Try
     End Sub
 
