@@ -113,9 +113,9 @@ Partial Public Class EkContentRW
             End If
         End If
 
-        ' Deletion runs after either copy branch and does not depend on the value of
-        ' newTaxonomyId_out.
-        If (DeleteSource = True) Then
+        ' Deletion runs after either copy branch, and only when newTaxonomyId_out holds a
+        ' positive id.
+        If (DeleteSource = True AndAlso newTaxonomyId_out > 0) Then
             Dim req_copy As TaxonomyRequest
             req_copy = New TaxonomyRequest
             req_copy.TaxonomyId = sourceId
