@@ -194,7 +194,7 @@ Partial Public Class EkContentRW
                             If returnContent.IsInherited Then
                                 returnContent.IsPrivate = False
                             Else
-                                returnContent.IsPrivate = True
+                                returnContent.IsPrivate = EkFunctions.ReadDbBool(reader("Private_Content"))
                             End If
 
                             returnContent.AssetData = New Common.AssetData()
