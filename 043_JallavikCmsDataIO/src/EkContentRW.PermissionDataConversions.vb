@@ -116,7 +116,7 @@ Partial Public Class EkContentRW
             DirectCast(rslt, PermissionData).CanBreakPending = EkFunctions.DoesKeyExist(permissionObj, "BreakPending") AndAlso Convert.ToInt32(permissionObj("BreakPending")) = 1
             DirectCast(rslt, PermissionData).CanCreateTask = EkFunctions.DoesKeyExist(permissionObj, "CreateTask") AndAlso Convert.ToInt32(permissionObj("CreateTask")) = 1
             DirectCast(rslt, PermissionData).CanDecline = EkFunctions.DoesKeyExist(permissionObj, "CanIDecline") AndAlso Convert.ToInt32(permissionObj("CanIDecline")) = 1
-            DirectCast(rslt, PermissionData).CanDelete = EkFunctions.DoesKeyExist(permissionObj, "CanIDecline") AndAlso Convert.ToInt32(permissionObj("CanIDecline")) = 1
+            DirectCast(rslt, PermissionData).CanDelete = EkFunctions.DoesKeyExist(permissionObj, "Delete") AndAlso Convert.ToInt32(permissionObj("Delete")) = 1
             DirectCast(rslt, PermissionData).CanDeleteFolders = EkFunctions.DoesKeyExist(permissionObj, "DeleteFolders") AndAlso Convert.ToInt32(permissionObj("DeleteFolders")) = 1
             DirectCast(rslt, PermissionData).CanDeleteTask = EkFunctions.DoesKeyExist(permissionObj, "CanIDeleteTask") AndAlso Convert.ToInt32(permissionObj("CanIDeleteTask")) = 1
             DirectCast(rslt, PermissionData).CanDestructTask = EkFunctions.DoesKeyExist(permissionObj, "DestructTask") AndAlso Convert.ToInt32(permissionObj("DestructTask")) = 1
@@ -136,8 +136,8 @@ Partial Public Class EkContentRW
             DirectCast(rslt, PermissionData).CanRedirectTask = EkFunctions.DoesKeyExist(permissionObj, "CanIRedirectTask") AndAlso Convert.ToInt32(permissionObj("CanIRedirectTask")) = 1
             DirectCast(rslt, PermissionData).CanRestore = EkFunctions.DoesKeyExist(permissionObj, "Restore") AndAlso Convert.ToInt32(permissionObj("Restore")) = 1
             DirectCast(rslt, PermissionData).CanSeeProperty = EkFunctions.DoesKeyExist(permissionObj, "SeeProperties") AndAlso Convert.ToInt32(permissionObj("SeeProperties")) = 1
-            DirectCast(rslt, PermissionData).CanTraverseFolders = EkFunctions.DoesKeyExist(permissionObj, "CanIDecline") AndAlso Convert.ToInt32(permissionObj("CanIDecline")) = 1
-            DirectCast(rslt, PermissionData).CanView = EkFunctions.DoesKeyExist(permissionObj, "TransverseFolder") AndAlso Convert.ToInt32(permissionObj("TransverseFolder")) = 1
+            DirectCast(rslt, PermissionData).CanTraverseFolders = EkFunctions.DoesKeyExist(permissionObj, "TransverseFolder") AndAlso Convert.ToInt32(permissionObj("TransverseFolder")) = 1
+            DirectCast(rslt, PermissionData).CanView = EkFunctions.DoesKeyExist(permissionObj, "ReadOnly") AndAlso Convert.ToInt32(permissionObj("ReadOnly")) = 1
 
             ' Role flags follow the same rule as the permission flags: the key must be present and
             ' its value must equal 1.
