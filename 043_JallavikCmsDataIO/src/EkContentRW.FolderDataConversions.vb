@@ -92,7 +92,7 @@ Partial Public Class EkContentRW
                 retPermObj.CanBreakPending = (DoesKeyExist(permissionObj, "BreakPending") AndAlso Convert.ToInt32(permissionObj("BreakPending")) = 1)
                 retPermObj.CanCreateTask = (DoesKeyExist(permissionObj, "CreateTask") AndAlso Convert.ToInt32(permissionObj("CreateTask")) = 1)
                 retPermObj.CanDecline = (DoesKeyExist(permissionObj, "CanIDecline") AndAlso Convert.ToInt32(permissionObj("CanIDecline")) = 1)
-                retPermObj.CanDelete = (DoesKeyExist(permissionObj, "CanIDecline") AndAlso Convert.ToInt32(permissionObj("CanIDecline")) = 1)
+                retPermObj.CanDelete = (DoesKeyExist(permissionObj, "Delete") AndAlso Convert.ToInt32(permissionObj("Delete")) = 1)
                 retPermObj.CanDeleteFolders = (DoesKeyExist(permissionObj, "DeleteFolders") AndAlso Convert.ToInt32(permissionObj("DeleteFolders")) = 1)
                 retPermObj.CanDeleteTask = (DoesKeyExist(permissionObj, "CanIDeleteTask") AndAlso Convert.ToInt32(permissionObj("CanIDeleteTask")) = 1)
                 retPermObj.CanDestructTask = (DoesKeyExist(permissionObj, "DestructTask") AndAlso Convert.ToInt32(permissionObj("DestructTask")) = 1)
@@ -112,8 +112,8 @@ Partial Public Class EkContentRW
                 retPermObj.CanRedirectTask = (DoesKeyExist(permissionObj, "CanIRedirectTask") AndAlso Convert.ToInt32(permissionObj("CanIRedirectTask")) = 1)
                 retPermObj.CanRestore = (DoesKeyExist(permissionObj, "Restore") AndAlso Convert.ToInt32(permissionObj("Restore")) = 1)
                 retPermObj.CanSeeProperty = (DoesKeyExist(permissionObj, "SeeProperties") AndAlso Convert.ToInt32(permissionObj("SeeProperties")) = 1)
-                retPermObj.CanTraverseFolders = (DoesKeyExist(permissionObj, "CanIDecline") AndAlso Convert.ToInt32(permissionObj("CanIDecline")) = 1)
-                retPermObj.CanView = (DoesKeyExist(permissionObj, "TransverseFolder") AndAlso Convert.ToInt32(permissionObj("TransverseFolder")) = 1)
+                retPermObj.CanTraverseFolders = (DoesKeyExist(permissionObj, "TransverseFolder") AndAlso Convert.ToInt32(permissionObj("TransverseFolder")) = 1)
+                retPermObj.CanView = (DoesKeyExist(permissionObj, "ReadOnly") AndAlso Convert.ToInt32(permissionObj("ReadOnly")) = 1)
 
                 ' The state flags follow the same rule: key present and value equal to 1.
                 retPermObj.IsAdmin = (DoesKeyExist(permissionObj, "IsAdmin") AndAlso Convert.ToInt32(permissionObj("IsAdmin")) = 1)
@@ -155,7 +155,7 @@ Partial Public Class EkContentRW
             If DoesKeyExist(cCol, "break_inherit_button") Then
                 cCol.Remove("break_inherit_button")
             End If
-            cCol.Add(data.Inherited, "break_inherit_button")
+            cCol.Add(Not data.Inherited, "break_inherit_button")
 
             If DoesKeyExist(cCol, "XmlInherited") Then
                 cCol.Remove("XmlInherited")
