@@ -40,7 +40,7 @@ Partial Public Class EkContentRW
 
         If searchText.IndexOf("http://") <> -1 OrElse searchText.IndexOf("https://") <> -1 Then
             Dim uri As System.Uri = New Uri(input.Groups("url").Value)
-            Return String.Format("src='{0}'", uri.LocalPath)
+            Return String.Format("src='{0}'", uri.PathAndQuery & uri.Fragment)
         Else
             Return input.Value
         End If
