@@ -252,7 +252,8 @@ Partial Public Class EkContentRW
                 m_sql = m_sql & " AND c.content_language = " & m_RequestInfo.ContentLanguage
             End If
 
-            m_sql = m_sql & " ORDER BY " & OrderBy
+            Dim sortDirection As String = If(LCase(Trim(OrderByDirection)) = "desc", " DESC", " ASC")
+            m_sql = m_sql & " ORDER BY " & Replace(OrderBy, ",", sortDirection & ",") & sortDirection
 
             Using conn As New SqlConnection(m_RequestInfo.ConnectionString), comm As New SqlCommand(m_sql, conn)
                 conn.Open()
