@@ -283,7 +283,7 @@ Partial Public Class EkContentRW
                                 aryOut(i).CompareType = Jallavik.ASM.AssetConfig.enComparision.isLessThanOrEqualTo
                                 aryOut(i).MetaDataLowValue = .SearchStringMax
                                 aryOut(i).MetaDataHighValue = ""
-                            ElseIf ((.SearchDateMax.ToString <> "") And (.SearchDateMin.ToString <> "")) Then
+                            ElseIf ((.SearchDateMax <> Date.MinValue) And (.SearchDateMin <> Date.MinValue)) Then
                                 aryOut(i).CompareType = Jallavik.ASM.AssetConfig.enComparision.isBetween
                                 ' Dates are sent as sortable 24-hour text in the form
                                 ' yyyy-MM-dd HH:mm:ss.
