@@ -114,7 +114,7 @@ Partial Public Class EkContentRW
                     End If
                 End If
 
-                Exit Function
+                Return True
 
             End Using
         End Using
