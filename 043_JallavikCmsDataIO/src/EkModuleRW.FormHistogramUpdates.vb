@@ -82,8 +82,8 @@ Partial Public Class EkModuleRW
 
                     thisItem = New ArrayList
                     thisItem.Add(FieldList.Fields(iCount).FieldName) 'marks type
-                    thisItem.Add("checked<TellaraComma>true") 'marks a new item!
-                    thisItem.Add("unchecked<TellaraComma>false")
+                    thisItem.Add("checked<TellaraColon>true") 'marks a new item!
+                    thisItem.Add("unchecked<TellaraColon>false")
 
                     ' Hashtable.Add throws on a repeated key, so two fields with the same name
                     ' end the run through the Catch below.
@@ -193,7 +193,7 @@ Partial Public Class EkModuleRW
 
                 For iListCount = 0 To strArrOld.Length - 1
                     Using connection As New SqlConnection(m_RequestInfo.ConnectionString)
-                        Using command As New SqlCommand("select selection_desc, selection_id from form_histogram_tbl where form_id = @form_id and form_field_name like @form_field_name and content_language = @content_language order by form_field_name", connection)
+                        Using command As New SqlCommand("select selection_desc, selection_id from form_histogram_tbl where form_id = @form_id and form_field_name = @form_field_name and content_language = @content_language order by form_field_name", connection)
                             command.CommandType = CommandType.Text
 
                             command.Parameters.Add("@form_id", SqlDbType.BigInt).Value = FormId
@@ -234,6 +234,7 @@ Partial Public Class EkModuleRW
 
                     ' sNewOptions receives the form options this field still lacks in the
                     ' table; the other list is not used.
+                    sNewOptions = ""
                     If strNewItem.Length > 0 Then
                         sNewOptions = ""
                         sVal = ""
@@ -247,13 +248,11 @@ Partial Public Class EkModuleRW
                         strArrNew = Regex.Split(sNewOptions, "{sep}")
 
                         For jCount = 0 To strArrNew.Length - 1
-                            strArrNew(jCount) = strArrNew(jCount).Replace("'", "''") 'if the value has a single ticks, replace them with two ticks
-
-                            ' Splits each "display<TellaraColon>data" entry at the marker; 10 is
+                            ' Splits each "display<TellaraColon>data" entry at the marker; 14 is
                             ' the length of "<TellaraColon>". For "Red<TellaraComma>Dark<TellaraColon>r1"
                             ' the display value is "Red,Dark" and the data value "r1", with
                             ' commas restored.
-                            AddSingleHistogramField(FormId, strArrOld(iListCount), strArrNew(jCount).Substring(0, strArrNew(jCount).IndexOf("<TellaraColon>")).Replace("<TellaraComma>", ","), strArrNew(jCount).Substring(strArrNew(jCount).IndexOf("<TellaraColon>") + 10).Replace("<TellaraComma>", ","), arCurrFormFields(strArrOld(iListCount)))
+                            AddSingleHistogramField(FormId, strArrOld(iListCount), strArrNew(jCount).Substring(0, strArrNew(jCount).IndexOf("<TellaraColon>")).Replace("<TellaraComma>", ","), strArrNew(jCount).Substring(strArrNew(jCount).IndexOf("<TellaraColon>") + 14).Replace("<TellaraComma>", ","), arCurrFormFields(strArrOld(iListCount)))
                         Next jCount
 
                     End If
