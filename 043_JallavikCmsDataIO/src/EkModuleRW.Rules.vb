@@ -217,7 +217,6 @@ Partial Public Class EkModuleRW
     Public Sub UpdateRule(ByVal ruleid As Long, ByVal RuleName As String, ByVal RuleXML As String)
 
         Try
-            RuleXML = Replace(RuleXML, "'", "''")
             Using connection As New System.Data.SqlClient.SqlConnection(m_RequestInfo.ConnectionString)
                 ' An id with no matching row updates nothing and raises no error.
                 Using command As New System.Data.SqlClient.SqlCommand("UPDATE rule_tbl SET rule_name = @rule_name, rule_xml = @rule_xml WHERE rule_tbl_id = @rule_tbl_id", connection)
