@@ -314,6 +314,7 @@ Partial Public Class EkModuleRW
                 End If
             End If
         Catch ex As Exception
+            EkException.ThrowException(ex)
         Finally
             ' The objects are released in the order reader, command, then connection,
             ' whichever of them were created.
