@@ -56,7 +56,7 @@ Partial Public Class EkModuleRW
 
             SQLString &= "show_end_time = @show_end_time," _
             & "content_id = @content_id," _
-            & "content_language = @content_language," _
+            & "content_language = @set_content_language," _
             & "use_qlink = @use_qlink," _
             & "launch_new_browser = @launch_new_browser," _
             & "qlink = @qlink," _
@@ -123,7 +123,7 @@ Partial Public Class EkModuleRW
                                                          DbType.Int32, 8))
             parameters.Add(SqlDbParameter.SqlInParameter("content_id", Convert.ToInt64(EvtObj("ContentID")),
                                                          DbType.Int64, 8))
-            parameters.Add(SqlDbParameter.SqlInParameter("content_language", m_RequestInfo.ContentLanguage,
+            parameters.Add(SqlDbParameter.SqlInParameter("set_content_language", m_RequestInfo.ContentLanguage,
                                                          DbType.Int32, 8))
             parameters.Add(SqlDbParameter.SqlInParameter("use_qlink", CInt(EvtObj("UseQLink")), DbType.Int32, 8))
             parameters.Add(SqlDbParameter.SqlInParameter("launch_new_browser", CInt(EvtObj("LaunchNewBrowser")),
