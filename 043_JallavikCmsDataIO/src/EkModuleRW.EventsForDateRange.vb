@@ -91,7 +91,7 @@ Partial Public Class EkModuleRW
                 startDateString = EkFunctions.ReadDbDate(startDate).ToString("yyyy-MM-dd", System.Globalization.CultureInfo.InvariantCulture.DateTimeFormat) & " 00:00:00"
                 endDateString = EkFunctions.ReadDbDate(endDate).ToString("yyyy-MM-dd", System.Globalization.CultureInfo.InvariantCulture.DateTimeFormat) & " 23:59:59"
             ElseIf Me.m_RequestInfo.ProviderInvariantName = Common.EkEnumeration.Database.Oracle Then
-                dateInsertstring = " AND calendar_event_tbl.event_start_time between(" & "TO_DATE('@startDate', 'YYYY-MM-DD HH24:MI:SS')" & ") AND  (" & "TO_DATE('@endDate', 'YYYY-MM-DD HH24:MI:SS')" & ") "
+                dateInsertstring = " AND calendar_event_tbl.event_start_time between(" & "TO_DATE(@startDate, 'YYYY-MM-DD HH24:MI:SS')" & ") AND  (" & "TO_DATE(@endDate, 'YYYY-MM-DD HH24:MI:SS')" & ") "
                 startDateString = Format(EkFunctions.ReadDbDate(startDate), "yyyy-MM-dd") & " 00:00:00"
                 endDateString = Format(EkFunctions.ReadDbDate(endDate), "yyyy-MM-dd") & " 23:59:59"
             End If
@@ -116,10 +116,11 @@ Partial Public Class EkModuleRW
             sql = sql & dateInsertstring
 
             'Treat content type matters
-            sql = sql & " AND (calendar_event_tbl.content_id in(NULL,0) ) "
-            ' These are ordinal positions in the select list: 9 is event_day, 1 is
-            ' event_start_time and 2 is event_end_time. Reordering the columns changes the sort.
-            sql = sql & " ORDER BY  9 , 1, 2"
+            sql = sql & " AND (calendar_event_tbl.content_id IS NULL OR calendar_event_tbl.content_id = 0) "
+            ' These are ordinal positions in the select list: 7 is event_year, 8 is event_month,
+            ' 9 is event_day, 1 is event_start_time and 2 is event_end_time. Reordering the
+            ' columns changes the sort.
+            sql = sql & " ORDER BY  7, 8, 9 , 1, 2"
             parameterList.Add(SqlDbParameter.SqlInParameter("calendarId", calendarID, DbType.Int64, 8))
             parameterList.Add(SqlDbParameter.SqlInParameter("startDate", startDateString, DbType.String, 50))
             parameterList.Add(SqlDbParameter.SqlInParameter("endDate", endDateString, DbType.String, 50))
@@ -180,6 +181,8 @@ Partial Public Class EkModuleRW
                 calendarEventsCollection.Add(CBool(calendarEventDataRecord("use_qlink")), "UseQLink", , )
                 If (Not IsDBNull(calendarEventDataRecord("launch_new_browser"))) Then
                     launchNewBrowser = CBool(calendarEventDataRecord("launch_new_browser"))
+                Else
+                    launchNewBrowser = False
                 End If
 
                 qLink = EkFunctions.ReadDbString(calendarEventDataRecord("qlink"))
