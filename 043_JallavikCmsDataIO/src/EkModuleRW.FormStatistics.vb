@@ -102,6 +102,8 @@ Partial Public Class EkModuleRW
         Dim i As Integer = 0
         Dim j As Integer = 0
         Dim hitcount As Integer = 0
+        Dim aryHitCounts As New List(Of Integer)
+        Dim tempIsChoice As Boolean = False
         Dim strDataValue As String = ""
         Dim strInvalidHit As String = "/iTellaraTotal"
         Dim strSQL As String = "cms_getformhistogramdata"
@@ -127,7 +129,7 @@ Partial Public Class EkModuleRW
                             If tempQuestion <> "" Then
                                 '           When multiple selects are possible , the /iEkttotal is not used because it cant tell us what the % value will be based on with multiple selections.
                                 '           Therefore, the sum of the hits for each answer is shown on the quesiton only line.
-                                If IsDBNull(datareader.Item("field_datatype")) Or (Not IsDBNull(datareader.Item("field_datatype")) AndAlso "choice" = Trim(datareader.Item("field_datatype"))) Then
+                                If tempIsChoice Then
                                     For j = 0 To aryForm.Count - 1
                                         strDataValue = aryForm.Item(j).ToString
                                         If (strInvalidHit = Microsoft.VisualBasic.Right(strDataValue, Len(strInvalidHit))) Then
@@ -142,11 +144,13 @@ Partial Public Class EkModuleRW
                                     Next
                                 End If
                                 aryStats.Add(aryForm)
+                                aryHitCounts.Add(hitcount)
                                 aryForm = Nothing
                                 aryForm = New ArrayList
                                 hitcount = 0
                             End If
                             tempQuestion = Trim(datareader.Item("Form_field_name"))
+                            tempIsChoice = IsDBNull(datareader.Item("field_datatype")) OrElse "choice" = Trim(datareader.Item("field_datatype"))
                             aryForm.Add(tempQuestion)
                             ' Start a new set of data and add the question
                         End If
@@ -165,8 +169,9 @@ Partial Public Class EkModuleRW
                     ' The last group is added unconditionally, so a query with no rows returns
                     ' one empty list instead of an empty result.
                     aryStats.Add(aryForm) ' Added this so last form data will be added
+                    aryHitCounts.Add(hitcount)
                     strDataValue = ""
-                    ' On this pass hitcount still holds the sum for the last question read.
+                    ' On this pass each question uses its own hit sum from aryHitCounts.
                     ' Each entry is HTML-decoded, but the decoded text is stored only when a
                     ' placeholder is replaced.
                     For i = 0 To aryStats.Count - 1
@@ -178,7 +183,7 @@ Partial Public Class EkModuleRW
                             strDataValue = Jallavik.Cms.Common.EkFunctions.HtmlDecode(aryForm.Item(j).ToString)
                             If (strInvalidHit = Microsoft.VisualBasic.Right(strDataValue, Len(strInvalidHit))) Then
                                 aryForm.RemoveAt(j)
-                                strDataValue = strDataValue.Replace(strInvalidHit, "/" & hitcount)
+                                strDataValue = strDataValue.Replace(strInvalidHit, "/" & aryHitCounts(i))
                                 aryForm.Insert(j, strDataValue)
                             End If
                         Next
