@@ -632,7 +632,7 @@ Partial Public Class EkModuleRW
                     Dim dr As SqlClient.SqlDataReader
 
                     dr = sqlCommand.ExecuteReader
-                    If dr.Read Then
+                    If dr.Read AndAlso Not IsDBNull(dr("HistoryID")) Then
                         ID = CLng(dr("HistoryID"))
                     End If
                 End Using
