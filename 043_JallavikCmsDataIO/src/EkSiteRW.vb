@@ -701,9 +701,10 @@ Public Class EkSiteRW : Inherits EkDataAccess
         ' licence key every call goes back to the database. The copy returned is a shallow
         ' Clone: callers can add or remove keys without touching the shared table, but values
         ' inside it, such as PasswordRegexSettings or ModuleLicenses, are the same objects.
-        If (Not (m_Shared_SiteVariables Is Nothing) AndAlso m_Shared_SiteVariables.Count > 0 AndAlso m_Shared_SiteVariables.ContainsKey("LicKey") AndAlso Len(m_Shared_SiteVariables("LicKey")) > 0) Then
+        Dim sharedSiteVariables As Hashtable = m_Shared_SiteVariables
+        If (Not (sharedSiteVariables Is Nothing) AndAlso sharedSiteVariables.Count > 0 AndAlso sharedSiteVariables.ContainsKey("LicKey") AndAlso Len(sharedSiteVariables("LicKey")) > 0) Then
             'return this instance of the class its already run this sproc once before or was initialized
-            Return (CType(m_Shared_SiteVariables.Clone(), Hashtable))
+            Return (CType(sharedSiteVariables.Clone(), Hashtable))
         End If
 
         strSQL = "select lic_key, pass_regex,pass_regex_iscustom,pass_regex_errormsg, app_language, app_currency, system_email, enable_messaging, style_sheet,"
