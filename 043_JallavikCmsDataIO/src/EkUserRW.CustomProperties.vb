@@ -329,8 +329,8 @@ Partial Public Class EkUserRW
         Dim success As Boolean = False
         Try
             sSql = "DELETE FROM dynamic_definition_tbl WHERE id = @id AND object_type = @object_type "
-            ' With LabelOnly, only the current language's definition row is removed. Without it,
-            ' the rows for every language go and dynamic_data_tbl is left untouched.
+            ' With LabelOnly, only the current language's definition row is removed and
+            ' dynamic_data_tbl is left untouched. Without it, the rows for every language go.
             If LabelOnly = True Then
                 sSql &= " AND content_language = @content_language "
             End If
@@ -351,7 +351,7 @@ Partial Public Class EkUserRW
             ' This delete has no language filter, so it removes every dynamic_data_tbl row for the
             ' id in all languages. The two deletes use separate connections and no transaction, so
             ' a failure here leaves the first delete in place.
-            If LabelOnly = True Then
+            If LabelOnly = False Then
                 sSql = "DELETE FROM dynamic_data_tbl WHERE definition_id = @definition_id"
 
                 Using conn As New SqlClient.SqlConnection(m_RequestInfo.ConnectionString)
@@ -363,7 +363,7 @@ Partial Public Class EkUserRW
                     End Using
                 End Using
             End If
-            ' Reached only after both statements have run.
+            ' Reached only after every statement that applies has run.
             success = True
         Catch ex As Exception
             EkException.ThrowException(ex)
