@@ -45,6 +45,7 @@ Partial Public Class EkUserRW
                    Throw New System.Exception(New Jallavik.Cms.Common.EkMessageHelper(m_RequestInfo).GetMessage("invalid username or password"))
                End If
            End If
+           sb = New System.Text.StringBuilder()
            sb.Append("DELETE FROM dynamic_data_tbl WHERE definition_id in (select id from dynamic_definition_tbl where value_type = @value_type ) ")
            sb.Append(" AND ")
            ' If no active user has this name, the subquery yields NULL, nothing is deleted,
@@ -237,6 +238,7 @@ Partial Public Class EkUserRW
                    command.Parameters.Add("@verifyguid", SqlDbType.NVarChar, 50).Value = accGUID
                    connection.Open()
                    command.ExecuteNonQuery()
+                   Return (True)
 
                End Using
            End Using
@@ -327,15 +329,18 @@ Partial Public Class EkUserRW
        Dim strSql As String
        Dim userId As String
        Dim parameters As List(Of SqlParameter)
+       Dim deletedIds As New List(Of String)
 
        Try
 
+           sb.Append("DECLARE @deleted TABLE (user_id bigint) ")
            sb.Append("UPDATE users SET users.user_deleted = 1, users.verifyGUID = NULL")
            sb.Append(", last_edit_date = GETUTCDATE() ")
            ' Only rows that still have a verifyGUID, meaning accounts that are pending or
            ' awaiting a reset, are marked deleted. Active accounts in the list are left as
            ' they are.
-           sb.Append(" WHERE users.user_id IN (select id from dbo.splitid(@user_id, ',')) AND users.verifyGUID IS NOT NULL")
+           sb.Append(" OUTPUT inserted.user_id INTO @deleted WHERE users.user_id IN (select id from dbo.splitid(@user_id, ',')) AND users.verifyGUID IS NOT NULL")
+           sb.Append(" SELECT user_id FROM @deleted")
            Using connection As New SqlClient.SqlConnection(m_RequestInfo.ConnectionString)
                Using command As New SqlClient.SqlCommand(sb.ToString(), connection)
                    command.CommandType = CommandType.Text
@@ -344,7 +349,11 @@ Partial Public Class EkUserRW
                    ' The whole list goes in as one string and is split into ids on the server
                    ' by dbo.splitid.
                    command.Parameters.Add("@user_id", SqlDbType.NVarChar).Value = GetValididatedLongIntList(UserIds)
-                   command.ExecuteNonQuery()
+                   Using reader As SqlClient.SqlDataReader = command.ExecuteReader
+                       While reader.Read = True
+                           deletedIds.Add(reader("user_id").ToString())
+                       End While
+                   End Using
                End Using
            End Using
 
@@ -354,9 +363,9 @@ Partial Public Class EkUserRW
                "exec cms_DeleteObjectTags @userId={0},@siteAddress='{1}' " & _
                "exec cms_DeleteAllUserActionRequests @userId={0}"
 
-           ' This uses the raw list, so the cleanup runs for every listed id, including ones
-           ' the UPDATE above skipped.
-           For Each userId In UserIds.Split(","c)
+           ' This uses the ids returned by the UPDATE above, so the cleanup runs only for
+           ' accounts that were marked deleted.
+           For Each userId In deletedIds
                Dim id As Long = CType(userId, Long)
                ExecSQL(String.Format(strSql, id, EkFunctions.GetDbString(System.Net.Dns.GetHostName, -1, False)), parameters)
        Next
