@@ -178,7 +178,7 @@ Partial Public Class EkUserRW
         Dim sSqlStmt As String = String.Empty
         Dim result As UserData() = Nothing
         Dim Index As Integer = 0
-        Dim PropValuesArray() As String = Nothing
+        Dim PropValuesArray() As String = New String() {}
         Dim sValues As String = String.Empty
         Dim nLanguageID As Integer = 0
 
