@@ -395,7 +395,7 @@ Partial Public Class EkUserRW
                     conn.Open()
                     Using dr As SqlClient.SqlDataReader = cmd.ExecuteReader()
                         If dr.Read() Then
-                            If Trim(dr("allow_access")) = True Then
+                            If Trim(dr("allow_access")) <> True Then
                                 sqlstr = "UPDATE user_permission Set allow_access = 1 WHERE (entry_id = @entry_id)"
 
                                 ' This needs its own connection because dr still holds conn open,
