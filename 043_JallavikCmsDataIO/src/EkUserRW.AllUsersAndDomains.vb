@@ -18,8 +18,9 @@ Partial Public Class EkUserRW
         Dim cusers As New List(Of Jallavik.Cms.UserData)()
 
         Dim sql As String = "cms_LoadUsers"
+        Dim conn As DbConnection = Nothing
         Try
-            Dim conn As DbConnection = Me.Provider.CreateConnection()
+            conn = Me.Provider.CreateConnection()
             conn.ConnectionString = m_RequestInfo.ConnectionString
 
             Me.Command = Provider.CreateCommand()
@@ -104,6 +105,7 @@ Partial Public Class EkUserRW
         Finally
             ' Command is a shared member, so it is disposed on every path, including failure.
             Me.Command.Dispose()
+            If conn IsNot Nothing Then conn.Dispose()
         End Try
         Return (cusers.ToArray)
     End Function
