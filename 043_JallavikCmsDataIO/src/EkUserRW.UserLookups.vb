@@ -172,7 +172,7 @@ Partial Public Class EkUserRW
     ''' <summary>
     ''' Map, Exclude and Editable each filter only when they are 0 or 1; any other value adds no
     ''' condition for that column. The Exclude, Editable and MapType clauses start with AND, so
-    ''' they rely on Map being 0 or 1 to supply the WHERE.
+    ''' a WHERE is always written before them.
     ''' </summary>
     Public Function GetADMapping(ByVal MapType As String, ByVal Map As Integer, ByVal Exclude As Integer, ByVal Editable As Integer) As Collection
         Dim mapEntry As Collection
@@ -184,6 +184,8 @@ Partial Public Class EkUserRW
                 sql = sql & " WHERE is_map = 1"
             ElseIf Map = 0 Then
                 sql = sql & " WHERE is_map = 0"
+            Else
+                sql = sql & " WHERE 1 = 1"
             End If
             If Exclude = 1 Then
                 sql = sql & " AND is_excluded = 1"
@@ -248,6 +250,8 @@ Partial Public Class EkUserRW
                 sSql.Append(" WHERE is_map = 1")
             ElseIf Map = 0 Then
                 sSql.Append(" WHERE is_map = 0")
+            Else
+                sSql.Append(" WHERE 1 = 1")
             End If
             If Exclude = 1 Then
                 sSql.Append(" AND is_excluded = 1")
