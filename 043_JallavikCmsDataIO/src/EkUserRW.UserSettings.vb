@@ -208,7 +208,7 @@ Partial Public Class EkUserRW
                 End Using
             End Using
 
-            retVal = False
+            retVal = True
 
         Catch ex As Exception
             EkException.ThrowException(ex)
@@ -268,7 +268,7 @@ Partial Public Class EkUserRW
                 End Using
             End Using
 
-            retVal = False
+            retVal = True
 
         Catch ex As Exception
             EkException.ThrowException(ex)
@@ -328,7 +328,11 @@ Partial Public Class EkUserRW
             End If
         Catch ec As Exceptions.EventCancelledException
             Throw
+        Catch ex As SqlClient.SqlException When ex.Number = 2627 OrElse ex.Number = 2601
+            ' The link is there already, as when UpDateUserv2_0 saves a user whose type is
+            ' unchanged, so the user is in the group.
         Catch ex As Exception
+            EkException.ThrowException(ex)
         End Try
 
     End Sub
