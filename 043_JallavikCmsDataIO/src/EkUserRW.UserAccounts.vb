@@ -76,12 +76,15 @@ Partial Public Class EkUserRW
             Command.Parameters.Add(SqlDbParameter.SqlInParameter("groupid", GroupID, DbType.Int64, 8))
             Connection.Open()
             Command.ExecuteNonQuery()
-            Connection.Close()
-            Command.Dispose()
-            Connection.Dispose()
             Return False
         Catch ex As Exception
             EkException.ThrowException(ex)
+        Finally
+            If Command IsNot Nothing Then Command.Dispose()
+            If Connection IsNot Nothing Then
+                Connection.Close()
+                Connection.Dispose()
+            End If
         End Try
     End Function
 
@@ -277,6 +280,9 @@ Partial Public Class EkUserRW
             ' Removed first because Collection.Add rejects a key that already exists.
             If EkFunctions.DoesKeyExist(UserObj, "UserID") Then
                 UserObj.Remove("UserID")
+            End If
+            If EkFunctions.DoesKeyExist(UserObj, "MemberShipUser") Then
+                UserObj.Remove("MemberShipUser")
             End If
 
             UserObj.Add(ID, "UserID")
