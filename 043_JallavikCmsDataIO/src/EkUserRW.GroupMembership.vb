@@ -106,6 +106,7 @@ Partial Public Class EkUserRW
                 End Using
             End Using
             OnAftereUserDeleteFromGroup(UserId, GroupID)
+            Return True
         Catch ex As Exception
             EkException.ThrowException(ex)
         End Try
@@ -114,7 +115,7 @@ Partial Public Class EkUserRW
     Public Function DeleteUserFromGroupv2_0(ByVal UserId As Int64, ByVal GroupID As Int64) As Boolean
         Dim result As Boolean
         Try
-            DeleteUserFromGroup(UserId, GroupID)
+            result = DeleteUserFromGroup(UserId, GroupID)
             If m_RequestInfo.CommerceSettings.ComplianceMode And GroupID = 1 Then
                 Dim msgHelp As New EkMessageHelper(m_RequestInfo)
                 Log.WriteMessage(String.Format(msgHelp.GetMessage("log commerce rightsaccess-remove admin"), UserId, m_RequestInfo.CallerId), {"CommerceRightsAccess"}, GetLogProperties)
@@ -122,7 +123,7 @@ Partial Public Class EkUserRW
             Dim communityGroupID As Int64 = GetCommunityGroupForCmsGroup(GroupID)
 
             If communityGroupID > 0 Then
-                Dim taxSql As String = "DELETE FROM taxonomy_item_tbl where taxonomy_language_id = 0 and taxonomy_item_id = @taxonomy_item_id AND taxonomy_item_type = 2 AND taxonomy_id in (select taxonomy_id from taxonomy_tbl where CHARINDEX('\@user_id\Groups', taxonomy_path) > 0)"
+                Dim taxSql As String = "DELETE FROM taxonomy_item_tbl where taxonomy_language_id = 0 and taxonomy_item_id = @taxonomy_item_id AND taxonomy_item_type = 2 AND taxonomy_id in (select taxonomy_id from taxonomy_tbl where CHARINDEX('\' + @user_id + '\Groups', taxonomy_path) > 0)"
 
                 Using sqlConnection As New Data.SqlClient.SqlConnection(m_RequestInfo.ConnectionString)
                     Using sqlCommand As New SqlCommand(taxSql, sqlConnection)
@@ -224,6 +225,7 @@ Partial Public Class EkUserRW
             EkException.ThrowException(ex)
         Finally
             Command.Dispose()
+            If Connection IsNot Nothing Then Connection.Close()
         End Try
         Return result.ToArray
     End Function
