@@ -397,7 +397,7 @@ Partial Public Class EkUserRW
                     ' j still holds the index of the "usergroup_name" entry because Exit For
                     ' left the loop there. The group search value is therefore the one paired
                     ' with that entry.
-                    aParams.Add(SqlDbParameter.SqlInParameter("groupName", "%" & EkFunctions.GetDbString(GroupNames(j), -1, True) & "%", DbType.Int64, 8))
+                    aParams.Add(New SqlClient.SqlParameter("@groupName", SqlDbType.NVarChar) With {.Value = "%" & EkFunctions.GetDbString(GroupNames(j), -1, True) & "%"})
                 End If
 
             End If
@@ -518,7 +518,7 @@ Partial Public Class EkUserRW
 
                     SqlCmd.CommandType = CommandType.Text
 
-                    SqlCmd.Parameters.Add("@email_address", SqlDbType.NVarChar).Value = Replace(emailAddress, "'", "''")
+                    SqlCmd.Parameters.Add("@email_address", SqlDbType.NVarChar).Value = emailAddress
 
                     SqlConn.Open()
                     Using SqlDR As SqlClient.SqlDataReader = SqlCmd.ExecuteReader
