@@ -360,11 +360,11 @@ Partial Public Class EkUserRW
                                 colRes.Add("LastPasswordChangeDate", EkFunctions.ReadDbDate(dr("last_password_change")))
 
                                 If Not (IsDBNull(dr("accepted_terms"))) Then
-                                    colRes.Add(CType(dr("accepted_terms"), Boolean), "AcceptedTerms")
+                                    colRes.Add("AcceptedTerms", CType(dr("accepted_terms"), Boolean))
                                 Else
-                                    colRes.Add(False, "AcceptedTerms")
+                                    colRes.Add("AcceptedTerms", False)
                                 End If
-                                colRes.Add(EkFunctions.ReadDbString(dr("avatar")), "Avatar")
+                                colRes.Add("Avatar", EkFunctions.ReadDbString(dr("avatar")))
                                 uniqueNum = EkFunctions.ReadDbWholeNumber(dr("login_identification"))
                                 attempts = EkFunctions.ReadDbWholeNumber(dr("login_attempts"))
                                 If m_RequestInfo.LoginAttempts <> -1 Then
