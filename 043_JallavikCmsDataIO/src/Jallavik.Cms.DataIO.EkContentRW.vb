@@ -51,7 +51,7 @@ Partial Public Class EkContentRW
                 If m_RequestInfo.ContentLanguage <> -1 Then
                     sb.Append(" and content_meta_tbl.content_language=" & m_RequestInfo.ContentLanguage)
                 End If
-                sb.Append(" ORDER BY content_meta_tbl.meta_type_id ")
+                sb.Append(" ORDER BY content_meta_tbl.meta_type_id, CASE WHEN content_meta_tbl.content_language = c.content_language THEN 0 ELSE 1 END, CASE WHEN metadata_type.meta_language = content_meta_tbl.content_language THEN 0 ELSE 1 END ")
                 command.Connection = connection
                 command.CommandText = sb.ToString
                 connection.Open()
@@ -82,10 +82,13 @@ Partial Public Class EkContentRW
                             tmpRow.Add(EkFunctions.ReadDbString(reader.Item("meta_language")), "MetaLanguage")
                             tmpRow.Add(EkFunctions.ReadDbWholeNumber(reader.Item("meta_display_ee")), "MetaDisplayEE")
                             tmpRow.Add(CType(reader.Item("object_type"), Integer), "ObjectType")
-                            ' The key is the meta type ID. A second row with the same
-                            ' meta_type_id, such as one per language when no language filter
-                            ' applies, makes Collection.Add raise an ArgumentException.
-                            MainIndex.Add(tmpRow, tmpRow("MetaTypeID"))
+                            ' The key is the meta type ID. When no language filter applies there
+                            ' can be one row per language for a meta_type_id; only the first is
+                            ' kept, which the ORDER BY puts in the content item's language if any, with
+                            ' the type's row in that same language.
+                            If Not MainIndex.Contains(CStr(tmpRow("MetaTypeID"))) Then
+                                MainIndex.Add(tmpRow, tmpRow("MetaTypeID"))
+                            End If
                             ' A fresh collection per row keeps each entry separate from the next.
                             tmpRow = New Collection
                         Loop While reader.Read()
