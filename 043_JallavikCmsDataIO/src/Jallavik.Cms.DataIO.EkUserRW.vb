@@ -47,8 +47,8 @@ Partial Public Class EkUserRW
                 End If
                 ' Rows whose ID is not in the kept list are deleted before any update or
                 ' insert. New rows are inserted only after this, so the NOT IN filter can
-                ' never remove them. If every entry has ID 0, this block is skipped and
-                ' nothing is deleted.
+                ' never remove them. If every entry has ID 0, every existing row is deleted
+                ' in the Else branch below.
                 strSQL = "DELETE FROM ad_domain_tbl WHERE NOT (ad_domain_tbl_id IN (select id from dbo.splitid(@ad_domain_tbl_id, ',')))"
                 Using cn As SqlClient.SqlConnection = New SqlClient.SqlConnection(m_RequestInfo.ConnectionString)
                     Using cmd As SqlClient.SqlCommand = New SqlClient.SqlCommand(strSQL, cn)
@@ -99,6 +99,15 @@ Partial Public Class EkUserRW
                         End Using
                     End If
                 Next
+            Else
+                strSQL = "DELETE FROM ad_domain_tbl"
+                Using cn As SqlClient.SqlConnection = New SqlClient.SqlConnection(m_RequestInfo.ConnectionString)
+                    Using cmd As SqlClient.SqlCommand = New SqlClient.SqlCommand(strSQL, cn)
+                        cmd.CommandType = CommandType.Text
+                        cn.Open()
+                        cmd.ExecuteNonQuery()
+                    End Using
+                End Using
             End If
             ' Only entries with ID exactly 0 are inserted. Entries with a negative ID are
             ' never kept, updated or inserted, so they are dropped.
@@ -232,9 +241,8 @@ Partial Public Class EkUserRW
                 End Using
             End Using
         Catch ex As Exception
-            ' Any failure returns 0, which is the same result as no match, so callers cannot
-            ' tell the two apart.
-            ret = 0
+            ' Any failure goes to EkException.ThrowException, so it is not mistaken for no match.
+            EkException.ThrowException(ex)
         End Try
 
         Return ret
