@@ -39,7 +39,7 @@ Namespace Global.Jallavik.Cms
                 Command.Parameters.Add(SqlDbParameter.SqlInParameter("@minDate", minDate, DbType.String, 50))
                 Command.Parameters.Add(SqlDbParameter.SqlInParameter("@maxDate", maxDate, DbType.String, 50))
                 Command.Parameters.Add(SqlDbParameter.SqlInParameter("@contentId", contentID, DbType.Int64, 8))
-                Command.Parameters.Add(SqlDbParameter.SqlInParameter("@url", url, DbType.String, 100))
+                Command.Parameters.Add(SqlDbParameter.SqlInParameter("@url", url, DbType.String, 1024))
                 DataAdapter.Fill(ds)
 
             Catch ex As Exception
@@ -86,7 +86,7 @@ Namespace Global.Jallavik.Cms
                 ElseIf restrictionType = "page" Or restrictionType = "referring" Then
                     ' "page" and "referring" share the @url parameter, and only the column
                     ' compared differs.
-                    Command.Parameters.Add(SqlDbParameter.SqlInParameter("@url", restriction, DbType.String, 100))
+                    Command.Parameters.Add(SqlDbParameter.SqlInParameter("@url", restriction, DbType.String, 1024))
                 End If
                 DataAdapter.Fill(ds)
 
@@ -110,7 +110,7 @@ Namespace Global.Jallavik.Cms
             Try
                 SetUpAdapter()
                 Command.CommandText = "SELECT COUNT(visitor_id) AS HITS, " & "COUNT(DISTINCT visitor_id) AS VISITORS, " & "(SELECT COUNT(DISTINCT visitor_id) FROM content_hits_tbl WHERE visit_type = 1 AND url = @pageID AND hit_date >= @minDate AND hit_date <= @maxDate) AS NEW, " & "(SELECT COUNT(DISTINCT visitor_id) FROM content_hits_tbl WHERE visit_type = 2 AND url = @pageID AND hit_date >= @minDate AND hit_date <= @maxDate) AS RETURNING " & "FROM content_hits_tbl " & "WHERE hit_date >= @minDate " & "AND hit_date <= @maxDate " & "AND url = @pageID"
-                Command.Parameters.Add(SqlDbParameter.SqlInParameter("@pageID", pageID, DbType.String, 240))
+                Command.Parameters.Add(SqlDbParameter.SqlInParameter("@pageID", pageID, DbType.String, 1024))
                 Command.Parameters.Add(SqlDbParameter.SqlInParameter("@minDate", minDate, DbType.String, 50))
                 Command.Parameters.Add(SqlDbParameter.SqlInParameter("@maxDate", maxDate, DbType.String, 50))
                 Command.CommandType = CommandType.Text
@@ -132,8 +132,8 @@ Namespace Global.Jallavik.Cms
 
             Try
                 SetUpAdapter()
-                Command.CommandText = "SELECT content.content_title as content_title, COUNT(DISTINCT content_hits_tbl.content_id) as Visits, COUNT(content_hits_tbl.content_id) as Views, content_hits_tbl.content_id as content_id FROM content_hits_tbl LEFT JOIN content ON content.content_id = content_hits_tbl.content_id WHERE content.content_language = @langID  AND hit_date >= @minDate AND hit_date <= @maxDate AND url=@pageID GROUP BY content_hits_tbl.content_id, content.content_title ORDER BY Visits DESC"
-                Command.Parameters.Add(SqlDbParameter.SqlInParameter("@pageID", pageID, DbType.String, 240))
+                Command.CommandText = "SELECT content.content_title as content_title, COUNT(DISTINCT content_hits_tbl.visitor_id) as Visits, COUNT(content_hits_tbl.content_id) as Views, content_hits_tbl.content_id as content_id FROM content_hits_tbl LEFT JOIN content ON content.content_id = content_hits_tbl.content_id WHERE content.content_language = @langID  AND hit_date >= @minDate AND hit_date <= @maxDate AND url=@pageID GROUP BY content_hits_tbl.content_id, content.content_title ORDER BY Visits DESC"
+                Command.Parameters.Add(SqlDbParameter.SqlInParameter("@pageID", pageID, DbType.String, 1024))
                 Command.Parameters.Add(SqlDbParameter.SqlInParameter("@langID", langID, DbType.String, 4))
                 Command.Parameters.Add(SqlDbParameter.SqlInParameter("@minDate", minDate, DbType.String, 50))
                 Command.Parameters.Add(SqlDbParameter.SqlInParameter("@maxDate", maxDate, DbType.String, 50))
