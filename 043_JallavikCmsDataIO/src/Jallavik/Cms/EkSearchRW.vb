@@ -554,9 +554,10 @@ Namespace Global.Jallavik.Cms
                     ' Content and index rows are joined on both id and language. Each matching
                     ' index row yields one result row, so a content item with several matching
                     ' rows appears several times.
-                    sWhereSql = " WHERE c.content_id = x.content_id AND cf.folder_id = c.folder_id AND x.content_language = @content_language AND c.content_language = x.content_language AND x.xml_config_id = @xml_config_id "
+                    sWhereSql = " WHERE c.content_id = x.content_id AND cf.folder_id = c.folder_id AND x.content_language = @content_language AND c.content_language = x.content_language AND x.xml_config_id = @xml_config_id AND x.xpath = @xpath "
                     command.Parameters.Add("@content_language", SqlDbType.Int).Value = ContentLanguage
                     command.Parameters.Add("@xml_config_id", SqlDbType.BigInt).Value = xml_config_id
+                    command.Parameters.Add("@xpath", SqlDbType.NVarChar, 512).Value = xpath
 
                     If folderIDs <> "" Then
                         sWhereSql = sWhereSql & " AND c.folder_id IN (select id from dbo.splitid(@folderIDs, ',')) "
@@ -748,7 +749,7 @@ Namespace Global.Jallavik.Cms
                     Dim val As String = ""
                     cmd.Parameters.Add("@xml_config_id", SqlDbType.BigInt).Value = xml_config_id
                     cmd.Parameters.Add("@xpath", SqlDbType.NVarChar, 512).Value = xpath
-                    cmd.Parameters.Add("@content_language", SqlDbType.Int).Value = m_RequestInfo.ContentLanguage
+                    cmd.Parameters.Add("@content_language", SqlDbType.Int).Value = ContentLanguage
                     If folderIDs <> "" Then
                         cmd.Parameters.Add("@folderIDs", SqlDbType.NVarChar).Value = folderIDs
                     End If
