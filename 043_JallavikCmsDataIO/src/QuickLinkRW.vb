@@ -41,6 +41,7 @@ Public Class QuickLinkRW
                         ' CInt throws OverflowException if the stored language value lies
                         ' outside the Int32 range.
                         x.ContentLanguage = CInt(EkFunctions.ReadDbLong(reader.Item(2)))
+                        x.ContentType = CType(EkFunctions.ReadDbLong(reader.Item(4)), EkEnumeration.CMSContentType)
                         x.StagingHostName = EkFunctions.ReadDbString(reader.Item(5))
                         x.ProductionHostName = EkFunctions.ReadDbString(reader.Item(6))
                         x.AliasLink = EkFunctions.ReadDbString(reader.Item(7))
@@ -81,6 +82,7 @@ Public Class QuickLinkRW
                         data.OriginalLink = EkFunctions.ReadDbString(reader.Item(0))
                         data.ContentId = EkFunctions.ReadDbLong(reader.Item(1))
                         data.ContentLanguage = CInt(EkFunctions.ReadDbLong(reader.Item(2)))
+                        data.ContentType = CType(EkFunctions.ReadDbLong(reader.Item(4)), EkEnumeration.CMSContentType)
                         data.StagingHostName = EkFunctions.ReadDbString(reader.Item(5))
                         data.ProductionHostName = EkFunctions.ReadDbString(reader.Item(6))
                         data.AliasLink = EkFunctions.ReadDbString(reader.Item(7))
@@ -234,7 +236,9 @@ Public Class ThumbnailGenerator
             screenshotAPI.ImageFormat = WebsitesScreenshot.WebsitesScreenshot.ImageFormats.JPEG
 
             ' The bitmap is encoded as JPEG here through System.Drawing.
-            Return BitmapExtensions.ToBase64String(screenshotAPI.GetImage(), System.Drawing.Imaging.ImageFormat.Jpeg)
+            Using bmp As System.Drawing.Bitmap = screenshotAPI.GetImage()
+                Return BitmapExtensions.ToBase64String(bmp, System.Drawing.Imaging.ImageFormat.Jpeg)
+            End Using
         End Function
 
         ''' <summary>
@@ -246,8 +250,9 @@ Public Class ThumbnailGenerator
                 obj.ImageWidth = width
                 obj.ImageHeight = height
                 obj.ImageFormat = WebsitesScreenshot.WebsitesScreenshot.ImageFormats.JPEG
-                obj.GetImage()
-                obj.SaveImage(saveTo)
+                Using img As System.Drawing.Bitmap = obj.GetImage()
+                    obj.SaveImage(saveTo)
+                End Using
             End If
             obj = Nothing
         End Sub
