@@ -45,8 +45,8 @@ Partial Public Class EkModule
         End If
 
         sResults = "<Form>" & vbCrLf
-        sResults = sResults & "<Title>" & sFormTitle & "</Title>" & vbCrLf
-        sResults = sResults & "<Description>" & sFormDescription & "</Description>" & vbCrLf
+        sResults = sResults & "<Title>" & escapeXML(sFormTitle) & "</Title>" & vbCrLf
+        sResults = sResults & "<Description>" & escapeXML(sFormDescription) & "</Description>" & vbCrLf
         sResults = sResults & "<SubmittedData>" & vbCrLf
         sResults = sResults & "<Date>" & sDateModified & "</Date>" & vbCrLf
         If Len(sChartImg) > 0 Then
@@ -95,7 +95,7 @@ Partial Public Class EkModule
                 If aSectionResults.Count > 0 Then
                     sSectionTitle = aSectionResults.Item(0).ToString
                     sFieldName = CStr(tQuestions.Item(aSectionResults.Item(0).ToString))
-                    sResults = sResults & "<field name=""" & sSectionTitle & """ title=""" & sFieldName & """>" & sSectionTitle & "</field>" & vbCrLf
+                    sResults = sResults & "<field name=""" & sSectionTitle & """ title=""" & Jallavik.Cms.Common.EkFunctions.HtmlEncode(sFieldName) & """>" & sSectionTitle & "</field>" & vbCrLf
                 End If
             Next
             sResults = sResults & "</fieldlist>" & vbCrLf
@@ -297,6 +297,7 @@ Partial Public Class EkModule
         sText = Regex.Replace(sText, "<\/p>", vbCrLf & vbCrLf, RegexOptions.IgnoreCase)
         sText = Regex.Replace(sText, "<\/tr>", vbCrLf, RegexOptions.IgnoreCase)
         sText = Regex.Replace(sText, "<\/t[dh]>", vbTab, RegexOptions.IgnoreCase)
+        sText = Regex.Replace(sText, "<\/\w[^>]*>", "", RegexOptions.IgnoreCase)
         sText = Regex.Replace(sText, "<\w[^>]*>", vbCrLf, RegexOptions.IgnoreCase)
         Return sText
     End Function
@@ -335,7 +336,7 @@ Partial Public Class EkModule
                             If Not (".x" = sSuffix Or ".y" = sSuffix) Then
                                 If Len(sValue) > 0 Then
                                     SendEmail = True
-                                    sName = Replace(sName, " ", "_")
+                                    sName = System.Xml.XmlConvert.EncodeLocalName(Replace(sName, " ", "_"))
                                     sData = sData & "<" & sName & ">" & escapeXML(sValue) & "</" & sName & ">"
                                 End If
                             End If
@@ -359,6 +360,7 @@ Partial Public Class EkModule
                 sXml = sMail
             Catch ex As Exception
                 sXml = ""
+                EkException.ThrowException(ex)
             End Try
         End With
         Return sXml
@@ -369,7 +371,8 @@ Partial Public Class EkModule
         Try
             objContent = New Jallavik.Cms.Content.EkContent(m_RequestInfo)
             sXml = objContent.GetFormFieldListXml(FormId)
-        Catch
+        Catch ex As Exception
+            EkException.ThrowException(ex)
         End Try
         Return sXml
     End Function
