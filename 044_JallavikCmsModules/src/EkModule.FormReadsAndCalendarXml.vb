@@ -93,7 +93,7 @@ Partial Public Class EkModule
             Dim nFID As Long
             tmpForm = GetFormById(nID)
             nFID = AddNewForm(tmpForm)
-            Return newID
+            Return nFID
         Catch ex As Exception
             EkException.ThrowException(ex)
         Finally
@@ -153,7 +153,7 @@ Partial Public Class EkModule
             Dim contentApi As EkContent = New EkContent(m_RequestInfo)
             ' When form HTML is supplied, the field list is built from it instead of from the
             ' stored form.
-            If FormContentHtml IsNot String.Empty Then
+            If Not String.IsNullOrEmpty(FormContentHtml) Then
                 formFieldList = contentApi.GetFormFieldList(FormContentHtml)
             Else
                 formFieldList = contentApi.GetFormFieldList(FormID)
@@ -179,7 +179,7 @@ Partial Public Class EkModule
             Dim contentApi As EkContent = New EkContent(m_RequestInfo)
             ' When form HTML is supplied, the field list is built from it instead of from the
             ' stored form.
-            If FormContentHtml IsNot String.Empty Then
+            If Not String.IsNullOrEmpty(FormContentHtml) Then
                 formFieldList = contentApi.GetFormFieldList(FormContentHtml)
             Else
                 formFieldList = contentApi.GetFormFieldList(FormID)
@@ -281,6 +281,8 @@ Partial Public Class EkModule
                         Dim reader As New System.IO.StringReader(inputXslt.Substring(fieldStart, posEnd - fieldStart))
                         Dim xmlreader As New System.Xml.XmlTextReader(reader)
                         xmlreader.MoveToContent()
+                        formField = ""
+                        formQuestion = ""
                         If xmlreader.MoveToAttribute("name") AndAlso xmlreader.ReadAttributeValue() Then
                             formField = EkFunctions.GetDbString(System.Convert.ToString(xmlreader.Value), -1, True)
                         End If
@@ -551,13 +553,16 @@ Partial Public Class EkModule
                 Throw New Exception("calendarIdList and languageIdList must have the same amount of Calendar Ids to Calendar Language IDs.")
             End If
             xmlString = "<ektroncalendars>"
+            Try
             For i As Integer = 0 To calendarIds.Length - 1
                 ' ContentLanguage is shared request state. Calendar i is generated under
                 ' language i, and the original value is restored after the loop.
                 m_RequestInfo.ContentLanguage = languageIds(i)
                 xmlString &= generate_calendarEventXML(CLng(calendarIds(i)), startDate, endDate, highlightEventID, highlightEventTypeID, "12:00:00 AM")
             Next
-            m_RequestInfo.ContentLanguage = languageId_orig
+            Finally
+                m_RequestInfo.ContentLanguage = languageId_orig
+            End Try
             xmlString &= "</ektroncalendars>"
             Return (xmlString)
         Catch ex As Exception
