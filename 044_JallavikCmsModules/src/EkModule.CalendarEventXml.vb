@@ -275,7 +275,7 @@ Partial Public Class EkModule
                         Content.Append("		</calendarmonth>" & vbCrLf)
                     End If
                     Content.Append("		<calendarmonth month_number=""" & calDayMonthNumber & """ quarterofyear=""" & calQuarterOfYear & """>" & vbCrLf)
-                    weekDay = 1
+                    weekDay = If(calDayWeekday <> DTF1.FirstDayOfWeek.GetHashCode, 1, 0)
                     ' A month that starts mid-week opens its partial week here. A month that
                     ' starts on the first weekday gets its week from the block below.
                     If (calDayWeekday <> DTF1.FirstDayOfWeek.GetHashCode) Then
@@ -303,8 +303,8 @@ Partial Public Class EkModule
                 ' day of a forward-only calendar, or when a signed-in user (both ids above
                 ' zero) is not in preview. Neither And nor Or short-circuits, so ForwardOnly
                 ' is always passed to CBool and must convert to a Boolean. Past days are
-                ' judged against the UTC date.
-                If Not (loopDate < DateTime.UtcNow.Date And CBool(collCalendarInfo("ForwardOnly"))) Or m_RequestInfo.UserId > 0 And m_RequestInfo.UniqueId > 0 And Not m_RequestInfo.PreviewMode Then
+                ' judged against the server's local date.
+                If Not (loopDate < DateTime.Now.Date And CBool(collCalendarInfo("ForwardOnly"))) Or m_RequestInfo.UserId > 0 And m_RequestInfo.UniqueId > 0 And Not m_RequestInfo.PreviewMode Then
                     ' The key is the day's short date in the server culture. A day with no
                     ' entry in the events collection makes the Collection lookup throw, and
                     ' the whole method then returns "".
