@@ -41,7 +41,9 @@ Partial Public Class EkModule
             End If
             calcol = iMod.GetAllCalendarsInfo("", True)
             If calcol.Count <> 0 Then
-
+                Dim bumped As Boolean
+                Do
+                bumped = False
                 For Each thingys In calcol
                     calobig = thingys
                     ctitle = calobig("CalendarTitle")
@@ -53,8 +55,10 @@ Partial Public Class EkModule
                     If ctitle.ToLower = newctitle.ToLower And m_RequestInfo.ContentLanguage = CInt(calobig("ContentLanguage")) Then
                         tmpLong = tmpLong + 1
                         newctitle = ftitle & "(" & tmpLong & ")"
+                        bumped = True
                     End If
                 Next
+                Loop While bumped
             End If
             calobig = Nothing
             tcol = New Collection
@@ -131,10 +135,10 @@ Partial Public Class EkModule
                 For Each thingy In calcol
                     calobig = thingy
                     ftitle = calobig("CalendarTitle")
-                    ' Unlike the add path, this check is case-sensitive and spans every
-                    ' language. A matching title is allowed only when it belongs to the
-                    ' calendar being updated.
-                    If CStr(calobig("CalendarTitle")) = CStr(calObj("CalendarTitle")) Then
+                    ' Unlike the add path, this check is case-sensitive. Like it, only
+                    ' calendars in the current content language count. A matching title is
+                    ' allowed only when it belongs to the calendar being updated.
+                    If CStr(calobig("CalendarTitle")) = CStr(calObj("CalendarTitle")) And m_RequestInfo.ContentLanguage = CInt(calobig("ContentLanguage")) Then
                         If CLng(calobig("CalendarID")) <> CLng(calObj("CalendarID")) Then
                             Throw New Exception("Calendar Title already exist. Please choose a different title")
                         End If
