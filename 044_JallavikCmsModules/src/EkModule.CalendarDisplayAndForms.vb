@@ -304,7 +304,7 @@ Partial Public Class EkModule
                     If objecCol("EventTypeID") = eventTypeID Then
                         CalendarText = CalendarText & " SELECTED"
                     End If
-                    CalendarText = CalendarText & ">" & objecCol("EventTypeName") & "</option>" & Chr(10)
+                    CalendarText = CalendarText & ">" & System.Net.WebUtility.HtmlEncode(Convert.ToString(objecCol("EventTypeName"))) & "</option>" & Chr(10)
                 Next
                 CalendarText = CalendarText & "</SELECT></FORM>&nbsp;&nbsp;</TD></TR>"
             End If
