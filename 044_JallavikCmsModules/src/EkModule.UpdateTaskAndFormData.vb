@@ -386,8 +386,8 @@ Partial Public Class EkModule
             End If
             Return cResultFormData
         Catch ex As Exception
-            ' Errors are not rethrown here. The caller gets whatever had been built, possibly
-            ' Nothing.
+            ' Errors go to EkException.ThrowException, as in the other members.
+            EkException.ThrowException(ex)
             Return cResultFormData
         Finally
             FormDataCollection = Nothing
