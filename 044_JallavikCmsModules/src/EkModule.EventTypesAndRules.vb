@@ -204,6 +204,7 @@ Partial Public Class EkModule
                 blnIsUserError = True
                 Throw New Exception("Start Date and Time may be after End Date and Time")
             End If
+            retBool = AddCalendarEvent(EvtDict, eventID)
             ' BEGIN DELETE existing events
             If allEventIDs <> "" Then
                 theEventIDs = Split(allEventIDs, ",")
@@ -212,7 +213,6 @@ Partial Public Class EkModule
                 Next
             End If
             ' END DELETE
-            retBool = AddCalendarEvent(EvtDict, eventID)
             allEventIDs = eventID
             Return retBool
         Catch ex As Exception
