@@ -42,7 +42,7 @@ Public Partial Class EkModule
                                         DatePart(DateInterval.Month, accumDateVar), _
                                         dayNum)
             End If
-            accumDateStr = accumDateStr & Format(dteDateVar, "dd-MMM-yyyy") & ","
+            If dteDateVar <= dateTypeVar Then accumDateStr = accumDateStr & Format(dteDateVar, "dd-MMM-yyyy") & ","
             accumDateVar = DateAdd(DateInterval.Year, 1, accumDateVar)
 
         Loop
@@ -98,7 +98,7 @@ Public Partial Class EkModule
                                         dayNum - ((7 - (DatePart(DateInterval.Weekday, inpStartDate) - DatePart(DateInterval.Weekday, dateTypeVarLastDay))) Mod 7))
 
 
-                accumDateStr = accumDateStr & Format(dteDateVar, "dd-MMM-yyyy") & ","
+                If dteDateVar <= dateTypeVar Then accumDateStr = accumDateStr & Format(dteDateVar, "dd-MMM-yyyy") & ","
                 accumDateVar = DateAdd(DateInterval.Year, 1, accumDateVar)
             Loop
         Else
@@ -112,7 +112,7 @@ Public Partial Class EkModule
                 dteDateVar = DateSerial(DatePart(DateInterval.Year, accumDateVar), _
                                         DatePart(DateInterval.Month, accumDateVar), _
                                         ((7 + (DatePart(DateInterval.Weekday, inpStartDate) - DatePart(DateInterval.Weekday, accumDateVarLastDay))) Mod 7) + 1 + 7 * (yrMoWkNum - 1))
-                accumDateStr = accumDateStr & Format(dteDateVar, "dd-MMM-yyyy") & ","
+                If dteDateVar <= dateTypeVar Then accumDateStr = accumDateStr & Format(dteDateVar, "dd-MMM-yyyy") & ","
                 accumDateVar = DateAdd(DateInterval.Year, 1, accumDateVar)
             Loop
         End If
@@ -170,7 +170,7 @@ Public Partial Class EkModule
                                         DatePart(DateInterval.Month, accumDateVar), _
                                         dayNum)
             End If
-            accumDateStr = accumDateStr & Format(dteDateVar, "dd-MMM-yyyy") & ","
+            If dteDateVar <= dateTypeVar Then accumDateStr = accumDateStr & Format(dteDateVar, "dd-MMM-yyyy") & ","
             accumDateVar = DateAdd(DateInterval.Month, 1, accumDateVar)
 
         Loop
@@ -217,7 +217,7 @@ Public Partial Class EkModule
                                         dayNum - ((7 - (DatePart(DateInterval.Weekday, inpStartDate) - DatePart(DateInterval.Weekday, dateTypeVarLastDay))) Mod 7))
 
 
-                accumDateStr = accumDateStr & Format(dteDateVar, "dd-MMM-yyyy") & ","
+                If dteDateVar <= dateTypeVar Then accumDateStr = accumDateStr & Format(dteDateVar, "dd-MMM-yyyy") & ","
                 accumDateVar = DateAdd(DateInterval.Month, 1, accumDateVar)
             Loop
         Else
@@ -229,7 +229,7 @@ Public Partial Class EkModule
                 dteDateVar = DateSerial(DatePart(DateInterval.Year, accumDateVar), _
                                         DatePart(DateInterval.Month, accumDateVar), _
                                         ((7 + (DatePart(DateInterval.Weekday, inpStartDate) - DatePart(DateInterval.Weekday, accumDateVarLastDay))) Mod 7) + 1 + 7 * (moWkNum - 1))
-                accumDateStr = accumDateStr & Format(dteDateVar, "dd-MMM-yyyy") & ","
+                If dteDateVar <= dateTypeVar Then accumDateStr = accumDateStr & Format(dteDateVar, "dd-MMM-yyyy") & ","
                 accumDateVar = DateAdd(DateInterval.Month, 1, accumDateVar)
             Loop
         End If
