@@ -339,7 +339,7 @@ Partial Public Class EkModule
         Dim eKContent As New EkContent(m_RequestInfo)
         Dim formFieldList As Jallavik.Cms.FormFieldList
         Try
-            If (HistoryContentHtml IsNot String.Empty) Then
+            If Not String.IsNullOrEmpty(HistoryContentHtml) Then
                 xmlFormFieldList = eKContent.GetFormFieldListXmlFromHtml(HistoryContentHtml)
             Else
                 xmlFormFieldList = eKContent.GetFormFieldListXml(FormId)
@@ -433,6 +433,7 @@ Partial Public Class EkModule
                 Dim FormDataList As Collection = moduleData.GetSortedFormDataById(FormId, "form_data_id DESC")
                 If Not FormDataList Is Nothing AndAlso FormDataList.Count > 0 Then
                     Dim submittedData As FormSubmittedData() = Me.GetFormFieldDataById(FormId, "", "", m_RequestInfo.UserId, "", "", Nothing, "")
+                    submittedData = LastFormSubmission(submittedData)
                     tempResult = SerializeFormData(slFreshness, submittedData, FormFieldList)
                 End If
             End If
@@ -441,6 +442,16 @@ Partial Public Class EkModule
         End Try
 
         Return tempResult
+    End Function
+
+    Private Function LastFormSubmission(ByVal submittedData As FormSubmittedData()) As FormSubmittedData()
+        If submittedData Is Nothing Then Return Nothing
+        Dim last As FormSubmittedData = Nothing
+        For Each fd As FormSubmittedData In submittedData
+            If fd IsNot Nothing AndAlso (last Is Nothing OrElse fd.FormDataID > last.FormDataID) Then last = fd
+        Next
+        If last Is Nothing Then Return submittedData
+        Return New FormSubmittedData() {last}
     End Function
 
     Public Function SerializeFormData(ByVal FormInfo As FormData, ByVal Data() As FormSubmittedData, Optional ByVal FormFieldList As FormFieldList = Nothing) As String
