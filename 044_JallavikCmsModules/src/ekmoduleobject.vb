@@ -161,7 +161,7 @@ Partial Public Class EkModule
 
         Catch ex As Exception
 
-            Return Nothing
+            Throw (New Exception(ex.Message + " [EkModule->generate_calendarEventCol] ", ex))
 
         End Try
 
@@ -173,9 +173,9 @@ Partial Public Class EkModule
     ''' <returns></returns>
     Public Function vbTextToXHTMLString(ByVal instring As String) As String
 
+        instring = instring.Replace("&", "&#38;")
         instring = instring.Replace("<", "&lt;")
         instring = instring.Replace(">", "&gt;")
-        instring = instring.Replace("&", "&#38;")
         instring = instring.Replace("'", "&#39;")
         instring = instring.Replace("""", "&#34;")
         instring = instring.Replace(vbCrLf, "<br/>")
