@@ -166,10 +166,10 @@ Partial Public Class EkWebMenu
             ' viewing.
             If m_menuInformation.ObjectId = 0 Then
                 If (IsUXEnabled) Then
-                    btn.Href = g_appPath & "workarea.aspx?page=businessrules/ruleset.aspx&amp;action=Add&amp;identifier=" & m_menuInformation.ObjectTitle & "&amp;LangType=" & m_menuInformation.ObjectLanguage
+                    btn.Href = g_appPath & "workarea.aspx?page=businessrules/ruleset.aspx&amp;action=Add&amp;identifier=" & HttpUtility.UrlEncode(m_menuInformation.ObjectTitle) & "&amp;LangType=" & m_menuInformation.ObjectLanguage
                     btn.OnClick = OpenNewWindow
                 Else
-                    btn.EventCommand = "javascript:EkTbWebMenuPopUpWindow('" & g_appPath & "workarea.aspx?page=businessrules/ruleset.aspx&amp;action=Add&amp;identifier=" & m_menuInformation.ObjectTitle & "&amp;LangType=" & m_menuInformation.ObjectLanguage & "', 'Admin400', " & g_Width & "," & g_Height & ", 1, 1);return false;"
+                    btn.EventCommand = "javascript:EkTbWebMenuPopUpWindow('" & g_appPath & "workarea.aspx?page=businessrules/ruleset.aspx&amp;action=Add&amp;identifier=" & HttpUtility.JavaScriptStringEncode(HttpUtility.UrlEncode(m_menuInformation.ObjectTitle)) & "&amp;LangType=" & m_menuInformation.ObjectLanguage & "', 'Admin400', " & g_Width & "," & g_Height & ", 1, 1);return false;"
                 End If
                 btn.AltText = m_refMsg.GetMessage("btn Create New")
             Else
