@@ -103,7 +103,7 @@ Partial Public Class EkWebMenu
                             'Context Menu
                             If (Convert.ToInt32(MenuType.MenuType) = Convert.ToInt32(MenuType.EditorsMenu)) Then
                                 'EditorsMenu for context do not want to show borders and hide borders.
-                                If ((ObjectInformation.Button(i).AltText <> "Show Borders") And (ObjectInformation.Button(i).AltText <> "Hide Borders")) Then
+                                If ((ObjectInformation.Button(i).AltText <> m_refMsg.GetMessage("btn Show Borders")) And (ObjectInformation.Button(i).AltText <> m_refMsg.GetMessage("btn Hide Borders"))) Then
                                     sButtonBar = sButtonBar & EkTbCreateButtonList(m_menuInformation.Button(i).EventCommand, m_menuInformation.Button(i).AltText, m_menuInformation.Button(i).Icon, False)
                                 End If
                             Else
@@ -121,7 +121,7 @@ Partial Public Class EkWebMenu
                                     ' number.
                                     If CType(System.Web.Configuration.WebConfigurationManager.AppSettings("ExcludeEditorMenuItems"), Boolean) Then
                                         Select Case m_menuInformation.Button(i).AltText.ToLowerInvariant
-                                            Case "edit", "edit in context", "properties", "add new language"
+                                            Case m_refMsg.GetMessage("generic Edit title").ToLowerInvariant, m_refMsg.GetMessage("generic Edit in Context title").ToLowerInvariant, m_refMsg.GetMessage("properties text").ToLowerInvariant, m_refMsg.GetMessage("generic Add new language").ToLowerInvariant
                                             Case Else
                                                 ' With the setting on, content menus keep only
                                                 ' buttons whose lower-cased text is one of the four
@@ -248,7 +248,7 @@ Partial Public Class EkWebMenu
         End If
 
         ' Check if current button is workarea
-        If (AltText = "Workarea") Then
+        If (AltText = m_refMsg.GetMessage("workarea page title")) Then
             isButtonWorkarea = True
         End If
 

@@ -43,7 +43,7 @@ Public Class ToolBarTests
     ''' <summary>
     ''' The site's toolbar manager (IToolBarManager from 029's Web.config) gives the editors menu of
     ''' an image to edit: the toolbar script, then a hidden list of the image's button and the
-    ''' generic ones (work area, log out, borders), each a popup command.
+    ''' generic ones (work area, log out), each a popup command; no border toggle.
     ''' </summary>
     <Fact>
     Public Sub TheEditorsMenuListsTheItemsButtonThenTheGenericOnes()
@@ -52,11 +52,11 @@ Public Class ToolBarTests
         Assert.StartsWith("<script type=""text/javascript"" src=""/site/WorkArea/java/webtoolbar.js""></script>", markup)
         Assert.Contains("class=""JallavikEditorsMenu"" style=""display:none;"">", markup)
         Dim items As List(Of String) = Regex.Matches(markup, "<li>.*?</li>").Cast(Of Match)().Select(Function(m) m.Value).ToList()
-        Assert.Equal(4, items.Count)
+        Assert.Equal(3, items.Count)
         Assert.Equal("<li><a href=""#"" onclick=""javascript:EkEditImage('');return false;""><img src=""" & Icons & "pencil.png"" alt=""btn add image"" title=""btn add image"" /><span>btn add image</span></a></li>", items(0))
         Assert.Contains("onclick=""javascript:EkTbWebMenuPopUpWindow('/site/WorkArea/workarea.aspx?page=content.aspx&action=ViewContentByCategory&folder_id=0&LangType=1033', 'Admin400', 900,580, 1, 1);return false;""><img src=""" & Icons & "wrenchOrange.png""", items(1))
         Assert.Contains("onclick=""javascript:EkTbWebMenuPopUpWindow('/site/WorkArea/login.aspx?action=logout', 'Login', 250, 190, 0, 0);return false;""><img src=""" & Icons & "lockGo.png""", items(2))
-        Assert.Contains("<img src=""" & Icons & "bordersOff.png"" alt=""btn Hide Borders""", items(3))
+        Assert.DoesNotContain("btn Hide Borders", markup)
     End Sub
 
     ''' <summary>
