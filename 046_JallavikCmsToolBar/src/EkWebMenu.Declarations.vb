@@ -191,7 +191,7 @@ Partial Public Class EkWebMenu
         Set(ByVal value As Object)
             ' Any value other than 0, 1, 2 or 3 after CLng raises error 1 instead of being
             ' stored.
-            If value = "" Then
+            If Convert.ToString(value) = "" Then
                 Err.Raise(1, "", "Illegal MenuType specified.")
             ElseIf CLng(value) <> 0 And CLng(value) <> 1 And CLng(value) <> 2 And CLng(value) <> 3 Then
                 Err.Raise(1, "", "Illegal MenuType specified.")
