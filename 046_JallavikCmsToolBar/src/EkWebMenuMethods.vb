@@ -182,10 +182,10 @@ Partial Public Class EkWebMenu
         objEkWebMenuButton.Icon = m_buttonIcons.Analytics
         If (Me.IsUXEnabled) Then
 
-            objEkWebMenuButton.Href = g_appPath & "workarea.aspx?page=ContentAnalytics.aspx&amp;type=content&amp;id=" & m_menuInformation.ObjectId & "&url=" & m_menuInformation.ObjectTitle & "&amp;LangType=" & m_menuInformation.ObjectLanguage & "&report=2&landing=1"
+            objEkWebMenuButton.Href = g_appPath & "workarea.aspx?page=ContentAnalytics.aspx&amp;type=content&amp;id=" & m_menuInformation.ObjectId & "&url=" & System.Uri.EscapeDataString(m_menuInformation.ObjectTitle & "").Replace("'", "%27") & "&amp;LangType=" & m_menuInformation.ObjectLanguage & "&report=2&landing=1"
             objEkWebMenuButton.OnClick = Me.OpenNewWindow
         Else
-            objEkWebMenuButton.EventCommand = "javascript:EkTbWebMenuPopUpWindow('" & g_appPath & "workarea.aspx?page=ContentAnalytics.aspx&amp;type=content&amp;id=" & m_menuInformation.ObjectId & "&url=" & m_menuInformation.ObjectTitle & "&amp;LangType=" & m_menuInformation.ObjectLanguage & "&report=2&landing=1', 'Admin400', " & g_Width & "," & g_Height & ", 1, 1);return false;"
+            objEkWebMenuButton.EventCommand = "javascript:EkTbWebMenuPopUpWindow('" & g_appPath & "workarea.aspx?page=ContentAnalytics.aspx&amp;type=content&amp;id=" & m_menuInformation.ObjectId & "&url=" & System.Uri.EscapeDataString(m_menuInformation.ObjectTitle & "").Replace("'", "%27") & "&amp;LangType=" & m_menuInformation.ObjectLanguage & "&report=2&landing=1', 'Admin400', " & g_Width & "," & g_Height & ", 1, 1);return false;"
         End If
 
         objEkWebMenuButton.AltText = m_refMsg.GetMessage("btn View Pre8 Page Activity")
