@@ -1476,7 +1476,7 @@ namespace Jallavik.Cms.BusinessObjects
         /// </summary>
         public void DeleteCookie()
         {
-            if (EkFunctions.IsContextValid())
+            if (EkFunctions.IsContextValid() && HttpContext.Current.Request.Cookies[CookieName] != null)
             {
 				HttpContext.Current.Request.Cookies[CookieName].Path = "/";
 				HttpContext.Current.Request.Cookies[CookieName].Expires = System.DateTime.UtcNow.AddYears(-1);
