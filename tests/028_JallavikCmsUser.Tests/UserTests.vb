@@ -119,4 +119,17 @@ Public Class UserTests
         Assert.Equal("jsmith", users.FormatDisplayName("jsmith", "corp.example.com", EkUser.eUserType.user))
     End Sub
 
+    <Fact>
+    Public Sub SignOutOfARequestWithoutTheSignInCookieExpiresNothing()
+        SiteSettings(0, False)
+        Dim users As New EkUser(Request())
+        System.Web.HttpContext.Current = New System.Web.HttpContext(New System.Web.HttpRequest("", "http://127.0.0.1/logout.aspx", ""), New System.Web.HttpResponse(System.IO.TextWriter.Null))
+        Try
+            users.DeleteCookie()
+            Assert.Equal(0, System.Web.HttpContext.Current.Response.Cookies.Count)
+        Finally
+            System.Web.HttpContext.Current = Nothing
+        End Try
+    End Sub
+
 End Class
