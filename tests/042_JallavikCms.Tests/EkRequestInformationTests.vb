@@ -19,4 +19,14 @@ Public Class EkRequestInformationTests
         Assert.Equal(840, original.CommerceSettings.CurrencyId)
     End Sub
 
+    <Fact>
+    Public Sub CloneKeepsTheConnectionStringSetAfterSettingsWereRead()
+        Dim original As New EkRequestInformation
+        original.ConnectionString = "Data Source=first;Initial Catalog=site"
+        Assert.Equal("Data Source=first;Initial Catalog=site", original.ConnectionStringSettings.ConnectionString)
+        original.ConnectionString = "Data Source=second;Initial Catalog=site"
+        Dim copy As EkRequestInformation = CType(original.Clone(), EkRequestInformation)
+        Assert.Equal("Data Source=second;Initial Catalog=site", copy.ConnectionString)
+    End Sub
+
 End Class
