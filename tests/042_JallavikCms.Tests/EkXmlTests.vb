@@ -25,4 +25,10 @@ Public Class EkXmlTests
         Assert.Contains("<li>Hello a</li>", result)
     End Sub
 
+    <Fact>
+    Public Sub BuiltInStylesheetIsWhiteListedUnderARootApplication()
+        Assert.True(EkXml.IsWhiteListFile("C:\site\ContentDesigner\CmsDataList.xslt", "/", "C:\site\", "www.example.org"))
+        Assert.True(EkXml.IsWhiteListFile("C:\inetpub\site\ContentDesigner\CmsDataList.xslt", "/site/", "C:\inetpub\", "www.example.org"))
+    End Sub
+
 End Class
