@@ -26,4 +26,17 @@ Public Class ContentRWTests
         Assert.Equal("<img src=""//staging.example.org"" />", teaser)
     End Sub
 
+    <Fact>
+    Public Sub UpdateWithAnEndDateButNoContentTypeSavesPlainContent()
+        Dim ri As New Jallavik.Cms.Common.EkRequestInformation()
+        ri.SetConnectionStringSettings(New System.Configuration.ConnectionStringSettings("Jallavik.DbConnection", "Data Source=nohost.invalid;Connect Timeout=1", "System.Data.SqlClient"))
+        Dim content As New Collection()
+        content.Add("<p>a</p>", "ContentHtml")
+        content.Add(DateTime.UtcNow.AddDays(1).ToString("s"), "EndDate")
+        Dim update As Hashtable = Nothing
+        Call New EkContentRW(ri).GetContentSqlUpdate(content, True, True, True, True, False, update)
+        Assert.Equal("1", update("content_type"))
+        Assert.Equal("<p>a</p>", update("content_html"))
+    End Sub
+
 End Class
