@@ -58,7 +58,7 @@ Partial Public Class EkContentRW
             If m_RequestInfo.ContentLanguage <> -1 Then
                 sqlStmt = sqlStmt & "WHERE content_edit.content_id = @content_id AND content_edit.content_language=@content_language AND content.content_id =@content_id AND content.content_language=@content_language"
             Else
-                sqlStmt = sqlStmt & "WHERE content_edit.content_id = @content_id AND content.content_id =@content_id"
+                sqlStmt = sqlStmt & "WHERE content_edit.content_id = @content_id AND content.content_id =@content_id AND content.content_language = content_edit.content_language"
             End If
             ' The folder is joined through content.folder_id, not content_edit.folder_id, so
             ' the domains come from the live item's folder.
