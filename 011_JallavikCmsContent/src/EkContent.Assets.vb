@@ -195,7 +195,7 @@ Partial Public Class EkContent
             Dim contentRW As New Jallavik.Cms.DataIO.EkContentRW(m_RequestInfo)
             Return contentRW.GetAssetDataBasedOnFileNameWithoutExt(fileName, folderID, taxonomyID)
         Catch ex As Exception
-            'Do nothing
+            EkException.ThrowException(ex)
         End Try
     End Function
 
