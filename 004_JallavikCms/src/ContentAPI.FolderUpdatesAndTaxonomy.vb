@@ -59,8 +59,8 @@ Partial Public Class ContentAPI
                 xmlconfigstring = xmlconfigstring.TrimEnd(CType(",", Char))
             End If
             myfolder.XmlConfiguration = xmlconfigstring
-            ' The folder's Inherited value is sent as BreakInheritButton.
-            myfolder.BreakInheritButton = request.Inherited
+            ' BreakInheritButton is the inverse of the folder's Inherited value.
+            myfolder.BreakInheritButton = Not request.Inherited
             myfolder.IsDomainFolder = request.IsDomainFolder
             myfolder.DomainProduction = request.DomainProduction
             myfolder.DomainStaging = request.DomainStaging
