@@ -294,6 +294,7 @@ Partial Public Class EkContentRW
                 objCmd.Parameters.Add("@task_id", SqlDbType.BigInt).Value = commentID
                 objSQLConn.Open()
                 objCmd.ExecuteNonQuery()
+                successful = True
             End Using
         End Using
         Return successful
