@@ -28,15 +28,36 @@ Public Class ContentRWTests
 
     <Fact>
     Public Sub UpdateWithAnEndDateButNoContentTypeSavesPlainContent()
-        Dim ri As New Jallavik.Cms.Common.EkRequestInformation()
-        ri.SetConnectionStringSettings(New System.Configuration.ConnectionStringSettings("Jallavik.DbConnection", "Data Source=nohost.invalid;Connect Timeout=1", "System.Data.SqlClient"))
         Dim content As New Collection()
         content.Add("<p>a</p>", "ContentHtml")
         content.Add(DateTime.UtcNow.AddDays(1).ToString("s"), "EndDate")
         Dim update As Hashtable = Nothing
-        Call New EkContentRW(ri).GetContentSqlUpdate(content, True, True, True, True, False, update)
+        Writer().GetContentSqlUpdate(content, True, True, True, True, False, update)
         Assert.Equal("1", update("content_type"))
         Assert.Equal("<p>a</p>", update("content_html"))
     End Sub
 
+    Private Shared Function Writer() As EkContentRW
+        Dim ri As New Jallavik.Cms.Common.EkRequestInformation()
+        ri.SetConnectionStringSettings(New System.Configuration.ConnectionStringSettings("Jallavik.DbConnection", "Data Source=nohost.invalid;Connect Timeout=1", "System.Data.SqlClient"))
+        Return New EkContentRW(ri)
+    End Function
+
+    <Fact>
+    Public Sub PermissionRowsKeepTheirOwnDeleteAndTraverseRights()
+        ' A user's folder permission row as the permission list reads it: delete and traverse
+        ' granted, decline not.
+        Dim row As New Collection
+        row.Add("12", "FolderID")
+        row.Add("7", "UserID")
+        row.Add(0, "CanIDecline")
+        row.Add(1, "Delete")
+        row.Add(1, "TransverseFolder")
+        Dim table As New Hashtable From {{"FolderId", "12"}, {"UserID", "7"}, {"CanIDecline", 0}, {"Delete", 1}, {"TransverseFolder", 1}}
+        For Each permission As PermissionData In {Writer().ConvertCollectionToPermissionData(row), Writer().ConvertCollectionToPermissionData(table)}
+            Assert.False(permission.CanDecline)
+            Assert.True(permission.CanDelete)
+            Assert.True(permission.CanTraverseFolders)
+        Next
+    End Sub
 End Class
