@@ -60,4 +60,17 @@ Public Class ContentRWTests
             Assert.True(permission.CanTraverseFolders)
         Next
     End Sub
+
+    <Fact>
+    Public Sub AFolderThatInheritsDoesNotBreakInheritanceWhenItsCollectionIsUpdated()
+        Dim folder As New FolderData()
+        folder.Inherited = True
+        Dim stored As New Collection
+        Writer().ConvertFolderDataToCollection(stored, folder)
+        Assert.False(CBool(stored("break_inherit_button")))
+        folder.Inherited = False
+        Writer().ConvertFolderDataToCollection(stored, folder)
+        Assert.True(CBool(stored("break_inherit_button")))
+    End Sub
+
 End Class
