@@ -111,4 +111,22 @@ Public Class FormResultsTests
         Assert.Equal("Which color?", xml.SelectSingleNode("/Form/ektdesignpackage_list/fieldlist/field[@name='Color']/@title").Value)
     End Sub
 
+    <Fact>
+    Public Sub PollReportKeepsMarkupCharactersOfTitleAndQuestionAsText()
+        Dim poll As New Collection()
+        poll.Add(12L, "FormID")
+        poll.Add("Q&A <2024>", "FormTitle")
+        poll.Add("Fish & chips", "FormDescription")
+        poll.Add("2024-03-01", "LastEditDate")
+        Dim questions As New Hashtable()
+        questions("Color") = "Your ""best"" color?"
+
+        Dim xml As New XmlDocument()
+        xml.LoadXml(New EkModule(New EkRequestInformation()).CreateHistogramFormDataXml(poll, 0, Histogram("Color", "Red00001,3/10"), questions))
+
+        Assert.Equal("Q&A <2024>", xml.SelectSingleNode("/Form/Title").InnerText)
+        Assert.Equal("Fish & chips", xml.SelectSingleNode("/Form/Description").InnerText)
+        Assert.Equal("Your ""best"" color?", xml.SelectSingleNode("/Form/ektdesignpackage_list/fieldlist/field[@name='Color']/@title").Value)
+    End Sub
+
 End Class
