@@ -43,4 +43,14 @@ Public Class CalendarTests
                      dates.Split(","c).Select(Function(d) DateTime.Parse(d)).ToArray())
     End Sub
 
+    <Fact>
+    Public Sub MonthlyByDayStopsAtTheEndDate()
+        ' 31 January recurs on the 31st, or the month's last day, until 30 March: the 31 March
+        ' occurrence lies after the end date.
+        Dim dates As String = CStr(GetType(EkModule).GetMethod("DateList_MonthlyByDay", BindingFlags.NonPublic Or BindingFlags.Instance) _
+            .Invoke(New EkModule(New EkRequestInformation()), New Object() {New DateTime(2024, 1, 31), New DateTime(2024, 3, 30)}))
+        Assert.Equal(New DateTime() {New DateTime(2024, 1, 31), New DateTime(2024, 2, 29)},
+                     dates.Split(","c).Select(Function(d) DateTime.Parse(d)).ToArray())
+    End Sub
+
 End Class
