@@ -53,4 +53,14 @@ Public Class CalendarTests
                      dates.Split(","c).Select(Function(d) DateTime.Parse(d)).ToArray())
     End Sub
 
+    <Fact>
+    Public Sub MonthlyByWeekdayStopsAtTheEndDate()
+        ' 8 May 2024 is the second Wednesday of May. The second Wednesday of August is the
+        ' 14th, after the end date of 10 August.
+        Dim dates As String = CStr(GetType(EkModule).GetMethod("DateList_MonthlyByWeekday", BindingFlags.NonPublic Or BindingFlags.Instance) _
+            .Invoke(New EkModule(New EkRequestInformation()), New Object() {New DateTime(2024, 5, 8), New DateTime(2024, 8, 10)}))
+        Assert.Equal(New DateTime() {New DateTime(2024, 5, 8), New DateTime(2024, 6, 12), New DateTime(2024, 7, 10)},
+                     dates.Split(","c).Select(Function(d) DateTime.Parse(d)).ToArray())
+    End Sub
+
 End Class
