@@ -63,4 +63,9 @@ Public Class CalendarTests
                      dates.Split(","c).Select(Function(d) DateTime.Parse(d)).ToArray())
     End Sub
 
+    <Fact>
+    Public Sub LongDescriptionTextIsEscapedOnce()
+        Assert.Equal("2 &lt; 3 &#38; 4 &gt; 1", New EkModule(New EkRequestInformation()).vbTextToXHTMLString("2 < 3 & 4 > 1"))
+    End Sub
+
 End Class
