@@ -49,8 +49,8 @@ namespace Jallavik.Cms.BusinessObjects.CampaignManagement
                 screenshot.ImageWidth = thumbNailWidth;
             }
             using (MemoryStream stream = new MemoryStream())
+            using (Bitmap image = screenshot.GetImage())
             {
-                Bitmap image = screenshot.GetImage();
                 image.Save(stream, ImageFormat.Jpeg);
                 string base64 = Convert.ToBase64String(stream.ToArray());
                 return addResourcePrefix ? "data:image/jpeg;base64," + base64 : base64;
