@@ -97,4 +97,11 @@ Public Class ContentTests
         Assert.Contains("<node active=""true""><title>About</title>", xml)
     End Sub
 
+    <Fact>
+    Public Sub MediaMarkupSpanningLinesStaysOneScriptString()
+        Dim xml As String = "<root><MediaPlayer player=""flash""><p>Watch the clip" & vbLf & "or download it.</p></MediaPlayer><MediaPlayer player=""wmv""><p>Play</p></MediaPlayer><MediaPlayer player=""MediaPlaceHolder""><p>Pick a player</p></MediaPlayer></root>"
+        Dim html As String = NewContent().CreateMultimediaSnippetHtml(xml, 5, False)
+        Assert.Contains(" var flash_object = '<p>Watch the clip\nor download it.</p>';", html)
+    End Sub
+
 End Class
