@@ -24,4 +24,11 @@ Public Class EkDataAccessTests
         Assert.Throws(Of NullReferenceException)(Function() reader.Validate(Nothing))
     End Sub
 
+    <Fact>
+    Public Sub AnEmptyStatementFailsWithTheValidationMessage()
+        Dim reader As New ListReader()
+        Dim ex As Exception = Assert.ThrowsAny(Of Exception)(Sub() reader.ExecSQL(""))
+        Assert.Equal("A valid Sql String must be provided.", ex.Message)
+    End Sub
+
 End Class
