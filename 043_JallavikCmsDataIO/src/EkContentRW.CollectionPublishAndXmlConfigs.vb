@@ -134,13 +134,13 @@ Partial Public Class EkContentRW
                 If Len(sQuery) Then
                     sQuery = sQuery & "AND "
                 End If
-                sQuery = sQuery & "(usergroup_id IN(" & BuildConfigInList("@usergroup_id", UserGroups) & ")) "
+                sQuery = sQuery & "(usergroup_id IN(select id from dbo.splitid(@usergroup_id, ','))) "
             End If
             If Len(Folders) Then
                 If Len(sQuery) Then
                     sQuery = sQuery & "AND "
                 End If
-                sQuery = sQuery & "(folder_id IN(" & BuildConfigInList("@folder_id", Folders) & ")) "
+                sQuery = sQuery & "(folder_id IN(select id from dbo.splitid(@folder_id, ','))) "
             End If
             If ContentID <> 0 Then
                 If Len(sQuery) Then
@@ -163,10 +163,10 @@ Partial Public Class EkContentRW
                 Using command As New SqlCommand(cSQL, connection)
                     command.CommandType = CommandType.Text
                     If Len(UserGroups) Then
-                        AddConfigInParams(command, "@usergroup_id", UserGroups)
+                        command.Parameters.Add("@usergroup_id", SqlDbType.NVarChar).Value = UserGroups
                     End If
                     If Len(Folders) Then
-                        AddConfigInParams(command, "@folder_id", Folders)
+                        command.Parameters.Add("@folder_id", SqlDbType.NVarChar).Value = Folders
                     End If
                     If ContentID <> 0 Then
                         command.Parameters.Add("@content_id", SqlDbType.BigInt).Value = ContentID
@@ -426,21 +426,5 @@ Partial Public Class EkContentRW
         End Try
         Return New Collection
     End Function
-
-    Private Function BuildConfigInList(ByVal prefix As String, ByVal values As String) As String
-        Dim parts() As String = values.Split(","c)
-        Dim names(parts.Length - 1) As String
-        For i As Integer = 0 To parts.Length - 1
-            names(i) = prefix & i.ToString()
-        Next
-        Return String.Join(",", names)
-    End Function
-
-    Private Sub AddConfigInParams(ByVal command As SqlCommand, ByVal prefix As String, ByVal values As String)
-        Dim parts() As String = values.Split(","c)
-        For i As Integer = 0 To parts.Length - 1
-            command.Parameters.Add(prefix & i.ToString(), SqlDbType.NVarChar).Value = parts(i).Trim()
-        Next
-    End Sub
 
 End Class
