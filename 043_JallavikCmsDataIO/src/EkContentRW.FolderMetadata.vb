@@ -593,26 +593,26 @@ Partial Public Class EkContentRW
             languageId = m_RequestInfo.DefaultContentLanguage
         End If
 
-        Dim xOver As XmlAttributeOverrides = New XmlAttributeOverrides()
-        Dim ignoreAttributes As XmlAttributes = New XmlAttributes()
-        ignoreAttributes.XmlIgnore = True
-
-        ' Every ContentMetaData property except Id, DefaultValue and Name is marked XmlIgnore.
-        ' The XML sent to cms_AddContentMetadata therefore carries only those three values per
-        ' item.
-        For Each pInfo As PropertyInfo In GetType(ContentMetaData).GetProperties
-            If Not pInfo.Name.Equals("Id", StringComparison.OrdinalIgnoreCase) _
-                AndAlso Not pInfo.Name.Equals("DefaultValue", StringComparison.OrdinalIgnoreCase) _
-                AndAlso Not pInfo.Name.Equals("Name", StringComparison.OrdinalIgnoreCase) Then
-
-                ignoreAttributes.XmlElements.Add(New XmlElementAttribute(pInfo.Name))
-                xOver.Add(GetType(ContentMetaData), pInfo.Name, ignoreAttributes)
-
-            End If
-        Next
-
         Dim serializerMeta As XmlSerializer = s_contentMetaListSerializer
         If serializerMeta Is Nothing Then
+            Dim xOver As XmlAttributeOverrides = New XmlAttributeOverrides()
+            Dim ignoreAttributes As XmlAttributes = New XmlAttributes()
+            ignoreAttributes.XmlIgnore = True
+
+            ' Every ContentMetaData property except Id, DefaultValue and Name is marked XmlIgnore.
+            ' The XML sent to cms_AddContentMetadata therefore carries only those three values per
+            ' item.
+            For Each pInfo As PropertyInfo In GetType(ContentMetaData).GetProperties
+                If Not pInfo.Name.Equals("Id", StringComparison.OrdinalIgnoreCase) _
+                    AndAlso Not pInfo.Name.Equals("DefaultValue", StringComparison.OrdinalIgnoreCase) _
+                    AndAlso Not pInfo.Name.Equals("Name", StringComparison.OrdinalIgnoreCase) Then
+
+                    ignoreAttributes.XmlElements.Add(New XmlElementAttribute(pInfo.Name))
+                    xOver.Add(GetType(ContentMetaData), pInfo.Name, ignoreAttributes)
+
+                End If
+            Next
+
             serializerMeta = New XmlSerializer(GetType(ContentMetaData()), xOver)
             s_contentMetaListSerializer = serializerMeta
         End If
