@@ -101,8 +101,8 @@ Namespace API
                     actualUserID = flaggingAPI.RequestInformationRef.UserId
                     actualUniqueID = flaggingAPI.RequestInformationRef.UniqueId
                     ' Assign the CMS API Team callerid, userid and uniqueid to the instance
-                    flaggingAPI.RequestInformationRef.CallerId = 18611864
-                    flaggingAPI.RequestInformationRef.UserId = 18611864
+                    flaggingAPI.RequestInformationRef.CallerId = EkConstants.InternalAdmin
+                    flaggingAPI.RequestInformationRef.UserId = EkConstants.InternalAdmin
                     ' This is a known int that will be converted to long so not an issue, better that using teh name and typcasting to int.
                     flaggingAPI.RequestInformationRef.UniqueId = 0
                 End If
@@ -124,8 +124,8 @@ Namespace API
                     actualUserID = messageBoardAPI.RequestInformationRef.UserId
                     actualUniqueID = messageBoardAPI.RequestInformationRef.UniqueId
                     ' Assign the CMS API Team callerid, userid and uniqueid to the instance
-                    messageBoardAPI.RequestInformationRef.CallerId = 18611864
-                    messageBoardAPI.RequestInformationRef.UserId = 18611864
+                    messageBoardAPI.RequestInformationRef.CallerId = EkConstants.InternalAdmin
+                    messageBoardAPI.RequestInformationRef.UserId = EkConstants.InternalAdmin
                     ' This is a known int that will be converted to long so not an issue, better that using teh name and typcasting to int.
                     messageBoardAPI.RequestInformationRef.UniqueId = 0
                 End If
@@ -145,8 +145,8 @@ Namespace API
                     actualUserID = friendsAPI.RequestInformationRef.UserId
                     actualUniqueID = friendsAPI.RequestInformationRef.UniqueId
                     ' Assign the CMS API Team callerid, userid and uniqueid to the instance
-                    friendsAPI.RequestInformationRef.CallerId = 18611864
-                    friendsAPI.RequestInformationRef.UserId = 18611864
+                    friendsAPI.RequestInformationRef.CallerId = EkConstants.InternalAdmin
+                    friendsAPI.RequestInformationRef.UserId = EkConstants.InternalAdmin
                     ' This is a known int that will be converted to long so not an issue, better that using teh name and typcasting to int.
                     friendsAPI.RequestInformationRef.UniqueId = 0
                 End If
@@ -162,8 +162,8 @@ Namespace API
                     actualUserID = tagsAPI.RequestInformationRef.UserId
                     actualUniqueID = tagsAPI.RequestInformationRef.UniqueId
                     ' Assign the CMS API Team callerid, userid and uniqueid to the instance
-                    tagsAPI.RequestInformationRef.CallerId = 18611864
-                    tagsAPI.RequestInformationRef.UserId = 18611864
+                    tagsAPI.RequestInformationRef.CallerId = EkConstants.InternalAdmin
+                    tagsAPI.RequestInformationRef.UserId = EkConstants.InternalAdmin
                     ' This is a known int that will be converted to long so not an issue, better that using teh name and typcasting to int.
                     tagsAPI.RequestInformationRef.UniqueId = 0
                 End If
@@ -179,8 +179,8 @@ Namespace API
                     actualUserID = favoritesAPI.RequestInformationRef.UserId
                     actualUniqueID = favoritesAPI.RequestInformationRef.UniqueId
                     ' Assign the CMS API Team callerid, userid and uniqueid to the instance
-                    favoritesAPI.RequestInformationRef.CallerId = 18611864
-                    favoritesAPI.RequestInformationRef.UserId = 18611864
+                    favoritesAPI.RequestInformationRef.CallerId = EkConstants.InternalAdmin
+                    favoritesAPI.RequestInformationRef.UserId = EkConstants.InternalAdmin
                     ' This is a known int that will be converted to long so not an issue, better that using teh name and typcasting to int.
                     favoritesAPI.RequestInformationRef.UniqueId = 0
                 End If
@@ -196,8 +196,8 @@ Namespace API
                     actualUserID = communityGroupAPI.RequestInformationRef.UserId
                     actualUniqueID = communityGroupAPI.RequestInformationRef.UniqueId
                     ' Assign the CMS API Team callerid, userid and uniqueid to the instance
-                    communityGroupAPI.RequestInformationRef.CallerId = 18611864
-                    communityGroupAPI.RequestInformationRef.UserId = 18611864
+                    communityGroupAPI.RequestInformationRef.CallerId = EkConstants.InternalAdmin
+                    communityGroupAPI.RequestInformationRef.UserId = EkConstants.InternalAdmin
                     ' This is a known int that will be converted to long so not an issue, better that using teh name and typcasting to int.
                     communityGroupAPI.RequestInformationRef.UniqueId = 0
                     Me.CopyProperties(communityGroupAPI)
@@ -218,8 +218,8 @@ Namespace API
                     actualUserID = searchAPI.RequestInformationRef.UserId
                     actualUniqueID = searchAPI.RequestInformationRef.UniqueId
                     ' Assign the CMS API Team callerid, userid and uniqueid to the instance
-                    searchAPI.RequestInformationRef.CallerId = 18611864
-                    searchAPI.RequestInformationRef.UserId = 18611864
+                    searchAPI.RequestInformationRef.CallerId = EkConstants.InternalAdmin
+                    searchAPI.RequestInformationRef.UserId = EkConstants.InternalAdmin
                     ' This is a known int that will be converted to long so not an issue, better that using teh name and typcasting to int.
                     searchAPI.RequestInformationRef.UniqueId = 0
                 End If
@@ -238,8 +238,8 @@ Namespace API
                     actualUniqueID = calendarEvtTypeAPI.RequestInformationRef.UniqueId
 
                     ' Assign the CMS API Team callerid, userid and uniqueid to the instance
-                    calendarEvtTypeAPI.RequestInformationRef.CallerId = 18611864
-                    calendarEvtTypeAPI.RequestInformationRef.UserId = 18611864
+                    calendarEvtTypeAPI.RequestInformationRef.CallerId = EkConstants.InternalAdmin
+                    calendarEvtTypeAPI.RequestInformationRef.UserId = EkConstants.InternalAdmin
                     ' This is a known int that will be converted to long so not an issue, better that using teh name and typcasting to int.
                     calendarEvtTypeAPI.RequestInformationRef.UniqueId = 0
                 End If
@@ -256,8 +256,8 @@ Namespace API
                     actualUserID = analyticsAPI.RequestInformationRef.UserId
                     actualUniqueID = analyticsAPI.RequestInformationRef.UniqueId
                     ' Assign the CMS API Team callerid, userid and uniqueid to the instance
-                    analyticsAPI.RequestInformationRef.CallerId = 18611864
-                    analyticsAPI.RequestInformationRef.UserId = 18611864
+                    analyticsAPI.RequestInformationRef.CallerId = EkConstants.InternalAdmin
+                    analyticsAPI.RequestInformationRef.UserId = EkConstants.InternalAdmin
                     ' This is a known int that will be converted to long so not an issue, better that using teh name and typcasting to int.
                     analyticsAPI.RequestInformationRef.UniqueId = 0
                 End If
@@ -277,8 +277,8 @@ Namespace API
                     actualUniqueID = customFieldsAPI.RequestInformationRef.UniqueId
 
                     ' Assign the CMS API Team callerid, userid and uniqueid to the instance
-                    customFieldsAPI.RequestInformationRef.CallerId = 18611864
-                    customFieldsAPI.RequestInformationRef.UserId = 18611864
+                    customFieldsAPI.RequestInformationRef.CallerId = EkConstants.InternalAdmin
+                    customFieldsAPI.RequestInformationRef.UserId = EkConstants.InternalAdmin
                     ' This is a known int that will be converted to long so not an issue, better that using teh name and typcasting to int.
                     customFieldsAPI.RequestInformationRef.UniqueId = 0
                 End If
@@ -300,8 +300,8 @@ Namespace API
                     actualUniqueID = calendarEvtAPI.RequestInformationRef.UniqueId
 
                     ' Assign the CMS API Team callerid, userid and uniqueid to the instance
-                    calendarEvtAPI.RequestInformationRef.CallerId = 18611864
-                    calendarEvtAPI.RequestInformationRef.UserId = 18611864
+                    calendarEvtAPI.RequestInformationRef.CallerId = EkConstants.InternalAdmin
+                    calendarEvtAPI.RequestInformationRef.UserId = EkConstants.InternalAdmin
                     ' This is a known int that will be converted to long so not an issue, better that using teh name and typcasting to int.
                     calendarEvtAPI.RequestInformationRef.UniqueId = 0
                 End If
@@ -321,8 +321,8 @@ Namespace API
                     actualUniqueID = contentAPI.RequestInformationRef.UniqueId
 
                     ' Assign the CMS API Team callerid, userid and uniqueid to the instance
-                    contentAPI.RequestInformationRef.CallerId = 18611864
-                    contentAPI.RequestInformationRef.UserId = 18611864
+                    contentAPI.RequestInformationRef.CallerId = EkConstants.InternalAdmin
+                    contentAPI.RequestInformationRef.UserId = EkConstants.InternalAdmin
                     ' This is a known int that will be converted to long so not an issue, better that using teh name and typcasting to int.
                     contentAPI.RequestInformationRef.UniqueId = 0
                 End If
@@ -346,8 +346,8 @@ Namespace API
                     actualUniqueID = calendarAPI.RequestInformationRef.UniqueId
 
                     ' Assign the API callerid, userid and uniqueid to the instance
-                    calendarAPI.RequestInformationRef.CallerId = 18611864
-                    calendarAPI.RequestInformationRef.UserId = 18611864
+                    calendarAPI.RequestInformationRef.CallerId = EkConstants.InternalAdmin
+                    calendarAPI.RequestInformationRef.UserId = EkConstants.InternalAdmin
                     ' This is a known int that will be converted to long so not an issue, better that using teh name and typcasting to int.
                     calendarAPI.RequestInformationRef.UniqueId = 0
                 End If
@@ -367,8 +367,8 @@ Namespace API
                     actualUniqueID = siteAPI.RequestInformationRef.UniqueId
 
                     ' Assign the CMS API Team callerid, userid and uniqueid to the instance
-                    siteAPI.RequestInformationRef.CallerId = 18611864
-                    siteAPI.RequestInformationRef.UserId = 18611864
+                    siteAPI.RequestInformationRef.CallerId = EkConstants.InternalAdmin
+                    siteAPI.RequestInformationRef.UserId = EkConstants.InternalAdmin
                     ' This is a known int that will be converted to long so not an issue, better that using teh name and typcasting to int.
                     siteAPI.RequestInformationRef.UniqueId = 0
                 End If
@@ -388,8 +388,8 @@ Namespace API
                     actualUniqueID = userAPI.RequestInformationRef.UniqueId
 
                     ' Assign the CMS API Team callerid, userid and uniqueid to the instance
-                    userAPI.RequestInformationRef.CallerId = 18611864
-                    userAPI.RequestInformationRef.UserId = 18611864
+                    userAPI.RequestInformationRef.CallerId = EkConstants.InternalAdmin
+                    userAPI.RequestInformationRef.UserId = EkConstants.InternalAdmin
                     ' This is a known int that will be converted to long so not an issue, better that using teh name and typcasting to int.
                     userAPI.RequestInformationRef.UniqueId = 0
                 End If
@@ -408,8 +408,8 @@ Namespace API
                     actualUserID = localizationAPI.RequestInformationRef.UserId
                     actualUniqueID = localizationAPI.RequestInformationRef.UniqueId
                     ' Assign the CMS API Team callerid, userid and uniqueid to the instance
-                    localizationAPI.RequestInformationRef.CallerId = 18611864
-                    localizationAPI.RequestInformationRef.UserId = 18611864
+                    localizationAPI.RequestInformationRef.CallerId = EkConstants.InternalAdmin
+                    localizationAPI.RequestInformationRef.UserId = EkConstants.InternalAdmin
                     ' This is a known int that will be converted to long so not an issue, better that using teh name and typcasting to int.
                     localizationAPI.RequestInformationRef.UniqueId = 0
                 End If
@@ -430,8 +430,8 @@ Namespace API
                     actualUniqueID = taskAPI.RequestInformationRef.UniqueId
 
                     ' Assign the CMS API Team callerid, userid and uniqueid to the instance
-                    taskAPI.RequestInformationRef.CallerId = 18611864
-                    taskAPI.RequestInformationRef.UserId = 18611864
+                    taskAPI.RequestInformationRef.CallerId = EkConstants.InternalAdmin
+                    taskAPI.RequestInformationRef.UserId = EkConstants.InternalAdmin
                     ' This is a known int that will be converted to long so not an issue, better that using teh name and typcasting to int.
                     taskAPI.RequestInformationRef.UniqueId = 0
                 End If
@@ -459,8 +459,8 @@ Namespace API
                     actualUniqueID = commonAPI.RequestInformationRef.UniqueId
 
                     ' Assign the CMS API Team callerid, userid and uniqueid to the instance
-                    commonAPI.RequestInformationRef.CallerId = 18611864
-                    commonAPI.RequestInformationRef.UserId = 18611864
+                    commonAPI.RequestInformationRef.CallerId = EkConstants.InternalAdmin
+                    commonAPI.RequestInformationRef.UserId = EkConstants.InternalAdmin
                     ' This is a known int that will be converted to long so not an issue, better that using teh name and typcasting to int.
                     commonAPI.RequestInformationRef.UniqueId = 0
                 End If
