@@ -18,9 +18,9 @@ Public Class MessageBoard : Inherits Common
     End Function
 
     Public Function GetMessageBoardEntry(ByVal messageId As Long, ByVal objectId As Long, ByVal objectType As Jallavik.Cms.Common.EkEnumeration.MessageBoardObjectType) As MessageBoardData
-        ' The shorter overloads all forward to the five-argument version with caller id 18611864
+        ' The shorter overloads all forward to the five-argument version with the internal admin caller id
         ' and moderation off. Only the longest overload lets the caller choose both values.
-        Return Me.GetMessageBoardEntry(messageId, objectId, objectType, 18611864, False)
+        Return Me.GetMessageBoardEntry(messageId, objectId, objectType, Jallavik.Cms.Common.EkConstants.InternalAdmin, False)
     End Function
 
     ''' <summary>
@@ -45,8 +45,8 @@ Public Class MessageBoard : Inherits Common
     End Function
 
     Public Function GetAllMessageBoardEntries(ByVal objectId As Long, ByVal objectType As Jallavik.Cms.Common.EkEnumeration.MessageBoardObjectType, ByVal paging As PagingInfo) As Collections.ObjectModel.Collection(Of MessageBoardData)
-        ' Uses caller id 18611864 and moderation off, like the other short overloads.
-        Return Me.GetAllMessageBoardEntries(objectId, objectType, paging, 18611864, False)
+        ' Uses the internal admin caller id and moderation off, like the other short overloads.
+        Return Me.GetAllMessageBoardEntries(objectId, objectType, paging, Jallavik.Cms.Common.EkConstants.InternalAdmin, False)
     End Function
 
     Public Function GetAllMessageBoardEntries(ByVal objectId As Long, ByVal objectType As Jallavik.Cms.Common.EkEnumeration.MessageBoardObjectType, ByVal paging As PagingInfo, ByVal callerUserId As Long) As Collections.ObjectModel.Collection(Of MessageBoardData)
@@ -69,8 +69,8 @@ Public Class MessageBoard : Inherits Common
     End Function
 
     Public Function GetAllMessageBoardEntriesByUser(ByVal objectId As Long, ByVal objectType As Jallavik.Cms.Common.EkEnumeration.MessageBoardObjectType, ByVal userId As Long, ByVal paging As PagingInfo) As Collections.ObjectModel.Collection(Of MessageBoardData)
-        ' Forwards with caller id 18611864 and moderation off.
-        Return Me.GetAllMessageBoardEntriesByUser(objectId, objectType, userId, paging, 18611864, False)
+        ' Forwards with the internal admin caller id and moderation off.
+        Return Me.GetAllMessageBoardEntriesByUser(objectId, objectType, userId, paging, Jallavik.Cms.Common.EkConstants.InternalAdmin, False)
     End Function
 
     Public Function GetAllMessageBoardEntriesByUser(ByVal objectId As Long, ByVal objectType As Jallavik.Cms.Common.EkEnumeration.MessageBoardObjectType, ByVal userId As Long, ByVal paging As PagingInfo, ByVal callerUserId As Long) As Collections.ObjectModel.Collection(Of MessageBoardData)
@@ -93,13 +93,13 @@ Public Class MessageBoard : Inherits Common
 
 
     ''' <summary>
-    ''' No overload accepts a caller or moderation flag; the count always uses caller id 18611864
+    ''' No overload accepts a caller or moderation flag; the count always uses the internal admin caller id
     ''' and moderation off.
     ''' </summary>
     Public Function GetRecordCount(ByVal objectId As Long, ByVal objectType As Jallavik.Cms.Common.EkEnumeration.MessageBoardObjectType) As Integer
         Try
             Me.messageBoardAPI = Me.MessageBoardAPIInstance
-            Return Me.messageBoardAPI.GetRecordCount(objectId, objectType, 18611864, False)
+            Return Me.messageBoardAPI.GetRecordCount(objectId, objectType, Jallavik.Cms.Common.EkConstants.InternalAdmin, False)
 
         Finally
             Me.restoreActualUserID(CmsApi.InstanceType.MessageBoard)
@@ -112,7 +112,7 @@ Public Class MessageBoard : Inherits Common
     Public Function GetRowCount(ByVal objectId As Long, ByVal objectType As Jallavik.Cms.Common.EkEnumeration.MessageBoardObjectType) As Integer
         Try
             Me.messageBoardAPI = Me.MessageBoardAPIInstance
-            Return Me.messageBoardAPI.GetRecordCount(objectId, objectType, 18611864, False)
+            Return Me.messageBoardAPI.GetRecordCount(objectId, objectType, Jallavik.Cms.Common.EkConstants.InternalAdmin, False)
 
         Finally
             Me.restoreActualUserID(CmsApi.InstanceType.MessageBoard)
@@ -139,7 +139,7 @@ Public Class MessageBoard : Inherits Common
     ''' Deletes the message board entry
     ''' </summary>
     Public Function DeleteMessageBoardEntry(ByVal messageId As Long, ByVal objectId As Long, ByVal objectType As Jallavik.Cms.Common.EkEnumeration.MessageBoardObjectType) As Boolean
-        Return Me.DeleteMessageBoardEntry(messageId, objectId, objectType, 18611864, False)
+        Return Me.DeleteMessageBoardEntry(messageId, objectId, objectType, Jallavik.Cms.Common.EkConstants.InternalAdmin, False)
     End Function
 
     ''' <summary>
@@ -166,9 +166,9 @@ Public Class MessageBoard : Inherits Common
     ''' Deletes the message board entries of the given object
     ''' </summary>
     Public Function DeleteMessageBoardEntries(ByVal objectId As Long, ByVal objectType As Jallavik.Cms.Common.EkEnumeration.MessageBoardObjectType) As Boolean
-        ' Removes every entry on the object, not a single message, using caller id 18611864 and
+        ' Removes every entry on the object, not a single message, using the internal admin caller id and
         ' moderation off.
-        Return Me.DeleteMessageBoardEntries(objectId, objectType, 18611864, False)
+        Return Me.DeleteMessageBoardEntries(objectId, objectType, Jallavik.Cms.Common.EkConstants.InternalAdmin, False)
     End Function
 
     ''' <summary>
@@ -194,9 +194,9 @@ Public Class MessageBoard : Inherits Common
     ''' Deletes the message board entries of the given user on the given object
     ''' </summary>
     Public Function DeleteMessageBoardEntriesByUser(ByVal objectId As Long, ByVal objectType As Jallavik.Cms.Common.EkEnumeration.MessageBoardObjectType, ByVal userId As Long) As Boolean
-        ' userId is the author whose entries are removed; the caller defaults to 18611864 with
+        ' userId is the author whose entries are removed; the caller defaults to the internal admin with
         ' moderation off.
-        Return Me.DeleteMessageBoardEntriesByUser(objectId, objectType, userId, 18611864, False)
+        Return Me.DeleteMessageBoardEntriesByUser(objectId, objectType, userId, Jallavik.Cms.Common.EkConstants.InternalAdmin, False)
     End Function
 
     ''' <summary>
@@ -218,11 +218,11 @@ Public Class MessageBoard : Inherits Common
     End Function
 
     ''' <summary>
-    ''' Forwards with caller id 18611864 and moderation off; the returned data comes from the inner
+    ''' Forwards with the internal admin caller id and moderation off; the returned data comes from the inner
     ''' API after the update.
     ''' </summary>
     Public Function UpdateMessageText(ByVal messageId As Long, ByVal objectId As Long, ByVal objectType As Jallavik.Cms.Common.EkEnumeration.MessageBoardObjectType, ByVal messageText As String) As MessageBoardData
-        Return Me.UpdateMessageText(messageId, objectId, objectType, messageText, 18611864, False)
+        Return Me.UpdateMessageText(messageId, objectId, objectType, messageText, Jallavik.Cms.Common.EkConstants.InternalAdmin, False)
     End Function
 
     ''' <summary>
@@ -246,8 +246,8 @@ Public Class MessageBoard : Inherits Common
 
 
     Public Function ApproveMessage(ByVal messageId As Long, ByVal objectId As Long, ByVal objectType As Jallavik.Cms.Common.EkEnumeration.MessageBoardObjectType) As MessageBoardData
-        ' Forwards with caller id 18611864 and moderation off.
-        Return Me.ApproveMessage(messageId, objectId, objectType, 18611864, False)
+        ' Forwards with the internal admin caller id and moderation off.
+        Return Me.ApproveMessage(messageId, objectId, objectType, Jallavik.Cms.Common.EkConstants.InternalAdmin, False)
     End Function
 
     ''' <summary>
