@@ -227,7 +227,7 @@ Partial Public Class CommonApi
         Dim ResultValue As Boolean = False
         Try
             'Plug in the correct name for signed-in users
-            If NeedUserInfo = True And RequestInformationRef.CallerId > 0 And RequestInformationRef.CallerId <> 18611864 Then
+            If NeedUserInfo = True And RequestInformationRef.CallerId > 0 And RequestInformationRef.CallerId <> EkConstants.InternalAdmin Then
                 Dim ColAdd As Collection
                 Try
                     Try

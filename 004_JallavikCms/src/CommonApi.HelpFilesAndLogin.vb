@@ -540,7 +540,7 @@ Partial Public Class CommonApi
 		Dim _Blog As New BlogData
 		Try
 			Dim ObjContent As Content.EkContent = EkContentRef
-			If Me.RequestInformationRef.CallerId = 18611864 Then
+			If Me.RequestInformationRef.CallerId = EkConstants.InternalAdmin Then
 				Dim maxEntry As Integer
 				Dim d As DateTime
 				Dim _posts As BlogPostData() = CType(Array.CreateInstance(GetType(BlogPostData), 0), BlogPostData())

@@ -405,8 +405,8 @@ Partial Public Class CommonApi
         Dim _admin As Boolean = False
 
         Try
-            ' This one caller id returns true before any session value is read or written.
-            If (Me.RequestInformationRef.CallerId = 18611864) Then
+            ' The internal admin caller returns true before any session value is read or written.
+            If (Me.RequestInformationRef.CallerId = EkConstants.InternalAdmin) Then
                 result = True
                 Return result
 

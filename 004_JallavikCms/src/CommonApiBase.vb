@@ -165,8 +165,8 @@ Public MustInherit Class CommonApiBase
 
   Public ReadOnly Property IsLoggedIn() As Boolean
     Get
-      ' One specific positive id is treated as not logged in, as is any id of zero or less.
-      Return (Me.UserId > 0 AndAlso Not Me.UserId = 18611864)
+      ' The internal admin id is treated as not logged in, as is any id of zero or less.
+      Return (Me.UserId > 0 AndAlso Not Me.UserId = EkConstants.InternalAdmin)
     End Get
   End Property
 

@@ -225,7 +225,7 @@ Partial Public Class ContentAPI
                                     'this is an illegal attemt to read a private message, attemt minimizing damage
                                     Dim callerid As Long = userFromApi.RequestInformationRef.CallerId
                                     Try
-                                        userFromApi.RequestInformationRef.CallerId = 18611864
+                                        userFromApi.RequestInformationRef.CallerId = EkConstants.InternalAdmin
                                         touser = userFromApi.GetUserById(toUserId, False, False)
                                         userFromApi.RequestInformationRef.CallerId = callerid
                                     Catch ex As Exception
@@ -237,7 +237,7 @@ Partial Public Class ContentAPI
                             Else
                                 Dim callerid As Long = userFromApi.RequestInformationRef.CallerId
                                 Try
-                                    userFromApi.RequestInformationRef.CallerId = 18611864
+                                    userFromApi.RequestInformationRef.CallerId = EkConstants.InternalAdmin
                                     touser = userFromApi.GetUserById(toUserId, False, False)
                                     userFromApi.RequestInformationRef.CallerId = callerid
                                 Catch ex As Exception

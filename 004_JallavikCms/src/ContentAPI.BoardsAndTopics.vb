@@ -223,7 +223,7 @@ Partial Public Class ContentAPI
                 ' and failure paths, so the shared request information keeps the caller it had
                 ' on entry. A failed lookup leaves userObj as Nothing, which later routes to
                 ' the email-required message.
-                userApiApi.RequestInformationRef.CallerId = 18611864
+                userApiApi.RequestInformationRef.CallerId = EkConstants.InternalAdmin
                 userObj = userApiApi.GetUserById(Me.UserId, False, False)
                 userApiApi.RequestInformationRef.CallerId = tempCallerId
             Catch ex As Exception

@@ -368,7 +368,7 @@ Partial Public Class ContentAPI
                                 Dim currentCallerId As Long = userapi.RequestInformationRef.CallerId
 
                                 Try
-                                    userapi.RequestInformationRef.CallerId = 18611864
+                                    userapi.RequestInformationRef.CallerId = EkConstants.InternalAdmin
 
                                     MToUser = userapi.GetUserById(fromuserid, False, False)
 
@@ -388,7 +388,7 @@ Partial Public Class ContentAPI
                             Dim currentCallerId As Long = userapi.RequestInformationRef.CallerId
 
                             Try
-                                userapi.RequestInformationRef.CallerId = 18611864
+                                userapi.RequestInformationRef.CallerId = EkConstants.InternalAdmin
 
                                 MToUser = userapi.GetUserById(fromuserid, False, False)
 
@@ -419,7 +419,7 @@ Partial Public Class ContentAPI
                             Dim currentCallerId As Long = userapi.RequestInformationRef.CallerId
 
                             Try
-                                userapi.RequestInformationRef.CallerId = 18611864
+                                userapi.RequestInformationRef.CallerId = EkConstants.InternalAdmin
 
                                 arrTo = recipients.Split(CChar(","))
                                 Dim recip As String = ""

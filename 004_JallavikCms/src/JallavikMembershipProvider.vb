@@ -96,7 +96,7 @@ Public Class JallavikMembershipProvider
         Dim UserInfo As UserGroupData() = Nothing
         CurrentUserID = m_refUserApi.RequestInformationRef.CallerId
         Try
-            m_refUserApi.RequestInformationRef.CallerId = 18611864
+            m_refUserApi.RequestInformationRef.CallerId = Jallavik.Cms.Common.EkConstants.InternalAdmin
             UserInfo = m_refUserApi.GetUsersByUserName(username, "")
             If Not (UserInfo Is Nothing) Then
                 If (UserInfo(0).UserName.ToString.ToLower = username.ToLower) Then
@@ -149,7 +149,7 @@ Public Class JallavikMembershipProvider
         intFailedPasswordAttemptCount = 0
         Dim dtLastLoginDate As Date = Nothing
         CurrentUserID = m_refUserApi.RequestInformationRef.CallerId
-        m_refUserApi.RequestInformationRef.CallerId = 18611864
+        m_refUserApi.RequestInformationRef.CallerId = Jallavik.Cms.Common.EkConstants.InternalAdmin
         Dim ekUserData As Jallavik.Cms.UserData = Nothing
         Try
             ekUserData = m_refUserApi.GetUserById(CLng(providerUserKey), False, False)
@@ -381,7 +381,7 @@ Public Class JallavikMembershipProvider
         Dim CurrentUserID As Long
         Dim dtLastLoginDate As Date = Nothing
         CurrentUserID = m_refUserApi.RequestInformationRef.CallerId
-        m_refUserApi.RequestInformationRef.CallerId = 18611864
+        m_refUserApi.RequestInformationRef.CallerId = Jallavik.Cms.Common.EkConstants.InternalAdmin
         userRequest.Type = 1
         userRequest.Group = 888888
         userRequest.RequiredFlag = 0

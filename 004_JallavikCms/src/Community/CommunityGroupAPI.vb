@@ -452,7 +452,7 @@ Public Class CommunityGroupAPI
     ''' <param name="cgGroup">Object containing information about the new Community Group</param>
     Public Function AddCommunityGroup(ByVal cgGroup As CommunityGroupData) As Long
         Try
-            If RequestInformationRef.CallerId = 18611864 OrElse Me.IsARoleMember(EkEnumeration.CmsRoleIds.AdministratorsGroup, RequestInformationRef.CallerId, False) OrElse Me.IsARoleMember(EkEnumeration.CmsRoleIds.Community, RequestInformationRef.CallerId, False) Then
+            If RequestInformationRef.CallerId = EkConstants.InternalAdmin OrElse Me.IsARoleMember(EkEnumeration.CmsRoleIds.AdministratorsGroup, RequestInformationRef.CallerId, False) OrElse Me.IsARoleMember(EkEnumeration.CmsRoleIds.Community, RequestInformationRef.CallerId, False) Then
                 Return Me.CommunityGroupRef.CreateGroup(cgGroup)
             Else
                 Return 0
@@ -469,7 +469,7 @@ Public Class CommunityGroupAPI
     ''' <param name="cgGroup">Object containing the updated information about the Community Group</param>
     Public Sub UpdateCommunityGroup(ByVal cgGroup As CommunityGroupData)
         Try
-            If RequestInformationRef.CallerId = 18611864 OrElse Me.IsARoleMember(EkEnumeration.CmsRoleIds.AdministratorsGroup, RequestInformationRef.CallerId, False) OrElse Me.IsCommunityGroupAdmin(RequestInformationRef.CallerId, cgGroup.GroupId) Then
+            If RequestInformationRef.CallerId = EkConstants.InternalAdmin OrElse Me.IsARoleMember(EkEnumeration.CmsRoleIds.AdministratorsGroup, RequestInformationRef.CallerId, False) OrElse Me.IsCommunityGroupAdmin(RequestInformationRef.CallerId, cgGroup.GroupId) Then
                 If (cgGroup.GroupAdmin.Id > 0) Then
                     Me.DeletePendingGroupUser(cgGroup.GroupAdmin.Id, cgGroup.GroupId)
                 End If
