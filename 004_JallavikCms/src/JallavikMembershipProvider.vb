@@ -383,7 +383,7 @@ Public Class JallavikMembershipProvider
         CurrentUserID = m_refUserApi.RequestInformationRef.CallerId
         m_refUserApi.RequestInformationRef.CallerId = Jallavik.Cms.Common.EkConstants.InternalAdmin
         userRequest.Type = 1
-        userRequest.Group = 888888
+        userRequest.Group = Jallavik.Cms.Common.EkConstants.g_AllMemberShipGroup
         userRequest.RequiredFlag = 0
         userRequest.OrderBy = "user_name"
         userRequest.OrderDirection = "asc"
