@@ -397,13 +397,13 @@ Public Class JallavikMembershipProvider
             m_refUserApi.RequestInformationRef.CallerId = CurrentUserID
         End Try
         If (userRequest.RecordsAffected > 0) AndAlso (userRequest.PageSize > 0) Then
-            totalPages = CInt(userRequest.RecordsAffected \ userRequest.PageSize)
+            totalPages = userRequest.RecordsAffected \ userRequest.PageSize
             If (userRequest.RecordsAffected <> (totalPages * userRequest.PageSize)) Then
                 totalPages = totalPages + 1
             End If
         End If
         If Not userList Is Nothing Then
-            totalRecords = CInt(userRequest.RecordsAffected)
+            totalRecords = userRequest.RecordsAffected
         End If
         If Not userList Is Nothing Then
             For Each ekUserData As Jallavik.Cms.UserData In userList
