@@ -156,7 +156,7 @@ Partial Public Class ContentAPI
                     If toUserId > 0 Then
                         htmOut.Append("<table class=""content ekContent"" cellspacing=""0"" cellpadding=""0"">").Append(System.Environment.NewLine)
                         Dim touser As UserData = Nothing
-                        Dim message2 As Integer = 0
+                        Dim messageSent As Integer = 0
                         If bPostBack Then
                             Dim sError As String = ""
                             Dim sMessageLink As String = ""
@@ -173,13 +173,13 @@ Partial Public Class ContentAPI
                                 sError = ex.Message
                             End Try
                             Dim sMessage As String = ""
-                            If sError = "" Then message2 = 1
+                            If sError = "" Then messageSent = 1
                             htmOut.Append(vbTab & "<tr>").Append(System.Environment.NewLine)
                             htmOut.Append(vbTab & "    <td class=""postformheader"" colspan=""2"">Message Sent</td>").Append(System.Environment.NewLine)
                             htmOut.Append("   </tr>").Append(System.Environment.NewLine)
                             htmOut.Append(vbTab & "<tr>").Append(System.Environment.NewLine)
                             htmOut.Append("   <td class=""post ekPostPrivateMessage"">")
-                            If message2 = 1 Then
+                            If messageSent = 1 Then
                                 sMessageLink = [Common].EkFunctions.HtmlEncode(urlpath) & geturlstring(New String() {CustomParams.GetItemByName("DynamicGroupParam").Value, "folder", "u", "page", CustomParams.GetItemByName("DynamicForumParam").Value, "objectid", "objecttype", "page", "pm"}, New String() {"messages"}, urlparams)
                                 htmOut.Append("<div class=""ek_subaddtop"">" & Me.EkMsgRef.GetMessageForLanguage("msg this private message has been sent", Me.RequestInformationRef.ContentLanguage) & "</div><br/>")
                                 htmOut.Append("<div class=""ek_subaddlink""><a href=""" & sMessageLink & """>" & Me.EkMsgRef.GetMessageForLanguage("lbl click proceed", Me.RequestInformationRef.ContentLanguage) & "</a></div>")
@@ -198,12 +198,12 @@ Partial Public Class ContentAPI
                             Dim userFromApi As New UserAPI
                             Dim from As String = ""
                             Dim oTempPM As PrivateMessage
-                            Dim message3 As String
+                            Dim quotedMessage As String
                             If messageid > 0 Then
                                 oTempPM = New PrivateMessage(Me.RequestInformationRef)
                                 oTempPM.GetByMessageID(messageid)
                                 If oTempPM.FromUserID = UserId Or oTempPM.IsARecipient(UserId) = True Then
-                                    message3 = ""
+                                    quotedMessage = ""
                                     If oTempPM.Subject.ToLower().IndexOf("re:") = 0 Then
                                         subject = oTempPM.Subject
                                     Else
@@ -211,16 +211,16 @@ Partial Public Class ContentAPI
                                     End If
                                     from = IIf(oTempPM.FromUserDeleted, "", oTempPM.FromUserDisplayName)
 
-                                    message3 = "<br /><br /><hr/>"
-                                    message3 += Me.EkMsgRef.GetMessageForLanguage("lbl generic from", Me.RequestInformationRef.ContentLanguage) & ": " & from & "<br />"
-                                    message3 += Me.EkMsgRef.GetMessageForLanguage("generic sent label", Me.RequestInformationRef.ContentLanguage) & " " & Me.GetLongDatePattern(oTempPM.DateCreated) & " " & oTempPM.DateCreated.ToShortTimeString() & "<br />"
+                                    quotedMessage = "<br /><br /><hr/>"
+                                    quotedMessage += Me.EkMsgRef.GetMessageForLanguage("lbl generic from", Me.RequestInformationRef.ContentLanguage) & ": " & from & "<br />"
+                                    quotedMessage += Me.EkMsgRef.GetMessageForLanguage("generic sent label", Me.RequestInformationRef.ContentLanguage) & " " & Me.GetLongDatePattern(oTempPM.DateCreated) & " " & oTempPM.DateCreated.ToShortTimeString() & "<br />"
 
-                                    message3 += Me.EkMsgRef.GetMessageForLanguage("lbl generic subject", Me.RequestInformationRef.ContentLanguage) & ": " & oTempPM.Subject & "<br />"
+                                    quotedMessage += Me.EkMsgRef.GetMessageForLanguage("lbl generic subject", Me.RequestInformationRef.ContentLanguage) & ": " & oTempPM.Subject & "<br />"
 
-                                    message3 += "<br />" & oTempPM.Message
+                                    quotedMessage += "<br />" & oTempPM.Message
 
                                     CustomParams.Add("message")
-                                    CustomParams.GetItemByName("message").Value = message3
+                                    CustomParams.GetItemByName("message").Value = quotedMessage
                                 Else
                                     'this is an illegal attemt to read a private message, attemt minimizing damage
                                     Dim callerid As Long = userFromApi.RequestInformationRef.CallerId
