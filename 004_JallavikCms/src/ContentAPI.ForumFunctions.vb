@@ -13,9 +13,9 @@ Partial Public Class ContentAPI
     Public Function GetDiscussionBoard_Board(ByVal boardID As Long, ByVal scUniqueID As String, ByVal ShowMode As String, ByVal urlpath As String, ByVal urlparams As NameValueCollection, ByRef CustomParams As CustomAttributeList, ByVal page As System.Web.UI.Page, ByVal LanguageID As Integer) As String
         Dim returnValue As String
         Dim DB As DiscussionBoard
-        Dim coll1 As DiscussionCategory()
+        Dim categories As DiscussionCategory()
         Dim outstr As New StringBuilder
-        Dim coll2 As DiscussionForum()
+        Dim forums As DiscussionForum()
         Dim boardPermissions As PermissionData = Nothing
         Dim addLink As Boolean = True
         Dim profileUrl As String = "Use Default"
@@ -84,8 +84,8 @@ Partial Public Class ContentAPI
                     currentCulture = New DateTimeFormatInfo
                     currentCulture = DateTimeFormatInfo.CurrentInfo
                     DateTimeCulture = SitePathForCulture.DateTimeFormat
-                    coll1 = DB.Categories
-                    coll2 = DB.Forums
+                    categories = DB.Categories
+                    forums = DB.Forums
                     ThemePath = GetTheme(customTheme)
                     If ThemePath.Length > 0 Then
                         strLink = ThemePath
@@ -184,49 +184,49 @@ Partial Public Class ContentAPI
                     If extraparameter <> "" Then
                         extraparameter = "&amp;" & extraparameter & "=" & boardID
                     End If
-                    For i = 0 To coll1.Length - 1
+                    For i = 0 To categories.Length - 1
                         outstr.Append("<tr>").Append(Environment.NewLine)
-                        outstr.Append("<td class=""header2"" colspan=""5""><span class=""ekforumcategory"">" & EkFunctions.HtmlEncode(coll1(i).Name) & "</span></td>").Append(Environment.NewLine)
+                        outstr.Append("<td class=""header2"" colspan=""5""><span class=""ekforumcategory"">" & EkFunctions.HtmlEncode(categories(i).Name) & "</span></td>").Append(Environment.NewLine)
                         outstr.Append("</tr>").Append(Environment.NewLine)
-                        If Not (coll2 Is Nothing) Then
-                            For j = 0 To coll2.Length - 1
-                                If coll2(j).CategoryID = coll1(i).CategoryID Then
+                        If Not (forums Is Nothing) Then
+                            For j = 0 To forums.Length - 1
+                                If forums(j).CategoryID = categories(i).CategoryID Then
                                     outstr.Append("<tr class=""post"">").Append(Environment.NewLine)
                                     outstr.Append("<td><img src=""" & strLink & "topic.png"" alt=""").Append(EkMsgRef.GetMessageForLanguage("lbl forum", LanguageID)).Append("""/></td>").Append(Environment.NewLine)
                                     outstr.Append("<td>").Append(Environment.NewLine)
-                                    outstr.Append("<span class=""forumheading""><a href=""").Append(EkFunctions.HtmlEncode(urlpath)).Append(geturlstring({CustomParams.GetItemByName("DynamicGroupParam").Value, CustomParams.GetItemByName("DynamicForumParam").Value, CustomParams.GetItemByName("DynamicThreadParam").Value, "u", "pm", "folder", "objectid", "objecttype", "page"}, {"topics", coll2(j).Id.ToString}, urlparams)).Append(""">" & EkFunctions.HtmlEncode(coll2(j).Name) & "</a></span>").Append(Environment.NewLine)
+                                    outstr.Append("<span class=""forumheading""><a href=""").Append(EkFunctions.HtmlEncode(urlpath)).Append(geturlstring({CustomParams.GetItemByName("DynamicGroupParam").Value, CustomParams.GetItemByName("DynamicForumParam").Value, CustomParams.GetItemByName("DynamicThreadParam").Value, "u", "pm", "folder", "objectid", "objecttype", "page"}, {"topics", forums(j).Id.ToString}, urlparams)).Append(""">" & EkFunctions.HtmlEncode(forums(j).Name) & "</a></span>").Append(Environment.NewLine)
                                     outstr.Append("<span class=""forumviewing""></span><br/>").Append(Environment.NewLine)
-                                    outstr.Append("<span class=""subforumheading"">" & EkFunctions.HtmlEncode(coll2(j).Description) & "</span>").Append(Environment.NewLine)
+                                    outstr.Append("<span class=""subforumheading"">" & EkFunctions.HtmlEncode(forums(j).Description) & "</span>").Append(Environment.NewLine)
                                     outstr.Append("<br/>").Append(Environment.NewLine)
                                     outstr.Append("</td>").Append(Environment.NewLine)
-                                    outstr.Append("<td align=""center"">" & coll2(j).NumberofTopics.ToString & "</td>").Append(Environment.NewLine)
-                                    outstr.Append("<td align=""center"">" & coll2(j).NumberofPosts.ToString & "</td>").Append(Environment.NewLine)
-                                    If coll2(j).NumberofPosts > 0 Then
-                                        If (coll2(j).LastUserID = -1) Or (coll2(j).LastUserID = 0) Or (Not coll2(j).LastUsername Is Nothing AndAlso coll2(j).LastUsername.Trim.ToLower() = "anonymous") Then
-                                            outstr.Append("<td align=""center"" class=""smallfont"" nowrap=""nowrap"">").Append(Me.GetLongDatePattern(coll2(j).LastPosted)).Append(" ").Append(EkFunctions.ConvertDateTimeUtcToClient(coll2(j).LastPosted, CommonApi.Current.RequestInformationRef.UserTimeZone).ToString(DateTimeCulture.ShortTimePattern))
+                                    outstr.Append("<td align=""center"">" & forums(j).NumberofTopics.ToString & "</td>").Append(Environment.NewLine)
+                                    outstr.Append("<td align=""center"">" & forums(j).NumberofPosts.ToString & "</td>").Append(Environment.NewLine)
+                                    If forums(j).NumberofPosts > 0 Then
+                                        If (forums(j).LastUserID = -1) Or (forums(j).LastUserID = 0) Or (Not forums(j).LastUsername Is Nothing AndAlso forums(j).LastUsername.Trim.ToLower() = "anonymous") Then
+                                            outstr.Append("<td align=""center"" class=""smallfont"" nowrap=""nowrap"">").Append(Me.GetLongDatePattern(forums(j).LastPosted)).Append(" ").Append(EkFunctions.ConvertDateTimeUtcToClient(forums(j).LastPosted, CommonApi.Current.RequestInformationRef.UserTimeZone).ToString(DateTimeCulture.ShortTimePattern))
                                             outstr.Append("<br />" & EkMsgRef.GetMessageForLanguage("lbl last post by", LanguageID) & " " & EkMsgRef.GetMessageForLanguage("lbl anon", LanguageID) & "").Append(Environment.NewLine)
                                         Else
-                                            outstr.Append("<td align=""center"" class=""smallfont"" nowrap=""nowrap"">").Append(Me.GetLongDatePattern(coll2(j).LastPosted))
+                                            outstr.Append("<td align=""center"" class=""smallfont"" nowrap=""nowrap"">").Append(Me.GetLongDatePattern(forums(j).LastPosted))
                                             outstr.Append("<br />" & EkMsgRef.GetMessageForLanguage("lbl last post by", LanguageID) & " <a target=" & """" & profileLinkTarget & """" & " href=""")
                                             If bUseDefaultProfileLink Then
                                                 Dim aliasSettingsData As AliasSettings = ObjectFactory.GetAliasSettingsManager(Me.RequestInformationRef).Get()
                                                 If aliasSettingsData.IsAliasingEnabled And aliasSettingsData.IsUserAliasingEnabled Then
-                                                    Dim alias_data As AliasData = ObjectFactory.GetAliasManager(Me.RequestInformationRef).GetAlias(coll2(j).LastUserID, 0, EkEnumeration.TargetType.Users)
+                                                    Dim alias_data As AliasData = ObjectFactory.GetAliasManager(Me.RequestInformationRef).GetAlias(forums(j).LastUserID, 0, EkEnumeration.TargetType.Users)
                                                     If Not alias_data Is Nothing AndAlso Not alias_data.Alias = String.Empty Then
                                                         profileUrl = alias_data.Alias
                                                         outstr.Append(SitePath & profileUrl)
                                                     Else
-                                                        outstr.Append(EkFunctions.HtmlEncode(urlpath)).Append(geturlstring({CustomParams.GetItemByName("DynamicGroupParam").Value, CustomParams.GetItemByName("DynamicForumParam").Value, CustomParams.GetItemByName("DynamicThreadParam").Value, "u", "pm", "folder", "objectid", "objecttype", "page"}, {"profile", "", "", coll2(j).LastUserID.ToString}, urlparams))
+                                                        outstr.Append(EkFunctions.HtmlEncode(urlpath)).Append(geturlstring({CustomParams.GetItemByName("DynamicGroupParam").Value, CustomParams.GetItemByName("DynamicForumParam").Value, CustomParams.GetItemByName("DynamicThreadParam").Value, "u", "pm", "folder", "objectid", "objecttype", "page"}, {"profile", "", "", forums(j).LastUserID.ToString}, urlparams))
                                                     End If
                                                 Else
-                                                    outstr.Append(EkFunctions.HtmlEncode(urlpath)).Append(geturlstring({CustomParams.GetItemByName("DynamicGroupParam").Value, CustomParams.GetItemByName("DynamicForumParam").Value, CustomParams.GetItemByName("DynamicThreadParam").Value, "u", "pm", "folder", "objectid", "objecttype", "page"}, {"profile", "", "", coll2(j).LastUserID.ToString}, urlparams))
+                                                    outstr.Append(EkFunctions.HtmlEncode(urlpath)).Append(geturlstring({CustomParams.GetItemByName("DynamicGroupParam").Value, CustomParams.GetItemByName("DynamicForumParam").Value, CustomParams.GetItemByName("DynamicThreadParam").Value, "u", "pm", "folder", "objectid", "objecttype", "page"}, {"profile", "", "", forums(j).LastUserID.ToString}, urlparams))
                                                 End If
                                             Else
-                                                outstr.Append(String.Format(profileUrl, coll2(j).LastUserID.ToString))
+                                                outstr.Append(String.Format(profileUrl, forums(j).LastUserID.ToString))
                                             End If
-                                            outstr.Append("""").Append(">").Append(EkFunctions.HtmlEncode(coll2(j).LastUsername)).Append("</a>")
+                                            outstr.Append("""").Append(">").Append(EkFunctions.HtmlEncode(forums(j).LastUsername)).Append("</a>")
                                         End If
-                                        outstr.Append("&nbsp;<a ").Append(" title=""").Append(EkMsgRef.GetMessageForLanguage("alt go to last post", LanguageID)).Append("""").Append(" href=""").Append(EkFunctions.HtmlEncode(urlpath)).Append(geturlstring({CustomParams.GetItemByName("DynamicGroupParam").Value, CustomParams.GetItemByName("DynamicForumParam").Value, CustomParams.GetItemByName("DynamicThreadParam").Value, "page", "u", "pm", "folder", "objectid", "objecttype"}, {"posts", "", coll2(j).LastTopicID.ToString, "-1"}, urlparams)).Append("""").Append("><img alt="""" src=""").Append(strLink).Append("icon_latest_reply.gif"" border=""0"" /></a>")
+                                        outstr.Append("&nbsp;<a ").Append(" title=""").Append(EkMsgRef.GetMessageForLanguage("alt go to last post", LanguageID)).Append("""").Append(" href=""").Append(EkFunctions.HtmlEncode(urlpath)).Append(geturlstring({CustomParams.GetItemByName("DynamicGroupParam").Value, CustomParams.GetItemByName("DynamicForumParam").Value, CustomParams.GetItemByName("DynamicThreadParam").Value, "page", "u", "pm", "folder", "objectid", "objecttype"}, {"posts", "", forums(j).LastTopicID.ToString, "-1"}, urlparams)).Append("""").Append("><img alt="""" src=""").Append(strLink).Append("icon_latest_reply.gif"" border=""0"" /></a>")
                                         outstr.Append("</td>").Append(Environment.NewLine)
                                     Else
                                         outstr.Append("<td align=""center"" class=""smallfont"" nowrap=""nowrap"">-</td>").Append(Environment.NewLine)
