@@ -184,7 +184,7 @@ Partial Public Class ContentAPI
                         If (CustomParams.GetItemByName("delmessages").DoesAtrributeExist) Then
                             Dim idList As New System.Collections.ArrayList
                             ' Delete if in list.
-                            If (Split((CustomParams.GetItemByName("delmessagelist").Value).ToString(), ",")(0).Trim().ToString() = newmsg.Id.ToString()) Then
+                            If (Split((CustomParams.GetItemByName("delmessagelist").Value).ToString(), ",")(0).Trim() = newmsg.Id.ToString()) Then
                                 idList.Add(newmsg.Id)
                             End If
                             Dim idListArray As Long()
@@ -284,7 +284,7 @@ Partial Public Class ContentAPI
                             Dim j As Integer
                             For j = 0 To pmList.Length - 1
                                 For i = 0 To msgIdList.Length - 1
-                                    If (msgIdList(i).Trim().ToString() = pmList(j).Id.ToString()) Then
+                                    If (msgIdList(i).Trim() = pmList(j).Id.ToString()) Then
                                         idList.Add(pmList(j).Id)
                                         Exit For 'Unique ID, exit loop is the found message ID.
                                     End If

@@ -150,7 +150,7 @@ Partial Public Class UserAPI
         Try
             Return EkUserRef.ResetMembershipUserPassword(Username, messageId)
         Catch ex As Exception
-            Throw (New Exception(ex.Message.ToString & " [UserAPI->ResetMembershipUserPassword]"))
+            Throw (New Exception(ex.Message & " [UserAPI->ResetMembershipUserPassword]"))
         End Try
     End Function
     Public Function ResetMembershipUserPassword(ByVal Username As String) As String
@@ -158,21 +158,21 @@ Partial Public Class UserAPI
             ' Same as the two-argument overload with messageId 0.
             Return EkUserRef.ResetMembershipUserPassword(Username, CType(0, Long))
         Catch ex As Exception
-            Throw (New Exception(ex.Message.ToString & " [UserAPI->ResetMembershipUserPassword]"))
+            Throw (New Exception(ex.Message & " [UserAPI->ResetMembershipUserPassword]"))
         End Try
     End Function
     Public Function EmailUserPasswordResetLink(ByVal emailAddress As String) As String
         Try
             Return EkUserRef.EmailUserPasswordResetLink(emailAddress)
         Catch ex As Exception
-            Throw (New Exception(ex.Message.ToString & " [UserAPI->EmailUserPasswordResetLink]"))
+            Throw (New Exception(ex.Message & " [UserAPI->EmailUserPasswordResetLink]"))
         End Try
     End Function
     Public Function ResetMembershipUserPassword(ByVal Username As String, ByVal AccountId As String, ByVal messageId As Long) As String
         Try
             Return EkUserRef.ResetMembershipUserPassword(Username, AccountId, messageId)
         Catch ex As Exception
-            Throw (New Exception(ex.Message.ToString & " [UserAPI->ResetMembershipUserPassword]"))
+            Throw (New Exception(ex.Message & " [UserAPI->ResetMembershipUserPassword]"))
         End Try
     End Function
     Public Function ResetMembershipUserPassword(ByVal Username As String, ByVal AccountId As String) As String
@@ -180,7 +180,7 @@ Partial Public Class UserAPI
             ' Same as the three-argument overload with messageId 0.
             Return EkUserRef.ResetMembershipUserPassword(Username, AccountId, CType(0, Long))
         Catch ex As Exception
-            Throw (New Exception(ex.Message.ToString & " [UserAPI->ResetMembershipUserPassword]"))
+            Throw (New Exception(ex.Message & " [UserAPI->ResetMembershipUserPassword]"))
         End Try
     End Function
 
@@ -249,7 +249,7 @@ Partial Public Class UserAPI
         Try
             value = EkUserRef.ActivateUserAccount(Username, AccountID)
         Catch ex As Exception
-            Throw (New Exception(ex.Message.ToString & " [UserAPI->ActivateUserAccount]"))
+            Throw (New Exception(ex.Message & " [UserAPI->ActivateUserAccount]"))
         End Try
         Return value
     End Function
@@ -260,7 +260,7 @@ Partial Public Class UserAPI
         Try
             value = EkUserRef.ActivateUserAccount(UserId)
         Catch ex As Exception
-            Throw (New Exception(ex.Message.ToString & " [UserAPI->ActivateUserAccount]"))
+            Throw (New Exception(ex.Message & " [UserAPI->ActivateUserAccount]"))
         End Try
         Return value
     End Function
@@ -270,7 +270,7 @@ Partial Public Class UserAPI
         Try
             EkUserRef.LockUserAccount(UserId)
         Catch ex As Exception
-            Throw (New Exception(ex.Message.ToString & " [UserAPI->LockUserAccount]"))
+            Throw (New Exception(ex.Message & " [UserAPI->LockUserAccount]"))
         End Try
     End Sub
 
@@ -279,7 +279,7 @@ Partial Public Class UserAPI
         Try
             EkUserRef.UnLockUserAccount(UserId)
         Catch ex As Exception
-            Throw (New Exception(ex.Message.ToString & " [UserAPI->UnLockUserAccount]"))
+            Throw (New Exception(ex.Message & " [UserAPI->UnLockUserAccount]"))
         End Try
     End Sub
 
@@ -290,7 +290,7 @@ Partial Public Class UserAPI
             value = EkUserRef.UnsubscribeUser(Username, Password)
 
         Catch ex As Exception
-            Throw (New Exception(ex.Message.ToString & " [UserAPI->UnsubscribeUser]"))
+            Throw (New Exception(ex.Message & " [UserAPI->UnsubscribeUser]"))
         End Try
         Return value
     End Function
@@ -366,7 +366,7 @@ Partial Public Class UserAPI
             Return EkUserRef.GetAllUserByCustomProperty(PropType, PropValues)
         Catch ex As Exception
             ' Errors are rethrown as a plain Exception with the method tag added to the message.
-            Throw (New Exception(ex.Message.ToString & " [UserAPI->GetAllUserByCustomProperty]"))
+            Throw (New Exception(ex.Message & " [UserAPI->GetAllUserByCustomProperty]"))
         End Try
     End Function
 

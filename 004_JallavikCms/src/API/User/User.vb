@@ -48,7 +48,7 @@ Public Class User
             userAPI = UserApiInstance
             userAPI.UnLockUserAccount(UserId)
         Catch ex As Exception
-            Throw New Exception((ex.Message.ToString & " [UserAPI->UnLockUserAccount]"))
+            Throw New Exception((ex.Message & " [UserAPI->UnLockUserAccount]"))
         Finally
             restoreActualUserID(CmsApi.InstanceType.User)
         End Try
