@@ -310,12 +310,12 @@ Partial Public Class CommonApi
                                         fReturnValue &= "<div class=""ek_addposttop"">" & Me.EkMsgRef.GetMessage("lbl post added") & ".</div><br/>"
                                         fReturnValue &= "<div class=""ek_addpostlink""><a href=""" & EncodeUrlAttribute(urlpath & "?" & (FixEncodedQueryStrings(customQueryString))) & """>" & Me.EkMsgRef.GetMessage("lbl click proceed") & "</a></div>"
                                         fReturnValue &= "<script type=""text/javascript"" language=""Javascript"">" & Environment.NewLine
-                                        fReturnValue &= "   setTimeout(""location.href='" & EncodeNestedScriptString(urlpath & "?" & CustomParams.Item("dynamicparameter") & "=" & BlogID & CStr(customQueryString)) & "'"",5000); " & Environment.NewLine
+                                        fReturnValue &= "   setTimeout(""location.href='" & EncodeNestedScriptString(urlpath & "?" & CustomParams.Item("dynamicparameter") & "=" & BlogID & customQueryString) & "'"",5000); " & Environment.NewLine
                                     Else
                                         fReturnValue &= "<div class=""ek_addposttop"">" & Me.EkMsgRef.GetMessage("lbl post added") & "</div><br/>"
-                                        fReturnValue &= "<div class=""ek_addpostlink""><a href=""" & EncodeUrlAttribute(urlpath & "?" & CustomParams.Item("postparameter") & "=" & blogpostid.ToString() & CStr(customQueryString)) & """>" & Me.EkMsgRef.GetMessage("lbl click proceed") & "</a></div>"
+                                        fReturnValue &= "<div class=""ek_addpostlink""><a href=""" & EncodeUrlAttribute(urlpath & "?" & CustomParams.Item("postparameter") & "=" & blogpostid.ToString() & customQueryString) & """>" & Me.EkMsgRef.GetMessage("lbl click proceed") & "</a></div>"
                                         fReturnValue &= "<script type=""text/javascript"" language=""Javascript"">" & Environment.NewLine
-                                        fReturnValue &= "   setTimeout(""location.href='" & EncodeNestedScriptString(urlpath & "?" & CustomParams.Item("postparameter") & "=" & blogpostid.ToString & "&" & CustomParams.Item("dynamicparameter") & "=" & BlogID & CStr(customQueryString)) & "'"",5000); " & Environment.NewLine
+                                        fReturnValue &= "   setTimeout(""location.href='" & EncodeNestedScriptString(urlpath & "?" & CustomParams.Item("postparameter") & "=" & blogpostid.ToString & "&" & CustomParams.Item("dynamicparameter") & "=" & BlogID & customQueryString) & "'"",5000); " & Environment.NewLine
                                     End If
 
                                     fReturnValue &= "</script>" & Environment.NewLine

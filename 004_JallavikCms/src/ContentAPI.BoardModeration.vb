@@ -47,7 +47,7 @@ Partial Public Class ContentAPI
             theme = ""
             If CBool(CustomParams.GetItemByName("theme").DoesAtrributeExist) Then
                 theme = CStr(CustomParams.GetItemByName("theme").Value)
-                If Not (db Is Nothing) Then db.StyleSheet = CStr(theme)
+                If Not (db Is Nothing) Then db.StyleSheet = theme
             End If
             If CBool(CustomParams.GetItemByName("addlinktag").DoesAtrributeExist) Then
                 AddLinkTag = Convert.ToBoolean(CustomParams.GetItemByName("addlinktag").Value)
