@@ -63,7 +63,7 @@ Partial Public Class ContentAPI
             ' nothing comes back, Nothing is returned rather than an empty array.
             If (collData.Count > 0) Then
                 ReDim retData(collData.Count - 1)
-                Dim max As Integer = CType(collData.Count, Integer)
+                Dim max As Integer = collData.Count
                 iCount = 1
                 While iCount <= max
                     retData(iCount - 1) = New UserPermissionData
@@ -248,7 +248,7 @@ Partial Public Class ContentAPI
             ' iterating.
             If collData.Count > 0 Then
                 ReDim retData(collData.Count - 1)
-                Dim max As Integer = CType(collData.Count, Integer)
+                Dim max As Integer = collData.Count
                 iCount = 1
                 While iCount <= max
                     retData(iCount - 1) = New FormData
@@ -312,7 +312,7 @@ Partial Public Class ContentAPI
             ' The rows are 1-based as above. An empty folder returns Nothing.
             If collData.Count > 0 Then
                 ReDim retData(collData.Count - 1)
-                Dim max As Integer = CType(collData.Count, Integer)
+                Dim max As Integer = collData.Count
                 iCount = 1
                 While iCount <= max
                     retData(iCount - 1) = New FormData
