@@ -29,8 +29,8 @@ Partial Public Class EkContent
             End If
             iMenuFolderId = dNewItemObj("FolderID")
             ' Any one of these four checks is enough to allow the edit.
-            If (Not (IsAllowed(iMenuFolderId, 0, "Folder", "Collections", 0) OrElse IsARoleMemberForFolder(8, iMenuFolderId, Me.m_RequestInfo.CallerId, False) OrElse
-                 IsARoleMember(12, Me.m_RequestInfo.CallerId, False) OrElse IsARoleMember(37, Me.m_RequestInfo.CallerId, False))) Then
+            If (Not (IsAllowed(iMenuFolderId, 0, "Folder", "Collections", 0) OrElse IsARoleMemberForFolder(EkEnumeration.CmsRoleIds.AdminFolderUsers, iMenuFolderId, Me.m_RequestInfo.CallerId, False) OrElse
+                 IsARoleMember(EkEnumeration.CmsRoleIds.AminCollectionMenu, Me.m_RequestInfo.CallerId, False) OrElse IsARoleMember(EkEnumeration.CmsRoleIds.AdminMenu, Me.m_RequestInfo.CallerId, False))) Then
                 Throw (New Exception(GetMessage("com: user does not have permission")))
             End If
             ' Only a positive ItemOrderLoc is honoured. Otherwise the item goes after the

@@ -42,14 +42,14 @@ Partial Public Class EkContent
                 Dim groupMemberStatus As EkEnumeration.GroupMemberStatus = cm.GetGroupMemberStatus(groupId, m_RequestInfo.UserId)
                 If groupMemberStatus <> EkEnumeration.GroupMemberStatus.Manager Then
                     'Restrict this to members with "manager" status
-                    If (IsAllowed(cFolder("FolderID"), 0, "folder", "EditFolders", 0) = False AndAlso ((cCurrentData("FolderType") = EkEnumeration.FolderType.BoardForum AndAlso IsARoleMember(26, m_RequestInfo.CallerId, False) = False) OrElse _
-                        (Not (cCurrentData("FolderType") = EkEnumeration.FolderType.BoardForum) AndAlso IsARoleMemberForFolder(8, cFolder("FolderID"), m_RequestInfo.CallerId, False) = False))) Then
+                    If (IsAllowed(cFolder("FolderID"), 0, "folder", "EditFolders", 0) = False AndAlso ((cCurrentData("FolderType") = EkEnumeration.FolderType.BoardForum AndAlso IsARoleMember(EkEnumeration.CmsRoleIds.CommerceAdmin, m_RequestInfo.CallerId, False) = False) OrElse _
+                        (Not (cCurrentData("FolderType") = EkEnumeration.FolderType.BoardForum) AndAlso IsARoleMemberForFolder(EkEnumeration.CmsRoleIds.AdminFolderUsers, cFolder("FolderID"), m_RequestInfo.CallerId, False) = False))) Then
                         Throw (New Exception(GetMessage("com: user does not have permission")))
                     End If
                 End If
             Else 'original logic
-                If (IsAllowed(cFolder("FolderID"), 0, "folder", "EditFolders", 0) = False AndAlso ((cCurrentData("FolderType") = EkEnumeration.FolderType.BoardForum AndAlso IsARoleMember(26, m_RequestInfo.CallerId, False) = False) OrElse _
-                    (Not (cCurrentData("FolderType") = EkEnumeration.FolderType.BoardForum) AndAlso IsARoleMemberForFolder(8, cFolder("FolderID"), m_RequestInfo.CallerId, False) = False))) Then
+                If (IsAllowed(cFolder("FolderID"), 0, "folder", "EditFolders", 0) = False AndAlso ((cCurrentData("FolderType") = EkEnumeration.FolderType.BoardForum AndAlso IsARoleMember(EkEnumeration.CmsRoleIds.CommerceAdmin, m_RequestInfo.CallerId, False) = False) OrElse _
+                    (Not (cCurrentData("FolderType") = EkEnumeration.FolderType.BoardForum) AndAlso IsARoleMemberForFolder(EkEnumeration.CmsRoleIds.AdminFolderUsers, cFolder("FolderID"), m_RequestInfo.CallerId, False) = False))) Then
                     Throw (New Exception(GetMessage("com: user does not have permission")))
                 End If
             End If
@@ -451,7 +451,7 @@ Partial Public Class EkContent
     Function UpdateFolderPreapproval(ByVal cFolder As Collection) As Boolean Implements IPermission.UpdateFolderPreapproval
         Try
             ' Either the EditApprovals right or the folder role is enough.
-            If ((IsAllowed(cFolder("FolderID"), 0, "folder", "EditApprovals", 0) = False) AndAlso (IsARoleMemberForFolder(8, cFolder("FolderID"), m_RequestInfo.CallerId, False) = False)) Then
+            If ((IsAllowed(cFolder("FolderID"), 0, "folder", "EditApprovals", 0) = False) AndAlso (IsARoleMemberForFolder(EkEnumeration.CmsRoleIds.AdminFolderUsers, cFolder("FolderID"), m_RequestInfo.CallerId, False) = False)) Then
                 Throw (New Exception(GetMessage("com: user does not have permission")))
             End If
             Return New DataIO.EkContentRW(m_RequestInfo).UpdateFolderPreapproval(cFolder)

@@ -221,8 +221,8 @@ Partial Public Class EkContent
 
     ''' <summary>
     ''' Checks permission, checks the content out, then updates the caller's tasks for this
-    ''' content. Scheduled content (type 1111) is allowed for role 8 members, admins, or holders
-    ''' of Edit or AddToImageLib on the ID. Other content is allowed for role 8 or role 29
+    ''' content. Scheduled content (type 1111) is allowed for AdminFolderUsers members, admins, or holders
+    ''' of Edit or AddToImageLib on the ID. Other content is allowed for AdminFolderUsers or MoveOrCopy
     ''' members, admins, or holders of Edit.
     ''' </summary>
     Public Function CheckContentOutv2_0(ByVal ID As Long, Optional ByVal IsSearchable As System.Nullable(Of Integer) = Nothing) As Boolean
@@ -239,7 +239,7 @@ Partial Public Class EkContent
             If contentType = CONTENT_TYPE_SCHEDULED Then
                 If (
                     (
-                        Not IsARoleMember(8, m_RequestInfo.CallerId, False) AndAlso
+                        Not IsARoleMember(EkEnumeration.CmsRoleIds.AdminFolderUsers, m_RequestInfo.CallerId, False) AndAlso
                         Not IsAllowed(0, 0, "content", "IsAdmin", 0) AndAlso
                         Not IsAllowed(ID, 0, "content", "Edit", 0) AndAlso
                         Not IsAllowed(ID, 0, "content", "AddToImageLib", 0)
@@ -247,7 +247,7 @@ Partial Public Class EkContent
                     Throw New Exception(GetMessage("com: user does not have permission"))
                 End If
             Else
-                If ((Not IsARoleMember(8, m_RequestInfo.CallerId, False) AndAlso (Not IsARoleMember(29, m_RequestInfo.CallerId, False)) AndAlso Not ((IsAllowed(0, 0, "content", "IsAdmin", 0)) OrElse (IsAllowed(ID, 0, "content", "Edit", 0))))) Then
+                If ((Not IsARoleMember(EkEnumeration.CmsRoleIds.AdminFolderUsers, m_RequestInfo.CallerId, False) AndAlso (Not IsARoleMember(EkEnumeration.CmsRoleIds.MoveOrCopy, m_RequestInfo.CallerId, False)) AndAlso Not ((IsAllowed(0, 0, "content", "IsAdmin", 0)) OrElse (IsAllowed(ID, 0, "content", "Edit", 0))))) Then
                     Throw New Exception(GetMessage("com: user does not have permission"))
                 End If
             End If

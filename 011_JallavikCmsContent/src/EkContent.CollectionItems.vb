@@ -22,9 +22,9 @@ Partial Public Class EkContent
         Try
             ParentFolderId = navObj.Item("FolderID")
             ' Access is granted if any one of three tests passes: the folder allows
-            ' Collections, or the caller belongs to role 12 or role 36. The same rule guards
+            ' Collections, or the caller belongs to AminCollectionMenu or CollectionAdmin. The same rule guards
             ' every method in this region.
-            If (Not (Me.IsAllowed(ParentFolderId, 0, "Folder", "Collections", 0)) AndAlso Not IsARoleMember(12, m_RequestInfo.CallerId, False) AndAlso Not IsARoleMember(36, m_RequestInfo.CallerId, False)) Then
+            If (Not (Me.IsAllowed(ParentFolderId, 0, "Folder", "Collections", 0)) AndAlso Not IsARoleMember(EkEnumeration.CmsRoleIds.AminCollectionMenu, m_RequestInfo.CallerId, False) AndAlso Not IsARoleMember(EkEnumeration.CmsRoleIds.CollectionAdmin, m_RequestInfo.CallerId, False)) Then
                 Throw New Exception(GetMessage("com: user does not have permission"))
             End If
             EcmRW = New EkContentRW(Me.m_RequestInfo)
@@ -143,7 +143,7 @@ Partial Public Class EkContent
         Try
             returnInfo = Nothing
 
-            If (Not (Me.IsAllowed(RequestedFolderID, 0, "Folder", "Collections", 0)) AndAlso Not IsARoleMember(12, m_RequestInfo.CallerId, False) AndAlso Not IsARoleMember(36, m_RequestInfo.CallerId, False)) Then
+            If (Not (Me.IsAllowed(RequestedFolderID, 0, "Folder", "Collections", 0)) AndAlso Not IsARoleMember(EkEnumeration.CmsRoleIds.AminCollectionMenu, m_RequestInfo.CallerId, False) AndAlso Not IsARoleMember(EkEnumeration.CmsRoleIds.CollectionAdmin, m_RequestInfo.CallerId, False)) Then
                 Throw New Exception(GetMessage("com: user does not have permission"))
             End If
 
@@ -224,7 +224,7 @@ Partial Public Class EkContent
         Try
             returnInfo = Nothing
 
-            If (Not (Me.IsAllowed(RequestedFolderID, 0, "Folder", "Collections", 0)) AndAlso Not IsARoleMember(12, m_RequestInfo.CallerId, False) AndAlso Not IsARoleMember(36, m_RequestInfo.CallerId, False)) Then
+            If (Not (Me.IsAllowed(RequestedFolderID, 0, "Folder", "Collections", 0)) AndAlso Not IsARoleMember(EkEnumeration.CmsRoleIds.AminCollectionMenu, m_RequestInfo.CallerId, False) AndAlso Not IsARoleMember(EkEnumeration.CmsRoleIds.CollectionAdmin, m_RequestInfo.CallerId, False)) Then
                 Throw New Exception(GetMessage("com: user does not have permission"))
             End If
 
@@ -287,7 +287,7 @@ Partial Public Class EkContent
             ' after the lookup. An unknown ID fails with "not found" before any permission
             ' test.
             ParentFolderId = collCollectionInfo("FolderID")
-            If (Not (Me.IsAllowed(ParentFolderId, 0, "Folder", "Collections", 0)) AndAlso Not IsARoleMember(12, m_RequestInfo.CallerId, False) AndAlso Not IsARoleMember(36, m_RequestInfo.CallerId, False)) Then
+            If (Not (Me.IsAllowed(ParentFolderId, 0, "Folder", "Collections", 0)) AndAlso Not IsARoleMember(EkEnumeration.CmsRoleIds.AminCollectionMenu, m_RequestInfo.CallerId, False) AndAlso Not IsARoleMember(EkEnumeration.CmsRoleIds.CollectionAdmin, m_RequestInfo.CallerId, False)) Then
                 Throw New Exception(GetMessage("com: user does not have permission"))
             End If
 
@@ -364,7 +364,7 @@ Partial Public Class EkContent
             If collCollectionInfo.Count = 0 Then
                 Throw New Exception(GetMessage("com: collection not found"))
             End If
-            If (Not (Me.IsAllowed(collCollectionInfo("FolderID"), 0, "Folder", "Collections", 0)) AndAlso Not IsARoleMember(12, m_RequestInfo.CallerId, False) AndAlso Not IsARoleMember(36, m_RequestInfo.CallerId, False)) Then
+            If (Not (Me.IsAllowed(collCollectionInfo("FolderID"), 0, "Folder", "Collections", 0)) AndAlso Not IsARoleMember(EkEnumeration.CmsRoleIds.AminCollectionMenu, m_RequestInfo.CallerId, False) AndAlso Not IsARoleMember(EkEnumeration.CmsRoleIds.CollectionAdmin, m_RequestInfo.CallerId, False)) Then
                 Throw New Exception(GetMessage("com: user does not have permission"))
             End If
 

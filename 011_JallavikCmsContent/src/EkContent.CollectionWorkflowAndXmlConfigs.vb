@@ -67,10 +67,10 @@ Partial Public Class EkContent
             End If
 
             ' Any one of these grants access: the Collections permission on the folder, or
-            ' membership in role 12 or role 36.
+            ' membership in AminCollectionMenu or CollectionAdmin.
             If Not IsAllowed(CType(CollData("FolderID"), Long), 0, "Folder", "Collections", 0) AndAlso _
-                Not Me.IsARoleMember(12, m_RequestInfo.CallerId, False) AndAlso _
-                    Not Me.IsARoleMember(36, m_RequestInfo.CallerId, False) Then
+                Not Me.IsARoleMember(EkEnumeration.CmsRoleIds.AminCollectionMenu, m_RequestInfo.CallerId, False) AndAlso _
+                    Not Me.IsARoleMember(EkEnumeration.CmsRoleIds.CollectionAdmin, m_RequestInfo.CallerId, False) Then
                 Throw New Exception(GetMessage("com: user does not have permission"))
             End If
 
@@ -434,9 +434,9 @@ Partial Public Class EkContent
 
         Try
             If (checkPermissions) Then
-                ' A logged-in user or a member of role 11 passes. With checkPermissions False, no
+                ' A logged-in user or a member of AdminXmlConfig passes. With checkPermissions False, no
                 ' check is made at all.
-                If (False = IsAllowed(0, 0, "users", "IsLoggedIn", 0) AndAlso Not Me.IsARoleMember(11, Me.m_RequestInfo.CallerId, False)) Then
+                If (False = IsAllowed(0, 0, "users", "IsLoggedIn", 0) AndAlso Not Me.IsARoleMember(EkEnumeration.CmsRoleIds.AdminXmlConfig, Me.m_RequestInfo.CallerId, False)) Then
                     Throw New Exception(GetMessage("com: user does not have permission"))
                 End If
             End If

@@ -253,7 +253,7 @@ Partial Public Class EkContent
                     End If
                     newarMenuData.Add(newMnuItemData)
                 ElseIf SuppressAddEdit = False AndAlso m_RequestInfo.CallerId > 0 AndAlso (m_RequestInfo.PreviewMode = False) AndAlso (IsRoot = False) Then
-                    isAdmin = IsARoleMember(12, m_RequestInfo.CallerId, False) OrElse IsARoleMember(37, m_RequestInfo.CallerId, False)
+                    isAdmin = IsARoleMember(EkEnumeration.CmsRoleIds.AminCollectionMenu, m_RequestInfo.CallerId, False) OrElse IsARoleMember(EkEnumeration.CmsRoleIds.AdminMenu, m_RequestInfo.CallerId, False)
                     Try
                         ' If the permission check fails with an error, the caller gets no
                         ' links and no exception.

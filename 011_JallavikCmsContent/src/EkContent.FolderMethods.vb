@@ -110,9 +110,9 @@ Partial Public Class EkContent
             If (pFType = Jallavik.Cms.Common.EkEnumeration.FolderType.Catalog Or iscatalog = True) Then
 
                 ' Catalog folders, including a new catalog under a normal parent, need
-                ' membership in role 26 or admin rights instead of the parent's AddFolders
+                ' membership in CommerceAdmin or admin rights instead of the parent's AddFolders
                 ' permission.
-                If Not (IsARoleMember(26, m_RequestInfo.UserId, False) Or IsUserAdmin) Then
+                If Not (IsARoleMember(EkEnumeration.CmsRoleIds.CommerceAdmin, m_RequestInfo.UserId, False) Or IsUserAdmin) Then
                     Throw New Exception(GetMessage("com: user does not have permission"))
                 End If
             Else

@@ -64,9 +64,9 @@ Partial Public Class EkContent
             RequestType = ItemObj.Item("RequestType")
             Approvalname = ItemObj.Item("Approvalname")
             If "folder" = RequestType.ToLower() Then
-                bAllowed = (IsAllowed(ItemID, 0, RequestType, "IsAdmin", 0) OrElse IsARoleMemberForFolder(8, ItemID, m_RequestInfo.CallerId, False))
+                bAllowed = (IsAllowed(ItemID, 0, RequestType, "IsAdmin", 0) OrElse IsARoleMemberForFolder(EkEnumeration.CmsRoleIds.AdminFolderUsers, ItemID, m_RequestInfo.CallerId, False))
             Else
-                bAllowed = (IsAllowed(ItemID, 0, RequestType, "IsAdmin", 0) OrElse IsARoleMemberForContent(8, ItemID, m_RequestInfo.CallerId, False))
+                bAllowed = (IsAllowed(ItemID, 0, RequestType, "IsAdmin", 0) OrElse IsARoleMemberForContent(EkEnumeration.CmsRoleIds.AdminFolderUsers, ItemID, m_RequestInfo.CallerId, False))
             End If
             If (bAllowed = False) Then
                 Throw (New Exception(GetMessage("com: user does not have permission")))
@@ -213,9 +213,9 @@ Partial Public Class EkContent
             ItemID = CType(ItemObj.Item("ItemID"), Long)
             RequestType = ItemObj.Item("RequestType")
             If "folder" = RequestType.ToLower() Then
-                bAllowed = (IsAllowed(ItemID, 0, "users", "IsAdmin", 0) OrElse IsARoleMemberForFolder(8, ItemID, m_RequestInfo.CallerId, False))
+                bAllowed = (IsAllowed(ItemID, 0, "users", "IsAdmin", 0) OrElse IsARoleMemberForFolder(EkEnumeration.CmsRoleIds.AdminFolderUsers, ItemID, m_RequestInfo.CallerId, False))
             Else
-                bAllowed = (IsAllowed(ItemID, 0, "users", "IsAdmin", 0) OrElse IsARoleMemberForContent(8, ItemID, m_RequestInfo.CallerId, False))
+                bAllowed = (IsAllowed(ItemID, 0, "users", "IsAdmin", 0) OrElse IsARoleMemberForContent(EkEnumeration.CmsRoleIds.AdminFolderUsers, ItemID, m_RequestInfo.CallerId, False))
             End If
             If (bAllowed = False) Then
                 Throw (New Exception(GetMessage("com: user does not have permission")))
@@ -279,9 +279,9 @@ Partial Public Class EkContent
             If bypass Then
                 bAllowed = True
             ElseIf "folder" = RequestType.ToLower() Then
-                bAllowed = (IsAllowed(ItemID, 0, "users", "IsAdmin", 0) OrElse IsAllowed(ItemID, 0, "folder", "EditFolders", 0) OrElse IsARoleMemberForFolder(8, ItemID, m_RequestInfo.CallerId, False))
+                bAllowed = (IsAllowed(ItemID, 0, "users", "IsAdmin", 0) OrElse IsAllowed(ItemID, 0, "folder", "EditFolders", 0) OrElse IsARoleMemberForFolder(EkEnumeration.CmsRoleIds.AdminFolderUsers, ItemID, m_RequestInfo.CallerId, False))
             Else
-                bAllowed = (IsAllowed(ItemID, 0, "users", "IsAdmin", 0) OrElse IsARoleMemberForContent(8, ItemID, m_RequestInfo.CallerId, False))
+                bAllowed = (IsAllowed(ItemID, 0, "users", "IsAdmin", 0) OrElse IsARoleMemberForContent(EkEnumeration.CmsRoleIds.AdminFolderUsers, ItemID, m_RequestInfo.CallerId, False))
             End If
 
 
@@ -334,9 +334,9 @@ Partial Public Class EkContent
             If bypass Then
                 bAllowed = True
             ElseIf "folder" = RequestType.ToLower() Then
-                bAllowed = (IsAllowed(ItemID, 0, "users", "IsAdmin", 0) OrElse IsAllowed(ItemID, 0, "folder", "EditFolders", 0) OrElse IsARoleMemberForFolder(8, ItemID, m_RequestInfo.CallerId, False))
+                bAllowed = (IsAllowed(ItemID, 0, "users", "IsAdmin", 0) OrElse IsAllowed(ItemID, 0, "folder", "EditFolders", 0) OrElse IsARoleMemberForFolder(EkEnumeration.CmsRoleIds.AdminFolderUsers, ItemID, m_RequestInfo.CallerId, False))
             Else
-                bAllowed = (IsAllowed(ItemID, 0, "users", "IsAdmin", 0) OrElse IsARoleMemberForContent(8, ItemID, m_RequestInfo.CallerId, False))
+                bAllowed = (IsAllowed(ItemID, 0, "users", "IsAdmin", 0) OrElse IsARoleMemberForContent(EkEnumeration.CmsRoleIds.AdminFolderUsers, ItemID, m_RequestInfo.CallerId, False))
             End If
 
             If (bAllowed = False) Then
@@ -385,11 +385,11 @@ Partial Public Class EkContent
             If EkFunctions.IsNumeric(params.Item("FolderID")) = True Then
                 RequestType = "folder"
                 ItemID = CType(params.Item("FolderID"), Long)
-                bAllowed = (IsAllowed(ItemID, 0, "users", "IsAdmin", 0) OrElse IsARoleMemberForFolder(8, ItemID, m_RequestInfo.CallerId, False))
+                bAllowed = (IsAllowed(ItemID, 0, "users", "IsAdmin", 0) OrElse IsARoleMemberForFolder(EkEnumeration.CmsRoleIds.AdminFolderUsers, ItemID, m_RequestInfo.CallerId, False))
             Else
                 RequestType = "content"
                 ItemID = CType(params.Item("ContentID"), Long)
-                bAllowed = (IsAllowed(ItemID, 0, "users", "IsAdmin", 0) OrElse IsARoleMemberForContent(8, ItemID, m_RequestInfo.CallerId, False))
+                bAllowed = (IsAllowed(ItemID, 0, "users", "IsAdmin", 0) OrElse IsARoleMemberForContent(EkEnumeration.CmsRoleIds.AdminFolderUsers, ItemID, m_RequestInfo.CallerId, False))
             End If
 
             If (bAllowed = False) Then
@@ -444,11 +444,11 @@ Partial Public Class EkContent
             If EkFunctions.IsNumeric(params.Item("FolderID")) = True Then
                 RequestType = "folder"
                 ItemID = CType(params.Item("FolderID"), Long)
-                bAllowed = (IsAllowed(ItemID, 0, RequestType, "IsAdmin", 0) OrElse IsARoleMemberForFolder(8, ItemID, m_RequestInfo.CallerId, False))
+                bAllowed = (IsAllowed(ItemID, 0, RequestType, "IsAdmin", 0) OrElse IsARoleMemberForFolder(EkEnumeration.CmsRoleIds.AdminFolderUsers, ItemID, m_RequestInfo.CallerId, False))
             Else
                 RequestType = "content"
                 ItemID = CType(params.Item("ContentID"), Long)
-                bAllowed = (IsAllowed(ItemID, 0, RequestType, "IsAdmin", 0) OrElse IsARoleMemberForContent(8, ItemID, m_RequestInfo.CallerId, False))
+                bAllowed = (IsAllowed(ItemID, 0, RequestType, "IsAdmin", 0) OrElse IsARoleMemberForContent(EkEnumeration.CmsRoleIds.AdminFolderUsers, ItemID, m_RequestInfo.CallerId, False))
             End If
 
             If (bAllowed = False) Then
@@ -517,11 +517,11 @@ Partial Public Class EkContent
             If EkFunctions.IsNumeric(params.Item("FolderID")) = True Then
                 RequestType = "folder"
                 ItemID = CType(params.Item("FolderID"), Long)
-                bAllowed = (IsAllowed(ItemID, 0, "users", "IsAdmin", 0) OrElse IsARoleMemberForFolder(8, ItemID, m_RequestInfo.CallerId, False))
+                bAllowed = (IsAllowed(ItemID, 0, "users", "IsAdmin", 0) OrElse IsARoleMemberForFolder(EkEnumeration.CmsRoleIds.AdminFolderUsers, ItemID, m_RequestInfo.CallerId, False))
             Else
                 RequestType = "content"
                 ItemID = CType(params.Item("ContentID"), Long)
-                bAllowed = (IsAllowed(ItemID, 0, "users", "IsAdmin", 0) OrElse IsARoleMemberForContent(8, ItemID, m_RequestInfo.CallerId, False))
+                bAllowed = (IsAllowed(ItemID, 0, "users", "IsAdmin", 0) OrElse IsARoleMemberForContent(EkEnumeration.CmsRoleIds.AdminFolderUsers, ItemID, m_RequestInfo.CallerId, False))
             End If
 
             If (bAllowed = False) Then

@@ -256,18 +256,18 @@ Partial Public Class EkContent
 
             ' Or evaluates both role checks. The result only grants access when
             ' isMembershipUser is 1.
-            HasProfileWrite = IsARoleMember(31, m_RequestInfo.UserId, False) Or IsARoleMember(38, m_RequestInfo.UserId, False)
+            HasProfileWrite = IsARoleMember(EkEnumeration.CmsRoleIds.CommunityAdmin, m_RequestInfo.UserId, False) Or IsARoleMember(EkEnumeration.CmsRoleIds.MemberAdmin, m_RequestInfo.UserId, False)
 
             ' The unused id is passed as "", so IsNumeric fails and the content branch is
             ' taken.
             If EkFunctions.IsNumeric(PermObj.Item("FolderID")) Then
                 ResultItemID = CType(PermObj.Item("FolderID"), Long)
                 ResultTypeName = "folder"
-                bGroupMember = IsAllowed(ResultItemID, 0, ResultTypeName, "IsAdmin", 0) OrElse Me.IsARoleMember(7, m_RequestInfo.UserId, False) OrElse Me.IsARoleMemberForFolder(8, ResultItemID, m_RequestInfo.CallerId, False) OrElse (HasProfileWrite And IsMembershipUser = 1)
+                bGroupMember = IsAllowed(ResultItemID, 0, ResultTypeName, "IsAdmin", 0) OrElse Me.IsARoleMember(EkEnumeration.CmsRoleIds.AdminUsers, m_RequestInfo.UserId, False) OrElse Me.IsARoleMemberForFolder(EkEnumeration.CmsRoleIds.AdminFolderUsers, ResultItemID, m_RequestInfo.CallerId, False) OrElse (HasProfileWrite And IsMembershipUser = 1)
             Else
                 ResultItemID = CType(PermObj.Item("ContentID"), Long)
                 ResultTypeName = "content"
-                bGroupMember = IsAllowed(ResultItemID, 0, ResultTypeName, "IsAdmin", 0) OrElse Me.IsARoleMember(7, m_RequestInfo.UserId, False) OrElse Me.IsARoleMemberForContent(8, ResultItemID, m_RequestInfo.CallerId, False) OrElse (HasProfileWrite And IsMembershipUser = 1)
+                bGroupMember = IsAllowed(ResultItemID, 0, ResultTypeName, "IsAdmin", 0) OrElse Me.IsARoleMember(EkEnumeration.CmsRoleIds.AdminUsers, m_RequestInfo.UserId, False) OrElse Me.IsARoleMemberForContent(EkEnumeration.CmsRoleIds.AdminFolderUsers, ResultItemID, m_RequestInfo.CallerId, False) OrElse (HasProfileWrite And IsMembershipUser = 1)
             End If
 
             If Not (bGroupMember) Then
@@ -399,9 +399,9 @@ Partial Public Class EkContent
             If (EkFunctions.DoesKeyExist(ItemObj, "Override") AndAlso (ItemObj.Item("Override") = True)) Then
                 bGroupMember = True
             ElseIf "folder" = RequestType.ToLower Then
-                bGroupMember = IsAllowed(ItemID, 0, "users", "IsAdmin", 0) OrElse Me.IsARoleMemberForFolder(8, ItemID, m_RequestInfo.CallerId, False)
+                bGroupMember = IsAllowed(ItemID, 0, "users", "IsAdmin", 0) OrElse Me.IsARoleMemberForFolder(EkEnumeration.CmsRoleIds.AdminFolderUsers, ItemID, m_RequestInfo.CallerId, False)
             Else
-                bGroupMember = IsAllowed(ItemID, 0, "users", "IsAdmin", 0) OrElse Me.IsARoleMemberForContent(8, ItemID, m_RequestInfo.CallerId, False)
+                bGroupMember = IsAllowed(ItemID, 0, "users", "IsAdmin", 0) OrElse Me.IsARoleMemberForContent(EkEnumeration.CmsRoleIds.AdminFolderUsers, ItemID, m_RequestInfo.CallerId, False)
             End If
 
             If Not (bGroupMember) Then

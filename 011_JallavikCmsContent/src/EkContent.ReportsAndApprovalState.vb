@@ -44,13 +44,13 @@ Partial Public Class EkContent
                 lItemId = CLng(cPermission("ContentID"))
                 cPerms.Add("", "FolderId")
                 cPerms.Add(cPermission("ContentID"), "ContentId")
-                bAllowed = IsAllowed(0, 0, "users", "IsAdmin", 0) OrElse IsARoleMemberForContent(8, lItemId, m_RequestInfo.CallerId, False)
+                bAllowed = IsAllowed(0, 0, "users", "IsAdmin", 0) OrElse IsARoleMemberForContent(EkEnumeration.CmsRoleIds.AdminFolderUsers, lItemId, m_RequestInfo.CallerId, False)
             Else
                 sItemType = "folder"
                 lItemId = CLng(cPermission("FolderID"))
                 cPerms.Add(cPermission("FolderID"), "FolderId")
                 cPerms.Add("", "ContentId")
-                bAllowed = IsAllowed(0, 0, "users", "IsAdmin", 0) OrElse IsARoleMemberForFolder(8, lItemId, m_RequestInfo.CallerId, False)
+                bAllowed = IsAllowed(0, 0, "users", "IsAdmin", 0) OrElse IsARoleMemberForFolder(EkEnumeration.CmsRoleIds.AdminFolderUsers, lItemId, m_RequestInfo.CallerId, False)
             End If
 
             If (Not bAllowed) Then

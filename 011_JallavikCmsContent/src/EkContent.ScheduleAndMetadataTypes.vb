@@ -301,8 +301,8 @@ End Function
         Dim Data As Collection = Nothing
         Try
             ' Access is granted if any one of these holds: folder admin, logged-in for
-            ' folders, or membership in role 9 or role 6.
-            If (Not (IsAllowed(0, 0, "folder", "IsAdmin", 0) OrElse IsAllowed(0, 0, "folder", "IsLoggedIn", 0) OrElse Me.IsARoleMember(9, m_RequestInfo.CallerId, False) OrElse Me.IsARoleMember(6, m_RequestInfo.CallerId, False))) Then
+            ' folders, or membership in AdminXliff or AdminMetadata.
+            If (Not (IsAllowed(0, 0, "folder", "IsAdmin", 0) OrElse IsAllowed(0, 0, "folder", "IsLoggedIn", 0) OrElse Me.IsARoleMember(EkEnumeration.CmsRoleIds.AdminXliff, m_RequestInfo.CallerId, False) OrElse Me.IsARoleMember(EkEnumeration.CmsRoleIds.AdminMetadata, m_RequestInfo.CallerId, False))) Then
                 Throw New Exception(GetMessage("com: user does not have permission"))
             End If
             Data = pGetMetadataTypeByID(TypeID)
@@ -324,8 +324,8 @@ End Function
     Public Function GetIntegratedFolderByID(ByVal TypeID As Long) As IntegratedFolderData
         Dim data As IntegratedFolderData = Nothing
         Try
-            ' Access requires folder admin or membership in role 6.
-            If (Not IsAllowed(0, 0, "folder", "IsAdmin", 0) AndAlso Not (Me.IsARoleMember(6, m_RequestInfo.CallerId, False))) Then
+            ' Access requires folder admin or membership in AdminMetadata.
+            If (Not IsAllowed(0, 0, "folder", "IsAdmin", 0) AndAlso Not (Me.IsARoleMember(EkEnumeration.CmsRoleIds.AdminMetadata, m_RequestInfo.CallerId, False))) Then
                 Throw New Exception(GetMessage("com: user does not have permission"))
             End If
             data = pGetIntegratedFolderByID(TypeID)
@@ -359,9 +359,9 @@ End Function
     ' Updates Metadata Type based on TypeID
     Public Function UpdateMetadataTypeByID(ByVal cType1 As Collection) As Boolean
         Try
-            ' Access requires user admin or membership in role 6. The same check guards every
+            ' Access requires user admin or membership in AdminMetadata. The same check guards every
             ' metadata and folder write in this region.
-            If (Not IsAllowed(0, 0, "users", "IsAdmin", 0) AndAlso Not (Me.IsARoleMember(6, m_RequestInfo.CallerId, False))) Then
+            If (Not IsAllowed(0, 0, "users", "IsAdmin", 0) AndAlso Not (Me.IsARoleMember(EkEnumeration.CmsRoleIds.AdminMetadata, m_RequestInfo.CallerId, False))) Then
                 Throw New Exception(GetMessage("com: user does not have permission"))
             End If
             Return pUpdateMetadataTypeByID(cType1)
@@ -384,7 +384,7 @@ End Function
     End Function
     Public Function UpdateIntegratedFolderByID(ByVal integratedFolder As IntegratedFolderData) As Boolean
         Try
-            If (Not IsAllowed(0, 0, "users", "IsAdmin", 0) AndAlso Not (Me.IsARoleMember(6, m_RequestInfo.CallerId, False))) Then
+            If (Not IsAllowed(0, 0, "users", "IsAdmin", 0) AndAlso Not (Me.IsARoleMember(EkEnumeration.CmsRoleIds.AdminMetadata, m_RequestInfo.CallerId, False))) Then
                 Throw New Exception(GetMessage("com: user does not have permission"))
             End If
             Return pUpdateIntegratedFolderByID(integratedFolder)
@@ -405,7 +405,7 @@ End Function
     ' Adds Metadata Type
     Public Function AddMetadataType(ByRef cType1 As Collection) As Boolean
         Try
-            If (Not IsAllowed(0, 0, "users", "IsAdmin", 0) AndAlso Not (Me.IsARoleMember(6, m_RequestInfo.CallerId, False))) Then
+            If (Not IsAllowed(0, 0, "users", "IsAdmin", 0) AndAlso Not (Me.IsARoleMember(EkEnumeration.CmsRoleIds.AdminMetadata, m_RequestInfo.CallerId, False))) Then
                 Throw New Exception(GetMessage("com: user does not have permission"))
             End If
             Return pAddMetadataType(cType1)

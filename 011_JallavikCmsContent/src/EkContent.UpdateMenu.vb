@@ -100,7 +100,7 @@ Partial Public Class EkContent
         Dim m_refUsers As New DataIO.EkUserRW(m_RequestInfo)
         Try
             m_refApi = New DataIO.EkContentRW(m_RequestInfo)
-            If Not ((Me.IsAllowed(CLng(MenuObj("FolderID")), 0, "Folder", "Collections", 0)) OrElse (Me.IsARoleMemberForFolder(8, CLng(MenuObj("FolderID")), m_RequestInfo.CallerId, False)) OrElse (Me.IsARoleMember(12, m_RequestInfo.CallerId, False)) OrElse (Me.IsARoleMember(37, m_RequestInfo.CallerId, False))) Then
+            If Not ((Me.IsAllowed(CLng(MenuObj("FolderID")), 0, "Folder", "Collections", 0)) OrElse (Me.IsARoleMemberForFolder(EkEnumeration.CmsRoleIds.AdminFolderUsers, CLng(MenuObj("FolderID")), m_RequestInfo.CallerId, False)) OrElse (Me.IsARoleMember(EkEnumeration.CmsRoleIds.AminCollectionMenu, m_RequestInfo.CallerId, False)) OrElse (Me.IsARoleMember(EkEnumeration.CmsRoleIds.AdminMenu, m_RequestInfo.CallerId, False))) Then
                 Throw (New Exception(GetMessage("com: user does not have permission")))
             End If
             Dim existingMenuTitle As String = GetMenuDataByID(CLng(MenuObj("MenuID"))).Title.ToLower()

@@ -367,7 +367,7 @@ Partial Public Class EkContent
     Public Function UpdateForum(ByVal forum As DiscussionForum) As DiscussionForum
 
         Try
-            If forum.Id < 1 OrElse (Not IsAllowed(forum.Id, 0, "folder", "EditFolders", 0) AndAlso Not IsARoleMemberForFolder(8, forum.Id, m_RequestInfo.CallerId, False)) Then
+            If forum.Id < 1 OrElse (Not IsAllowed(forum.Id, 0, "folder", "EditFolders", 0) AndAlso Not IsARoleMemberForFolder(EkEnumeration.CmsRoleIds.AdminFolderUsers, forum.Id, m_RequestInfo.CallerId, False)) Then
                 Throw New Exception(GetMessage("com: user does not have permission"))
             Else
                 Return pUpdateForum(forum)
@@ -387,7 +387,7 @@ Partial Public Class EkContent
             status = contentData.GetGroupMemberStatus(groupID, m_RequestInfo.UserId)
             If status = EkEnumeration.GroupMemberStatus.Administrator Then
                 Return pUpdateForum(forum)
-            ElseIf forum.Id < 1 OrElse (Not IsAllowed(forum.Id, 0, "folder", "EditFolders", 0) AndAlso Not IsARoleMemberForFolder(8, forum.Id, m_RequestInfo.CallerId, False)) Then
+            ElseIf forum.Id < 1 OrElse (Not IsAllowed(forum.Id, 0, "folder", "EditFolders", 0) AndAlso Not IsARoleMemberForFolder(EkEnumeration.CmsRoleIds.AdminFolderUsers, forum.Id, m_RequestInfo.CallerId, False)) Then
                 Throw New Exception(GetMessage("com: user does not have permission"))
             Else
                 Return pUpdateForum(forum)
@@ -416,7 +416,7 @@ Partial Public Class EkContent
     Public Function UpdateBoard(ByVal board As DiscussionBoard) As DiscussionBoard
 
         Try
-            If board.Id < 1 OrElse (Not IsAllowed(board.Id, 0, "folder", "EditFolders", 0) AndAlso Not IsARoleMemberForFolder(8, board.Id, m_RequestInfo.CallerId, False)) Then
+            If board.Id < 1 OrElse (Not IsAllowed(board.Id, 0, "folder", "EditFolders", 0) AndAlso Not IsARoleMemberForFolder(EkEnumeration.CmsRoleIds.AdminFolderUsers, board.Id, m_RequestInfo.CallerId, False)) Then
                 Throw New Exception(GetMessage("com: user does not have permission"))
             Else
                 Return pUpdateBoard(board)
@@ -436,7 +436,7 @@ Partial Public Class EkContent
             status = contentData.GetGroupMemberStatus(groupID, m_RequestInfo.UserId)
             If status = EkEnumeration.GroupMemberStatus.Administrator Then
                 Return pUpdateBoard(board)
-            ElseIf board.Id < 1 OrElse (Not IsAllowed(board.Id, 0, "folder", "EditFolders", 0) AndAlso Not IsARoleMemberForFolder(8, board.Id, m_RequestInfo.CallerId, False)) Then
+            ElseIf board.Id < 1 OrElse (Not IsAllowed(board.Id, 0, "folder", "EditFolders", 0) AndAlso Not IsARoleMemberForFolder(EkEnumeration.CmsRoleIds.AdminFolderUsers, board.Id, m_RequestInfo.CallerId, False)) Then
                 Throw New Exception(GetMessage("com: user does not have permission"))
             Else
                 Return pUpdateBoard(board)

@@ -232,8 +232,8 @@ Partial Public Class EkContent
             contentLanguage = m_RequestInfo.ContentLanguage
 
             ' Validate that user has permission to ADD to target folder.
-            bAllowed = IsARoleMember(8, m_RequestInfo.CallerId, False) _
-                       OrElse IsARoleMember(29, m_RequestInfo.CallerId, False) _
+            bAllowed = IsARoleMember(EkEnumeration.CmsRoleIds.AdminFolderUsers, m_RequestInfo.CallerId, False) _
+                       OrElse IsARoleMember(EkEnumeration.CmsRoleIds.MoveOrCopy, m_RequestInfo.CallerId, False) _
                        OrElse (IsAllowed(targetFolderID, CInt(cLanguages), "folder", "Add", 0))
             If (Not bAllowed) Then
                 EkException.ThrowException(New Exception(GetMessage("com: user does not have permission")))
@@ -496,8 +496,8 @@ Partial Public Class EkContent
             contentLanguage = m_RequestInfo.ContentLanguage
 
             ' Validate that user has permission to ADD to target folder.
-            bAllowed = IsARoleMember(8, m_RequestInfo.CallerId, False) _
-                       OrElse IsARoleMember(29, m_RequestInfo.CallerId, False) _
+            bAllowed = IsARoleMember(EkEnumeration.CmsRoleIds.AdminFolderUsers, m_RequestInfo.CallerId, False) _
+                       OrElse IsARoleMember(EkEnumeration.CmsRoleIds.MoveOrCopy, m_RequestInfo.CallerId, False) _
                        OrElse (IsAllowed(targetFolderID, 0, "folder", "Add", 0))
 
             ' bCommunityOverride grants the copy even without either role or Add permission on
