@@ -324,8 +324,8 @@ Public Class CmsBlogStrategy
 		Dim origUserId As Long = Content.RequestInformation.UserId
 		Dim origCallerId As Long = Content.RequestInformation.CallerId
 		' The folder lookups below run with these ids instead of the commenter's.
-		Content.RequestInformation.UserId = 18611864
-		Content.RequestInformation.CallerId = 18611864
+		Content.RequestInformation.UserId = EkConstants.InternalAdmin
+		Content.RequestInformation.CallerId = EkConstants.InternalAdmin
 		Dim blogFolderId As Long
 		Dim blogFolder As FolderData
 		Try

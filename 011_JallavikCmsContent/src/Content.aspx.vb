@@ -430,7 +430,7 @@ Partial Public Class EkContent
 
                 ' delete approval stuff
                 pcmsContent.DeleteApprovalStatus(iId)
-                If (m_iCallerId = 18611864) Then
+                If (m_iCallerId = EkConstants.InternalAdmin) Then
                     cTemp2 = pcmsUser.GetUserByID(m_iCallerId, False, True)
                 Else
                     cTemp2 = pcmsUser.GetUserByID(m_iCallerId, False, False)

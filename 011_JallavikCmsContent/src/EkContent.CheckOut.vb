@@ -132,9 +132,9 @@ Partial Public Class EkContent
                     oContentReader.SetContentState(cParams, Nothing)
 
                 ElseIf status = "I" Or status = "T" Or status = "P" Then
-                    ' For caller id 18611864 the third argument to GetUserByID is True; for
+                    ' For the internal admin caller the third argument to GetUserByID is True; for
                     ' every other caller it is False. The branches below repeat this.
-                    If m_iCallerId = 18611864 Then
+                    If m_iCallerId = EkConstants.InternalAdmin Then
                         cAuthorInfo = oUser.GetUserByID(m_iCallerId, False, True)
                     Else
                         cAuthorInfo = oUser.GetUserByID(m_iCallerId, False, False)
@@ -160,7 +160,7 @@ Partial Public Class EkContent
                     oContentReader.SetContentState(cParams, Nothing)
 
                 ElseIf status = "S" And m_iCallerId = CLng(cContentStatus("CurrentUserID")) Then
-                    If m_iCallerId = 18611864 Then
+                    If m_iCallerId = EkConstants.InternalAdmin Then
                         cAuthorInfo = oUser.GetUserByID(m_iCallerId, False, True)
                     Else
                         cAuthorInfo = oUser.GetUserByID(m_iCallerId, False, False)
@@ -178,8 +178,8 @@ Partial Public Class EkContent
                     cParams.Add("", "UserID")
                     oContentReader.SetContentState(cParams, Nothing)
 
-                ElseIf status = "M" And (m_iCallerId = CLng(cContentStatus("UserID")) Or m_iCallerId = 18611864) Then
-                    If m_iCallerId = 18611864 Then
+                ElseIf status = "M" And (m_iCallerId = CLng(cContentStatus("UserID")) Or m_iCallerId = EkConstants.InternalAdmin) Then
+                    If m_iCallerId = EkConstants.InternalAdmin Then
                         cAuthorInfo = oUser.GetUserByID(m_iCallerId, False, True)
                     Else
                         cAuthorInfo = oUser.GetUserByID(m_iCallerId, False, False)

@@ -229,7 +229,7 @@ Partial Public Class EkContent
                             libItemColl.Add(rd.GetFolderParentFolderIdRecursive(contentInfo("FolderID")).Replace(",", "/") & "/" & contentInfo("AssetID") & "." & contentInfo("FileExtension"), "LibraryFilename")
                         End If
                         libItemColl.Add(True, "PublishProcess")
-                        [lib].UpdateLibraryItemByIDv2_0(libItemColl, 18611864, libItemColl("ContentType"))
+                        [lib].UpdateLibraryItemByIDv2_0(libItemColl, EkConstants.InternalAdmin, libItemColl("ContentType"))
                     Else
                         ' There is no library entry yet, and only image MIME types get one
                         ' created.
@@ -287,7 +287,7 @@ Partial Public Class EkContent
                                 ' folder.
                                 contentInfo.Add(contentInfo("FolderID"), "ParentID")
                             End If
-                            [lib].AddLibraryItemv2_0(contentInfo, 18611864, contentInfo("ContentType"))
+                            [lib].AddLibraryItemv2_0(contentInfo, EkConstants.InternalAdmin, contentInfo("ContentType"))
                         End If
                     End If
                 End If

@@ -317,7 +317,7 @@ Partial Public Class EkContent
 					' still stands.
 					Try
 						col.Add("True", "PublishProcess")
-						[lib].UpdateLibraryItemByIDv2_0(col, 18611864, col("ContentType"))
+						[lib].UpdateLibraryItemByIDv2_0(col, EkConstants.InternalAdmin, col("ContentType"))
 					Catch ex As Exception
 						' Item in Library has not been updated.
 					End Try

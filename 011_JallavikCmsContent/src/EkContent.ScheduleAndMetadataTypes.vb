@@ -106,8 +106,8 @@ Partial Public Class EkContent
         ' For the whole loop the request runs under this fixed caller and user id with preview
         ' mode on. The original language, caller, user and preview values are saved just above
         ' and restored when the loop ends, also when it fails.
-        m_RequestInfo.CallerId = 18611864
-        m_RequestInfo.UserId = 18611864
+        m_RequestInfo.CallerId = EkConstants.InternalAdmin
+        m_RequestInfo.UserId = EkConstants.InternalAdmin
         m_RequestInfo.PreviewMode = True
         Try
         For i = 0 To IDs.Length - 1

@@ -256,8 +256,8 @@ Partial Public Class EkContent
                 cFolderData.Add(commuFolderFlag, "FolderID")
                 cFolderData.Add(ASM.AssetConfig.ActionToPerform.Delete_Jallavik_Communities_Folder, "ActionToPerform")
                 Dim FolderCleanUpMailToAdmin As New EkContentRW(m_RequestInfo)
-                Dim commuFolderid As Long = 18611864L
-                DeleteContentFolderRecursionv2_0(commuFolderid, commuFolderFlag)
+                Dim internalAdminId As Long = EkConstants.InternalAdmin
+                DeleteContentFolderRecursionv2_0(internalAdminId, commuFolderFlag)
             End If
             ' OnAfterDeleteTaxonomy runs after the folder removal, so it is skipped if that
             ' removal throws.

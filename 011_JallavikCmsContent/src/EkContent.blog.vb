@@ -206,7 +206,7 @@ Partial Public Class EkContent
             'Added the below line to fix the issue with the blog comments coming from anonymous user 
             'getting saved with the username instead of displayname. 
 
-            If (bcComment.UserID > 0) AndAlso (bcComment.UserID <> 18611864) Then
+            If (bcComment.UserID > 0) AndAlso (bcComment.UserID <> EkConstants.InternalAdmin) Then
                 _task.AssignedByUserID = bcComment.UserID.ToString
             Else
                 _task.AssignedByUserID = "999999999" ' Anonymous user.

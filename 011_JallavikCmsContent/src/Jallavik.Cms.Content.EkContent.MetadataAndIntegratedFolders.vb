@@ -152,13 +152,13 @@ Partial Public Class EkContent
 
                 ' For statuses "O", "S" and "I" the caller must match CurrentUserID. The
                 ' change is written to the edit metadata.
-                If (CStr(cContentStatus("ContentStatus")) = "O") And ((CLng(cContentStatus("CurrentUserID")) = m_iCallerId) Or (m_iCallerId = 18611864)) Then
+                If (CStr(cContentStatus("ContentStatus")) = "O") And ((CLng(cContentStatus("CurrentUserID")) = m_iCallerId) Or (m_iCallerId = EkConstants.InternalAdmin)) Then
                     UpdateMetaData = dataObject.UpdateEditMetadata(cMetaData2)
 
-                ElseIf (CStr(cContentStatus("ContentStatus")) = "S") And ((CLng(cContentStatus("CurrentUserID")) = m_iCallerId) Or (m_iCallerId = 18611864)) Then
+                ElseIf (CStr(cContentStatus("ContentStatus")) = "S") And ((CLng(cContentStatus("CurrentUserID")) = m_iCallerId) Or (m_iCallerId = EkConstants.InternalAdmin)) Then
                     UpdateMetaData = dataObject.UpdateEditMetadata(cMetaData2)
 
-                ElseIf (CStr(cContentStatus("ContentStatus")) = "I") And ((CLng(cContentStatus("CurrentUserID")) = m_iCallerId) Or (m_iCallerId = 18611864)) Then
+                ElseIf (CStr(cContentStatus("ContentStatus")) = "I") And ((CLng(cContentStatus("CurrentUserID")) = m_iCallerId) Or (m_iCallerId = EkConstants.InternalAdmin)) Then
                     UpdateMetaData = dataObject.UpdateEditMetadata(cMetaData2)
 
                 ElseIf (CStr(cContentStatus("ContentStatus")) = "A") Then

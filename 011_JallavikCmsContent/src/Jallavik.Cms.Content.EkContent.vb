@@ -107,7 +107,7 @@ Partial Public Class EkContent
                     Or CStr(cntInfo("ContentStatus")) = "S" _
                     Or ((CStr(cntInfo("ContentStatus")) = "A" Or CStr(cntInfo("ContentStatus")) = "M") And (strRequestType = "Delete")) Then
 
-                    If m_iCallerId = 18611864 Then
+                    If m_iCallerId = EkConstants.InternalAdmin Then
                         AuthInfo = UserRW.GetUserByID(m_iCallerId, False, True)
                     Else
                         AuthInfo = UserRW.GetUserByID(m_iCallerId, False, False)

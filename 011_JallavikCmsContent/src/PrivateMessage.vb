@@ -273,7 +273,7 @@ Public Class PrivateMessage
     ''' <remarks></remarks>
     Public Sub DeleteMessage()
         Me.Get()
-        If (Me.m_RequestInfo.UserId = MyBase.FromUserID) Or (Me.IsARecipient(Me.m_RequestInfo.UserId)) Or (Me.m_RequestInfo.UserId = 18611864) Then
+        If (Me.m_RequestInfo.UserId = MyBase.FromUserID) Or (Me.IsARecipient(Me.m_RequestInfo.UserId)) Or (Me.m_RequestInfo.UserId = EkConstants.InternalAdmin) Then
             m_refContentRW.DeletePrivateMessage(MyBase.Id, m_RequestInfo.UserId, False)
         End If
     End Sub
@@ -283,7 +283,7 @@ Public Class PrivateMessage
     ''' <remarks></remarks>
     Public Sub DeleteMessage(ByVal FromSentItems As Boolean)
         Me.Get()
-        If (Me.m_RequestInfo.UserId = MyBase.FromUserID) Or (Me.IsARecipient(Me.m_RequestInfo.UserId)) Or (Me.m_RequestInfo.UserId = 18611864) Then
+        If (Me.m_RequestInfo.UserId = MyBase.FromUserID) Or (Me.IsARecipient(Me.m_RequestInfo.UserId)) Or (Me.m_RequestInfo.UserId = EkConstants.InternalAdmin) Then
             m_refContentRW.DeletePrivateMessage(MyBase.Id, m_RequestInfo.UserId, FromSentItems)
         End If
     End Sub
@@ -400,7 +400,7 @@ Public Class PrivateMessage
         Try
             ekSite = New Site.EkSite(m_RequestInfo)
 
-            If (m_iCallerId = 18611864) Then
+            If (m_iCallerId = EkConstants.InternalAdmin) Then
                 Return True
             End If
 
