@@ -965,7 +965,7 @@ Public Class EkTask
         comment.PostID = task.ContentID
         comment.Title = task.ContentTitle
         comment.URI = task.URLpath
-        If (Me.AssignedByUserID = 999999999 AndAlso (task.CommentEmail.Trim() <> "" Or task.CommentDisplayName.Trim() <> "")) Then
+        If (Me.AssignedByUserID = EkConstants.BuiltIn AndAlso (task.CommentEmail.Trim() <> "" Or task.CommentDisplayName.Trim() <> "")) Then
             comment.UserID = 0
             comment.DisplayName = task.CommentDisplayName
             comment.Email = task.CommentEmail
@@ -1069,7 +1069,7 @@ Public Class EkTask
             End If
 
             If MyBase.TaskTypeID = EkEnumeration.TaskType.TopicReply And MyBase.AssignedByUserID = 0 Then
-                MyBase.AssignedByUserID = 999999999 'adding internal admin as default
+                MyBase.AssignedByUserID = EkConstants.BuiltIn 'adding the built-in user as default
             End If
             cmd.Parameters.Add("@assigned_by_user_id", SqlDbType.BigInt).Value = MyBase.AssignedByUserID
 
