@@ -1051,7 +1051,7 @@ Public NotInheritable Class EkLibrary
             ObjLib.Remove("LibraryFilename")
             ObjLib.Add(tempPath, "LibraryFilename")
             ObjLib.Add(DateTime.UtcNow, "LastEditDate")
-            If (CallerID = 18611864) Then
+            If (CallerID = EkConstants.InternalAdmin) Then
                 If (EkFunctions.DoesKeyExist(LibObj, "UserID")) Then
                     ObjLib.Add(CLng(LibObj("UserID")), "UserID")
                     ObjLib.Add(Trim(LibObj("EditFName")), "EditorFname")
@@ -1382,7 +1382,7 @@ Public NotInheritable Class EkLibrary
 
             tObj1.Remove("LibraryFilename")
             tObj1.Add(tempPath, "LibraryFilename")
-            If (Me.m_RequestInfo.CallerId = 18611864) Then
+            If (Me.m_RequestInfo.CallerId = EkConstants.InternalAdmin) Then
                 objUser = objContent.GetUserByID(tObj1.Item("UserID"), True, False)
             Else
                 objUser = objContent.GetUserByID(tObj1.Item("UserID"), False, False)
@@ -2232,7 +2232,7 @@ Public NotInheritable Class EkLibrary
             End If
 
             'Always allow CMS User access to everything
-            If (CallerId = 18611864) Then
+            If (CallerId = EkConstants.InternalAdmin) Then
                 Return (True)
             End If
 
