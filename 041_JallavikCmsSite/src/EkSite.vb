@@ -363,7 +363,7 @@ Public Class EkSite
             ' flow-control var to bypass asss perm check
             htUserInfo = New Hashtable
 
-            If UserID = 18611864 Then
+            If UserID = EkConstants.InternalAdmin Then
                 htUserInfo.Add("LoginNumber", 0)
             Else
                 If IsStateCookieUsed = False Then
@@ -395,7 +395,7 @@ Public Class EkSite
             End If
 
 
-            If UserID = 18611864 OrElse (UserID = 999999999 AndAlso htUserInfo.Count > 0 AndAlso cookieRoot = arSiteVals(0) AndAlso arSiteVals.Length > 1 AndAlso CLng(arSiteVals(1)) = CLng(htUserInfo.Item("LoginNumber")) AndAlso CLng(htUserInfo.Item("LoginNumber")) <> 0) Then
+            If UserID = EkConstants.InternalAdmin OrElse (UserID = EkConstants.BuiltIn AndAlso htUserInfo.Count > 0 AndAlso cookieRoot = arSiteVals(0) AndAlso arSiteVals.Length > 1 AndAlso CLng(arSiteVals(1)) = CLng(htUserInfo.Item("LoginNumber")) AndAlso CLng(htUserInfo.Item("LoginNumber")) <> 0) Then
                 aPermission = LoadPermissionList(True)
                 Return aPermission
             End If
@@ -1346,7 +1346,7 @@ Public Class EkSite
             Dim userRw As New EkUserRW(m_RequestInfo)
             Dim siteRw As New EkSiteRW(m_RequestInfo)
 
-            If Not (m_iCallerId = 18611864 OrElse userRw.IsUserIdCommerceAdmin(m_iCallerId)) Then
+            If Not (m_iCallerId = EkConstants.InternalAdmin OrElse userRw.IsUserIdCommerceAdmin(m_iCallerId)) Then
                 If (m_refMsg Is Nothing) Then
                     m_refMsg = New EkMessageHelper(m_RequestInfo)
                 End If
