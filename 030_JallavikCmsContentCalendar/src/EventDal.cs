@@ -288,7 +288,7 @@ namespace Jallavik.Cms.Content.Calendar
                     // Variances are added under a fixed CallerId. Afterwards the caller is reset
                     // to UserId and the cached EkContent is dropped, so the next EkContentRef
                     // access builds a fresh one.
-                    EkContentRef.RequestInformation.CallerId = 18611864;
+                    EkContentRef.RequestInformation.CallerId = EkConstants.InternalAdmin;
                     eventData.Id = this.EkContentRef.AddContent(
                         ""
                         , ""

@@ -127,7 +127,7 @@ namespace Jallavik.Cms.Content.Calendar
                         EkRequestInformation requestInformation = ObjectFactory.GetRequestInfoProvider().GetRequestInformation();
                         // The caller id is set on a freshly obtained request object before the
                         // metadata lookup; the lookup runs under that id, not the caller's own.
-                        requestInformation.CallerId = 18611864;
+                        requestInformation.CallerId = EkConstants.InternalAdmin;
                         EkContent contentApi = new EkContent(requestInformation);
                         // The result is cached as found, so an id that does not exist is stored
                         // and returned until the cache entry goes.

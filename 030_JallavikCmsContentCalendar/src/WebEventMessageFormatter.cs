@@ -59,8 +59,8 @@ namespace Jallavik.Cms.Content.Calendar {
 			EkRequestInformation request = ObjectFactory.GetRequestInfoProvider().GetRequestInformation();
 			// Lookups run under this fixed caller and user id rather than the current request's
 			// user.
-			request.CallerId = Convert.ToInt64(18611864);
-			request.UserId = Convert.ToInt64(18611864);
+			request.CallerId = EkConstants.InternalAdmin;
+			request.UserId = EkConstants.InternalAdmin;
 			#endregion
 
 			WebEventManager eventManager = new WebEventManager(request);
