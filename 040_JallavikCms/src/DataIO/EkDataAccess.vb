@@ -584,20 +584,18 @@ Public MustInherit Class EkDataAccess
         ' Checked inside the lock so two requests missing the same host run the lookup only
         ' once.
         If Not SiteIds.ContainsKey(host) Then
-                If Not SiteIds.ContainsKey(host) Then
-                    ' Always opens a SqlConnection from m_objRI.ConnectionString, whatever
-                    ' Provider is configured. m_objRI must be set, so only instances built from
-                    ' EkRequestInformation can call this.
-                    Using conn As SqlConnection = New SqlConnection(m_objRI.ConnectionString)
-                        Using command As SqlCommand = conn.CreateCommand()
-                            command.CommandText = "Select dbo.cms_GetSiteId(@Host)"
-                            command.CommandType = CommandType.Text
-                            command.Parameters.Add("@Host", SqlDbType.NVarChar).Value = host
-                            conn.Open()
-                            SiteIds.Add(host, EkFunctions.ReadDbLong(command.ExecuteScalar()))
-                        End Using
-                    End Using
-                End If
+            ' Always opens a SqlConnection from m_objRI.ConnectionString, whatever
+            ' Provider is configured. m_objRI must be set, so only instances built from
+            ' EkRequestInformation can call this.
+            Using conn As SqlConnection = New SqlConnection(m_objRI.ConnectionString)
+                Using command As SqlCommand = conn.CreateCommand()
+                    command.CommandText = "Select dbo.cms_GetSiteId(@Host)"
+                    command.CommandType = CommandType.Text
+                    command.Parameters.Add("@Host", SqlDbType.NVarChar).Value = host
+                    conn.Open()
+                    SiteIds.Add(host, EkFunctions.ReadDbLong(command.ExecuteScalar()))
+                End Using
+            End Using
         End If
 
         If SiteIds.ContainsKey(host) Then
