@@ -67,7 +67,6 @@ Partial Public Class EkContent
                     objData.DeleteContentFromEcmCollection(CType(lstContentCollection("CollectionID"), Long), ContentID)
                 End If
             Next
-exitLoops:
             Return (False)
         Catch ex As Exception
             Jallavik.Cms.EkException.ThrowException(ex)
