@@ -152,7 +152,7 @@ Partial Public Class EkContent
 
 		Dim myValue As Collection
 		Dim userIDLocal As Long = m_RequestInfo.CallerId
-		Dim bIsReadOnly As Long = 0
+		Dim readOnlyState As Long = 0
 		Dim bHasAccess As Boolean = False
 		Dim data As DataIO.EkContentRW = New DataIO.EkContentRW(m_RequestInfo)
 		Dim original_languageid As Long = m_RequestInfo.ContentLanguage
@@ -188,9 +188,9 @@ Partial Public Class EkContent
                             If cCont.Count > 0 Then
                                 bHasAccess = True
                             End If
-                            bIsReadOnly = 2 'Prevent content from being edited
+                            readOnlyState = 2 'Prevent content from being edited
                         Else
-                            bIsReadOnly = 1 'Prevent content from being edited
+                            readOnlyState = 1 'Prevent content from being edited
                         End If
                     End If
                 End If
@@ -221,9 +221,9 @@ Partial Public Class EkContent
                     If Not (userIDLocal = 0 Or userIDLocal.ToString.Length = 0) Then
                         'This code is changed for precedence from review and read only.
                         'This code allows for going from the Page Builder to eWebEditPro
-                        If bIsReadOnly = 2 Then
+                        If readOnlyState = 2 Then
                             bHasAccess = True
-                        ElseIf bIsReadOnly = 0 Then
+                        ElseIf readOnlyState = 0 Then
                             If IsAllowed(cCont("ContentID"), 0, "content", "ReadOnly", 0) Then
                                 bHasAccess = True
                             End If
