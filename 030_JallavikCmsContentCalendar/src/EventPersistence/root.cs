@@ -301,15 +301,15 @@ namespace Jallavik.Cms.Content.Calendar.EventPersistence {
                     switch (eventData.Recurrence.Days)
                     {
                         case Jallavik.Cms.Common.RecurrenceDaysOfWeek.Weekdays:
-                            daysDaily.Value = ((int)62).ToString();
+                            daysDaily.Value = ((int)Jallavik.Cms.Common.RecurrenceDaysOfWeek.Weekdays).ToString();
                             daysDailyList.Add(daysDaily);
                             break;
                         case Jallavik.Cms.Common.RecurrenceDaysOfWeek.Weekends:
-                            daysDaily.Value = ((int)65).ToString();
+                            daysDaily.Value = ((int)Jallavik.Cms.Common.RecurrenceDaysOfWeek.Weekends).ToString();
                             daysDailyList.Add(daysDaily);
                             break;
                         case Jallavik.Cms.Common.RecurrenceDaysOfWeek.All:
-                            daysDaily.Value = ((int)127).ToString();
+                            daysDaily.Value = ((int)Jallavik.Cms.Common.RecurrenceDaysOfWeek.All).ToString();
                             daysDailyList.Add(daysDaily);
                             break;
                     }
@@ -341,15 +341,15 @@ namespace Jallavik.Cms.Content.Calendar.EventPersistence {
                     switch (eventData.Recurrence.Days)
                     {
                         case Jallavik.Cms.Common.RecurrenceDaysOfWeek.Weekdays:
-                            daysWeekly.Value = ((int)62).ToString();
+                            daysWeekly.Value = ((int)Jallavik.Cms.Common.RecurrenceDaysOfWeek.Weekdays).ToString();
                             daysWeeklyList.Add(daysWeekly);
                             break;
                         case Jallavik.Cms.Common.RecurrenceDaysOfWeek.Weekends:
-                            daysWeekly.Value = ((int)65).ToString();
+                            daysWeekly.Value = ((int)Jallavik.Cms.Common.RecurrenceDaysOfWeek.Weekends).ToString();
                             daysWeeklyList.Add(daysWeekly);
                             break;
                         case Jallavik.Cms.Common.RecurrenceDaysOfWeek.All:
-                            daysWeekly.Value = ((int)127).ToString();
+                            daysWeekly.Value = ((int)Jallavik.Cms.Common.RecurrenceDaysOfWeek.All).ToString();
                             daysWeeklyList.Add(daysWeekly);
                             break;
                     }
@@ -385,15 +385,15 @@ namespace Jallavik.Cms.Content.Calendar.EventPersistence {
                     switch (eventData.Recurrence.Days)
                     {
                         case Jallavik.Cms.Common.RecurrenceDaysOfWeek.Weekdays:
-                            daysMonthly.Value = ((int)62).ToString();
+                            daysMonthly.Value = ((int)Jallavik.Cms.Common.RecurrenceDaysOfWeek.Weekdays).ToString();
                             daysMonthlyList.Add(daysMonthly);
                             break;
                         case Jallavik.Cms.Common.RecurrenceDaysOfWeek.Weekends:
-                            daysMonthly.Value = ((int)65).ToString();
+                            daysMonthly.Value = ((int)Jallavik.Cms.Common.RecurrenceDaysOfWeek.Weekends).ToString();
                             daysMonthlyList.Add(daysMonthly);
                             break;
                         case Jallavik.Cms.Common.RecurrenceDaysOfWeek.All:
-                            daysMonthly.Value = ((int)127).ToString();
+                            daysMonthly.Value = ((int)Jallavik.Cms.Common.RecurrenceDaysOfWeek.All).ToString();
                             daysMonthlyList.Add(daysMonthly);
                             break;
                     }
@@ -426,15 +426,15 @@ namespace Jallavik.Cms.Content.Calendar.EventPersistence {
                     switch (eventData.Recurrence.Days)
                     {
                         case Jallavik.Cms.Common.RecurrenceDaysOfWeek.Weekdays:
-                            daysYearly.Value = ((int)62).ToString();
+                            daysYearly.Value = ((int)Jallavik.Cms.Common.RecurrenceDaysOfWeek.Weekdays).ToString();
                             daysYearlyList.Add(daysYearly);
                             break;
                         case Jallavik.Cms.Common.RecurrenceDaysOfWeek.Weekends:
-                            daysYearly.Value = ((int)65).ToString();
+                            daysYearly.Value = ((int)Jallavik.Cms.Common.RecurrenceDaysOfWeek.Weekends).ToString();
                             daysYearlyList.Add(daysYearly);
                             break;
                         case Jallavik.Cms.Common.RecurrenceDaysOfWeek.All:
-                            daysYearly.Value = ((int)127).ToString();
+                            daysYearly.Value = ((int)Jallavik.Cms.Common.RecurrenceDaysOfWeek.All).ToString();
                             daysYearlyList.Add(daysYearly);
                             break;
                     }
