@@ -375,7 +375,7 @@ Partial Public Class EkContentRW
                         ' For anonymous or deleted authors the name stored with the comment is
                         ' used. Otherwise the user's display name is used, falling back to
                         ' first and last name when it is blank.
-                        If userid = 0 Or userid = 999999999 Then
+                        If userid = 0 Or userid = EkConstants.BuiltIn Then
                             comment.DisplayName = EkFunctions.ReadDbString(EkFunctions.ReadDbString(dv(j)("display_name")))
                         Else
                             comment.DisplayName = EkFunctions.ReadDbString(EkFunctions.ReadDbString(dv(j)("u_display_name")))
@@ -388,7 +388,7 @@ Partial Public Class EkContentRW
 
                         ' A deleted author is reported with UserID 0, so callers see deleted
                         ' and anonymous authors the same way.
-                        If userid = 999999999 Then
+                        If userid = EkConstants.BuiltIn Then
                             comment.UserID = 0
                         Else
                             comment.UserID = EkFunctions.ReadDbLongNumber(dv(j)("user_id"))

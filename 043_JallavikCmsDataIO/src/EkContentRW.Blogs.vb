@@ -62,7 +62,7 @@ Partial Public Class EkContentRW
                     objBC.Message = ReadDbString(drv(drvRow).Item("description"))
                     bcuid = ReadDbLongNumber(drv(drvRow).Item("user_id"), 0)
                     ' Anonymous post
-                    If bcuid = 0 Or bcuid = 999999999 Then
+                    If bcuid = 0 Or bcuid = EkConstants.BuiltIn Then
                         objBC.DisplayName = ReadDbString(ReadDbString(drv(drvRow).Item("display_name")))
                     Else
                         ' Registered post
@@ -81,7 +81,7 @@ Partial Public Class EkContentRW
                     objBC.URI = ReadDbString(ReadDbString(drv(drvRow).Item("uri")))
                     ' 999999999 is reported as UserID 0, so callers see the same id as for
                     ' user 0.
-                    If bcuid = 999999999 Then
+                    If bcuid = EkConstants.BuiltIn Then
                         objBC.UserID = 0
                     Else
                         objBC.UserID = ReadDbLongNumber(drv(drvRow).Item("user_id"), 0)

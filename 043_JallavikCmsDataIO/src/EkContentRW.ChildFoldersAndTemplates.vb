@@ -280,7 +280,7 @@ Private Function LoadPermission(ByVal Id As Long) As PermissionData
     Try
 
         ' This caller ID is granted read, library-read and traverse without a database call.
-        If m_RequestInfo.CallerId = 18611864L Then
+        If m_RequestInfo.CallerId = EkConstants.InternalAdmin Then
             f.IsReadOnly = True
             f.IsReadOnlyLib = True
             f.CanTraverseFolders = True

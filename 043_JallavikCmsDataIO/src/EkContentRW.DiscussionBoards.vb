@@ -383,7 +383,7 @@ Partial Public Class EkContentRW
             Using cmd As New SqlCommand(strSQL, conn)
                 ' This fixed user id must match the one in GetBuiltinUserName. Both methods
                 ' address the same built-in user row.
-                cmd.Parameters.Add("@userId", SqlDbType.BigInt).Value = 999999999L
+                cmd.Parameters.Add("@userId", SqlDbType.BigInt).Value = EkConstants.BuiltIn
                 cmd.Parameters.Add("@login_identification", SqlDbType.Int).Value = loginid
                 conn.Open()
                 cmd.ExecuteNonQuery()
@@ -395,7 +395,7 @@ Partial Public Class EkContentRW
         Dim userName As String = String.Empty
         Using conn As New SqlConnection(m_RequestInfo.ConnectionString)
             Using cmd As New SqlCommand("SELECT user_name from users WHERE user_id = @user_id", conn)
-                cmd.Parameters.Add("@user_id", SqlDbType.BigInt).Value = 999999999L
+                cmd.Parameters.Add("@user_id", SqlDbType.BigInt).Value = EkConstants.BuiltIn
                 conn.Open()
                 Dim dr As SqlDataReader = cmd.ExecuteReader()
                 ' The result is an empty string when the user row is absent or its name is NULL.

@@ -73,7 +73,7 @@ Partial Public Class EkContentRW
                 query.AppendLine("FROM users ")
                 query.AppendLine("WHERE user_deleted = 0 ")
                 query.AppendLine("AND Membership_User " & field)
-                query.AppendLine("AND (user_id <> " & 999999999 & ")")
+                query.AppendLine("AND (user_id <> " & EkConstants.BuiltIn & ")")
                 query.AppendLine("AND user_id NOT IN (")
 
                 If (RequestType = "folder_id = ") Then

@@ -462,7 +462,7 @@ Partial Public Class EkUserRW
 	''' </summary>
 	Public Function IsAdmin(ByVal UserId As Int64) As Boolean
 		Dim isAdminBool As Boolean = False
-		If (UserId = 999999999 Or UserId = 18611864 Or UserId = 1) Then
+		If (UserId = EkConstants.BuiltIn Or UserId = EkConstants.InternalAdmin Or UserId = EkConstants.AdminUser) Then
 			Return True
 		End If
 		Using connection As New SqlConnection(m_RequestInfo.ConnectionString)

@@ -197,7 +197,7 @@ Partial Public Class EkUserRW
            Try
                ' When both the caller and the requested id are 18611864, ReturnDeleted is forced
                ' on, so deleted rows are returned for that id whatever the argument says.
-               If (m_RequestInfo.CallerId = 18611864 AndAlso Id = 18611864) Then ReturnDeleted = True
+               If (m_RequestInfo.CallerId = EkConstants.InternalAdmin AndAlso Id = EkConstants.InternalAdmin) Then ReturnDeleted = True
                Using connection As New SqlConnection(m_RequestInfo.ConnectionString)
                    Using cmd = New SqlCommand(statement, connection)
                        cmd.CommandType = CommandType.StoredProcedure
