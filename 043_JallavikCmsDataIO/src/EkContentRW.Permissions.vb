@@ -310,9 +310,9 @@ Partial Public Class EkContentRW
                              "AND users.user_deleted = 0 AND (user_id <> @userId)" & _
                              "ORDER BY users.user_name,users.membership_user "
             End If
-            ' The user id equal to the enum value 999999999 is always left out of the
+            ' The built-in user (UserGroups.BuiltIn) is always left out of the
             ' unassigned list.
-            arParams.Add(SqlDbParameter.SqlInParameter("@userId", CType(999999999, Common.EkEnumeration.UserGroups), DbType.Int64, 8))
+            arParams.Add(SqlDbParameter.SqlInParameter("@userId", Common.EkEnumeration.UserGroups.BuiltIn, DbType.Int64, 8))
             objResult = ExecSQLReturnDR(strSQL, arParams)
             While objResult.Read()
                 objList.Add(EkFunctions.ReadDbString(objResult("user_id")), "UserID")

@@ -201,7 +201,7 @@ Partial Public Class EkUserRW
                 Using command As New SqlClient.SqlCommand(sSql, connection)
 
                     command.CommandType = CommandType.Text
-                    command.Parameters.Add("@user_id", SqlDbType.BigInt).Value = CType(999999999, UserGroups)
+                    command.Parameters.Add("@user_id", SqlDbType.BigInt).Value = UserGroups.BuiltIn
                     connection.Open()
                     totalCount = Convert.ToInt32(command.ExecuteScalar())
                 End Using
