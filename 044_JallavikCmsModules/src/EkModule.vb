@@ -334,7 +334,7 @@ Public Partial Class EkModule
             nUserId = m_RequestInfo.UserId
         End If
         If nUserId > 0 Then
-            pIsARoleMember_CalendarAdmin = pIsARoleMember(5, nUserId, False)
+            pIsARoleMember_CalendarAdmin = pIsARoleMember(CmsRoleIds.AdminCalendar, nUserId, False)
         Else
             pIsARoleMember_CalendarAdmin = False
         End If
