@@ -171,7 +171,7 @@ Partial Public Class EkModule
 
             qrCollection2.Add((oTemplateData.FileName & strUrlDelimiter & "ekfrm=" & lContentID), "LibraryFilename")
 
-            lLibraryID = CLng(objLibrary.AddLibraryItemv2_0(qrCollection2, 18611864, qrCollection2.Item("ContentType")))
+            lLibraryID = CLng(objLibrary.AddLibraryItemv2_0(qrCollection2, EkConstants.InternalAdmin, qrCollection2.Item("ContentType")))
 
             'object to send back to client
             AddNewFormV42 = qrResult
