@@ -89,7 +89,6 @@ Partial Public Class EkModule
     Public Function CopyFormById(ByVal nID As Long) As Long
         Try
             Dim tmpForm As Collection
-            Dim newID As Long = 0
             Dim nFID As Long
             tmpForm = GetFormById(nID)
             nFID = AddNewForm(tmpForm)
