@@ -236,7 +236,6 @@ Partial Public Class EkModuleRW
                     ' table; the other list is not used.
                     sNewOptions = ""
                     If strNewItem.Length > 0 Then
-                        sNewOptions = ""
                         sVal = ""
 
                         strNewItem = strNewItem.Substring(5, strNewItem.Length - 5) 'remove the first {sep}
