@@ -172,7 +172,7 @@ Public Class AdSyncData
             Return m_bSyncUsers
         End Get
         Set(ByVal Value As Boolean)
-            m_bSyncUsers = CBool(Value)
+            m_bSyncUsers = Value
         End Set
     End Property
     Public Property DeSyncUsers() As Boolean
@@ -180,7 +180,7 @@ Public Class AdSyncData
             Return m_DeSynchUsers
         End Get
         Set(ByVal Value As Boolean)
-            m_DeSynchUsers = CBool(Value)
+            m_DeSynchUsers = Value
         End Set
     End Property
 
@@ -189,7 +189,7 @@ Public Class AdSyncData
             Return m_bSyncRelationships
         End Get
         Set(ByVal Value As Boolean)
-            m_bSyncRelationships = CBool(Value)
+            m_bSyncRelationships = Value
         End Set
     End Property
 
@@ -198,7 +198,7 @@ Public Class AdSyncData
             Return m_bSyncGroups
         End Get
         Set(ByVal Value As Boolean)
-            m_bSyncGroups = CBool(Value)
+            m_bSyncGroups = Value
         End Set
     End Property
     Public Property DeSyncGroups() As Boolean
@@ -206,7 +206,7 @@ Public Class AdSyncData
             Return m_bDeSyncGroups
         End Get
         Set(ByVal Value As Boolean)
-            m_bDeSyncGroups = CBool(Value)
+            m_bDeSyncGroups = Value
         End Set
     End Property
 End Class

@@ -405,7 +405,7 @@ Namespace Common
 
         Public Property WorkAreaDateFormat() As String
             Get
-                Return CStr(m_strWAdateFormat)
+                Return m_strWAdateFormat
             End Get
             Set(ByVal value As String)
                 m_strWAdateFormat = value
@@ -415,7 +415,7 @@ Namespace Common
         <Obsolete("This property is not supported in CMS400.NET. It will use your environment localization settings for date format.")> _
         Public Property DateFormat() As String
             Get
-                Return CStr(m_strDateFormat)
+                Return m_strDateFormat
             End Get
             Set(ByVal value As String)
                 m_strDateFormat = value
@@ -424,7 +424,7 @@ Namespace Common
 
         Public Property UserId() As Long
             Get
-                Return CLng(m_iUserId)
+                Return m_iUserId
             End Get
             Set(ByVal value As Long)
                 m_iUserId = value
@@ -433,7 +433,7 @@ Namespace Common
 
         Public Property CallerId() As Long
             Get
-                Return CLng(m_iCallerId)
+                Return m_iCallerId
             End Get
             Set(ByVal value As Long)
                 m_iCallerId = value
@@ -442,7 +442,7 @@ Namespace Common
 
         Public Property UniqueId() As Integer
             Get
-                Return CInt(m_iUniqueId)
+                Return m_iUniqueId
             End Get
             Set(ByVal value As Integer)
                 m_iUniqueId = value
@@ -460,7 +460,7 @@ Namespace Common
 
         Public Property DeclineAdminBehavior() As Boolean
             Get
-                Return CBool(m_bDeclineAdminBehavior)
+                Return m_bDeclineAdminBehavior
             End Get
             Set(ByVal value As Boolean)
                 m_bDeclineAdminBehavior = value
@@ -469,7 +469,7 @@ Namespace Common
 
         Public Property PreviewMode() As Boolean
             Get
-                Return CBool(m_bPreviewMode)
+                Return m_bPreviewMode
             End Get
             Set(ByVal value As Boolean)
                 m_bPreviewMode = value
@@ -478,7 +478,7 @@ Namespace Common
 
         Public Property UserCulture() As Integer
             Get
-                Return CInt(m_iUserCulture)
+                Return m_iUserCulture
             End Get
             Set(ByVal value As Integer)
                 ' 0 is taken as unset and replaced by the same default the field starts with.
@@ -492,7 +492,7 @@ Namespace Common
 
         Public Property UserTimeZone() As String
             Get
-                Return CStr(m_iUserTimeZone)
+                Return m_iUserTimeZone
             End Get
             Set(ByVal value As String)
                 m_iUserTimeZone = value
@@ -501,7 +501,7 @@ Namespace Common
 
         Public Property TreeModel() As Integer
             Get
-                Return CInt(m_intTreeModel)
+                Return m_intTreeModel
             End Get
             Set(ByVal value As Integer)
                 m_intTreeModel = value
@@ -510,7 +510,7 @@ Namespace Common
 
         Public Property FullTextSearch() As Boolean
             Get
-                Return CBool(m_bFullTextSearch)
+                Return m_bFullTextSearch
             End Get
             Set(ByVal value As Boolean)
                 m_bFullTextSearch = value
@@ -537,7 +537,7 @@ Namespace Common
 
         Public Property SitePath() As String
             Get
-                Return CStr(m_strSitePath)
+                Return m_strSitePath
             End Get
             Set(ByVal value As String)
                 m_strSitePath = value
@@ -546,7 +546,7 @@ Namespace Common
 
         Public Property ApplicationPath() As String
             Get
-                Return CStr(m_strAppPath)
+                Return m_strAppPath
             End Get
             Set(ByVal value As String)
                 m_strAppPath = value
@@ -555,7 +555,7 @@ Namespace Common
 
         Public Property WorkAreaDir() As String
             Get
-                Return CStr(m_strWorkAreaDir)
+                Return m_strWorkAreaDir
             End Get
             Set(ByVal value As String)
                 m_strWorkAreaDir = value
@@ -564,7 +564,7 @@ Namespace Common
 
         Public Property AppImgPath() As String
             Get
-                Return CStr(m_strAppImgPath)
+                Return m_strAppImgPath
             End Get
             Set(ByVal value As String)
                 m_strAppImgPath = value
@@ -573,7 +573,7 @@ Namespace Common
 
         Public Property AssetPath() As String
             Get
-                Return CStr(m_strAssetPath)
+                Return m_strAssetPath
             End Get
             Set(ByVal value As String)
                 m_strAssetPath = value
@@ -582,7 +582,7 @@ Namespace Common
 
         Public Property AppXSLTPath() As String
             Get
-                Return CStr(m_strAppXSLTPath)
+                Return m_strAppXSLTPath
             End Get
             Set(ByVal value As String)
                 m_strAppXSLTPath = value
@@ -591,7 +591,7 @@ Namespace Common
 
         Public Property CookieSite() As String
             Get
-                Return CStr(m_strCookieSite)
+                Return m_strCookieSite
             End Get
             Set(ByVal value As String)
                 m_strCookieSite = value
@@ -600,7 +600,7 @@ Namespace Common
 
         Public Property XmlPath() As String
             Get
-                Return CStr(m_strXmlPath)
+                Return m_strXmlPath
             End Get
             Set(ByVal value As String)
                 m_strXmlPath = value
@@ -614,7 +614,7 @@ Namespace Common
         <Xml.Serialization.XmlIgnoreAttribute()> _
         Public Property SMTPServerName() As String
             Get
-                Return CStr(m_strSMTPServerName)
+                Return m_strSMTPServerName
             End Get
             Set(ByVal value As String)
                 m_strSMTPServerName = value
@@ -623,7 +623,7 @@ Namespace Common
 
         Public Property SMTPPort() As Integer
             Get
-                Return CInt(m_intSMTPPort)
+                Return m_intSMTPPort
             End Get
             Set(ByVal value As Integer)
                 m_intSMTPPort = value
@@ -633,7 +633,7 @@ Namespace Common
         <Xml.Serialization.XmlIgnoreAttribute()> _
         Public Property SMTPUsername() As String
             Get
-                Return CStr(m_strSMTPUser)
+                Return m_strSMTPUser
             End Get
             Set(ByVal value As String)
                 m_strSMTPUser = value
@@ -643,7 +643,7 @@ Namespace Common
         <Xml.Serialization.XmlIgnoreAttribute()> _
         Public Property SMTPPassword() As String
             Get
-                Return CStr(m_strSMTPPass)
+                Return m_strSMTPPass
             End Get
             Set(ByVal value As String)
                 m_strSMTPPass = value
@@ -661,7 +661,7 @@ Namespace Common
 
         Public Property MailFormat() As String
             Get
-                Return CStr(m_strMailFormat)
+                Return m_strMailFormat
             End Get
             Set(ByVal value As String)
                 m_strMailFormat = value
@@ -755,7 +755,7 @@ Namespace Common
 
         Public Property EnableMultilingual() As Integer
             Get
-                Return CInt(m_iEnableMultilingual)
+                Return m_iEnableMultilingual
             End Get
             Set(ByVal value As Integer)
                 m_iEnableMultilingual = value
@@ -764,7 +764,7 @@ Namespace Common
 
         Public Property DefaultContentLanguage() As Integer
             Get
-                Return CInt(m_iDefaultContentLanguage)
+                Return m_iDefaultContentLanguage
             End Get
             Set(ByVal value As Integer)
                 m_iDefaultContentLanguage = value
@@ -818,7 +818,7 @@ Namespace Common
 
         Public Property PhysicalSitePath() As String
             Get
-                Return CStr(m_strPhysicalPath)
+                Return m_strPhysicalPath
             End Get
             Set(ByVal value As String)
                 m_strPhysicalPath = value
@@ -827,7 +827,7 @@ Namespace Common
 
         Public Property PhysicalAppPath() As String
             Get
-                Return CStr(m_strPhysicalAppPath)
+                Return m_strPhysicalAppPath
             End Get
             Set(ByVal value As String)
                 m_strPhysicalAppPath = value
@@ -836,7 +836,7 @@ Namespace Common
 
         Public Property WorkAreaOperationMode() As Boolean
             Get
-                Return CBool(m_bWorkAreaOperationMode)
+                Return m_bWorkAreaOperationMode
             End Get
             Set(ByVal value As Boolean)
                 m_bWorkAreaOperationMode = value
@@ -847,7 +847,7 @@ Namespace Common
         'web server is reset.
         Public Property ClientTellaraGUID() As String
             Get
-                Return CStr(m_ClientTellaraGUID)
+                Return m_ClientTellaraGUID
             End Get
             Set(ByVal value As String)
                 m_ClientTellaraGUID = value
@@ -856,7 +856,7 @@ Namespace Common
 
         Public Property LinkManagement() As Boolean
             Get
-                Return CBool(m_bLinkManagement)
+                Return m_bLinkManagement
             End Get
             Set(ByVal value As Boolean)
                 m_bLinkManagement = value
@@ -865,7 +865,7 @@ Namespace Common
 
         Public Property BrowserType() As String
             Get
-                Return CStr(m_strBrowserType)
+                Return m_strBrowserType
             End Get
             Set(ByVal value As String)
                 m_strBrowserType = value
@@ -877,7 +877,7 @@ Namespace Common
                 Return m_PagingSize
             End Get
             Set(ByVal value As Integer)
-                m_PagingSize = CInt(value)
+                m_PagingSize = value
             End Set
         End Property
 
@@ -980,7 +980,7 @@ Namespace Common
 
         Public Property XliffVersion() As String
             Get
-                Return CStr(m_strXliffVersion)
+                Return m_strXliffVersion
             End Get
             Set(ByVal value As String)
                 m_strXliffVersion = value
@@ -989,7 +989,7 @@ Namespace Common
 
         Public Property IsStaging() As Boolean
             Get
-                Return CBool(m_IsStaging)
+                Return m_IsStaging
             End Get
             Set(ByVal Value As Boolean)
                 m_IsStaging = Value
@@ -998,7 +998,7 @@ Namespace Common
 
         Public Property IsDirty() As Boolean
             Get
-                Return CBool(m_IsDirty)
+                Return m_IsDirty
             End Get
             Set(ByVal Value As Boolean)
                 m_IsDirty = Value
@@ -1007,7 +1007,7 @@ Namespace Common
 
         Public Property AppName() As String
             Get
-                Return CStr(m_appName)
+                Return m_appName
             End Get
             Set(ByVal Value As String)
                 m_appName = Value
@@ -1016,7 +1016,7 @@ Namespace Common
 
         Public Property Version() As String
             Get
-                Return CStr(m_version)
+                Return m_version
             End Get
             Set(ByVal Value As String)
                 m_version = Value
@@ -1025,7 +1025,7 @@ Namespace Common
 
         Public Property BuildNumber() As String
             Get
-                Return CStr(m_buildNumber)
+                Return m_buildNumber
             End Get
             Set(ByVal Value As String)
                 m_buildNumber = Value
@@ -1034,7 +1034,7 @@ Namespace Common
 
         Public Property ServicePack() As String
             Get
-                Return CStr(m_servicepack)
+                Return m_servicepack
             End Get
             Set(ByVal Value As String)
                 m_servicepack = Value
@@ -1043,7 +1043,7 @@ Namespace Common
 
         Public Property AppeWebPath() As String
             Get
-                Return CStr(m_AppeWebPath)
+                Return m_AppeWebPath
             End Get
             Set(ByVal value As String)
                 m_AppeWebPath = value
@@ -1081,7 +1081,7 @@ Namespace Common
 
         Public Property Debug_ShowHelpAlias() As Boolean
             Get
-                Return CBool(m_bDebug_ShowHelpAlias)
+                Return m_bDebug_ShowHelpAlias
             End Get
             Set(ByVal Value As Boolean)
                 m_bDebug_ShowHelpAlias = Value
@@ -1263,7 +1263,7 @@ Namespace Common
 
         Public Property SyncCommunicationKey() As String
             Get
-                Return CStr(m_syncCommunicationKey)
+                Return m_syncCommunicationKey
             End Get
             Set(ByVal value As String)
                 m_syncCommunicationKey = value
