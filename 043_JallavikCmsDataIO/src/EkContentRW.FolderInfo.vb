@@ -245,7 +245,7 @@ Partial Public Class EkContentRW
                 Dim flags As New List(Of FolderFlagDefData)
                 ' The list holds at most the folder's default flag definition and is an empty
                 ' array when there is none.
-                Dim flagDef As FolderFlagDefData = GetDefaultFolderFlagDef(CLng(FolderID))
+                Dim flagDef As FolderFlagDefData = GetDefaultFolderFlagDef(FolderID)
                 If flagDef IsNot Nothing Then flags.Add(flagDef)
                 _retFolderInfo.Add(flags.ToArray, "FlagDefList")
             Else

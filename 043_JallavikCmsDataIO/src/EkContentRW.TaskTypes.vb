@@ -373,7 +373,7 @@ Partial Public Class EkContentRW
         Using sqlConnection As New SqlConnection(m_RequestInfo.ConnectionString), _
                 sqlCommand = New SqlCommand("select * from task_type_tbl where admin_only_change = @admin_only_change order by task_type_title", sqlConnection)
             sqlCommand.CommandType = CommandType.Text
-            sqlCommand.Parameters.Add("@admin_only_change", SqlDbType.BigInt).Value = CLng(lngParentID)
+            sqlCommand.Parameters.Add("@admin_only_change", SqlDbType.BigInt).Value = lngParentID
             Dim sqlReader As SqlDataReader
             sqlConnection.Open()
             sqlReader = sqlCommand.ExecuteReader()
@@ -396,7 +396,7 @@ Partial Public Class EkContentRW
         Using sqlConnection As New SqlConnection(m_RequestInfo.ConnectionString), _
                 sqlCommand = New SqlCommand("select * from task_type_tbl where task_type_id = @task_type_id", sqlConnection)
             sqlCommand.CommandType = CommandType.Text
-            sqlCommand.Parameters.Add("@task_type_id", SqlDbType.BigInt).Value = CLng(lngTaskTypeID)
+            sqlCommand.Parameters.Add("@task_type_id", SqlDbType.BigInt).Value = lngTaskTypeID
             Dim sqlReader As SqlDataReader
             sqlConnection.Open()
             sqlReader = sqlCommand.ExecuteReader()
@@ -440,7 +440,7 @@ Partial Public Class EkContentRW
         Using sqlConnection As New SqlConnection(m_RequestInfo.ConnectionString), _
                 sqlCommand = New SqlCommand("select * from task_type_tbl where task_type_id = (select admin_only_change from task_type_tbl where task_type_id = @task_type_id)", sqlConnection)
             sqlCommand.CommandType = CommandType.Text
-            sqlCommand.Parameters.Add("@task_type_id", SqlDbType.BigInt).Value = CLng(lngTaskTypeID)
+            sqlCommand.Parameters.Add("@task_type_id", SqlDbType.BigInt).Value = lngTaskTypeID
             Dim sqlReader As SqlDataReader
             sqlConnection.Open()
             sqlReader = sqlCommand.ExecuteReader()

@@ -443,7 +443,7 @@ Partial Public Class EkUserRW
         Catch ex As Exception
             EkException.ThrowException(ex)
         Finally
-            RemovePrefixFromCustomUserRoleName = CStr(result)
+            RemovePrefixFromCustomUserRoleName = result
         End Try
     End Function
 #End Region
