@@ -50,7 +50,7 @@ Partial Public Class EkContentRW
             ' follow the configured order. The "default" key matches none of the branches and
             ' adds nothing.
             For Each player In playerList.Keys
-                player = player.ToString().Trim.ToLowerInvariant()
+                player = player.Trim.ToLowerInvariant()
                 If player = "windowsmedia" Then
                     result.Append(wmObject)
                     ' Browsers that support HTML5 video use the source element and ignore the
@@ -192,7 +192,7 @@ Partial Public Class EkContentRW
                         ' AssetHtml must contain "</root>". Without it LastIndexOf returns -1
                         ' and Substring throws. Anything after the last "</root>" is dropped
                         ' before the document is re-closed.
-                        objXmlDoc.LoadXml(AssetHtml.Substring(0, AssetHtml.ToString().LastIndexOf("</root>")) & "</root>")
+                        objXmlDoc.LoadXml(AssetHtml.Substring(0, AssetHtml.LastIndexOf("</root>")) & "</root>")
                         If Not objXmlDoc Is Nothing Then
                             Dim divNodes As XmlNodeList = objXmlDoc.GetElementsByTagName("div")
                             If Not divNodes Is Nothing Then

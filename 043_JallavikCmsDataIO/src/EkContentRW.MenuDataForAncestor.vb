@@ -247,7 +247,7 @@ Partial Public Class EkContentRW
 									' 6, so this gives "abc.png". With no "/" the index is -1
 									' and the whole name is kept.
 									Dim dateDir As String = MenuInfoRecordCollection("LibItemFileName").ToString.Substring(lastSepIndex + 1, fileValue - lastSepIndex - 1)
-									fileItems = dateDir.ToString.Split(".")
+									fileItems = dateDir.Split(".")
 									If fileItems.Length > 1 Then
 										If fileItems(0).ToString.Length = 32 Then
 											'check for 32 byte, all hexadecimal GUId (files that don't use date based folder structure)

@@ -549,7 +549,7 @@ Partial Public Class EkModuleRW
 		' Descriptions longer than 1500 characters keep their first 1499. A 1600-character text
 		' becomes 1499 characters, while one of exactly 1500 is kept whole.
 		If Len(strChoiceDesc) > 1500 Then 'If exceed the length
-			strChoiceDesc = strChoiceDesc.ToString().Substring(0, 1499)
+			strChoiceDesc = strChoiceDesc.Substring(0, 1499)
 		End If
 
 		Try

@@ -499,7 +499,7 @@ Partial Public Class EkModuleRW
 
             ' Limit it to 1500 chars (because some databases have a restriction)
             If Len(sDisplayValue) > 1500 Then
-                sDisplayValue = sDisplayValue.ToString().Substring(0, 1499)
+                sDisplayValue = sDisplayValue.Substring(0, 1499)
             End If
 
             nSeq = Me.GetNextOptionDisplayIndex(FormId, sQName)

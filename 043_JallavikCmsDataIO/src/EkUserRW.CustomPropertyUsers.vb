@@ -183,7 +183,7 @@ Partial Public Class EkUserRW
         Dim nLanguageID As Integer = 0
 
         Try
-            If (PropValues.ToString().Trim() <> String.Empty) Then
+            If (PropValues.Trim() <> String.Empty) Then
                 ' Each comma-separated value becomes its own parameter. "a,b" yields @value0
                 ' and @value1, which the loop at the parameter setup must number the same way.
                 PropValuesArray = PropValues.Split(",")
