@@ -65,8 +65,8 @@ Partial Public Class EkModule
                     For y = 1 To aSectionResults.Count - 1
                         sSelection = aSectionResults.Item(y).ToString.Substring(0, aSectionResults.Item(y).ToString.LastIndexOf(",") - 5)
                         sSelectionCount = aSectionResults.Item(y).ToString.Substring(aSectionResults.Item(y).ToString.LastIndexOf(",") + 1)
-                        iSelection = sSelectionCount.ToString.Substring(sSelectionCount.ToString.IndexOf("/") + 1)
-                        iSelectionCountNow = sSelectionCount.ToString.Substring(0, sSelectionCount.ToString.IndexOf("/"))
+                        iSelection = sSelectionCount.Substring(sSelectionCount.IndexOf("/") + 1)
+                        iSelectionCountNow = sSelectionCount.Substring(0, sSelectionCount.IndexOf("/"))
                         If iSelection > iSelectionMax Then iSelectionMax = iSelection
                         nSum = nSum + iSelectionCountNow
                         sResults = sResults & "<item value=""" & Jallavik.Cms.Common.EkFunctions.HtmlEncode(sSelection) & """ totalCount=""" & iSelectionCountNow & """>" & Jallavik.Cms.Common.EkFunctions.HtmlEncode(sSelection) & "</item>" & vbCrLf

@@ -213,8 +213,8 @@ Partial Public Class EkModule
                                             Dim strStatsvalue As String = objarrHismatching.Item(iLoopStatsCount).ToString.Substring(0, objarrHismatching.Item(iLoopStatsCount).ToString.LastIndexOf(",") - 5)
                                             If strStatsvalue.Equals(objdatalistitem.DataValue.Trim, StringComparison.OrdinalIgnoreCase) Then
                                                 Dim strItem As String = objarrHismatching.Item(iLoopStatsCount).ToString.Substring(objarrHismatching.Item(iLoopStatsCount).ToString.LastIndexOf(",") + 1)
-                                                iTotalCount = strItem.ToString.Substring(strItem.ToString.IndexOf("/") + 1)
-                                                iHistCount = strItem.ToString.Substring(0, strItem.ToString.IndexOf("/"))
+                                                iTotalCount = strItem.Substring(strItem.IndexOf("/") + 1)
+                                                iHistCount = strItem.Substring(0, strItem.IndexOf("/"))
                                                 objStringBuilder.Append("<item value=""" & escapeCurlyBracesXML(Encode19429(strStatsvalue)) & """ hitCount=""" & iHistCount & """ totalCount=""" & iTotalCount & """>" & escapeCurlyBracesXML(Encode19429(strStatsvalue)) & "</item>" & vbCrLf)
                                                 blnDataFound = True
                                                 Exit For
@@ -234,8 +234,8 @@ Partial Public Class EkModule
                                 For iLoopStatsCount = 1 To objarrHismatching.Count - 1
                                     strParseKey = objarrHismatching.Item(iLoopStatsCount).ToString.Substring(0, objarrHismatching.Item(iLoopStatsCount).ToString.LastIndexOf(",") - 5)
                                     Dim strItem As String = objarrHismatching.Item(iLoopStatsCount).ToString.Substring(objarrHismatching.Item(iLoopStatsCount).ToString.LastIndexOf(",") + 1)
-                                    iTotalCount = strItem.ToString.Substring(strItem.ToString.IndexOf("/") + 1)
-                                    iHistCount = strItem.ToString.Substring(0, strItem.ToString.IndexOf("/"))
+                                    iTotalCount = strItem.Substring(strItem.IndexOf("/") + 1)
+                                    iHistCount = strItem.Substring(0, strItem.IndexOf("/"))
                                     objStringBuilder.Append("<item value=""" & escapeCurlyBracesXML(Encode19429(strParseKey)) & """ hitCount=""" & iHistCount & """ totalCount=""" & iTotalCount & """>" & escapeCurlyBracesXML(Encode19429(strParseKey)) & "</item>" & vbCrLf)
                                 Next
                             End If
@@ -267,8 +267,8 @@ Partial Public Class EkModule
 
                                         strParseKey = questions(iLoopHistCount).ToString.Substring(0, questions(iLoopHistCount).ToString.LastIndexOf(",") - 5)
                                         Dim strItem As String = questions(iLoopHistCount).ToString.Substring(questions(iLoopHistCount).ToString.LastIndexOf(",") + 1)
-                                        iTotalCount = strItem.ToString.Substring(strItem.ToString.IndexOf("/") + 1)
-                                        iHistCount = strItem.ToString.Substring(0, strItem.ToString.IndexOf("/"))
+                                        iTotalCount = strItem.Substring(strItem.IndexOf("/") + 1)
+                                        iHistCount = strItem.Substring(0, strItem.IndexOf("/"))
 
                                         objStringBuilder.Append("<item value=""" & escapeCurlyBracesXML(Encode19429(strParseKey)) & """ hitCount=""" & iHistCount & """ totalCount=""" & iTotalCount & """>" & escapeCurlyBracesXML(Encode19429(strParseKey)) & "</item>" & vbCrLf)
                                     Next
