@@ -500,7 +500,7 @@ Partial Public NotInheritable Class EkUser
             If (IsAllowed(m_RequestInfo.CallerId, 0, "users", "IsAdmin", 0) OrElse _
                   IsARoleMember_UserAdmin() OrElse _
                   IsARoleMember_MemberAdmin() OrElse _
-                  m_RequestInfo.CallerId = 18611864) Then
+                  m_RequestInfo.CallerId = EkConstants.InternalAdmin) Then
                 Dim m_refUser As DataIO.EkUserRW
                 m_refUser = New DataIO.EkUserRW(m_RequestInfo)
                 m_refUser.DeleteMembershipUsers(UserIds)

@@ -79,8 +79,8 @@ Partial Public NotInheritable Class EkUser
             End If
 
             ' Test to see if 999999999 (guest user) will get user name changed
-            If UserId <> 999999999 Then
-                requestTable = reader.GetUserByID(999999999, True, False)
+            If UserId <> EkConstants.BuiltIn Then
+                requestTable = reader.GetUserByID(EkConstants.BuiltIn, True, False)
                 If requestTable("UserName") = UserName Then
                     If Me.m_refMsg Is Nothing Then
                         Me.m_refMsg = New Jallavik.Cms.Common.EkMessageHelper(Me.m_RequestInfo)
@@ -109,7 +109,7 @@ Partial Public NotInheritable Class EkUser
                     Dim vr As Microsoft.Practices.EnterpriseLibrary.Validation.ValidationResults
                     ' Account 999999999 and members of group 1 get the admin rules, even if
                     ' they are also commerce admins.
-                    If UserId = 999999999 OrElse IsAGroupMember(UserId, 1) Then
+                    If UserId = EkConstants.BuiltIn OrElse IsAGroupMember(UserId, 1) Then
                         vr = Me.PasswordValidator.ValidateForAdmin(UserObj("Password"))
                         ' The flag name aside, true here means reuse history applies to this
                         ' change: the checks below run and a history row is added after the

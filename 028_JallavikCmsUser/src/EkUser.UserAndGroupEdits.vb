@@ -172,7 +172,7 @@ Partial Public NotInheritable Class EkUser
             Dim isCurrentUserInContributorAdminRole As Boolean = Me.IsARoleMember(7, CallerId, False)
             Dim isCurrentUserSiteAdmin As Boolean = Me.IsUserIdAdmin(CallerId)
 
-            If (Me.IsAllowed(CallerId, 0, "users", "IsAdmin", 0) OrElse Me.IsARoleMember_UserAdmin OrElse Me.IsARoleMember_MemberAdmin OrElse CallerId = 18611864 OrElse isCurrentUserInUserAdminRole) Then
+            If (Me.IsAllowed(CallerId, 0, "users", "IsAdmin", 0) OrElse Me.IsARoleMember_UserAdmin OrElse Me.IsARoleMember_MemberAdmin OrElse CallerId = EkConstants.InternalAdmin OrElse isCurrentUserInUserAdminRole) Then
 
                 If Not (urw.IsAdvancedWorkflowUserRemovable(id, False)) Then
                     If Me.m_refMsg Is Nothing Then

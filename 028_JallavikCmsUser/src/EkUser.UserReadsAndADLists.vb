@@ -147,7 +147,7 @@ Partial Public NotInheritable Class EkUser
         Try
 
             dr = New DataIO.EkUserRW(m_RequestInfo)
-            If (id = 18611864) Then
+            If (id = EkConstants.InternalAdmin) Then
                 ret = dr.GetUserByIDv2_6(id, True, GetPreference)
             Else
                 ret = dr.GetUserByIDv2_6(id, ReturnDeleted, GetPreference)
@@ -330,7 +330,7 @@ Partial Public NotInheritable Class EkUser
 
                 colADUsers = New ArrayList(arrADUsers)
                 sLdapUsersFQDN = objUserRW.GetAllFQDN("uid=", ",")
-                adminName = CType((objUserRW.GetUserByID(999999999, False, False)("Username")), String)
+                adminName = CType((objUserRW.GetUserByID(EkConstants.BuiltIn, False, False)("Username")), String)
 
                 'Compare FQDN 
                 For i = colADUsers.Count - 1 To 0 Step -1
@@ -404,7 +404,7 @@ Partial Public NotInheritable Class EkUser
 
                 colADUsers = New ArrayList(arrADUsers)
                 sADUsersFQDN = objUserRW.GetAllFQDN("", "@")
-                adminName = objUserRW.GetUserByID(999999999, False, False).Item("Username")
+                adminName = objUserRW.GetUserByID(EkConstants.BuiltIn, False, False).Item("Username")
 
                 'Compare FQDN 
                 For i = colADUsers.Count - 1 To 0 Step -1

@@ -193,7 +193,7 @@ Partial Public NotInheritable Class EkUser
 	End Function
 
 	Public Function GetBuiltInUser() As Collection
-		GetBuiltInUser = GetUserByIDv2_0(999999999, False)
+		GetBuiltInUser = GetUserByIDv2_0(EkConstants.BuiltIn, False)
 	End Function
 
 	''' <summary>

@@ -67,8 +67,8 @@ Public Class UserMessageFormatter
             user = _userDictionary(id)
         Else
             Dim epi As New EkUser(_requestInfo)
-            epi.RequestInformation.CallerId = 18611864
-            epi.RequestInformation.UserId = 18611864
+            epi.RequestInformation.CallerId = EkConstants.InternalAdmin
+            epi.RequestInformation.UserId = EkConstants.InternalAdmin
             user = epi.GetUserDataById(id, False, False)
             _userDictionary.Add(id, user)
         End If
