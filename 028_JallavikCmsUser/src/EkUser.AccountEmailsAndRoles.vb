@@ -638,18 +638,18 @@ Partial Public NotInheritable Class EkUser
     ''' Returns whether currently logged-in user is a User Admin
     ''' </summary>
     Public Function IsARoleMember_UserAdmin() As Boolean
-        If m_RequestInfo.CallerId = 18611864 Then Return True
-        Return IsARoleMember(7, m_RequestInfo.CallerId)
+        If m_RequestInfo.CallerId = EkConstants.InternalAdmin Then Return True
+        Return IsARoleMember(EkEnumeration.CmsRoleIds.AdminUsers, m_RequestInfo.CallerId)
     End Function
 
     Public Function IsARoleMember_CommerceAdmin() As Boolean
-        If m_RequestInfo.CallerId = 18611864 Then Return True
-        Return IsARoleMember(26, m_RequestInfo.CallerId)
+        If m_RequestInfo.CallerId = EkConstants.InternalAdmin Then Return True
+        Return IsARoleMember(EkEnumeration.CmsRoleIds.CommerceAdmin, m_RequestInfo.CallerId)
     End Function
 
     Public Function IsARoleMember_MemberAdmin() As Boolean
-        If m_RequestInfo.CallerId = 18611864 Then Return True
-        Return IsARoleMember(38, m_RequestInfo.CallerId)
+        If m_RequestInfo.CallerId = EkConstants.InternalAdmin Then Return True
+        Return IsARoleMember(EkEnumeration.CmsRoleIds.MemberAdmin, m_RequestInfo.CallerId)
     End Function
 
 #End Region

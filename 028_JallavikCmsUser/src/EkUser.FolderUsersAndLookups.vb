@@ -162,7 +162,7 @@ Partial Public NotInheritable Class EkUser : Implements Jallavik.Cms.DataIO.IPer
             ' request.
             If IsAllowed(m_iCallerId, 0, "users", "IsAdmin", 0) Then
                 _users = (New EkUserRW(m_RequestInfo)).GetAllUsers(userRequest)
-            ElseIf (IsARoleMember_UserAdmin() Or IsARoleMember_MemberAdmin()) OrElse (userRequest.Type = UserRequestData.UserType.Member AndAlso IsARoleMember(31, m_iCallerId, False)) Then
+            ElseIf (IsARoleMember_UserAdmin() Or IsARoleMember_MemberAdmin()) OrElse (userRequest.Type = UserRequestData.UserType.Member AndAlso IsARoleMember(EkEnumeration.CmsRoleIds.CommunityAdmin, m_iCallerId, False)) Then
                 Dim _allUsers() As UserData = (New EkUserRW(m_RequestInfo)).GetAllUsers(userRequest)
                 _usersByGroup = GetUsersByGroupHT(1)
                 For Each user In _allUsers

@@ -168,8 +168,8 @@ Partial Public NotInheritable Class EkUser
                 End If
                 Throw New Exception(Me.m_refMsg.GetMessage("com: can not delete explorer user"))
             End If
-            Dim isCurrentUserInUserAdminRole As Boolean = Me.IsARoleMember(31, CallerId, False)
-            Dim isCurrentUserInContributorAdminRole As Boolean = Me.IsARoleMember(7, CallerId, False)
+            Dim isCurrentUserInUserAdminRole As Boolean = Me.IsARoleMember(EkEnumeration.CmsRoleIds.CommunityAdmin, CallerId, False)
+            Dim isCurrentUserInContributorAdminRole As Boolean = Me.IsARoleMember(EkEnumeration.CmsRoleIds.AdminUsers, CallerId, False)
             Dim isCurrentUserSiteAdmin As Boolean = Me.IsUserIdAdmin(CallerId)
 
             If (Me.IsAllowed(CallerId, 0, "users", "IsAdmin", 0) OrElse Me.IsARoleMember_UserAdmin OrElse Me.IsARoleMember_MemberAdmin OrElse CallerId = EkConstants.InternalAdmin OrElse isCurrentUserInUserAdminRole) Then
@@ -435,7 +435,7 @@ Partial Public NotInheritable Class EkUser
         rCollection = New Jallavik.Cms.DataIO.EkUserRW(Me.m_RequestInfo).GetUserByID(UserObj("UserID"), True, False)
         Try
             IsAllowed = (Me.IsAllowed(CallerId, 0, "users", "IsAdmin", 0) OrElse Me.IsARoleMember_UserAdmin OrElse Me.IsARoleMember_MemberAdmin OrElse _
-                         (rCollection("MemberShipUser") = 1 And Me.IsARoleMember(31, CallerId, False)))
+                         (rCollection("MemberShipUser") = 1 And Me.IsARoleMember(EkEnumeration.CmsRoleIds.CommunityAdmin, CallerId, False)))
             If Not IsAllowed AndAlso CallerId <> CLng(UserObj("UserID")) Then
                 If Me.m_refMsg Is Nothing Then
                     Me.m_refMsg = New EkMessageHelper(m_RequestInfo)
@@ -502,7 +502,7 @@ Partial Public NotInheritable Class EkUser
 
         CallerId = Me.m_iCallerId
 
-        Dim IsAllowed As Boolean = (Me.IsARoleMember(31, CallerId, False))
+        Dim IsAllowed As Boolean = (Me.IsARoleMember(EkEnumeration.CmsRoleIds.CommunityAdmin, CallerId, False))
 
         Try
             If (Me.IsAllowed(CallerId, 0, "groups", "IsAdmin", 0) OrElse Me.IsARoleMember_UserAdmin OrElse Me.IsARoleMember_MemberAdmin OrElse IsAllowed) Then
@@ -609,7 +609,7 @@ Partial Public NotInheritable Class EkUser
         CallerId = Me.m_iCallerId
         AddUserGroupByTypeV4 = False
         Try
-            If (Me.IsAllowed(CallerId, 0, "groups", "IsAdmin", 0) OrElse Me.IsARoleMember_UserAdmin OrElse Me.IsARoleMember_MemberAdmin OrElse (groupType = 2000 And Me.IsARoleMember(31, Me.m_iCallerId, False))) Then
+            If (Me.IsAllowed(CallerId, 0, "groups", "IsAdmin", 0) OrElse Me.IsARoleMember_UserAdmin OrElse Me.IsARoleMember_MemberAdmin OrElse (groupType = 2000 And Me.IsARoleMember(EkEnumeration.CmsRoleIds.CommunityAdmin, Me.m_iCallerId, False))) Then
                 myUserAPI = New Jallavik.Cms.DataIO.EkUserRW(Me.m_RequestInfo)
 
                 Dim rCollection As Collection

@@ -40,13 +40,13 @@ Partial Public NotInheritable Class EkUser
 
         isAdmin = False
 
-        bIsMembershipAdmin = IsARoleMember(31, caller_id, False)
-        bIsCommunityAdmin = IsARoleMember(7, caller_id, False)
+        bIsMembershipAdmin = IsARoleMember(EkEnumeration.CmsRoleIds.CommunityAdmin, caller_id, False)
+        bIsCommunityAdmin = IsARoleMember(EkEnumeration.CmsRoleIds.AdminUsers, caller_id, False)
         isAdmin = IsUserIdAdmin(caller_id)
 
         Try
             If IsAllowed(caller_id, 0, "users", "IsAdmin", 0) OrElse (id = caller_id AndAlso IsAllowed(caller_id, 0, "users", "IsLoggedIn", 0)) _
-                OrElse IsARoleMember_UserAdmin() OrElse IsARoleMember_MemberAdmin() OrElse (FolderId >= 0 AndAlso IsARoleMemberForFolder(8, FolderId, caller_id, False)) OrElse bIsMembershipAdmin Then
+                OrElse IsARoleMember_UserAdmin() OrElse IsARoleMember_MemberAdmin() OrElse (FolderId >= 0 AndAlso IsARoleMemberForFolder(EkEnumeration.CmsRoleIds.AdminFolderUsers, FolderId, caller_id, False)) OrElse bIsMembershipAdmin Then
                 'User exists or valid user -----------------------------
                 ret = New Jallavik.Cms.DataIO.EkUserRW(m_RequestInfo).GetUserByIDv2_6(id, ReturnDeleted, GetPreference)
 

@@ -543,7 +543,7 @@ Partial Public NotInheritable Class EkUser
     Public Function GetGroupsUserIsInv2_0(ByVal UserID As Long, ByVal OrderBy As GroupOrderBy) As Collection
         Dim result, collection1, collection2 As Collection
         Dim callerId As Long = Me.m_iCallerId
-        Dim isRoleAdmin As Boolean = IsARoleMember(31, callerId, False)
+        Dim isRoleAdmin As Boolean = IsARoleMember(EkEnumeration.CmsRoleIds.CommunityAdmin, callerId, False)
 
         Try
 
