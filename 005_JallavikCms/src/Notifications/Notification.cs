@@ -863,7 +863,7 @@ namespace Jallavik.Cms.Notifications
 
         #region Private Fields
 
-        private const long SystemUserId = 18611864L;
+        private const long SystemUserId = EkConstants.InternalAdmin;
         private const long NotificationReplyMessagePrependedSettingId = 3L;
         private const long DisableNotificationOfServicePackUpdateSettingId = 7L;
 

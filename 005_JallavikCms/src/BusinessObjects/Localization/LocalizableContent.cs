@@ -996,7 +996,7 @@ namespace Jallavik.Cms.BusinessObjects.Localization
                             (objTemplate.FileName.IndexOf("?", 1) > -1) ? "&" : "?",
                             contentId);
                         libraryData.Add(formFileName, "LibraryFilename", null, null);
-                        libraryApi.AddLibraryItemv2_0(libraryData, 18611864L);
+                        libraryApi.AddLibraryItemv2_0(libraryData, EkConstants.InternalAdmin);
                     }
                 }
                 else
@@ -1181,8 +1181,8 @@ namespace Jallavik.Cms.BusinessObjects.Localization
                     long userId = contentApi.RequestInformation.UserId;
                     try
                     {
-                        contentApi.RequestInformation.CallerId = 18611864L;
-                        contentApi.RequestInformation.UserId = 18611864L;
+                        contentApi.RequestInformation.CallerId = EkConstants.InternalAdmin;
+                        contentApi.RequestInformation.UserId = EkConstants.InternalAdmin;
 
                         attribData = contentApi.GetMetadataTypeByID(typeId);
                     }

@@ -219,7 +219,7 @@ namespace Jallavik.Cms.BusinessObjects.Localization
         /// </summary>
         internal static void UsingElevation(EkRequestInformation reqInfo, Action procedure)
         {
-            const long administratorId = 18611864L;
+            const long administratorId = EkConstants.InternalAdmin;
             long callerId;
             long userId;
 

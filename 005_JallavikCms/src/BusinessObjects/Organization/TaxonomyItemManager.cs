@@ -426,7 +426,7 @@ namespace Jallavik.Cms.BusinessObjects.Organization
         private void CheckLogin()
         {
             // If basic authenticated or root user and real user, dont error.
-            if (RequestInformation.UserId != 18611864)
+            if (RequestInformation.UserId != EkConstants.InternalAdmin)
             {
                 if ((0 >= RequestInformation.UserId) || (0 != RequestInformation.IsMembershipUser))
                 {

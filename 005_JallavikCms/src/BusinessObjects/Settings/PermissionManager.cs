@@ -382,9 +382,9 @@ namespace Jallavik.Cms.BusinessObjects.Settings
             try
             {
                 permissionData = new UserPermissionData();
-                // Requests from user id 18611864 skip the lookup and get an object whose flags are
+                // Requests from the internal admin id skip the lookup and get an object whose flags are
                 // all false.
-                if (RequestInformation.UserId != 18611864L)
+                if (RequestInformation.UserId != EkConstants.InternalAdmin)
                 {
                     // The rights are read from the Hashtable. Content or folder existence is
                     // checked separately, so CanView means only that the item could be loaded for
@@ -455,9 +455,9 @@ namespace Jallavik.Cms.BusinessObjects.Settings
             try
             {
                 permissionData = new UserPermissionData();
-                // Both 18611864 and any id of zero or less skip the lookup, so the caller gets an
+                // Both the internal admin id and any id of zero or less skip the lookup, so the caller gets an
                 // object whose flags are all false and whose ids are unset.
-                if (userId != 18611864L && userId > 0)
+                if (userId != EkConstants.InternalAdmin && userId > 0)
                 {
                     Microsoft.VisualBasic.Collection permissionCollection = new Microsoft.VisualBasic.Collection();
                     hashtable = this.Site.GetPermissions(userId, objectId, languageId, type, ref permissionCollection);

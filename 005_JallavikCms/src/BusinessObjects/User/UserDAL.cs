@@ -81,7 +81,7 @@ namespace Jallavik.Cms.BusinessObjects.User
             }
             // For this one request user id no visibility filter is set, so every user the other
             // filters match is returned.
-            if (RequestInformation.UserId != 18611864L)
+            if (RequestInformation.UserId != EkConstants.InternalAdmin)
             {
                 criteria.RequiredFilterSql = requiredFilter;
             }

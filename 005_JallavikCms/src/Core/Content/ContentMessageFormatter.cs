@@ -21,7 +21,7 @@ namespace Jallavik.Cms.Core.Content
     /// </summary>
     public class ContentMessageFormatter : MessageFormatter
     {
-        private const long AdminUserId = 18611864L;
+        private const long AdminUserId = EkConstants.InternalAdmin;
 
         public override string Format(ActivityData activityData, int languageId, string messageTemplate)
         {

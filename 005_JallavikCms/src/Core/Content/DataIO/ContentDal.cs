@@ -30,7 +30,7 @@ namespace Jallavik.Cms.Core.Content.DataIO
         private const string View_ContentAssetListView = "ContentAssetListView";
         private const string View_ContentRevisionView = "cms_ContentRevisionListView";
         private const string Proc_GetAllAssignedCategory = "cms_getallassignedcategory";
-        private const long AnalyticsUserId = 18611864;
+        private const long AnalyticsUserId = EkConstants.InternalAdmin;
         private string BaseContentTableSelectListSubQuery = " ,content_title,content_language,content_status,date_created,user_id,last_edit_lname,last_edit_fname,last_edit_date,last_edit_comment,content_teaser,Folder_Id,template_id,Folder_Name,Inherit_Permissions,Inherit_Permissions_From,Inherit_xml,Inherit_xml_From,Private_Content,Folder_Private_Content,Content_Type,Content_SubType,ExternalContentTypeId,Content_Text,Content_html,Asset_Id,Asset_Version,FileName,Private,Language_Name,go_live,end_date,searchable,FolderPath,staginghost_domain_name,productionhost_domain_name,AliasLink,xml_config_id,image,published,end_date_action,template_name,template_filename,handle,Path";
         private const string SubClauseContentIdKey = "contentid_sub";
 
