@@ -1272,7 +1272,7 @@ namespace Jallavik.Cms.Community
                 long originalUserId = this.RequestInformation.UserId;
                 try
                 {
-                    this.RequestInformation.UserId = 18611864; // Admin Id
+                    this.RequestInformation.UserId = EkConstants.InternalAdmin;
                     communityGroupData = this.GetGroup(communityGroupId);
                 }
                 finally

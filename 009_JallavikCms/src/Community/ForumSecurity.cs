@@ -54,7 +54,7 @@ namespace Jallavik.Cms.Community
             {
                 return false;
             }
-            if (18611864L == RequestInfo.UserId) //admin
+            if (EkConstants.InternalAdmin == RequestInfo.UserId)
             {
                 return true;
             }

@@ -297,8 +297,8 @@ namespace Jallavik.Cms.Community {
             Jallavik.Cms.Content.EkContent contentObj = this.GetEkContentInstance;
 
             //Handle system users first.
-            if (argUserId == 18611864) { return true; }
-            if (argUserId == 999999999) { return true; }
+            if (argUserId == EkConstants.InternalAdmin) { return true; }
+            if (argUserId == EkConstants.BuiltIn) { return true; }
 
             isMember = rwUser.IsAGroupMember(argUserId, 1); //Administrator
             if (isMember) { return isMember; }

@@ -297,7 +297,7 @@ namespace Jallavik.Cms.BusinessObjects.Community
             RoleMemberData filter = new RoleMemberData();
             filter.MemberId = RequestInformation.UserId;
             filter.MemberType = RoleMemberData.RoleMemberType.User;
-            if (RequestInformation.UserId == 18611864 || this.Content.IsARoleMember((long)EkEnumeration.CmsRoleIds.SiteAdmin, ref filter)) { return true; }
+            if (RequestInformation.UserId == EkConstants.InternalAdmin || this.Content.IsARoleMember((long)EkEnumeration.CmsRoleIds.SiteAdmin, ref filter)) { return true; }
             return this.FavoriteFolderDal.CanViewUserProfile(userId, RequestInformation.UserId);
 
         }

@@ -24,8 +24,8 @@ namespace Jallavik.Cms.Messaging.MessageFormatting
         public override string Format(ActivityData activityData, int languageId, string messageTemplate)
         {
             ICommunityGroup communityGroup = ObjectFactory.GetCommunityGroup();
-            communityGroup.RequestInformation.CallerId = 18611864;
-            communityGroup.RequestInformation.UserId = 18611864;
+            communityGroup.RequestInformation.CallerId = EkConstants.InternalAdmin;
+            communityGroup.RequestInformation.UserId = EkConstants.InternalAdmin;
             long id = communityGroup.GetGroupIdForActivity(activityData);
 
             CommunityGroupMessageData data = null;
@@ -77,8 +77,8 @@ namespace Jallavik.Cms.Messaging.MessageFormatting
             }
 
             ICommunityGroup communityGroup = ObjectFactory.GetCommunityGroup();
-            communityGroup.RequestInformation.CallerId = 18611864;
-            communityGroup.RequestInformation.UserId = 18611864;
+            communityGroup.RequestInformation.CallerId = EkConstants.InternalAdmin;
+            communityGroup.RequestInformation.UserId = EkConstants.InternalAdmin;
             var item = communityGroup.GetGroup(id);
             this._groupDictionary.Add(id, item);
             return item;

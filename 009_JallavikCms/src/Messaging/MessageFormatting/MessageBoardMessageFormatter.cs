@@ -62,8 +62,8 @@ namespace Jallavik.Cms.Messaging.MessageFormatting
 
             var item = new MessageBoard(ObjectFactory.GetRequestInfoProvider().GetRequestInformation())
                                {
-                                   RequestInformation = {CallerId = 18611864, UserId = 18611864}
-                               }.GetMessageBoardEntry(id, 0, EkEnumeration.MessageBoardObjectType.MessageBoard, false, 18611864);
+                                   RequestInformation = {CallerId = EkConstants.InternalAdmin, UserId = EkConstants.InternalAdmin}
+                               }.GetMessageBoardEntry(id, 0, EkEnumeration.MessageBoardObjectType.MessageBoard, false, EkConstants.InternalAdmin);
 
             _messageBoardDictionary.Add(id, item);
 

@@ -56,7 +56,7 @@ namespace Jallavik.Cms.Messaging.MessageFormatting
                 return this._microMessageDictionary[id];
             }
 
-            var item = new MicroMessageBL(ObjectFactory.GetRequestInfoProvider().GetRequestInformation()){RequestInformation = {CallerId = 18611864, UserId = 18611864}}.GetItem(id);
+            var item = new MicroMessageBL(ObjectFactory.GetRequestInfoProvider().GetRequestInformation()){RequestInformation = {CallerId = EkConstants.InternalAdmin, UserId = EkConstants.InternalAdmin}}.GetItem(id);
             this._microMessageDictionary.Add(id, item);
 
             return item;
