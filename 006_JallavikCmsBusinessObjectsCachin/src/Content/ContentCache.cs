@@ -739,7 +739,7 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Content
 
             try
             {
-                this.Service.RequestInformation.CallerId = this.Service.RequestInformation.UserId = 18611864;
+                this.Service.RequestInformation.CallerId = this.Service.RequestInformation.UserId = EkConstants.InternalAdmin;
                 criteria.PagingInfo = new PagingInfo(1);
 
                 privateContentExist = this.DoesPrivateContentExist(criteria);
