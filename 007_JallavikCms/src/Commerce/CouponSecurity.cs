@@ -55,8 +55,8 @@ namespace Jallavik.Cms.Commerce
         /// </summary>
         protected static bool IsCommerceAdmin(EkRequestInformation RequestInfo)
         {
-            // A caller id of 999999999 skips both role and admin checks and is always granted.
-            if (RequestInfo.CallerId == 999999999) return true;
+            // The built-in caller id skips both role and admin checks and is always granted.
+            if (RequestInfo.CallerId == EkConstants.BuiltIn) return true;
             
             EkUser UserApi = new EkUser(RequestInfo);
 

@@ -36,7 +36,7 @@ namespace Jallavik.Cms.Commerce
         /// <summary>
         /// Id of the system user used for privileged operations.
         /// </summary>
-        private const long SystemUserId = 18611864L;
+        private const long SystemUserId = EkConstants.InternalAdmin;
 
         #region Constructors
         #region Default Constructor

@@ -10,7 +10,7 @@ namespace Jallavik.Cms.Commerce
     /// </summary>
     public class PricebookSecurity
     {
-        private const long SystemCallerId = 999999999L;
+        private const long SystemCallerId = EkConstants.BuiltIn;
 
         /// <summary>
         /// Checks if a user can add a <see cref="PricebookData"/> object

@@ -55,8 +55,8 @@ namespace Jallavik.Cms.Commerce.Providers.Subscriptions {
         /// calls run under that fixed id.
         /// </summary>
         private void SetAdmin(EkRequestInformation requestInformation) {
-            requestInformation.UserId = 18611864;
-            requestInformation.CallerId = 18611864;
+            requestInformation.UserId = EkConstants.InternalAdmin;
+            requestInformation.CallerId = EkConstants.InternalAdmin;
         }
         /// <summary>
         /// Always false, so an active membership subscription is never repurchased.
