@@ -453,7 +453,7 @@ namespace Jallavik.Cms.BusinessObjects.Content
         /// </summary>
         private void EnableContentPrivacySettings(ContentData contentData)
         {
-            if (EkContentInstance.IsAllowed(Convert.ToInt64(contentData.Id), 0, "users", "IsAdmin", 0) || (EkContentInstance.IsARoleMemberForContent(8, Convert.ToInt64(contentData.Id), contentData.UserId, false)))
+            if (EkContentInstance.IsAllowed(Convert.ToInt64(contentData.Id), 0, "users", "IsAdmin", 0) || (EkContentInstance.IsARoleMemberForContent((long)EkEnumeration.CmsRoleIds.AdminFolderUsers, Convert.ToInt64(contentData.Id), contentData.UserId, false)))
             {
                 if (contentData.IsPermissionsInherited == false)
                 {

@@ -689,7 +689,7 @@ using System.ServiceModel;
         private void IsAdminOrTaxonomyAdmin()
         {
             var callerId = this.RequestInformation.UserId;
-            if (!this.IsAdmin() && !this.EkContent.IsARoleMember(21, callerId, false))
+            if (!this.IsAdmin() && !this.EkContent.IsARoleMember((long)EkEnumeration.CmsRoleIds.TaxonomyAdministrator, callerId, false))
             {
                 throw new CmsException(this.GetMessage("msg login taxonomy administrator"));
             }
@@ -788,14 +788,14 @@ using System.ServiceModel;
 
                                 if (taxData.TaxonomyType == TaxonomyType.GroupCategory)
                                 {
-                                    if (!this.User.IsAGroupMember(this.RequestInformation.CallerId, this.User.GetCmsGroupForCommunityGroup(ownerId)) && !this.IsAdmin() && !this.EkContent.IsARoleMember(21, this.RequestInformation.CallerId, false))
+                                    if (!this.User.IsAGroupMember(this.RequestInformation.CallerId, this.User.GetCmsGroupForCommunityGroup(ownerId)) && !this.IsAdmin() && !this.EkContent.IsARoleMember((long)EkEnumeration.CmsRoleIds.TaxonomyAdministrator, this.RequestInformation.CallerId, false))
                                     {
                                         throw new Jallavik.Cms.Common.CmsException("Loggedin user must be member of a given ParentId taxonomy group.");
                                     }
                                 }
                                 else
                                 {
-                                    if (!(this.RequestInformation.CallerId == ownerId || this.Content.IsFriendForUser(ownerId, this.RequestInformation.CallerId) || this.IsAdmin() || this.EkContent.IsARoleMember(21, this.RequestInformation.CallerId, false)))
+                                    if (!(this.RequestInformation.CallerId == ownerId || this.Content.IsFriendForUser(ownerId, this.RequestInformation.CallerId) || this.IsAdmin() || this.EkContent.IsARoleMember((long)EkEnumeration.CmsRoleIds.TaxonomyAdministrator, this.RequestInformation.CallerId, false)))
                                     {
                                         throw new Jallavik.Cms.Common.CmsException("Loggedin user must be a admin or colleague or same user to the given ParentId taxonomy.");
                                     }
@@ -816,12 +816,12 @@ using System.ServiceModel;
                         throw new Jallavik.Cms.Common.CmsException("Cannot add group or user taxonomy without ParentId.");
                     }
                 }
-                else if(!this.IsAdmin() && !this.EkContent.IsARoleMember(21, this.RequestInformation.CallerId, false))
+                else if(!this.IsAdmin() && !this.EkContent.IsARoleMember((long)EkEnumeration.CmsRoleIds.TaxonomyAdministrator, this.RequestInformation.CallerId, false))
                 {
                     throw new CmsException(this.GetMessage("msg login taxonomy administrator"));
                 }
             }
-            else if (!this.IsAdmin() && !this.EkContent.IsARoleMember(21, this.RequestInformation.CallerId, false))
+            else if (!this.IsAdmin() && !this.EkContent.IsARoleMember((long)EkEnumeration.CmsRoleIds.TaxonomyAdministrator, this.RequestInformation.CallerId, false))
             {
                 throw new CmsException(this.GetMessage("msg login taxonomy administrator"));
             }

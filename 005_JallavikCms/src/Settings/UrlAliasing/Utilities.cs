@@ -251,7 +251,7 @@ namespace Jallavik.Cms.Settings.UrlAliasing
                 return true;
             }
 
-            else if (_ContentRW.IsARoleMember(27, ekRequestInfo.UserId, false))
+            else if (_ContentRW.IsARoleMember((long)EkEnumeration.CmsRoleIds.UrlAliasingAdmin, ekRequestInfo.UserId, false))
             {
                 return true;
             }
@@ -268,7 +268,7 @@ namespace Jallavik.Cms.Settings.UrlAliasing
                 return true;
             }
             // Relies on _ContentRW having been created by HasAdminPermissions above.
-            return _ContentRW.IsARoleMember(4, ekRequestInfo.UserId, false);
+            return _ContentRW.IsARoleMember((long)EkEnumeration.CmsRoleIds.EditAlias, ekRequestInfo.UserId, false);
         }
 
         public static bool HasViewPermissions(EkRequestInformation ekRequestInfo = null)
