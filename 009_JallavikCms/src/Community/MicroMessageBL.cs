@@ -303,7 +303,7 @@ namespace Jallavik.Cms.Community {
             isMember = rwUser.IsAGroupMember(argUserId, 1); //Administrator
             if (isMember) { return isMember; }
 
-            isMember = contentObj.IsARoleMember(31, argUserId, false);  //Administrator Role
+            isMember = contentObj.IsARoleMember((long)EkEnumeration.CmsRoleIds.CommunityAdmin, argUserId, false);  //Administrator Role
             return isMember;
         }
 
