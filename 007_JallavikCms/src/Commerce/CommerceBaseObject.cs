@@ -159,11 +159,11 @@ namespace Jallavik.Cms.Commerce
 
         /// <summary>
         /// A site administrator counts as a commerce admin. Otherwise the user must be a member of
-        /// role 26.
+        /// the commerce admin role.
         /// </summary>
         protected bool IsCommerceAdmin(long userId)
         {
-            return IsAdmin() || Content.IsARoleMember(26, userId, false);
+            return IsAdmin() || Content.IsARoleMember((long)EkEnumeration.CmsRoleIds.CommerceAdmin, userId, false);
         }
 
         protected bool IsAdmin()
