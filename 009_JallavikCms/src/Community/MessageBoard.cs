@@ -29,7 +29,7 @@ namespace Jallavik.Cms.Community
             Updating = 2,
             Deleting = 3
         }
-        private const long AnonymousUserId = 18611864;
+        private const long InternalAdminId = EkConstants.InternalAdmin;
         private const long AdministratorRoleId = 22;
         private const int SubmittedStatus = 4;
         private EkContent _EkContent;
@@ -1205,7 +1205,7 @@ namespace Jallavik.Cms.Community
 
             if (callerUserId == 0)
             {
-                if (RequestInformation.CallerId == AnonymousUserId)
+                if (RequestInformation.CallerId == InternalAdminId)
 
                 {
                     throw new CmsException(GetMsgHelper.GetMessage("UserId is required"));
@@ -1461,7 +1461,7 @@ namespace Jallavik.Cms.Community
             {
                 return returnVal;
             }
-            if (_RequestInfo.CallerId == AnonymousUserId && argUserId != AnonymousUserId)
+            if (_RequestInfo.CallerId == InternalAdminId && argUserId != InternalAdminId)
             {
                 returnVal = _MessageBoardRW.IsUserAdmin(argUserId);
             }
