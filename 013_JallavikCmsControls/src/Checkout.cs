@@ -2375,7 +2375,7 @@ namespace Jallavik.Cms.Controls
 
             if (IsLoggedIn())
             {
-                if (_userApi.UserId == 999999999) // built-in user
+                if (_userApi.UserId == EkConstants.BuiltIn) // built-in user
                 {
                     _errorMessage = GetMessage("lbl cannot proceed using built in user account");
                     CurrentPhase = ControlPhase.Error_UnhandledException;

@@ -445,7 +445,7 @@ namespace Jallavik.Cms.Controls {
             this.GetToolbarCss();
             if (RunTime) {
                 long previousCallerId = Connection.contentapi.RequestInformationRef.CallerId;
-                Connection.contentapi.RequestInformationRef.CallerId = Convert.ToInt64(18611864L);
+                Connection.contentapi.RequestInformationRef.CallerId = EkConstants.InternalAdmin;
                 FolderData BoardData = Connection.contentapi.GetFolderById(GetBoardID, true);
                 if (BoardData != null) {
                     CategoryRequired = BoardData.CategoryRequired;
