@@ -74,8 +74,8 @@ namespace Jallavik.Cms.Framework
                 }
                 else
                 {
-                    RequestInformation.UserId = 18611864L;
-                    RequestInformation.CallerId = 18611864L;
+                    RequestInformation.UserId = EkConstants.InternalAdmin;
+                    RequestInformation.CallerId = EkConstants.InternalAdmin;
                     RequestInformation.UniqueId = 0;
                 }
             }

@@ -73,7 +73,7 @@ namespace Jallavik.Cms.Framework.Services
                         // The cookie is read only for a positive user id other than the one
                         // excluded here; with no token the channel is still created.
                         if ( (this.RequestInformation.UserId > 0) && 
-                             (this.RequestInformation.UserId != 18611864L) )
+                             (this.RequestInformation.UserId != Jallavik.Cms.Common.EkConstants.InternalAdmin) )
                         {
                             HttpCookie cookie = RequestInformationManager.GetEcmCookie();
 
