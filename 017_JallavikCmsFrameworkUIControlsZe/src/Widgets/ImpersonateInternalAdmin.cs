@@ -48,7 +48,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo.Widgets
             this._originalUniqueId = this._requestInformation.UniqueId;
 
             // Elevate the current users permissions to internal admin.
-            this._requestInformation.CallerId = 18611864;
+            this._requestInformation.CallerId = EkConstants.InternalAdmin;
             // The user id is set from the caller id assigned just above, so both carry the same
             // elevated identity.
             this._requestInformation.UserId = _requestInformation.CallerId;
