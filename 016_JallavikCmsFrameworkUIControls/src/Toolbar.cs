@@ -12,7 +12,7 @@ namespace Jallavik.Cms.Framework.UI.Controls
     [ToolboxBitmap(typeof(Toolbar), "Resources.Jallavik.bmp")]
     public class Toolbar : System.Web.UI.Control
     {
-        private const long UnknownUserId = 999999999;
+        private const long BuiltInUserId = Jallavik.Cms.Common.EkConstants.BuiltIn;
 
         protected override void OnLoad(EventArgs e)
         {
@@ -27,7 +27,7 @@ namespace Jallavik.Cms.Framework.UI.Controls
 
             Jallavik.Cms.User.IUser userService = Jallavik.Cms.ObjectFactory.GetUser();
 
-            if (userService.IsLoggedIn && userService.IsCmsUser && userService.RequestInformation.UserId != UnknownUserId && cmsContextService.IsDeviceHTML5)
+            if (userService.IsLoggedIn && userService.IsCmsUser && userService.RequestInformation.UserId != BuiltInUserId && cmsContextService.IsDeviceHTML5)
             {
                 Packages.Jallavik.UX.Register(this, true);
             }
