@@ -573,7 +573,7 @@ namespace Jallavik.Cms.Controls
                             // A cached empty string counts as a miss and is rebuilt, the same as a
                             // missing entry. With CacheInterval at 0 or below, the cache is
                             // neither read nor written.
-                            result = (this.CacheInterval > 0) ? (System.Convert.ToString(Jallavik.Cms.Common.Cache.ApplicationCache.Get<string>(cache_Key))) : (null);
+                            result = (this.CacheInterval > 0) ? (Jallavik.Cms.Common.Cache.ApplicationCache.Get<string>(cache_Key)) : (null);
                             if ((result == null) || (result == string.Empty))
                             {
                                 if (m_eShowType == eShowType.Description)

@@ -311,7 +311,7 @@ namespace Jallavik.Cms.Controls
         /// <summary>
         /// Gets or sets how much padding to provide content rating.
         /// </summary>
-        [Bindable(true), Category("Jallavik"), DefaultValue((int)10), Description("Padding, in pixels, to be applied between the content rating input and display graph.")]
+        [Bindable(true), Category("Jallavik"), DefaultValue(10), Description("Padding, in pixels, to be applied between the content rating input and display graph.")]
         public int Padding
         {
             get

@@ -3548,7 +3548,7 @@ namespace Jallavik.Cms.Controls
                         long updateTaxonomyid = 0;
                         TaxonomyData tData = new TaxonomyData();
                         tData.Description = "";
-                        tData.Name = Jallavik.Cms.Common.EkFunctions.HtmlEncode(Convert.ToString(_catname));
+                        tData.Name = Jallavik.Cms.Common.EkFunctions.HtmlEncode(_catname);
                         tData.LanguageId = Connection.api.ContentLanguage;
                         tData.ParentId = txid;
                         tData.TemplateInherited = true;

@@ -443,7 +443,7 @@ namespace Jallavik.Cms.Controls
                 }
                 else
                 {
-                    return Convert.ToString("[" + contentID + "]");
+                    return "[" + contentID + "]";
                 }
             }
             catch

@@ -1539,7 +1539,7 @@ namespace Jallavik.Cms.Controls
 					string sObjectType = PostBackData["objectType"];
 
 					// Define the eventName
-					string sEventName = string.Format("{0}SocialBar.{1}", Convert.ToString(sObjectType).ToLower(), Convert.ToString(sSocialBarItem).ToLower());
+					string sEventName = string.Format("{0}SocialBar.{1}", sObjectType.ToLower(), sSocialBarItem.ToLower());
 
 					// Log the event for analytics:
 					Framework.Analytics.BusinessAnalytics.IAnalyticsEventData eData = Framework.Analytics.BusinessAnalytics.EventLogger.CreateAnalyticsEventData();
