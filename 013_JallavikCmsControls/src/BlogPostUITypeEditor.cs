@@ -43,22 +43,22 @@ namespace Jallavik.Cms.Controls
 
 				// The instance type is matched by lowercased class name, so a subclass with
 				// another name falls through to the ContentBlock cast below.
-				if (context.Instance.GetType().Name.ToString().ToLower() == "metadata")
+				if (context.Instance.GetType().Name.ToLower() == "metadata")
 				{
 					_ = (MetaData)context.Instance;
 					ismetadata = true;
 				}
-				else if (context.Instance.GetType().Name.ToString().ToLower() == "breadcrumb")
+				else if (context.Instance.GetType().Name.ToLower() == "breadcrumb")
 				{
 					_ = (BreadCrumb)context.Instance;
 					isbreadcrumb = true;
 				}
-				else if (context.Instance.GetType().Name.ToString().ToLower() == "contentrating")
+				else if (context.Instance.GetType().Name.ToLower() == "contentrating")
 				{
 					cr = (ContentRating)context.Instance;
 					iscontentrating = true;
 				}
-				else if (context.Instance.GetType().Name.ToString().ToLower() == "htmleditor")
+				else if (context.Instance.GetType().Name.ToLower() == "htmleditor")
 				{
 					hs = (HtmlEditor)context.Instance;
 					ishtmleditor = true;

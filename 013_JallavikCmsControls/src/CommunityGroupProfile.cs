@@ -942,7 +942,7 @@ namespace Jallavik.Cms.Controls
                 // Matches on the lower-cased type name, so "Workspace", "CommunityGroupMembers"
                 // and "MessageBoard" each get the three CSS options; any other type gets a single
                 // empty entry.
-                switch (context.Instance.GetType().Name.ToString().ToLower())
+                switch (context.Instance.GetType().Name.ToLower())
                 {
                     case "workspace":
                         values = new string[] { "None", "Use Default", "(Path To CSS Path)" };

@@ -396,7 +396,7 @@ namespace Jallavik.Cms.Controls
                         {
                             if(GetQueryStringValue(parameter) != null)
                             {
-                                if (parameter.ToLower().ToString() == "ekfrm") { blnIsForm = true; }
+                                if (parameter.ToLower() == "ekfrm") { blnIsForm = true; }
                                 return Convert.ToInt64(GetQueryStringValue(parameter));
                             }
                         }
@@ -404,7 +404,7 @@ namespace Jallavik.Cms.Controls
                 }
                 else if (GetQueryStringValue(this.DynamicParameter) != null)
                 {
-                    if (DynamicParameter.ToLower().ToString() == "ekfrm") { blnIsForm = true; }
+                    if (DynamicParameter.ToLower() == "ekfrm") { blnIsForm = true; }
                     return Convert.ToInt64(GetQueryStringValue(DynamicParameter));
                 }
 

@@ -47,16 +47,16 @@ namespace Jallavik.Cms.Controls
                     // Each control is matched by both its lower-cased type name and a type check.
                     // A subclass with a different name is therefore not recognised and gets the
                     // default 1033 language and display type.
-                    if ((context.Instance.GetType().Name.ToString().ToLower() == "metadata") && (context.Instance is MetaData))
+                    if ((context.Instance.GetType().Name.ToLower() == "metadata") && (context.Instance is MetaData))
                     {
                         bMetaData = true;
                     }
-                    else if ((context.Instance.GetType().Name.ToString().ToLower() == "breadcrumb") && (context.Instance is BreadCrumb))
+                    else if ((context.Instance.GetType().Name.ToLower() == "breadcrumb") && (context.Instance is BreadCrumb))
                     {
                         bBreadCrumb = true;
                     }
                     ContentRating plidContentRating = null;
-                    if (context.Instance.GetType().Name.ToString().ToLower() == "contentrating")
+                    if (context.Instance.GetType().Name.ToLower() == "contentrating")
                     {
                         plidContentRating = context.Instance as ContentRating;
                         if (plidContentRating != null)
@@ -65,7 +65,7 @@ namespace Jallavik.Cms.Controls
                         }
                     }
                     Jallavik.ContentDesigner.ContentDesigner plidHtmlEditor = null;
-                    if (context.Instance.GetType().Name.ToString().ToLower() == "htmleditor")
+                    if (context.Instance.GetType().Name.ToLower() == "htmleditor")
                     {
                         plidHtmlEditor = context.Instance as Jallavik.ContentDesigner.ContentDesigner;
                         if (plidHtmlEditor != null)
@@ -74,7 +74,7 @@ namespace Jallavik.Cms.Controls
                         }
                     }
                     FolderBreadcrumb plidFolderBreadcrumb = null;
-                    if (context.Instance.GetType().Name.ToString().ToLower() == "folderbreadcrumb")
+                    if (context.Instance.GetType().Name.ToLower() == "folderbreadcrumb")
                     {
                         plidFolderBreadcrumb = context.Instance as FolderBreadcrumb;
                         if (plidFolderBreadcrumb != null)
@@ -83,7 +83,7 @@ namespace Jallavik.Cms.Controls
                         }
                     }
                     ContentBlock plidContentBlock = null;
-                    if (context.Instance.GetType().Name.ToString().ToLower() == "contentblock")
+                    if (context.Instance.GetType().Name.ToLower() == "contentblock")
                     {
                         plidContentBlock = context.Instance as ContentBlock;
                         if (plidContentBlock != null)
@@ -91,13 +91,13 @@ namespace Jallavik.Cms.Controls
                             bContentBlock = true;
                         }
                     }
-                    else if ((context.Instance.GetType().Name.ToString().ToLower() == "ektroncatalogpart") && (context.Instance is JallavikCatalogPart))
+                    else if ((context.Instance.GetType().Name.ToLower() == "ektroncatalogpart") && (context.Instance is JallavikCatalogPart))
                     {
                         bJallavikCatalog = true;
                     }
                     ImageControl plidImageControl = null;
 
-                    if (context.Instance.GetType().Name.ToString().ToLowerInvariant() == "imagecontrol")
+                    if (context.Instance.GetType().Name.ToLowerInvariant() == "imagecontrol")
                     {
                         plidImageControl = context.Instance as ImageControl;
                         if (plidImageControl != null)
@@ -107,7 +107,7 @@ namespace Jallavik.Cms.Controls
                     }
 
                     AssetControl plidAssetControl = null;
-                    if (context.Instance.GetType().Name.ToString().ToLower() == "assetcontrol")
+                    if (context.Instance.GetType().Name.ToLower() == "assetcontrol")
                     {
                         plidAssetControl = context.Instance as AssetControl;
                         if (plidAssetControl != null)

@@ -43,7 +43,7 @@ namespace Jallavik.Cms.Controls
                     MetaDataList metadata = null;
                     // The instance is told apart by its runtime type name compared in lower case,
                     // so a subclass with another name falls through to the MetaDataList cast.
-                    if (context.Instance.GetType().Name.ToString().ToLower() == "breadcrumb")
+                    if (context.Instance.GetType().Name.ToLower() == "breadcrumb")
                     {
                         BreadCrumb metadata1 = (BreadCrumb)context.Instance;
                         breadcrumb = true;

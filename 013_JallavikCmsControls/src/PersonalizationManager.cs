@@ -572,8 +572,8 @@ namespace Jallavik.Cms.Controls
                         bool showButton = true;
 
                         // show move button even without edit rights
-                        if (mode.Name.ToString().ToLower() == "edit") showButton = m_permPersonalizeEditOnly;
-                        if (mode.Name.ToString().ToLower() == "design")
+                        if (mode.Name.ToLower() == "edit") showButton = m_permPersonalizeEditOnly;
+                        if (mode.Name.ToLower() == "design")
                         {
                             if (m_permPersonalizeEditOnly && !m_permPersonalizeAdmin)
                             {
@@ -584,7 +584,7 @@ namespace Jallavik.Cms.Controls
                                 showButton = m_permPersonalizeMoveOnly;
                             }
                         }
-                        if (mode.Name.ToString().ToLower() == "catalog") showButton = m_permPersonalizeAddOnly;
+                        if (mode.Name.ToLower() == "catalog") showButton = m_permPersonalizeAddOnly;
                         if (mode.Name.ToLower().ToLower() == "browse") showButton = false;
 
                         if (showButton)
@@ -632,7 +632,7 @@ namespace Jallavik.Cms.Controls
                                     button.Visible = false;
                                 }
                             }
-                            else if (mode.Name.ToString().ToLower() == "catalog" &&
+                            else if (mode.Name.ToLower() == "catalog" &&
                                 this.m_manager.DisplayMode != WebPartManager.EditDisplayMode &&
                               this.m_manager.DisplayMode != WebPartManager.DesignDisplayMode)
                             {
@@ -737,18 +737,18 @@ namespace Jallavik.Cms.Controls
                 panel.Controls.Add(new LiteralControl("<br />"));
 
                 LinkButton button = new LinkButton();
-                button.Text = GetDisplayName(WebPartManager.BrowseDisplayMode.Name.ToString());
-                button.ID = "tellaraModeBtn_" + WebPartManager.BrowseDisplayMode.Name.ToString();
+                button.Text = GetDisplayName(WebPartManager.BrowseDisplayMode.Name);
+                button.ID = "tellaraModeBtn_" + WebPartManager.BrowseDisplayMode.Name;
                 button.Style.Add("white-space", "no-wrap");
-                button.ToolTip = WebPartManager.BrowseDisplayMode.Name.ToString();
-                button.CommandName = WebPartManager.BrowseDisplayMode.Name.ToString();
+                button.ToolTip = WebPartManager.BrowseDisplayMode.Name;
+                button.CommandName = WebPartManager.BrowseDisplayMode.Name;
                 button.Click += new EventHandler(this.LinkButtonModes_Click);
                 // The browse (Done) button starts hidden. RefreshButton shows it in design or edit
                 // mode.
                 button.Visible = false;
 
                 // set button icon
-                buttonIconURL = GetIconSrc(WebPartManager.BrowseDisplayMode.Name.ToString());
+                buttonIconURL = GetIconSrc(WebPartManager.BrowseDisplayMode.Name);
                 if (buttonIconURL != String.Empty)
                 {
                     buttonIconURL = "<img src=\"" + buttonIconURL + "\" border=\"0\" alt=\"" + button.Text + "\" />" + "&nbsp;" + button.Text;
@@ -997,7 +997,7 @@ namespace Jallavik.Cms.Controls
                             controlBtn.Visible = false;
 
                             // get browse/exit button icon
-                            buttonIconURL = GetIconSrc(WebPartManager.BrowseDisplayMode.Name.ToString());
+                            buttonIconURL = GetIconSrc(WebPartManager.BrowseDisplayMode.Name);
 
                             // set button icon
                             controlBtn.Text = m_LabelAddContentExit;
@@ -1024,7 +1024,7 @@ namespace Jallavik.Cms.Controls
                         if (controlBtn != null)
                         {
                             // get browse/exit button icon
-                            buttonIconURL = GetIconSrc(WebPartManager.BrowseDisplayMode.Name.ToString());
+                            buttonIconURL = GetIconSrc(WebPartManager.BrowseDisplayMode.Name);
 
                             // set button icon
                             controlBtn.Text = m_LabelAddContentExit;
@@ -1068,7 +1068,7 @@ namespace Jallavik.Cms.Controls
                         if (controlBtn != null)
                         {
                             // get edit button icon
-                            buttonIconURL = GetIconSrc(WebPartManager.EditDisplayMode.Name.ToString());
+                            buttonIconURL = GetIconSrc(WebPartManager.EditDisplayMode.Name);
 
                             // set button icon
                             controlBtn.Text = m_LabelEdit;
@@ -1086,7 +1086,7 @@ namespace Jallavik.Cms.Controls
                         if (controlBtn != null)
                         {
                             // get design button icon
-                            buttonIconURL = GetIconSrc(WebPartManager.DesignDisplayMode.Name.ToString());
+                            buttonIconURL = GetIconSrc(WebPartManager.DesignDisplayMode.Name);
 
                             // set button icon
                             controlBtn.Text = m_LabelEdit;

@@ -77,7 +77,7 @@ namespace Jallavik.Cms.Controls
             {
                 // Matches the class name only, lower-cased, so a subclass with a different name
                 // gets just the empty entry, not its base type's keys.
-                string typeName = context.Instance.GetType().Name.ToString().ToLower();
+                string typeName = context.Instance.GetType().Name.ToLower();
                 switch (typeName)
                 {
                     case "search":
