@@ -993,7 +993,7 @@ namespace Jallavik.Cms.Controls
 
 		private void ReadCachedItem()
 		{
-			_identifier = GetIdentifier((long)ContentID, LanguageID, Preview);
+			_identifier = GetIdentifier(ContentID, LanguageID, Preview);
 			if ((RunTime == true) && (Cache.Cacheable(false)))
 			{
 				try

@@ -68,7 +68,7 @@ namespace Jallavik.Cms.Controls
 						if (ID != 0)
 						{
 							// Get the collection id the user has selected :
-							value = ((long)ID);
+							value = ID;
 						}
 						// The dialog's language is copied back only when both the dialog and the
 						// Collection have a nonzero language; otherwise Language, not LanguageID,
@@ -98,7 +98,7 @@ namespace Jallavik.Cms.Controls
 						// Zero means no selection; the value passed in stays.
 						if (ID != 0)
 						{
-							value = (long)ID;
+							value = ID;
 						}
 
 						// Destroy the pager explorer dialog:

@@ -635,7 +635,7 @@ namespace Jallavik.Cms.Controls
                 iRetVal = DefaultContentID;
             }
 
-            return (long)iRetVal;
+            return iRetVal;
         }
 
         #endregion GetContenID

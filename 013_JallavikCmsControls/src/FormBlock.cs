@@ -725,7 +725,7 @@ namespace Jallavik.Cms.Controls
             Row.LastEditorLname = _Item.LastEditorLname;
             Row.Hyperlink = _Item.HyperLink;
             Row.DisplayStartDate = _Item.DisplayStartDate;
-            Row.FolderID = (long)(_Item.FolderId);
+            Row.FolderID = _Item.FolderId;
             Row.ContentStatus = _Item.ContentStatus;
             Row.Language = (long)(_Item.Language);
             Row.DisplayDateModified = _Item.DisplayDateModified;

@@ -239,16 +239,16 @@ namespace Jallavik.Cms.Controls
             {
                 // Only non-zero IDs are kept here, so the load-error message still names the last
                 // real ID after the property is cleared to 0.
-                if (value != 0) m_iMsgContentId = (long)value;
+                if (value != 0) m_iMsgContentId = value;
 
                 // The content is reloaded when the ID changes, or when nothing has been drawn yet
                 // even if the ID is the same. The stored ID only changes when
                 // DisplaySelectedContent reports success.
-                if (((long)value) != m_iContentId || !m_bContentDrawn)
+                if (value != m_iContentId || !m_bContentDrawn)
                 {
-                    if (DisplaySelectedContent ((long)value, m_iLanguageID))
+                    if (DisplaySelectedContent (value, m_iLanguageID))
                     {
-                        m_iContentId = (long)value;
+                        m_iContentId = value;
                     }
                 }
             }
@@ -280,9 +280,9 @@ namespace Jallavik.Cms.Controls
                 // display with the new language succeeds. The load uses the current m_iContentId.
                 if (((long)value) != ((long)m_iLanguageID) || !m_bContentDrawn)
                 {
-                    if (DisplaySelectedContent (m_iContentId, ((int)value)))
+                    if (DisplaySelectedContent (m_iContentId, value))
                     {
-                        m_iLanguageID = (int)value;
+                        m_iLanguageID = value;
                     }
                 }
             }
