@@ -108,7 +108,7 @@ namespace Jallavik.Cms.Framework.Analytics
                 // "Jallavik.DbConnection" entry is absent, the empty string is returned.
                 if (_ConnectionString.Trim().Length == 0 && ConfigurationManager.ConnectionStrings["Jallavik.DbConnection"] != null)
                 {
-                    _ConnectionString = (string)(ConfigurationManager.ConnectionStrings["Jallavik.DbConnection"].ConnectionString);
+                    _ConnectionString = ConfigurationManager.ConnectionStrings["Jallavik.DbConnection"].ConnectionString;
                 }
                 return _ConnectionString;
             }
