@@ -76,7 +76,7 @@ namespace Jallavik.Cms.Framework.UI.Controls.ZenteTo
                     {
 						foreach (AdaptiveView adaptiveView in AdaptiveViews)
 						{
-							if (adaptiveView.GroupId == (long) device.Id)
+							if (adaptiveView.GroupId == device.Id)
 							{
 								// Device names are compared with spaces removed, so a device named
 								// "Fall back" still matches FALLBACK. This branch does not check
