@@ -1138,7 +1138,7 @@ DefaultValue("id"),
         {
             if (LanguageID != 0)
             {
-                m_LangIDBak = Convert.ToInt32(Connection.api.ContentLanguage);
+                m_LangIDBak = Connection.api.ContentLanguage;
                     Connection.api.ContentLanguage = LanguageID;
             }
             else

@@ -939,7 +939,7 @@ namespace Jallavik.Cms.Controls
                         toolBar.ObjectInformation.ObjectTitle = EkItem.Title;
                         try
                         {
-                            toolBar.ObjectInformation.FolderId = Convert.ToInt64(EkItem.FolderId);
+                            toolBar.ObjectInformation.FolderId = EkItem.FolderId;
                         }
                         catch
                         {

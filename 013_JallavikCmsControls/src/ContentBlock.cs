@@ -670,7 +670,7 @@ namespace Jallavik.Cms.Controls
                         WebMenuObjInfo.ObjectTitle = this.EkItem.Title;
                         try
                         {
-                            WebMenuObjInfo.FolderId = Convert.ToInt64(this.EkItem.FolderId);
+                            WebMenuObjInfo.FolderId = this.EkItem.FolderId;
                         }
                         catch
                         {

@@ -3819,7 +3819,7 @@ namespace Jallavik.Cms.Controls
                 default:
                     {
                         SearchText = "";
-                        if (Convert.ToInt64(Connection.contentapi.UserId) > 0)
+                        if (Connection.contentapi.UserId > 0)
                         {
                             if (PostBackData["__ecmchk" + this.ClientID] != null && Convert.ToString(PostBackData["__ecmchk" + this.ClientID]).ToLower() == "on")
                             {

@@ -22,7 +22,7 @@ namespace Jallavik.Cms.Controls
 			CultureInfo C;
 			try
 			{
-                C = new CultureInfo(Convert.ToInt32(this.Connection.api.ContentLanguage), false);
+                C = new CultureInfo(this.Connection.api.ContentLanguage, false);
 			}
 			catch
 			{

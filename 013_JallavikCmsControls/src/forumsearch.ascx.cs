@@ -45,7 +45,7 @@ namespace Jallavik.Cms.Controls
 			// Content language ids are used as Windows LCIDs. If the id is invalid or unsupported,
 			// 1033 is used instead. Passing false ignores the user's overrides of the culture
 			// settings.
-			try { ci = new CultureInfo(Convert.ToInt32(Connection.api.ContentLanguage), false); }
+			try { ci = new CultureInfo(Connection.api.ContentLanguage, false); }
 			catch { ci = new CultureInfo(1033, false); }
 			
             DateTimeFormatInfo clientDateFormat = new DateTimeFormatInfo();

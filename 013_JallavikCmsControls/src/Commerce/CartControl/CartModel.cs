@@ -83,7 +83,7 @@ namespace Jallavik.Cms.Controls.Commerce.CartControl
                 // not recognized.
                 if (couponId > 0 && coupon.ValidateCoupon(couponId))
                 {
-                    coupon.ApplyCouponToBasket(couponId, Convert.ToInt64(this.Id));
+                    coupon.ApplyCouponToBasket(couponId, this.Id);
                     return true;
                 }
                 else
@@ -473,7 +473,7 @@ namespace Jallavik.Cms.Controls.Commerce.CartControl
             {
                 return false;
             }
-            myApi.RemoveCouponFromBasket(couponId, Convert.ToInt64(this.Id));
+            myApi.RemoveCouponFromBasket(couponId, this.Id);
             return true;
         }
 
