@@ -37,8 +37,8 @@ namespace Jallavik.Cms
                     this._userService = ObjectFactory.GetUser();
                     // The activity and user services run under this fixed caller and user id
                     // rather than the requesting user's.
-                    this._userService.RequestInformation.CallerId = 18611864L;
-                    this._userService.RequestInformation.UserId = 18611864L;
+                    this._userService.RequestInformation.CallerId = EkConstants.InternalAdmin;
+                    this._userService.RequestInformation.UserId = EkConstants.InternalAdmin;
                 }
 
                 return this._userService;

@@ -400,7 +400,7 @@ namespace Jallavik.Cms.BusinessObjects
 							cookObj.HttpOnly = this._requestInformation.HttpOnly;
 							theUserId = Convert.ToInt32(GetCookieValue(cookObj, "unique_id"));
 
-                            if (UserId == 18611864)
+                            if (UserId == EkConstants.InternalAdmin)
                             {
                                 UserId = 0;
                             }
@@ -409,7 +409,7 @@ namespace Jallavik.Cms.BusinessObjects
 							// second, figure out if this is a read-only situation or a true users-cookie load...
 							if (EkFunctions.IsContextValid() && HttpContext.Current.Session != null)
 							{
-								if (UserId != 18611864 && UserId != 0)
+								if (UserId != EkConstants.InternalAdmin && UserId != 0)
 								{
 									object sessionUserId = HttpContext.Current.Session["ekuserid"];
 
@@ -1704,7 +1704,7 @@ namespace Jallavik.Cms.BusinessObjects
         /// </summary>
         public static void ProcessServiceCall(EkRequestInformation requestInformation)
         {
-            if (requestInformation.UserId == 18611864)
+            if (requestInformation.UserId == EkConstants.InternalAdmin)
             {
                 return;
             }
@@ -2004,8 +2004,8 @@ namespace Jallavik.Cms.BusinessObjects
             if (user == null || string.IsNullOrEmpty(user.AuthenticationToken))
             {
                 IUser userService = ObjectFactory.GetUser(requestInfo.Clone() as EkRequestInformation);
-                userService.RequestInformation.CallerId = 18611864;
-                userService.RequestInformation.UserId = 18611864;
+                userService.RequestInformation.CallerId = EkConstants.InternalAdmin;
+                userService.RequestInformation.UserId = EkConstants.InternalAdmin;
                 user = userService.GetItemByToken(authenticationToken);
             }
 

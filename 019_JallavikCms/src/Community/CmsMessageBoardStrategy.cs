@@ -26,8 +26,8 @@ namespace Jallavik.Cms.Community
                     this._msgBoardService = ObjectFactory.GetMessageBoard();
                     // The lazily created service gets fixed caller and user ids, and every
                     // activity published through it uses this request context.
-                    this._msgBoardService.RequestInformation.CallerId = 18611864;
-                    this._msgBoardService.RequestInformation.UserId = 18611864;
+                    this._msgBoardService.RequestInformation.CallerId = EkConstants.InternalAdmin;
+                    this._msgBoardService.RequestInformation.UserId = EkConstants.InternalAdmin;
                 }
                 return this._msgBoardService;
             }
@@ -100,7 +100,7 @@ namespace Jallavik.Cms.Community
                 case EkEnumeration.MessageBoardObjectType.Reply:
                     // A reply takes the activity of the message it answers, found by its ObjectId,
                     // and then swaps in the replier and the reply id.
-                    MessageBoardData message = MessageBoardService.GetMessageBoardEntry(messageBoardData.ObjectId, messageBoardData.ObjectId, EkEnumeration.MessageBoardObjectType.Reply, false, 18611864);
+                    MessageBoardData message = MessageBoardService.GetMessageBoardEntry(messageBoardData.ObjectId, messageBoardData.ObjectId, EkEnumeration.MessageBoardObjectType.Reply, false, EkConstants.InternalAdmin);
                     // Recursive; ends once the parent message is not itself a reply.
                     activity = GetActivity(message);
                     if (activity != null)
