@@ -21,8 +21,8 @@ namespace Jallavik.Cms.Settings.UrlAliasing.Strategies
         {
             EkRequestInformation requestInfo = ObjectFactory.GetRequestInfoProvider().GetRequestInformation();
             // need to do this because the requestInformation object caches user information. 
-            requestInfo.UserId = 18611864L;
-            requestInfo.CallerId = 18611864L;
+            requestInfo.UserId = EkConstants.InternalAdmin;
+            requestInfo.CallerId = EkConstants.InternalAdmin;
             requestInfo.UniqueId = 0;
             return requestInfo;
         }
