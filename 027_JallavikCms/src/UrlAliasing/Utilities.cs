@@ -325,7 +325,7 @@ namespace Jallavik.Cms.UrlAliasing
 			
             
             //admin command line user
-            if (UserId == 18611864)
+            if (UserId == EkConstants.InternalAdmin)
 			{
 				return true;
 			}
@@ -581,7 +581,7 @@ namespace Jallavik.Cms.UrlAliasing
         private static bool IsAdmin(EkRequestInformation requestInfo)
         {
             //admin command line user
-            if (requestInfo.CallerId == 18611864)
+            if (requestInfo.CallerId == EkConstants.InternalAdmin)
             {
                 return true;
             }
