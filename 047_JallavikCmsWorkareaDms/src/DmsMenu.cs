@@ -990,10 +990,10 @@ namespace Jallavik.Cms.Workarea.Dms
 
                 blnIsAdmin = currentUserDeletePermission.CanDelete;
 
-                // The workflow delete dialog is offered for role 42 together with delete rights,
-                // membership in group 1, or caller id 18611864. Everyone else gets the
-                // cannot-delete dialog.
-                if ((myContentApi.IsARoleMember(42, objReqInfo.UserId, true) && blnIsAdmin != false) || objUserGroup.IsUserInGroup(objReqInfo.UserId, 1) || objReqInfo.CallerId == 18611864)
+                // The workflow delete dialog is offered for the content workflow admin role together
+                // with delete rights, membership in the administrators group, or the internal admin
+                // caller. Everyone else gets the cannot-delete dialog.
+                if ((myContentApi.IsARoleMember((long)EkEnumeration.CmsRoleIds.ContentWorkflowAdmin, objReqInfo.UserId, true) && blnIsAdmin != false) || objUserGroup.IsUserInGroup(objReqInfo.UserId, (long)EkEnumeration.CmsUserGroupIds.Administrators) || objReqInfo.CallerId == EkConstants.InternalAdmin)
                 {
                     string strJs;
                     strJs = "OpenAdvancedWorkflowDeleteDialog(this.href, " + ContentId + "," + FolderId + "," + ContentLanguage + "); return false;";
