@@ -425,7 +425,7 @@ namespace Jallavik.Cms.Workarea.Dms
                                     }
                                     // Rotation entries appear only for ContentType 106 in a photo
                                     // gallery. In this branch they also require the write flag.
-                                    if (((UserPermissions & ContentAPI.userPermissions.Edit) == ContentAPI.userPermissions.Edit) && Convert.ToInt32(ContentType) == EkConstants.ImageContent && IsPhotoGallery)
+                                    if (((UserPermissions & ContentAPI.userPermissions.Edit) == ContentAPI.userPermissions.Edit) && ContentType == EkConstants.ImageContent && IsPhotoGallery)
                                     {
                                         myDmsMenuItems.Add(GetMenuItemRotateCW());
                                         myDmsMenuItems.Add(GetMenuItemRotateCCW());
@@ -525,7 +525,7 @@ namespace Jallavik.Cms.Workarea.Dms
                                     }
                                 }
                                 // Admins get the rotation entries without a write check.
-                                if (Convert.ToInt32(ContentType) == EkConstants.ImageContent && IsPhotoGallery)
+                                if (ContentType == EkConstants.ImageContent && IsPhotoGallery)
                                 {
                                     myDmsMenuItems.Add(GetMenuItemRotateCW());
                                     myDmsMenuItems.Add(GetMenuItemRotateCCW());
@@ -1763,7 +1763,7 @@ namespace Jallavik.Cms.Workarea.Dms
             Jallavik.ASM.AssetConfig.AssetData myAsset = null;
             // Types 101 and 102 load their asset to build the Office path. That path is used only
             // by the 101 branch below.
-            if (Convert.ToInt32(ContentType) == 101 || Convert.ToInt32(ContentType) == 102)
+            if (ContentType == 101 || ContentType == 102)
             {
                 AssetService = new AssetManagement.AssetManagementService();
                 myAsset = AssetService.GetAssetData(m_ContentData.AssetData.Id);
@@ -1984,7 +1984,7 @@ namespace Jallavik.Cms.Workarea.Dms
                     myMenuItems.Add(myMenuItem);
                 }
             }
-            if (Convert.ToInt32(ContentType) == 104 || Convert.ToInt32(ContentType) == 101 || Convert.ToInt32(ContentType) == 102 || Convert.ToInt32(ContentType) == 106)
+            if (ContentType == 104 || ContentType == 101 || ContentType == 102 || ContentType == 106)
             {
                 myMenuItem = new dmsMenuItem();
                 myMenuItem.menuItemType = dmsMenuItemMenuItemType.DmsMenuViewHistory;
