@@ -1825,7 +1825,7 @@ namespace Jallavik.Cms.Workarea.Dms
                         case jallavikDmsMenuMenuType.Favorites:
                             // In community menus, asset types other than 104 open the workspace
                             // page, unless the quicklink already points to the download handler.
-                            if (EkConstants.IsAssetContentType(m_ContentData.ContType, true) && m_ContentData.ContType != 104 && m_ContentData.Type != 104)
+                            if (EkConstants.IsAssetContentType(m_ContentData.ContType, true) && m_ContentData.ContType != EkConstants.CMSContentType_Media && m_ContentData.Type != EkConstants.CMSContentType_Media)
                             {
                                 if (m_ContentData.Quicklink.ToLower().IndexOf("downloadasset.aspx") == -1)
                                 {
@@ -1910,7 +1910,7 @@ namespace Jallavik.Cms.Workarea.Dms
                         case jallavikDmsMenuMenuType.CommunityGroup:
                         case jallavikDmsMenuMenuType.CommunityUser:
                         case jallavikDmsMenuMenuType.Favorites:
-                            if (EkConstants.IsAssetContentType(m_ContentData.ContType, true) && m_ContentData.ContType != 104 && m_ContentData.Type != 104)
+                            if (EkConstants.IsAssetContentType(m_ContentData.ContType, true) && m_ContentData.ContType != EkConstants.CMSContentType_Media && m_ContentData.Type != EkConstants.CMSContentType_Media)
                             {
                                 if (m_ContentData.Quicklink.ToLower().IndexOf("downloadasset.aspx") == -1)
                                 {
