@@ -255,51 +255,51 @@ namespace Jallavik.Cms.RulesEngine
 				permissionData = site.GetPermissions(ObjectId, ObjectLanguage, RequestType, ref oUsed);
 				// Permission names match case-insensitively. An unknown name gives false, and a
 				// missing key converts from null to false.
-				if (PermissionType.ToString().ToLower() == "add"){
+				if (PermissionType.ToLower() == "add"){
 					IsAllowed = Convert.ToBoolean(permissionData["Add"]);
-				}else if (PermissionType.ToString().ToString().ToLower() == "edit"){
+				}else if (PermissionType.ToLower() == "edit"){
 					IsAllowed = Convert.ToBoolean(permissionData["Edit"]);
-				}else if (PermissionType.ToString().ToLower() == "delete"){
+				}else if (PermissionType.ToLower() == "delete"){
 					IsAllowed = Convert.ToBoolean(permissionData["Delete"]);
-				}else if (PermissionType.ToString().ToLower() == "restore"){
+				}else if (PermissionType.ToLower() == "restore"){
 					IsAllowed = Convert.ToBoolean(permissionData["Restore"]);
-				}else if (PermissionType.ToString().ToLower() == "readonly"){
+				}else if (PermissionType.ToLower() == "readonly"){
 					IsAllowed = Convert.ToBoolean(permissionData["ReadOnly"]);
-				}else if (PermissionType.ToString().ToLower() == "readonlylib"){
+				}else if (PermissionType.ToLower() == "readonlylib"){
 					IsAllowed = Convert.ToBoolean(permissionData["ReadOnlyLib"]);
-				}else if (PermissionType.ToString().ToLower() == "addtoimagelib"){
+				}else if (PermissionType.ToLower() == "addtoimagelib"){
 					IsAllowed = Convert.ToBoolean(permissionData["AddToImageLib"]);
-				}else if (PermissionType.ToString().ToLower() == "addtofilelib"){
+				}else if (PermissionType.ToLower() == "addtofilelib"){
 					IsAllowed = Convert.ToBoolean(permissionData["AddToFileLib"]);
-				}else if (PermissionType.ToString().ToLower() == "addtohyperlinklib"){
+				}else if (PermissionType.ToLower() == "addtohyperlinklib"){
 					IsAllowed = Convert.ToBoolean(permissionData["AddToHyperlinkLib"]);
-				}else if (PermissionType.ToString().ToLower() == "addtoquicklinklib"){
+				}else if (PermissionType.ToLower() == "addtoquicklinklib"){
 					IsAllowed = Convert.ToBoolean(permissionData["AddToQuicklinkLib"]);
-				}else if (PermissionType.ToString().ToLowerInvariant() == "isloggedin"){
+				}else if (PermissionType.ToLowerInvariant() == "isloggedin"){
 					IsAllowed = Convert.ToBoolean(permissionData["IsLoggedIn"]);
-				}else if (PermissionType.ToString().ToLowerInvariant() == "isadmin"){
+				}else if (PermissionType.ToLowerInvariant() == "isadmin"){
 					IsAllowed = Convert.ToBoolean(permissionData["IsAdmin"]);
-				}else if (PermissionType.ToString().ToLower() == "overwritelib"){
+				}else if (PermissionType.ToLower() == "overwritelib"){
 					IsAllowed = Convert.ToBoolean(permissionData["OverwriteLib"]);
-				}else if (PermissionType.ToString().ToLower() == "addfolders"){
+				}else if (PermissionType.ToLower() == "addfolders"){
 					IsAllowed = Convert.ToBoolean(permissionData["AddFolders"]);
-				}else if (PermissionType.ToString().ToLower() == "editfolders"){
+				}else if (PermissionType.ToLower() == "editfolders"){
 					IsAllowed = Convert.ToBoolean(permissionData["EditFolders"]);
-				}else if (PermissionType.ToString().ToLower() == "deletefolders"){
+				}else if (PermissionType.ToLower() == "deletefolders"){
 					IsAllowed = Convert.ToBoolean(permissionData["DeleteFolders"]);
-				}else if (PermissionType.ToString().ToLower() == "hashtables"){
+				}else if (PermissionType.ToLower() == "hashtables"){
 					IsAllowed = Convert.ToBoolean(permissionData["HashTables"]);
-				}else if (PermissionType.ToString().ToLower() == "transversefolder"){
+				}else if (PermissionType.ToLower() == "transversefolder"){
 					IsAllowed = Convert.ToBoolean(permissionData["TransverseFolder"]);
-				}else if (PermissionType.ToString().ToLower() == "createtask"){
+				}else if (PermissionType.ToLower() == "createtask"){
 					IsAllowed = Convert.ToBoolean(permissionData["CreateTask"]);
-				}else if (PermissionType.ToString().ToLower() == "redirecttask"){
+				}else if (PermissionType.ToLower() == "redirecttask"){
 					IsAllowed = Convert.ToBoolean(permissionData["RedirectTask"]);
-				}else if (PermissionType.ToString().ToLower() == "destructtask"){
+				}else if (PermissionType.ToLower() == "destructtask"){
 					IsAllowed = Convert.ToBoolean(permissionData["DestructTask"]);
-				}else if (PermissionType.ToString().ToLower() == "collections"){
+				}else if (PermissionType.ToLower() == "collections"){
 					IsAllowed = Convert.ToBoolean(permissionData["Collections"]);
-				}else if (PermissionType.ToString().ToLower() == "editapprovals"){
+				}else if (PermissionType.ToLower() == "editapprovals"){
 					IsAllowed = Convert.ToBoolean(permissionData["EditApprovals"]);
 				}else{
 					IsAllowed = false;

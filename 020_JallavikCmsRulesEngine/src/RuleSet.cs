@@ -140,97 +140,97 @@ namespace Jallavik.Cms.RulesEngine
                 htblPermission = refSiteApi.GetPermissions(ObjectId, ObjectLanguage, RequestType, ref tmpCollection);
                 // A null PermissionType throws here, and the catch passes it on through
                 // EkException.
-                if (PermissionType.ToString().ToLower() == "add")
+                if (PermissionType.ToLower() == "add")
                 {
                     // Convert.ToBoolean turns a missing key (null) into false, so an absent entry
                     // means not allowed.
                     bValue = System.Convert.ToBoolean(htblPermission["Add"]);
                 }
-                else if (PermissionType.ToString().ToString().ToLower() == "edit")
+                else if (PermissionType.ToLower() == "edit")
                 {
                     bValue = System.Convert.ToBoolean(htblPermission["Edit"]);
                 }
-                else if (PermissionType.ToString().ToLower() == "delete")
+                else if (PermissionType.ToLower() == "delete")
                 {
                     bValue = System.Convert.ToBoolean(htblPermission["Delete"]);
                 }
-                else if (PermissionType.ToString().ToLower() == "restore")
+                else if (PermissionType.ToLower() == "restore")
                 {
                     bValue = System.Convert.ToBoolean(htblPermission["Restore"]);
                 }
-                else if (PermissionType.ToString().ToLower() == "readonly")
+                else if (PermissionType.ToLower() == "readonly")
                 {
                     bValue = System.Convert.ToBoolean(htblPermission["ReadOnly"]);
                 }
-                else if (PermissionType.ToString().ToLower() == "readonlylib")
+                else if (PermissionType.ToLower() == "readonlylib")
                 {
                     bValue = System.Convert.ToBoolean(htblPermission["ReadOnlyLib"]);
                 }
-                else if (PermissionType.ToString().ToLower() == "addtoimagelib")
+                else if (PermissionType.ToLower() == "addtoimagelib")
                 {
                     bValue = System.Convert.ToBoolean(htblPermission["AddToImageLib"]);
                 }
-                else if (PermissionType.ToString().ToLower() == "addtofilelib")
+                else if (PermissionType.ToLower() == "addtofilelib")
                 {
                     bValue = System.Convert.ToBoolean(htblPermission["AddToFileLib"]);
                 }
-                else if (PermissionType.ToString().ToLower() == "addtohyperlinklib")
+                else if (PermissionType.ToLower() == "addtohyperlinklib")
                 {
                     bValue = System.Convert.ToBoolean(htblPermission["AddToHyperlinkLib"]);
                 }
-                else if (PermissionType.ToString().ToLower() == "addtoquicklinklib")
+                else if (PermissionType.ToLower() == "addtoquicklinklib")
                 {
                     bValue = System.Convert.ToBoolean(htblPermission["AddToQuicklinkLib"]);
                 }
-                else if (PermissionType.ToString().ToLowerInvariant() == "isloggedin")
+                else if (PermissionType.ToLowerInvariant() == "isloggedin")
                 {
                     bValue = System.Convert.ToBoolean(htblPermission["IsLoggedIn"]);
                 }
-                else if (PermissionType.ToString().ToLowerInvariant() == "isadmin")
+                else if (PermissionType.ToLowerInvariant() == "isadmin")
                 {
                     bValue = System.Convert.ToBoolean(htblPermission["IsAdmin"]);
                 }
-                else if (PermissionType.ToString().ToLower() == "overwritelib")
+                else if (PermissionType.ToLower() == "overwritelib")
                 {
                     bValue = System.Convert.ToBoolean(htblPermission["OverwriteLib"]);
                 }
-                else if (PermissionType.ToString().ToLower() == "addfolders")
+                else if (PermissionType.ToLower() == "addfolders")
                 {
                     bValue = System.Convert.ToBoolean(htblPermission["AddFolders"]);
                 }
-                else if (PermissionType.ToString().ToLower() == "editfolders")
+                else if (PermissionType.ToLower() == "editfolders")
                 {
                     bValue = System.Convert.ToBoolean(htblPermission["EditFolders"]);
                 }
-                else if (PermissionType.ToString().ToLower() == "deletefolders")
+                else if (PermissionType.ToLower() == "deletefolders")
                 {
                     bValue = System.Convert.ToBoolean(htblPermission["DeleteFolders"]);
                 }
-                else if (PermissionType.ToString().ToLower() == "hashtables")
+                else if (PermissionType.ToLower() == "hashtables")
                 {
                     bValue = System.Convert.ToBoolean(htblPermission["HashTables"]);
                 }
-                else if (PermissionType.ToString().ToLower() == "transversefolder")
+                else if (PermissionType.ToLower() == "transversefolder")
                 {
                     bValue = System.Convert.ToBoolean(htblPermission["TransverseFolder"]);
                 }
-                else if (PermissionType.ToString().ToLower() == "createtask")
+                else if (PermissionType.ToLower() == "createtask")
                 {
                     bValue = System.Convert.ToBoolean(htblPermission["CreateTask"]);
                 }
-                else if (PermissionType.ToString().ToLower() == "redirecttask")
+                else if (PermissionType.ToLower() == "redirecttask")
                 {
                     bValue = System.Convert.ToBoolean(htblPermission["RedirectTask"]);
                 }
-                else if (PermissionType.ToString().ToLower() == "destructtask")
+                else if (PermissionType.ToLower() == "destructtask")
                 {
                     bValue = System.Convert.ToBoolean(htblPermission["DestructTask"]);
                 }
-                else if (PermissionType.ToString().ToLower() == "collections")
+                else if (PermissionType.ToLower() == "collections")
                 {
                     bValue = System.Convert.ToBoolean(htblPermission["Collections"]);
                 }
-                else if (PermissionType.ToString().ToLower() == "editapprovals")
+                else if (PermissionType.ToLower() == "editapprovals")
                 {
                     bValue = System.Convert.ToBoolean(htblPermission["EditApprovals"]);
                 }
