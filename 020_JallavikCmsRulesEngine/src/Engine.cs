@@ -122,7 +122,7 @@ namespace Jallavik.Cms.RulesEngine
 		}
 
 		private string __Predicate_getValue(){
-			return _xdPredicate.InnerXml.ToString();
+			return _xdPredicate.InnerXml;
 		}
 
 		public string getType(){
@@ -130,7 +130,7 @@ namespace Jallavik.Cms.RulesEngine
 		}
 
 		private string __Predicate_getType(){
-			return _xdPredicate.Attributes.GetNamedItem("type").Value.ToString();
+			return _xdPredicate.Attributes.GetNamedItem("type").Value;
 		}
 
 		public System.Xml.XmlNode getArgument(int i){
@@ -441,7 +441,7 @@ namespace Jallavik.Cms.RulesEngine
 
 				oaction = oactions1[i];
 
-				switch(oaction.Attributes.GetNamedItem("type").Value.ToString()){
+				switch(oaction.Attributes.GetNamedItem("type").Value){
 					case "show-content":
 					{
 						oactions2 = oaction.ChildNodes;
