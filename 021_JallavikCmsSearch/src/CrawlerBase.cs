@@ -16,7 +16,7 @@ namespace Jallavik.Cms.Search
     {
         private const string MetadataSystemFolder = "_meta_";
         private const string PublishedContentStatus = "A";
-        private const int BuiltinUserId = 999999999;
+        private const long BuiltinUserId = EkConstants.BuiltIn;
         /// <summary>
         /// Alias setting names that trigger a full crawl rather than an incremental one.
         /// List.Contains is an ordinal, case-sensitive match, so a setting name in any other casing
