@@ -577,7 +577,7 @@ namespace Jallavik.FileSync.Framework
 				ChangeType = ChangeType.Overwrite.ToString(),
 				CurrentFilePath = targetFile,
 				Exception = skipException,
-				NewFilePath = (string)null,
+				NewFilePath = null,
 				SkipReason = FileSyncTranslator.TranslateClassic(SkipReason.UnreadableFile)
 			};
 
