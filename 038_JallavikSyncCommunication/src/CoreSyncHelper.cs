@@ -191,7 +191,7 @@ namespace Jallavik.Sync.Communication
             if (profile.SiteUrl != matchedServerInfo.ServerUrl)
             {
                 matchedServerInfo.ServerUrl = ServerUrlParser.GetSiteCommServiceUrl(profile.SiteUrl);
-                DebugWriter.WriteLine(WriterCategories.ServerInfo, string.Format(" was updated to '{0}'.", (string)matchedServerInfo.ServerUrl));
+                DebugWriter.WriteLine(WriterCategories.ServerInfo, string.Format(" was updated to '{0}'.", matchedServerInfo.ServerUrl));
                 isUpdateAsNecessary = true;
             }
             if (profile.LocalSiteConnString != matchedServerInfo.ConnectionInfo)
