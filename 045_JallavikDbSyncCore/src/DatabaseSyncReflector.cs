@@ -53,7 +53,7 @@ namespace Jallavik.DbSync.Core
         {
             // The cache key is built from the interface full name, so two interfaces with the same
             // full name share one entry.
-            string key = "GetLinkerTypes_" + queryBuilderImplementedInterface.FullName.ToString();
+            string key = "GetLinkerTypes_" + queryBuilderImplementedInterface.FullName;
 
             if (_getLinkerTypesLookUp.ContainsKey(key))
             {
