@@ -35,7 +35,7 @@ namespace Jallavik.FileSync.Common
 
 
         /// <summary>
-        /// Set to false by the constructor; the shown code gives no other meaning.
+        /// Set to false by the constructor.
         /// </summary>
         [DataMember]
         public System.Nullable<bool> ProfilesIncludeNull { get; set; }

@@ -128,7 +128,7 @@ namespace Jallavik.FileSync.Common
             profile.ESyncProfile.ReceivingSitePhysicalPath = this.SyncReceivingSitePhysicalPath;
             profile.ESyncProfile.SendingServerName = this.SyncSendingServerName;
             profile.ESyncProfile.SendingSitePhysicalPath = this.SyncSendingSitePhysicalPath;
-            // Safe.List is not shown here; it decides whether SyncingFolders is copied at all.
+            // SyncingFolders is copied only when it holds at least one folder (Safe.List).
             if (Safe.List(this.SyncingFolders))
             {
                 profile.ESyncProfile.SyncedFolders = this.SyncingFolders.Select(p => p.ToSyncedFolderInstance()).ToList();

@@ -21,8 +21,8 @@ namespace Jallavik.FileSync.Common
         public TaxonomySyncEnvelope(SyncProfileActions profile, List<TaxonomySyncCriteria> criteria)
         {
             this.SyncProfile = profile;
-            // The caller's list is stored by reference, and Initialize runs afterwards, presumably
-            // to cover a null list.
+            // The caller's list is stored by reference; Initialize afterwards replaces a null list
+            // with an empty one.
             this.CriteriaList = criteria;
 
             this.Initialize();

@@ -379,7 +379,7 @@ namespace Jallavik.DbSync.Framework.ContentWebService {
         }
         
         /// <summary>
-        /// Returns the array exactly as it is deserialized from the response. The shown code does
+        /// Returns the array exactly as it is deserialized from the response. This method does
         /// not replace a null array with an empty one, so callers should handle both.
         /// </summary>
         public Jallavik.DbSync.Framework.ContentWebService.LanguageData[] GetAddViewLanguage(Jallavik.DbSync.Framework.ContentWebService.AuthenticationHeader AuthenticationHeader, Jallavik.DbSync.Framework.ContentWebService.RequestInfoParameters RequestInfoParameters, long ContentID) {
