@@ -104,7 +104,7 @@ namespace Jallavik.Cms.Sync.Presenters
 
         /// <summary>
         /// Rebuilds the common folder lists from scratch: ID 0 for the site root, then every child
-        /// folder whose type is not 2.
+        /// folder that is not a domain folder.
         /// </summary>
         private void PrepareMultiSiteRelationship(Relationship relationship)
         {
@@ -121,7 +121,7 @@ namespace Jallavik.Cms.Sync.Presenters
             {
                 foreach (FolderData folder in folders)
                 {
-                    if (folder.FolderType != 2)
+                    if (folder.FolderType != (int)EkEnumeration.FolderType.Domain)
                     {
                         relationship.MultiSite.CommonFolderIds.Add(folder.Id);
                         relationship.MultiSite.CommonFolderPaths.Add(folder.NameWithPath);
