@@ -16,7 +16,7 @@ namespace Jallavik.Cms.Sync.Client
 		internal static SyncPreviewData GetFilePreview(Profile profile, JallavikServiceProxy caller)
 		{
 			// The preview is always requested as user 1.
-			long userId = 1;
+			long userId = Jallavik.Cms.Common.EkConstants.AdminUser;
 			SyncPreviewData data = new SyncPreviewData();
 			// Created outside the try, so a failure here is not caught and propagates to the
 			// caller.
