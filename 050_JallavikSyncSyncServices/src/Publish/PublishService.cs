@@ -116,7 +116,7 @@ namespace Jallavik.Sync.SyncServices.Publish
 					contentData = new SearchContentData();
 					contentData.ID = dataReader.GetInt64(0);
 					contentData.Language = dataReader.GetInt32(1);
-					contentData.Type = 3; //ContentType..AssetContent
+					contentData.Type = (int)Jallavik.FileSync.Common.ContentType.Asset;
 					if (!dataReader.IsDBNull(10))
 					{
 						contentData.AssetPubFile = dataReader.GetString(10) + ".pdf";
