@@ -90,15 +90,15 @@ namespace Jallavik.FileSync.Common
 			// The connection string goes through GetSecureString before logging.
 			DebugWriter.WriteLine("serverinfo", $"Loading based on sitePath={sitePath} and connectionInfo={ConnStringParser.GetSecureString(connectionInfo)}", 2);
 			XDocument xDocument = null;
-			string text = SyncStatusInfoList.MakeFilepath(sitePath, "ServerInfo85");
-			if (File.Exists(text))
+			string filePath = SyncStatusInfoList.MakeFilepath(sitePath, "ServerInfo85");
+			if (File.Exists(filePath))
 			{
 				lock (syncServerLock)
 				{
 					// FileShare.Write on the next line lets a writer keep the file open while it
 					// is read here.
-					FileUtils.TryOpenRead(text);
-					using (FileStream fileStream = File.Open(text, FileMode.Open, FileAccess.Read, FileShare.Write))
+					FileUtils.TryOpenRead(filePath);
+					using (FileStream fileStream = File.Open(filePath, FileMode.Open, FileAccess.Read, FileShare.Write))
 					{
 						StreamReader streamReader = new StreamReader(fileStream);
 						xDocument = XDocument.Load(streamReader);
@@ -154,13 +154,13 @@ namespace Jallavik.FileSync.Common
 		{
 			DebugWriter.WriteLine("serverinfo", string.Format("Loading based on sitePath={0}, connectionInfo={1} and remoteConnectionInfo={2}", sitePath, ConnStringParser.GetSecureString(connectionInfo), ConnStringParser.GetSecureString(remoteConnectionInfo)), 2);
 			XDocument xDocument = null;
-			string text = SyncStatusInfoList.MakeFilepath(sitePath, "ServerInfo85");
-			if (File.Exists(text))
+			string filePath = SyncStatusInfoList.MakeFilepath(sitePath, "ServerInfo85");
+			if (File.Exists(filePath))
 			{
 				lock (syncServerLock)
 				{
-					FileUtils.TryOpenRead(text);
-					using (FileStream fileStream = File.Open(text, FileMode.Open, FileAccess.Read, FileShare.Write))
+					FileUtils.TryOpenRead(filePath);
+					using (FileStream fileStream = File.Open(filePath, FileMode.Open, FileAccess.Read, FileShare.Write))
 					{
 						StreamReader streamReader = new StreamReader(fileStream);
 						xDocument = XDocument.Load(streamReader);
@@ -191,13 +191,13 @@ namespace Jallavik.FileSync.Common
 		{
 			DebugWriter.WriteLine("serverinfo", $"Loading based on sitePath={sitePath}", 2);
 			XDocument xDocument = null;
-			string text = SyncStatusInfoList.MakeFilepath(sitePath, "ServerInfo85");
-			if (File.Exists(text))
+			string filePath = SyncStatusInfoList.MakeFilepath(sitePath, "ServerInfo85");
+			if (File.Exists(filePath))
 			{
 				lock (syncServerLock)
 				{
-					FileUtils.TryOpenRead(text);
-					using (FileStream fileStream = File.Open(text, FileMode.Open, FileAccess.Read, FileShare.Write))
+					FileUtils.TryOpenRead(filePath);
+					using (FileStream fileStream = File.Open(filePath, FileMode.Open, FileAccess.Read, FileShare.Write))
 					{
 						StreamReader streamReader = new StreamReader(fileStream);
 						xDocument = XDocument.Load(streamReader);
@@ -239,13 +239,13 @@ namespace Jallavik.FileSync.Common
 		{
 			DebugWriter.WriteLine("serverinfo", $"Loading based on sitePath={sitePath} and loadInvalid={loadInvalid}", 2);
 			XDocument xDocument = null;
-			string text = SyncStatusInfoList.MakeFilepath(sitePath, "ServerInfo85");
-			if (File.Exists(text))
+			string filePath = SyncStatusInfoList.MakeFilepath(sitePath, "ServerInfo85");
+			if (File.Exists(filePath))
 			{
 				lock (syncServerLock)
 				{
-					FileUtils.TryOpenRead(text);
-					using (FileStream fileStream = File.Open(text, FileMode.Open, FileAccess.Read, FileShare.Write))
+					FileUtils.TryOpenRead(filePath);
+					using (FileStream fileStream = File.Open(filePath, FileMode.Open, FileAccess.Read, FileShare.Write))
 					{
 						StreamReader streamReader = new StreamReader(fileStream);
 						xDocument = XDocument.Load(streamReader);
