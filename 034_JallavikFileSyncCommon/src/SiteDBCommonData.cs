@@ -40,7 +40,7 @@ namespace Jallavik.FileSync.Common
         #endregion
 
         // object used for thread-safe access to the database IDs
-        object obj = new object();
+        object _databaseIdsLock = new object();
 
         // Dictionary that holds all IDs and their database info
         private Dictionary<string, string> _databaseIDs = new Dictionary<string, string>();
@@ -232,7 +232,7 @@ namespace Jallavik.FileSync.Common
         {
             DebugWriter.MarkMethodEntry("info");
 
-            lock (obj)
+            lock (_databaseIdsLock)
             {
                 // _databaseIDs is assigned a new dictionary in Initialize, so this branch only
                 // runs if something else set it to null.
