@@ -155,7 +155,7 @@ namespace Jallavik.ASM.BrameRia
         /// </returns>
         private bool UserHasPerms(string assetID)
         {
-            if (userId == 999999999 || userId == 18611864 || userId == 1)
+            if (userId == EkConstants.BuiltIn || userId == EkConstants.InternalAdmin || userId == EkConstants.AdminUser)
             {
                 return true;
             }

@@ -9,6 +9,7 @@ namespace Jallavik.ASM.BrameRia
   using System.Web.Security;
   using Jallavik.ASM.AssetConfig;
   using Jallavik.ASM.FileHandler;
+  using EkConstants = Jallavik.Cms.Common.EkConstants;
 
   /// <summary>
   /// Finds the stored file location for a requested asset. Private requests need the session cookie
@@ -91,7 +92,7 @@ namespace Jallavik.ASM.BrameRia
     /// </summary>
     private bool UserHasPerms(string assetID, long userId)
     {
-      if (userId == 999999999 || userId == 18611864 || userId == 1)
+      if (userId == EkConstants.BuiltIn || userId == EkConstants.InternalAdmin || userId == EkConstants.AdminUser)
       {
         return true;
       }
