@@ -56,7 +56,7 @@ namespace Jallavik.ASM.BrameRia
                     
                     // A UserId of -1 means the caller is identified from the authenticated HTTP
                     // user rather than from a stored login token.
-                    if ((long)this.UserId == -1 && EkFunctions.IsContextValid()) {
+                    if (this.UserId == -1 && EkFunctions.IsContextValid()) {
                     userData = EkDavCore.GetAuthInfo(HttpContext.Current.User.Identity.Name);
                 } else {
                     userData = EkDavCore.GetAuthInfo(this.UserId, this.LoginToken, this.ContentLanguage); 
@@ -404,15 +404,15 @@ namespace Jallavik.ASM.BrameRia
             libraryitem.Add(UserId, "UserId", null, null);
                 libraryitem.Add(ContentLanguage, "ContentLanguage", null, null);
 
-            Collection libItem = ApplicationAPI.EkLibraryRef.GetChildLibraryItemByTitlev2_0(libraryitem, (long)UserId, -1);
+            Collection libItem = ApplicationAPI.EkLibraryRef.GetChildLibraryItemByTitlev2_0(libraryitem, UserId, -1);
             if (libItem == null || libItem.Count == 0)
             {
-                ApplicationAPI.EkLibraryRef.AddLibraryItemv2_0(libraryitem, (long)UserId, -1);
+                ApplicationAPI.EkLibraryRef.AddLibraryItemv2_0(libraryitem, UserId, -1);
             }
             else
             {
                 libItem.Add(1, "UpdateLibData", null, null);
-                ApplicationAPI.EkLibraryRef.UpdateLibraryItemByIDv2_0(libItem, (long)UserId, -1);
+                ApplicationAPI.EkLibraryRef.UpdateLibraryItemByIDv2_0(libItem, UserId, -1);
             }
 
             // Content Id should always be zero whne dealing with the library
@@ -1041,7 +1041,7 @@ namespace Jallavik.ASM.BrameRia
                         if (EkFunctions.IsContextValid())
                         {
                             // Internal ContentBlock paths work fine
-                            relWebShare = (string)Jallavik.Cms.WebSearch.Utils.GetFolderPathForID(System.Convert.ToInt64(this.ID), isPrivate, HttpContext.Current);
+                            relWebShare = Jallavik.Cms.WebSearch.Utils.GetFolderPathForID(System.Convert.ToInt64(this.ID), isPrivate, HttpContext.Current);
                         }
                         String sExt = relWebShare.Replace("/", "\\") + System.IO.Path.DirectorySeparatorChar;
 
@@ -1092,7 +1092,7 @@ namespace Jallavik.ASM.BrameRia
                         if (EkFunctions.IsContextValid())
                         {
                             // Internal ContentBlock paths work fine
-                            relWebShare = (string)Jallavik.Cms.WebSearch.Utils.GetFolderPathForID(System.Convert.ToInt64(this.ID), isPrivate, HttpContext.Current);
+                            relWebShare = Jallavik.Cms.WebSearch.Utils.GetFolderPathForID(System.Convert.ToInt64(this.ID), isPrivate, HttpContext.Current);
                         }
                         String sExt = relWebShare.Replace("/", "\\") + System.IO.Path.DirectorySeparatorChar;
 
@@ -1220,7 +1220,7 @@ namespace Jallavik.ASM.BrameRia
                         if (EkFunctions.IsContextValid())
                         {
                             // Internal ContentBlock paths work fine
-                            relWebShare = (string)Jallavik.Cms.WebSearch.Utils.GetFolderPathForID(System.Convert.ToInt64(this.ID), isPrivate, HttpContext.Current);
+                            relWebShare = Jallavik.Cms.WebSearch.Utils.GetFolderPathForID(System.Convert.ToInt64(this.ID), isPrivate, HttpContext.Current);
                         }
                         String sExt = relWebShare.Replace("/", "\\") + System.IO.Path.DirectorySeparatorChar;
 
@@ -2355,7 +2355,7 @@ namespace Jallavik.ASM.BrameRia
             if (body.Length > 0)
             {
                 // Empty converted HTML adds nothing, and 0 is returned.
-                ContId = (long)ApplicationAPI.AddContent(
+                ContId = ApplicationAPI.AddContent(
                                                         userName,
                                                         "",
                                                         "",
