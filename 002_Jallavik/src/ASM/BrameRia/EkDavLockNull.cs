@@ -117,20 +117,20 @@ namespace Jallavik.ASM.BrameRia
                     if (cmsId != -1)
                     {
                         string createdItem = Name;
-                        string session2 = string.Format("{0}_{1}#CU#;", UserId, LoginToken);
-                        if (MemoryCache.Default.Contains(session2))
+                        string folderUserKey = string.Format("{0}_{1}#CU#;", UserId, LoginToken);
+                        if (MemoryCache.Default.Contains(folderUserKey))
                         {
-                            MemoryCache.Default.Remove(session2);
+                            MemoryCache.Default.Remove(folderUserKey);
                         }
 
-                        string session3 = string.Format("{0}_{1}#CD#;", UserId, LoginToken);
-                        string newList = (string)MemoryCache.Default[session3];
+                        string docUserKey = string.Format("{0}_{1}#CD#;", UserId, LoginToken);
+                        string newList = (string)MemoryCache.Default[docUserKey];
                         if (newList == null)
                         {
                             newList = string.Empty;
                         }
                         newList += string.Format("{0}#{1}#;#CD#;", cmsId, createdItem);
-                        MemoryCache.Default.Set(session3, newList, new CacheItemPolicy() { AbsoluteExpiration = DateTimeOffset.UtcNow.AddMinutes(10) });
+                        MemoryCache.Default.Set(docUserKey, newList, new CacheItemPolicy() { AbsoluteExpiration = DateTimeOffset.UtcNow.AddMinutes(10) });
                     }
                 }
             }
