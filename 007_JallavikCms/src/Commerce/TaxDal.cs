@@ -275,18 +275,18 @@ namespace Jallavik.Cms.Commerce
                     CountryTaxRateData countryTaxRate = newTaxRateData as CountryTaxRateData;
                     countryTaxRate.CountryData = new CountryData();
                     countryTaxRate.CountryData.Id = (int)reader.GetInt64(7);
-                    countryTaxRate.CountryData.Name = (string)reader.GetString(11);
+                    countryTaxRate.CountryData.Name = reader.GetString(11);
                     break;
                 case (long)CommerceTaxType.Region:
                     RegionTaxRateData regionTaxRate = newTaxRateData as RegionTaxRateData;
                     regionTaxRate.RegionData = new RegionData();
                     regionTaxRate.RegionData.Id = reader.GetInt64(7);
-                    regionTaxRate.RegionData.Name = (string)reader.GetString(9);
+                    regionTaxRate.RegionData.Name = reader.GetString(9);
                     break;
                 case (long)CommerceTaxType.PostalCode:
                     PostalCodeTaxRateData postalCodeTaxRate = newTaxRateData as PostalCodeTaxRateData;
-                    postalCodeTaxRate.PostalCode = (string)reader.GetString(8);
-                    postalCodeTaxRate.RegionId = (long)reader.GetInt64(10);
+                    postalCodeTaxRate.PostalCode = reader.GetString(8);
+                    postalCodeTaxRate.RegionId = reader.GetInt64(10);
                     break;
                 default:
                     break;
