@@ -35,8 +35,8 @@ namespace Jallavik.Cms.DataIO
 
 						command.Parameters.Clear();
 						command.Parameters.Add(SqlDbParameter.SqlInParameter("ObjectType", Convert.ToInt32(objectType), DbType.Int32, 4));
-						command.Parameters.Add(SqlDbParameter.SqlInParameter("ObjectId", Convert.ToInt64(objectId), DbType.Int64, 8));
-						command.Parameters.Add(SqlDbParameter.SqlInParameter("ObjectLanguage", Convert.ToInt32(objectLanguage), DbType.Int32, 4));
+						command.Parameters.Add(SqlDbParameter.SqlInParameter("ObjectId", objectId, DbType.Int64, 8));
+						command.Parameters.Add(SqlDbParameter.SqlInParameter("ObjectLanguage", objectLanguage, DbType.Int32, 4));
                     command.CommandText = "l10n_LocalizationObjectTable_GetObject";
                     command.CommandType = System.Data.CommandType.StoredProcedure;
                     connection.Open();

@@ -345,10 +345,10 @@ namespace Jallavik.Cms.BusinessObjects.Content
 
                 // The checkout must come before SaveContent. The save writes into the checked-out
                 // copy, and CheckIn then commits it.
-                EkContentInstance.CheckContentOutv2_0(Convert.ToInt64(contentData.Id), Convert.ToInt16(contentData.IsSearchable));
+                EkContentInstance.CheckContentOutv2_0(contentData.Id, Convert.ToInt16(contentData.IsSearchable));
 
                 SaveContent(contentData);
-                EkContentInstance.CheckIn(Convert.ToInt64(contentData.Id), "");
+                EkContentInstance.CheckIn(contentData.Id, "");
 
                 long workflowDefinitionId = GetAdvancedWorkflowDefinitionId(contentData.Id, contentData.FolderId, EkContentInstance.RequestInformation.ContentLanguage, EkContentInstance.RequestInformation);
 
@@ -369,7 +369,7 @@ namespace Jallavik.Cms.BusinessObjects.Content
                 }
                 else
                 {
-                    EkContentInstance.SubmitForPublicationv2_0(Convert.ToInt64(contentData.Id), contentData.FolderId, "");
+                    EkContentInstance.SubmitForPublicationv2_0(contentData.Id, contentData.FolderId, "");
                 }
 
                 EnableContentPrivacySettings(contentData);
@@ -453,7 +453,7 @@ namespace Jallavik.Cms.BusinessObjects.Content
         /// </summary>
         private void EnableContentPrivacySettings(ContentData contentData)
         {
-            if (EkContentInstance.IsAllowed(Convert.ToInt64(contentData.Id), 0, "users", "IsAdmin", 0) || (EkContentInstance.IsARoleMemberForContent((long)EkEnumeration.CmsRoleIds.AdminFolderUsers, Convert.ToInt64(contentData.Id), contentData.UserId, false)))
+            if (EkContentInstance.IsAllowed(contentData.Id, 0, "users", "IsAdmin", 0) || (EkContentInstance.IsARoleMemberForContent((long)EkEnumeration.CmsRoleIds.AdminFolderUsers, contentData.Id, contentData.UserId, false)))
             {
                 if (contentData.IsPermissionsInherited == false)
                 {
@@ -461,7 +461,7 @@ namespace Jallavik.Cms.BusinessObjects.Content
 
                     // Disable inheritance on this node
                     parameters = new Collection();
-                    parameters.Add(Convert.ToInt64(contentData.Id), "ItemID", null, null);
+                    parameters.Add(contentData.Id, "ItemID", null, null);
                     parameters.Add("content", "RequestType", null, null);
 
                     Content.DisableItemInheritancev2_0(parameters);

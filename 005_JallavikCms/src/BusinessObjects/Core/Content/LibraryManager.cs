@@ -726,7 +726,7 @@ namespace Jallavik.Cms.BusinessObjects.Core.Content
 
                 if (long.TryParse(tempCol["ParentID"].ToString(), out db_val_l) && db_val_l > 0)
                 {
-                    tempData.ParentId = Convert.ToInt64(db_val_l);
+                    tempData.ParentId = db_val_l;
                 }
 
                 if (int.TryParse(tempCol["Searchable"].ToString(), out db_val_i) && db_val_i > 0)
