@@ -128,7 +128,7 @@ namespace Jallavik.Cms.Analytics.Providers.WebTrends
                     var requestedDimensionName = data.SelectToken("definition").SelectToken("dimensions").First.SelectToken("name").ToString();
                     var requestedDimensionId = data.SelectToken("definition").SelectToken("dimensions").First.SelectToken("ID").ToString();
                     var responseDataSet = new DataSet("rawTable");
-                    var isTimePeriod = "timeperiod" == (requestedDimensionId.ToLower().ToString());
+                    var isTimePeriod = "timeperiod" == (requestedDimensionId.ToLower());
                     // One count is produced per item under SubRows. The number of counts becomes
                     // TotalResults, and so the number of data rows.
                     var totals = (data.SelectToken("data")?.Children()["SubRows"].Children().Children()
@@ -363,7 +363,7 @@ namespace Jallavik.Cms.Analytics.Providers.WebTrends
                                 aggregatesArray[c].MetricName = webTrendsReport.Entries.ElementAt(0).Metrics.ElementAt(c).Key; // row aggregate - just get first node row for this
                                 aggregatesArray[c].MetricValue = (double)summedValues[c]; // calctotal
 
-                                if (Convert.ToString((string)webTrendsReport.Entries.ElementAt(0).Metrics.ElementAt(c).Key).Equals("AvgVisitDurationMin", StringComparison.CurrentCultureIgnoreCase))
+                                if (((string)webTrendsReport.Entries.ElementAt(0).Metrics.ElementAt(c).Key).Equals("AvgVisitDurationMin", StringComparison.CurrentCultureIgnoreCase))
                                 {
                                     // The total average duration is a weighted mean: the sum of
                                     // the per-row TotalAvgVisitDuration products divided by the
@@ -373,14 +373,14 @@ namespace Jallavik.Cms.Analytics.Providers.WebTrends
                                     // both go away from zero.
                                     dataTable.Rows[webTrendsReport.TotalResults][columnHeaderArray[c]] = Math.Round(Math.Round((Convert.ToDecimal(Math.Round(Convert.ToDecimal((dataTable.Compute("Sum(TotalAvgVisitDuration)", ""))), 2)) / Convert.ToDecimal(summedValues[0])), 3, MidpointRounding.AwayFromZero), 2, MidpointRounding.AwayFromZero);
                                 }
-                                else if (Convert.ToString((string)webTrendsReport.Entries.ElementAt(0).Metrics.ElementAt(c).Key).Equals("ViewsperVisit", StringComparison.CurrentCultureIgnoreCase))
+                                else if (((string)webTrendsReport.Entries.ElementAt(0).Metrics.ElementAt(c).Key).Equals("ViewsperVisit", StringComparison.CurrentCultureIgnoreCase))
                                 {
                                     // Views per visit in the Total row is the second summed column
                                     // divided by the first. For example, 120 / 40 = 3.00. Both
                                     // indexes are positional, like the weighting columns above.
                                     dataTable.Rows[webTrendsReport.TotalResults][columnHeaderArray[c]] = Math.Round(Math.Round((Convert.ToDecimal(summedValues[1]) / Convert.ToDecimal(summedValues[0])), 3, MidpointRounding.AwayFromZero), 2, MidpointRounding.AwayFromZero);
                                 }
-                                else if (Convert.ToString((string)webTrendsReport.Entries.ElementAt(0).Metrics.ElementAt(c).Key).Equals("BounceRate", StringComparison.CurrentCultureIgnoreCase))
+                                else if (((string)webTrendsReport.Entries.ElementAt(0).Metrics.ElementAt(c).Key).Equals("BounceRate", StringComparison.CurrentCultureIgnoreCase))
                                 {
                                     dataTable.Rows[webTrendsReport.TotalResults][columnHeaderArray[c]] = Math.Round(Math.Round((Convert.ToDecimal(Math.Round(Convert.ToDecimal((dataTable.Compute("Sum(TotalBounceRate)", ""))), 2, MidpointRounding.AwayFromZero)) / Convert.ToDecimal(summedValues[0])), 3, MidpointRounding.AwayFromZero), 2, MidpointRounding.AwayFromZero);
                                 }

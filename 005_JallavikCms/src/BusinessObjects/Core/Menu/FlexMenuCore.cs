@@ -110,7 +110,7 @@ namespace Jallavik.Cms.BusinessObjects.Core.Menu
             string zeros = "00000000";
             if (id.Length > 0)
             {
-                hc = System.Convert.ToString(id.GetHashCode(), 16).ToString();
+                hc = System.Convert.ToString(id.GetHashCode(), 16);
                 hc3 = "e" + zeros.Substring(0, 8 - hc.Length) + hc;
             }
             return hc3;
@@ -1558,8 +1558,8 @@ namespace Jallavik.Cms.BusinessObjects.Core.Menu
                         removeRequired = true;
                         if (EnableAjax && (itemNode.Name.ToLowerInvariant() == "item") && (itemNode.ParentNode.Name.ToLower() == "menu"))
                         {
-                            if ((itemNode.ParentNode.SelectSingleNode("MenuSelected") != null && itemNode.ParentNode.SelectSingleNode("MenuSelected").InnerText.ToString() == "true")
-                                || (itemNode.ParentNode.SelectSingleNode("ChildMenuSelected") != null && itemNode.ParentNode.SelectSingleNode("ChildMenuSelected").InnerText.ToString() == "true"))
+                            if ((itemNode.ParentNode.SelectSingleNode("MenuSelected") != null && itemNode.ParentNode.SelectSingleNode("MenuSelected").InnerText == "true")
+                                || (itemNode.ParentNode.SelectSingleNode("ChildMenuSelected") != null && itemNode.ParentNode.SelectSingleNode("ChildMenuSelected").InnerText == "true"))
                             {
                                 //Retrieve the subnode submenu's child and null it if that submenu is not selected 
                                 if (itemNode.SelectSingleNode("ItemType").InnerText.ToLower() == "submenu")
@@ -2437,11 +2437,11 @@ namespace Jallavik.Cms.BusinessObjects.Core.Menu
                 {
                     if (m_xsltDoc != null && m_xsltDoc.InnerXml != null && (m_xsltDoc.InnerXml.Length) > 0)
                     {
-                        m_text = EkXml.XSLTransform(m_xmlDoc.InnerXml.ToString(), m_xsltDoc.InnerXml.ToString());
+                        m_text = EkXml.XSLTransform(m_xmlDoc.InnerXml, m_xsltDoc.InnerXml);
                     }
                     else
                     {
-                        m_text = m_xmlDoc.InnerXml.ToString();
+                        m_text = m_xmlDoc.InnerXml;
                     }
                 }
                 xhtml = m_text;

@@ -117,10 +117,10 @@ namespace Jallavik.Cms.Analytics.Providers.Google.OAuth2
                             switch (header.ColumnType.ToLower())
                             {
                                 case "dimension":
-                                    dimensionList.Add(new KeyValuePair<Dimension, string>(header.Name.ToString().Replace("ga:", ""), item[i].ToString()));
+                                    dimensionList.Add(new KeyValuePair<Dimension, string>(header.Name.Replace("ga:", ""), item[i].ToString()));
                                     break;
                                 case "metric":
-                                    metricList.Add(new KeyValuePair<Metric, string>(header.Name.ToString().Replace("ga:", ""), item[i].ToString()));
+                                    metricList.Add(new KeyValuePair<Metric, string>(header.Name.Replace("ga:", ""), item[i].ToString()));
                                     break;
                             }
                             i++;
