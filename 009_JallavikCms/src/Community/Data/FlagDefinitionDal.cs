@@ -93,7 +93,7 @@ namespace Jallavik.Cms.Community.Data
             catch (Exception ex)
             {
                 // Will throw an application exception regardless
-                throw new ApplicationException(ex.Message.ToString());
+                throw new ApplicationException(ex.Message);
             }
         }
 
@@ -149,7 +149,7 @@ namespace Jallavik.Cms.Community.Data
             catch (Exception ex)
             {
                 // Will throw an application exception regardless
-                throw new ApplicationException(ex.Message.ToString());
+                throw new ApplicationException(ex.Message);
             }
             finally
             {
@@ -264,7 +264,7 @@ namespace Jallavik.Cms.Community.Data
             catch (Exception ex)
             {
                 // Will throw an application exception regardless
-                throw new ApplicationException(ex.Message.ToString());
+                throw new ApplicationException(ex.Message);
             }
 
             return flagItemDataList;
@@ -376,7 +376,7 @@ namespace Jallavik.Cms.Community.Data
             catch (Exception ex)
             {
                 // Will throw an application exception regardless
-                throw new ApplicationException(ex.Message.ToString());
+                throw new ApplicationException(ex.Message);
             }
 
             return flagDefinitionData;

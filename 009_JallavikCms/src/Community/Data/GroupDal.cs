@@ -312,7 +312,7 @@ namespace Jallavik.Cms.Community.Data
                 }
                 // Only the message is kept when rethrowing. The original exception and its stack
                 // trace are not attached.
-                throw new ApplicationException(e.Message.ToString());
+                throw new ApplicationException(e.Message);
             }
             return id;
         }
@@ -377,7 +377,7 @@ namespace Jallavik.Cms.Community.Data
             }
             catch (Exception e)
             {
-                throw new ApplicationException(e.Message.ToString());
+                throw new ApplicationException(e.Message);
             }
         }
 
@@ -430,7 +430,7 @@ namespace Jallavik.Cms.Community.Data
             }
             catch (Exception e)
             {
-                throw new ApplicationException(e.Message.ToString());
+                throw new ApplicationException(e.Message);
             }
         }
 
@@ -470,7 +470,7 @@ namespace Jallavik.Cms.Community.Data
             }
             catch (Exception e)
             {
-                throw new ApplicationException(e.Message.ToString());
+                throw new ApplicationException(e.Message);
             }
 
             return groupId;
@@ -512,7 +512,7 @@ namespace Jallavik.Cms.Community.Data
             }
             catch (Exception e)
             {
-                throw new ApplicationException(e.Message.ToString());
+                throw new ApplicationException(e.Message);
             }
 
             return groupId;
@@ -573,7 +573,7 @@ namespace Jallavik.Cms.Community.Data
             }
             catch (Exception e)
             {
-                throw new ApplicationException(e.Message.ToString());
+                throw new ApplicationException(e.Message);
             }
 
             return userDataList;
