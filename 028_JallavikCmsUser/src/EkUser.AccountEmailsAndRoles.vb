@@ -143,7 +143,7 @@ Partial Public NotInheritable Class EkUser
             Message = Message.Replace("\n", ControlChars.NewLine)
             SendEmail(EmailFrom, emailTo, Subject, Message)
         Catch ex As Exception
-            Throw New Exception(ex.Message.ToString() & " [EkUser->SendReqActivateAccEmail]")
+            Throw New Exception(ex.Message & " [EkUser->SendReqActivateAccEmail]")
         End Try
     End Sub
 
@@ -257,7 +257,7 @@ Partial Public NotInheritable Class EkUser
             SendEmail(EmailFrom, EmailTo, Subject, Message)
 
         Catch ex As Exception
-            Throw New Exception(ex.Message.ToString() & " [EkUser->SendPasswordResetEmail]")
+            Throw New Exception(ex.Message & " [EkUser->SendPasswordResetEmail]")
         End Try
     End Sub
 
@@ -390,7 +390,7 @@ Partial Public NotInheritable Class EkUser
             End If
             Return (strPwd)
         Catch ex As Exception
-            Throw New Exception(ex.Message.ToString() & " [UserAPI->ResetMembershipUserPassword]")
+            Throw New Exception(ex.Message & " [UserAPI->ResetMembershipUserPassword]")
         End Try
     End Function
 
@@ -420,7 +420,7 @@ Partial Public NotInheritable Class EkUser
             End If
             RequestResetMembershipPassword(cUser)
         Catch ex As Exception
-            Throw New Exception(ex.Message.ToString() & " [UserAPI->EmailUserPasswordResetLink]")
+            Throw New Exception(ex.Message & " [UserAPI->EmailUserPasswordResetLink]")
         End Try
         Return result
     End Function
@@ -429,7 +429,7 @@ Partial Public NotInheritable Class EkUser
         Dim activationGUID As String = ""
         Try
             Dim userObj As New DataIO.EkUserRW(m_RequestInfo)
-            activationGUID = System.Guid.NewGuid.ToString().Replace("-", "").ToString
+            activationGUID = System.Guid.NewGuid.ToString().Replace("-", "")
             userObj.RequestResetMembershipPassword(cUser("UserID"), activationGUID)
 
             If (m_RequestInfo.EnableMessaging) Then

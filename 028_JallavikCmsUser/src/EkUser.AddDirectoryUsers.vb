@@ -120,7 +120,7 @@ Partial Public NotInheritable Class EkUser
 						' The activation code is a GUID with its hyphens removed, 32 hex
 						' characters. It is stored as UserGUID and mailed with the activation
 						' request.
-						activationCode = Guid.NewGuid().ToString().Replace("-", "").ToString()
+						activationCode = Guid.NewGuid().ToString().Replace("-", "")
 						tmpUserVal.Add(activationCode, "UserGUID")
 
 					End If
