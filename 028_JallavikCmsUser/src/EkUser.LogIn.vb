@@ -197,10 +197,10 @@ Partial Public NotInheritable Class EkUser
                 ElseIf CLng(ADUser("ADAuthentication")) = 2 AndAlso ekUserStore Then
                     If (EkL.ValidADLic AndAlso EkL.ValidLicDomain) Or ServerName = "localhost" Or ServerName = "127.0.0.1" Then
                         result = pLDAPLogInUser(0, ADUser, username, Password, ADUser("ADDomainName").ToString(), Protocol)
-                        Dim str As String = EkFunctions.GetLDAPSettings(ADUser("ADDomainName").ToString()).Base
+                        Dim ldapBase As String = EkFunctions.GetLDAPSettings(ADUser("ADDomainName").ToString()).Base
                         ' Domain is replaced by the LDAP base so that the lookup at 225 uses
                         ' that base.
-                        Domain = str
+                        Domain = ldapBase
                     Else
                         If m_refMsg Is Nothing Then
                             m_refMsg = New EkMessageHelper(m_RequestInfo)

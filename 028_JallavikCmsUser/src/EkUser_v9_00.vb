@@ -541,7 +541,7 @@ Partial Public NotInheritable Class EkUser
     ''' <param name="OrderBy">the order of the groups</param>
     ''' <returns>Returns a list of groups.</returns>
     Public Function GetGroupsUserIsInv2_0(ByVal UserID As Long, ByVal OrderBy As GroupOrderBy) As Collection
-        Dim result, collection1, collection2 As Collection
+        Dim result, groups, group As Collection
         Dim callerId As Long = Me.m_iCallerId
         Dim isRoleAdmin As Boolean = IsARoleMember(EkEnumeration.CmsRoleIds.CommunityAdmin, callerId, False)
 
@@ -554,12 +554,12 @@ Partial Public NotInheritable Class EkUser
                  (isRoleAdmin) _
             Then
 
-                collection1 = pGetGroupsUserIsInv2_0(UserID, OrderBy)
+                groups = pGetGroupsUserIsInv2_0(UserID, OrderBy)
 
-                For Each collection2 In collection1
-                    collection2.Add(FormatDisplayName(collection2.Item("GroupName"), (collection2.Item("GroupDomain")), 1), "DisplayGroupName")
+                For Each group In groups
+                    group.Add(FormatDisplayName(group.Item("GroupName"), (group.Item("GroupDomain")), 1), "DisplayGroupName")
                 Next
-                Return (collection1)
+                Return (groups)
             Else
                 result = New Collection
                 If m_refMsg Is Nothing Then
@@ -571,8 +571,8 @@ Partial Public NotInheritable Class EkUser
         Catch ex As Exception
             EkException.ThrowException(ex)
         Finally
-            collection1 = Nothing
-            collection2 = Nothing
+            groups = Nothing
+            group = Nothing
         End Try
 
         Return (New Collection)
