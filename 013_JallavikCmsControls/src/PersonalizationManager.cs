@@ -585,7 +585,7 @@ namespace Jallavik.Cms.Controls
                             }
                         }
                         if (mode.Name.ToLower() == "catalog") showButton = m_permPersonalizeAddOnly;
-                        if (mode.Name.ToLower().ToLower() == "browse") showButton = false;
+                        if (mode.Name.ToLower() == "browse") showButton = false;
 
                         if (showButton)
                         {
@@ -624,7 +624,7 @@ namespace Jallavik.Cms.Controls
                             }
 
 
-                            if (mode.Name.ToLower().ToLower() == "browse")
+                            if (mode.Name.ToLower() == "browse")
                             {
                                 // prevent miskilled button from showing
                                 if (this.m_manager.DisplayMode == WebPartManager.BrowseDisplayMode)
