@@ -55,7 +55,7 @@ Partial Public Class EkContentRW
                                     ' Only the first occurrence of this rule's ekv marker is reset
                                     ' to 0 for each copied row, so each row renames one marker in
                                     ' the HTML.
-                                    strInputString = Replace(strInputString, strEkv, "ekv=""" & CStr(CLng("0")) & """", 1)
+                                    strInputString = Replace(strInputString, strEkv, "ekv=""0""", 1)
                                     ' The following creates a new validation record using the current form validation content ID.
                                     Using connExtI As SqlConnection = New SqlConnection(m_RequestInfo.ConnectionString)
                                         Using cmdExtI As SqlCommand = New SqlCommand("cms_AddFormValidation", connExtI)
@@ -85,7 +85,7 @@ Partial Public Class EkContentRW
                                         Using drFormValEdit As SqlDataReader = cmdEdit.ExecuteReader()
                                             Do While drFormValEdit.Read
                                                 strEkv = "ekv=""" & drFormValEdit("validation_id") & """"
-                                                strInputString = Replace(strInputString, strEkv, "ekv=""" & CStr(CLng("0")) & """", 1)
+                                                strInputString = Replace(strInputString, strEkv, "ekv=""0""", 1)
                                                 ' The following creates a new validation record using the current form validation content ID.
                                                 Using connExtI As SqlConnection = New SqlConnection(m_RequestInfo.ConnectionString)
                                                     Using cmdExtI As SqlCommand = New SqlCommand("cms_AddFormValidation", connExtI)
