@@ -1586,7 +1586,9 @@ namespace Jallavik.Cms.Community
             Log.WriteStartMethod();
             try
             {
-                return (CreateMessageBoardRecord(messageBoardData.ObjectId, messageBoardData.ObjectType, messageBoardData.MessageText, messageBoardData.IsModerated, messageBoardData.UserId));
+                // The message is the caller's own; only the internal admin posts for the user the data names.
+                long callerUserId = (RequestInformation.CallerId == InternalAdminId) ? messageBoardData.UserId : RequestInformation.CallerId;
+                return (CreateMessageBoardRecord(messageBoardData.ObjectId, messageBoardData.ObjectType, messageBoardData.MessageText, messageBoardData.IsModerated, callerUserId));
             }
             finally
             {
@@ -1606,9 +1608,11 @@ namespace Jallavik.Cms.Community
             CheckUserLogin();
             try
             {
-                MessageBoardData currData = this.GetMessageBoardEntry(messageBoardData.MessageId, messageBoardData.ObjectId, messageBoardData.ObjectType, messageBoardData.IsModerated, messageBoardData.UserId);
+                // Rights are the caller's; only the internal admin acts for the user the data names.
+                long callerUserId = (RequestInformation.CallerId == InternalAdminId) ? messageBoardData.UserId : RequestInformation.CallerId;
+                MessageBoardData currData = this.GetMessageBoardEntry(messageBoardData.MessageId, messageBoardData.ObjectId, messageBoardData.ObjectType, messageBoardData.IsModerated, callerUserId);
                 messageBoardData.Status = currData.Status;
-                this.UpdateRecord(messageBoardData, currData, messageBoardData.IsModerated, messageBoardData.UserId);
+                this.UpdateRecord(messageBoardData, currData, messageBoardData.IsModerated, callerUserId);
 
                 OnAfterUpdate(messageBoardData);
 
