@@ -19,6 +19,13 @@ namespace Jallavik.ASM.BrameRia.Security
             string authHeader = app.Request.Headers["Authorization"];
             if ((authHeader == null) || (authHeader.Substring(0, 5).ToLower() != "forms"))
                 Unauthorized();
+            else
+            {
+                // The scheme word is followed by "user:password" in Base64, as Basic sends it.
+                string[] values = new System.Text.UTF8Encoding().GetString(Convert.FromBase64String(authHeader.Substring(6))).Split(':');
+                if (!Authenticate(values[0], values[1]))
+                    Unauthorized();
+            }
         }
 
         protected virtual bool Authenticate(string userName, string password)
