@@ -125,4 +125,34 @@ namespace Jallavik.ASM.BrameRia.Tests
             Assert.Equal(png, site.Site.Request("GET", "/uploadedfiles/photo.png?TargetTypeID=phone").Body);
         }
     }
+
+    /// <summary>A folder of one file served through the forms authentication module, which 029's Web.config does not name.</summary>
+    public class FormsAuthenticationTests
+    {
+        private static string Forms(string credentials)
+        {
+            return "Authorization: Forms " + Convert.ToBase64String(Encoding.UTF8.GetBytes(credentials));
+        }
+
+        [Fact]
+        public void FormsCredentialsAreCheckedAgainstTheModulesUser()
+        {
+            string folder = Path.Combine(Path.GetTempPath(), "002-forms-" + Guid.NewGuid().ToString("N"));
+            Directory.CreateDirectory(folder);
+            File.WriteAllText(Path.Combine(folder, "Web.config"), "<configuration><system.web><authentication mode=\"None\" /><httpModules>"
+                + "<add name=\"Forms\" type=\"Jallavik.ASM.BrameRia.Security.FormsAuthenticationModule, Jallavik.ASM.BrameRia\" />"
+                + "</httpModules></system.web></configuration>");
+            File.WriteAllText(Path.Combine(folder, "notes.txt"), "notes");
+            using (var link = System.Diagnostics.Process.Start("ln", "-s \"" + AppDomain.CurrentDomain.BaseDirectory.TrimEnd('/') + "\" \"" + Path.Combine(folder, "bin") + "\""))
+            {
+                link.WaitForExit();
+            }
+            var site = (Site)System.Web.Hosting.ApplicationHost.CreateApplicationHost(typeof(Site), "/", folder);
+
+            Assert.Equal("notes", site.Request("GET", "/notes.txt", Forms("User1:pwd")).Text);
+            Assert.Equal(401, site.Request("GET", "/notes.txt", Forms("User1:other")).Status);
+            Assert.Equal(401, site.Request("GET", "/notes.txt").Status);
+            Directory.Delete(folder, true);
+        }
+    }
 }
