@@ -63,6 +63,13 @@ Public Class ContentApiTests
     End Sub
 
     <Fact>
+    Public Sub BreadcrumbNodeWithAScriptUrlIsNotLinked()
+        Dim api As ContentAPI = NewContentApi()
+        Dim nodes() As SitemapPath = {New SitemapPath With {.Title = "Back", .Url = "javascript:history.back()", .Description = ""}}
+        Assert.Equal("Back", api.RenderFolderBreadcrumbHtml(nodes, " &gt; ", True, "_self", False, "/site/other.aspx"))
+    End Sub
+
+    <Fact>
     Public Sub ListFormatsPlaceTheFieldsByListType()
         Dim api As ContentAPI = NewContentApi()
         Dim item As New ContentBase With {.Id = 42, .Title = "News", .QuickLink = "/news.aspx", .ContentStatus = "A"}
