@@ -205,8 +205,8 @@ namespace Jallavik.Cms.BusinessObjects.Localization
                     {
                         xni.MoveNext();
                         id = skeleton.GetValueAsLong(xni.Current, "@resname", 0);
-                        // Missing menuid reads as 0. UpdateData then looks the parent menu up by
-                        // item id and source language.
+                        // Missing menuid reads as 0. UpdateData looks the parent menu up by item id
+                        // and source language in any case.
                         menuId = skeleton.GetValueAsLong(xni.Current, "@tellara:menuid", 0);
                         name = skeleton.GetValueAsString(xni.Current, "xlf:group[@resname='Title']/skeleton", string.Empty);
                         desc = skeleton.GetValueAsString(xni.Current, "xlf:group[@resname='Description']/skeleton", string.Empty);
@@ -247,10 +247,8 @@ namespace Jallavik.Cms.BusinessObjects.Localization
                 {
                     try
                     {
-                        if (0 == row.MenuID)
-                        {
-                            row.MenuID = System.Convert.ToInt64(menuItemTA.GetMenuID(row.id, sourceLanguageId));
-                        }
+                        // The item's own menu decides the permission, not the menu id the file names.
+                        row.MenuID = System.Convert.ToInt64(menuItemTA.GetMenuID(row.id, sourceLanguageId));
 
                         if (row.MenuID != lastMenuId)
                         {
