@@ -62,8 +62,9 @@ namespace Jallavik.Cms.Commerce
         /// </summary>
         public void Add(ContractData contractData)
         {
-            // No permission or validation check is made here, unlike Coupon.Add; the data is
-            // handed straight to the data layer.
+            // No validation check is made here, unlike Coupon.Add; once the caller passes the
+            // commerce-admin check the data is handed straight to the data layer.
+            this.CheckUserPermission();
             this.ContractDal.AddContract(contractData);
         }
 
@@ -72,6 +73,7 @@ namespace Jallavik.Cms.Commerce
         /// </summary>
         public void Update(ContractData contractData)
         {
+            this.CheckUserPermission();
             this.ContractDal.UpdateContract(contractData);
         }
 
@@ -80,6 +82,7 @@ namespace Jallavik.Cms.Commerce
         /// </summary>
         public void Delete(long contractId)
         {
+            this.CheckUserPermission();
             this.ContractDal.DeleteContract(contractId);
         }
 
