@@ -120,7 +120,7 @@ namespace Jallavik.Cms.Settings.UrlAliasing
                 {
                     ReplacementCharacter character = GetItem(Id);
                     character = Jallavik.Cms.ObjectFactory.GetReplacementCharacterValidator(RequestInformation).validate(character, EkEnumeration.CRUDMode.Delete);
-                    AliasRuleData data = Jallavik.Cms.ObjectFactory.GetAliasRuleManager(RequestInformation).GetItem(Id);
+                    AliasRuleData data = Jallavik.Cms.ObjectFactory.GetAliasRuleManager(RequestInformation).GetItem(character.ConfigId);
                     OnBeforeUpdateConfiguration(data);
                     ReplacementCharacterDal.Delete(Id);
                     OnAfterUpdateConfiguration(data);
