@@ -603,6 +603,11 @@ Partial Public Class EkContent
     End Sub
 
     Public Sub UpdateFolderTaxonomies(folderid As Long, TaxonomiesIdList As List(Of Long))
+        ' The folder row is written below, so the caller needs the rights UpdateFolderPropertiesv2_0 asks for.
+        Dim folderType As EkEnumeration.FolderType = GetFolderType(folderid)
+        If Not IsAllowed(folderid, 0, "folder", "EditFolders", 0) AndAlso (folderType = EkEnumeration.FolderType.Catalog AndAlso Not IsARoleMember(EkEnumeration.CmsRoleIds.CommerceAdmin, m_RequestInfo.CallerId, False) OrElse Not folderType = EkEnumeration.FolderType.Catalog AndAlso Not IsARoleMemberForFolder(EkEnumeration.CmsRoleIds.EditorAdmin, folderid, m_RequestInfo.CallerId, False)) Then
+            Throw New Exception(GetMessage("com: user does not have permission"))
+        End If
         ' GetFolderInfov2_0 returns Nothing when the folder is missing or only traversable. In
         ' that case Contains throws.
         Dim folderInfoCollection As Collection = Me.GetFolderInfov2_0(folderid)
