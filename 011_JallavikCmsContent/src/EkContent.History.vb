@@ -76,9 +76,9 @@ Partial Public Class EkContent
 
         Dim result As Collection = Nothing
         Try
-            ' Permission is checked against cId only. assetId and SearchText go to the search
-            ' unchanged.
-            If False = Me.IsAllowed(cId, 0, "content", "ReadOnly", 0) Then
+            ' Permission is checked against the content that holds assetId, whose history is
+            ' searched. assetId and SearchText go to the search unchanged.
+            If False = Me.IsAllowed(GetContentIDFromAssetId(assetId), 0, "content", "ReadOnly", 0) Then
                 Throw New System.Exception(GetMessage("com: user does not have permission"))
             End If
             result = (New EkContentRW(m_RequestInfo)).SearchAssetHistory(assetId, SearchText)
