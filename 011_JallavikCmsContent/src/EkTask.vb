@@ -380,7 +380,7 @@ Public Class EkTask
             End If
 
             If Not currenttask Is Nothing Then
-                If Not Me.bTaskPermission() Then
+                If Not Me.bTaskPermission(currenttask) Then
                     UpdateTask = True
                     If (m_refMsg Is Nothing) Then
                         m_refMsg = New EkMessageHelper(m_RequestInfo)
@@ -550,7 +550,9 @@ Public Class EkTask
                 If InStr(1, TaskIDs, ",") = 0 And Not bUserIsAdmin Then
                     objDA.GetTaskCollection(-1, CLng(TaskIDs), -1, "", ObjTasks, EkEnumeration.ReturnType.Tasks, "", Nothing, "")
                     If ObjTasks.Count > 0 Then Interrogate(ObjTasks.Item(1))
-                    If ObjTasks.Count > 0 AndAlso Not bTaskPermission() Then
+                    ' A forced delete goes with the deletion of the task's content or folder, which its
+                    ' caller has cleared, so it asks only for a logged-in user.
+                    If ObjTasks.Count > 0 AndAlso Not If(ForceDelete, content.IsAllowed(0, 0, "users", "IsLoggedIn", 0), bTaskPermission(ObjTasks.Item(1))) Then
                         EkException.ThrowException(New Exception(m_refMsg.GetMessage("com: user does not have permission")))
                     End If
                 ElseIf Not bUserIsAdmin Then
@@ -1368,10 +1370,10 @@ Public Class EkTask
         Dim objRequestCallerId As Long = m_iCallerId
         Dim objTask As EkTask
         Try
-            If Not bTaskPermission() Then
+            objTask = GetTaskByID(TaskID)
+            If Not bTaskPermission(objTask) Then
                 EkException.ThrowException(New Exception("com: user does not have permission"))
             End If
-            objTask = GetTaskByID(TaskID)
             GetTaskState = objTask.State
 
         Catch ex As Exception
@@ -1582,11 +1584,14 @@ Public Class EkTask
     End Function
 
     ''' <summary>
-    ''' check whether user has permission to access the task data
+    ''' check whether user has permission to access the task data: the user who assigned, created
+    ''' or is assigned the task, a member of its group, a user with edit rights on its content (for a
+    ''' forum reply, the moderator's rights), an admin or a member of the task role
     ''' </summary>
+    ''' <param name="task">the stored task</param>
     ''' <returns>boolean</returns>
     ''' <remarks></remarks>
-    Private Function bTaskPermission() As Boolean
+    Private Function bTaskPermission(ByVal task As TaskData) As Boolean
         Dim colTaskResults As Collection = New Collection()
         Dim Users_Col As Collection
         Dim Permit_Col As Collection
@@ -1602,7 +1607,10 @@ Public Class EkTask
             If Not Content.IsAllowed(0, 0, "users", "IsLoggedIn", 0) Then
                 Return False
             End If
-            Return True
+            If CStr(objRequestCallerId) = task.AssignedByUserID OrElse objRequestCallerId = task.AssignedToUserID OrElse objRequestCallerId = task.CreatedByUserID Then Return True
+            If task.AssignToUserGroupID > 0 AndAlso objDA.IsAGroupMember(objRequestCallerId, task.AssignToUserGroupID) Then Return True
+            If task.ContentID > 0 AndAlso Content.IsAllowed(task.ContentID, 0, "content", If(task.TaskTypeID = EkEnumeration.TaskType.TopicReply, "AddToImageLib", "Edit"), 0) Then Return True
+            Return Content.IsAllowed(0, 0, "users", "IsAdmin", 0) OrElse Content.IsARoleMember(EkEnumeration.CmsRoleIds.TaskView, objRequestCallerId, False)
 
         Catch ex As Exception
             EkException.ThrowException(ex)
