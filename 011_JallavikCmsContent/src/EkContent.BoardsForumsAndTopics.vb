@@ -385,7 +385,9 @@ Partial Public Class EkContent
         Try
             Dim contentData As New DataIO.EkContentRW(m_RequestInfo)
             status = contentData.GetGroupMemberStatus(groupID, m_RequestInfo.UserId)
-            If status = EkEnumeration.GroupMemberStatus.Administrator Then
+            ' The group's administrator may update only a forum of the group's own board.
+            Dim boardId As Long = contentData.GetParentIdByFolderId(forum.Id)
+            If status = EkEnumeration.GroupMemberStatus.Administrator AndAlso boardId > 0 AndAlso boardId = ObjectFactory.GetCommunityGroup(m_RequestInfo).GetCommunityGroupBoard(groupID) Then
                 Return pUpdateForum(forum)
             ElseIf forum.Id < 1 OrElse (Not IsAllowed(forum.Id, 0, "folder", "EditFolders", 0) AndAlso Not IsARoleMemberForFolder(EkEnumeration.CmsRoleIds.AdminFolderUsers, forum.Id, m_RequestInfo.CallerId, False)) Then
                 Throw New Exception(GetMessage("com: user does not have permission"))
@@ -434,7 +436,8 @@ Partial Public Class EkContent
         Try
             Dim contentData As New DataIO.EkContentRW(m_RequestInfo)
             status = contentData.GetGroupMemberStatus(groupID, m_RequestInfo.UserId)
-            If status = EkEnumeration.GroupMemberStatus.Administrator Then
+            ' The group's administrator may update only the group's own board.
+            If status = EkEnumeration.GroupMemberStatus.Administrator AndAlso board.Id > 0 AndAlso board.Id = ObjectFactory.GetCommunityGroup(m_RequestInfo).GetCommunityGroupBoard(groupID) Then
                 Return pUpdateBoard(board)
             ElseIf board.Id < 1 OrElse (Not IsAllowed(board.Id, 0, "folder", "EditFolders", 0) AndAlso Not IsARoleMemberForFolder(EkEnumeration.CmsRoleIds.AdminFolderUsers, board.Id, m_RequestInfo.CallerId, False)) Then
                 Throw New Exception(GetMessage("com: user does not have permission"))
