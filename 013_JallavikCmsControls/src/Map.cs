@@ -1335,12 +1335,10 @@ namespace Jallavik.Cms.Controls
                     string tmp = string.Empty;
                     if (TemplateUserProfile.Length > 0)
                         tmp = _sitePath + EkFunctions.NormalizeData(TemplateUserProfile) + "?" + TemplateParamName + "=" + ContentId;
-                    // The avatar here is not passed through NormalizeData, unlike in the search
-                    // results.
                     res = @"{""items"":[{""Id"":""" + ContentId.ToString() + @""","
                                             + string.Format(jsontemplate, EkFunctions.NormalizeData(ud.DisplayUserName), tmp,
                                                 ud.Latitude, ud.Longitude, 0,
-                                                EkFunctions.NormalizeData(ud.Address), EkFunctions.NormalizeData(ud.FirstName) + " " + EkFunctions.NormalizeData(ud.LastName), (string.IsNullOrEmpty(ud.Avatar) ? _uapi.AppImgPath + "who.jpg" : ud.Avatar)) + "}]}";
+                                                EkFunctions.NormalizeData(ud.Address), EkFunctions.NormalizeData(ud.FirstName) + " " + EkFunctions.NormalizeData(ud.LastName), EkFunctions.NormalizeData((string.IsNullOrEmpty(ud.Avatar) ? _uapi.AppImgPath + "who.jpg" : ud.Avatar))) + "}]}";
                     res = res.Replace("\r\n", "<br/>");
                     res = res.Replace("\n", "<br/>");
                 }
