@@ -884,7 +884,7 @@ namespace Jallavik.Cms.Controls
                     string displayName = Jallavik.Cms.Common.EkFunctions.HtmlEncode(ud.DisplayName);
                     if (displayName.Length == 0)
                     {
-                        displayName = ud.FirstName;
+                        displayName = Jallavik.Cms.Common.EkFunctions.HtmlEncode(ud.FirstName);
                         if (displayName.Length == 0)
                         {
                             displayName = GetLocalizedString("lbl no display name");
@@ -921,11 +921,11 @@ namespace Jallavik.Cms.Controls
                                 sb.Append("              <span class=\"TellaraProfileCtl_TagItemName\" > ").Append(Environment.NewLine);
                                 if (string.Empty == this.TagTemplate)
                                 {
-                                    sb.Append("                    " + arr[i].ToString().Trim() + "<br/>").Append(Environment.NewLine);
+                                    sb.Append("                    " + Jallavik.Cms.Common.EkFunctions.HtmlEncode(arr[i].ToString().Trim()) + "<br/>").Append(Environment.NewLine);
                                 }
                                 else
                                 {
-                                    sb.Append("                    <a class=\"TellaraProfileCtl_TagLinks\" target=\"" + Jallavik.Cms.Common.EkFunctions.HtmlEncode(Enum.GetName(typeof(EkWebControl.ItemLinkTargets), this.TagTemplateTarget)) + "\" href=\"" + Jallavik.Cms.Common.EkFunctions.HtmlEncode(this.TagTemplate + (this.TagTemplate.Contains("?") ? "&" : "?") + "searchtag=" + arr[i].ToString().Trim()) + "\" >" + arr[i].ToString().Trim() + "</a>").Append(Environment.NewLine);
+                                    sb.Append("                    <a class=\"TellaraProfileCtl_TagLinks\" target=\"" + Jallavik.Cms.Common.EkFunctions.HtmlEncode(Enum.GetName(typeof(EkWebControl.ItemLinkTargets), this.TagTemplateTarget)) + "\" href=\"" + Jallavik.Cms.Common.EkFunctions.HtmlEncode(this.TagTemplate + (this.TagTemplate.Contains("?") ? "&" : "?") + "searchtag=" + arr[i].ToString().Trim()) + "\" >" + Jallavik.Cms.Common.EkFunctions.HtmlEncode(arr[i].ToString().Trim()) + "</a>").Append(Environment.NewLine);
                                 }
                                 sb.Append("              </span> ").Append(Environment.NewLine);
                                 sb.Append("            </div> ").Append(Environment.NewLine);
@@ -1074,7 +1074,7 @@ namespace Jallavik.Cms.Controls
                 string displayName = Jallavik.Cms.Common.EkFunctions.HtmlEncode(ud.DisplayName);
                 if (displayName.Length == 0)
                 {
-                    displayName = ud.FirstName;
+                    displayName = Jallavik.Cms.Common.EkFunctions.HtmlEncode(ud.FirstName);
                     if (displayName.Length == 0)
                     {
                         displayName = GetLocalizedString("lbl no display name");
@@ -1143,7 +1143,7 @@ namespace Jallavik.Cms.Controls
                         if (arr[i].Trim() != "")
                         {
                             sb.Append("   <personaltag>").Append(Environment.NewLine);
-                            sb.Append("    <tag>" + arr[i].ToString().Trim() + "</tag>").Append(Environment.NewLine);
+                            sb.Append("    <tag>" + Jallavik.Cms.Common.EkFunctions.HtmlEncode(arr[i].ToString().Trim()) + "</tag>").Append(Environment.NewLine);
                             sb.Append("    <tagTemplate>" + Jallavik.Cms.Common.EkFunctions.HtmlEncode(this.TagTemplate + (TagTemplate.Contains("?") ? "&" : "?") + "searchtag=" + arr[i].ToString().Trim()) + "</tagTemplate>").Append(Environment.NewLine);
                             sb.Append("   </personaltag>").Append(Environment.NewLine);
                         }
