@@ -36,6 +36,16 @@ namespace Jallavik.Cms.Controls.Tests
             public string Rendered() { return Html(RenderContents); }
         }
 
+        private class AssetControlOnPage : AssetControl
+        {
+            public string Rendered() { return Html(RenderContents); }
+        }
+
+        private class BlogArchiveOnPage : BlogArchive
+        {
+            public string Rendered() { return Html(RenderContents); }
+        }
+
         [Fact]
         public void FailingControlsKeepTheExceptionOutOfThePage()
         {
@@ -43,7 +53,7 @@ namespace Jallavik.Cms.Controls.Tests
             try
             {
                 string html = new SitemapOnPage().Rendered() + new BlogCalendarOnPage().Rendered() + new TagCloudOnPage().Rendered()
-                    + new LanguageSelectOnPage().Rendered();
+                    + new LanguageSelectOnPage().Rendered() + new AssetControlOnPage().Rendered() + new BlogArchiveOnPage().Rendered();
 
                 Assert.DoesNotContain("Exception", html);
             }
