@@ -405,6 +405,16 @@ namespace Jallavik.Cms.BusinessObjects
                                 UserId = 0;
                             }
 
+                            // A user that this session has not signed in is taken from the cookie only with the
+                            // sign-in number or authentication token that the user's sign-in stored, as the site's
+                            // permission check asks; else the visitor stays anonymous.
+                            object signedInUserId = EkFunctions.IsContextValid() && HttpContext.Current.Session != null ? HttpContext.Current.Session["ekuserid"] : null;
+                            if (UserId != 0 && (signedInUserId == null || (signedInUserId is long && ((long)signedInUserId) == 0 && _isMultidomainAllowed)) && !IsSignInStored(UserId, theUserId, GetCookieValue(cookObj, "AuthenticationToken")))
+                            {
+                                UserId = 0;
+                                theUserId = 0;
+                            }
+
                             // first, note that we are in RInfoMgr.InitializeRequestInformation()
 							// second, figure out if this is a read-only situation or a true users-cookie load...
 							if (EkFunctions.IsContextValid() && HttpContext.Current.Session != null)
@@ -2010,6 +2020,24 @@ namespace Jallavik.Cms.BusinessObjects
             }
 
             return user;
+        }
+
+        /// <summary>
+        /// True when the given sign-in number (not 0) is the one the user's sign-in stored, or the
+        /// token is the user's own unexpired authentication token.
+        /// </summary>
+        private bool IsSignInStored(long userId, int loginNumber, string authenticationToken)
+        {
+            IUser userService = ObjectFactory.GetUser(this._requestInformation.Clone() as EkRequestInformation);
+            userService.RequestInformation.CallerId = EkConstants.InternalAdmin;
+            userService.RequestInformation.UserId = EkConstants.InternalAdmin;
+            UserData user = userService.GetItem(userId);
+            if (user != null && loginNumber != 0 && user.LoginIdentification == loginNumber.ToString())
+            {
+                return true;
+            }
+            UserData tokenUser = string.IsNullOrEmpty(authenticationToken) ? null : userService.GetItemByToken(authenticationToken);
+            return tokenUser != null && tokenUser.Id == userId;
         }
 
         /// <summary>
