@@ -47,7 +47,6 @@ namespace Jallavik.Cms.UrlAliasing
         /// calls, whoever the caller is.
         /// </summary>
         private static DataIO.EkContentRW _ContentRW;
-        private static EkSite _EkSite;
         private static readonly string _connectionString = string.Empty;
         private static readonly string _sitePath = string.Empty;
         #endregion
@@ -587,14 +586,11 @@ namespace Jallavik.Cms.UrlAliasing
             }
 
 
-            if (_EkSite == null)
-            {
-                // Cached from the first caller's request information, so later calls reuse that
-                // instance regardless of who is calling now.
-                _EkSite = new EkSite(requestInfo);
-            }
+            // Made from this caller's request information: EkSite keeps the caller and sign-in
+            // cookie it was made with, and one shared object would answer for its first caller.
+            EkSite site = new EkSite(requestInfo);
 
-            Hashtable PermissionInfo = _EkSite.GetPermissions(0, CommonApi.SecurityType.Role, "IsAdmin");
+            Hashtable PermissionInfo = site.GetPermissions(0, CommonApi.SecurityType.Role, "IsAdmin");
 
             // Convert.ToBoolean of a missing (null) entry gives false.
             if (Convert.ToBoolean(PermissionInfo["IsAdmin"]))
