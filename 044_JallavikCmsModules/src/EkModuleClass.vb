@@ -212,16 +212,19 @@ Partial Public Class EkModule
                     With Data.DataItems(i)
                         Dim FieldName As String = .FieldName
                         Select Case LCase(FieldName)
+                            ' A posted mail field counts only where the form's own mail setting
+                            ' names it, as with the field list above; else the mail keeps the
+                            ' form's settings.
                             Case "send_email"
-                                slFreshness.MailTo = .DataValue
+                                If LCase(MailToFld) = "send_email" Then slFreshness.MailTo = .DataValue
                             Case "send_from"
-                                slFreshness.MailFrom = .DataValue
+                                If LCase(MailFromFld) = "send_from" Then slFreshness.MailFrom = .DataValue
                             Case "send_cc"
-                                slFreshness.MailCc = .DataValue
+                                If LCase(MailCcFld) = "send_cc" Then slFreshness.MailCc = .DataValue
                             Case "send_subject"
-                                slFreshness.MailSubject = .DataValue
+                                If LCase(MailSubjectFld) = "send_subject" Then slFreshness.MailSubject = .DataValue
                             Case "send_preamble"
-                                slFreshness.MailPreamble = .DataValue
+                                If LCase(MailPreambleFld) = "send_preamble" Then slFreshness.MailPreamble = .DataValue
 
                             Case "applicationapi" 'ignore these
                             Case "applicationapi" & CStr(slFreshness.Id) 'ignore these
