@@ -1,3 +1,4 @@
+Imports System.IO
 Imports System.Xml
 Imports Jallavik.Cms
 Imports Jallavik.Cms.Common
@@ -6,7 +7,8 @@ Imports Xunit
 
 ''' <summary>
 ''' The form results that SerializeFormData and CreateHistogramFormDataXml write, from a field
-''' list, submissions and histogram rows handed in, so no database is reached.
+''' list, submissions and histogram rows handed in, and the mail that SubmitFormFieldData makes
+''' of a submission to a form handed in, with no notice sent, so no database is reached.
 ''' </summary>
 Public Class FormResultsTests
 
@@ -35,6 +37,40 @@ Public Class FormResultsTests
         data.Title = "Survey"
         data.Description = "Tell us"
         Return data
+    End Function
+
+    ''' <summary>A form that mails its answers to the address its author set.</summary>
+    Private Shared Function MailForm() As FormData
+        Dim data As FormData = Form()
+        data.Id = 5
+        data.Html = "<p><input name=""Comments"" /></p>"
+        data.StoreDataTo = "mail"
+        data.MailTo = "owner@example.com"
+        data.MailSubject = "Feedback"
+        Return data
+    End Function
+
+    ''' <summary>
+    ''' Submits the answers to the form without sending the notice; the site's field-list
+    ''' stylesheet finds no field definitions in the form. Returns the submitted data XML.
+    ''' </summary>
+    Private Shared Function Submit(ByVal target As FormData, ByVal ParamArray answers() As FormFieldDataItem) As String
+        Dim submission As New FormSubmittedData()
+        submission.DateSubmitted = New DateTime(2024, 3, 1)
+        submission.DataItems = answers
+        Dim site As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(Path.Combine(site, "ContentDesigner"))
+        File.WriteAllText(Path.Combine(site, "ContentDesigner", "DesignToFieldList.xslt"), "<xsl:stylesheet version=""1.0"" xmlns:xsl=""http://www.w3.org/1999/XSL/Transform""><xsl:template match=""/""/></xsl:stylesheet>")
+        Dim appPath As String = EkFunctions.PhysicalAppPath
+        Dim packet As String = ""
+        Try
+            EkFunctions.PhysicalAppPath = site & "/"
+            Call New EkModule(New EkRequestInformation() With {.ApplicationPath = "/"}).SubmitFormFieldData(target.Id, submission, False, packet, target)
+        Finally
+            EkFunctions.PhysicalAppPath = appPath
+            Directory.Delete(site, True)
+        End Try
+        Return packet
     End Function
 
     <Fact>
@@ -127,6 +163,14 @@ Public Class FormResultsTests
         Assert.Equal("Q&A <2024>", xml.SelectSingleNode("/Form/Title").InnerText)
         Assert.Equal("Fish & chips", xml.SelectSingleNode("/Form/Description").InnerText)
         Assert.Equal("Your ""best"" color?", xml.SelectSingleNode("/Form/ektdesignpackage_list/fieldlist/field[@name='Color']/@title").Value)
+    End Sub
+
+    <Fact>
+    Public Sub PostedRecipientFieldDoesNotRedirectTheFormMail()
+        Dim xml As New XmlDocument()
+        xml.LoadXml(Submit(MailForm(), Answer("Comments", "Nice site"), Answer("send_email", "someone@example.org")))
+
+        Assert.Equal("owner@example.com", xml.SelectSingleNode("/SubmittedData/Mail/To").InnerText)
     End Sub
 
 End Class
