@@ -319,16 +319,18 @@ Partial Public Class EkModule
                         sValue = CStr(.DataValue)
                     End With
                     Select Case LCase(sName)
+                        ' A posted mail field counts only where the form's own mail setting
+                        ' names it; else the mail keeps the form's settings.
                         Case "send_email"
-                            FormInfo.MailTo = sValue
+                            If LCase(ExtractFieldName(FormInfo.MailTo)) = "send_email" Then FormInfo.MailTo = sValue
                         Case "send_from"
-                            FormInfo.MailFrom = sValue
+                            If LCase(ExtractFieldName(FormInfo.MailFrom)) = "send_from" Then FormInfo.MailFrom = sValue
                         Case "send_cc"
-                            FormInfo.MailCc = sValue
+                            If LCase(ExtractFieldName(FormInfo.MailCc)) = "send_cc" Then FormInfo.MailCc = sValue
                         Case "send_subject"
-                            FormInfo.MailSubject = sValue
+                            If LCase(ExtractFieldName(FormInfo.MailSubject)) = "send_subject" Then FormInfo.MailSubject = sValue
                         Case "send_preamble"
-                            FormInfo.MailPreamble = sValue
+                            If LCase(ExtractFieldName(FormInfo.MailPreamble)) = "send_preamble" Then FormInfo.MailPreamble = sValue
                         Case "applicationapi", "applicationapi" & FormInfo.Id, "__viewstate"
                             ' not form data
                         Case Else
