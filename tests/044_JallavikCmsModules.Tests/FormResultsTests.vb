@@ -173,4 +173,14 @@ Public Class FormResultsTests
         Assert.Equal("owner@example.com", xml.SelectSingleNode("/SubmittedData/Mail/To").InnerText)
     End Sub
 
+    <Fact>
+    Public Sub PostedRecipientFieldDoesNotRedirectTheXmlPacketMail()
+        Dim packetForm As FormData = MailForm()
+        packetForm.SendXmlPacket = True
+        Submit(packetForm, Answer("Comments", "Nice site"), Answer("send_email", "someone@example.org"))
+
+        ' The packet is mailed with the form's settings as the submission leaves them.
+        Assert.Equal("owner@example.com", packetForm.MailTo)
+    End Sub
+
 End Class
