@@ -57,8 +57,9 @@ Partial Public Class EkModule
         Dim bDataSaved As Boolean
         Dim EvTypeApi As Jallavik.Cms.DataIO.EkModuleRW
         Try
-            'Check permissions before continuing
-            If DoesUserHavePermissions(EvtTypeDict("CalendarID"), "EventTypes", m_RequestInfo.CallerId) = False AndAlso pIsARoleMember_CalendarAdmin(0) = False Then
+            'Check permissions before continuing, on the calendar that the event type belongs to
+            Dim EvType As Collection = GetEventTypeByID(EvtTypeDict("EventTypeID"))
+            If DoesUserHavePermissions(If(EvType Is Nothing, 0, EvType("CalendarID")), "EventTypes", m_RequestInfo.CallerId) = False AndAlso pIsARoleMember_CalendarAdmin(0) = False Then
                 Throw New Exception("The current user does not have permissions for this request")
             End If
 
@@ -79,8 +80,9 @@ Partial Public Class EkModule
         Dim CollData As New Collection
 
         Try
-            'Check permissions before continuing
-            If DoesUserHavePermissions(EvtTypeDict("CalendarID"), "EventTypes", m_RequestInfo.CallerId) = False AndAlso pIsARoleMember_CalendarAdmin(0) = False Then
+            'Check permissions before continuing, on the calendar that the event type belongs to
+            Dim EvType As Collection = GetEventTypeByID(EvtTypeDict("EventTypeID"))
+            If DoesUserHavePermissions(If(EvType Is Nothing, 0, EvType("CalendarID")), "EventTypes", m_RequestInfo.CallerId) = False AndAlso pIsARoleMember_CalendarAdmin(0) = False Then
                 Throw New Exception("The current user does not have permissions for this request")
             End If
 
