@@ -3,10 +3,13 @@
 /// </summary>
 
 using System;
+using System.Collections.Generic;
 using System.IO;
+using System.Linq;
 using System.ServiceModel;
 
 using Jallavik.FileSync.Common;
+using Jallavik.FileSync.Common.DataConfiguration;
 
 
 namespace Jallavik.Sync.SyncServices
@@ -26,7 +29,7 @@ namespace Jallavik.Sync.SyncServices
 			try
 			{
 			    FileSyncServiceDownloadInfo downloadInfo = new FileSyncServiceDownloadInfo();
-			    if (File.Exists(request.path))
+			    if (File.Exists(request.path) && IsInSiteFolder(request.path))
 			    {
 			        FileStream rawFileByteStream = FileStreamCreator.Create(request.path);
 			        downloadInfo.FileByteStream = rawFileByteStream;
@@ -44,6 +47,19 @@ namespace Jallavik.Sync.SyncServices
 				// rethrow ex
 				throw;
 			}
+		}
+
+		/// <summary>
+		/// Whether the file lies inside a folder that this server's sites sync (the folders the
+		/// site indexer of the file sync walks); no other file is handed out.
+		/// </summary>
+		private static bool IsInSiteFolder(string path)
+		{
+			string fullPath = Path.GetFullPath(path);
+			List<SiteDbSettings> sites = SiteCommunicationService.SiteDbCommonData.SiteDbConfigList;
+			return sites != null && sites.Any(s => new[] { s.PhysicalPath, s.AssetLocation, s.PrivateAssetLocation, s.AssetLibraryLocation, s.UploadedFilesLoc, s.UploadedImagesLoc }
+				.Any(folder => !string.IsNullOrEmpty(folder)
+					&& fullPath.StartsWith(Path.GetFullPath(folder).TrimEnd('\\', '/') + Path.DirectorySeparatorChar, StringComparison.OrdinalIgnoreCase)));
 		}
 
 		/// <summary>

@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.IO;
 using Jallavik.FileSync.Common;
+using Jallavik.FileSync.Common.DataConfiguration;
 using Jallavik.Sync.SyncServices;
 using Xunit;
 
@@ -12,14 +13,29 @@ namespace Jallavik.Sync.SyncServices.Tests
     {
         private readonly string _folder = Path.Combine(Path.GetTempPath(), "p050-" + Guid.NewGuid().ToString("N"));
 
+        /// <summary>The folder stands as the asset folder of the one site of this server.</summary>
         public FileHelperTests()
         {
             Directory.CreateDirectory(_folder);
+            SiteCommunicationService.SiteDbCommonData = new Sites { SiteDatabases = new SiteDbConfigurationList { new SiteDbSettings { Name = "site", AssetLocation = _folder } } };
         }
 
         public void Dispose()
         {
+            SiteCommunicationService.SiteDbCommonData = null;
             Directory.Delete(_folder, true);
+        }
+
+        /// <summary>The sites of this server as a test sets them.</summary>
+        private sealed class Sites : ISiteDBCommonData
+        {
+            public SiteDbConfigurationList SiteDatabases { get; set; }
+            public SiteDbConfigurationList SiteDbConfigList { get { return SiteDatabases; } }
+            public Dictionary<string, string> GetAllIDsForDB() { return new Dictionary<string, string>(); }
+            public Dictionary<string, string> GetDatabaseIDs() { return new Dictionary<string, string>(); }
+            public string GetDatabaseInfo(string ID) { return null; }
+            public void Initialize() { }
+            public void UpdateServerData() { }
         }
 
         [Fact]
