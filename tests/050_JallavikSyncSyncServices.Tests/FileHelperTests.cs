@@ -78,6 +78,24 @@ namespace Jallavik.Sync.SyncServices.Tests
         }
 
         [Fact]
+        public void DownloadStream_hands_out_nothing_outside_the_sites_folders()
+        {
+            string other = _folder + "-other";
+            Directory.CreateDirectory(other);
+            try
+            {
+                string file = Path.Combine(other, "asset.txt");
+                File.WriteAllText(file, "content");
+
+                Assert.Null(new EkFileHelperSyncService().DownloadStream(new FileSyncServiceDownloadRequest { path = file }).FileByteStream);
+            }
+            finally
+            {
+                Directory.Delete(other, true);
+            }
+        }
+
+        [Fact]
         public void ExecuteActionOnPeerService_refuses_an_action_it_does_not_know()
         {
             Assert.Throws<System.ServiceModel.FaultException>(() => new SiteCommunicationService().ExecuteActionOnPeerService(
