@@ -37,7 +37,8 @@ namespace Jallavik.Sync.SyncServices
                 return null;
 
             string sql = parameters[0].ToString();
-            sql = sql.ToLower().Replace("select", "select top 1000");
+            // Only a query's own select is limited; the rest of the text runs as sent.
+            sql = Regex.Replace(sql, @"^\s*select\b", "$0 top 1000", RegexOptions.IgnoreCase);
 
             Database db = null;
 
