@@ -40,8 +40,8 @@ Partial Public Class EkContent
             ' caller needs EditFolders, or else the role that matches the folder type.
             If groupId <> -1 Then
                 Dim groupMemberStatus As EkEnumeration.GroupMemberStatus = cm.GetGroupMemberStatus(groupId, m_RequestInfo.UserId)
-                Dim groupBoardId As Long = ObjectFactory.GetCommunityGroup(m_RequestInfo).GetCommunityGroupBoard(groupId)
-                If groupMemberStatus <> EkEnumeration.GroupMemberStatus.Manager OrElse groupBoardId < 1 OrElse (CLng(cFolder("FolderID")) <> groupBoardId AndAlso CLng(cCurrentData("ParentID")) <> groupBoardId) Then
+                Dim groupBoardId As Long = If(groupMemberStatus = EkEnumeration.GroupMemberStatus.Manager, ObjectFactory.GetCommunityGroup(m_RequestInfo).GetCommunityGroupBoard(groupId), 0)
+                If groupBoardId < 1 OrElse (CLng(cFolder("FolderID")) <> groupBoardId AndAlso CLng(cCurrentData("ParentID")) <> groupBoardId) Then
                     'Restrict this to members with "manager" status
                     If (IsAllowed(cFolder("FolderID"), 0, "folder", "EditFolders", 0) = False AndAlso ((cCurrentData("FolderType") = EkEnumeration.FolderType.BoardForum AndAlso IsARoleMember(EkEnumeration.CmsRoleIds.CommerceAdmin, m_RequestInfo.CallerId, False) = False) OrElse _
                         (Not (cCurrentData("FolderType") = EkEnumeration.FolderType.BoardForum) AndAlso IsARoleMemberForFolder(EkEnumeration.CmsRoleIds.AdminFolderUsers, cFolder("FolderID"), m_RequestInfo.CallerId, False) = False))) Then

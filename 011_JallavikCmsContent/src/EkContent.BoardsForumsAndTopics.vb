@@ -386,8 +386,8 @@ Partial Public Class EkContent
             Dim contentData As New DataIO.EkContentRW(m_RequestInfo)
             status = contentData.GetGroupMemberStatus(groupID, m_RequestInfo.UserId)
             ' The group's administrator may update only a forum of the group's own board.
-            Dim boardId As Long = contentData.GetParentIdByFolderId(forum.Id)
-            If status = EkEnumeration.GroupMemberStatus.Administrator AndAlso boardId > 0 AndAlso boardId = ObjectFactory.GetCommunityGroup(m_RequestInfo).GetCommunityGroupBoard(groupID) Then
+            Dim boardId As Long = If(status = EkEnumeration.GroupMemberStatus.Administrator, contentData.GetParentIdByFolderId(forum.Id), 0)
+            If boardId > 0 AndAlso boardId = ObjectFactory.GetCommunityGroup(m_RequestInfo).GetCommunityGroupBoard(groupID) Then
                 Return pUpdateForum(forum)
             ElseIf forum.Id < 1 OrElse (Not IsAllowed(forum.Id, 0, "folder", "EditFolders", 0) AndAlso Not IsARoleMemberForFolder(EkEnumeration.CmsRoleIds.AdminFolderUsers, forum.Id, m_RequestInfo.CallerId, False)) Then
                 Throw New Exception(GetMessage("com: user does not have permission"))
