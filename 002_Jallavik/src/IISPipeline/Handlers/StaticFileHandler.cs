@@ -53,7 +53,7 @@ namespace Jallavik.IISPipeline.Handlers {
 
         bool IHttpHandler.IsReusable {
             get {
-                return true;
+                return false;
             }
         }
 
@@ -431,6 +431,7 @@ namespace Jallavik.IISPipeline.Handlers {
             }
 
             HttpResponse Response = context.Response;
+            Response.Output.NewLine = "\r\n";// multipart lines end in CRLF, as ComputeContentLength counts them
 
             byte[] buffer = new byte[BufferSize];
             using (FileStream fs = InternalRequestedFileInfo.OpenRead()) {//can't pass locally defined parameter to a using operation
