@@ -3,6 +3,7 @@ using System.Drawing;
 using System.Drawing.Imaging;
 using System.IO;
 using System.IO.Compression;
+using System.Linq;
 using System.Text;
 using Jallavik.Cms.Tests.Site;
 using Xunit;
@@ -98,6 +99,32 @@ namespace Jallavik.ASM.BrameRia.Tests
             Assert.Equal("bytes", whole.Header("Accept-Ranges"));
             Assert.Equal("0123456789", whole.Text);
             Assert.Equal(404, site.Site.Request("GET", "/uploadedfiles/Docs/missing.txt").Status);
+        }
+
+        [Fact]
+        public void TwoByteRangeRequestsServedAtOnceEachGetTheirOwnBytes()
+        {
+            byte[] content = new byte[1024 * 1024];
+            for (int i = 0; i < content.Length; i++)
+            {
+                content[i] = (byte)('a' + i % 26);
+            }
+            SiteFile("uploadedfiles/Docs/long.txt", content);
+
+            // While one request sends two long ranges, another asks for four bytes, again and again.
+            var twoRanges = System.Threading.Tasks.Task.Run(() => Enumerable.Range(0, 10)
+                .Select(i => site.Site.Request("GET", "/uploadedfiles/Docs/long.txt", "Range: bytes=0-1,2-1048575")).ToList());
+            for (int i = 0; i < 50; i++)
+            {
+                SiteResponse four = site.Site.Request("GET", "/uploadedfiles/Docs/long.txt", "Range: bytes=2-5");
+                Assert.Equal("bytes 2-5/1048576", four.Header("Content-Range"));
+                Assert.Equal("cdef", four.Text);
+            }
+            foreach (SiteResponse both in twoRanges.Result)
+            {
+                Assert.Equal(206, both.Status);
+                Assert.EndsWith("--<q1w2e3r4t5y6u7i8o9p0>--\r\n", both.Text);
+            }
         }
 
         [Fact]
