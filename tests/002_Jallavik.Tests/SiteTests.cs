@@ -128,6 +128,17 @@ namespace Jallavik.ASM.BrameRia.Tests
         }
 
         [Fact]
+        public void AnAnswerOfTwoByteRangesIsAsLongAsItsContentLengthSays()
+        {
+            SiteFile("uploadedfiles/Docs/two.txt", Encoding.ASCII.GetBytes("0123456789"));
+
+            SiteResponse both = site.Site.Request("GET", "/uploadedfiles/Docs/two.txt", "Range: bytes=0-1,4-5");
+            Assert.Equal(206, both.Status);
+            Assert.Equal(both.Body.Length.ToString(), both.Header("Content-Length"));
+            Assert.StartsWith("--<q1w2e3r4t5y6u7i8o9p0>\r\nContent-Type: text/plain\r\nContent-Range: bytes 0-1/10\r\n\r\n01\r\n", both.Text);
+        }
+
+        [Fact]
         public void AnImageOfTheLibraryIsResizedToTheBreakpointTheRequestNames()
         {
             byte[] png;
