@@ -61,7 +61,6 @@ Partial Public Class JallavikPersonalizationProvider
             connection = New SqlConnection(m_refComAPI.RequestInformationRef.ConnectionString)
             connection.Open()
 
-            path = GetPath(Nothing)
             Dim command As SqlCommand = New SqlCommand("dbo.aspnet_PersonalizationAdministration_FindState", connection)
             SetCommandTypeAndTimeout(command)
             Dim p As SqlParameter
@@ -152,7 +151,6 @@ Partial Public Class JallavikPersonalizationProvider
             connection = New SqlConnection(m_refComAPI.RequestInformationRef.ConnectionString)
             connection.Open()
 
-            path = GetPath(Nothing)
             Dim command As SqlCommand = New SqlCommand("dbo.aspnet_PersonalizationAdministration_FindState", connection)
             SetCommandTypeAndTimeout(command)
             Dim p As SqlParameter
@@ -252,7 +250,6 @@ Partial Public Class JallavikPersonalizationProvider
             connection = New SqlConnection(m_refComAPI.RequestInformationRef.ConnectionString)
             connection.Open()
 
-            path = GetPath(Nothing)
             Dim command As SqlCommand = New SqlCommand("dbo.aspnet_PersonalizationAdministration_GetCountOfState", connection)
             SetCommandTypeAndTimeout(command)
 
@@ -307,7 +304,6 @@ Partial Public Class JallavikPersonalizationProvider
             connection = New SqlConnection(m_refComAPI.RequestInformationRef.ConnectionString)
             connection.Open()
 
-            path = GetPath(Nothing)
             Dim command As SqlCommand = New SqlCommand("dbo.aspnet_PersonalizationAdministration_GetCountOfState", connection)
             SetCommandTypeAndTimeout(command)
 
