@@ -170,7 +170,7 @@ namespace Jallavik.Cms.BusinessObjects.Settings
             }
             if (methodName.ToUpper() == "DELETE")
             {
-                if (!this.IsAdmin() && (this.RequestInformation.CallerId != taskCommentData.UserId) && !(this.IsARoleMember(EkEnumeration.CmsRoleIds.Reader)))
+                if (!this.IsAdmin() && (this.RequestInformation.CallerId != taskCommentData.UserId) && !(this.IsARoleMember(EkEnumeration.CmsRoleIds.LibraryAuthor)))
                 {
                     throw new CmsException("Current user does not have the permission");
                 }
