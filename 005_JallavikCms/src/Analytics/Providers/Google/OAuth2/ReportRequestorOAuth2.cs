@@ -142,6 +142,12 @@ namespace Jallavik.Cms.Analytics.Providers.Google.OAuth2
         {
             SegmentData segment = null;
             SegmentItem segmentItem = new SegmentItem();
+            // A null filter (all visitors) gives an empty SegmentData, as the providers' own
+            // segment lookups do.
+            if (segmentFilter == null)
+            {
+                return new SegmentData();
+            }
             // The key is built from segmentFilter and the last report request, so different
             // filters keep separate cached segments.
             Uri uri = GetResponseIdCacheKey(string.Format("segmentFilter: {0} {1} {2}", segmentFilter.Field, segmentFilter.Value, GetCacheKey(GaDataRequest)));
@@ -303,13 +309,13 @@ namespace Jallavik.Cms.Analytics.Providers.Google.OAuth2
 
             if (sortRequestString.Length > 0)
             {
-                // The signs look reversed: Descending gets no "-" and every other direction gets a
-                // leading "-", so changing this alters the order of every existing report.
-                if (criteria.OrderByDirection == EkEnumeration.OrderByDirection.Descending)
+                // Only Ascending gets no "-"; every other direction gets a leading "-", which
+                // makes the sort descending.
+                if (criteria.OrderByDirection == EkEnumeration.OrderByDirection.Ascending)
                 {
                     sortRequestString = dimensionPrefix + sortRequestString;
                 }
-                else //Default is Ascending
+                else
                 {
                     sortRequestString = "-" + dimensionPrefix + sortRequestString;
                 }
@@ -492,9 +498,9 @@ namespace Jallavik.Cms.Analytics.Providers.Google.OAuth2
         {
             System.Text.StringBuilder sb = new System.Text.StringBuilder();
 
-            // A null Value gives an empty segment string, meaning no segment; an unlisted Field
-            // adds no prefix and only the value is appended.
-            if (filter.Value != null)
+            // A null filter or Value gives an empty segment string, meaning no segment; an unlisted
+            // Field adds no prefix and only the value is appended.
+            if (filter != null && filter.Value != null)
             {
                 switch (filter.Field)
                 {
