@@ -556,9 +556,9 @@ namespace Jallavik.Cms.Analytics.Providers.Google
         {
             var filterCode = new StringBuilder();
 
-            // A null Value yields "", so no &segment is added. A field not listed below adds no
-            // prefix.
-            if (filter.Value != null)
+            // A null filter or Value yields "", so no &segment is added. A field not listed below
+            // adds no prefix.
+            if (filter != null && filter.Value != null)
             {
                 switch (filter.Field)
                 {
