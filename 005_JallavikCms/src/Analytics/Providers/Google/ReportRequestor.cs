@@ -545,8 +545,8 @@ namespace Jallavik.Cms.Analytics.Providers.Google
         protected virtual string generateFilterCode(SegmentFilter filter)
         {
             StringBuilder filterCode = new StringBuilder();
-            // A null value gives an empty code, so the caller adds no segment parameter.
-            if (filter.Value != null)
+            // A null filter or value gives an empty code, so the caller adds no segment parameter.
+            if (filter != null && filter.Value != null)
             {
                 // A field not listed here adds no prefix, and only the operator and value are
                 // written.
