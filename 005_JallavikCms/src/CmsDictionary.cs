@@ -15,7 +15,11 @@ namespace Jallavik.Cms
         {
             get
             {
-                return (Jallavik.Cms.DataIO.CmsDictionaryDAL)(object)CMSGenericDAL;
+                if (!(_CMSGenericDAL is Jallavik.Cms.DataIO.CmsDictionaryDAL))
+                {
+                    _CMSGenericDAL = new Jallavik.Cms.DataIO.CmsDictionaryDAL(RequestInformation);
+                }
+                return (Jallavik.Cms.DataIO.CmsDictionaryDAL)_CMSGenericDAL;
             }
         }
 
