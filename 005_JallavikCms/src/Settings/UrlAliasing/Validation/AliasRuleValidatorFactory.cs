@@ -15,10 +15,10 @@ namespace Jallavik.Cms.Settings.UrlAliasing.Validation
                 case EkEnumeration.AliasRuleType.Taxonomy:
                     rule = new TaxonomyAliasRuleValidator();
                     break;
-                case EkEnumeration.AliasRuleType.DirectoryLevel:
+                case EkEnumeration.AliasRuleType.Folder:
                     rule = new FolderAliasRuleValidator();
                     break;
-                case EkEnumeration.AliasRuleType.ByAsset:
+                case EkEnumeration.AliasRuleType.Manual:
                     rule = new ManualAliasRuleValidator();
                     break;
                 case EkEnumeration.AliasRuleType.User:
