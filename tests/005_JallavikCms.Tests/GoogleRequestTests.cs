@@ -1,6 +1,11 @@
 using System;
+using System.Reflection;
 using System.Security.Cryptography;
 using System.Security.Cryptography.X509Certificates;
+using Jallavik.Cms.Analytics.Providers.Google.OAuth2;
+using Jallavik.Cms.Analytics.Reporting;
+using Jallavik.Cms.Common;
+using Jallavik.Cms.Interfaces.Analytics.Provider;
 using Jallavik.Cms.ThirdParty.Google.OAuth2;
 using Xunit;
 
@@ -20,6 +25,41 @@ namespace Jallavik.Cms.BusinessObjects.Tests
             // The service account's sign-in (Google.Apis.Auth's token request) finds no host.
             Assert.StartsWith(typeof(System.Net.Http.HttpRequestException).FullName + ": ", stop);
             Assert.Contains("ServiceAccountCredential.RequestAccessTokenAsync", stop);
+        }
+
+        [Fact]
+        public void AReportSortedDescendingAsksGoogleForTheLargestFirst()
+        {
+            var google = new RequestRecorder();
+            var requestor = new ReportRequestorOAuth2 { ProfileId = "12345" };
+            // The service account's key (read from the site's folder) and Google's API are put in place.
+            typeof(ReportRequestorOAuth2).GetField("_certificate", BindingFlags.Instance | BindingFlags.NonPublic).SetValue(requestor, new X509Certificate2());
+            typeof(ReportRequestorOAuth2).GetField("_request", BindingFlags.Instance | BindingFlags.NonPublic).SetValue(requestor, google);
+            var criteria = new AnalyticsCriteria { OrderByField = AnalyticsSortableField.Pageviews, OrderByDirection = EkEnumeration.OrderByDirection.Descending };
+
+            requestor.RequestReport(new Dimension[] { "pagePath" }, new Metric[] { "pageviews" }, new DateTime(2024, 3, 1), new DateTime(2024, 3, 31), criteria);
+            Assert.Equal("-ga:pageviews", google.Sort);
+
+            criteria.OrderByDirection = EkEnumeration.OrderByDirection.Ascending;
+            requestor.RequestReport(new Dimension[] { "pagePath" }, new Metric[] { "pageviews" }, new DateTime(2024, 3, 1), new DateTime(2024, 3, 31), criteria);
+            Assert.Equal("ga:pageviews", google.Sort);
+        }
+
+        /// <summary>Google's API in a report's place: keeps the sort it is asked for and answers nothing.</summary>
+        private sealed class RequestRecorder : IGaRequest
+        {
+            public string Sort;
+
+            public GoogleData FetchGaData(GaDataRequest request)
+            {
+                Sort = request.Sort;
+                return null;
+            }
+
+            public SegmentsData FetchSegmentData(GaDataRequest request)
+            {
+                throw new NotSupportedException();
+            }
         }
     }
 
