@@ -45,14 +45,30 @@ namespace Jallavik.Cms.BusinessObjects.Tests
             Assert.Equal("ga:pageviews", google.Sort);
         }
 
-        /// <summary>Google's API in a report's place: keeps the sort it is asked for and answers nothing.</summary>
+        [Fact]
+        public void AGoogleReportOfAllVisitorsAsksForNoSegment()
+        {
+            var google = new RequestRecorder();
+            var requestor = new ReportRequestorOAuth2 { ProfileId = "12345" };
+            typeof(ReportRequestorOAuth2).GetField("_certificate", BindingFlags.Instance | BindingFlags.NonPublic).SetValue(requestor, new X509Certificate2());
+            typeof(ReportRequestorOAuth2).GetField("_request", BindingFlags.Instance | BindingFlags.NonPublic).SetValue(requestor, google);
+
+            requestor.RequestReport(new Dimension[] { "country" }, new Metric[] { "sessions" }, new DateTime(2024, 3, 1), new DateTime(2024, 3, 31), new AnalyticsCriteria());
+
+            Assert.Equal(string.Empty, google.Segment);
+            Assert.Null(requestor.GetSegmentData(null).Id);
+        }
+
+        /// <summary>Google's API in a report's place: keeps the sort and segment it is asked for and answers nothing.</summary>
         private sealed class RequestRecorder : IGaRequest
         {
             public string Sort;
+            public string Segment;
 
             public GoogleData FetchGaData(GaDataRequest request)
             {
                 Sort = request.Sort;
+                Segment = request.Segment;
                 return null;
             }
 
