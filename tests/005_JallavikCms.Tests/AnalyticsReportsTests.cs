@@ -36,11 +36,31 @@ namespace Jallavik.Cms.BusinessObjects.Tests
             Assert.Equal("ga:visits>0", new FilterCode().Of(filters));
         }
 
+        [Fact]
+        public void AGoogleReportOfAllVisitorsSendsNoSegment()
+        {
+            Assert.Equal(string.Empty, new FilterCode().Of((SegmentFilter)null));
+            Assert.Equal(string.Empty, new OlderFilterCode().Of(null));
+        }
+
         private sealed class FilterCode : ReportRequestorv3
         {
             public string Of(MetricFilterGroup filters)
             {
                 return generateFilterCode(filters);
+            }
+
+            public string Of(SegmentFilter filter)
+            {
+                return generateFilterCode(filter);
+            }
+        }
+
+        private sealed class OlderFilterCode : ReportRequestor
+        {
+            public string Of(SegmentFilter filter)
+            {
+                return generateFilterCode(filter);
             }
         }
     }
