@@ -121,6 +121,13 @@ namespace Jallavik.Cms.BusinessObjects.Tests
             // on, and the failure is logged.
             Assert.Contains("GetDxhConnectionData", site.SubmitFormAndReadTheLog());
         }
+
+        [Fact]
+        public void ADictionaryValueIsSavedInTheStore()
+        {
+            var error = Assert.Throws<ApplicationException>(() => new CmsDictionary(TestRequestInfo.Request()).SetValue("Site", "Title", "News"));
+            Assert.IsType<System.Data.SqlClient.SqlException>(error.InnerException);
+        }
     }
 
     public class SiteObjectsProbe : MarshalByRefObject
