@@ -5,6 +5,7 @@ using Jallavik.Cms.Common;
 using Jallavik.Cms.Settings.UrlAliasing;
 using Jallavik.Cms.Settings.UrlAliasing.DataObjects;
 using Jallavik.Cms.Settings.UrlAliasing.Exceptions;
+using Jallavik.Cms.Settings.UrlAliasing.Validation;
 using Xunit;
 
 namespace Jallavik.Cms.BusinessObjects.Tests
@@ -123,6 +124,13 @@ namespace Jallavik.Cms.BusinessObjects.Tests
             Assert.False(Utilities.HasInvalidCharacters("news-12"));
             Assert.True(Utilities.IsValidExtension(".aspx,.htm"));
             Assert.False(Utilities.IsValidExtension(".as?x"));
+        }
+
+        [Fact]
+        public void FolderAndManualAliasRulesHaveTheirValidators()
+        {
+            Assert.IsType<FolderAliasRuleValidator>(AliasRuleValidatorFactory.Create(EkEnumeration.AliasRuleType.Folder));
+            Assert.IsType<ManualAliasRuleValidator>(AliasRuleValidatorFactory.Create(EkEnumeration.AliasRuleType.Manual));
         }
     }
 }
