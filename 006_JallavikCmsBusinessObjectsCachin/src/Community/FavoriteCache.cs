@@ -59,8 +59,7 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Community
         /// <returns>Favorite item information if the operation is successful.</returns>
         public FavoriteItemData Add(FavoriteItemData favoriteData)
         {
-            // Add, Update and Delete pass straight to the service and clear no cached items or
-            // lists.
+            // Add passes straight to the service and clears no cached items or lists.
             return Service.Add(favoriteData);
         }
 
@@ -71,7 +70,12 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Community
         /// <returns>Updated favorite information if the operation is successful.</returns>
         public FavoriteItemData Update(FavoriteItemData favoriteData)
         {
-            return Service.Update(favoriteData);
+            FavoriteItemData ret = Service.Update(favoriteData);
+            // The cached entries are dropped: the one GetItem reads (by object id and type) and
+            // the one a cached list holds (by the favorite's own id).
+            InvalidateCacheSegment(GetCacheKey(favoriteData.ObjectId, favoriteData.ObjectType));
+            InvalidateCacheSegment(KeyPrefix + favoriteData.Id);
+            return ret;
         }
 
         /// <summary>
@@ -81,7 +85,15 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Community
         /// <param name="type">Specifies the enumeration type.</param>
         public void Delete(long favoriteId, FavoriteType type)
         {
+            // The favorite is read first, because cached lists hold it under its own id, not
+            // under the object id given here.
+            FavoriteItemData favoriteData = GetItem(favoriteId, type);
             Service.Delete(favoriteId, type);
+            InvalidateCacheSegment(GetCacheKey(favoriteId, type));
+            if (favoriteData != null)
+            {
+                InvalidateCacheSegment(KeyPrefix + favoriteData.Id);
+            }
         }
 
         /// <summary>
@@ -175,9 +187,10 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Community
         private string GetCacheKey(long favoriteId, Common.FavoriteType type)
         {
             // The type is part of the key, so one id with two favorite types gets two separate
-            // entries. Example: id 42 gives "favorite:42:type:" followed by the enum member's
-            // name.
-            return KeyPrefix + favoriteId + ":type:" + type.ToString();
+            // entries, and so is the user, as the service finds only the current user's
+            // favorites. Example: id 42 gives "favorite:42:type:" followed by the enum member's
+            // name, ":user:" and the user id.
+            return KeyPrefix + favoriteId + ":type:" + type.ToString() + ":user:" + RequestInformation.UserId;
         }
         #endregion
     }
