@@ -10,7 +10,7 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Notifications
     /// <summary>
     /// Caches notification settings by id and lists by criteria under the
     /// "userNotificationSetting:" prefix. Add, Update, Delete and code verification go to the data
-    /// service.
+    /// service; Update and Delete also drop the cached setting.
     /// </summary>
     public class UserNotificationSettingCache : CacheService<IUserNotificationSetting>, IUserNotificationSetting
     {
@@ -49,6 +49,9 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Notifications
         public void Delete(long id)
         {
             Service.Delete(id);
+            // Drops the entry GetItem reads and the one a cached list holds.
+            InvalidateCacheSegment(GetCacheKey(id));
+            InvalidateCacheSegment(KeyPrefix + id);
         }
 
         public UserNotificationSettingData GetItem(long id)
@@ -109,7 +112,11 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Notifications
 
         public UserNotificationSettingData Update(UserNotificationSettingData userSettingData)
         {
-            return Service.Update(userSettingData);
+            var updated = Service.Update(userSettingData);
+            // Drops the entry GetItem reads and the one a cached list holds.
+            InvalidateCacheSegment(GetCacheKey(userSettingData.Id));
+            InvalidateCacheSegment(KeyPrefix + userSettingData.Id);
+            return updated;
         }
 
         public bool VerifyValidationCode(long userSettingId, string verificationCode)
