@@ -123,5 +123,21 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Tests
             Assert.Equal(new[] { "color=red", "size=10" }, site.ReadWidgetSettings(3));
             Assert.Equal(new[] { "color=red", "size=10" }, site.ReadWidgetSettings(3));
         }
+
+        [Fact]
+        public void AFavoriteAndItsListAreReadAgainOnceTheFavoriteIsMovedOrDeleted()
+        {
+            site.StoreFavorite(7, 42, 1);
+            Assert.Equal(1, site.ReadFavoriteFolder(7, 42));
+            Assert.Equal(new[] { "42 in 1" }, site.ReadFavorites(7));
+
+            site.MoveFavorite(7, 42, 2);
+            Assert.Equal(2, site.ReadFavoriteFolder(7, 42));
+            Assert.Equal(new[] { "42 in 2" }, site.ReadFavorites(7));
+
+            site.DeleteFavorite(7, 42);
+            Assert.Null(site.ReadFavoriteFolder(7, 42));
+            Assert.Empty(site.ReadFavorites(7));
+        }
     }
 }

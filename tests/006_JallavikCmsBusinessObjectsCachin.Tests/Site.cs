@@ -6,6 +6,7 @@ using System.Linq;
 using System.Reflection;
 using Jallavik.Cms.Caching.Provider;
 using Jallavik.Cms.Common;
+using Jallavik.Cms.Community;
 using Jallavik.Cms.Messaging;
 using Jallavik.Cms.Search;
 using Jallavik.Cms.Settings;
@@ -37,6 +38,7 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Tests
                 new[] { "Jallavik.Cms.Messaging.CmsMessageType, Jallavik.Cms.BusinessObjects", typeof(InMemoryMessageTypes).FullName },
                 new[] { "Jallavik.Cms.BusinessObjects.Settings.PermissionManager, Jallavik.Cms.BusinessObjects", typeof(InMemoryPermissions).FullName },
                 new[] { "Jallavik.Cms.Widget.WidgetSettingsModel, Jallavik.Cms.BusinessObjects", typeof(InMemoryWidgetSettings).FullName },
+                new[] { "Jallavik.Cms.BusinessObjects.Community.FavoriteManager, Jallavik.Cms.Community", typeof(InMemoryFavorites).FullName },
             })
             {
                 string mapTo = "mapTo=\"" + inner[0] + "\"";
@@ -129,6 +131,7 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Tests
             InMemoryMessageTypes.Reads = 0;
             InMemoryPermissions.Stored.Clear();
             InMemoryWidgetSettings.Settings.Clear();
+            InMemoryFavorites.Favorites.Clear();
             TestRequestInfoProvider.PreviewMode = false;
             ObjectFactory.GetCacheManager().Clear();
         }
@@ -227,6 +230,42 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Tests
         public string[] ReadWidgetSettings(long widgetId)
         {
             return ObjectFactory.GetWidgetSettingsModel().FindAll(widgetId).Select(s => s.Key + "=" + s.Value).OrderBy(s => s).ToArray();
+        }
+
+        /// <summary>Stores a user's favorite content in a folder, past this site's cache.</summary>
+        public void StoreFavorite(long userId, long contentId, long folderId)
+        {
+            InMemoryFavorites.Favorites.Add(new FavoriteItemData { Id = InMemoryFavorites.Favorites.Count + 1, UserId = userId, ObjectId = contentId, ObjectType = FavoriteType.Content, TaxonomyId = folderId });
+        }
+
+        /// <summary>The folder of the user's favorite content (null: none), read through the factory's favorites.</summary>
+        public long? ReadFavoriteFolder(long userId, long contentId)
+        {
+            FavoriteItemData favorite = Favorites(userId).GetItem(contentId, FavoriteType.Content);
+            return favorite == null ? (long?)null : favorite.TaxonomyId;
+        }
+
+        /// <summary>Each favorite as "content in folder", read through the factory's favorites.</summary>
+        public string[] ReadFavorites(long userId)
+        {
+            return Favorites(userId).GetList(new FavoriteItemCriteria()).Select(f => f.ObjectId + " in " + f.TaxonomyId).ToArray();
+        }
+
+        public void MoveFavorite(long userId, long contentId, long folderId)
+        {
+            FavoriteItemData favorite = Favorites(userId).GetItem(contentId, FavoriteType.Content);
+            favorite.TaxonomyId = folderId;
+            Favorites(userId).Update(favorite);
+        }
+
+        public void DeleteFavorite(long userId, long contentId)
+        {
+            Favorites(userId).Delete(contentId, FavoriteType.Content);
+        }
+
+        private static IFavoriteManager Favorites(long userId)
+        {
+            return ObjectFactory.GetFavoriteManager(new EkRequestInformation { ContentLanguage = 1033, UserId = userId, PreviewMode = TestRequestInfoProvider.PreviewMode });
         }
 
         private static string Terms(SynonymSet set)
@@ -428,6 +467,51 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Tests
         {
             string head = widgetId + " ";
             return Settings.Where(s => s.Key.StartsWith(head)).ToDictionary(s => s.Key.Substring(head.Length), s => s.Value);
+        }
+    }
+
+    /// <summary>The favorites in memory (the site keeps them in SQL Server); as the site's, one is found among the current user's.</summary>
+    public class InMemoryFavorites : IFavoriteManager
+    {
+        public static readonly List<FavoriteItemData> Favorites = new List<FavoriteItemData>();
+
+        public EkRequestInformation RequestInformation { get; set; }
+
+        public FavoriteItemData Add(FavoriteItemData favoriteItemData)
+        {
+            Favorites.Add(Copy(favoriteItemData));
+            return favoriteItemData;
+        }
+
+        public FavoriteItemData Update(FavoriteItemData favoriteItemData)
+        {
+            Favorites[Favorites.FindIndex(f => f.Id == favoriteItemData.Id)] = Copy(favoriteItemData);
+            return favoriteItemData;
+        }
+
+        public void Delete(long id, FavoriteType type)
+        {
+            Favorites.RemoveAll(f => f.ObjectId == id && f.ObjectType == type && f.UserId == RequestInformation.UserId);
+        }
+
+        public FavoriteItemData GetItem(long id, FavoriteType type)
+        {
+            return Favorites.Where(f => f.ObjectId == id && f.ObjectType == type && f.UserId == RequestInformation.UserId).Select(Copy).FirstOrDefault();
+        }
+
+        public List<FavoriteItemData> GetList(FavoriteItemCriteria criteria)
+        {
+            return Favorites.Select(Copy).ToList();
+        }
+
+        public List<FavoriteItemData> GetListRef(ref FavoriteItemCriteria criteria)
+        {
+            return GetList(criteria);
+        }
+
+        private static FavoriteItemData Copy(FavoriteItemData f)
+        {
+            return new FavoriteItemData { Id = f.Id, UserId = f.UserId, ObjectId = f.ObjectId, ObjectType = f.ObjectType, TaxonomyId = f.TaxonomyId };
         }
     }
 }
