@@ -139,5 +139,14 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Tests
             Assert.Null(site.ReadFavoriteFolder(7, 42));
             Assert.Empty(site.ReadFavorites(7));
         }
+
+        [Fact]
+        public void AFavoriteCachedForOneUserIsNotHandedToAnother()
+        {
+            site.StoreFavorite(7, 42, 1);
+
+            Assert.Equal(1, site.ReadFavoriteFolder(7, 42));
+            Assert.Null(site.ReadFavoriteFolder(8, 42));
+        }
     }
 }
