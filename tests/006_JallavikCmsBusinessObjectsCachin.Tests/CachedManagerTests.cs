@@ -148,5 +148,21 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Tests
             Assert.Equal(1, site.ReadFavoriteFolder(7, 42));
             Assert.Null(site.ReadFavoriteFolder(8, 42));
         }
+
+        [Fact]
+        public void ANotificationSettingAndItsListAreReadAgainOnceTheSettingIsUpdatedOrDeleted()
+        {
+            site.StoreNotificationSetting(5, true);
+            Assert.Equal("5 on", site.ReadNotificationSetting(5));
+            Assert.Equal(new[] { "5 on" }, site.ReadNotificationSettings());
+
+            site.SwitchNotificationSetting(5, false);
+            Assert.Equal("5 off", site.ReadNotificationSetting(5));
+            Assert.Equal(new[] { "5 off" }, site.ReadNotificationSettings());
+
+            site.DeleteNotificationSetting(5);
+            Assert.Null(site.ReadNotificationSetting(5));
+            Assert.Empty(site.ReadNotificationSettings());
+        }
     }
 }

@@ -8,6 +8,7 @@ using Jallavik.Cms.Caching.Provider;
 using Jallavik.Cms.Common;
 using Jallavik.Cms.Community;
 using Jallavik.Cms.Messaging;
+using Jallavik.Cms.Notifications;
 using Jallavik.Cms.Search;
 using Jallavik.Cms.Settings;
 using Jallavik.Cms.Widget;
@@ -39,6 +40,7 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Tests
                 new[] { "Jallavik.Cms.BusinessObjects.Settings.PermissionManager, Jallavik.Cms.BusinessObjects", typeof(InMemoryPermissions).FullName },
                 new[] { "Jallavik.Cms.Widget.WidgetSettingsModel, Jallavik.Cms.BusinessObjects", typeof(InMemoryWidgetSettings).FullName },
                 new[] { "Jallavik.Cms.BusinessObjects.Community.FavoriteManager, Jallavik.Cms.Community", typeof(InMemoryFavorites).FullName },
+                new[] { "Jallavik.Cms.Notifications.UserNotificationSetting, Jallavik.Cms.BusinessObjects", typeof(InMemoryNotificationSettings).FullName },
             })
             {
                 string mapTo = "mapTo=\"" + inner[0] + "\"";
@@ -132,6 +134,7 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Tests
             InMemoryPermissions.Stored.Clear();
             InMemoryWidgetSettings.Settings.Clear();
             InMemoryFavorites.Favorites.Clear();
+            InMemoryNotificationSettings.Settings.Clear();
             TestRequestInfoProvider.PreviewMode = false;
             ObjectFactory.GetCacheManager().Clear();
         }
@@ -263,9 +266,42 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Tests
             Favorites(userId).Delete(contentId, FavoriteType.Content);
         }
 
+        public void StoreNotificationSetting(long id, bool enabled)
+        {
+            InMemoryNotificationSettings.Settings.Add(new UserNotificationSettingData(id, 7, 1) { IsEnabled = enabled });
+        }
+
+        /// <summary>The setting as "id on" or "id off" (null: none), read through the factory's settings.</summary>
+        public string ReadNotificationSetting(long id)
+        {
+            return OnOff(ObjectFactory.GetUserNotificationSetting().GetItem(id));
+        }
+
+        public string[] ReadNotificationSettings()
+        {
+            return ObjectFactory.GetUserNotificationSetting().GetList(new UserNotificationSettingCriteria()).Select(OnOff).ToArray();
+        }
+
+        public void SwitchNotificationSetting(long id, bool enabled)
+        {
+            UserNotificationSettingData setting = ObjectFactory.GetUserNotificationSetting().GetItem(id);
+            setting.IsEnabled = enabled;
+            ObjectFactory.GetUserNotificationSetting().Update(setting);
+        }
+
+        public void DeleteNotificationSetting(long id)
+        {
+            ObjectFactory.GetUserNotificationSetting().Delete(id);
+        }
+
         private static IFavoriteManager Favorites(long userId)
         {
             return ObjectFactory.GetFavoriteManager(new EkRequestInformation { ContentLanguage = 1033, UserId = userId, PreviewMode = TestRequestInfoProvider.PreviewMode });
+        }
+
+        private static string OnOff(UserNotificationSettingData setting)
+        {
+            return setting == null ? null : setting.Id + (setting.IsEnabled ? " on" : " off");
         }
 
         private static string Terms(SynonymSet set)
@@ -512,6 +548,56 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Tests
         private static FavoriteItemData Copy(FavoriteItemData f)
         {
             return new FavoriteItemData { Id = f.Id, UserId = f.UserId, ObjectId = f.ObjectId, ObjectType = f.ObjectType, TaxonomyId = f.TaxonomyId };
+        }
+    }
+
+    /// <summary>The users' notification settings in memory (the site keeps them in SQL Server).</summary>
+    public class InMemoryNotificationSettings : IUserNotificationSetting
+    {
+        public static readonly List<UserNotificationSettingData> Settings = new List<UserNotificationSettingData>();
+
+        public EkRequestInformation RequestInformation { get; set; }
+
+        public UserNotificationSettingData Add(UserNotificationSettingData userSettingData)
+        {
+            Settings.Add(Copy(userSettingData));
+            return userSettingData;
+        }
+
+        public UserNotificationSettingData Update(UserNotificationSettingData userSettingData)
+        {
+            Settings[Settings.FindIndex(s => s.Id == userSettingData.Id)] = Copy(userSettingData);
+            return userSettingData;
+        }
+
+        public void Delete(long id)
+        {
+            Settings.RemoveAll(s => s.Id == id);
+        }
+
+        public UserNotificationSettingData GetItem(long id)
+        {
+            return Settings.Where(s => s.Id == id).Select(Copy).FirstOrDefault();
+        }
+
+        public List<UserNotificationSettingData> GetList(Criteria<UserNotificationSettingProperty> criteria)
+        {
+            return Settings.Select(Copy).ToList();
+        }
+
+        public List<UserNotificationSettingData> GetListRef(ref UserNotificationSettingCriteria criteria)
+        {
+            return GetList(criteria);
+        }
+
+        public bool VerifyValidationCode(long userSettingId, string verificationCode)
+        {
+            throw new NotSupportedException();
+        }
+
+        private static UserNotificationSettingData Copy(UserNotificationSettingData s)
+        {
+            return new UserNotificationSettingData(s.Id, s.UserId, s.AgentId) { IsEnabled = s.IsEnabled };
         }
     }
 }
