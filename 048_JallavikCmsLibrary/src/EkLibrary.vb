@@ -807,6 +807,12 @@ Public NotInheritable Class EkLibrary
     Public Function DeleteLibraryItemByIDv2_0(ByVal parentID As Long, ByVal libraryID As Long) As Boolean
         Dim RCol As New Collection
         Dim retVal As Boolean
+        If Not IsAllowed(parentID, 0, "folder", "delete") Then
+            If (Me.m_refMsg Is Nothing) Then
+                Me.m_refMsg = New EkMessageHelper(Me.m_RequestInfo)
+            End If
+            EkException.ThrowException(New Exception(Me.m_refMsg.GetMessage("com: user does not have permission")))
+        End If
         RCol.Add(parentID, "ParentID")
         RCol.Add(libraryID, "LibraryID")
         retVal = pDeleteLibraryItemByID(RCol)
