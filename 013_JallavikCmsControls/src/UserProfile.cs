@@ -925,7 +925,7 @@ namespace Jallavik.Cms.Controls
                                 }
                                 else
                                 {
-                                    sb.Append("                    <a class=\"TellaraProfileCtl_TagLinks\" target=\"" + Jallavik.Cms.Common.EkFunctions.HtmlEncode(Enum.GetName(typeof(EkWebControl.ItemLinkTargets), this.TagTemplateTarget)) + "\" href=\"" + Jallavik.Cms.Common.EkFunctions.HtmlEncode(this.TagTemplate + (this.TagTemplate.Contains("?") ? "&" : "?") + "searchtag=" + arr[i].ToString().Trim()) + "\" >" + Jallavik.Cms.Common.EkFunctions.HtmlEncode(arr[i].ToString().Trim()) + "</a>").Append(Environment.NewLine);
+                                    sb.Append("                    <a class=\"TellaraProfileCtl_TagLinks\" target=\"" + Jallavik.Cms.Common.EkFunctions.HtmlEncode(Enum.GetName(typeof(EkWebControl.ItemLinkTargets), this.TagTemplateTarget)) + "\" href=\"" + Jallavik.Cms.Common.EkFunctions.HtmlEncode(this.TagTemplate + (this.TagTemplate.Contains("?") ? "&" : "?") + "searchtag=" + HttpUtility.UrlEncode(arr[i].ToString().Trim())) + "\" >" + Jallavik.Cms.Common.EkFunctions.HtmlEncode(arr[i].ToString().Trim()) + "</a>").Append(Environment.NewLine);
                                 }
                                 sb.Append("              </span> ").Append(Environment.NewLine);
                                 sb.Append("            </div> ").Append(Environment.NewLine);
@@ -941,7 +941,7 @@ namespace Jallavik.Cms.Controls
                     if (this.EnableEmailDisplay && this.ShowPersonalInfo(ud))
                     {
                         sb.Append("			<div class=\"TellaraProfileCtl_EmailContainer\" >").Append(Environment.NewLine);
-                        sb.Append("				" + GetLocalizedString("lbl email address") + ": " + ud.Email).Append(Environment.NewLine);
+                        sb.Append("				" + GetLocalizedString("lbl email address") + ": " + Jallavik.Cms.Common.EkFunctions.HtmlEncode(ud.Email)).Append(Environment.NewLine);
                         sb.Append("			</div>").Append(Environment.NewLine);//end ektprofilectl_emailcontainer
                     }
                     sb.Append("			<div class=\"TellaraProfileCtl_PropertiesContainer\" >").Append(Environment.NewLine);
@@ -1144,7 +1144,7 @@ namespace Jallavik.Cms.Controls
                         {
                             sb.Append("   <personaltag>").Append(Environment.NewLine);
                             sb.Append("    <tag>" + Jallavik.Cms.Common.EkFunctions.HtmlEncode(arr[i].ToString().Trim()) + "</tag>").Append(Environment.NewLine);
-                            sb.Append("    <tagTemplate>" + Jallavik.Cms.Common.EkFunctions.HtmlEncode(this.TagTemplate + (TagTemplate.Contains("?") ? "&" : "?") + "searchtag=" + arr[i].ToString().Trim()) + "</tagTemplate>").Append(Environment.NewLine);
+                            sb.Append("    <tagTemplate>" + Jallavik.Cms.Common.EkFunctions.HtmlEncode(this.TagTemplate + (TagTemplate.Contains("?") ? "&" : "?") + "searchtag=" + HttpUtility.UrlEncode(arr[i].ToString().Trim())) + "</tagTemplate>").Append(Environment.NewLine);
                             sb.Append("   </personaltag>").Append(Environment.NewLine);
                         }
                     }
