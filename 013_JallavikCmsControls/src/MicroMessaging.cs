@@ -823,8 +823,8 @@ namespace Jallavik.Cms.Controls
 						sb.Append("<LastName>" + data.UserLastname + "</LastName>");
 						sb.Append("<Id>" + data.UserId + "</Id>");
 						sb.Append("<UserName>" + data.UserName + "</UserName>");
-						sb.Append("<DisplayName>" + data.DisplayName + "</DisplayName>");
-						sb.Append("<DisplayUserName>" + data.DisplayName + "</DisplayUserName>");
+						sb.Append("<DisplayName>" + HttpUtility.HtmlEncode(data.DisplayName) + "</DisplayName>");
+						sb.Append("<DisplayUserName>" + HttpUtility.HtmlEncode(data.DisplayName) + "</DisplayUserName>");
 						sb.Append("</User>");
 						sb.Append("<DeleteEntryJS>\"_DeleteMicroMessageEntry" + ClientID + "(IAjax.getArguements(),'control=" + ClientID + "&amp;__ecmmsgaction" + ClientID + "=deletemessage&amp;__ecmid=" + data.Id + "' )</DeleteEntryJS>");
 						sb.Append("<ExpandRepliesJS>\"_GetReplyMessages" + ClientID + "(IAjax.getArguements(),'control=" + ClientID + "&amp;__ecmmsgaction" + ClientID + "=getreplymessage&amp;__ecmid=" + data.Id + "' )</ExpandRepliesJS>");
@@ -838,7 +838,7 @@ namespace Jallavik.Cms.Controls
 								{
 									sb.Append("<Replies>");
 									sb.Append("<UserAvatar>" + reply.UserAvatar + "</UserAvatar>");
-									sb.Append("<UserDisplayName>" + reply.DisplayName + "</UserDisplayName>");
+									sb.Append("<UserDisplayName>" + HttpUtility.HtmlEncode(reply.DisplayName) + "</UserDisplayName>");
 									sb.Append("<DateCreated>" + EkFunctions.ConvertDateTimeUtcToClient(reply.DateCreated, CommonApi.Current.RequestInformationRef.UserTimeZone) + "</DateCreated>");
 									sb.Append("<MessageText>" + reply.MessageText + "</MessageText>");
 									sb.Append("<DeleteEntryJS>\"_DeleteMicroMessageEntry" + ClientID + "(IAjax.getArguements(),'control=" + ClientID + "&amp;__ecmmsgaction" + ClientID + "=deletemessage&amp;__ecmid=" + reply.Id + "' )</DeleteEntryJS>");
@@ -1067,16 +1067,16 @@ namespace Jallavik.Cms.Controls
 			{
 				if (item.UserName == string.Empty)
 				{
-					this.username = item.UserFirstName + " " + item.UserLastname;
+					this.username = HttpUtility.HtmlEncode(item.UserFirstName + " " + item.UserLastname);
 				}
 				else
 				{
-					this.username = item.UserName;
+					this.username = HttpUtility.HtmlEncode(item.UserName);
 				}
 			}
 			else
 			{
-				this.username = item.DisplayName;
+				this.username = HttpUtility.HtmlEncode(item.DisplayName);
 			}
 
 			itemBuffer.AppendLine("<p class=\"body\">");
