@@ -489,17 +489,19 @@ Partial Public Class EkModule
             args.AddParam("btncancel", "", m_refMsg.GetMessage("btn cancel"))
             ' With no stylesheet found, the result stays empty.
             If xsl <> "" Then returnString = Jallavik.Cms.Common.EkFunctions.XSLTransform(xml, xsl, True, False, args, False, Nothing)
+            ' The transform writes its result as XML, so "&", "<" and ">" come out escaped in the
+            ' text of script and style blocks too, where HTML reads no entities. Only that text is
+            ' HTML-decoded as the last step, so the blocks' code runs; escaped markup anywhere else
+            ' stays text.
+            Dim rawTextBlocks As String = "(?<=<(script|style)\b[^>]*>)[\s\S]*?(?=</\1>)"
             If displayName.ToLower = "event" Then
-                ' Script tags are escaped one extra level because the whole result is
+                ' Script tags in those blocks are escaped one extra level because they are
                 ' HTML-decoded next. For example, "&lt;script&gt;" becomes
                 ' "&amp;lt;script&amp;gt;", which decodes back to the text "&lt;script&gt;"
                 ' rather than a live tag.
-                returnString = returnString.Replace("&lt;script&gt;", "&amp;lt;script&amp;gt;")
-                returnString = returnString.Replace("&lt;/script&gt;", "&amp;lt;/script&amp;gt;")
+                returnString = System.Text.RegularExpressions.Regex.Replace(returnString, rawTextBlocks, Function(block) block.Value.Replace("&lt;script&gt;", "&amp;lt;script&amp;gt;").Replace("&lt;/script&gt;", "&amp;lt;/script&amp;gt;"), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
             End If
-            ' The transform output is HTML-decoded as the last step, so any escaping meant to
-            ' survive must be applied before this.
-            returnString = Jallavik.Cms.Common.EkFunctions.HtmlDecode(returnString)
+            returnString = System.Text.RegularExpressions.Regex.Replace(returnString, rawTextBlocks, Function(block) Jallavik.Cms.Common.EkFunctions.HtmlDecode(block.Value), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
             Return returnString
         Catch ex As Exception
             ' Any failure while rendering yields "".
