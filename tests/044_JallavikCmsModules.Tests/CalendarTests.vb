@@ -68,4 +68,19 @@ Public Class CalendarTests
         Assert.Equal("2 &lt; 3 &#38; 4 &gt; 1", New EkModule(New EkRequestInformation()).vbTextToXHTMLString("2 < 3 & 4 > 1"))
     End Sub
 
+    <Fact>
+    Public Sub TheRenderedCalendarKeepsEscapedTextAsTextAndDecodesOnlyItsScript()
+        ' The stylesheet path is written with backslashes and must read as a drive path; under
+        ' Mono "C:/" is a folder "C:" in the working folder.
+        Dim site As String = "C:/" & Guid.NewGuid().ToString("N")
+        IO.Directory.CreateDirectory(site & "/xslt")
+        IO.File.WriteAllText(site & "/xslt/calendar_event.xsl", "<xsl:stylesheet version=""1.0"" xmlns:xsl=""http://www.w3.org/1999/XSL/Transform""><xsl:template match=""/""><div><script>if (1 &lt; 2 &amp;&amp; go) {}</script><p>&lt;b&gt;x&lt;/b&gt;</p></div></xsl:template></xsl:stylesheet>")
+        Try
+            Dim shown As String = New EkModule(New EkRequestInformation() With {.PhysicalAppPath = site & "/", .AppXSLTPath = "xslt"}).OutputRenderedCalendarHTML(3, "event", New DateTime(2024, 5, 1), New DateTime(2024, 5, 1))
+            Assert.Equal("<div><script>if (1 < 2 && go) {}</script><p>&lt;b&gt;x&lt;/b&gt;</p></div>", shown)
+        Finally
+            IO.Directory.Delete(site, True)
+        End Try
+    End Sub
+
 End Class
