@@ -6,9 +6,9 @@ Public Class EkFileIO
 
     Public Function EkFileSave(ByRef BinaryFormData As Object, ByVal FormFieldName As Object, ByVal DestinationDir As Object, ByRef ErrorCode As Object, Optional ByVal NameConflict As Object = Nothing, Optional ByVal AcceptType As Object = "", Optional ByVal FilePermissionSetting As Object = "", Optional ByVal FileAttributes As Object = "") As Object
         If IsNothing(NameConflict) Then
-            EkFileSave = EkFileSave2(BinaryFormData, FormFieldName, DestinationDir, ErrorCode, Nothing, Nothing, Nothing, Nothing, Nothing)
+            EkFileSave = EkFileSave2(BinaryFormData, FormFieldName, DestinationDir, ErrorCode, Nothing, Nothing, AcceptType, Nothing, Nothing)
         Else
-            EkFileSave = EkFileSave2(BinaryFormData, FormFieldName, DestinationDir, ErrorCode, NameConflict, Nothing, Nothing, Nothing, Nothing)
+            EkFileSave = EkFileSave2(BinaryFormData, FormFieldName, DestinationDir, ErrorCode, NameConflict, Nothing, AcceptType, Nothing, Nothing)
         End If
     End Function
 
@@ -100,7 +100,15 @@ Public Class EkFileIO
             If Len(NewFilename) > 0 Then
                 strFilename = NewFilename
             End If
-            strFilename = GetLocalFilename(DestinationDir, strFilename, strHandleConflict, lErrorCode)
+            ' AcceptType is a comma-separated list of content types ("image/gif, image/*"). The
+            ' file's type is the one its name maps to, not the one the browser sent.
+            If Len(AcceptType) > 0 AndAlso Not Split(AcceptType, ",").Any(Function(accepted) LCase(System.Web.MimeMapping.GetMimeMapping(strFilename)) Like LCase(Trim(accepted))) Then
+                ErrorCode = 107
+                pEkFileSave2 = "Error: File type not accepted."
+                Exit Function
+            End If
+            ' A size query writes nothing, so it does not delete the file an overwrite would replace.
+            strFilename = GetLocalFilename(DestinationDir, strFilename, If(GetSizeOnly, "", strHandleConflict), lErrorCode)
             If lErrorCode <> 0 Then
                 ErrorCode = lErrorCode
                 pEkFileSave2 = strFilename
