@@ -113,6 +113,28 @@ Public Class CommonApiTests
         Assert.Equal(42L, request.CallerId)
     End Sub
 
+    ''' <summary>A form that uploads the file under the name given, sent by the browser as a PNG image.</summary>
+    Private Shared Function Upload(ByVal fileName As String) As Object
+        Return System.Text.Encoding.UTF8.GetBytes("--XyZ" & vbCrLf & "Content-Disposition: form-data; name=""upload""; filename=""" & fileName & """" & vbCrLf & "Content-Type: image/png" & vbCrLf & vbCrLf & "<b>x</b>" & vbCrLf & "--XyZ--" & vbCrLf)
+    End Function
+
+    <Fact>
+    Public Sub TheFileFacadeSavesNoUploadOfATypeTheCallerDoesNotAccept()
+        NewApi()
+        Dim folder As String = IO.Path.Combine(IO.Path.GetTempPath(), "ekfileio-" & Guid.NewGuid().ToString("N"))
+        IO.Directory.CreateDirectory(folder)
+        Try
+            Dim errorCode As Object = Nothing
+            Assert.Equal("Error: File type not accepted.", New API.FileIO().SaveFile(Upload("page.aspx"), "upload", folder, errorCode, Nothing, "image/png, image/gif"))
+            Assert.Equal(107, CInt(errorCode))
+            Assert.False(IO.File.Exists(IO.Path.Combine(folder, "page.aspx")))
+            Assert.Equal("note.png", New API.FileIO().SaveFile(Upload("note.png"), "upload", folder, errorCode, Nothing, "image/png, image/gif"))
+            Assert.Equal(0, CInt(errorCode))
+        Finally
+            IO.Directory.Delete(folder, True)
+        End Try
+    End Sub
+
     <Fact>
     Public Sub TheSiteNamesTheProvidersAndTheObjectsCommonApiResolves()
         Dim webConfig As String = IO.Path.GetFullPath(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../../029_JallavikCmsUXSiteWeb/Web.config"))
