@@ -136,6 +136,21 @@ Public Class CommonApiTests
     End Sub
 
     <Fact>
+    Public Sub TheFileFacadesSizeQueryDeletesNoFileOfTheSameName()
+        NewApi()
+        Dim folder As String = IO.Path.Combine(IO.Path.GetTempPath(), "ekfileio-" & Guid.NewGuid().ToString("N"))
+        IO.Directory.CreateDirectory(folder)
+        IO.File.WriteAllText(IO.Path.Combine(folder, "note.png"), "kept")
+        Try
+            Dim errorCode As Object = Nothing
+            Assert.Equal(8, CInt(New API.FileIO().SaveFile(Upload("note.png"), "upload", folder, errorCode, "overwrite", "", "", "", "", True)))
+            Assert.Equal("kept", IO.File.ReadAllText(IO.Path.Combine(folder, "note.png")))
+        Finally
+            IO.Directory.Delete(folder, True)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub TheSiteNamesTheProvidersAndTheObjectsCommonApiResolves()
         Dim webConfig As String = IO.Path.GetFullPath(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../../029_JallavikCmsUXSiteWeb/Web.config"))
         Dim configuration As Configuration = ConfigurationManager.OpenMappedExeConfiguration(New ExeConfigurationFileMap With {.ExeConfigFilename = webConfig}, ConfigurationUserLevel.None)
