@@ -493,15 +493,11 @@ Partial Public Class EkModule
             ' text of script and style blocks too, where HTML reads no entities. Only that text is
             ' HTML-decoded as the last step, so the blocks' code runs; escaped markup anywhere else
             ' stays text.
-            Dim rawTextBlocks As String = "(?<=<(script|style)\b[^>]*>)[\s\S]*?(?=</\1>)"
-            If displayName.ToLower = "event" Then
-                ' Script tags in those blocks are escaped one extra level because they are
-                ' HTML-decoded next. For example, "&lt;script&gt;" becomes
-                ' "&amp;lt;script&amp;gt;", which decodes back to the text "&lt;script&gt;"
-                ' rather than a live tag.
-                returnString = System.Text.RegularExpressions.Regex.Replace(returnString, rawTextBlocks, Function(block) block.Value.Replace("&lt;script&gt;", "&amp;lt;script&amp;gt;").Replace("&lt;/script&gt;", "&amp;lt;/script&amp;gt;"), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
-            End If
-            returnString = System.Text.RegularExpressions.Regex.Replace(returnString, rawTextBlocks, Function(block) Jallavik.Cms.Common.EkFunctions.HtmlDecode(block.Value), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+            ' In the event view, script tags in those blocks are escaped one extra level before
+            ' the decode. For example, "&lt;script&gt;" becomes "&amp;lt;script&amp;gt;", which
+            ' decodes back to the text "&lt;script&gt;" rather than a live tag.
+            Dim isEventView As Boolean = (displayName.ToLower = "event")
+            returnString = System.Text.RegularExpressions.Regex.Replace(returnString, "(?<=<(script|style)\b[^>]*>)[\s\S]*?(?=</\1>)", Function(block) Jallavik.Cms.Common.EkFunctions.HtmlDecode(If(isEventView, block.Value.Replace("&lt;script&gt;", "&amp;lt;script&amp;gt;").Replace("&lt;/script&gt;", "&amp;lt;/script&amp;gt;"), block.Value)), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
             Return returnString
         Catch ex As Exception
             ' Any failure while rendering yields "".
