@@ -31,10 +31,7 @@ namespace Jallavik.Cms.BusinessObjects.Tests
         public void AReportSortedDescendingAsksGoogleForTheLargestFirst()
         {
             var google = new RequestRecorder();
-            var requestor = new ReportRequestorOAuth2 { ProfileId = "12345" };
-            // The service account's key (read from the site's folder) and Google's API are put in place.
-            typeof(ReportRequestorOAuth2).GetField("_certificate", BindingFlags.Instance | BindingFlags.NonPublic).SetValue(requestor, new X509Certificate2());
-            typeof(ReportRequestorOAuth2).GetField("_request", BindingFlags.Instance | BindingFlags.NonPublic).SetValue(requestor, google);
+            var requestor = Requestor(google);
             var criteria = new AnalyticsCriteria { OrderByField = AnalyticsSortableField.Pageviews, OrderByDirection = EkEnumeration.OrderByDirection.Descending };
 
             requestor.RequestReport(new Dimension[] { "pagePath" }, new Metric[] { "pageviews" }, new DateTime(2024, 3, 1), new DateTime(2024, 3, 31), criteria);
@@ -49,14 +46,21 @@ namespace Jallavik.Cms.BusinessObjects.Tests
         public void AGoogleReportOfAllVisitorsAsksForNoSegment()
         {
             var google = new RequestRecorder();
-            var requestor = new ReportRequestorOAuth2 { ProfileId = "12345" };
-            typeof(ReportRequestorOAuth2).GetField("_certificate", BindingFlags.Instance | BindingFlags.NonPublic).SetValue(requestor, new X509Certificate2());
-            typeof(ReportRequestorOAuth2).GetField("_request", BindingFlags.Instance | BindingFlags.NonPublic).SetValue(requestor, google);
+            var requestor = Requestor(google);
 
             requestor.RequestReport(new Dimension[] { "country" }, new Metric[] { "sessions" }, new DateTime(2024, 3, 1), new DateTime(2024, 3, 31), new AnalyticsCriteria());
 
             Assert.Equal(string.Empty, google.Segment);
             Assert.Null(requestor.GetSegmentData(null).Id);
+        }
+
+        /// <summary>A report requestor with the service account's key (read from the site's folder) and Google's API put in place.</summary>
+        private static ReportRequestorOAuth2 Requestor(IGaRequest google)
+        {
+            var requestor = new ReportRequestorOAuth2 { ProfileId = "12345" };
+            typeof(ReportRequestorOAuth2).GetField("_certificate", BindingFlags.Instance | BindingFlags.NonPublic).SetValue(requestor, new X509Certificate2());
+            typeof(ReportRequestorOAuth2).GetField("_request", BindingFlags.Instance | BindingFlags.NonPublic).SetValue(requestor, google);
+            return requestor;
         }
 
         /// <summary>Google's API in a report's place: keeps the sort and segment it is asked for and answers nothing.</summary>
