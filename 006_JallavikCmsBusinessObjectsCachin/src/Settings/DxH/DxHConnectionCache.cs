@@ -4,8 +4,8 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Settings.DxH
     using Jallavik.Cms.Settings.DxH;
 
     /// <summary>
-    /// Caching wrapper over IDxHConnection. Add, Update and Delete pass straight to Service and
-    /// drop no cache entries here.
+    /// Caching wrapper over IDxHConnection. Add, Update and Delete pass straight to Service;
+    /// Update and Delete also drop the cached connection.
     /// </summary>
     public class DxHConnectionCache : CacheService<IDxHConnection>, IDxHConnection
     {
@@ -28,12 +28,19 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Settings.DxH
 
         public DxHConnectionData Update(DxHConnectionData dxhConnectionData)
         {
-            return this.Service.Update(dxhConnectionData);
+            DxHConnectionData updated = this.Service.Update(dxhConnectionData);
+            // Drops the entry GetItem reads and the one a cached list holds.
+            this.InvalidateCacheSegment(this.GetCacheKey(dxhConnectionData.Id));
+            this.InvalidateCacheSegment(this.KeyPrefix + dxhConnectionData.Id);
+            return updated;
         }
 
         public void Delete(long id)
         {
             this.Service.Delete(id);
+            // Drops the entry GetItem reads and the one a cached list holds.
+            this.InvalidateCacheSegment(this.GetCacheKey(id));
+            this.InvalidateCacheSegment(this.KeyPrefix + id);
         }
 
         public DxHConnectionData GetItem(long id)
