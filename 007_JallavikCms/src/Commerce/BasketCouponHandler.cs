@@ -159,21 +159,21 @@ namespace Jallavik.Cms.Commerce
         /// </summary>
         /// <param name="coupon">Coupon to evaluate.</param>
         /// <param name="cost">Cost that the coupon applies to.</param>
+        /// <param name="item">Item to evaluate.</param>
         /// <returns>Discount amount.</returns>
-        protected override decimal GetDiscountAmount(CouponData coupon, decimal cost)
+        protected override decimal GetDiscountAmount(CouponData coupon, decimal cost, AdjustedBasketItem item)
         {
             if (coupon.DiscountType == EkEnumeration.CouponDiscountType.Amount)
             {
+                decimal discountValue = coupon.DiscountValue;
                 if (coupon.AppliesToQuantity)
                 {
-                    // This changes the coupon object passed in, so calling the method again
-                    // multiplies DiscountValue a second time.
-                    coupon.DiscountValue = coupon.DiscountValue * _totalbasketquantitywithoutsubscriptions;
+                    discountValue = coupon.DiscountValue * _totalbasketquantitywithoutsubscriptions;
                 }
                 // A fixed discount is capped at the basket amount. The share for each item is then
                 // amt * cost / _basketAmount. For example, 20.00 off a 200.00 basket on a 50.00
                 // line gives 5.00.
-                decimal amt = coupon.DiscountValue > _basketAmount ? _basketAmount : coupon.DiscountValue;
+                decimal amt = discountValue > _basketAmount ? _basketAmount : discountValue;
                 if (amt == 0)
                     return 0.00m;
 
