@@ -977,7 +977,7 @@ namespace Jallavik.Cms.Commerce.Data
             {
                 using (DbConnection connection = isStandAlone ? this.GetInitializedDBConnection() : null)
                 {
-                    using (Command = this.GetInitializedDBCommand(isStandAlone ? connection : (DbConnection)transaction.Connection, Proc_Entry_UpdateArchive))
+                    using (Command = this.GetInitializedDBCommand(isStandAlone ? connection : (DbConnection)transaction.Connection, Proc_Entry_UpdateBuyable))
                     {
                         Command.Parameters.Add(this.InParameter("entryId", entryId, DbType.Int64, 8));
                         Command.Parameters.Add(this.InParameter("buyableBit", isBuyable, DbType.Boolean, 4));
