@@ -419,10 +419,10 @@ namespace Jallavik.Cms.Commerce.Data
                 {PaymentGatewayProperty.IsDefault,"gw_default" },
                 {PaymentGatewayProperty.UserId,"gw_userid"},
                 {PaymentGatewayProperty.Password,"password"},
-                {PaymentGatewayProperty.IsCustom,"jallavik_supported"},
+                {PaymentGatewayProperty.IsCustom,"(1 - jallavik_supported)"},
                 {PaymentGatewayProperty.CustomFieldOne,"spare_1"},
                 {PaymentGatewayProperty.CustomFieldTwo,"spare_2"},
-                {PaymentGatewayProperty.AllowsCreditCardPayments,"payment_options"},
+                {PaymentGatewayProperty.AllowsCreditCardPayments,"(payment_options & 1)"},
             };
         }
 
