@@ -98,6 +98,25 @@ namespace Jallavik.Cms.Commerce.Tests
         }
 
         [Fact]
+        public void AnAmountOffTheBasketIsSharedOverTheLinesByTheirCost()
+        {
+            // 15.00 off the 100.00 basket: 9.00 on the 60.00 line and 6.00 on the 40.00 line.
+            BasketCalculator calculator = Calculator(Coupon(27, EkEnumeration.CouponDiscountType.FixedAmount, 15));
+            calculator.Calculate();
+            Assert.Equal(15.00M, calculator.TotalCouponDiscount);
+            Assert.Equal(new[] { 51.00M, 34.00M }, calculator.AdjustedItems.Select(item => item.AdjustedTotal));
+
+            // 2.00 off each of the three units is 6.00, shared 3.60 and 2.40; the coupon still reads 2.00.
+            CouponData perUnit = Coupon(28, EkEnumeration.CouponDiscountType.FixedAmount, 2);
+            perUnit.AppliesToQuantity = true;
+            calculator = Calculator(perUnit);
+            calculator.Calculate();
+            Assert.Equal(6.00M, calculator.TotalCouponDiscount);
+            Assert.Equal(new[] { 56.40M, 37.60M }, calculator.AdjustedItems.Select(item => item.AdjustedTotal));
+            Assert.Equal(2.00M, perUnit.DiscountValue);
+        }
+
+        [Fact]
         public void NoShippingWithoutAShipToAddressOrAMethod()
         {
             BasketCalculator calculator = Calculator();
