@@ -46,26 +46,24 @@ namespace Jallavik.Cms.Commerce.KPI
                     endDate = DateTime.UtcNow.Date;
                     break;
                 case EkEnumeration.KPIPeriod.Last7Days:
-                    // Start 7 days ago, end one day later.
+                    // Start 7 days ago, end today.
                     startDate = DateTime.UtcNow.AddDays(-7).Date;
-                    // The end is one day after the start, so this covers one day, not seven. For
-                    // example, on the 10th it spans the 3rd to the 4th.
-                    endDate = startDate.AddDays(1);
+                    endDate = DateTime.UtcNow.Date;
                     break;
                 case EkEnumeration.KPIPeriod.LastMonth:
-                    // Start a month ago, end one day later.
+                    // Start a month ago, end today.
                     startDate = DateTime.UtcNow.AddMonths(-1).Date;
-                    endDate = startDate.AddDays(1);
+                    endDate = DateTime.UtcNow.Date;
                     break;
                 case EkEnumeration.KPIPeriod.Last3Months:
-                    // Start 3 months ago, end one day later.
+                    // Start 3 months ago, end today.
                     startDate = DateTime.UtcNow.AddMonths(-3).Date;
-                    endDate = startDate.AddDays(1);
+                    endDate = DateTime.UtcNow.Date;
                     break;
                 case EkEnumeration.KPIPeriod.LastYear:
-                    // Start a year ago, end one day later.
+                    // Start a year ago, end today.
                     startDate = DateTime.UtcNow.AddYears(-1).Date;
-                    endDate = startDate.AddDays(1);
+                    endDate = DateTime.UtcNow.Date;
                     break;
                 case EkEnumeration.KPIPeriod.ThisWeek:
                     // Start at the beginning of this week.
@@ -97,11 +95,9 @@ namespace Jallavik.Cms.Commerce.KPI
                     startDate = DateTime.UtcNow.AddDays(1 - DateTime.UtcNow.Date.Day).AddMonths(-1).Date;
                     break;
                 case EkEnumeration.KPIPeriod.LastFullQuarter:
-                    // Start on the first of the month 3 months ago, end a month later.
+                    // Start on the first of the month 3 months ago, end on the first of this month.
                     startDate = DateTime.UtcNow.AddDays(1 - DateTime.UtcNow.Date.Day).AddMonths(-3).Date;
-                    // The end is the 1st of the month two months back, so only the first of the
-                    // three months is covered.
-                    endDate = DateTime.UtcNow.Date.AddDays(1 - DateTime.UtcNow.Date.Day).Date.AddMonths(-2);
+                    endDate = DateTime.UtcNow.Date.AddDays(1 - DateTime.UtcNow.Date.Day).Date;
                     break;
                 case EkEnumeration.KPIPeriod.LastFullCalendarYear:
                     // Start on January 1 of last year, end on January 1 of this year.
