@@ -19,5 +19,15 @@ namespace Jallavik.Cms.Commerce.Tests
             Assert.Equal(today, kpi.GetEndDateForKPIPeriod(EkEnumeration.KPIPeriod.Last3Months));
             Assert.Equal(today, kpi.GetEndDateForKPIPeriod(EkEnumeration.KPIPeriod.LastYear));
         }
+
+        [Fact]
+        public void TheLastFullQuarterRunsThreeWholeMonths()
+        {
+            var kpi = new KPIManager();
+            DateTime thisMonth = new DateTime(DateTime.UtcNow.Year, DateTime.UtcNow.Month, 1);
+
+            Assert.Equal(thisMonth.AddMonths(-3), kpi.GetStartDateForKPIPeriod(EkEnumeration.KPIPeriod.LastFullQuarter));
+            Assert.Equal(thisMonth, kpi.GetEndDateForKPIPeriod(EkEnumeration.KPIPeriod.LastFullQuarter));
+        }
     }
 }
