@@ -279,6 +279,8 @@ namespace Jallavik.Cms.Commerce
             {
                 EkException.ThrowException(new CmsException("Cannot find payment gateway provider " + name));
             }
+            // Each manager takes its own instance, so one request's amount and order never reach another's.
+            _provider = PaymentProviderManager.GetProvider(name);
             // Get gateway data
             PaymentGatewayData gatewayData = GetGatewayData(name);
             // GatewayData is null if no database row matches name.
