@@ -72,8 +72,9 @@ Public Class CmsContentStrategy
 				If data.Path.Contains("_u") Then
 					' Scope activity to the WS folder in case we decide to add other folders under the Workspace folder
 					Dim indexWS As Integer = data.Path.IndexOf("_u")
+					Dim startWS As Integer = data.Path.LastIndexOf("/"c, indexWS) + 1
 					Dim scopeId As Long = 0
-					Long.TryParse(data.Path.Substring(0, indexWS), scopeId)
+					Long.TryParse(data.Path.Substring(startWS, indexWS - startWS), scopeId)
 					If scopeId > 0 Then
 						contentActivity.ScopeObjectId = scopeId
 						If ctUpdated Then
