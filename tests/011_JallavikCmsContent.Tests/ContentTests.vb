@@ -66,6 +66,15 @@ Public Class ContentTests
     End Sub
 
     <Fact>
+    Public Sub ContentInAMemberWorkspaceFolderIsScopedToThatMember()
+        Dim data As New ContentData() With {.Id = 7, .ContType = 1, .Path = "/Workspace/12_u/Documents/"}
+        Dim getActivity As MethodInfo = GetType(CmsContentStrategy).GetMethod("GetContentActivity", BindingFlags.NonPublic Or BindingFlags.Instance)
+        Dim activity As Activity.ActivityData = CType(getActivity.Invoke(New CmsContentStrategy(), New Object() {data, New EkRequestInformation()}), Activity.ActivityData)
+        Assert.Equal(12L, activity.ScopeObjectId)
+        Assert.Equal(11L, activity.ActivityTypeId)
+    End Sub
+
+    <Fact>
     Public Sub MenuAncestorReadPutsBackTheLanguageTheRequestHad()
         Dim ri As New EkRequestInformation()
         ri.OriginalLanguageId = 1033
