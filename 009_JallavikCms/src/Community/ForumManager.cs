@@ -161,7 +161,7 @@ namespace Jallavik.Cms.Community
                 // This is written even when no reply was found; TaskID is then whatever a new
                 // EkTask holds.
                 topic.Forums[0].Topics[0].LastMessageID = task.TaskID;
-                if (replyDetails[0] != null)
+                if (!string.IsNullOrEmpty(replyDetails[0]))
                 {
                     topic.Forums[0].Topics[0].LastPostedDate = dateCreated;
                 }
