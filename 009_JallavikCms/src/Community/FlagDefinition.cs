@@ -142,8 +142,8 @@ namespace Jallavik.Cms.Community
         #region GetItem
 
         /// <summary>
-        /// Reads through GetList with an Id filter, so the profile visibility check in GetList also
-        /// applies and a hidden result looks the same as a missing one.
+        /// Reads the data layer with an Id filter, as Update does; GetList would check the id as a
+        /// user id and report an existing definition missing.
         /// </summary>
         public FlagDefData GetItem(long id)
         {
@@ -153,7 +153,7 @@ namespace Jallavik.Cms.Community
                 Flag.FlagDefinitionCriteria criteria = new Flag.FlagDefinitionCriteria();
                 criteria.AddFilter(FlagDefinitionProperty.Id, CriteriaFilterOperator.EqualTo, id);
 
-                List<FlagDefData> flagDefinitionList = this.GetList(criteria);
+                List<FlagDefData> flagDefinitionList = this.flagDefinitionDal.GetList(criteria);
 
                 if (flagDefinitionList.Count > 0)
                 {
@@ -231,7 +231,7 @@ namespace Jallavik.Cms.Community
             try
             {
                 // Loading first means the permission rule follows the stored Hidden value; an id
-                // that is missing or not viewable returns silently without deleting.
+                // that is missing returns silently without deleting.
                 FlagDefData definitionData = this.GetItem(id);
                 if (definitionData != null)
                 {
