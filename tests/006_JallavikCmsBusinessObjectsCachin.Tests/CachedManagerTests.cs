@@ -1,9 +1,4 @@
 using System;
-using System.Collections.Generic;
-using System.Linq;
-using System.Reflection;
-using Jallavik.Cms.Common;
-using Jallavik.Cms.Settings.DxH;
 using Xunit;
 
 namespace Jallavik.Cms.BusinessObjects.Caching.Tests
@@ -11,11 +6,9 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Tests
     public class CachedManagerTests : IClassFixture<SiteDomain>
     {
         private readonly Site site;
-        private readonly SiteDomain siteDomain;
 
         public CachedManagerTests(SiteDomain siteDomain)
         {
-            this.siteDomain = siteDomain;
             site = siteDomain.Site;
             site.Reset();
         }
@@ -175,112 +168,17 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Tests
         [Fact]
         public void ADxHConnectionAndItsListAreReadAgainOnceTheConnectionIsUpdatedOrDeleted()
         {
-            DxHConnections connections = DxHConnections.In(siteDomain);
-            connections.Store(5, "LocalWordPress");
-            Assert.Equal("LocalWordPress", connections.Read(5));
-            Assert.Equal(new[] { "LocalWordPress" }, connections.ReadAll());
+            site.StoreDxHConnection(5, "LocalWordPress");
+            Assert.Equal("LocalWordPress", site.ReadDxHConnection(5));
+            Assert.Equal(new[] { "LocalWordPress" }, site.ReadDxHConnections());
 
-            connections.Rename(5, "DynamicsLocal");
-            Assert.Equal("DynamicsLocal", connections.Read(5));
-            Assert.Equal(new[] { "DynamicsLocal" }, connections.ReadAll());
+            site.RenameDxHConnection(5, "DynamicsLocal");
+            Assert.Equal("DynamicsLocal", site.ReadDxHConnection(5));
+            Assert.Equal(new[] { "DynamicsLocal" }, site.ReadDxHConnections());
 
-            connections.Delete(5);
-            Assert.Null(connections.Read(5));
-            Assert.Empty(connections.ReadAll());
-        }
-    }
-
-    /// <summary>
-    /// DxH connections read and written in the site's domain through the factory's connections,
-    /// whose business object (SQL Server in the site) is the store in memory below.
-    /// </summary>
-    public class DxHConnections : MarshalByRefObject
-    {
-        public static readonly List<DxHConnectionData> Stored = new List<DxHConnectionData>();
-        private readonly IDxHConnection connections = ObjectFactory.GetDxHConnection();
-
-        public DxHConnections()
-        {
-            Stored.Clear();
-            typeof(CacheService<IDxHConnection>).GetField("_service", BindingFlags.NonPublic | BindingFlags.Instance).SetValue(connections, new InMemoryDxHConnections());
-        }
-
-        public static DxHConnections In(SiteDomain siteDomain)
-        {
-            var domain = (AppDomain)typeof(SiteDomain).GetField("domain", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(siteDomain);
-            return (DxHConnections)domain.CreateInstanceAndUnwrap(typeof(DxHConnections).Assembly.FullName, typeof(DxHConnections).FullName);
-        }
-
-        /// <summary>Stores a connection as another server would: past this site's cache.</summary>
-        public void Store(long id, string name)
-        {
-            Stored.Add(new DxHConnectionData { Id = id, ConnectionName = name });
-        }
-
-        public string Read(long id)
-        {
-            DxHConnectionData connection = connections.GetItem(id);
-            return connection == null ? null : connection.ConnectionName;
-        }
-
-        public string[] ReadAll()
-        {
-            return connections.GetList(new DxHConnectionCriteria()).Select(c => c.ConnectionName).ToArray();
-        }
-
-        public void Rename(long id, string name)
-        {
-            DxHConnectionData connection = connections.GetItem(id);
-            connection.ConnectionName = name;
-            connections.Update(connection);
-        }
-
-        public void Delete(long id)
-        {
-            connections.Delete(id);
-        }
-    }
-
-    /// <summary>The DxH connections in memory (the site keeps them in SQL Server).</summary>
-    public class InMemoryDxHConnections : IDxHConnection
-    {
-        public EkRequestInformation RequestInformation { get; set; }
-
-        public DxHConnectionData Add(DxHConnectionData dxhConnectionData)
-        {
-            DxHConnections.Stored.Add(Copy(dxhConnectionData));
-            return dxhConnectionData;
-        }
-
-        public DxHConnectionData Update(DxHConnectionData dxhConnectionData)
-        {
-            DxHConnections.Stored[DxHConnections.Stored.FindIndex(c => c.Id == dxhConnectionData.Id)] = Copy(dxhConnectionData);
-            return dxhConnectionData;
-        }
-
-        public void Delete(long id)
-        {
-            DxHConnections.Stored.RemoveAll(c => c.Id == id);
-        }
-
-        public DxHConnectionData GetItem(long id)
-        {
-            return DxHConnections.Stored.Where(c => c.Id == id).Select(Copy).FirstOrDefault();
-        }
-
-        public List<DxHConnectionData> GetList(DxHConnectionCriteria criteria)
-        {
-            return DxHConnections.Stored.Select(Copy).ToList();
-        }
-
-        public List<DxHConnectionData> GetListRef(ref DxHConnectionCriteria criteria)
-        {
-            return GetList(criteria);
-        }
-
-        private static DxHConnectionData Copy(DxHConnectionData c)
-        {
-            return new DxHConnectionData { Id = c.Id, ConnectionName = c.ConnectionName };
+            site.DeleteDxHConnection(5);
+            Assert.Null(site.ReadDxHConnection(5));
+            Assert.Empty(site.ReadDxHConnections());
         }
     }
 }

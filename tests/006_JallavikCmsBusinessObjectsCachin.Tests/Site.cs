@@ -11,6 +11,7 @@ using Jallavik.Cms.Messaging;
 using Jallavik.Cms.Notifications;
 using Jallavik.Cms.Search;
 using Jallavik.Cms.Settings;
+using Jallavik.Cms.Settings.DxH;
 using Jallavik.Cms.Widget;
 using Microsoft.Practices.Unity.Configuration;
 
@@ -41,6 +42,7 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Tests
                 new[] { "Jallavik.Cms.Widget.WidgetSettingsModel, Jallavik.Cms.BusinessObjects", typeof(InMemoryWidgetSettings).FullName },
                 new[] { "Jallavik.Cms.BusinessObjects.Community.FavoriteManager, Jallavik.Cms.Community", typeof(InMemoryFavorites).FullName },
                 new[] { "Jallavik.Cms.Notifications.UserNotificationSetting, Jallavik.Cms.BusinessObjects", typeof(InMemoryNotificationSettings).FullName },
+                new[] { "Jallavik.Cms.BusinessObjects.Settings.DxH.DxHConnection, Jallavik.Cms.BusinessObjects", typeof(InMemoryDxHConnections).FullName },
             })
             {
                 string mapTo = "mapTo=\"" + inner[0] + "\"";
@@ -135,6 +137,7 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Tests
             InMemoryWidgetSettings.Settings.Clear();
             InMemoryFavorites.Favorites.Clear();
             InMemoryNotificationSettings.Settings.Clear();
+            InMemoryDxHConnections.Connections.Clear();
             TestRequestInfoProvider.PreviewMode = false;
             ObjectFactory.GetCacheManager().Clear();
         }
@@ -292,6 +295,35 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Tests
         public void DeleteNotificationSetting(long id)
         {
             ObjectFactory.GetUserNotificationSetting().Delete(id);
+        }
+
+        /// <summary>Stores a DxH connection as another server would: past this site's cache.</summary>
+        public void StoreDxHConnection(long id, string name)
+        {
+            InMemoryDxHConnections.Connections.Add(new DxHConnectionData { Id = id, ConnectionName = name });
+        }
+
+        public string ReadDxHConnection(long id)
+        {
+            DxHConnectionData connection = ObjectFactory.GetDxHConnection().GetItem(id);
+            return connection == null ? null : connection.ConnectionName;
+        }
+
+        public string[] ReadDxHConnections()
+        {
+            return ObjectFactory.GetDxHConnection().GetList(new DxHConnectionCriteria()).Select(c => c.ConnectionName).ToArray();
+        }
+
+        public void RenameDxHConnection(long id, string name)
+        {
+            DxHConnectionData connection = ObjectFactory.GetDxHConnection().GetItem(id);
+            connection.ConnectionName = name;
+            ObjectFactory.GetDxHConnection().Update(connection);
+        }
+
+        public void DeleteDxHConnection(long id)
+        {
+            ObjectFactory.GetDxHConnection().Delete(id);
         }
 
         private static IFavoriteManager Favorites(long userId)
@@ -598,6 +630,51 @@ namespace Jallavik.Cms.BusinessObjects.Caching.Tests
         private static UserNotificationSettingData Copy(UserNotificationSettingData s)
         {
             return new UserNotificationSettingData(s.Id, s.UserId, s.AgentId) { IsEnabled = s.IsEnabled };
+        }
+    }
+
+    /// <summary>The DxH connections in memory (the site keeps them in SQL Server).</summary>
+    public class InMemoryDxHConnections : IDxHConnection
+    {
+        public static readonly List<DxHConnectionData> Connections = new List<DxHConnectionData>();
+
+        public EkRequestInformation RequestInformation { get; set; }
+
+        public DxHConnectionData Add(DxHConnectionData dxhConnectionData)
+        {
+            Connections.Add(Copy(dxhConnectionData));
+            return dxhConnectionData;
+        }
+
+        public DxHConnectionData Update(DxHConnectionData dxhConnectionData)
+        {
+            Connections[Connections.FindIndex(c => c.Id == dxhConnectionData.Id)] = Copy(dxhConnectionData);
+            return dxhConnectionData;
+        }
+
+        public void Delete(long id)
+        {
+            Connections.RemoveAll(c => c.Id == id);
+        }
+
+        public DxHConnectionData GetItem(long id)
+        {
+            return Connections.Where(c => c.Id == id).Select(Copy).FirstOrDefault();
+        }
+
+        public List<DxHConnectionData> GetList(DxHConnectionCriteria criteria)
+        {
+            return Connections.Select(Copy).ToList();
+        }
+
+        public List<DxHConnectionData> GetListRef(ref DxHConnectionCriteria criteria)
+        {
+            return GetList(criteria);
+        }
+
+        private static DxHConnectionData Copy(DxHConnectionData c)
+        {
+            return new DxHConnectionData { Id = c.Id, ConnectionName = c.ConnectionName };
         }
     }
 }
