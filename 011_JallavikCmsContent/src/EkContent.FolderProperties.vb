@@ -106,7 +106,7 @@ Partial Public Class EkContent
 
       'Checking for if IsContentSearchable changed. Updating the inherited child folders 
       If Jallavik.Cms.Common.EkFunctions.DoesKeyExist(cFolder, "IsContentSearchableInherited") AndAlso Jallavik.Cms.Common.EkFunctions.DoesKeyExist(cOldFolder, "IsContentSearchableInherited") Then
-        If (cFolder.Item("IsContentSearchableInherited") And cFolder.Item("IsContentSearchableInherited") = False) And cOldFolder.Item("IsContentSearchableInherited") <> cFolder.Item("IsContentSearchableInherited") Then
+        If (Not cFolder.Item("IsContentSearchableInherited") And cFolder.Item("IsContentSearchableInherited") = False) And CBool(cOldFolder.Item("IsContentSearchableInherited")) <> cFolder.Item("IsContentSearchableInherited") Then
           Dim childfolders() As Jallavik.Cms.FolderData = Me.GetChildFolders(cFolder.Item("FolderID"), True, 0)
           For Each folderData As Jallavik.Cms.FolderData In childfolders
             If folderData.IsContentSearchableInherited Then
@@ -117,7 +117,7 @@ Partial Public Class EkContent
         End If
         ' Switching searchable inheritance on stores the parent's source, not the parent's ID,
         ' so the chain points at the folder that owns the setting.
-        If (cFolder.Item("IsContentSearchableInherited") And cFolder.Item("IsContentSearchableInherited") = True) And cOldFolder.Item("IsContentSearchableInherited") <> cFolder.Item("IsContentSearchableInherited") Then
+        If (cFolder.Item("IsContentSearchableInherited") And cFolder.Item("IsContentSearchableInherited") = True) And CBool(cOldFolder.Item("IsContentSearchableInherited")) <> cFolder.Item("IsContentSearchableInherited") Then
           Dim parentfolder As Jallavik.Cms.FolderData = Me.GetFolderById(nParentID)
           If cFolder.Item("IsContentSearchableInheritedFrom") IsNot Nothing Then
             cFolder.Remove("IsContentSearchableInheritedFrom")
